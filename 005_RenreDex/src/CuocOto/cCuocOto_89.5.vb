@@ -1,0 +1,8 @@
+Imports MiraLio
+Imports MiraLio.Interfaces
+
+Namespace CuocOto
+    Partial Public Class cCuocOto_89 : Inherits cBaseSheet : Implements iSoltaVex
+
+    End Class
+End Namespace

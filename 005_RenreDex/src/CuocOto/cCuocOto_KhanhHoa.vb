@@ -1,0 +1,381 @@
+Imports System
+Imports System.Drawing
+Imports Microsoft.VisualBasic
+Imports System.Data
+Imports System.Windows.Forms
+Imports MiraLio
+Imports RenreDex.Zendaria
+Imports MivaTix
+
+
+Namespace CuocOto
+
+
+Partial Public Class cCuocOto_KhanhHoa
+    Inherits cBaseSheet
+    Implements Interfaces.iSoltaVex
+
+    Private objHost As Interfaces.IHost
+    Public Sub Initialize(ByVal Host As Interfaces.IHost) Implements Interfaces.iSoltaVex.Initialize
+        objHost = Host
+    End Sub
+
+    Public Sub New()
+        MakeNew()
+    End Sub
+
+    Public Overloads Property Infos() As MiraLio.EtaData.StringHash Implements Interfaces.iSoltaVex.Infos
+        Get
+            Return _Infos
+        End Get
+        Set(ByVal value As MiraLio.EtaData.StringHash)
+            _Infos = value
+        End Set
+    End Property
+
+    Public Overloads Property Data() As DataTable Implements Interfaces.iSoltaVex.Data
+        Get
+            Return _Data
+        End Get
+        Set(ByVal value As DataTable)
+            _Data = value
+            'đặt khóa chính cho Data
+            If Not _Data Is Nothing Then
+                If (_Data.PrimaryKey Is Nothing OrElse _Data.PrimaryKey.Length <= 0) Then
+                    ' The key is set only when the table has none, so a key the caller already set
+                    ' is kept. Rows are then keyed by the "RowIndex" column, which the table must
+                    ' contain.
+                    _Data.PrimaryKey = New DataColumn() {_Data.Columns("RowIndex")}
+                End If
+            End If
+        End Set
+    End Property
+
+    Public Shadows Property DataRow(ByVal RowIndex As Integer) As DataRow Implements Interfaces.iSoltaVex.DataRow
+        Get
+            Return Me._DataRow(RowIndex)
+        End Get
+        Set(ByVal value As DataRow)
+            Me._DataRow(RowIndex) = value
+        End Set
+    End Property
+    Public Shadows ReadOnly Property RowCount() As Integer Implements Interfaces.iSoltaVex.RowCount
+        Get
+            Return Me._RowCount
+        End Get
+    End Property
+
+    Public Shadows ReadOnly Property LastRowIndex() As Integer Implements Interfaces.iSoltaVex.LastRowIndex
+        Get
+            Return Me._LastRowIndex
+        End Get
+    End Property
+
+    Public Function FillData() As Boolean Implements Interfaces.iSoltaVex.FillData
+        Return Me._FillData()
+    End Function
+
+    Public Function GetColWidths() As Integer() Implements Interfaces.iSoltaVex.GetColWidths
+        Return Me.ColWidths
+    End Function
+
+#Region "Bảng tính EventArgs của bảng tính"
+
+    Public Shadows Event CustomEvent As Interfaces.iSoltaVex.CustomEventEventHandler Implements Interfaces.iSoltaVex.CustomEvent
+    Public Event ToolBar_Item_SelectedIndexChanged As Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChangedEventHandler Implements Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChanged
+    Public Event ToolBar_Item_CheckedChanged As Interfaces.iSoltaVex.ToolBar_Item_CheckedChangedEventHandler Implements Interfaces.iSoltaVex.ToolBar_Item_CheckedChanged
+    Public Event ToolBar_Item_Click As Interfaces.iSoltaVex.ToolBar_Item_ClickEventHandler Implements Interfaces.iSoltaVex.ToolBar_Item_Click
+
+    Public Shadows Property RangeSelected As MiraLio.WelroVan.Range Implements Interfaces.iSoltaVex.RangeSelected
+
+    Public Shadows Event BeforeRangeSelectionChanged As Interfaces.iSoltaVex.BeforeRangeSelectionChangedEventHandler Implements Interfaces.iSoltaVex.BeforeRangeSelectionChanged
+    Public Shadows Event RangeSelectionChanged As Interfaces.iSoltaVex.RangeSelectionChangedEventHandler Implements Interfaces.iSoltaVex.RangeSelectionChanged
+#End Region
+
+
+#Region "hàm chung cho đối tượng"
+
+#Region "ROW HEIGHT"
+
+    Public Function Draw(Optional ByRef gr As System.Drawing.Graphics = Nothing) As Boolean Implements Interfaces.iSoltaVex.Draw
+        Return Me._Draw(gr, False)
+    End Function
+
+    Public Function Preview() As Bitmap Implements Interfaces.iSoltaVex.Preview
+        Dim bm As Bitmap
+        ' Landscape is read with True as the fallback given to ToBool. Both orientations use the
+        ' same two sizes, with width and height swapped.
+        If BrameNix.ToBool(Me.Infos("Landscape"), True) Then
+            bm = New Bitmap(1169, 827)
+        Else
+            bm = New Bitmap(827, 1169)
+        End If
+        Dim gr As Graphics = Graphics.FromImage(bm)
+        ' The second argument is True only here, so preview rendering differs from the on-screen
+        ' Draw call, which passes False.
+        Me._Draw(gr, True)
+        Return bm
+    End Function
+
+    Public Sub DisposeComponents() Implements Interfaces.iSoltaVex.DisposeComponents
+        Me._DisposeComponents()
+    End Sub
+
+    Public Sub Initialize_Controls() Implements Interfaces.iSoltaVex.Initialize_Controls
+        Me._Initialize_ToolBar()
+        Me._Initialize_CMS()
+    End Sub
+
+
+    Public Sub SetControls(ByVal zpic_Main As System.Windows.Forms.PictureBox, ByVal ztxt_Focus As System.Windows.Forms.TextBox, ByVal zcb_Focus As System.Windows.Forms.ComboBox, ByVal zVScrollBar1 As System.Windows.Forms.VScrollBar, ByVal zHScrollBar1 As System.Windows.Forms.HScrollBar, ByVal zCMS_Main As System.Windows.Forms.ContextMenuStrip, ByVal zpn_ToolBar As System.Windows.Forms.Panel, ByVal zpn_Bottom As System.Windows.Forms.Panel, ByVal zuFormulaBar1 As MiraLio.uFormulaBar) Implements Interfaces.iSoltaVex.SetControls
+        Me._SetControls(zpic_Main, ztxt_Focus, zcb_Focus, zVScrollBar1, zHScrollBar1, zCMS_Main, zpn_ToolBar, zpn_Bottom, zuFormulaBar1)
+    End Sub
+
+#Region "FormulaBar"
+    Private Sub uFormulaBar1_FormulaTextBox_GotFocus() Handles uFormulaBar1.FormulaTextBox_GotFocus
+
+    End Sub
+
+    ''' <summary>
+    ''' Each keystroke in the formula bar is copied into the cell editor, so the two stay in step
+    ''' while typing.
+    ''' </summary>
+    Private Sub uFormulaBar1_FormulaTextBox_Typing(ByVal txt As String) Handles uFormulaBar1.FormulaTextBox_Typing
+        Me.txt_Focus.Text = txt
+    End Sub
+
+    Private Sub uFormulaBar1_FormulaTextBox_Apply() Handles uFormulaBar1.FormulaTextBox_Apply
+        Me.txt_Focus.Focus()
+    End Sub
+
+    Private Sub uFormulaBar1_FormulaTextBox_Cancel() Handles uFormulaBar1.FormulaTextBox_Cancel
+        ' This always writes an empty string, so Cancel clears the formula bar rather than
+        ' restoring the cell's earlier text. Focus then returns to the cell editor.
+        Me.ShowValueInuFormulaBar()
+        Me.txt_Focus.Focus()
+    End Sub
+
+    Private Sub uFormulaBar1_SearchBox_Typing(ByVal txt As String) Handles uFormulaBar1.SearchBox_Typing
+
+    End Sub
+
+    Private Sub uFormulaBar1_FindNext(ByVal keyword As String) Handles uFormulaBar1.FindNext
+
+    End Sub
+
+    Private Sub uFormulaBar1_FindPrev(ByVal keyword As String) Handles uFormulaBar1.FindPrev
+
+    End Sub
+
+    Private Sub ShowValueInuFormulaBar()
+        Try
+            Dim s As String = ""
+            Me.uFormulaBar1.Formular = s
+        Catch ex As Exception
+            ' Errors are reported and swallowed, so a failure here never reaches the Cancel
+            ' handler.
+            BrameNix.mEEr.Report(ex, "ShowValueInuFormulaBar", "", Nothing)
+        End Try
+    End Sub
+
+#End Region
+
+#Region "UNDOREDO"
+    ''' <summary>
+    ''' Being Private, this is reachable only through an iSoltaVex reference, not through the class
+    ''' itself.
+    ''' </summary>
+    Private Property UnRedo() As MiraLio.EtaUnReDo.cEtaUnReDo Implements Interfaces.iSoltaVex.UnRedo
+        Get
+            Return Me._UnRedo
+        End Get
+        Set(ByVal value As MiraLio.EtaUnReDo.cEtaUnReDo)
+            Me._UnRedo = value
+        End Set
+    End Property
+
+    Public ReadOnly Property CanUndo() As Boolean Implements Interfaces.iSoltaVex.CanUndo
+        Get
+            ' The setter can store Nothing, so both Can* properties treat a missing history as
+            ' nothing to undo or redo.
+            If (Me._UnRedo Is Nothing) Then Return False
+
+            Return Me._UnRedo.CanUndo
+        End Get
+    End Property
+    Public ReadOnly Property CanRedo() As Boolean Implements Interfaces.iSoltaVex.CanRedo
+        Get
+            If (Me._UnRedo Is Nothing) Then Return False
+
+            Return Me._UnRedo.CanRedo
+        End Get
+    End Property
+    Public Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements Interfaces.iSoltaVex.Undo
+        Return _Undo(DrawWhenOK)
+    End Function
+    Public Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements Interfaces.iSoltaVex.Redo
+        Return _Redo(DrawWhenOK)
+    End Function
+
+    Private Function _Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean
+        ' Nothing means there is no step to take, and the method returns False without redrawing.
+        Dim uoIt As MiraLio.EtaUnReDo.cEtaUnReDoItem = _UnRedo.Undo
+        If uoIt Is Nothing Then Return False
+
+        ' True applies the item as an undo and False as a redo. The sheet is redrawn only after
+        ' the item was applied and DrawWhenOK is set.
+        If Me.FillEtaUnReDoItem(uoIt, True) Then
+            If DrawWhenOK = True Then
+                Dim gr As Drawing.Graphics = Nothing
+                Me.Draw(gr)
+            End If
+            Return True
+        End If
+        Return False
+    End Function
+    Private Function _Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean
+        Dim uoIt As MiraLio.EtaUnReDo.cEtaUnReDoItem = _UnRedo.Redo
+        If uoIt Is Nothing Then Return False
+
+        If Me.FillEtaUnReDoItem(uoIt, False) Then
+            If DrawWhenOK = True Then
+                Dim gr As Drawing.Graphics = Nothing
+                Me.Draw(gr)
+            End If
+            Return True
+        End If
+        Return False
+    End Function
+#End Region
+
+#End Region
+
+#Region "Khai bao trong bao gia"
+    Private MeLoadOK As Boolean = False
+
+    Private _UnRedo As New MiraLio.EtaUnReDo.cEtaUnReDo
+
+    Private CachTinhCuocOto As String = "Khánh Hòa"
+
+    ' Khai bao cot
+    Friend ColIndex_State As Integer = 0
+    ''' <summary>
+    ''' Column indexes run 0 to 30 in order, with no gaps or repeats. Inserting a column means
+    ''' shifting every index after it.
+    ''' </summary>
+    Friend ColIndex_STT As Integer = 1
+    Friend ColIndex_MSVT As Integer = 2
+    Friend ColIndex_TenVT As Integer = 3
+    Friend ColIndex_DVTinh As Integer = 4
+    Friend ColIndex_KLDonVi As Integer = 5
+
+    Friend ColIndex_BacHang As Integer = 6
+    Friend ColIndex_HSBacHang As Integer = 7
+    Friend ColIndex_NguonMua As Integer = 8
+    Friend ColIndex_PhuongTien As Integer = 9
+    Friend ColIndex_HSPhuongTien As Integer = 10
+    Friend ColIndex_LoaiDuong As Integer = 11
+    Friend ColIndex_CuLy As Integer = 12
+    Friend ColIndex_TongCuLy As Integer = 13
+    Friend ColIndex_CuocCoBan As Integer = 14
+    Friend ColIndex_CuocSauThue As Integer = 15
+    Friend ColIndex_CuocTruocThue As Integer = 16
+    Friend ColIndex_DMNCBocDo As Integer = 17
+    Friend ColIndex_CuocNangHa As Integer = 18
+    Friend ColIndex_ThanhTienBocDo As Integer = 19
+    Friend ColIndex_GiaTB As Integer = 20
+    Friend ColIndex_DMHaoHut As Integer = 21
+    Friend ColIndex_TTHaoHut As Integer = 22
+    Friend ColIndex_ChiPhiKhac As Integer = 23
+
+    ''' <summary>
+    ''' TongCuoc is the last cost column. Everything from Nhom on holds row bookkeeping, not freight
+    ''' figures.
+    ''' </summary>
+    Friend ColIndex_TongCuoc As Integer = 24
+    Friend ColIndex_Nhom As Integer = 25
+    Friend ColIndex_RowStyle As Integer = 26
+    Friend ColIndex_RowIndex As Integer = 27
+    Friend ColIndex_Height As Integer = 28
+    Friend ColIndex_LastTime As Integer = 29
+    Friend ColIndex_MoreInfo As Integer = 30
+
+#End Region
+
+#Region "Khai bao trong bang tinh chuoc oto"
+
+    Private Lock_cb_DSBangCuoc_SelectedIndexChanged As Boolean = False
+
+    Friend RowMaps As Collections.Hashtable
+    Private VTDaTinhCuoc As New Collections.Hashtable
+
+    Private OldHMIndex As Integer = 0
+
+    Dim _VLCount As Integer = 0
+    Dim _DSVLs As New Collections.Hashtable
+    Dim _BangCuoc As New RenreDex.Zendaria.EtaData.cNoiSuyCuoc89
+    Dim BacHangs As New Collections.Hashtable
+    Dim BacHangsArr() As String
+    Dim PhuongTiens As New Collections.Hashtable
+    Dim PhuongTiensArr() As String
+    Dim LoaiDuongs As New Collections.Hashtable
+    Dim LoaiDuongsArr() As String
+
+    Public txt_TieuDeBang As String = "BẢNG TÍNH CƯỚC VẬN CHUYỂN VẬT LIỆU BẰNG Ô TÔ"
+    Public txt_LuongNCBocXep As String = "Lương nhân công bốc xếp: "
+    Public txt_ThueVAT As String = "Thuế VAT:"
+    Public txt_HSDieuChinhGiaCuoc As String = "Hệ số điều chỉnh giá cước:"
+    Public txt_TieuDeCot() As String
+#End Region
+
+#Region "Khai bao trong bang tinh"
+    Public Lock_cb_Focus_SelectedIndexChanged As Boolean = False
+
+    Private FrontX As Integer = -1
+    Private MouseDownColumn As Integer = -1
+    Private MouseDownColumnLeft As Integer
+    Private GridRec As Drawing.Rectangle
+
+    Private _ViewDataRowCount As Integer
+    Friend LastViewColumn As Integer = -1
+    Friend LastVisibleColumn As Integer = -1
+
+    Friend ViewDataRowCountMax As Integer = 10
+
+
+    'Các Brush thường dùng
+    Friend ColumnTitleBGBrush As New System.Drawing.SolidBrush(AppMain.ColumnTitleBackColor)
+    Friend EnableCellBrush As New System.Drawing.SolidBrush(AppMain.EnableCellColor)
+    Friend ErrorCellBrush As New System.Drawing.SolidBrush(AppMain.ErrorCellColor)
+    ''' <summary>
+    ''' Unlike the other brushes, this grey is fixed and does not follow the AppMain colour
+    ''' settings.
+    ''' </summary>
+    Friend DisableCellBrush As New System.Drawing.SolidBrush(System.Drawing.Color.FromArgb(214, 214, 214))
+    Dim _IsEditing As Boolean = False
+    Dim BeginEditValue As String
+    Dim Lock_VScrollBar1_ValueChanged As Boolean = False
+    Dim Lock_HScrollBar1_ValueChanged As Boolean = False
+
+
+
+    Friend StartSelectedCell As New MiraLio.WelroVan.Range(-1, -1, 1, 1)
+    Dim MouseDownPoint As New System.Drawing.Point
+    Dim MouseMode As String = ""
+
+#End Region
+
+#End Region
+
+    ''' <summary>
+    ''' All three charge groups default to included, so loading and unloading, losses and other
+    ''' charges are counted unless switched off.
+    ''' </summary>
+    Friend CoTinhChiPhiBocDo As Boolean = True
+    Friend CoTinhHaoHut As Boolean = True
+    Friend CoTinhChiPhiKhac As Boolean = True
+
+End Class
+
+
+End Namespace

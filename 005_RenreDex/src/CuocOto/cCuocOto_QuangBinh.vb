@@ -1,0 +1,387 @@
+Imports System.Runtime.InteropServices
+Imports System.ComponentModel
+Imports MiraLio.EtaData
+Imports MiraLio.EtaData.Statics
+Imports RenreDex.Zendaria.EtaData
+Imports MiraLio
+Imports BrameNix
+Imports BrameNix.Converts
+Imports BrameNix.Dates
+Imports MiraLio.EtaUnReDo
+Imports MiraLio.ExcelCells
+Imports MiraLio.WelroVan
+Imports MiraLio.ThuVienVatLieu
+Imports RenreDex.UCs
+Imports FenveVia
+Imports DalleRa.ExcelIO.Consts
+Imports DalleRa.ExcelIO.Utils
+Imports UnRARNET
+Imports MiraLio.EtaWebRequest
+Imports MiraLio.Interfaces
+Imports Newtonsoft.Json.Linq
+Imports Newtonsoft.Json
+Imports System.ComponentModel.Design
+
+Namespace CuocOto
+Partial Public Class cCuocOto_QuangBinh
+    Inherits MiraLio.cBaseSheet
+    Implements iSoltaVex
+    Private objHost As IHost
+    Public Shadows Sub Initialize(Host As IHost) Implements iSoltaVex.Initialize
+        objHost = Host
+    End Sub
+    Public Shadows Event CustomEvent As iSoltaVex.CustomEventEventHandler Implements iSoltaVex.CustomEvent
+    Public Shadows Event ToolBar_Item_SelectedIndexChanged As iSoltaVex.ToolBar_Item_SelectedIndexChangedEventHandler Implements iSoltaVex.ToolBar_Item_SelectedIndexChanged
+    Public Shadows Event ToolBar_Item_CheckedChanged As iSoltaVex.ToolBar_Item_CheckedChangedEventHandler Implements iSoltaVex.ToolBar_Item_CheckedChanged
+    Public Shadows Event ToolBar_Item_Click As iSoltaVex.ToolBar_Item_ClickEventHandler Implements iSoltaVex.ToolBar_Item_Click
+
+    Public Property RangeSelected As Range Implements iSoltaVex.RangeSelected
+    Public Shadows Event BeforeRangeSelectionChanged As iSoltaVex.BeforeRangeSelectionChangedEventHandler Implements iSoltaVex.BeforeRangeSelectionChanged
+    Public Shadows Event RangeSelectionChanged As iSoltaVex.RangeSelectionChangedEventHandler Implements iSoltaVex.RangeSelectionChanged
+
+    Private _UnRedo As cEtaUnReDo = New cEtaUnReDo
+    ''' <summary>
+    ''' This sheet always uses this province's freight rules.
+    ''' </summary>
+    Private CachTinhCuocOto As String = "Quảng Bình"
+    Private MeLoadOK As Boolean = False
+    'Dinh nghia cac cot
+    Friend ColIndex_State As Integer = 0
+    Friend ColIndex_STT As Integer = 1
+    Friend ColIndex_MSVT As Integer = 2
+    Friend ColIndex_TenVT As Integer = 3
+    Friend ColIndex_DVTinh As Integer = 4
+    Friend ColIndex_KLDonVi As Integer = 5
+    Friend ColIndex_BacHang As Integer = 6
+    Friend ColIndex_HSBacHang As Integer = 7
+    Friend ColIndex_NguonMua As Integer = 8
+    Friend ColIndex_GiaMua As Integer = 9
+    Friend ColIndex_TyLeKL As Integer = 10
+    Friend ColIndex_PhuongTien As Integer = 11
+    Friend ColIndex_HSPhuongTien As Integer = 12
+    Friend ColIndex_LoaiDuong As Integer = 13
+    Friend ColIndex_CuLy As Integer = 14
+    Friend ColIndex_TongCuLy As Integer = 15
+    Friend ColIndex_CuocCoBan As Integer = 16
+    Friend ColIndex_CPKhac As Integer = 17
+    Friend ColIndex_ThanhTienVC As Integer = 18
+    Friend ColIndex_TongChiPhiVC As Integer = 19
+
+    ''' <summary>
+    ''' The TC_ columns hold loading and loss costs for delivery to the foot of the works. The HT_
+    ''' columns from 79 repeat the same idea for carrying on to the site.
+    ''' </summary>
+    Friend ColIndex_TC_DMBocXep As Integer = 20
+    Friend ColIndex_TC_TTBocXep As Integer = 21
+    Friend ColIndex_TC_DMHaoHut As Integer = 22
+    Friend ColIndex_TC_TTHaoHut As Integer = 23
+    Friend ColIndex_TC_TongCP As Integer = 24
+    Friend ColIndex_GiaVLDenChanCT As Integer = 25
+    Friend ColIndex_GiaVLBQDenChanCT As Integer = 26
+
+    Friend ColIndex_HT_DMBocXep As Integer = 27
+    Friend ColIndex_HT_TTBocXep As Integer = 28
+    Friend ColIndex_HT_DMHaoHut As Integer = 29
+    Friend ColIndex_HT_TTHaoHut As Integer = 30
+    Friend ColIndex_HT_HinhThuc As Integer = 31
+    Friend ColIndex_HT_CuLy As Integer = 32
+    Friend ColIndex_HT_DM10mDau As Integer = 33
+    Friend ColIndex_HT_DM10mTiep As Integer = 34
+    Friend ColIndex_HT_ThanhTien As Integer = 35
+    Friend ColIndex_HT_CongCP As Integer = 36
+    Friend ColIndex_GiaVLDenHT As Integer = 37
+
+    ''' <summary>
+    ''' Columns from here to 43 hold grouping, row style, row key, height, timestamp and extra info.
+    ''' They have zero width in OrgColWidths, so they are stored but never shown.
+    ''' </summary>
+    Friend ColIndex_Nhom As Integer = 38
+    Friend ColIndex_RowStyle As Integer = 39
+    Friend ColIndex_RowIndex As Integer = 40
+    Friend ColIndex_Height As Integer = 41
+    Friend ColIndex_LastTime As Integer = 42
+    Friend ColIndex_MoreInfo As Integer = 43
+
+#Region "Cac Object tren Form"
+    'ComboBoxs
+
+    Private Lock_cb_DSBangCuoc_SelectedIndexChanged As Boolean = False
+    'Menu chuot phai
+
+    Friend RowMaps As Hashtable
+    Private VTDaTinhCuoc As Hashtable = New Hashtable
+    Private OldHMIndex As Integer = 0
+
+    'Cac danh muc
+    Private _VLCount As Integer = 0
+    Private _DSVLs As Hashtable = New Hashtable
+    Private _BangCuoc As cNoiSuyCuoc89 = New cNoiSuyCuoc89
+
+    Private BacHangs As Hashtable = New Hashtable
+    Private BacHangsArr() As String
+    Private PhuongTiens As Hashtable = New Hashtable
+    Private PhuongTiensArr() As String
+    Private LoaiDuongs As Hashtable = New Hashtable
+    Private LoaiDuongsArr() As String
+    ''' <summary>
+    ''' This is the fixed list of on-site carrying modes, offered for the HT_HinhThuc column.
+    ''' </summary>
+    Private HT_HinhThucsArr() As String = New String() {"Gánh vác bộ", "PT thô sơ"}
+
+    Public txt_TieuDeBang As String = "BẢNG TÍNH GIÁ VẬT LIỆU ĐẾN HIỆN TRƯỜNG XÂY DỰNG CÔNG TRÌNH"
+    Public txt_LuongNCBocXep As String = "Lương nhân công bốc xếp: "
+    Public txt_ThueVAT As String = "Thuế VAT:"
+    Public txt_HSDieuChinhGiaCuoc As String = "Hệ số điều chỉnh giá cước:"
+    Public txt_TieuDeCot() As String
+    Public Lock_cb_Focus_SelectedIndexChanged As Boolean = False
+
+    ''' <summary>
+    ''' A value of -1 means no column-border drag is in progress.
+    ''' </summary>
+    Private FrontX As Integer = -1
+    Private MouseDownColumn As Integer = -1, MouseDownColumnLeft As Integer
+    Private GridRec As Rectangle
+
+    Private _ViewDataRowCount As Integer
+    Friend LastViewColumn As Integer = -1, LastVisibleColumn As Integer = -1, ViewDataRowCountMax As Integer = 10
+    Friend ColumnTitleBGBrush As SolidBrush = New SolidBrush(AppMain.ColumnTitleBackColor)
+    Friend EnableCellBrush As SolidBrush = New SolidBrush(AppMain.EnableCellColor)
+    Friend ErrorCellBrush As SolidBrush = New SolidBrush(AppMain.ErrorCellColor)
+    Friend DisableCellBrush As SolidBrush = New SolidBrush(Color.FromArgb(214, 214, 214))
+
+    ''' <summary>
+    ''' There is one width per column index, 0 through 43, so this array must grow or shrink with
+    ''' the ColIndex list above. A width of 0 hides column 0 (State) and columns 38–43, which are
+    ''' bookkeeping fields.
+    ''' </summary>
+    Private OrgColWidths() As Integer = New Integer() {0, 35, 60, 133, 57, 48, 43, 45, 61, 77, 41, 90, 44, 48, 36, 42, 47, 54, 51, 55, 38, 50, 47, 50, 53, 71, 72, 41, 50, 45, 48, 89, 32, 39, 42, 49, 50, 61, 0, 0, 0, 0, 0, 0}
+
+    Private _IsEditing As Boolean = False
+    Private BeginEditValue As String
+    Private Lock_VScrollBar1_ValueChanged As Boolean = False
+    Private Lock_HScrollBar1_ValueChanged As Boolean = False
+    ''' <summary>
+    ''' A row and column of -1 mean no anchor cell has been chosen yet for a range selection.
+    ''' </summary>
+    Friend StartSelectedCell As New Range(-1, -1, 1, 1)
+
+    Private MouseDownPoint As New Point
+    Private MouseMode As String = ""
+#End Region
+#Region "Constructor"
+    Public Sub New()
+        MakeNew()
+
+    End Sub
+
+#End Region
+
+
+#Region "Properties"
+    Public Shadows Property Infos() As StringHash Implements iSoltaVex.Infos
+        Get
+            Return _Infos
+        End Get
+        Set(ByVal value As StringHash)
+            _Infos = value
+        End Set
+    End Property
+
+    Public Shadows Property Data() As DataTable Implements iSoltaVex.Data
+        Get
+            Return _Data
+        End Get
+        Set(ByVal value As DataTable)
+            _Data = value
+            If Not _Data Is Nothing Then
+                ' The key is checked for both Nothing and an empty array, because a table can
+                ' report either when no key is set.
+                If (_Data.PrimaryKey Is Nothing) OrElse (_Data.PrimaryKey.Length <= 0) Then
+                    ' The key is added only when the table has none, so a key the caller already
+                    ' set is kept. Setting it requires a "RowIndex" column whose values are unique
+                    ' and non-null; duplicate or missing values make the assignment throw.
+                    _Data.PrimaryKey = New DataColumn() {_Data.Columns("RowIndex")}
+                End If
+            End If
+        End Set
+    End Property
+
+    Public Shadows Property DataRow(ByVal RowIndex As Integer) As DataRow Implements iSoltaVex.DataRow
+        'Tra ve Dong thu i cua Data
+        Get
+            Return _DataRow(RowIndex)
+        End Get
+        Set(ByVal value As DataRow)
+            _DataRow(RowIndex) = value
+        End Set
+    End Property
+
+    Public Shadows ReadOnly Property RowCount() As Integer Implements iSoltaVex.RowCount
+        Get
+            Return _RowCount
+        End Get
+    End Property
+
+    Public Shadows ReadOnly Property LastRowIndex() As Integer Implements iSoltaVex.LastRowIndex
+        'Cung cap gia tri RowIndex cuoi cung
+        Get
+            Return _LastRowIndex
+        End Get
+    End Property
+
+    Public Function FillData() As Boolean Implements iSoltaVex.FillData
+        Return _FillData()
+    End Function
+
+    Public Shadows Function GetColWidths() As Integer()
+        Return ColWidths
+    End Function
+#End Region
+
+    Public Shadows Function Draw(Optional ByRef gr As Graphics = Nothing) As Boolean Implements iSoltaVex.Draw
+        ' When gr is left as Nothing, the Nothing is passed on to _Draw unchanged.
+        Return _Draw(gr, False)
+    End Function
+
+    Public Shadows Function Preview() As System.Drawing.Bitmap Implements iSoltaVex.Preview
+        ' Tao bitmap de ve len do
+        Dim ImgWidth As Integer
+        ' Sizes match A4 paper at 100 pixels per inch (8.27 × 11.69 in). Landscape gives 1169 ×
+        ' 827 and portrait gives 827 × 1169.
+        If Converts.ToBool(Infos("Landscape", basePrinter), True) = True Then
+            ImgWidth = 1169
+        Else
+            ImgWidth = 827
+        End If
+
+        Dim ImgHeight As Integer
+        ' Height is taken from the chosen width so the two sides always swap together. Changing
+        ' one size without the other would distort the page.
+        If ImgWidth = 1169 Then ImgHeight = 827 Else ImgHeight = 1169
+        Dim PreviewBm As Bitmap = New System.Drawing.Bitmap(ImgWidth, ImgHeight)
+
+        Dim PreviewGr As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(PreviewBm)
+        ' The True flag draws in preview mode, whereas Draw passes False for on-screen painting.
+        ' The caller receives the bitmap and must dispose of it.
+        _Draw(PreviewGr, True)
+        Return PreviewBm
+    End Function
+
+    Public Shadows Sub DisposeComponents() Implements iSoltaVex.DisposeComponents
+        _DisposeComponents()
+    End Sub
+
+#Region "Menu Ngu canh"
+
+    Public Shadows Sub Initialize_Controls() Implements iSoltaVex.Initialize_Controls
+        _Initialize_ToolBar()
+        _Initialize_CMS()
+
+    End Sub
+    Public Shadows Sub SetControls(ByVal zpic_Main As PictureBox, ByVal ztxt_Focus As TextBox, ByVal zcb_Focus As ComboBox, ByVal zVScrollBar1 As VScrollBar, ByVal zHScrollBar1 As HScrollBar, ByVal zCMS_Main As ContextMenuStrip, ByVal zpn_ToolBar As Panel, ByVal zpn_Bottom As Panel, ByVal zuFormulaBar1 As MiraLio.uFormulaBar) Implements iSoltaVex.SetControls
+        _SetControls(zpic_Main, ztxt_Focus, zcb_Focus, zVScrollBar1, zHScrollBar1, zCMS_Main, zpn_ToolBar, zpn_Bottom, zuFormulaBar1)
+
+    End Sub
+
+    Private Sub uFormulaBar1_FormulaTextBox_GotFocus() Handles uFormulaBar1.FormulaTextBox_GotFocus
+    End Sub
+
+    Private Sub uFormulaBar1_FormulaTextBox_Typing(ByVal txt As String) Handles uFormulaBar1.FormulaTextBox_Typing
+        ' Text typed in the formula bar is mirrored into the hidden editor box, so the edit goes
+        ' through the same path as typing in the cell.
+        txt_Focus.Text = txt
+    End Sub
+
+    Private Sub uFormulaBar1_FormulaTextBox_Apply() Handles uFormulaBar1.FormulaTextBox_Apply
+        ' Returning focus to the editor box applies the typed value the same way a normal cell
+        ' edit would.
+        txt_Focus.Focus()
+    End Sub
+
+    Private Sub uFormulaBar1_FormulaTextBox_Cancel() Handles uFormulaBar1.FormulaTextBox_Cancel
+        ' The bar is refilled before focus returns, so the cancelled text is thrown away.
+        Call ShowValueInuFormulaBar()
+        txt_Focus.Focus()
+    End Sub
+
+    Private Sub uFormulaBar1_SearchBox_Typing(ByVal txt As String) Handles uFormulaBar1.SearchBox_Typing
+
+    End Sub
+
+    Private Sub uFormulaBar1_FindNext(ByVal keyword As String) Handles uFormulaBar1.FindNext
+
+    End Sub
+
+    Private Sub uFormulaBar1_FindPrev(ByVal keyword As String) Handles uFormulaBar1.FindPrev
+    End Sub
+
+    Private Sub ShowValueInuFormulaBar()
+        Try
+            Dim txt As String = ""
+
+            uFormulaBar1.Formular = txt
+
+        Catch ex As Exception
+            mEEr.Report(ex, "ShowValueInuFormulaBar", "", Nothing)
+        End Try
+    End Sub
+#End Region
+
+#Region "Ghi DB, Hunt, Undo, Redo"
+
+    Private Property UnRedo As MiraLio.EtaUnReDo.cEtaUnReDo
+        Get
+            Return _UnRedo
+        End Get
+        Set(ByVal value As MiraLio.EtaUnReDo.cEtaUnReDo)
+            _UnRedo = value
+        End Set
+    End Property
+
+    Public ReadOnly Property CanUndo() As Boolean Implements iSoltaVex.CanUndo
+        Get
+            ' The UnRedo setter can store Nothing, so this reports False instead of failing.
+            If _UnRedo Is Nothing Then Return False
+            Return _UnRedo.CanUndo
+        End Get
+    End Property
+
+    Public ReadOnly Property CanRedo() As Boolean Implements iSoltaVex.CanRedo
+        Get
+            ' Same guard as CanUndo, for the case where the history has been replaced by Nothing.
+            If _UnRedo Is Nothing Then Return False
+            Return _UnRedo.CanRedo
+        End Get
+    End Property
+
+
+    Public Shadows Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements iSoltaVex.Undo
+        Return _Undo(DrawWhenOK)
+    End Function
+
+    Public Shadows Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements iSoltaVex.Redo
+        Return _Redo(DrawWhenOK)
+    End Function
+
+    Private Overloads Function _Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean
+        'Lay The huy bo hanh dong vua dc thuc hien ra
+        Dim zUndoAction As MiraLio.EtaUnReDo.cEtaUnReDoItem = _UnRedo.Undo
+
+        'Roi Fill lai
+        If zUndoAction Is Nothing Then Return False
+
+        ' True tells FillEtaUnReDoItem that the item is being applied as an undo.
+        If FillEtaUnReDoItem(zUndoAction, True) = True Then
+            ' Redraw happens only after the item was filled successfully. Callers that undo
+            ' several steps can pass False and draw once at the end.
+            If DrawWhenOK = True Then Draw()
+            Return True
+        Else
+            Return False
+        End If
+
+    End Function
+#End Region
+
+End Class
+End Namespace

@@ -1,0 +1,566 @@
+Option Strict Off
+Option Explicit On
+
+
+Imports BrameNix
+
+Imports MiraLio
+Imports DalleRa.ExcelIO
+Imports RenreDex.SG.mSGFunctions
+Imports SpreadsheetGear
+
+Namespace ExportExcel_QT
+    Partial Module mExport_ChietTinh
+
+
+#Region "Giao Thong"
+
+        Private Function Write_ChietTinh_HM_ChietTinhNgang_HSDCDoc(ByVal HMData As cHMData, ByVal iHMIndex As Integer, ByVal WBV As SpreadsheetGear.Windows.Forms.WorkbookView, ByVal WS As IWorksheet, ByRef RowIndex As Integer) As Boolean
+            Dim ldtrtinx As Integer
+            Dim cvtlkeyindex As Integer
+            Try
+                With WS
+
+                    ' When there is no grid or the grid has no rows, one row is skipped and
+                    ' nothing is written for this item.
+                    Dim GridChietTinh As DataTable = HMData.Datas("GridChietTinh")
+                    If GridChietTinh Is Nothing Then
+                        RowIndex += 1
+                        Return False
+                    End If
+                    If GridChietTinh.Rows.Count = 0 Then
+                        RowIndex += 1
+                        Return False
+                    End If
+
+                    .Range("C8:D8").EntireColumn.NumberFormat = "General"
+
+                    Dim r As MiraLio.WelroVan.Range = New MiraLio.WelroVan.Range(-1, -1, 0, 0)
+                    Dim s As String
+                    Dim PR_Nhom As String = ""
+                    Dim CR_Nhom As String = ""
+                    Dim AS_START As String()
+
+                    ' Rows are ordered by the RowIndex column, which is the same numbering
+                    ' ldrowindex uses for rebasing.
+                    Dim rZ As DataRow() = GridChietTinh.Select("", "RowIndex")
+                    Dim iHMStartRowIndex As Integer = RowIndex
+                    Dim bcvrow As Integer = -1
+                    Dim ldrowindex As Integer = -1
+                    Dim bcvend As Integer = 0
+                    Dim rCV As DataRow = Nothing
+
+                    Dim MSCV_CV As String = ""
+                    Dim ThanhPhanHP_CV As String = ""
+                    Dim MSVT_Row As String
+                    Dim DVTinh_CV As String = ""
+                    Dim DGTongHop_CV As Double
+
+                    Dim HSKH_rowindex As Integer = -1
+                    Dim TLRows As String = ""
+                    Dim gmrrs As Integer = -1
+                    Dim ptvtdx As Integer = -1
+                    Dim TLRowIndex As Integer = -1
+                    Dim HSKH_key As String = ""
+                    Dim cvtlkeyindexofbccv As Integer = -1
+                    Dim NhomM As String = ""
+                    Dim nhnvlrw1 As Integer = -1
+                    Dim NhomM_GTxr As String = ""
+                    Dim NhomM_Lairxr As String = ""
+                    Dim NhomM_NLxr As String = ""
+                    Dim nhomvl_rowindex As Integer = -1
+                    Dim nhomvlp_rowindex As Integer = -1
+                    Dim nhomnc_rowindex As Integer = -1
+                    Dim nhomm_rowindex As Integer = -1
+
+                    For i As Integer = 0 To rZ.Length - 1 Step 1
+                        PR_Nhom = CR_Nhom
+                        CR_Nhom = rZ(i)("Nhom")
+
+                        ldrowindex = rZ(i)("RowIndex")
+
+                        MSVT_Row = rZ(i)("MSVT")
+
+                        For j As Integer = 0 To 18 Step 1
+                            r = New MiraLio.WelroVan.Range(1, 1, ToStr(rZ(i)(j), ""))
+                            s = r.Value
+                            If j = 3 Then s = "'" & s
+                            .Cells(RowIndex, j).Value = s
+                        Next
+
+                        ' rCV is set here, before the Select below, so it already holds this CV
+                        ' row when EndCV is called in the CV case. CV rows show the column C value
+                        ' in D, and column C is hidden at the end.
+                        If CR_Nhom = "CV" Then
+                            rCV = rZ(i)
+                            s = rZ(i)(2)
+                            r.FromStr(1, 1, s)
+                            .Cells(RowIndex, 3).Value = r.Value
+                        End If
+
+                        ' Column J formulas in the grid are written against the grid's own row
+                        ' numbers, so each recognised pattern is rebuilt for this sheet. Sheet row
+                        ' numbers here are RowIndex + 1 because Cells is zero-based and A1
+                        ' references are one-based.
+                        s = rZ(i)(9)
+                        r.FromStr(1, 1, s)
+                        s = r.Formula
+                        If s = "" Then
+                            .Cells(RowIndex, 9).Value = r.Value
+                        ElseIf s.ToUpper.StartsWith("=PRODUCT(G") Then
+                            ' A PRODUCT that points at the 'Giá ca máy' sheet is written as its
+                            ' stored value and is not rebuilt.
+                            If s.Contains("'Giá ca máy'") Then
+                                .Cells(RowIndex, 9).Value = r.Value
+                            Else
+                                .Cells(RowIndex, 9).Formula = "=PRODUCT(G" & RowIndex + 1 & ";H" & RowIndex + 1 & ";I" & RowIndex + 1 & ")"
+                            End If
+                        ElseIf s.ToUpper.StartsWith("=G") And s.ToUpper.Contains("*H") Then
+                            .Cells(RowIndex, 9).Formula = "=G" & RowIndex + 1 & "*H" & RowIndex + 1
+                        ElseIf s.ToUpper.StartsWith("=J") And s.ToUpper.Contains("*G") Then
+                            s = s.Substring(2, s.IndexOf("*") - 2)
+                            ' A "=J5*G21" pattern keeps the referenced J row at the same distance
+                            ' from this row as in the grid. With ldrowindex 20 the distance is 15,
+                            ' so at RowIndex 50 the formula becomes =J35*G51.
+                            s = ldrowindex - ToInt(s, 0)
+
+                            .Cells(RowIndex, 9).Formula = "=J" & RowIndex - s & "*G" & RowIndex + 1
+                        ElseIf s.ToUpper.StartsWith("=J") And IsInt(s.Substring(2)) Then
+                            ' A bare J reference is shifted by RowIndex - ldrowindex. With =J12,
+                            ' ldrowindex 15 and RowIndex 40, the result is =J37.
+                            s = ToInt(s.Substring(2), 0) - ldrowindex
+                            s = "=J" & RowIndex + s
+                            .Cells(RowIndex, 9).Formula = s
+                        ElseIf s.ToUpper.StartsWith("=SUM(J") Then
+                            s = s.Substring(6)
+                            s = s.Replace(")", "")
+                            s = s.Replace("J", "")
+                            AS_START = Split(s, ":")
+                            ' Both ends of the SUM shift by the same amount. =SUM(J3:J7) with
+                            ' ldrowindex 10 at RowIndex 30 becomes =SUM(J23:J27).
+                            s = "=SUM(J" & RowIndex + ToInt(AS_START(0), 0) - ldrowindex & ":J" & RowIndex + ToInt(AS_START(1), 0) - ldrowindex & ")"
+
+                            .Cells(RowIndex, 9).Formula = s
+                        Else
+                            ' Any other content, constants included, is assigned as a formula
+                            ' string as it stands.
+                            .Cells(RowIndex, 9).Formula = r.Value
+                        End If
+
+                        Select Case CR_Nhom
+                            Case "TH"
+                                Dim rMerge As IRange
+
+                                rMerge = .Range(RowIndex, 0, RowIndex, 18)
+                                rMerge.Merge()
+                                rMerge.HorizontalAlignment = HAlign.Center
+                                With rMerge.Font
+                                    .Bold = True
+                                    ' The title on the item's first row gets size 14, and later
+                                    ' titles get size 11.
+                                    .Size = IIf(RowIndex = iHMStartRowIndex, 14, 11)
+                                End With
+                            Case "CH"
+
+                                bcvend += 1
+
+
+                                ' The first CH row is the column header. Every column except K, M,
+                                ' N, P and R is merged with the row below, and that row's cells in
+                                ' those five columns are coloured for input.
+                                If bcvend = 1 Then
+                                    Dim rMerge As IRange
+
+                                    rMerge = .Range(RowIndex, 0, RowIndex, 18)
+                                    rMerge.HorizontalAlignment = HAlign.Center
+                                    rMerge.WrapText = True
+                                    rMerge.VerticalAlignment = VAlign.Center
+
+                                    rMerge.Font.Bold = True
+
+                                    rMerge = .Range(RowIndex, 0, RowIndex, 18)
+                                    SetBorders(rMerge)
+
+                                    For c As Integer = 0 To 18 Step 1
+                                        If ",10,12,13,15,17,".Contains("," & c & ",") = False Then
+                                            .Range(RowIndex + 1, c).ClearContents()
+                                            .Range(RowIndex, c, RowIndex + 1, c).Merge()
+                                        Else
+                                            .Range(RowIndex + 1, c).Interior.Color = EnableCellColor
+                                        End If
+                                    Next
+                                Else
+                                    ' Later CH rows hold the rate coefficients, which are linked
+                                    ' into K, M, N, P and R.
+                                    Dim rMerge As IRange
+
+                                    ldtrtinx = RowIndex
+                                    rMerge = .Range(RowIndex, 0, RowIndex, 18)
+                                    rMerge.HorizontalAlignment = HAlign.Center
+                                    rMerge.WrapText = True
+                                    rMerge.Font.Bold = True
+
+                                    rMerge.VerticalAlignment = VAlign.Center
+
+
+                                    .Cells(RowIndex, 10).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsTTPK", iHMIndex)
+                                    AutoPercentageCellFormat(.Cells(RowIndex, 10), EnableCellColor)
+
+                                    .Cells(RowIndex, 12).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsCPC", iHMIndex)
+                                    AutoPercentageCellFormat(.Cells(RowIndex, 12), EnableCellColor)
+
+                                    .Cells(RowIndex, 13).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsTLTTT", iHMIndex)
+                                    AutoPercentageCellFormat(.Cells(RowIndex, 13), EnableCellColor)
+
+                                    .Cells(RowIndex, 15).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsVAT", iHMIndex)
+                                    AutoPercentageCellFormat(.Cells(RowIndex, 15), EnableCellColor)
+
+                                    .Cells(RowIndex, 17).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsLTNT", iHMIndex)
+                                    AutoPercentageCellFormat(.Cells(RowIndex, 17), EnableCellColor)
+
+                                    rMerge = .Range(RowIndex, 0, RowIndex, 18)
+                                    SetBorders(rMerge)
+
+                                    ' The column formats at the end start from the row after this
+                                    ' coefficient row.
+                                    HSKH_rowindex = RowIndex + 1
+                                End If
+
+
+                            Case "CV"
+                                ' This closes the previous work item. Its rows get hairline
+                                ' borders, and EndCV runs while bcvrow and the group row indexes
+                                ' still hold that item's values, which are overwritten below.
+                                If bcvrow > 0 Then
+                                    'Them duong ke ke cho cac dong tren - du chua gap Het CV
+                                    Dim rMerge As IRange
+                                    rMerge = .Range(bcvrow, 0, RowIndex - 1, 18)
+                                    SetBorders(rMerge, BorderWeight.Hairline)
+                                End If
+
+                                Call EndCV_Of_ChietTinhNgang_HSDCDoc(WS, rCV,
+                                                                    bcvrow, ldtrtinx,
+                                                                    nhomvl_rowindex,
+                                                                    nhomvlp_rowindex,
+                                                                    nhomnc_rowindex,
+                                                                    nhomm_rowindex)
+
+                                bcvrow = RowIndex
+
+                                TLRows = rZ(i)("TLRows")
+                                TLRowIndex = Findextlrinxd(rZ(i), iHMIndex, TLRows, TLRowIndex, False)
+
+                                ' D, E and F link to columns C, D and E of the work item's row on
+                                ' the quantity sheet.
+                                If TLRowIndex > 0 Then
+                                    .Cells("D" & RowIndex + 1).Formula = "='" & WSName_KLQT & "'!C" & TLRowIndex + 1
+                                    .Cells("E" & RowIndex + 1).Formula = "='" & WSName_KLQT & "'!D" & TLRowIndex + 1
+                                    .Cells("F" & RowIndex + 1).Formula = "='" & WSName_KLQT & "'!E" & TLRowIndex + 1
+
+                                End If
+
+                                ' The part after ">" in the conversion entry is the key index used
+                                ' with txmcmckchdx8. It stays -1 when the quantity row has no
+                                ' entry.
+                                cvtlkeyindex = -1
+                                If mExport_TienLuong.TienLuong_RowIndexConversionInv.ContainsKey(TLRowIndex) Then
+                                    s = mExport_TienLuong.TienLuong_RowIndexConversionInv(TLRowIndex)
+                                    AS_START = Split(s, ">")
+                                    cvtlkeyindex = ToInt(AS_START(1), 0)
+                                End If
+
+                                r = New MiraLio.WelroVan.Range(1, 1, ToStr(rZ(i)("MSCV"), ""))
+                                MSCV_CV = r.Value
+                                r = New MiraLio.WelroVan.Range(1, 1, ToStr(rZ(i)("ThanhPhanHP"), ""))
+                                ThanhPhanHP_CV = r.Value
+                                r = New MiraLio.WelroVan.Range(1, 1, ToStr(rZ(i)("DVTinh"), ""))
+                                DVTinh_CV = r.Value
+                                r = New MiraLio.WelroVan.Range(1, 1, ToStr(rZ(i)("DGTongHop"), ""))
+                                DGTongHop_CV = ToDbl(r.Value, 0)
+
+                                s = ctmpfdst_GetKey(iHMIndex, "", MSCV_CV, ThanhPhanHP_CV, DVTinh_CV, DGTongHop_CV, -1)
+
+                                ' Only the first row with a given key is recorded, so later
+                                ' duplicates keep pointing at the first row's column S.
+                                If ctmpfdst.ContainsKey(s) = False Then
+                                    ctmpfdst.Add(s, "S" & RowIndex + 1)
+                                End If
+
+                                ' Resetting each group row index to -1 marks that group as absent
+                                ' for the next EndCV call unless the group appears under this work
+                                ' item.
+                                nhomvl_rowindex = -1
+                                nhomvlp_rowindex = -1
+                                nhomnc_rowindex = -1
+                                nhomm_rowindex = -1
+                                HSKH_key = ""
+                            Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
+                                .Range(RowIndex, 0, RowIndex, 9).Font.Color = System.Drawing.Color.Blue
+
+                                nhnvlrw1 = RowIndex
+                                .Range(RowIndex, 0, RowIndex, 9).Font.Color = System.Drawing.Color.Blue
+
+                                Select Case CR_Nhom
+                                    Case "NhomVL"
+                                        nhomvl_rowindex = RowIndex
+                                        NhomM = "NhomVL"
+                                    Case "NhomVLC"
+                                        nhomvl_rowindex = RowIndex
+                                        NhomM = "NhomVLC"
+                                    Case "NhomVLP"
+                                        nhomvlp_rowindex = RowIndex
+                                        NhomM = "NhomVLP"
+                                    Case "NhomNC"
+                                        nhomnc_rowindex = RowIndex
+                                        NhomM = "NhomNC"
+                                    Case "NhomM"
+                                        nhomm_rowindex = RowIndex
+                                        NhomM = "NhomM"
+                                        nbgrinx = -1
+                                        NhomM_GTxr = ""
+                                        NhomM_Lairxr = ""
+                                        NhomM_NLxr = ""
+
+                                End Select
+                                HSKH_key = ""
+
+                                cvtlkeyindexofbccv = -1
+                            Case "HSCP:hsRVL", "HSCP:hsRNC", "HSCP:hsKVNC", "HSCP:hsBGNC", "HSCP:hsRM", "HSCP:hsKVM", "HSCP:hsBGM",
+                                 "TichCacHeSo:VL", "TichCacHeSo:VLC", "TichCacHeSo:VLp", "TichCacHeSo:VLP", "TichCacHeSo:NC", "TichCacHeSo:M"
+
+                                ' Coefficient rows chain. When the row above is also an HSCP row,
+                                ' H takes that row's J, so each coefficient applies to the result
+                                ' of the previous one. At RowIndex 30, H31 gets =J30.
+                                If PR_Nhom.StartsWith("HSCP:") Then
+                                    .Cells(RowIndex, 7).Formula = "=J" & RowIndex
+                                Else
+                                    ' Without a preceding HSCP row, H is the group subtotal from
+                                    ' the row after the group header to the row above. A header at
+                                    ' zero-based row 20 with RowIndex 25 gives =SUM(J22:J25). If a
+                                    ' bù giá header came after the group's last VT row, the sum
+                                    ' stops at and includes that header, whose J already totals
+                                    ' the rows under it.
+                                    If (nbgrinx > 0) Then
+                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & nhnvlrw1 + 2 & ":J" & nbgrinx + 1 & ")"
+                                    Else
+                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & nhnvlrw1 + 2 & ":J" & RowIndex & ")"
+                                    End If
+                                End If
+
+                                If CR_Nhom.StartsWith("TichCacHeSo:") Then
+                                    s = CR_Nhom.Replace("TichCacHeSo:", "")
+                                    ' VLC and VLP use the VL coefficient. Materials use hsR alone,
+                                    ' while labour and machines use the product hsBG*hsR*hsKV.
+                                    If s.ToUpper = "VLC" Or s.ToUpper = "VLP" Then s = "VL"
+                                    If s = "VL" Then
+                                        .Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsR" & s, iHMIndex)
+                                    Else
+                                        .Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsBG" & s, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsR" & s, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsKV" & s, iHMIndex)
+                                    End If
+                                Else
+                                    s = .Cells(RowIndex, 6).Value
+                                    If s IsNot Nothing Then
+                                        ' In a percent text in G, a comma is turned into a period.
+                                        If s.Contains("%") Then .Cells(RowIndex, 6).Value = s.Replace(",", ".")
+                                    End If
+
+                                End If
+                                .Cells(RowIndex, 6).Interior.Color = EnableCellColor
+
+                                .Cells(RowIndex, 9).Formula = "=Gz*Hz".Replace("z", RowIndex + 1)
+                            Case "VT"
+                                gmrrs = -1
+
+                                ptvtdx = fndpvtrn(rZ(i), iHMIndex, TLRowIndex)
+                                If ptvtdx > 0 Then
+                                    .Cells(RowIndex, 6).Formula = "=PTVT!G" & ptvtdx + 1
+                                End If
+                                .Cells(RowIndex, 6).NumberFormat = "###,##0.0000"
+                                ' A material code that starts with Z and ends in 999 is priced as
+                                ' a percentage of the G*H amounts of the items above it in the
+                                ' same group, as gathered in HSKH_key. Two items on sheet rows 21
+                                ' and 22 give =(G21*H21+G22*H22)/100. With no item before it the
+                                ' price is =(0)/100. The Z row itself adds nothing to HSKH_key.
+                                If MSVT_Row.StartsWith("Z") And MSVT_Row.EndsWith("999") Then
+                                    .Cells(RowIndex, 7).Formula = "=(0)/100"
+
+                                    If HSKH_key.Length >= 2 Then
+                                        .Cells(RowIndex, 7).Formula = "=(" & HSKH_key.Substring(1) & ")/100"
+                                    End If
+
+                                    cvtlkeyindexofbccv = RowIndex
+                                    .Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(NhomM = "NhomM", "X", IIf(NhomM = "NhomNC", "W", "V")) & TLRowIndex + 1
+                                Else
+                                    HSKH_key &= "+Gz*Hz".Replace("z", RowIndex + 1)
+                                    s = rZ(i)("ThanhPhanHP")
+                                    r.FromStr(1, 1, s)
+                                    If ToStr(r.Value, "").ToLower.Contains("theo đơn giá") Then
+
+                                        If TLRowIndex > 0 Then
+                                            If NhomM = "NhomM" Then
+                                                .Cells(RowIndex, 7).Formula = "='" & WSName_KLQT & "'!Q" & TLRowIndex + 1
+                                            ElseIf NhomM = "NhomNC" Then
+                                                .Cells(RowIndex, 7).Formula = "='" & WSName_KLQT & "'!P" & TLRowIndex + 1
+                                            ElseIf NhomM = "NhomVLP" Then
+                                                .Cells(RowIndex, 7).Formula = "='" & WSName_KLQT & "'!O" & TLRowIndex + 1
+                                            ElseIf NhomM = "NhomVL" Or NhomM = "NhomVLC" Then
+                                                .Cells(RowIndex, 7).Formula = "='" & WSName_KLQT & "'!N" & TLRowIndex + 1
+                                            End If
+
+                                        End If
+                                    Else
+                                        If NhomM = "NhomM" Then
+                                            gmrrs = fndmyrn(rZ(i), iHMIndex)
+                                            ' A value above 0 means the item was found; otherwise
+                                            ' E, F and H keep the values copied from the grid.
+                                            If gmrrs > 0 Then
+                                                .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá Máy'!E" & gmrrs + 1
+                                                .Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & gmrrs + 1
+                                                ' The machine price comes from column J when
+                                                ' CoBuGiaCM is set, otherwise from column O.
+                                                .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & gmrrs + 1
+                                            End If
+                                        ElseIf NhomM = "NhomNC" Then
+
+                                            gmrrs = FindNCRow(rZ(i), iHMIndex)
+                                            If gmrrs > 0 Then
+                                                .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá NC'!E" & gmrrs + 1
+                                                .Cells(RowIndex, 5).Formula = "='Giá NC'!F" & gmrrs + 1
+                                                .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & gmrrs + 1
+                                            End If
+                                        ElseIf NhomM.StartsWith("NhomVL") Then
+
+                                            gmrrs = FindVLRow(rZ(i), iHMIndex)
+                                            If gmrrs > 0 Then
+                                                .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá VL'!E" & gmrrs + 1
+                                                .Cells(RowIndex, 5).Formula = "='Giá VL'!F" & gmrrs + 1
+                                                .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & gmrrs + 1
+                                            End If
+                                        End If
+                                        .Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(NhomM = "NhomM", "X", IIf(NhomM = "NhomNC", "W", "V")) & TLRowIndex + 1
+                                    End If
+
+
+                                End If
+
+                                If NhomM = "NhomM" AndAlso gmrrs > 0 Then
+                                    NhomM_GTxr &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & gmrrs + 1 & ")").Replace("z", RowIndex + 1)
+                                    NhomM_Lairxr &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & gmrrs + 1 & ")").Replace("z", RowIndex + 1)
+                                    NhomM_NLxr &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & gmrrs + 1 & ")").Replace("z", RowIndex + 1)
+                                End If
+                                ' nbgrinx is cleared after every VT row, so it stays set only when
+                                ' bù giá rows follow the group's last item.
+                                nbgrinx = -1
+                            Case "BuGia"
+                                s = ToStr(.Cells(RowIndex, 4).Value, "")
+                                If s <> "" Then
+                                    s = s.ToLower
+                                    If s.Contains("nguyên giá") Then
+                                        If NhomM_GTxr <> "" Then
+                                            ' Substring(1) drops the leading plus of the
+                                            ' accumulated sum. If no machine was found, the column
+                                            ' J value written earlier is left unchanged.
+                                            .Cells(RowIndex, 9).Formula = "=" & NhomM_GTxr.Substring(1)
+                                        End If
+                                    ElseIf s.Contains("lái") Then
+                                        If NhomM_Lairxr <> "" Then
+                                            .Cells(RowIndex, 9).Formula = "=" & NhomM_Lairxr.Substring(1)
+                                        End If
+                                    ElseIf (s.Contains("nhiên liệu")) Then
+                                        If NhomM_NLxr <> "" Then
+                                            .Cells(RowIndex, 9).Formula = "=" & NhomM_NLxr.Substring(1)
+                                        End If
+                                    End If
+
+                                End If
+
+                                If nbgrinx > 0 Then
+                                    Dim addcrystx As String = ""
+                                    If cvtlkeyindexofbccv > 0 AndAlso txmcmckchdx8.ContainsKey(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex) Then
+                                        Dim crxyp As Integer = txmcmckchdx8(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex)
+
+                                        If crxyp > 0 Then addcrystx = "+PRODUCT(G" & cvtlkeyindexofbccv + 1 & ";I" & cvtlkeyindexofbccv + 1 & ";THM!Xz-THM!Rz".Replace("z", crxyp + 1) & ")"
+                                    End If
+
+                                    .Cells(nbgrinx, 9).Formula = "=SUM(J" & nbgrinx + 2 & ":J" & RowIndex + 1 & ")" & addcrystx
+                                End If
+                            Case "NhomBuGia1"
+                                ' nbgrinx is set before the empty-label exit so that later BuGia
+                                ' rows still total into this header.
+                                nbgrinx = RowIndex
+                                s = ToStr(.Cells(RowIndex, 4).Value, "")
+                                If s = "" Then Exit Select
+
+                                Dim addcrystx As String = ""
+                                If cvtlkeyindexofbccv > 0 AndAlso txmcmckchdx8.ContainsKey(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex) Then
+                                    Dim crxyp As Integer = txmcmckchdx8(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex)
+
+                                    If crxyp > 0 Then addcrystx = "+PRODUCT(G" & cvtlkeyindexofbccv + 1 & ";I" & cvtlkeyindexofbccv + 1 & ";THM!Xz-THM!Rz".Replace("z", crxyp + 1) & ")"
+                                End If
+
+                                s = s.ToLower
+                                If s.Contains("nguyên giá") Then
+                                    If NhomM_GTxr = "" Then Exit Select
+                                    .Cells(RowIndex, 9).Formula = "=" & NhomM_GTxr.Substring(1) & addcrystx
+                                ElseIf s.Contains("lái") Then
+                                    If NhomM_Lairxr = "" Then Exit Select
+                                    .Cells(RowIndex, 9).Formula = "=" & NhomM_Lairxr.Substring(1) & addcrystx
+                                ElseIf (s.Contains("nhiên liệu")) Then
+                                    If NhomM_NLxr = "" Then Exit Select
+                                    .Cells(RowIndex, 9).Formula = "=" & NhomM_NLxr.Substring(1) & addcrystx
+                                End If
+
+                            Case "NhomBuGia"
+                                nbgrinx = RowIndex
+                        End Select
+
+                        ' Exactly one output row is written per grid row, and the offset rebasing
+                        ' of column J depends on this one-to-one spacing.
+                        RowIndex += 1
+
+                    Next
+
+                    'Kẻ viền khung cho hạng mục tiếp theo - mà chưa gặp hạng mục tiếp
+                    If bcvrow > 0 Then
+                        Dim rMerge As IRange
+                        rMerge = .Range(bcvrow, 0, RowIndex - 1, 18)
+                        SetBorders(rMerge, BorderWeight.Hairline)
+                    End If
+
+                    Call EndCV_Of_ChietTinhNgang_HSDCDoc(WS, rCV,
+                                                                    bcvrow, ldtrtinx,
+                                                                    nhomvl_rowindex,
+                                                                    nhomvlp_rowindex,
+                                                                    nhomnc_rowindex,
+                                                                    nhomm_rowindex)
+
+                    .Range("C5").EntireColumn.Hidden = True
+
+                    'Format cho các cột
+                    .Range("A" & HSKH_rowindex + 1 & ":S" & RowIndex + 1).VerticalAlignment = VAlign.Top
+                    .Range("S" & HSKH_rowindex + 1 & ":S" & RowIndex + 1).Font.Bold = True
+                    .Range("B" & HSKH_rowindex + 1 & ":B" & RowIndex + 1).HorizontalAlignment = HAlign.Center
+                    .Range("E" & HSKH_rowindex + 1 & ":E" & RowIndex + 1).WrapText = True
+                    .Range("F" & HSKH_rowindex + 1 & ":F" & RowIndex + 1).HorizontalAlignment = HAlign.Center
+                    .Range("G" & HSKH_rowindex + 1 & ":G" & RowIndex + 1).HorizontalAlignment = HAlign.Right
+                    .Range("G" & HSKH_rowindex + 1 & ":G" & RowIndex + 1).NumberFormat = "###,###,##0.0000"
+                    .Range("I" & HSKH_rowindex + 1 & ":I" & RowIndex + 1).NumberFormat = "###,###,##0.0000"
+                    .Range("H" & HSKH_rowindex + 1 & ":H" & RowIndex + 1).NumberFormat = "###,###,###,###,##0"
+                    .Range("J" & HSKH_rowindex + 1 & ":S" & RowIndex + 1).NumberFormat = "###,###,###,###,##0"
+
+                End With
+
+                ' This leaves one blank row after the item.
+                RowIndex += 1
+            Catch ex As Exception
+                ' Errors are reported and not rethrown, and RowIndex then misses the closing
+                ' increment above.
+                mEEr.Report(ex, "mExport_ChietTinh.Write_ChietTinhNganh_HSDCDoc_HM", "", Nothing)
+            End Try
+            Return False
+        End Function
+
+#End Region
+
+    End Module
+End Namespace

@@ -1,0 +1,50 @@
+Partial Class Form1
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents mnu_File As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_SoanThao As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_HienThi As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_CongCu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_DuLieu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_TroGiup As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
+    Friend WithEvents mnu_NewCT As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_OpenExcel As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_Print As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnu_Exit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_Save As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_Undo As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_Redo As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_ShowHideProjectTree As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_ShowHideDMW As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents UBottomPanel1 As RenreDex.uBottomPanel
+    Friend WithEvents mnu_ShowHideFormulaBar As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_ShowHideToolBar As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents UMainContents1 As RenreDex.uMainContents
+    Friend WithEvents mnu_ThamTra As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TimerStartUp As System.Windows.Forms.Timer
+    Public WithEvents ULeftPanel1 As RenreDex.uLeftPanel
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnu_Open As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_OpenOther As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnu_Import As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_ImportHM As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_SaveAs As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_Export As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator6 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnu_Export2Excel As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_Export2Word As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_Export2PDF As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnu_Save2Cloud As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_OpenOther_G8 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_OpenOther_Escon As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_OpenOther_Delta As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_OpenOther_GXD As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_OpenOther_ACITT As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_OpenOther_Other As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator7 As System.Windows.Forms.ToolStripSeparator
+End Class

@@ -1,0 +1,39 @@
+Imports MiraLio.WelroVan
+Imports BrameNix
+
+Partial Public Class GridGiaVL
+    Inherits UserControl
+
+    Friend ColIndex_GiaTB As Integer
+    Public RangeSelected As Range
+    Public WithEvents txt_Focus As System.Windows.Forms.TextBox
+
+    Friend Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As System.Data.DataRow, ByVal RangeSeleted As Range)
+
+#Region " Event "
+
+    Private Sub UGiaTBSuggest1_GiaTBSelected(ByVal GiaTB As Double, ByVal VanBan As String)
+        Try
+            Dim CurCol = RangeSelected.ColumnIndex
+
+            ' Point the selection at the average price column so the edit below writes there; the
+            ' column saved above is restored afterwards.
+            RangeSelected.ColumnIndex = ColIndex_GiaTB
+            BeginEdit(False)
+            txt_Focus.Text = GiaTB
+            EndEdit()
+            Dim DR = Me.DataRow(RangeSelected.RowIndex)
+            ' With no data row, the selection stays on the price column and nothing is redrawn.
+            If DR Is Nothing Then Exit Sub
+            Dim SoHieuVT As String = DR("MSVT") & ConstDefinition.sp_iDataRow & DR("TenVT") & ConstDefinition.sp_iDataRow & DR("DVTinh")
+            RangeSelected.ColumnIndex = CurCol
+            Draw()
+        Catch ex As Exception
+            mEEr.Report(ex, "", "", Nothing)
+        End Try
+    End Sub
+#End Region
+
+    Friend Delegate Sub BeforeRangeSelectionChangedEventHandler()
+
+End Class

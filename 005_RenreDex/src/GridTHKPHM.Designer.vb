@@ -1,0 +1,51 @@
+Partial Class GridTHKPHM
+    Inherits System.Windows.Forms.UserControl
+
+    Friend WithEvents Pic_Main As System.Windows.Forms.PictureBox
+    Friend WithEvents pn_Bottom As System.Windows.Forms.Panel
+    Friend WithEvents CMS_Grid As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents mnu_Cut As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_Copy As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_Paste As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_Clear As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnu_RowAdd As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_RowDelete As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnu_RowHide As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_RowUnHide As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnu_MauChon As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_MauOpen As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem3 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem4 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem5 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem7 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem8 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem9 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem10 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem11 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem12 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem13 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_MauSave As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnu_HeSoCP As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_SignatureAreaEdit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_CoInChuKy As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_LayHSCPTuHMKhac As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_OpenHSCP As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_SaveHSCP As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents lb_ChenhLech As System.Windows.Forms.Label
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents pnPPTinh_hsCPC As System.Windows.Forms.Panel
+    Friend WithEvents RadioButton1 As System.Windows.Forms.RadioButton
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents txtCPXDTTInput As System.Windows.Forms.TextBox
+    Friend WithEvents rbPPTinh_hsCPC_NoiSuyDA As System.Windows.Forms.RadioButton
+    Friend WithEvents rbPPTinh_hsCPC_CoDinh As System.Windows.Forms.RadioButton
+    Friend WithEvents rbPPTinh_hsCPC_NoiSuyCT As System.Windows.Forms.RadioButton
+    Friend WithEvents txthsCPC As System.Windows.Forms.TextBox
+End Class

@@ -1,0 +1,53 @@
+Partial Class GridTL
+    Inherits System.Windows.Forms.UserControl
+
+    Friend WithEvents mnu_TraLaiDGDM As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator6 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnu_TinhLaiDG As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_TraLaiDGCT As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_TraLaiDGDMForm As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator7 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnu_TraLaiDMCT As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_TraLaiDMAll As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator8 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnu_ThuyetMinhCongTac As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CMS_State As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents mnu_State_None As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_State_Fix As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_State_OK As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_State_Error As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_State_Editing As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator9 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnu_State_Manager As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CMS_Filter_State As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents ToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator10 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnu_State_Exclamation As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_Vua As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_PhanTichVua As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_VuaThuongPham As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator11 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents chk_ShowCols_KichThuoc As System.Windows.Forms.CheckBox
+    Friend WithEvents chk_ShowCols_VLPhu As System.Windows.Forms.CheckBox
+    Friend WithEvents chk_ShowCols_ThanhTien As System.Windows.Forms.CheckBox
+    Friend WithEvents chk_ShowCols_DonGia As System.Windows.Forms.CheckBox
+    Friend WithEvents chk_ShowCols_HeSo As System.Windows.Forms.CheckBox
+    Friend WithEvents pn_Split_CheckBar As System.Windows.Forms.Panel
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents chk_AnDienGiaiKL As System.Windows.Forms.CheckBox
+    Friend WithEvents mnu_TinhLaiDGKL As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator12 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator13 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnu_LuuCongTac As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_RowInsertMore As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_ThayTenCVKhiTraLaiDG As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator14 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnu_TraLaiDGDMOne As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_TraLaiDGDMAll As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator15 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnu_LinkDonGiaTuChietTinh As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_ResetHeSo As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents TimerAutoScroll As System.Windows.Forms.Timer
+    Friend WithEvents mnu_PhanTichVuaAll As System.Windows.Forms.ToolStripMenuItem
+End Class

@@ -1,0 +1,54 @@
+Partial Class GridTLQT
+    Inherits System.Windows.Forms.UserControl
+
+    Friend WithEvents Pic_Main As System.Windows.Forms.PictureBox
+    Friend WithEvents CMS_Grid As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents mnu_Cut As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_Copy As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_Paste As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnu_RowInsert As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_RowRemove As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_ClearSelection As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents pn_Right As System.Windows.Forms.Panel
+    Public WithEvents VScrollBar1 As System.Windows.Forms.VScrollBar
+    Public WithEvents HScrollBar1 As System.Windows.Forms.HScrollBar
+    Public WithEvents txt_Focus As System.Windows.Forms.TextBox
+    Friend WithEvents pn_Main As System.Windows.Forms.Panel
+    Friend WithEvents pn_Bottom As System.Windows.Forms.Panel
+    Friend WithEvents UTraCV1 As uTraCV
+    Friend WithEvents Pic_ExpandBG As System.Windows.Forms.PictureBox
+    Friend WithEvents tCopyingAnimation As System.Windows.Forms.Timer
+    Friend WithEvents CMS_Ctrl_Grid As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents rmnu_FilterClear As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterBy As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents rmnu_FilterEquals As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterNotEquals As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterBeginWith As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterNotBeginWith As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterContains As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterNotContains As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterEndWith As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterNotEndWith As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterEqualsX As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterNotEqualsX As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterBeginWithX As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterNotBeginWithX As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterContainsX As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterNotContainsX As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterEndWithX As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterNotEndWithX As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents rmnu_FilterNUMEquals As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterNUMNotEquals As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterNUMLessThan As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterNUMGreaterThan As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents rmnu_FilterNUMEqualsX As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterNUMNotEqualsX As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterNUMLessThanX As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterNUMGreaterThanX As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents rmnu_FilterNUMBetweenX As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator5 As System.Windows.Forms.ToolStripSeparator
+End Class

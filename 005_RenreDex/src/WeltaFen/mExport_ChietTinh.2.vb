@@ -1,0 +1,598 @@
+Imports SpreadsheetGear
+Imports SpreadsheetGear.Windows.Forms
+Imports MiraLio.WelroVan
+
+Imports RenreDex.SG.mSGFunctions
+Imports RenreDex.Zendaria.StringFunctions
+
+Namespace WeltaFen
+
+Partial Module mExport_ChietTinh
+    ''' <summary>
+    ''' Writes the stored rows of "Data14" for work item iHMIndex from RowIndex on, leaving RowIndex
+    ''' one row past them plus a blank row. A missing or empty table advances RowIndex by one and
+    ''' returns False.
+    ''' </summary>
+    Private Function Write_ChietTinh_HM_ChietTinhDoc_Chuan(ByVal HMData As cHMData, ByVal iHMIndex As Integer, ByVal WBV As WorkbookView, ByVal WS As IWorksheet, ByRef RowIndex As Integer) As Boolean
+        Try
+            With WS
+                Dim Data As DataTable
+                Data = HMData.Datas("Data14")
+                If Data Is Nothing = True Then RowIndex += 1 : Return False
+                If Data.Rows.Count = 0 Then RowIndex += 1 : Return False
+                ' Text format keeps codes in C and D exactly as written, so they are not turned
+                ' into numbers.
+                .Range("C8:D8").EntireColumn.NumberFormat = "@"
+                ' R converts each stored cell string into a Value and a Formula through FromStr.
+                Dim R As New Range(-1, -1, 0, 0)
+                Dim sCellValue, ma As String
+                ma = ""
+                Dim mgd As String ' group cu
+                Dim mv() As String
+                ' Rows are taken in RowIndex order. The formula shifts below rely on each row's
+                ' rdx matching its source position.
+                Dim awrd() As DataRow = Data.Select("", "RowIndex")
+
+                ' The first row of the item gets the 14pt title, and the closing formats start
+                ' five rows below it.
+                Dim RowIndexOff As Integer = RowIndex
+
+                Dim nbgr As Integer = -1
+                Dim rdx As Integer = -1
+                Dim rscv As String = ""
+                Dim mach As String = ""
+                Dim ma1 As String = ""
+                Dim dvt As String = ""
+                Dim madvt As Integer = -1
+                Dim rcr6v As Integer = -1
+                Dim rch As Integer = -1
+                Dim rct As Integer = -1
+                Dim rdg As Integer = -1
+                Dim rdo As Integer = -1
+                Dim rcvlp As Integer = -1
+                Dim gnm1 As String = ""
+                Dim gnm2 As String = ""
+                Dim gxdnt As String = ""
+                Dim thstt As String = ""
+                Dim thmach As String = ""
+                Dim rxd As Integer = -1
+                Dim rdgm As Integer = -1
+                Dim rthm As Integer
+                Dim sphnx As String = ""
+                Dim nmthm As Integer = -1
+                nbgrinx = -1
+                For i As Integer = 0 To awrd.Length - 1
+                    ' mgd keeps the previous row's group code, which the coefficient rows test.
+                    mgd = ma
+                    ma = awrd(i)("Nhom")
+                    rdx = awrd(i)("RowIndex")
+                    rscv = awrd(i)("MSVT")
+                    For j As Integer = 0 To 8
+                        sCellValue = awrd(i)(j)
+                        R.FromStr(1, 1, sCellValue)
+                        .Cells(RowIndex, j).Value = R.Value
+                    Next
+                    If ma = "CV" Then
+                        sCellValue = awrd(i)(2)
+                        R.FromStr(1, 1, sCellValue)
+                        .Cells(RowIndex, 3).Value = R.Value
+                    End If
+                    sCellValue = awrd(i)(9)
+                    R.FromStr(1, 1, sCellValue)
+                    ' Column J carries the stored formula, written for the source layout. Each
+                    ' pattern below rebuilds it for the new row, using rdx as the source position.
+                    ' RowIndex is zero-based, so the sheet row is RowIndex + 1.
+                    sCellValue = R.Formula
+                    Dim sCellValueU As String = sCellValue.ToUpper
+                    If sCellValue = "" Then
+                        .Cells(RowIndex, 9).Value = R.Value
+                    Else
+
+                        If StringFunctions.StartsWith(sCellValueU, "=PRODUCT(G") Then
+                            ' Machine-rate products are kept as their value; other products are
+                            ' rebuilt on the new row.
+                            If sCellValue.Contains("'Giá ca máy'") Then
+                                .Cells(RowIndex, 9).Value = R.Value
+                            Else
+                                .Cells(RowIndex, 9).Formula = "=PRODUCT(G" & RowIndex + 1 & ";H" & RowIndex + 1 & ";I" & RowIndex + 1 & ")"
+                            End If
+                        ElseIf StringFunctions.StartsWith(sCellValueU, "=G") And sCellValueU.Contains("*H") Then
+                            .Cells(RowIndex, 9).Formula = "=G" & RowIndex + 1 & "*H" & RowIndex + 1
+                        ElseIf StringFunctions.StartsWith(sCellValueU, "=J") And sCellValueU.Contains("*G") Then
+                            ' A reference to another J row is moved by the same offset as the row
+                            ' itself. Example: source row index 20 holding "=J18*G21", written at
+                            ' index 50, becomes "=J48*G51".
+                            sCellValue = sCellValue.Substring(2, sCellValue.IndexOf("*") - 2)
+                            sCellValue = rdx - BrameNix.Converts.ToInt(sCellValue, 0)
+                            .Cells(RowIndex, 9).Formula = "=J" & RowIndex - sCellValue & "*G" & RowIndex + 1
+                        ElseIf StringFunctions.StartsWith(sCellValueU, "=J") And MiraLio.Checks.IsInt(sCellValue.Substring(2)) Then
+                            ' Same shift for a lone J reference. Example: "=J19" from source index
+                            ' 20 written at index 50 becomes "=J49".
+                            sCellValue = BrameNix.Converts.ToInt(sCellValue.Substring(2), 0) - rdx
+                            sCellValue = "=J" & RowIndex + sCellValue
+                            .Cells(RowIndex, 9).Formula = sCellValue
+                        ElseIf StringFunctions.StartsWith(sCellValueU, "=SUM(J") Then
+                            ' Both ends of the SUM range move by RowIndex - rdx. Example:
+                            ' "=SUM(J5:J9)" from index 10 written at index 40 becomes
+                            ' "=SUM(J35:J39)". A range without ":" throws and ends up in the
+                            ' handler below.
+                            sCellValue = sCellValue.Substring(6)
+                            sCellValue = sCellValue.Replace(")", "")
+                            sCellValue = sCellValue.Replace("J", "")
+                            Dim xi() As String = Split(sCellValue, ":")
+                            sCellValue = "=SUM(J" & RowIndex + BrameNix.Converts.ToInt(xi(0), 0) - rdx & ":J" & RowIndex + BrameNix.Converts.ToInt(xi(1), 0) - rdx & ")"
+                            .Cells(RowIndex, 9).Formula = sCellValue
+                        Else
+                            .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(sCellValue, awrd(i)("RowIndex"), RowIndex)
+                        End If
+
+                    End If
+
+                    Select Case ma
+
+                        Case "TH"
+                            Dim jr As IRange = .Range(RowIndex, 0, RowIndex, 9)
+                            jr.Merge()
+                            jr.HorizontalAlignment = HAlign.Center
+                            With jr.Font
+                                .Bold = True
+                                .Size = IIf(RowIndex = RowIndexOff, 14, 11)
+                            End With
+
+                        Case "CH"
+                            Dim jr As IRange = .Range(RowIndex, 0, RowIndex, 9)
+                            jr.HorizontalAlignment = HAlign.Center
+                            jr.WrapText = True
+                            jr.VerticalAlignment = VAlign.Center
+                            jr.Font.Bold = True
+                            SetBorders(.Range(RowIndex, 0, RowIndex, 9), BorderWeight.Thin, LineStyle.Continuous)
+
+                        Case "CV"
+
+                            rthm = Findextlrinxd(awrd(i), iHMIndex, sphnx, rthm, False)
+                            nmthm = -1
+                            If TienLuong_RowIndexConversionInv.ContainsKey(rthm) Then
+                                sCellValue = TienLuong_RowIndexConversionInv(rthm)
+                                mv = Split(sCellValue, ">")
+                                nmthm = BrameNix.Converts.ToInt(mv(1), 0)
+                            End If
+
+                            ' Closes the hairline border of the previous work item's block before
+                            ' this one starts.
+                            If nbgr > 0 Then
+                                SetBorders(.Range(nbgr, 0, RowIndex - 1, 9), BorderWeight.Hairline, LineStyle.Continuous)
+                                .Range(nbgr, 0, RowIndex - 1, 9).VerticalAlignment = VAlign.Top
+                            End If
+                            nbgr = RowIndex
+                            With awrd(i)
+                                ' Code, description and unit feed the ctmpfdst key at TongCP.
+                                mach = .Item("MSCV") : R.FromStr(1, 1, mach) : mach = R.Value
+                                ma1 = .Item("ThanhPhanHP") : R.FromStr(1, 1, ma1) : ma1 = R.Value
+                                dvt = .Item("DVTinh") : R.FromStr(1, 1, dvt) : dvt = R.Value
+
+                                ' Group and subtotal rows are cleared so this work item's sums
+                                ' never reach rows of the previous one.
+                                rxd = -1
+                                rch = -1
+                                rct = -1
+                                rdg = -1
+                                rdo = -1
+                                nbgrinx = -1
+                                gnm1 = ""
+                                gnm2 = ""
+                                gxdnt = ""
+                                thstt = ""
+                                thmach = ""
+                            End With
+
+
+                        Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
+
+                            ' This must run before rxd and thmach are overwritten, because it
+                            ' receives the previous group's code and start row.
+                            EndNhomVT(WS, mgd, rxd, RowIndex)
+
+                            thmach = ma
+                            ' Coefficient rows sum J from rxd + 2, the sheet row just below this
+                            ' header.
+                            rxd = RowIndex
+                            nbgrinx = -1
+                            .Range(RowIndex, 0, RowIndex, 9).Font.Color = Color.Blue
+                            Select Case ma
+                                Case "NhomVL"
+                                    ' VL and VLC both record into rch, so a later VLC header
+                                    ' replaces an earlier VL one in the TTPK and direct-cost sums.
+                                    rch = RowIndex
+                                    thmach = "NhomVL"
+                                    If amcalrdg_VL = True Then
+                                        ' The link names the sheet 'Chiết tính', so it points into
+                                        ' WS only when WS carries that name. Columns 13 to 16 are
+                                        ' N to Q, the same columns the VT rows read back under
+                                        ' "theo đơn giá".
+                                        wsTL.Cells(rthm, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    End If
+
+                                Case "NhomVLC"
+
+                                    rch = RowIndex
+                                    thmach = "NhomVLC"
+                                    If amcalrdg_VL = True Then
+                                        wsTL.Cells(rthm, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    End If
+
+                                Case "NhomVLP"
+                                    rct = RowIndex
+                                    thmach = "NhomVLP"
+                                    If amcalrdg_VL = True Then
+                                        wsTL.Cells(rthm, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    End If
+
+                                Case "NhomNC"
+                                    rdg = RowIndex
+                                    thmach = "NhomNC"
+                                    If amcalrdg_VL = True Then
+                                        wsTL.Cells(rthm, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    End If
+
+                                Case "NhomM"
+                                    rdo = RowIndex
+                                    thmach = "NhomM"
+                                    If amcalrdg_VL = True Then
+                                        wsTL.Cells(rthm, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    End If
+                                    nbgrinx = -1
+                                    gnm1 = ""
+                                    gnm2 = ""
+                                    gxdnt = ""
+                            End Select
+                            ' thstt collects only the current group's items for its Z...999 row.
+                            thstt = ""
+                            rcr6v = -1
+                            nbgrinx = -1
+
+                        Case "VT"
+
+                            madvt = -1
+                            ' G is linked to PTVT only when a row is found; otherwise the copied
+                            ' value stays.
+                            rdgm = fndpvtrn(awrd(i), iHMIndex, rthm)
+                            If rdgm > 0 Then
+                                .Cells(RowIndex, 6).Formula = "=PTVT!G" & rdgm + 1
+                            End If
+                            .Cells(RowIndex, 6).NumberFormat = "###,##0.0000"
+
+                            madvt = -1
+                            ' A Z...999 row prices a percentage of the group's earlier items.
+                            ' Example: after rows 31 and 32, thstt is "+G31*H31+G32*H32" and H
+                            ' becomes "=(G31*H31+G32*H32)/100". Items below it in the group are
+                            ' not included.
+                            If (rscv.StartsWith("Z") And rscv.EndsWith("999")) Then
+                                .Cells(RowIndex, 7).Formula = "=(0)/100"
+                                If thstt.Length >= 2 Then .Cells(RowIndex, 7).Formula = "=(" & thstt.Substring(1) & ")/100"
+                                rcr6v = RowIndex
+                                .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(thmach = "NhomM", "X", IIf(thmach = "NhomNC", "W", "V")) & (rthm + 1)
+                            Else
+                                thstt &= ("+Gz*Hz").Replace("z", RowIndex + 1)
+                                If thmach = "NhomM" Then
+                                    madvt = fndmyrn(awrd(i), iHMIndex)
+                                    If madvt > 0 Then
+                                        .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá Máy'!E" & madvt + 1
+                                        .Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & madvt + 1
+                                        ' CoBuGiaCM picks the machine price column, J or O.
+                                        .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & madvt + 1
+                                    ElseIf rscv = "" Then
+                                        sCellValue = awrd(i)("ThanhPhanHP") : R.FromStr(1, 1, sCellValue) : sCellValue = BrameNix.Converts.ToStr(R.Value, "")
+                                        ' The first three characters are skipped before the text
+                                        ' is checked. A row priced "theo đơn giá" takes its price
+                                        ' from the quantity sheet.
+                                        sCellValue = sCellValue.Substring(3) : If sCellValue.ToLower.Contains("theo đơn giá") = True Then .Cells(RowIndex, 7).Formula = "='Tiên lượng'!Q" & (rthm + 1)
+                                    End If
+
+                                ElseIf thmach = "NhomNC" Then
+                                    madvt = FindNCRow(awrd(i), iHMIndex)
+                                    If madvt > 0 Then
+                                        .Cells(RowIndex, 4).Formula = "=""" & " - " & """ & 'Giá NC'!E" & madvt + 1
+                                        .Cells(RowIndex, 5).Formula = "='Giá NC'!F" & madvt + 1
+                                        .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & madvt + 1
+                                    ElseIf rscv = "" Then
+                                        sCellValue = awrd(i)("ThanhPhanHP") : R.FromStr(1, 1, sCellValue) : sCellValue = BrameNix.Converts.ToStr(R.Value, "")
+                                        sCellValue = sCellValue.Substring(3) : If sCellValue.ToLower.Contains("theo đơn giá") = True Then .Cells(RowIndex, 7).Formula = "='Tiên lượng'!P" & (rthm + 1)
+                                    End If
+
+                                ElseIf thmach.StartsWith("NhomVL") Then
+                                    madvt = FindVLRow(awrd(i), iHMIndex)
+                                    If madvt > 0 Then
+                                        .Cells(RowIndex, 4).Formula = "=""" & " - " & """ & 'Giá VL'!E" & madvt + 1
+                                        .Cells(RowIndex, 5).Formula = "='Giá VL'!F" & madvt + 1
+                                        .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & madvt + 1
+                                    ElseIf rscv = "" Then
+                                        sCellValue = awrd(i)("ThanhPhanHP") : R.FromStr(1, 1, sCellValue) : sCellValue = BrameNix.Converts.ToStr(R.Value, "")
+                                        sCellValue = sCellValue.Substring(3)
+                                        If sCellValue.ToLower.Contains("theo đơn giá") = True Then
+                                            If sCellValue.ToLower.Contains("phụ") = True Then
+                                                .Cells(RowIndex, 7).Formula = "='Tiên lượng'!O" & (rthm + 1)
+                                            Else
+                                                .Cells(RowIndex, 7).Formula = "='Tiên lượng'!N" & (rthm + 1)
+                                            End If
+                                        End If
+                                    End If
+                                End If
+
+                            End If
+                            ' Quantity comes from V, W or X by group. This runs for Z...999 rows
+                            ' too and rewrites the same formula.
+                            .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(thmach = "NhomM", "X", IIf(thmach = "NhomNC", "W", "V")) & (rthm + 1)
+                            .Cells(RowIndex, 9).Formula = "=PRODUCT(Gz;Hz;Iz)".Replace("z", RowIndex + 1)
+
+                            If thmach = "NhomM" AndAlso madvt > 0 Then
+                                gnm1 &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & madvt + 1 & ")").Replace("z", RowIndex + 1)
+                                gnm2 &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & madvt + 1 & ")").Replace("z", RowIndex + 1)
+                                gxdnt &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & madvt + 1 & ")").Replace("z", RowIndex + 1)
+                            End If
+
+                            nbgrinx = -1
+
+                        Case "HSCP:hsRVL", "HSCP:hsRNC", "HSCP:hsKVNC", "HSCP:hsBGNC", "HSCP:hsRM", "HSCP:hsKVM", "HSCP:hsBGM", _
+                            "TichCacHeSo:VL", "TichCacHeSo:VLC", "TichCacHeSo:VLp", "TichCacHeSo:VLP", "TichCacHeSo:NC", "TichCacHeSo:M"
+                            ' Right after another HSCP row, the base is that row's J; "J" &
+                            ' RowIndex is the row above in sheet numbering. Otherwise the base is
+                            ' the group's rows. They run up to the BuGia header when one is still
+                            ' open, else up to the row above.
+                            If mgd.StartsWith("HSCP:") Then
+                                .Cells(RowIndex, 7).Formula = "=J" & RowIndex
+                            ElseIf nbgrinx > 0 Then
+                                .Cells(RowIndex, 7).Formula = "=SUM(J" & rxd + 2 & ":J" & nbgrinx + 1 & ")"
+                            Else
+                                .Cells(RowIndex, 7).Formula = "=SUM(J" & rxd + 2 & ":J" & RowIndex & ")"
+                            End If
+                            If ma.StartsWith("TichCacHeSo:") Then
+                                Dim sTCHS As String = ma.Replace("TichCacHeSo:", "")
+                                ' VLC and VLP (and "VLp" through ToUpper) share the VL
+                                ' coefficients. VL uses hsR alone; NC and M multiply hsBG, hsR and
+                                ' hsKV.
+                                If (sTCHS.ToUpper = "VLC" Or sTCHS.ToUpper = "VLP") Then sTCHS = ("VL")
+                                If sTCHS = "VL" Then
+                                    .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, ("hsR" & sTCHS), iHMIndex)
+                                Else
+                                    .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, ("hsBG" & sTCHS), iHMIndex) &
+                                             "*" & fndhxparx(WBV.ActiveWorkbook, ("hsR" & sTCHS), iHMIndex) &
+                                             "*" & fndhxparx(WBV.ActiveWorkbook, ("hsKV" & sTCHS), iHMIndex)
+
+                                End If
+                            Else
+                                .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, ma.Substring(5), iHMIndex)
+
+                            End If
+                            .Cells(RowIndex, 9).Formula = "=Hz*Iz".Replace("z", RowIndex + 1)
+
+                        Case "BuGia"
+                            Dim x1 As String = BrameNix.Converts.ToStr(.Cells(RowIndex, 4).Value, "")
+                            If x1 = "" Then
+                            Else
+                                x1 = x1.ToLower
+                                If x1.Contains("nguyên giá") = True Then
+                                    If gnm1 <> "" Then .Cells(RowIndex, 9).Formula = "=" & gnm1.Substring(1)
+                                ElseIf x1.Contains("lái") = True Then
+                                    If gnm2 <> "" Then .Cells(RowIndex, 9).Formula = "=" & gnm2.Substring(1)
+                                ElseIf x1.Contains("nhiên liệu") = True Then
+                                    If gxdnt <> "" Then .Cells(RowIndex, 9).Formula = "=" & gxdnt.Substring(1)
+                                End If
+                            End If
+
+                            ' Only while a BuGia header is open. Its J is rewritten as the sum
+                            ' from below it through this row, so the last BuGia row leaves the
+                            ' header covering all of them.
+                            If nbgrinx <= 0 Then Exit Select
+
+                            Dim xu As String = ""
+                            Dim cr6t As Integer
+                            If rcr6v > 0 Then
+                                If txmcmckchdx8.ContainsKey(iHMIndex & ">" & mach & ">" & nmthm) Then
+                                    cr6t = txmcmckchdx8(iHMIndex & ">" & mach & ">" & nmthm)
+                                    If cr6t > 0 Then
+                                        ' Adds the Z...999 row's quantity times the difference of
+                                        ' THM X and R at the row found for this item, group and
+                                        ' quantity row.
+                                        xu = "+PRODUCT(G" & rcr6v + 1 & ";I" & rcr6v + 1 & ";THM!Xz-THM!Rz".Replace("z", cr6t + 1) & ")"
+                                    End If
+                                End If
+                            End If
+
+                            ' xu is empty unless a Z...999 row and a THM row were found.
+                            .Cells(nbgrinx, 9).Formula = "=SUM(J" & nbgrinx + 2 & ":J" & RowIndex + 1 & ")" & xu
+
+                        Case "NhomBuGia1"
+                            ' This header holds the BuGia total itself, and nbgrinx marks it for
+                            ' the coefficient sum that follows.
+                            nbgrinx = RowIndex
+                            Dim x1 As String = BrameNix.Converts.ToStr(.Cells(RowIndex, 4).Value, "")
+                            If x1 = "" Then
+                                Exit Select
+                            End If
+                            Dim xu As String = ""
+                            Dim cr6t As Integer
+                            If rcr6v > 0 Then
+                                If txmcmckchdx8.ContainsKey(iHMIndex & ">" & mach & ">" & nmthm) Then
+                                    cr6t = txmcmckchdx8(iHMIndex & ">" & mach & ">" & nmthm)
+                                    If cr6t > 0 Then
+                                        xu = "+PRODUCT(G" & rcr6v + 1 & ";I" & rcr6v + 1 & ";THM!Xz-THM!Rz".Replace("z", cr6t + 1) & ")"
+                                    End If
+                                End If
+                            End If
+                            x1 = x1.ToLower
+                            If x1.Contains("nguyên giá") = True Then
+                                If gnm1 = "" Then Exit Select
+                                .Cells(RowIndex, 9).Formula = "=" & gnm1.Substring(1) & xu
+                            ElseIf x1.Contains("lái") = True Then
+                                If gnm2 = "" Then Exit Select
+                                .Cells(RowIndex, 9).Formula = "=" & gnm2.Substring(1) & xu
+                            ElseIf x1.Contains("nhiên liệu") = True Then
+                                If gxdnt = "" Then Exit Select
+                                .Cells(RowIndex, 9).Formula = "=" & gxdnt.Substring(1) & xu
+                            End If
+
+                        Case "NhomBuGia"
+
+                            nbgrinx = RowIndex
+
+                        Case "HSCP:hsCPC"
+
+                            ' Each percentage row is recorded once.
+                            If PercentageRows.Contains(RowIndex) Then Exit Select
+
+                            PercentageRows.Add(RowIndex)
+
+                        Case "HSCP:hsTTPK"
+
+                            If PercentageRows.Contains(RowIndex) = False Then PercentageRows.Add(RowIndex)
+                            .Range(RowIndex, 0, RowIndex, 9).Font.Color = Color.Blue
+                            sCellValue = ""
+                            If rch > 0 Then sCellValue = "J" & rch + 1
+                            If rct > 0 Then sCellValue &= "+J" & rct + 1
+                            If rdg > 0 Then sCellValue &= "+J" & rdg + 1
+                            If rdo > 0 Then sCellValue &= "+J" & rdo + 1
+                            ' Missing group rows drop out; a leading "+" is cut, and no group at
+                            ' all gives 0.
+                            If sCellValue = "" Then sCellValue = "0"
+                            If sCellValue.StartsWith("+") Then sCellValue = sCellValue.Substring(1)
+                            sCellValue = "=(" & sCellValue & ")*G" & RowIndex + 1
+                            .Range(RowIndex, 9).Formula = sCellValue
+                            rcvlp = RowIndex
+
+                        Case "HSCP:hsTLTTT"
+                            .Range(RowIndex, 0, RowIndex, 9).Font.Size = 10.0
+                            ' Positional: in sheet numbering it takes the two rows above, times
+                            ' this row's G. Example: index 40 gives "=(J39+J40)*G41". This relies
+                            ' on the template's row order, as do CPTruocThue and CPSauThue.
+                            .Range(RowIndex, 9).Formula = "=(J" & RowIndex - 1 & "+J" & RowIndex & ")*G" & RowIndex + 1
+                            If PercentageRows.Contains(RowIndex) Then Exit Select
+
+                            PercentageRows.Add(RowIndex)
+
+                        Case "CPTruocThue"
+                            .Range(RowIndex, 0, RowIndex, 9).Font.Bold = True
+                            .Range(RowIndex, 9).Formula = "=J" & RowIndex - 2 & "+J" & RowIndex - 1 & "+J" & RowIndex
+
+                        Case "CPSauThue"
+                            .Range(RowIndex, 0, RowIndex, 9).Font.Bold = True
+                            .Range(RowIndex, 9).Formula = "=J" & RowIndex - 1 & "+J" & RowIndex
+
+                        Case "CPTrucTiep"
+
+                            sCellValue = ""
+                            If rch > 0 Then sCellValue = "J" & rch + 1
+                            If rct > 0 Then sCellValue &= "+J" & rct + 1
+                            If rdg > 0 Then sCellValue &= "+J" & rdg + 1
+                            If rdo > 0 Then sCellValue &= "+J" & rdo + 1
+                            ' Direct cost also adds the TTPK row, when one was written.
+                            If rcvlp > 0 Then sCellValue &= "+J" & rcvlp + 1
+                            If sCellValue = "" Then sCellValue = "0"
+                            If sCellValue.StartsWith("+") Then sCellValue = sCellValue.Substring(1)
+                            .Range(RowIndex, 9).Formula = "=" & sCellValue
+
+                        Case "HSCP:hsLTNT"
+
+
+                            .Range(RowIndex, 9).Formula = "=J" & RowIndex & "*G" & RowIndex + 1
+                            ' Only the first hsLTNT row is recorded. This method never removes the
+                            ' key, so from then on every TongCP row also adds the row above it.
+                            If khrii1cx.ContainsKey("Gxdnt") = False Then
+                                khrii1cx.Add("Gxdnt", RowIndex)
+                            End If
+
+                            If PercentageRows.Contains(RowIndex) Then Exit Select
+
+                            PercentageRows.Add(RowIndex)
+
+                        Case "TongCP"
+                            If khrii1cx.ContainsKey("Gxdnt") Then
+                                .Range(RowIndex, 9).Formula = "=J" & RowIndex - 1 & "+J" & RowIndex
+                            Else
+                                .Range(RowIndex, 9).Formula = "=J" & RowIndex
+                            End If
+                            With .Range(RowIndex, 0, RowIndex, 9).Font
+                                .Bold = True
+                                .Color = Color.Blue
+                                .Size = 10.0
+                            End With
+
+                            ' The key includes J's current value, read right after the formula is
+                            ' set. If the key is already present, the first row's address is kept.
+                            sCellValue = ctmpfdst_GetKey(iHMIndex, "", mach, ma1, dvt, BrameNix.Converts.ToDbl(.Cells(RowIndex, 9).Value, 0), -1)
+                            If Not ctmpfdst.ContainsKey(sCellValue) Then
+                                ctmpfdst.Add(sCellValue, "J" & RowIndex + 1)
+                            End If
+
+
+                        Case Else
+
+
+                            If ma.StartsWith("HSCP:") Then
+
+                                .Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, ma.Substring(5), iHMIndex)
+                                If PercentageRows.Contains(RowIndex) = False Then PercentageRows.Add(RowIndex)
+
+                            End If
+
+                            R = New Range(BrameNix.Converts.ToStr(awrd(i)(9), ""))
+                            If (ma = "CPTruocThue") Or (ma = "CPSauThue") Then
+                                With .Range(RowIndex, 0, RowIndex, 9).Font
+                                    .Bold = True
+                                    .Size = 10.0
+                                End With
+                            End If
+
+                    End Select
+
+                    ' Every HSCP row gets its coefficient in G after the Select. The TTPK, TLTTT
+                    ' and LTNT formulas multiply by that G.
+                    If ma.StartsWith("HSCP:") Then .Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, ma.Substring(5), iHMIndex)
+
+                    ' A "#" code marks the closing row of a work item. It shuts the open border
+                    ' block, and nbgr = -1 keeps the next CV from bordering it again.
+                    If BrameNix.Converts.ToStr(awrd(i)("MSCV"), "") = "#" Then
+                        If nbgr > 0 Then
+                            SetBorders(.Range(nbgr, 0, RowIndex - 1, 9), BorderWeight.Hairline, LineStyle.Continuous)
+                            .Range(nbgr, 0, RowIndex - 1, 9).VerticalAlignment = VAlign.Top
+                        End If
+
+                        .Cells(RowIndex, 3).Value = .Cells(RowIndex, 2).Value
+
+                        SetBorders(.Range(RowIndex, 0, RowIndex, 9), BorderWeight.Hairline, LineStyle.Continuous)
+                        With .Range(RowIndex, 0, RowIndex, 9).Font
+                            .Bold = True
+                            .Size = 10.0
+                        End With
+                        nbgr = -1
+                        mgd = ""
+                    End If
+                    RowIndex += 1
+                Next
+                If nbgr > 0 Then
+                    SetBorders(.Range(nbgr, 0, RowIndex - 1, 9), BorderWeight.Hairline, LineStyle.Continuous)
+                    .Range(nbgr, 0, RowIndex - 1, 9).VerticalAlignment = VAlign.Top
+                End If
+
+
+                ' Sheet row RowIndexOff + 6 is the sixth row of the item, so the first five rows
+                ' keep their own formats. The ranges end at the last written row.
+                .Range("B" & RowIndexOff + 6 & ":B" & RowIndex).HorizontalAlignment = HAlign.Center
+                .Range("E" & RowIndexOff + 6 & ":E" & RowIndex).WrapText = True
+                .Range("F" & RowIndexOff + 6 & ":F" & RowIndex).HorizontalAlignment = HAlign.Center
+                .Range("G" & RowIndexOff + 6 & ":G" & RowIndex).HorizontalAlignment = HAlign.Right
+                .Range("G" & RowIndexOff + 6 & ":G" & RowIndex).NumberFormat = "###,###,##0.0000"
+                .Range("I" & RowIndexOff + 6 & ":I" & RowIndex).NumberFormat = "###,###,##0.0000"
+                .Range("H" & RowIndexOff + 6 & ":H" & RowIndex).NumberFormat = "###,###,###,###,##0"
+                .Range("J" & RowIndexOff + 6 & ":J" & RowIndex).NumberFormat = "###,###,###,###,##0"
+            End With
+            ' Leaves a blank row before the next item.
+            RowIndex += 1
+        Catch ex As Exception
+            ' Errors are reported, not rethrown. RowIndex keeps whatever it reached and gets no
+            ' blank row.
+            BrameNix.mEEr.Report(ex, "mExport_ChietTinh.Write_ChietTinhDoc_Chuan_HM", "", Nothing)
+        End Try
+    End Function
+
+End Module
+End Namespace

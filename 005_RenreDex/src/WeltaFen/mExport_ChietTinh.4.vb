@@ -1,0 +1,633 @@
+Imports System.Runtime.InteropServices.Marshal
+Imports MiraLio.WelroVan
+Imports MiraLio.Checks
+Imports EtaDMC
+Imports EtaDMC.Menus
+Imports MiraLio
+Imports MiraLio.mMiraLio
+Imports MiraLio.EtaFiles
+Imports BrameNix.mEEr
+Imports BrameNix
+Imports BrameNix.Converts
+Imports BrameNix.mRegistry
+Imports BrameNix.AppSettings
+Imports BrameNix.ConstDefinition
+Imports BrameNix.Networks
+Imports BrameNix.EtaCellFonts
+Imports EtaTinhGia.EtaTinhGia_HLCT
+Imports BrameNix.Dims
+Imports EtaBaoGia_HoSo
+Imports EtaTinhGia.EtaTinhGia_VTu
+Imports BrameNix.EtaCellBorders
+Imports BrameNix.EtaCellBorders.BorderWeight
+Imports BrameNix.EtaCellBorders.LineStyle
+Imports RenreDex.SG
+
+
+
+Namespace WeltaFen
+Partial Module mExport_ChietTinh
+
+    ''' <summary>
+    ''' Writes one item's horizontal unit-price analysis rows starting at RowIndex and leaves
+    ''' RowIndex one row past the last written row. Row numbers from the data are 0-based source
+    ''' rows (ibdrowb), and every formula taken from the data is rebased onto the target row
+    ''' RowIndex.
+    ''' </summary>
+    Private Function Write_ChietTinh_HM_ChietTinhNgang_HSDCDoc(HMData As cHMData, iHMIndex As Integer, WBV As SpreadsheetGear.Windows.Forms.WorkbookView, WS As SpreadsheetGear.IWorksheet, ByRef RowIndex As Integer) As Boolean
+        Dim VTData As DataTable
+        Dim ibdrowt As Integer
+        Dim ibdrowb As Integer
+        Dim i As Integer
+        Dim WSt As SpreadsheetGear.IWorksheet
+        Dim VTRows() As DataRow
+        Dim sValue As String
+        Dim EtaR As MiraLio.WelroVan.Range
+        Dim sArr() As String
+        Dim ColIndex As Integer
+        Dim CellFont As SpreadsheetGear.IFont
+        Dim cSTTi As String = ""
+        Dim cSTTiM1 As String = ""
+        Dim ibdrowtk As Integer = -1
+        Dim iCV As Integer = 0
+        Dim cvdtarw As DataRow = Nothing
+        Dim sMSCongViec As String = ""
+        Dim sThanhPhanHP As String = ""
+        Dim sDVTinh As String
+        Dim sTMPF As String = ""
+        Dim dDonGiaTH As Double
+        Dim itlr As Integer = -1
+        Dim sTLRows As String
+        Dim itlrdt As Integer
+        Dim itlrbd As Integer
+        Dim icsb As Integer
+        Dim dgmrn As Integer = -1
+        Dim dgncrn As Integer = -1
+        Dim dgvlrn As Integer = -1
+        Dim sHSX As String = ""
+        Dim iVLTHTB As Integer = -1
+        Dim sDMBG As String = ""
+        Dim scDMBG As String = ""
+        Dim scLRM As String = ""
+        Dim scLVLPhu As String = ""
+        Dim iVLCTB As Integer = -1
+        Dim iVLPTB As Integer = -1
+        Dim iNCTB As Integer = -1
+        Dim iMTB As Integer = -1
+        Dim sCHCinh As String = ""
+        Try
+
+            WSt = WS
+
+            VTData = HMData.Datas("Data14")
+
+            ' With no data the sheet is left untouched, but RowIndex still moves down one row so
+            ' the next item does not start on the same row.
+            If VTData Is Nothing Then
+                RowIndex += 1
+                Return False
+            End If
+            If VTData.Rows.Count = 0 Then
+                RowIndex += 1
+                Return False
+            End If
+
+            WSt.Range("C8:D8").EntireColumn.NumberFormat = "General"
+
+            EtaR = New MiraLio.WelroVan.Range(-1, -1, 0, 0)
+
+            ' Rows are sorted by the source RowIndex column because the rebasing below relies on
+            ' source and target rows advancing together.
+            VTRows = VTData.Select("", "RowIndex")
+            ibdrowt = RowIndex
+            ibdrowb = -1
+            icsb = -1
+
+            For i = 0 To VTRows.Length - 1
+
+                cSTTiM1 = cSTTi
+                cSTTi = VTRows(i)("Nhom")
+                ibdrowb = VTRows(i)("RowIndex")
+
+                sHSX = VTRows(i)("MSVT")
+
+                For ColIndex = 0 To 18
+                    EtaR = New MiraLio.WelroVan.Range(1, 1, BrameNix.Converts.ToStr(VTRows(i)(ColIndex), ""))
+                    sValue = EtaR.Value
+
+                    ' The leading apostrophe keeps column D as text, so a value that looks like a
+                    ' number or a date is not converted.
+                    If ColIndex = 3 Then
+                        sValue = "'" & sValue
+                    End If
+
+                    WSt.Cells(RowIndex, ColIndex).Value = sValue
+
+                    ' Maps "item, marker, column letter, 1-based source row" to the 1-based target
+                    ' address. The first mapping for a key is kept, and later duplicates are
+                    ' ignored.
+                    If Not adressMaps.ContainsKey(iHMIndex & BrameNix.ConstDefinition.sp_iDataRow & mMath.ABCHex(ColIndex) & ibdrowb + 1) Then
+                        adressMaps.Add(iHMIndex & BrameNix.ConstDefinition.sp_iDataRow & mMath.ABCHex(ColIndex) & ibdrowb + 1, mMath.ABCHex(ColIndex) & RowIndex + 1)
+                    End If
+                Next
+
+                ' Work rows show the text from source column 2 in column D, replacing the value
+                ' written in the loop above.
+                If cSTTi = "CV" Then
+                    cvdtarw = VTRows(i)
+                    sValue = VTRows(i)(2)
+                    EtaR.FromStr(1, 1, sValue)
+                    WSt.Cells(RowIndex, 3).Value = EtaR.Value
+                End If
+
+                sValue = VTRows(i)(9)
+                EtaR.FromStr(1, 1, sValue)
+
+                sValue = EtaR.Formula
+
+                If sValue = "" Then
+
+                    WSt.Cells(RowIndex, 9).Value = EtaR.Value
+
+                ElseIf sValue.ToUpper.StartsWith("=PRODUCT(G") Then
+                    If sValue.Contains("'Giá ca máy'") Then
+                        WSt.Cells(RowIndex, 9).Value = EtaR.Value
+                    Else
+                        WSt.Cells(RowIndex, 9).Formula = "=PRODUCT(G" & RowIndex + 1 & ";H" & RowIndex + 1 & ";I" & RowIndex + 1 & ")"
+                    End If
+
+
+                ElseIf sValue.ToUpper.StartsWith("=G") And sValue.ToUpper.Contains("*H") Then
+                    WSt.Cells(RowIndex, 9).Formula = "=G" & RowIndex + 1 & "*H" & RowIndex + 1
+                ElseIf sValue.ToUpper.StartsWith("=J") And sValue.ToUpper.Contains("*G") Then
+                    ' Handles "=J<n>*G…" by keeping the distance to the referenced row. For
+                    ' example, "=J10*G12" with ibdrowb 11 gives an offset of 1, and at RowIndex 40
+                    ' it becomes "=J39*G41", still two rows above.
+                    sValue = sValue.Substring(2, sValue.IndexOf("*") - 2)
+                    sValue = ibdrowb - BrameNix.Converts.ToInt(sValue, 0)
+                    WSt.Cells(RowIndex, 9).Formula = "=J" & RowIndex - sValue & "*G" & RowIndex + 1
+
+                ElseIf sValue.ToUpper.StartsWith("=J") And MiraLio.Checks.IsInt(sValue.Substring(2)) Then
+                    ' Handles "=J<n>" as a relative offset. For example, "=J15" with ibdrowb 11
+                    ' gives a delta of 4, and at RowIndex 40 it becomes "=J44", still three rows
+                    ' below.
+                    sValue = BrameNix.Converts.ToInt(sValue.Substring(2), 0) - ibdrowb
+                    sValue = "=J" & RowIndex + sValue
+                    WSt.Cells(RowIndex, 9).Formula = sValue
+                ElseIf sValue.ToUpper.StartsWith("=SUM(J") Then
+                    ' Handles "=SUM(J12:J14)" by stripping it to "12:14" and shifting both ends by
+                    ' the same offset as above.
+                    sValue = sValue.Substring(6)
+                    sValue = sValue.Replace(")", "")
+                    sValue = sValue.Replace("J", "")
+                    sArr = Split(sValue, ":")
+                    sValue = "=SUM(J" & RowIndex + BrameNix.Converts.ToInt(sArr(0), 0) - ibdrowb & ":J" & RowIndex + BrameNix.Converts.ToInt(sArr(1), 0) - ibdrowb & ")"
+                    WSt.Cells(RowIndex, 9).Formula = sValue
+                Else
+
+                    WSt.Cells(RowIndex, 9).Formula = EtaR.Value
+
+                End If
+
+
+                Select Case cSTTi
+                    Case "TH"
+                        With WSt.Range(RowIndex, 0, RowIndex, 18)
+                            .Merge()
+                            .HorizontalAlignment = SpreadsheetGear.HAlign.Center
+                            CellFont = .Font
+                            CellFont.Bold = True
+                            ' Only the very first row of the block gets the larger title font.
+                            CellFont.Size = IIf(RowIndex = ibdrowt, 14, 11)
+                        End With
+                    Case "CH"
+
+                        iCV += 1
+
+                        ' The first CH row is the header. Every column is merged with the row
+                        ' below it except 10, 12, 13, 15 and 17, which stay as separate colored
+                        ' entry cells. The lower cell is cleared before merging so no leftover
+                        ' content remains.
+                        If iCV = 1 Then
+                            With WSt.Range(RowIndex, 0, RowIndex, 18)
+                                .HorizontalAlignment = SpreadsheetGear.HAlign.Center
+                                .WrapText = True
+                                .VerticalAlignment = SpreadsheetGear.VAlign.Center
+                                .Font.Bold = True
+                            End With
+
+                            mSGFunctions.SetBorders(WSt.Range(RowIndex, 0, RowIndex, 18), SpreadsheetGear.BorderWeight.Thin, SpreadsheetGear.LineStyle.Double)
+
+                            For ci = 0 To 18
+                                If Not ",10,12,13,15,17,".Contains("," & ci & ",") Then
+                                    WSt.Range(RowIndex + 1, ci).ClearContents()
+                                    WSt.Range(RowIndex, ci, RowIndex + 1, ci).Merge()
+                                Else
+                                    WSt.Range(RowIndex + 1, ci).Interior.Color = AppMain.EnableCellColor
+                                End If
+                            Next
+
+                            ' Leaves the Select so the header row gets none of the coefficient
+                            ' formulas below.
+                            Exit Select
+                        End If
+
+                        itlrbd = RowIndex
+
+                        With WSt.Range(RowIndex, 0, RowIndex, 18)
+                            .HorizontalAlignment = SpreadsheetGear.HAlign.Center
+                            .WrapText = True
+                            .Font.Bold = True
+                            .VerticalAlignment = SpreadsheetGear.VAlign.Center
+                        End With
+
+                        ' On later CH rows, the cost coefficients of columns K, M, N, P and R are
+                        ' linked to this item's coefficient cells.
+                        WSt.Cells(RowIndex, 10).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsTTPK", iHMIndex)
+
+                        mSGFunctions.AutoPercentageCellFormat(WSt.Cells(RowIndex, 10), AppMain.EnableCellColor)
+
+                        WSt.Cells(RowIndex, 12).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsCPC", iHMIndex)
+
+                        mSGFunctions.AutoPercentageCellFormat(WSt.Cells(RowIndex, 12), AppMain.EnableCellColor)
+
+                        WSt.Cells(RowIndex, 13).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsTLTTT", iHMIndex)
+
+                        mSGFunctions.AutoPercentageCellFormat(WSt.Cells(RowIndex, 13), AppMain.EnableCellColor)
+
+
+                        WSt.Cells(RowIndex, 15).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsVAT", iHMIndex)
+
+                        mSGFunctions.AutoPercentageCellFormat(WSt.Cells(RowIndex, 15), AppMain.EnableCellColor)
+
+                        WSt.Cells(RowIndex, 17).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsLTNT", iHMIndex)
+
+                        mSGFunctions.AutoPercentageCellFormat(WSt.Cells(RowIndex, 17), AppMain.EnableCellColor)
+
+
+                        mSGFunctions.SetBorders(WSt.Range(RowIndex, 0, RowIndex, 18), SpreadsheetGear.BorderWeight.Thin, SpreadsheetGear.LineStyle.Double)
+                        ' dgmrn is the row after this CH row, and it marks where the final column
+                        ' formatting starts.
+                        dgmrn = RowIndex + 1
+
+                    Case "CV"
+
+                        ' A new work closes the previous one. Its rows are bordered, and EndCV
+                        ' runs while ibdrowtk and the group row indices still describe the
+                        ' previous work. On the first work ibdrowtk is still -1.
+                        If ibdrowtk > 0 Then
+                            mSGFunctions.SetBorders(WSt.Range(ibdrowtk, 0, RowIndex - 1, 18), SpreadsheetGear.BorderWeight.Hairline, SpreadsheetGear.LineStyle.Double)
+                        End If
+
+                        EndCV_Of_ChietTinhNgang_HSDCDoc(WS, cvdtarw, ibdrowtk, itlrbd, iVLCTB, iVLPTB, iNCTB, iMTB)
+
+                        ibdrowtk = RowIndex
+
+                        sTLRows = VTRows(i)("TLRows")
+
+                        ' The previous itlr is passed back in. When no quantity row is found, itlr
+                        ' is 0 or below, and columns D, E and F keep the values written above.
+                        itlr = Findextlrinxd(VTRows(i), iHMIndex, sTLRows, itlr, False)
+                        If itlr > 0 Then
+
+                            WSt.Cells("D" & RowIndex + 1).Formula = "='Tiên lượng'!C" & itlr + 1
+                            WSt.Cells("E" & RowIndex + 1).Formula = "='Tiên lượng'!D" & itlr + 1
+                            WSt.Cells("F" & RowIndex + 1).Formula = "='Tiên lượng'!E" & itlr + 1
+                        End If
+
+                        itlrdt = -1
+                        ' itlrdt is the part after ">" in the converted quantity row. It stays -1
+                        ' when itlr has no entry, so the THM key below is not found.
+                        If mExport_TienLuong.TienLuong_RowIndexConversionInv.ContainsKey(itlr) Then
+                            sValue = mExport_TienLuong.TienLuong_RowIndexConversionInv(itlr)
+
+                            sArr = Split(sValue, ">")
+                            itlrdt = BrameNix.Converts.ToInt(sArr(1), 0)
+
+                        End If
+
+                        EtaR = New MiraLio.WelroVan.Range(1, 1, BrameNix.Converts.ToStr(VTRows(i)("MSCV"), ""))
+
+                        sMSCongViec = EtaR.Value
+
+                        EtaR = New MiraLio.WelroVan.Range(1, 1, BrameNix.Converts.ToStr(VTRows(i)("ThanhPhanHP"), ""))
+
+                        sThanhPhanHP = EtaR.Value
+
+                        EtaR = New MiraLio.WelroVan.Range(1, 1, BrameNix.Converts.ToStr(VTRows(i)("DVTinh"), ""))
+
+                        sDVTinh = EtaR.Value
+
+                        EtaR = New MiraLio.WelroVan.Range(1, 1, BrameNix.Converts.ToStr(VTRows(i)("DGTongHop"), ""))
+
+                        dDonGiaTH = BrameNix.Converts.ToDbl(EtaR.Value, 0)
+
+
+                        ' Records the column S address of the first work row with this key. A
+                        ' later work with an equal key does not overwrite it.
+                        sValue = ctmpfdst_GetKey(iHMIndex, "", sMSCongViec, sThanhPhanHP, sDVTinh, dDonGiaTH, -1)
+
+                        If Not ctmpfdst.ContainsKey(sValue) Then
+                            ctmpfdst.Add(sValue, "S" & RowIndex + 1)
+                        End If
+
+
+                        ' Group row indices and the accumulated percentage terms are reset per
+                        ' work so none carry over from the previous work.
+                        iVLCTB = -1
+                        iVLPTB = -1
+                        iNCTB = -1
+                        iMTB = -1
+                        sDMBG = ""
+
+                    Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
+
+                        WSt.Range(RowIndex, 0, RowIndex, 9).Font.Color = System.Drawing.Color.Blue
+                        icsb = RowIndex
+
+                        WSt.Range(RowIndex, 0, RowIndex, 9).Font.Color = System.Drawing.Color.Blue
+
+                        Select Case cSTTi
+                            Case "NhomVL"
+                                iVLCTB = RowIndex
+                                sCHCinh = "NhomVL"
+                            Case "NhomVLC"
+                                iVLCTB = RowIndex
+                                sCHCinh = "NhomVLC"
+                            Case "NhomVLP"
+                                iVLPTB = RowIndex
+                                sCHCinh = "NhomVLP"
+                            Case "NhomNC"
+                                iNCTB = RowIndex
+                                sCHCinh = "NhomNC"
+                            Case "NhomM"
+                                iMTB = RowIndex
+                                sCHCinh = "NhomM"
+                                ' A machine group also clears the price-adjustment state. It
+                                ' starts with no open adjustment group and with empty K, L and M
+                                ' accumulators.
+                                nbgrinx = -1
+                                scDMBG = ""
+                                scLRM = ""
+                                scLVLPhu = ""
+                        End Select
+
+                        sDMBG = ""
+                        iVLTHTB = -1
+
+                    Case "HSCP:hsRVL", "HSCP:hsRNC", "HSCP:hsKVNC", "HSCP:hsBGNC", "HSCP:hsRM", "HSCP:hsKVM", "HSCP:hsBGM",
+                            "TichCacHeSo:VL", "TichCacHeSo:VLC", "TichCacHeSo:VLp", "TichCacHeSo:VLP", "TichCacHeSo:NC", "TichCacHeSo:M"
+                        ' Column H takes J of the row above when coefficient rows follow each
+                        ' other. Otherwise it sums J from the row after the group header to the
+                        ' row above. When an adjustment group is open, the sum stops at the
+                        ' adjustment header row, because that row already totals its detail rows.
+                        If cSTTiM1.StartsWith("HSCP:") Then
+                            WSt.Cells(RowIndex, 7).Formula = "=J" & RowIndex
+                        Else
+                            If nbgrinx > 0 Then
+                                WSt.Cells(RowIndex, 7).Formula = "=SUM(J" & icsb + 2 & ":J" & nbgrinx + 1 & ")"
+                            Else
+                                WSt.Cells(RowIndex, 7).Formula = "=SUM(J" & icsb + 2 & ":J" & RowIndex & ")"
+                            End If
+                        End If
+
+                        If cSTTi.StartsWith("TichCacHeSo:") Then
+                            sTMPF = cSTTi.Replace("TichCacHeSo:", "")
+
+                            ' VLC and VLP use the material coefficient, and the lowercase "VLp"
+                            ' tag is matched through ToUpper. Materials use only hsRVL, while NC
+                            ' and M use the product hsBG*hsR*hsKV.
+                            If sTMPF.ToUpper = "VLC" Or sTMPF.ToUpper = "VLP" Then
+                                sTMPF = "VL"
+                            End If
+
+                            If sTMPF = "VL" Then
+                                WSt.Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsR" & sTMPF, iHMIndex)
+                            Else
+                                WSt.Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsBG" & sTMPF, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsR" & sTMPF, iHMIndex) &
+                                    "*" & fndhxparx(WBV.ActiveWorkbook, "hsKV" & sTMPF, iHMIndex)
+                            End If
+
+                        Else
+
+                            ' Substring(5) drops the "HSCP:" prefix and leaves the coefficient
+                            ' name.
+                            WSt.Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, cSTTi.Substring(5), iHMIndex)
+
+                        End If
+
+                        WSt.Cells(RowIndex, 6).Interior.Color = AppMain.EnableCellColor
+                        WSt.Cells(RowIndex, 9).Formula = "=Gz*Hz".Replace("z", RowIndex + 1)
+
+                    Case "VT"
+                        dgvlrn = -1
+                        dgncrn = fndpvtrn(VTRows(i), iHMIndex, itlr)
+                        If dgncrn > 0 Then
+                            WSt.Cells(RowIndex, 6).Formula = "=PTVT!G" & dgncrn + 1
+                        End If
+
+                        WSt.Cells(RowIndex, 6).NumberFormat = "###,##0.0000"
+                        ' For a code starting with "Z" and ending with "999", column H is a
+                        ' percentage of the sum of G*H over the earlier rows of the group. For
+                        ' example, rows 41 and 42 give "=(G41*H41+G42*H42)/100". An empty sum
+                        ' gives 0.
+                        If sHSX.StartsWith("Z") And sHSX.EndsWith("999") Then
+                            WSt.Cells(RowIndex, 7).Formula = "=(0)/100"
+                            If sDMBG.Length >= 2 Then
+                                WSt.Cells(RowIndex, 7).Formula = "=(" & sDMBG.Substring(1) & ")/100"
+                            End If
+
+                            iVLTHTB = RowIndex
+
+                            ' Quantity comes from 'Tiên lượng' column X for machines, W for labour
+                            ' and V for materials.
+                            WSt.Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(sCHCinh = "NhomM", "X", IIf(sCHCinh = "NhomNC", "W", "V")) & itlr + 1
+                        Else
+
+                            ' Every other row is added to the running G*H sum. Substring(1) later
+                            ' removes the leading "+".
+                            sDMBG += "+Gz*Hz".Replace("z", RowIndex + 1)
+
+                            sValue = VTRows(i)("ThanhPhanHP")
+
+                            EtaR.FromStr(1, 1, sValue)
+
+                            ' Rows priced "theo đơn giá" take their price from 'Tiên lượng'
+                            ' columns N, O, P or Q by group, and only when a quantity row was
+                            ' found.
+                            If BrameNix.Converts.ToStr(EtaR.Value, "").ToLower.Contains("theo đơn giá") Then
+                                If itlr > 0 Then
+                                    If sCHCinh = "NhomM" Then
+                                        WSt.Cells(RowIndex, 7).Formula = "='Tiên lượng'!Q" & itlr + 1
+                                    ElseIf sCHCinh = "NhomNC" Then
+                                        WSt.Cells(RowIndex, 7).Formula = "='Tiên lượng'!P" & itlr + 1
+                                    ElseIf sCHCinh = "NhomVLP" Then
+                                        WSt.Cells(RowIndex, 7).Formula = "='Tiên lượng'!O" & itlr + 1
+                                    ElseIf sCHCinh = "NhomVL" Or sCHCinh = "NhomVLC" Then
+                                        WSt.Cells(RowIndex, 7).Formula = "='Tiên lượng'!N" & itlr + 1
+                                    End If
+                                End If
+                            Else
+                                If sCHCinh = "NhomM" Then
+
+                                    dgvlrn = fndmyrn(VTRows(i), iHMIndex)
+
+                                    If dgvlrn > 0 Then
+                                        WSt.Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá Máy'!E" & dgvlrn + 1
+                                        WSt.Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & dgvlrn + 1
+                                        ' The machine price is read from column J when CoBuGiaCM
+                                        ' is set, and from column O otherwise.
+                                        WSt.Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & dgvlrn + 1
+                                    End If
+
+
+                                ElseIf sCHCinh = "NhomNC" Then
+
+                                    dgvlrn = FindNCRow(VTRows(i), iHMIndex)
+
+                                    If dgvlrn > 0 Then
+                                        WSt.Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá NC'!E" & dgvlrn + 1
+                                        WSt.Cells(RowIndex, 5).Formula = "='Giá NC'!F" & dgvlrn + 1
+                                        WSt.Cells(RowIndex, 7).Formula = "='Giá NC'!K" & dgvlrn + 1
+                                    End If
+
+                                ElseIf sCHCinh.StartsWith("NhomVL") Then
+
+                                    dgvlrn = FindVLRow(VTRows(i), iHMIndex)
+                                    If dgvlrn > 0 Then
+                                        WSt.Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá VL'!E" & dgvlrn + 1
+                                        WSt.Cells(RowIndex, 5).Formula = "='Giá VL'!F" & dgvlrn + 1
+                                        WSt.Cells(RowIndex, 7).Formula = "='Giá VL'!V" & dgvlrn + 1
+                                    End If
+                                End If
+
+                                WSt.Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(sCHCinh = "NhomM", "X", IIf(sCHCinh = "NhomNC", "W", "V")) & itlr + 1
+                            End If
+                        End If
+                        If sCHCinh = "NhomM" AndAlso dgvlrn > 0 Then
+                            scDMBG += ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & dgvlrn + 1 & ")").Replace("z", RowIndex + 1)
+                            scLRM += ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & dgvlrn + 1 & ")").Replace("z", RowIndex + 1)
+                            scLVLPhu += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & dgvlrn + 1 & ")").Replace("z", RowIndex + 1)
+                        End If
+                        ' Any material row closes an open adjustment group.
+                        nbgrinx = -1
+
+                    Case "BuGia"
+                        ' The text in column E picks the accumulator. The checks run in order, so
+                        ' text containing "nguyên giá" never reaches the "lái" test.
+                        Dim sBGText As String = BrameNix.Converts.ToStr(WSt.Cells(RowIndex, 4).Value, "")
+                        If sBGText <> "" Then
+                            sBGText = sBGText.ToLower
+                            If sBGText.Contains("nguyên giá") Then
+                                If scDMBG <> "" Then
+                                    WSt.Cells(RowIndex, 9).Formula = "=" & scDMBG.Substring(1)
+                                End If
+                            ElseIf sBGText.Contains("lái") Then
+                                If scLRM <> "" Then
+                                    WSt.Cells(RowIndex, 9).Formula = "=" & scLRM.Substring(1)
+                                End If
+                            ElseIf sBGText.Contains("nhiên liệu") Then
+                                If scLVLPhu <> "" Then
+                                    WSt.Cells(RowIndex, 9).Formula = "=" & scLVLPhu.Substring(1)
+                                End If
+                            End If
+                        End If
+
+                        ' Each adjustment row rewrites the total on the adjustment header row. The
+                        ' last row of the group therefore leaves the sum over all of its rows,
+                        ' plus the THM term when there is a percentage row.
+                        If nbgrinx > 0 Then
+                            Dim sFMMore As String = ""
+                            Dim iTHMRow As Integer
+                            If iVLTHTB > 0 Then
+                                If mExport_THM.txmcmckchdx8.ContainsKey(iHMIndex & ">" & sMSCongViec & ">" & itlrdt) Then
+                                    iTHMRow = mExport_THM.txmcmckchdx8(iHMIndex & ">" & sMSCongViec & ">" & itlrdt)
+                                    If iTHMRow > 0 Then
+                                        sFMMore = "+PRODUCT(" & "G" & (iVLTHTB + 1).ToString & ";" & "I" & (iVLTHTB + 1).ToString & ";" & "THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
+                                    End If
+                                End If
+                            End If
+
+                            WSt.Cells(nbgrinx, 9).Formula = "=SUM(J" & (nbgrinx + 2).ToString & ":J" & (RowIndex + 1).ToString & ")" & sFMMore
+
+                        End If
+
+                    ' This header computes its own total from the accumulators. It writes nothing
+                    ' when its text or the matching accumulator is empty.
+                    Case "NhomBuGia1"
+
+                        nbgrinx = RowIndex
+
+                        Dim sBGText As String = BrameNix.Converts.ToStr(WSt.Cells(RowIndex, 4).Value, "")
+                        If sBGText = "" Then
+                            Exit Select
+                        End If
+
+                        Dim sFMMore As String = ""
+                        If iVLTHTB > 0 Then
+                            If mExport_THM.txmcmckchdx8.ContainsKey(iHMIndex & ">" & sMSCongViec & ">" & itlrdt) Then
+                                Dim iTHMRow As Integer = mExport_THM.txmcmckchdx8(iHMIndex & ">" & sMSCongViec & ">" & itlrdt)
+                                If iTHMRow > 0 Then
+                                    sFMMore = "+PRODUCT(" & "G" & (iVLTHTB + 1).ToString & ";" & "I" & (iVLTHTB + 1).ToString & ";" & "THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
+                                End If
+                            End If
+                        End If
+
+                        sBGText = sBGText.ToLower
+
+                        If sBGText.Contains("nguyên giá") Then
+                            If scDMBG = "" Then Exit Select
+                            WSt.Cells(RowIndex, 9).Formula = "=" & scDMBG.Substring(1) & sFMMore
+                        ElseIf sBGText.Contains("lái") Then
+                            If scLRM = "" Then Exit Select
+                            WSt.Cells(RowIndex, 9).Formula = "=" & scLRM.Substring(1) & sFMMore
+                        ElseIf sBGText.Contains("nhiên liệu") Then
+                            If scLVLPhu = "" Then Exit Select
+                            WSt.Cells(RowIndex, 9).Formula = "=" & scLVLPhu.Substring(1) & sFMMore
+                        End If
+
+
+                    Case "NhomBuGia"
+                        nbgrinx = RowIndex
+
+                End Select
+
+                RowIndex += 1
+            Next
+
+            If ibdrowtk > 0 Then
+                mSGFunctions.SetBorders(WSt.Range(ibdrowtk, 0, RowIndex - 1, 18), SpreadsheetGear.BorderWeight.Hairline, SpreadsheetGear.LineStyle.Double)
+            End If
+            ' Closes the last work, which no following CV row will close.
+            EndCV_Of_ChietTinhNgang_HSDCDoc(WS, cvdtarw, ibdrowtk, itlrbd, iVLCTB, iVLPTB, iNCTB, iMTB)
+
+            WSt.Range("C5").EntireColumn.Hidden = True
+
+            WSt.Range("A" & dgmrn + 1 & ":S" & RowIndex + 1).VerticalAlignment = SpreadsheetGear.VAlign.Top
+            WSt.Range("S" & dgmrn + 1 & ":S" & RowIndex + 1).Font.Bold = True
+            WSt.Range("B" & dgmrn + 1 & ":B" & RowIndex + 1).HorizontalAlignment = SpreadsheetGear.HAlign.Center
+
+            WSt.Range("E" & dgmrn + 1 & ":E" & RowIndex + 1).WrapText = True
+
+            WSt.Range("F" & dgmrn + 1 & ":F" & RowIndex + 1).HorizontalAlignment = SpreadsheetGear.HAlign.Center
+
+            WSt.Range("G" & dgmrn + 1 & ":G" & RowIndex + 1).HorizontalAlignment = SpreadsheetGear.HAlign.Right
+            WSt.Range("G" & dgmrn + 1 & ":G" & RowIndex + 1).NumberFormat = "###,###,##0.0000"
+            WSt.Range("I" & dgmrn + 1 & ":I" & RowIndex + 1).NumberFormat = "###,###,##0.0000"
+            WSt.Range("H" & dgmrn + 1 & ":H" & RowIndex + 1).NumberFormat = "###,###,###,###,##0"
+            WSt.Range("J" & dgmrn + 1 & ":S" & RowIndex + 1).NumberFormat = "###,###,###,###,##0"
+
+            WSt = Nothing
+
+            ' Leaves one blank row before the next block.
+            RowIndex += 1
+
+        Catch ex As Exception
+            BrameNix.mEEr.Report(ex, "mExport_ChietTinh.Write_ChietTinhNganh_HSDCDoc_HM", "", Nothing)
+        End Try
+
+    End Function
+
+
+End Module
+End Namespace

@@ -1,0 +1,128 @@
+Imports System.IO
+Imports System.IO.Compression
+
+
+Public Module mGZip
+#Region "Byte()"
+    Public Function ZIP(ByVal b As Byte()) As Byte()
+        Return _ZIP(b)
+    End Function
+    Private Function _ZIP(ByVal b As Byte()) As Byte()
+        Try
+            Dim ms As New MemoryStream
+            ' leaveOpen True keeps ms readable after gzs is disposed. Disposing gzs writes the
+            ' footer.
+            Dim gzs As New GZipStream(ms, CompressionMode.Compress, True)
+            gzs.Write(b, 0, b.Length)
+            gzs.Dispose()
+
+            ms.Position = 0
+            ' Dim res(n) makes n + 1 elements, so the result ends with one zero byte after the
+            ' gzip data. _UnZIP depends on this.
+            Dim res(CInt(ms.Length)) As Byte
+            ms.Read(res, 0, res.Length)
+            ms.Dispose()
+            GC.SuppressFinalize(ms)
+            ms = Nothing
+            GC.SuppressFinalize(gzs)
+            gzs = Nothing
+
+            Return res
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+    Public Function UnZIP(ByVal b As Byte()) As Byte()
+        Return _UnZIP(b)
+    End Function
+    Private Function _UnZIP(ByVal b As Byte()) As Byte()
+        Try
+            If b Is Nothing Then Return Nothing
+
+            Dim ms As New MemoryStream(b)
+            Dim gzs As New GZipStream(ms, CompressionMode.Decompress, True)
+            Dim bint(3) As Byte
+            ' The gzip footer ends with a 4-byte uncompressed size. Because of the extra trailing
+            ' byte from ZIP, it starts at Length - 5, not Length - 4.
+            ms.Position = ms.Length - 5
+            ms.Read(bint, 0, 4)
+            Dim i As Integer = BitConverter.ToInt32(bint, 0)
+            ' An empty original stores size 0, so it comes back as Nothing rather than an empty
+            ' array.
+            If i <= 0 Then Return Nothing
+
+            ms.Position = 0
+            Dim res() As Byte
+            Using outMs As New MemoryStream
+                Dim buf(81919) As Byte
+                Dim remaining As Integer = i
+                Do While remaining > 0
+                    ' Reads never go past the recorded size. For example, 100000 bytes are read as
+                    ' 81920 and then 18080.
+                    Dim n As Integer = gzs.Read(buf, 0, Math.Min(buf.Length, remaining))
+                    If n <= 0 Then Exit Do
+                    outMs.Write(buf, 0, n)
+                    remaining -= n
+                Loop
+                res = outMs.ToArray()
+            End Using
+            gzs.Dispose()
+            ms.Dispose()
+            GC.SuppressFinalize(ms)
+            ms = Nothing
+            GC.SuppressFinalize(gzs)
+            gzs = Nothing
+
+            Return res
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Public Function ZIPStrToBase64(ByVal [str] As String) As String
+        If [str] = "" Then Return ""
+        Dim b() As Byte = System.Text.Encoding.UTF8.GetBytes([str])
+        b = _ZIP(b)
+        [str] = Convert.ToBase64String(b)
+        GC.SuppressFinalize(b)
+        b = Nothing
+        Return [str]
+    End Function
+    Public Function UnZIPStrFromBase64(ByVal [str] As String) As String
+        If [str] = "" Then Return ""
+        Dim b() As Byte = Convert.FromBase64String([str])
+        b = _UnZIP(b)
+        ' If _UnZIP returned Nothing, GetString throws instead of returning Nothing.
+        [str] = System.Text.Encoding.UTF8.GetString(b)
+        GC.SuppressFinalize(b)
+        b = Nothing
+
+        Return [str]
+    End Function
+#End Region
+
+#Region "file"
+    Public Function ZIPFile(ByVal file As String, ByVal outFile As String, Optional OverWrite As Boolean = True) As Boolean
+        Return _ZIPFile(file, outFile, OverWrite)
+    End Function
+    Private Function _ZIPFile(ByVal file As String, ByVal outFile As String, Optional OverWrite As Boolean = True) As Boolean
+        If Not System.IO.File.Exists(file) Then Return False
+        If (Not OverWrite) AndAlso (System.IO.File.Exists(outFile)) Then Return False
+        System.IO.File.WriteAllBytes(outFile, _ZIP(System.IO.File.ReadAllBytes(file)))
+
+        Return True
+    End Function
+    Public Function UnZIPFile(ByVal file As String, ByVal outFile As String, Optional OverWrite As Boolean = True) As Boolean
+        Return _UnZIPFile(file, outFile, OverWrite)
+    End Function
+    Private Function _UnZIPFile(ByVal file As String, ByVal outFile As String, Optional OverWrite As Boolean = True) As Boolean
+        If Not System.IO.File.Exists(file) Then Return False
+        If (Not OverWrite) AndAlso (System.IO.File.Exists(outFile)) Then Return False
+        ' If _UnZIP returns Nothing, WriteAllBytes throws. File errors are not caught here.
+        System.IO.File.WriteAllBytes(outFile, _UnZIP(System.IO.File.ReadAllBytes(file)))
+
+        Return True
+    End Function
+#End Region
+
+End Module

@@ -1,0 +1,297 @@
+using System;
+using System.Data;
+using System.Data.SQLite;
+using System.IO;
+using System.IO.Compression;
+using System.Security.Cryptography;
+using System.Text;
+using BrameNix;
+using FenveVia.EEr;
+using Microsoft.VisualBasic;
+using Microsoft.VisualBasic.CompilerServices;
+
+namespace FenveVia.Compression
+{
+	[StandardModule]
+	public sealed class CompressFuns
+	{
+		public static byte[] CompressByte(byte[] byteSource, string Password = "")
+		{
+			return CompressFuns._CompressByte(byteSource, Password);
+		}
+
+		private static byte[] _CompressByte(byte[] byteSource, string Password = "")
+		{
+			byte[] result;
+			try
+			{
+				MemoryStream memoryStream = new MemoryStream();
+				GZipStream gzipStream = new GZipStream(memoryStream, CompressionMode.Compress, true);
+				gzipStream.Write(byteSource, 0, byteSource.Length);
+				gzipStream.Dispose();
+				memoryStream.Position = 0L;
+				byte[] array = new byte[checked((int)(memoryStream.Length + 1L))];
+				memoryStream.Read(array, 0, array.Length);
+				memoryStream.Dispose();
+				if (Operators.CompareString(Password, "", false) != 0)
+				{
+					array = EnCryptFunctions.EtaEncrypt(array, Password);
+				}
+				result = array;
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				result = null;
+				ProjectData.ClearProjectError();
+			}
+			return result;
+		}
+
+		public static byte[] DecompressByte(byte[] byteCompressed, string Password = "")
+		{
+			return CompressFuns._DecompressByte(byteCompressed, Password);
+		}
+
+		private static byte[] _DecompressByte(byte[] byteCompressed, string Password = "")
+		{
+			byte[] result;
+			try
+			{
+				if (byteCompressed == null)
+				{
+					result = null;
+				}
+				else
+				{
+					byte[] array = byteCompressed;
+					if (Operators.CompareString(Password, "", false) != 0)
+					{
+						array = EnCryptFunctions.EtaDecrypt(array, Password);
+					}
+					MemoryStream memoryStream = new MemoryStream(array);
+					checked
+					{
+						GZipStream gzipStream = new GZipStream(memoryStream, CompressionMode.Decompress, true);
+						byte[] array2 = new byte[4];
+						memoryStream.Position = memoryStream.Length - 5L;
+						memoryStream.Read(array2, 0, 4);
+						int num = BitConverter.ToInt32(array2, 0);
+						memoryStream.Position = 0L;
+						array = new byte[num - 1 + 1];
+						gzipStream.Read(array, 0, num);
+						gzipStream.Dispose();
+						memoryStream.Dispose();
+						result = array;
+					}
+				}
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				result = null;
+				ProjectData.ClearProjectError();
+			}
+			return result;
+		}
+
+		private static byte[] _CompressString2Bytes(string str, string Password, Encoding TextEncoding)
+		{
+			byte[] result;
+			if (Operators.CompareString(str, "", false) == 0)
+			{
+				result = null;
+			}
+			else
+			{
+				try
+				{
+					byte[] array = TextEncoding.GetBytes(str);
+					if (array == null)
+					{
+						result = null;
+					}
+					else
+					{
+						array = CompressFuns.CompressByte(array, "");
+						if (Operators.CompareString(Password, "", false) != 0)
+						{
+							array = EnCryptFunctions.EtaEncrypt(array, Password);
+						}
+						result = array;
+					}
+				}
+				catch (Exception ex)
+				{
+					ProjectData.SetProjectError(ex);
+					mEEr.Report(ex, "CompressString2Bytes", "");
+					result = null;
+					ProjectData.ClearProjectError();
+				}
+			}
+			return result;
+		}
+
+		private static string _DeCompressString2Bytes(byte[] compBytes, string Password, Encoding TextEncoding)
+		{
+			string result;
+			if (compBytes == null)
+			{
+				result = "";
+			}
+			else
+			{
+				try
+				{
+					byte[] array = compBytes;
+					if (Operators.CompareString(Password, "", false) != 0)
+					{
+						array = EnCryptFunctions.EtaDecrypt(array, Password);
+					}
+					array = CompressFuns.DecompressByte(array, "");
+					result = TextEncoding.GetString(array);
+				}
+				catch (Exception ex)
+				{
+					ProjectData.SetProjectError(ex);
+					result = null;
+					ProjectData.ClearProjectError();
+				}
+			}
+			return result;
+		}
+
+		public static string CompressString(string str, string Password, Encoding TextEncoding)
+		{
+			return CompressFuns._CompressString(str, Password, TextEncoding);
+		}
+
+		private static string _CompressString(string str, string Password, Encoding TextEncoding)
+		{
+			string result;
+			if (Operators.CompareString(str, "", false) == 0)
+			{
+				result = "";
+			}
+			else
+			{
+				try
+				{
+					result = Convert.ToBase64String(CompressFuns._CompressString2Bytes(str, Password, TextEncoding));
+				}
+				catch (Exception ex)
+				{
+					ProjectData.SetProjectError(ex);
+					mEEr.Report(ex, "CompressString", "");
+					result = "";
+					ProjectData.ClearProjectError();
+				}
+			}
+			return result;
+		}
+
+		public static string DeCompressString(string str, string Password, Encoding TextEncoding)
+		{
+			return CompressFuns._DeCompressString(str, Password, TextEncoding);
+		}
+
+		private static string _DeCompressString(string str, string Password, Encoding TextEncoding)
+		{
+			string result;
+			if (Operators.CompareString(str, "", false) == 0)
+			{
+				result = "";
+			}
+			else
+			{
+				try
+				{
+					result = CompressFuns._DeCompressString2Bytes(Convert.FromBase64String(str), Password, TextEncoding);
+				}
+				catch (Exception ex)
+				{
+					ProjectData.SetProjectError(ex);
+					result = "";
+					ProjectData.ClearProjectError();
+				}
+			}
+			return result;
+		}
+
+		public static string CompressString(string str, string Password = "")
+		{
+			return CompressFuns._CompressString(str, Password, Encoding.UTF8);
+		}
+
+		public static string DeCompressString(string str, string Password = "")
+		{
+			return CompressFuns._DeCompressString(str, Password, Encoding.UTF8);
+		}
+
+		public static bool CompressFile(string Source, string Destination, string Password = "")
+		{
+			return CompressFuns._CompressFile(Source, Destination, Password);
+		}
+
+		private static bool _CompressFile(string Source, string Destination, string Password = "")
+		{
+			bool result;
+			try
+			{
+				if (!File.Exists(Source))
+				{
+					result = false;
+				}
+				else
+				{
+					byte[] array = File.ReadAllBytes(Source);
+					array = CompressFuns.CompressByte(array, Password);
+					ZentaLio.CreateFolderIfNotExists(Destination, true);
+					File.WriteAllBytes(Destination, array);
+					array = null;
+					result = true;
+				}
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				mEEr.Report(ex, "_CompressFile", "");
+				result = false;
+				ProjectData.ClearProjectError();
+			}
+			return result;
+		}
+
+		public static bool DeCompressFile(string Source, string Destination, string Password = "")
+		{
+			return CompressFuns._DeCompressFile(Source, Destination, Password);
+		}
+
+		private static bool _DeCompressFile(string Source, string Destination, string Password = "")
+		{
+			bool result;
+			try
+			{
+				if (!File.Exists(Source))
+				{
+					result = false;
+				}
+				else
+				{
+					byte[] array = File.ReadAllBytes(Source);
+					array = CompressFuns.DecompressByte(array, Password);
+					File.WriteAllBytes(Destination, array);
+					result = true;
+				}
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				mEEr.Report(ex, "_DeCompressFile", "");
+				result = false;
+				ProjectData.ClearProjectError();
+			}
+			return result;
+		}
+	}
+}

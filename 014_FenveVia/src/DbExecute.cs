@@ -1,0 +1,242 @@
+using System;
+using System.Data;
+using System.Data.SQLite;
+using System.Linq;
+using System.Security.Cryptography;
+using FenveVia.EEr;
+using Microsoft.VisualBasic;
+using Microsoft.VisualBasic.CompilerServices;
+namespace FenveVia;
+
+	public class DbExecute
+	{
+
+		public SQLiteConnection conn;
+		public DbExecute(string dbName)
+		{
+			this.conn = new SQLiteConnection(DbContextObject.ConnectionString(dbName));
+		}
+		private void open()
+		{
+			try
+			{
+				if (this.conn.State != ConnectionState.Open)
+				{
+					this.conn.Close();
+					this.conn.Open();
+				}
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				throw new Exception(this.conn.DataSource + ",  " + ex.Message);
+			}
+		}
+
+		private void close()
+		{
+			if (this.conn != null)
+			{
+				this.conn.Close();
+			}
+		}
+
+		public int executeNonQuery(string query)
+		{
+			int result = 0;
+			try
+			{
+				this.open();
+				result = new SQLiteCommand(query, this.conn).ExecuteNonQuery();
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				ProjectData.ClearProjectError();
+			}
+			finally
+			{
+				this.close();
+			}
+			return result;
+		}
+
+		private int executeParameterizedNonQuery(string query, SQLiteParameter parameter)
+		{
+			int result = 0;
+			try
+			{
+				this.open();
+				using (SQLiteCommand command = new SQLiteCommand(query, this.conn))
+				{
+					command.Parameters.Add(parameter);
+					result = command.ExecuteNonQuery();
+				}
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				ProjectData.ClearProjectError();
+			}
+			finally
+			{
+				this.close();
+			}
+			return result;
+		}
+
+		public object executeScalar(string query)
+		{
+			object result;
+			try
+			{
+				this.open();
+				result = new SQLiteCommand(query, this.conn).ExecuteScalar();
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				result = null;
+				ProjectData.ClearProjectError();
+			}
+			finally
+			{
+				this.close();
+			}
+			return result;
+		}
+
+		public DataTable Select(string query)
+		{
+			DataTable result;
+			try
+			{
+				this.open();
+				DataSet dataSet = new DataSet();
+				using (SQLiteDataAdapter sQLiteDataAdapter = new SQLiteDataAdapter(query, this.conn))
+				{
+					sQLiteDataAdapter.Fill(dataSet);
+				}
+				result = dataSet.Tables[0];
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				mEEr.Report(ex, "DbExecute.[Select]", "");
+				result = null;
+				ProjectData.ClearProjectError();
+			}
+			finally
+			{
+				this.close();
+			}
+			return result;
+		}
+
+		private DataTable selectParameterized(string query, SQLiteParameter parameter)
+		{
+			DataTable result;
+			try
+			{
+				this.open();
+				DataSet dataSet = new DataSet();
+				using (SQLiteCommand command = new SQLiteCommand(query, this.conn))
+				{
+					command.Parameters.Add(parameter);
+					using (SQLiteDataAdapter sQLiteDataAdapter = new SQLiteDataAdapter(command))
+					{
+						sQLiteDataAdapter.Fill(dataSet);
+					}
+				}
+				result = dataSet.Tables[0];
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				mEEr.Report(ex, "DbExecute.[Select]", "");
+				result = null;
+				ProjectData.ClearProjectError();
+			}
+			finally
+			{
+				this.close();
+			}
+			return result;
+		}
+
+		public DataTable GetDataTables(string tableName, int selectTop = 0, string orderbyQuery = null)
+		{
+			string text = string.Format("Select * From {0}", tableName);
+			if (selectTop > 0)
+			{
+				text += " " + string.Format("LIMIT {0}", selectTop);
+			}
+			if (!string.IsNullOrEmpty(orderbyQuery))
+			{
+				text += " " + orderbyQuery;
+			}
+			return this.Select(text);
+		}
+
+		public DataTable GetItem(string tableName, string fieldName, string value)
+		{
+			string query = string.Format("Select * From {0} Where {1}=@value LIMIT 1", tableName, fieldName);
+			return this.selectParameterized(query, new SQLiteParameter("@value", value ?? ""));
+		}
+
+		public int del(string tableName, string fieldName, string value)
+		{
+			string query = string.Format("DELETE FROM {0} WHERE {1}=@value", tableName, fieldName);
+			return this.executeParameterizedNonQuery(query, new SQLiteParameter("@value", value ?? ""));
+		}
+
+		public int del(string tableName, string whereCondition)
+		{
+			string query = string.Format("DELETE FROM {0} WHERE {1}", tableName, whereCondition);
+			return this.executeNonQuery(query);
+		}
+
+		public DataTable GetObjectQuery(string tableName, string customQuery = null, int selectTop = 0)
+		{
+			DataTable result;
+			try
+			{
+				DataTable dataTable = new DataTable();
+				if (this.conn == null)
+				{
+					result = null;
+				}
+				else
+				{
+					this.open();
+					string text = string.Format("Select * From {0}", tableName);
+					if (selectTop > 0)
+					{
+						text = string.Format("Select * From {0} LIMIT {1}", tableName, selectTop);
+					}
+					if (!string.IsNullOrEmpty(customQuery))
+					{
+						text = customQuery;
+					}
+					DataSet dataSet = new DataSet();
+					using (SQLiteDataAdapter sQLiteDataAdapter = new SQLiteDataAdapter(text, this.conn))
+					{
+						sQLiteDataAdapter.Fill(dataSet);
+					}
+					dataTable = dataSet.Tables[0];
+					result = dataTable;
+				}
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				result = null;
+				ProjectData.ClearProjectError();
+			}
+			finally
+			{
+				this.close();
+			}
+			return result;
+		}
+	}

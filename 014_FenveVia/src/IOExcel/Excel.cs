@@ -1,0 +1,17 @@
+using System.Data.SQLite;
+using System.IO;
+using FenveVia.Compression;
+using Microsoft.VisualBasic;
+using Microsoft.VisualBasic.CompilerServices;
+namespace FenveVia.IOExcel;
+
+	[StandardModule]
+	public sealed class Excel
+	{
+		public static MemoryStream Read(string PathNFile)
+		{
+			byte[] array = File.ReadAllBytes(PathNFile);
+			array = CompressFuns.DecompressByte(array, DbContextObject.DbInfopass);
+			return new MemoryStream(array);
+		}
+	}

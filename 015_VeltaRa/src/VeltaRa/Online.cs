@@ -1,0 +1,402 @@
+using System;
+using System.Collections;
+using System.Data;
+using System.Runtime.CompilerServices;
+using Microsoft.VisualBasic.CompilerServices;
+using mshtml;
+using SHDocVw;
+
+namespace VeltaRa
+{
+    /// <summary>
+    /// Reads the bid price summary table from an open Internet Explorer page into a DataTable, and
+    /// writes unit prices back into that page's input fields.
+    /// </summary>
+    [StandardModule]
+    public sealed class Online
+    {
+        /// <summary>
+        /// Returns one row per table row across every page: Stt, Name, Amount (parsed as a double)
+        /// and Unit. Throws when no matching browser window is open.
+        /// </summary>
+        public static DataTable GetCVmoiThau()
+        {
+			InternetExplorer internetExplorer = null;
+			string text = "muasamcong.mpi.gov.vn:8081/";
+			string text2 = "/bang_gia_xl";
+			IEnumerator enumerator = null;
+			try
+			{
+				// This CLSID creates the shell's ShellWindows collection. Only the first window
+				// whose URL holds both the host and the path fragment is used.
+				enumerator = ((ShellWindows) Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("9BA05972-F6A8-11CF-A442-00A0C90A8F39")))).GetEnumerator();
+				while (enumerator.MoveNext())
+				{
+					InternetExplorer candidate = (InternetExplorer) enumerator.Current;
+					// Both substrings must match. A window on the portal but on another form is
+					// skipped.
+					if (candidate.LocationURL.Contains(text) && candidate.LocationURL.Contains(text2))
+					{
+						internetExplorer = candidate;
+						break;
+					}
+				}
+			}
+			finally
+			{
+				IDisposable disposable = enumerator as IDisposable;
+				if (disposable != null)
+				{
+					disposable.Dispose();
+				}
+			}
+			if (internetExplorer == null)
+			{
+				throw new Exception("Xin hãy mở trang web 'Mẫu số 18. BẢNG TỔNG HỢP GIÁ DỰ THẦU'");
+			}
+			HTMLDocument hTMLDocument = (HTMLDocument) internetExplorer.Document;
+			// Reading always starts from page 1. When the pager link for page 1 exists it is
+			// clicked first, so a table left on a later page is reread from its start.
+			int num = 1;
+			IHTMLElement nextBackTable = hTMLDocument.getElementById("nextBackTable");
+			if (nextBackTable != null)
+			{
+				object obj = RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null, null, null));
+				IEnumerator enumerator2 = null;
+				try
+				{
+					enumerator2 = ((IEnumerable) obj).GetEnumerator();
+					while (enumerator2.MoveNext())
+					{
+						IHTMLElement iHTMLElement = (IHTMLElement) enumerator2.Current;
+						string text3 = Conversions.ToString(iHTMLElement.getAttribute("href", 0));
+						if (!string.IsNullOrEmpty(text3))
+						{
+							string[] array = text3.Split(new char[] {','});
+							// Pager hrefs are taken to have exactly four comma-separated parts,
+							// the third being the page number. Other links are ignored, but a
+							// non-numeric third part makes int.Parse throw.
+							if (array.Length == 4)
+							{
+								int num2 = int.Parse(array[2]);
+								if (num2 == 1)
+								{
+									iHTMLElement.click();
+									num = num2;
+									break;
+								}
+							}
+						}
+					}
+				}
+				finally
+				{
+					IDisposable disposable2 = enumerator2 as IDisposable;
+					if (disposable2 != null)
+					{
+						disposable2.Dispose();
+					}
+				}
+			}
+			DataTable dataTable2 = new DataTable();
+			dataTable2.Columns.Add("Stt");
+			dataTable2.Columns.Add("Name");
+			dataTable2.Columns.Add("Amount");
+			dataTable2.Columns.Add("Unit");
+			getTable(hTMLDocument, num, ref dataTable2);
+			return dataTable2;
+        }
+        /// <summary>
+        /// Appends the rows of the current page, then clicks the first pager link whose page number
+        /// exceeds pageNo and recurses. Recursion stops when no such link exists, so each page adds
+        /// one stack frame.
+        /// </summary>
+        private static void getTable(HTMLDocument ieDoc, int pageNo, ref DataTable dt)
+        {
+			IEnumerator enumerator = null;
+			try
+			{
+				enumerator = ((IEnumerable) NewLateBinding.LateGet(ieDoc.getElementById("egp_table_works"), null, "Rows", new object[0], null, null, null)).GetEnumerator();
+				while (enumerator.MoveNext())
+				{
+					object current = RuntimeHelpers.GetObjectValue(enumerator.Current);
+					// Skips header rows (parent class "table-th-center") and the caption row whose
+					// first cell starts with the summary title text.
+					if (Operators.ConditionalCompareObjectEqual(NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "ParentElement", new object[0], null, null, null), null, "ClassName", new object[0], null, null, null), "table-th-center", false) || (NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null) != null && NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null).ToString().Contains("Tổng hợp giá dự thầu ")))
+					{
+						continue;
+					}
+					else if (NewLateBinding.LateGet(current, null, "Cells", new object[] {4}, null, null, null) == null)
+					{
+						DataRowCollection rows = dt.Rows;
+						object[] values = new object[]
+						{
+							NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null),
+							NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {1}, null, null, null), null, "outerText", new object[0], null, null, null),
+							null,
+							null
+						};
+						rows.Add(values);
+					}
+					else
+					{
+						// Converts a quantity such as "1.234,5" to 1234.5 by dropping dot
+						// separators and turning the decimal comma into a dot. The result is
+						// parsed with the current culture, which is assumed to use a dot as the
+						// decimal point.
+						double value = double.Parse(Conversions.ToString(NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {3}, null, null, null), null, "outerText", new object[0], null, null, null)).Replace(".", "").Replace(",", "."));
+						DataRowCollection rows2 = dt.Rows;
+						object[] values2 = new object[]
+						{
+							NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null),
+							NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {1}, null, null, null), null, "outerText", new object[0], null, null, null),
+							value,
+							NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {4}, null, null, null), null, "outerText", new object[0], null, null, null)
+						};
+						rows2.Add(values2);
+					}
+				}
+			}
+			finally
+			{
+				IDisposable disposable = enumerator as IDisposable;
+				if (disposable != null)
+				{
+					disposable.Dispose();
+				}
+			}
+			IHTMLElement iHTMLElement = ieDoc.getElementById("nextBackTable");
+			if (iHTMLElement != null)
+			{
+				object obj = RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(iHTMLElement, null, "getElementsByTagName", new object[] {"a"}, null, null, null));
+				IEnumerator enumerator2 = null;
+				try
+				{
+					enumerator2 = ((IEnumerable) obj).GetEnumerator();
+					while (enumerator2.MoveNext())
+					{
+						IHTMLElement iHTMLElement2 = (IHTMLElement) enumerator2.Current;
+						string text = Conversions.ToString(iHTMLElement2.getAttribute("href", 0));
+						if (!string.IsNullOrEmpty(text))
+						{
+							string[] array = text.Split(new char[] {','});
+							if (array.Length == 4)
+							{
+								int num = int.Parse(array[2]);
+								if (pageNo < num)
+								{
+									iHTMLElement2.click();
+									// The new page is read within the same document object.
+									// Whether the click has finished loading before reading begins
+									// is not checked here.
+									getTable(ieDoc, num, ref dt);
+									break;
+								}
+							}
+						}
+					}
+				}
+				finally
+				{
+					IDisposable disposable2 = enumerator2 as IDisposable;
+					if (disposable2 != null)
+					{
+						disposable2.Dispose();
+					}
+				}
+			}
+        }
+        /// <summary>
+        /// Writes each row's "DonGia" value into the page's price inputs. dt must list rows in the
+        /// same order as the web table, skipped rows included, and must have Amount, Unit and
+        /// DonGia columns.
+        /// </summary>
+        public static void SetGiaThau(DataTable dt)
+        {
+			InternetExplorer internetExplorer = null;
+			string text = "muasamcong.mpi.gov.vn:8081/";
+			string text2 = "/bang_gia_xl";
+			IEnumerator enumerator = null;
+			try
+			{
+				enumerator = ((ShellWindows) Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("9BA05972-F6A8-11CF-A442-00A0C90A8F39")))).GetEnumerator();
+				while (enumerator.MoveNext())
+				{
+					InternetExplorer candidate = (InternetExplorer) enumerator.Current;
+					if (candidate.LocationURL.Contains(text) && candidate.LocationURL.Contains(text2))
+					{
+						internetExplorer = candidate;
+						break;
+					}
+				}
+			}
+			finally
+			{
+				IDisposable disposable = enumerator as IDisposable;
+				if (disposable != null)
+				{
+					disposable.Dispose();
+				}
+			}
+			if (internetExplorer == null)
+			{
+				throw new Exception("Xin hãy mở trang web 'Mẫu số 18. BẢNG TỔNG HỢP GIÁ DỰ THẦU'");
+			}
+			HTMLDocument hTMLDocument = (HTMLDocument) internetExplorer.Document;
+			int num = 1;
+			IHTMLElement nextBackTable = hTMLDocument.getElementById("nextBackTable");
+			if (nextBackTable != null)
+			{
+				object obj = RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null, null, null));
+				IEnumerator enumerator2 = null;
+				try
+				{
+					enumerator2 = ((IEnumerable) obj).GetEnumerator();
+					while (enumerator2.MoveNext())
+					{
+						IHTMLElement iHTMLElement = (IHTMLElement) enumerator2.Current;
+						string text3 = Conversions.ToString(iHTMLElement.getAttribute("href", 0));
+						if (!string.IsNullOrEmpty(text3))
+						{
+							string[] array = text3.Split(new char[] {','});
+							if (array.Length == 4)
+							{
+								int num2 = int.Parse(array[2]);
+								if (num2 == 1)
+								{
+									iHTMLElement.click();
+									num = num2;
+									break;
+								}
+							}
+						}
+					}
+				}
+				finally
+				{
+					IDisposable disposable2 = enumerator2 as IDisposable;
+					if (disposable2 != null)
+					{
+						disposable2.Dispose();
+					}
+				}
+			}
+			// rowIdx is the position in dt that matches the next web row, and it carries across
+			// pages.
+			int num3 = 0;
+			setTable(hTMLDocument, num, dt, num3);
+        }
+		/// <summary>
+		/// Walks the web rows in step with dt rows. A price is written only where the web quantity
+		/// and unit equal the stored Amount and Unit.
+		/// </summary>
+		private static void setTable(HTMLDocument ieDoc, int pageNo, DataTable dt, int rowIdx)
+		{
+            double amount = 0.0;
+            string unit = "";
+            IEnumerator e = null;
+            try
+            {
+                e = ((IEnumerable) NewLateBinding.LateGet(ieDoc.getElementById("egp_table_works"), null, "Rows", new object[0], null, null, null)).GetEnumerator();
+                while (e.MoveNext())
+                {
+                    object row = RuntimeHelpers.GetObjectValue(e.Current);
+                    if (Operators.ConditionalCompareObjectEqual(NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "ParentElement", new object[0], null, null, null),
+                        null, "ClassName", new object[0], null, null, null), "table-th-center", false) ||
+                        NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] { 0 }, null, null, null), null, "outerText", new object[0], null, null, null).ToString().Contains("Tổng hợp giá dự thầu "))
+                    { continue; }
+
+                    if (NewLateBinding.LateGet(row, null, "Cells", new object[] { 4 }, null, null, null) != null)
+                    {
+                        amount = double.Parse(Conversions.ToString(NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {3}, null, null, null), null, "outerText", new object[0], null, null, null)).Replace(".", "").Replace(",", "."));
+                        unit = Conversions.ToString(NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {4}, null, null, null), null, "outerText", new object[0], null, null, null));
+
+                        // Only rows that have a fifth cell are checked against dt's row count.
+                        // Running out of dt rows stops the whole run with a row-count mismatch
+                        // error.
+                        if (dt.Rows.Count <= rowIdx)
+						{ 
+							throw new Exception(
+								"Số dòng ở 'Bảng đơn giá' với số dòng ở 'BẢNG TỔNG HỢP GIÁ DỰ THẦU' trên website không trùng nhau"); 
+						}
+
+						double amount2 = Conversions.ToDouble(dt.Rows[rowIdx]["Amount"]);
+						string unit2 = Conversions.ToString(dt.Rows[rowIdx]["Unit"]);
+                        // The doubles are compared exactly. 1234.5 parsed from "1.234,5" matches a
+                        // stored 1234.5, but any rounding difference skips the row without an
+                        // error.
+                        if (amount2 == amount && Operators.CompareString(unit2, unit, false) == 0)
+                        {
+                            int childCount = Conversions.ToInteger(NewLateBinding.LateGet(
+                                NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {5},
+                                    null, null, null), null, "Children", new object[0], null, null, null), null,
+                                "Length", new object[0], null, null, null));
+                            for (int childIdx = 0; childIdx < childCount; childIdx++)
+                            {
+                                object child = NewLateBinding.LateGet(
+                                    NewLateBinding.LateGet(row, null, "Cells", new object[] {5}, null, null, null), null,
+                                    "Children", new object[] {childIdx}, null, null, null);
+
+                                // Every text input in the sixth cell receives the price. Other
+                                // children, such as hidden fields, are left as they are.
+                                if (Operators.ConditionalCompareObjectEqual(NewLateBinding.LateGet(child, null, "Type",
+                                    new object[0], null, null, null), "text", false))
+                                {
+                                    NewLateBinding.LateSetComplex(child, null, "Value",
+                                        new object[] { dt.Rows[rowIdx]["DonGia"] }, null, null, false, true);
+                                }
+                            }
+                        }
+					}
+
+                    // Incremented for every non-skipped web row, including rows without a fifth
+                    // cell, so it stays aligned with the order GetCVmoiThau produced. checked
+                    // throws on overflow.
+                    rowIdx = checked(rowIdx + 1);
+                }
+            }
+            finally
+            {
+                var tempVar = e as IDisposable;
+                if (tempVar != null)
+                {
+                    tempVar.Dispose();
+                }
+            }
+            var nextBackTable = ieDoc.getElementById("nextBackTable");
+            // Moves to the next page only while dt still has unmatched rows.
+            if (rowIdx < dt.Rows.Count && nextBackTable != null)
+            {
+	            var obj = RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null,
+		            null, null));
+	            IEnumerator enumerator2 = null;
+	            try
+	            {
+		            enumerator2 = ((IEnumerable) obj).GetEnumerator();
+		            while (enumerator2.MoveNext())
+		            {
+			            var iHtmlElement2 = (IHTMLElement) enumerator2.Current;
+
+			            var text = Conversions.ToString(iHtmlElement2.getAttribute("href", 0));
+			            if (string.IsNullOrEmpty(text)) continue;
+			            var array = text.Split(',');
+			            if (array.Length != 4) continue;
+			            var num = int.Parse(array[2]);
+			            if (pageNo >= num) continue;
+			            iHtmlElement2.click();
+			            setTable(ieDoc, num, dt, rowIdx);
+			            break;
+		            }
+	            }
+	            finally
+	            {
+		            var tempVar2 = enumerator2 as IDisposable;
+		            if (tempVar2 != null)
+		            {
+			            tempVar2.Dispose();
+		            }
+	            }
+            }
+        }
+    }
+}
