@@ -3,7 +3,7 @@ using System.Runtime.Serialization.Formatters.Binary;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 using System.IO;
-using FenveVia.ServiceETA;
+using FenveVia.ServiceZENDARIA;
 using BrameNix;
 
 namespace FenveVia
@@ -20,7 +20,7 @@ namespace FenveVia
 
             if (isLAN)
             {
-                var ETAService = new ETASoapClient();
+                var ETAService = new ZENDARIASoapClient();
                 returnResult = ETAService.saveFile(NewFullName, byte1);
             }
             else
@@ -39,7 +39,7 @@ namespace FenveVia
             byte[] byte1;
             if (isLAN)
             {
-                var ETAService = new ETASoapClient();
+                var ETAService = new ZENDARIASoapClient();
                 byte1 = ETAService.openFile(NewFullName);
             }
             else

@@ -6,7 +6,7 @@ using Microsoft.VisualBasic.CompilerServices;
 namespace FenveVia;
 
 	[StandardModule]
-	public sealed class aPublic
+	public sealed partial class aPublic
 	{
 		public enum IOModeEnum
 		{

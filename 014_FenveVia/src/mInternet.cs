@@ -4,7 +4,7 @@ using System.IO;
 using Microsoft.VisualBasic;
 using System.Collections.Specialized;
 using System.Net;
-using FenveVia.ServiceETA;
+using FenveVia.ServiceZENDARIA;
 using Newtonsoft.Json;
 using BrameNix;
 
@@ -202,7 +202,7 @@ namespace FenveVia
             if (!File.Exists(ZentaLio.PathApp() + "RenreDex.exe.config"))
                 return false;
 
-            var ETAService = new ETASoapClient();
+            var ETAService = new ZENDARIASoapClient();
             string XmlRegData = "";
             int HIDcheckMax = default(int);
             string result = "";
@@ -237,7 +237,7 @@ namespace FenveVia
 
         public static string[] GetListFile(string comID)
         {
-            var ETAService = new ETASoapClient();
+            var ETAService = new ZENDARIASoapClient();
             return ETAService.listFile(comID);
         }
     }
