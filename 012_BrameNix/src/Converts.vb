@@ -1,24 +1,24 @@
-Module Converts
-    Friend Const Pixel2cm As Single = 0.03514598F
+Partial Public Module Converts
+    Public Const Pixel2cm As Single = 0.03514598F
     ''' <summary>
     ''' 1 mm is 0.1 cm, divided by 2.54 cm per inch, which is about 0.03937 inch.
     ''' </summary>
-    Friend Const mm2inch As Single = CSng((1 / 10) / 2.54)
-    Friend Const Point2PixelX As Double = 1.3442622950819672
-    Friend Const Point2PixelY As Double = 1.4
+    Public Const mm2inch As Single = CSng((1 / 10) / 2.54)
+    Public Const Point2PixelX As Double = 1.3442622950819672
+    Public Const Point2PixelY As Double = 1.4
 
-    Friend Function ToStr(ByVal obj As Object, Optional ByVal DefaultValue As String = "") As String
+    Public Function ToStr(ByVal obj As Object, Optional ByVal DefaultValue As String = "") As String
         If obj Is Nothing Then Return DefaultValue
         ' Checked before CStr, because CStr raises an error on DBNull.
         If obj Is System.DBNull.Value Then Return DefaultValue
         Try
             Return CStr(obj)
         Catch ex As Exception
-            EEr.EEr.Report(ex, "ToStr", "") : Return DefaultValue
+            mEEr.Report(ex, "ToStr", "") : Return DefaultValue
         End Try
     End Function
 
-    Friend Function ToDbl(ByVal obj As Object, Optional ByVal DefaultValue As Double = 0) As Double
+    Public Function ToDbl(ByVal obj As Object, Optional ByVal DefaultValue As Double = 0) As Double
         If obj Is Nothing Then Return DefaultValue
         If obj.Equals(System.DBNull.Value) Then Return DefaultValue
         If IsNumeric(obj) Then Return CDbl(obj)
@@ -37,7 +37,7 @@ Module Converts
             Return DefaultValue
         End If
     End Function
-    Friend Function FormatedNumberToDbl(FormatedNumber As String, Optional ByVal DefaultValue As Double = 0) As Double
+    Public Function FormatedNumberToDbl(FormatedNumber As String, Optional ByVal DefaultValue As Double = 0) As Double
         If FormatedNumber = "" Then Return DefaultValue
         ' Group separators are dropped and DerChar becomes "." before CDbl. Text that still is not
         ' numeric, including a lone "%", raises an error to the caller.
@@ -50,7 +50,7 @@ Module Converts
             Return CDbl(FormatedNumber)
         End If
     End Function
-    Friend Function PerCentStr2Dbl(ByVal PerCentStr As String, Optional ByVal DefaultValue As Double = 0) As Double
+    Public Function PerCentStr2Dbl(ByVal PerCentStr As String, Optional ByVal DefaultValue As Double = 0) As Double
         If PerCentStr = "" Then Return DefaultValue
         PerCentStr = PerCentStr.Replace(DerChar, ".")
         Try
@@ -65,10 +65,10 @@ Module Converts
                 Return ToDbl(PerCentStr, DefaultValue)
             End If
         Catch ex As Exception
-            EEr.EEr.Report(ex, "PerCentStr2Dbl", "") : Return DefaultValue
+            mEEr.Report(ex, "PerCentStr2Dbl", "") : Return DefaultValue
         End Try
     End Function
-    Friend Function ToPercentStr(ByVal x As Double, Optional ByVal Digits As Integer = 255, Optional ByVal ShowAllDigits As Boolean = True) As String
+    Public Function ToPercentStr(ByVal x As Double, Optional ByVal Digits As Integer = 255, Optional ByVal ShowAllDigits As Boolean = True) As String
         Dim percent As Double = 100 * x
         Dim S As String
         ' Math.Round accepts at most 15 digits, so larger values, including the default 255, skip
@@ -91,7 +91,7 @@ Module Converts
         S = S.Replace(".", DerChar)
         Return S & "%"
     End Function
-    Friend Function ToInt(ByVal obj As Object, Optional ByVal DefaultValue As Integer = 0) As Integer
+    Public Function ToInt(ByVal obj As Object, Optional ByVal DefaultValue As Integer = 0) As Integer
         If obj Is Nothing Then Return DefaultValue
         If obj.Equals(System.DBNull.Value) Then Return DefaultValue
         ' CInt rounds halves to even: 2.5 gives 2 and 3.5 gives 4. Non-numeric, non-empty text
@@ -100,7 +100,7 @@ Module Converts
         If obj.ToString = "" Then Return DefaultValue
         Return CInt(obj)
     End Function
-    Friend Function ToBool(ByVal obj As Object, Optional ByVal DefaultValue As Boolean = False) As Boolean
+    Public Function ToBool(ByVal obj As Object, Optional ByVal DefaultValue As Boolean = False) As Boolean
         If obj Is Nothing Then Return DefaultValue
         If obj Is DBNull.Value Then Return DefaultValue
         Dim S As String = obj.ToString
@@ -114,7 +114,7 @@ Module Converts
         End Select
     End Function
 
-    Friend Function FormatDouble(ByVal value As Double, ByVal Digits As Integer, Optional ByVal ShowZero As Boolean = False, Optional ByVal ShowAllDigits As Boolean = True) As String
+    Public Function FormatDouble(ByVal value As Double, ByVal Digits As Integer, Optional ByVal ShowZero As Boolean = False, Optional ByVal ShowAllDigits As Boolean = True) As String
         Dim S As String
         Dim smis As String = ""
         ' 255 means "as many digits as needed": at most 15 places and no zero padding. Digits = -1
@@ -169,7 +169,7 @@ Module Converts
         If sta.Length = 2 Then S &= DerChar & sta(1)
         Return smis & S
     End Function
-    Friend Function FormatGiaVatTu(ByVal value As Double, Optional ByVal ShowZero As Boolean = False) As String
+    Public Function FormatGiaVatTu(ByVal value As Double, Optional ByVal ShowZero As Boolean = False) As String
         If value = 0.0# Then
             If ShowZero Then Return "0" Else Return ""
         Else
@@ -196,7 +196,7 @@ Module Converts
             Return str
         End If
     End Function
-    Friend Function ConVertFont(ByVal sNoiDung As String, ByVal FontNguon As Byte) As String
+    Public Function ConVertFont(ByVal sNoiDung As String, ByVal FontNguon As Byte) As String
         Try
             Dim fn As String = ""
             ' 2 passes text through, 1 converts from VNI and 0 from ABC. Any other value yields
@@ -209,7 +209,7 @@ Module Converts
             Return sNoiDung
         End Try
     End Function
-    Friend Function VniToUni(ByVal VNIStr As String) As String
+    Public Function VniToUni(ByVal VNIStr As String) As String
         Try
             If VNIStr = "" Then Return ""
             Dim VNIStr1 As String = "aù,aø,aû,aõ,aï,aâ,aê,aá,aà,aå,aã,aä,aé,aè,aú,aü,aë,AÙ,AØ,AÛ,AÕ,AÏ,AÂ,AÊ,AÁ,AÀ,AÅ,AÃ,AÄ,AÉ,AÈ,AÚ,AÜ,AË,eù,eø,eû,eõ,eï,eâ,eá,eà,eå,eã,eä,EÙ,EØ,EÛ,EÕ,EÏ,EÂ,EÁ,EÀ,EÅ,EÃ,EÄ,í,ì,æ,ó,ò,Í,Ì,Æ,Ó,Ò,où,oø,oû,oõ,oï,oá,oà,oå,oã,oä,ôù,ôø,ôû,ôõ,ôï,OÙ,OØ,OÛ,OÕ,OÏ,OÁ,OÀ,OÅ,OÃ,OÄ,ÔÙ,ÔØ,ÔÛ,ÔÕ,ÔÏ,uù,uø,uû,uõ,uï,öù,öø,öû,öõ,öï,UÙ,UØ,UÛ,UÕ,UÏ,ÖÙ,ÖØ,ÖÛ,ÖÕ,ÖÏ,yù,yø,yû,yõ,î,YÙ,YØ,YÛ,YÕ,Î,ñ,Ñ,ö,Ö,ô,Ô,oâ,OÂ"
@@ -226,11 +226,11 @@ Module Converts
             Next
             Return S
         Catch ex As Exception
-            EEr.EEr.Report(ex, "VniToUni", "")
+            mEEr.Report(ex, "VniToUni", "")
             Return VNIStr
         End Try
     End Function
-    Friend Function ABC2Uni(ByVal ABCStr As String) As String
+    Public Function ABC2Uni(ByVal ABCStr As String) As String
         Try
             If ABCStr = "" Then Return ""
             Dim ABC As String = "¸µ¶·¹¨¾»¼½Æ©ÊÇÈÉËÐÌÎÏÑªÕÒÓÔÖÝ×ØÜÞãßáâä«èåæçé¬íêëìîóïñòô" & ChrW(173) & "øõö÷ùýúûüþ®¸µ¶·¹¡¾»¼½Æ¢ÊÇÈÉËÐÌÎÏÑ£ÕÒÓÔÖÝ×ØÜÞãßáâä¤èåæçé¥íêëìîóïñòô¦øõö÷ùýúûüþ§"
@@ -250,7 +250,7 @@ Module Converts
             Next
             Return Str
         Catch ex As Exception
-            EEr.EEr.Report(ex, "ABC2Uni", "")
+            mEEr.Report(ex, "ABC2Uni", "")
             Return ABCStr
         End Try
     End Function
@@ -322,7 +322,7 @@ Module Converts
             Next
             Return outt
         Catch ex As Exception
-            EEr.EEr.Report(ex, "ChuyenSangKhongDau", "")
+            mEEr.Report(ex, "ChuyenSangKhongDau", "")
             Return mystr
         End Try
     End Function
@@ -375,7 +375,7 @@ Module Converts
         Return Str
     End Function
 
-    Friend Function InvertColor(ByVal iColor As Color) As Color
+    Public Function InvertColor(ByVal iColor As Color) As Color
         ' Alpha is kept, and only the colour channels are inverted.
         Dim a As Byte = iColor.A
         Dim r As Byte = 255 - iColor.R
@@ -383,7 +383,7 @@ Module Converts
         Dim b As Byte = 255 - iColor.B
         Return Color.FromArgb(a, r, g, b)
     End Function
-    Friend Function Font2Str(ByVal FO As Font) As String
+    Public Function Font2Str(ByVal FO As Font) As String
         Try
             If FO Is Nothing Then Return ""
             ' The style is written as its integer value, which Str2Font casts back: Bold gives
@@ -391,10 +391,10 @@ Module Converts
             ' same culture.
             Return FO.Name & ";" & FO.Size & ";" & FO.Style
         Catch ex As Exception
-            EEr.EEr.Report(ex, "Font2Str", "") : Return ""
+            mEEr.Report(ex, "Font2Str", "") : Return ""
         End Try
     End Function
-    Friend Function Str2Font(ByVal FontStr As String) As Font
+    Public Function Str2Font(ByVal FontStr As String) As Font
         ' This 11 pt Times New Roman font is returned for empty text, text without exactly three
         ' ";"-separated parts, or any parse failure.
         Dim mfo As New Font("Times New Roman", 11, FontStyle.Regular, GraphicsUnit.Point)
@@ -405,11 +405,11 @@ Module Converts
             mfo = New Font(a(0), CSng(a(1)), CType(CInt(a(2)), FontStyle), GraphicsUnit.Point)
             Return mfo
         Catch ex As Exception
-            EEr.EEr.Report(ex, "Font2Str", "")
+            mEEr.Report(ex, "Font2Str", "")
             Return mfo
         End Try
     End Function
-    Friend Function Color2Hex(ByVal Col As Color) As String
+    Public Function Color2Hex(ByVal Col As Color) As String
         ' Each component is padded to two hex digits, so the result is always eight characters in
         ' AARRGGBB order. Example: FromArgb(255, 0, 128, 10) gives "FF00800A".
         Dim Str As String = Hex(Col.B)
@@ -422,7 +422,7 @@ Module Converts
         If Str.Length = 7 Then Str = "0" & Str
         Return Str
     End Function
-    Friend Function Hex2Color(ByVal HexCol As String) As Color
+    Public Function Hex2Color(ByVal HexCol As String) As Color
         Dim mColor As Color = Color.Black
         Try
             If HexCol = "" Then Return mColor
@@ -447,11 +447,11 @@ Module Converts
                 mColor = Color.FromArgb(Alpha, R, G, B)
             End If
         Catch ex As Exception
-            EEr.EEr.Report(ex, "Hex2Color", "")
+            mEEr.Report(ex, "Hex2Color", "")
         End Try
         Return mColor
     End Function
-    Friend Function ArrayInt2Str(ByVal arr() As Integer, Optional ByVal splitChar As String = ",") As String
+    Public Function ArrayInt2Str(ByVal arr() As Integer, Optional ByVal splitChar As String = ",") As String
         If arr Is Nothing Then Return ""
         If arr.Length = 0 Then Return ""
         Dim S As String = ToStr(arr(0))
@@ -462,12 +462,12 @@ Module Converts
         End If
         Return S
     End Function
-    Friend Function Str2StringArray(ByVal arrStr As String, Optional ByVal splitChar As String = ",") As String()
+    Public Function Str2StringArray(ByVal arrStr As String, Optional ByVal splitChar As String = ",") As String()
         ' Empty input returns Nothing, not an empty array, so callers must check for Nothing.
         If arrStr = "" Then Return Nothing
         Return Split(arrStr, splitChar)
     End Function
-    Friend Function Str2DoubleArray(ByVal arrStr As String, Optional ByVal splitChar As String = ",") As Double()
+    Public Function Str2DoubleArray(ByVal arrStr As String, Optional ByVal splitChar As String = ",") As Double()
         If arrStr = "" Then Return Nothing
         Dim S() As String = Split(arrStr, splitChar)
         Dim a(0 To S.Length - 1) As Double
@@ -477,7 +477,7 @@ Module Converts
         Next
         Return a
     End Function
-    Friend Function Str2IntArray(ByVal arrStr As String, Optional ByVal splitChar As String = ",") As Integer()
+    Public Function Str2IntArray(ByVal arrStr As String, Optional ByVal splitChar As String = ",") As Integer()
         If arrStr = "" Then Return Nothing
         Dim S() As String = Split(arrStr, splitChar)
         Dim a(0 To S.Length - 1) As Integer
@@ -491,7 +491,7 @@ Module Converts
     ''' The result is a multiplier from the source unit to the target: 500 m × 0.001 = 0.5 km.
     ''' Lookup ignores case and spaces in the units.
     ''' </summary>
-    Friend Function HeSoQuyDoiDonVi(ByVal DonViNguon As String, ByVal DonViDich As String, Optional ByVal DefaultValue As Double = 1.0#, Optional ByVal TenVatTu As String = "") As Double
+    Public Function HeSoQuyDoiDonVi(ByVal DonViNguon As String, ByVal DonViDich As String, Optional ByVal DefaultValue As Double = 1.0#, Optional ByVal TenVatTu As String = "") As Double
         If DonViNguon = "" Then Return DefaultValue
         If DonViDich = "" Then Return DefaultValue
         If DonViNguon = DonViDich Then Return 1.0#
@@ -520,7 +520,7 @@ Module Converts
                 Return DefaultValue
         End Select
     End Function
-    Friend Function FixFontError(Str As String) As String
+    Public Function FixFontError(Str As String) As String
         If Str = "" Then Return ""
         ' Rules match substrings in sequence. The longer, more specific patterns are listed before
         ' short fragments such as "ỳc" or "ỏt", which would otherwise change part of them first.
