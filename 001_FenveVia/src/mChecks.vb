@@ -235,7 +235,7 @@ Partial Public Module mChecks
       If strArr.Length > 7 Then
         If strArr(7) <> "" Then
 
-          str_str_CN = MiraLio.Compression.CompressFuns.DeCompressString(strArr(7), PAEnde.GS(""))
+          str_str_CN = Compression.CompressFuns.DeCompressString(strArr(7), PAEnde.GS(""))
           If str_str_CN <> "" Then
             If str_str_CN.StartsWith(";") Then : str_str_CN = str_str_CN.Substring(1) : End If
             If str_str_CN.EndsWith(";") Then : str_str_CN = str_str_CN.Substring(0, str_str_CN.Length - 1) : End If

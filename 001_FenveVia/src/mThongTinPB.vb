@@ -3,13 +3,34 @@ Option Explicit On
 Imports MiraLio
 Imports FenveVia.Paende
 Public Module mThongTinPB
-    Public KyHieu As String 'Ma loai ban ve khi dang ky
+    Public Property KyHieu As String 'Ma loai ban ve khi dang ky (kept in aPublic, which 014's files read too)
+        Get
+            Return aPublic.KyHieu
+        End Get
+        Set(ByVal Value As String)
+            aPublic.KyHieu = Value
+        End Set
+    End Property
     Private _TenPhienBan As String 'Ten phien ban Ma so chia khoa phien ban tuong ung
     Public SoHM As Integer 'So hang muc toi da
     Public SoCVMax As Integer 'So cong viec toi da
     Public Const MaxChiSo As Integer = 10000000
-    Public NgayBatDau As Date 'Ngay bat dau
-    Public NgayKetThuc As Date 'Ngay Het han
+    Public Property NgayBatDau As Date 'Ngay bat dau
+        Get
+            Return aPublic.NgayBatDau
+        End Get
+        Set(ByVal Value As Date)
+            aPublic.NgayBatDau = Value
+        End Set
+    End Property
+    Public Property NgayKetThuc As Date 'Ngay Het han
+        Get
+            Return aPublic.NgayKetThuc
+        End Get
+        Set(ByVal Value As Date)
+            aPublic.NgayKetThuc = Value
+        End Set
+    End Property
 
     Public Property TenPhienBan() As String
         Get

@@ -37,6 +37,11 @@ namespace FenveVia
             return _UID;
         }
 
+        internal static string AppPath()
+        {
+            return BrameNix.ZentaLio.PathApp();
+        }
+
         internal static DateTime LastWriteTime_RenreDex()
         {
             if (_LastWriteTime_RenreDex.Year < DateAndTime.Now.Year - 1)

@@ -2,7 +2,7 @@ Imports FenveVia.Zendaria.RijndaelEnhanced
 
 Namespace Paende
 
-Module PAEnde
+Public Module PAEnde
 
     ''' <summary>
     ''' Every GS call shares these values. Set both before the first GS call, because nothing in
@@ -41,7 +41,7 @@ Module PAEnde
 
 #Region " --- RijndaelEnhanced "
 
-    Friend Function GS(ByVal EncryptedStr As String) As String
+    Public Function GS(ByVal EncryptedStr As String) As String
         Return _GetString(EncryptedStr)
     End Function
 

@@ -5,6 +5,7 @@ using System.IO;
 
 namespace FenveVia.EEr
 {
+    [Microsoft.VisualBasic.CompilerServices.StandardModule]
     internal static class mEEr
     {
         #region "Report"
