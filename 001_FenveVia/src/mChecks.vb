@@ -169,7 +169,7 @@ Partial Public Module mChecks
         GoTo CloseKey
       End If
 
-      If strArr.Length >= 5 Then : LANComputerCount = MiraLio.Converts.ToInt(strArr(4), 0) : End If
+      If strArr.Length >= 5 Then : LANComputerCount = BrameNix.Converts.ToInt(strArr(4), 0) : End If
 
       If strArr(0) <> PAEnde.GS("PA") Then
         If ShowMsg Then : MsgBox("kc.sx234") : End If
@@ -177,8 +177,8 @@ Partial Public Module mChecks
         GoTo CloseKey
       End If
       '
-      NgayBatDau = MiraLio.DateTime.mDateTime.FixDateTime2(strArr(2))
-      NgayKetThuc = MiraLio.DateTime.mDateTime.FixDateTime2(strArr(3))
+      NgayBatDau = BrameNix.DateTime.mDateTime.FixDateTime2(strArr(2))
+      NgayKetThuc = BrameNix.DateTime.mDateTime.FixDateTime2(strArr(3))
 
       KyHieu = strArr(1)
       Select Case KyHieu
@@ -223,7 +223,7 @@ Partial Public Module mChecks
 
         SDX_Close(hdl)
 
-        Return PAEnde.GS("") & MiraLio.DateTime.mDateTime.FixDateTime(NgayKetThuc)
+        Return PAEnde.GS("") & BrameNix.DateTime.mDateTime.FixDateTime(NgayKetThuc)
       End If
 
       If Not MatchThongTinPB() Then
@@ -333,7 +333,7 @@ CloseKey:
         Return defTime
       End If
 
-      defTime = MiraLio.DateTime.mDateTime.FixDateTime2(BlockData)
+      defTime = BrameNix.DateTime.mDateTime.FixDateTime2(BlockData)
 
       If defTime < New Date(2012, 2, 5) Then
         Return NgayBatDau
@@ -369,7 +369,7 @@ CloseKey:
       hdl = rc
       ndx = 4
 
-      Dim s As String = MiraLio.DateTime.mDateTime.FixDateTime(d)
+      Dim s As String = BrameNix.DateTime.mDateTime.FixDateTime(d)
       s = EnCrypt(s, passPhrase, initVector)
 
       If s = "" Then
@@ -553,10 +553,10 @@ CloseKey:
         If ShowMsg Then : MsgBox("cukc.aHID=|" & aHID & "|" & vbCrLf & "HID=|" & aPublic.HexHID & "|") : End If
         Return ""
       End If
-      Dim d_Time As TimeSpan = (Now.Subtract(MiraLio.DateTime.mDateTime.FixDateTime2(Arr(1))))
+      Dim d_Time As TimeSpan = (Now.Subtract(BrameNix.DateTime.mDateTime.FixDateTime2(Arr(1))))
       If d_Time.TotalMinutes > 15 Then
         MsgBox("Nâng cấp thất bại." & vbCrLf & "Quý khách vui lòng kiểm tra lại ngày/giờ của máy tính.", MsgBoxStyle.Critical)
-        If ShowMsg Then : MsgBox("cukc.TotalMinutes: " & (Now.Subtract(MiraLio.DateTime.mDateTime.FixDateTime2(Arr(1)))).TotalMinutes & vbCrLf & Arr(1) & vbCrLf & "PC Time:" & MiraLio.DateTime.mDateTime.FixDateTime(Now)) : End If
+        If ShowMsg Then : MsgBox("cukc.TotalMinutes: " & (Now.Subtract(BrameNix.DateTime.mDateTime.FixDateTime2(Arr(1)))).TotalMinutes & vbCrLf & Arr(1) & vbCrLf & "PC Time:" & BrameNix.DateTime.mDateTime.FixDateTime(Now)) : End If
 
         Return ""
       End If
@@ -579,7 +579,7 @@ CloseKey:
         Return "End"
       End If
 
-      rc = SDX_Open(1, MiraLio.Converts.ToInt(PAEnde.GS(""), 0), aPublic.HID)
+      rc = SDX_Open(1, BrameNix.Converts.ToInt(PAEnde.GS(""), 0), aPublic.HID)
       hdl = rc
       rc = SDX_Write(hdl, 0, Arr(2))
       rc = SDX_Write(hdl, 1, Arr(2))
@@ -588,7 +588,7 @@ CloseKey:
         s = "Ghi khóa thành công" & vbCrLf & "----- <B>Thông tin máy tính </B>----" & vbCrLf & _
             "ComputerName: " & ComputerName & vbCrLf & _
             "ComputerID: " & ComputerID & vbCrLf & _
-            "Thời gian máy: " & MiraLio.DateTime.mDateTime.DateTime2Str(Now) & vbCrLf & vbCrLf & _
+            "Thời gian máy: " & BrameNix.DateTime.mDateTime.DateTime2Str(Now) & vbCrLf & vbCrLf & _
             "----- <B>Thông tin khách hàng </B>-----" & vbCrLf & _
             CustomerInfo.CustomerInfoStr.Replace(sp_iDataRow, vbCrLf)
         s = EnCryptQS(s)
