@@ -1,0 +1,54 @@
+Imports System.IO
+Imports System.Text
+Imports FenveVia
+Imports FenveVia.Compression
+Imports FenveVia.Zendaria.RijndaelEnhanced
+Imports Xunit
+
+Public Class FenveViaTests
+  Private Shared ReadOnly Big As String = String.Join(";", Enumerable.Range(0, 20000).Select(Function(i) "Công trình " & i))
+
+  <Fact>
+  Public Sub CompressStringGivesTheTextBack()
+    Dim packed As String = CompressFuns.CompressString(Big)
+    Assert.True(packed.Length < Big.Length)
+    Assert.Equal(Big, CompressFuns.DeCompressString(packed))
+  End Sub
+
+  <Fact>
+  Public Sub CompressByteWithPasswordGivesTheBytesBackOnlyWithThatPassword()
+    Dim data As Byte() = Encoding.UTF8.GetBytes(Big)
+    Dim packed As Byte() = CompressFuns.CompressByte(data, "mật khẩu")
+    Assert.Equal(data, CompressFuns.DecompressByte(CType(packed.Clone(), Byte()), "mật khẩu"))
+    Assert.NotEqual(Big, CompressFuns.DeCompressString(Convert.ToBase64String(packed), "sai"))
+  End Sub
+
+  <Fact>
+  Public Sub RijndaelDeCryptUndoesEnCryptOnlyWithTheSameKey()
+    Dim s As String = "Dự toán công trình 2024"
+    Dim enc As String = mRijndaelEnhanced.EnCrypt(s, "pass", "@1B2c3D4e5F6g7H8")
+    Assert.NotEqual(s, enc)
+    Assert.Equal(s, mRijndaelEnhanced.DeCrypt(enc, "pass", "@1B2c3D4e5F6g7H8"))
+    Assert.ThrowsAny(Of Exception)(Function() mRijndaelEnhanced.DeCrypt(enc, "other", "@1B2c3D4e5F6g7H8"))
+  End Sub
+
+  <Fact>
+  Public Sub SaveObjSavedToAFileOpensAgain()
+    Dim f As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".eta")
+    Dim so As New SaveObj With {.Infos = "Thông tin", .CongTrinh = New List(Of String) From {"HM1", "HM2"}}
+    Assert.True(ISaveObj.save(f, so, False))
+    Dim back As SaveObj = CType(ISaveObj.open(f, False), SaveObj)
+    Assert.Equal("Thông tin", back.Infos)
+    Assert.Equal(New List(Of String) From {"HM1", "HM2"}, back.CongTrinh)
+    File.Delete(f)
+  End Sub
+
+  <Fact>
+  Public Sub LicenceCheckRefusesWithoutAKey()
+    aPublic.IOMode = aPublic.IOModeEnum.Local
+    Assert.NotEqual("OK", mChecks.stcuuuu())
+    Assert.Equal(0, aPublic.HID)
+    Assert.False(mThongTinPB.MatchThongTinPB())
+    Assert.True(mChecks.CustomerInfo.IsEmpty)
+  End Sub
+End Class
