@@ -133,34 +133,34 @@ Public Class CellRange
                 Case 4
                     Value = txtFields(0)
                     Formula = txtFields(1)
-                    Alignment = Converts.ToInt(txtFields(2))
-                    VAlignment = Converts.ToInt(txtFields(3))
+                    Alignment = BrameNix.Converts.ToInt(txtFields(2))
+                    VAlignment = BrameNix.Converts.ToInt(txtFields(3))
                 Case 5
                     Value = txtFields(0)
                     Formula = txtFields(1)
-                    Alignment = Converts.ToInt(txtFields(2))
-                    VAlignment = Converts.ToInt(txtFields(3))
+                    Alignment = BrameNix.Converts.ToInt(txtFields(2))
+                    VAlignment = BrameNix.Converts.ToInt(txtFields(3))
                     Me.parseBorder(txtFields(4))
                 Case 6
                     Value = txtFields(0)
                     Formula = txtFields(1)
-                    If txtFields(2) <> "" Then ForeColor = Converts.Hex2Color(txtFields(2))
-                    If txtFields(3) <> "" Then BackColor = Converts.Hex2Color(txtFields(3))
-                    Alignment = Converts.ToInt(txtFields(4))
-                    VAlignment = Converts.ToInt(txtFields(5))
+                    If txtFields(2) <> "" Then ForeColor = BrameNix.Converts.Hex2Color(txtFields(2))
+                    If txtFields(3) <> "" Then BackColor = BrameNix.Converts.Hex2Color(txtFields(3))
+                    Alignment = BrameNix.Converts.ToInt(txtFields(4))
+                    VAlignment = BrameNix.Converts.ToInt(txtFields(5))
                 Case 8
                     Call case8(txtFields)
                 Case 9
                     Call case8(txtFields)
-                    ColumnSpan = Converts.ToInt(txtFields(8))
+                    ColumnSpan = BrameNix.Converts.ToInt(txtFields(8))
                 Case 10
                     Call case8(txtFields)
-                    ColumnSpan = Converts.ToInt(txtFields(8))
-                    RowSpan = Converts.ToInt(txtFields(9))
+                    ColumnSpan = BrameNix.Converts.ToInt(txtFields(8))
+                    RowSpan = BrameNix.Converts.ToInt(txtFields(9))
                 Case 11
                     Call case8(txtFields)
-                    ColumnSpan = Converts.ToInt(txtFields(8))
-                    RowSpan = Converts.ToInt(txtFields(9))
+                    ColumnSpan = BrameNix.Converts.ToInt(txtFields(8))
+                    RowSpan = BrameNix.Converts.ToInt(txtFields(9))
                     Me.parseBorder(txtFields(10))
                 ' Counts 3, 7 and above 11 land here, and everything after the first field is
                 ' dropped.
@@ -182,37 +182,37 @@ Public Class CellRange
             Dim pens() As String = Strings.Split(penStr, ":")
             If pens.Length = 1 Then
                 If pens(0) IsNot Nothing Then
-                    If pens(0) <> "" Then BorderTop = Converts.Str2Pen(pens(0))
+                    If pens(0) <> "" Then BorderTop = BrameNix.Converts.Str2Pen(pens(0))
                 End If
             ElseIf pens.Length = 2 Then
                 If pens(0) IsNot Nothing Then
-                    If pens(0) <> "" Then BorderTop = Converts.Str2Pen(pens(0))
+                    If pens(0) <> "" Then BorderTop = BrameNix.Converts.Str2Pen(pens(0))
                 End If
                 If pens(1) IsNot Nothing Then
-                    If pens(1) <> "" Then BorderLeft = Converts.Str2Pen(pens(1))
+                    If pens(1) <> "" Then BorderLeft = BrameNix.Converts.Str2Pen(pens(1))
                 End If
             ElseIf pens.Length = 3 Then
                 If pens(0) IsNot Nothing Then
-                    If pens(0) <> "" Then BorderTop = Converts.Str2Pen(pens(0))
+                    If pens(0) <> "" Then BorderTop = BrameNix.Converts.Str2Pen(pens(0))
                 End If
                 If pens(1) IsNot Nothing Then
-                    If pens(1) <> "" Then BorderLeft = Converts.Str2Pen(pens(1))
+                    If pens(1) <> "" Then BorderLeft = BrameNix.Converts.Str2Pen(pens(1))
                 End If
                 If pens(2) IsNot Nothing Then
-                    If pens(2) <> "" Then BorderBottom = Converts.Str2Pen(pens(2))
+                    If pens(2) <> "" Then BorderBottom = BrameNix.Converts.Str2Pen(pens(2))
                 End If
             ElseIf pens.Length = 4 Then
                 If pens(0) IsNot Nothing Then
-                    If pens(0) <> "" Then BorderTop = Converts.Str2Pen(pens(0))
+                    If pens(0) <> "" Then BorderTop = BrameNix.Converts.Str2Pen(pens(0))
                 End If
                 If pens(1) IsNot Nothing Then
-                    If pens(1) <> "" Then BorderLeft = Converts.Str2Pen(pens(1))
+                    If pens(1) <> "" Then BorderLeft = BrameNix.Converts.Str2Pen(pens(1))
                 End If
                 If pens(2) IsNot Nothing Then
-                    If pens(2) <> "" Then BorderBottom = Converts.Str2Pen(pens(2))
+                    If pens(2) <> "" Then BorderBottom = BrameNix.Converts.Str2Pen(pens(2))
                 End If
                 If pens(3) IsNot Nothing Then
-                    If pens(3) <> "" Then BorderRight = Converts.Str2Pen(pens(3))
+                    If pens(3) <> "" Then BorderRight = BrameNix.Converts.Str2Pen(pens(3))
                 End If
             End If
 
@@ -236,13 +236,13 @@ Public Class CellRange
             Select Case ValueType
                 Case "Double", "Single"
                     If IsNumeric(txtFields(1)) Then
-                        Value = Converts.ToDbl(txtFields(1))
+                        Value = BrameNix.Converts.ToDbl(txtFields(1))
                     Else
                         Value = txtFields(1)
                     End If
                 Case "Integer"
                     If IsNumeric(txtFields(1)) Then
-                        Value = Converts.ToInt(txtFields(1))
+                        Value = BrameNix.Converts.ToInt(txtFields(1))
                     Else
                         Value = txtFields(1)
                     End If
@@ -258,14 +258,14 @@ Public Class CellRange
         ElseIf txtFields(3) = mFonts.BaseFonts_BaseStr Then
             Font = mFonts.BaseFonts_Base
         Else
-            Font = Converts.Str2Font(txtFields(3))
+            Font = BrameNix.Converts.Str2Font(txtFields(3))
         End If
 
 
-        ForeColor = Converts.Hex2Color(txtFields(4))
-        BackColor = Converts.Hex2Color(txtFields(5))
-        Alignment = Converts.ToInt(txtFields(6))
-        VAlignment = Converts.ToInt(txtFields(7))
+        ForeColor = BrameNix.Converts.Hex2Color(txtFields(4))
+        BackColor = BrameNix.Converts.Hex2Color(txtFields(5))
+        Alignment = BrameNix.Converts.ToInt(txtFields(6))
+        VAlignment = BrameNix.Converts.ToInt(txtFields(7))
     End Sub
 
     Public Property ColumnIndex As Integer
@@ -339,12 +339,12 @@ Public Class CellRange
             If _celData.BColor Is Nothing Or _celData.BColor = "" Then
                 Return Color.White
             Else
-                Return Converts.Hex2Color(_celData.BColor)
+                Return BrameNix.Converts.Hex2Color(_celData.BColor)
             End If
 
         End Get
         Set(value As Color)
-            _celData.BColor = Converts.Color2Hex(value)
+            _celData.BColor = BrameNix.Converts.Color2Hex(value)
         End Set
     End Property
 
@@ -354,11 +354,11 @@ Public Class CellRange
             If _celData.FColor Is Nothing Or _celData.FColor = "" Then
                 Return Color.Black
             Else
-                Return Converts.Hex2Color(_celData.FColor)
+                Return BrameNix.Converts.Hex2Color(_celData.FColor)
             End If
         End Get
         Set(value As Color)
-            _celData.FColor = Converts.Color2Hex(value)
+            _celData.FColor = BrameNix.Converts.Color2Hex(value)
         End Set
     End Property
 
@@ -493,14 +493,14 @@ Public Class CellRange
             If _celData.BdrTop Is Nothing Then
                 Return Nothing
             Else
-                Return Converts.Str2Pen(_celData.BdrTop.BdrColor & ";" & _celData.BdrTop.BdrStyle & ";" & _celData.BdrTop.BdrWidth)
+                Return BrameNix.Converts.Str2Pen(_celData.BdrTop.BdrColor & ";" & _celData.BdrTop.BdrStyle & ";" & _celData.BdrTop.BdrWidth)
             End If
 
         End Get
         Set(value As Pen)
             ' An empty string from Pen2Str leaves the stored border as it was. Otherwise the
             ' string must hold colour, style and width split by ";".
-            Dim penStr As String = Converts.Pen2Str(value)
+            Dim penStr As String = BrameNix.Converts.Pen2Str(value)
             If penStr <> "" Then
                 If _celData.BdrTop Is Nothing Then _celData.BdrTop = New CellBorder
                 Dim bs() As String = Strings.Split(penStr, ";")
@@ -518,12 +518,12 @@ Public Class CellRange
             If _celData.BdrLeft Is Nothing Then
                 Return Nothing
             Else
-                Return Converts.Str2Pen(_celData.BdrLeft.BdrColor & ";" & _celData.BdrLeft.BdrStyle & ";" & _celData.BdrLeft.BdrWidth)
+                Return BrameNix.Converts.Str2Pen(_celData.BdrLeft.BdrColor & ";" & _celData.BdrLeft.BdrStyle & ";" & _celData.BdrLeft.BdrWidth)
             End If
 
         End Get
         Set(value As Pen)
-            Dim penStr As String = Converts.Pen2Str(value)
+            Dim penStr As String = BrameNix.Converts.Pen2Str(value)
             If penStr <> "" Then
                 If _celData.BdrLeft Is Nothing Then _celData.BdrLeft = New CellBorder
                 Dim bs() As String = Strings.Split(penStr, ";")
@@ -540,11 +540,11 @@ Public Class CellRange
             If _celData.BdrBottom Is Nothing Then
                 Return Nothing
             Else
-                Return Converts.Str2Pen(_celData.BdrBottom.BdrColor & ";" & _celData.BdrBottom.BdrStyle & ";" & _celData.BdrBottom.BdrWidth)
+                Return BrameNix.Converts.Str2Pen(_celData.BdrBottom.BdrColor & ";" & _celData.BdrBottom.BdrStyle & ";" & _celData.BdrBottom.BdrWidth)
             End If
         End Get
         Set(value As Pen)
-            Dim penStr As String = Converts.Pen2Str(value)
+            Dim penStr As String = BrameNix.Converts.Pen2Str(value)
             If penStr <> "" Then
                 If _celData.BdrBottom Is Nothing Then _celData.BdrBottom = New CellBorder
                 Dim bs() As String = Strings.Split(penStr, ";")
@@ -561,11 +561,11 @@ Public Class CellRange
             If _celData.BdrRight Is Nothing Then
                 Return Nothing
             Else
-                Return Converts.Str2Pen(_celData.BdrRight.BdrColor & ";" & _celData.BdrRight.BdrStyle & ";" & _celData.BdrRight.BdrWidth)
+                Return BrameNix.Converts.Str2Pen(_celData.BdrRight.BdrColor & ";" & _celData.BdrRight.BdrStyle & ";" & _celData.BdrRight.BdrWidth)
             End If
         End Get
         Set(value As Pen)
-            Dim penStr As String = Converts.Pen2Str(value)
+            Dim penStr As String = BrameNix.Converts.Pen2Str(value)
             If penStr <> "" Then
                 If _celData.BdrRight Is Nothing Then _celData.BdrRight = New CellBorder
                 Dim bs() As String = Strings.Split(penStr, ";")
@@ -665,13 +665,13 @@ Public Class CellRange
                     Select Case ValueType
                         Case "Double", "Single"
                             If IsNumeric(_celData.Value) Then
-                                Return Converts.ToDbl(_celData.Value)
+                                Return BrameNix.Converts.ToDbl(_celData.Value)
                             Else
                                 Throw New Exception("error value type on cell RowIndex" & RowIndex & " ColumnIndex " & ColumnIndex)
                             End If
                         Case "Integer"
                             If IsNumeric(_celData.Value) Then
-                                Return Converts.ToInt(_celData.Value)
+                                Return BrameNix.Converts.ToInt(_celData.Value)
                             Else
                                 Throw New Exception("error value type on cell RowIndex" & RowIndex & " ColumnIndex " & ColumnIndex)
                             End If
@@ -717,9 +717,9 @@ Public Class CellRange
                             ' Values strictly between -1000 and 1000 pass 1 to FormatDouble and
                             ' others pass 0. For example, 999.5 takes 1 and 1000 takes 0.
                             If -1000 < value AndAlso value < 1000 Then
-                                _Text = Converts.FormatDouble(value, 1)
+                                _Text = BrameNix.Converts.FormatDouble(value, 1)
                             Else
-                                _Text = Converts.FormatDouble(value, 0)
+                                _Text = BrameNix.Converts.FormatDouble(value, 0)
                             End If
                         Else
                             Throw New Exception("error value type on cell RowIndex" & RowIndex & " ColumnIndex " & ColumnIndex)
@@ -728,9 +728,9 @@ Public Class CellRange
                     Case "Integer"
                         If IsNumeric(value) Then
                             If -1000 < value AndAlso value < 1000 Then
-                                _Text = Converts.FormatDouble(value, 1)
+                                _Text = BrameNix.Converts.FormatDouble(value, 1)
                             Else
-                                _Text = Converts.FormatDouble(value, 0)
+                                _Text = BrameNix.Converts.FormatDouble(value, 0)
                             End If
                         Else
                             Throw New Exception("error value type on cell RowIndex" & RowIndex & " ColumnIndex " & ColumnIndex)

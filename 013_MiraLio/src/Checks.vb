@@ -127,9 +127,9 @@ Public Module Checks
                 ' A pair with a non-numeric side is skipped, and comparison continues with the
                 ' next part.
                 If IsNumeric(nw(i)) And IsNumeric(cur(i)) Then
-                    If Converts.ToInt(nw(i), 0) > Converts.ToInt(cur(i), 0) Then
+                    If BrameNix.Converts.ToInt(nw(i), 0) > BrameNix.Converts.ToInt(cur(i), 0) Then
                         Return True
-                    ElseIf Converts.ToInt(nw(i), 0) < Converts.ToInt(cur(i), 0) Then
+                    ElseIf BrameNix.Converts.ToInt(nw(i), 0) < BrameNix.Converts.ToInt(cur(i), 0) Then
                         Return False
                     Else
                         ' ok go on checking
@@ -164,10 +164,10 @@ Public Module Checks
                     ' sender is late bound and must expose Text and SelectedText.
                     s = sender.Text
                     If s <> "" Then
-                        If s.Contains(Converts.DerChar) Then
+                        If s.Contains(BrameNix.Converts.DerChar) Then
                             s = sender.SelectedText
-                            If s.Contains(Converts.DerChar) Then
-                                e.KeyChar = Converts.DerChar
+                            If s.Contains(BrameNix.Converts.DerChar) Then
+                                e.KeyChar = BrameNix.Converts.DerChar
                             Else
                                 e.KeyChar = vbNullChar
                             End If
@@ -175,7 +175,7 @@ Public Module Checks
                         End If
                     End If
                 End If
-                e.KeyChar = Converts.DerChar
+                e.KeyChar = BrameNix.Converts.DerChar
             End If
         Catch ex As Exception
             mEEr.Report(ex, "NumberInput", "", Nothing)
@@ -324,7 +324,7 @@ Public Module Checks
     Private Function _IsInt(ByVal s As String) As Boolean
         Try
             If Not _IsNumber(s) Then Return False
-            Dim d As Double = Converts.ToDbl(s, 0)
+            Dim d As Double = BrameNix.Converts.ToDbl(s, 0)
             ' CInt rounds, so d = i only holds without a fraction. "3.0" is True, "3.5" is False,
             ' and overflow beyond the Integer range returns False.
             Dim i As Integer = CInt(d)
@@ -348,7 +348,7 @@ Public Module Checks
         Dim ra As New WelroVan.Range(-1, -1, 0, 0)
         ra.FromStr(1, 1, WelroVantr)
 
-        Return Converts.ToDbl(ra.Value, 0)
+        Return BrameNix.Converts.ToDbl(ra.Value, 0)
     End Function
 
     Public Function Is_ASCII_String(ByVal str As String) As Boolean

@@ -1,4 +1,5 @@
 Imports BrameNix
+Namespace Converts
 ''' <summary>
 ''' Each public function here forwards to a private one that holds the logic.
 ''' </summary>
@@ -237,3 +238,4 @@ ReCheckToCode:
     End Function
 #End Region
 End Module
+End Namespace

@@ -351,7 +351,7 @@ Public Class cSheetView
                 For iCol = rec.Left + 2 To rec.Right + 1
                     If iCol < bm.Width Then
                         Color = bm.GetPixel(iCol, iRow)
-                        Color = Converts.InvertColor(Color)
+                        Color = BrameNix.Converts.InvertColor(Color)
                         bm.SetPixel(iCol, iRow, Color)
                     Else
                         Exit For
@@ -366,7 +366,7 @@ Public Class cSheetView
                 For iCol = rec.Left + 2 To rec.Right - 4
                     If iCol < bm.Width Then
                         Color = bm.GetPixel(iCol, iRow)
-                        Color = Converts.InvertColor(Color)
+                        Color = BrameNix.Converts.InvertColor(Color)
                         bm.SetPixel(iCol, iRow, Color)
                     Else
                         Exit For
@@ -387,7 +387,7 @@ Public Class cSheetView
                     If iRow > Me.ColumnHeaderHeight Then
                         If iRow < bm.Height Then
                             Color = bm.GetPixel(iCol, iRow)
-                            Color = Converts.InvertColor(Color)
+                            Color = BrameNix.Converts.InvertColor(Color)
                             bm.SetPixel(iCol, iRow, Color)
                         Else
                             Exit For
@@ -405,7 +405,7 @@ Public Class cSheetView
                     If iRow > Me.ColumnHeaderHeight Then
                         If iRow < bm.Height Then
                             Color = bm.GetPixel(iCol, iRow)
-                            Color = Converts.InvertColor(Color)
+                            Color = BrameNix.Converts.InvertColor(Color)
                             bm.SetPixel(iCol, iRow, Color)
                         Else
                             Exit For
@@ -423,7 +423,7 @@ Public Class cSheetView
                 For iCol = rec.Right - 1 To rec.Right + 1
                     If iCol < bm.Width Then
                         Color = bm.GetPixel(iCol, iRow)
-                        Color = Converts.InvertColor(Color)
+                        Color = BrameNix.Converts.InvertColor(Color)
                         bm.SetPixel(iCol, iRow, Color)
                     End If
                 Next
@@ -445,7 +445,7 @@ Public Class cSheetView
                 For iRow = rec.Bottom - 2 To rec.Bottom + 2
                     If iRow < bm.Height Then
                         Color = bm.GetPixel(iCol, iRow)
-                        Color = Converts.InvertColor(Color)
+                        Color = BrameNix.Converts.InvertColor(Color)
                         bm.SetPixel(iCol, iRow, Color)
                     Else
                         Exit For
@@ -459,7 +459,7 @@ Public Class cSheetView
                 For iRow = rec.Bottom - 2 To rec.Bottom + 2
                     If iRow < bm.Height Then
                         Color = bm.GetPixel(iCol, iRow)
-                        Color = Converts.InvertColor(Color)
+                        Color = BrameNix.Converts.InvertColor(Color)
                         bm.SetPixel(iCol, iRow, Color)
                     Else
                         Exit For

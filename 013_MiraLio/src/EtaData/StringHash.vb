@@ -1,9 +1,9 @@
-Namespace Zendaria.ZendariaData
+Namespace EtaData
 ''' <summary>
 ''' A string map saved as rows joined by sp_Row, with key and value in each row joined by
 ''' sp_KeyValue.
 ''' </summary>
-Friend Class StringHash
+Public Class StringHash
     Private sp_Row As String = "¤£ð¤"
     Private sp_KeyValue As String = "æð¿¥"
     Private _HT As Hashtable
@@ -51,9 +51,9 @@ Friend Class StringHash
         End Get
     End Property
     ''' <summary>
-    ''' As the default member, obj(key) answers whether the key exists; it does not give the value.
+    ''' Whether the key exists; obj(key) is the default member Item, which gives the value.
     ''' </summary>
-    Default ReadOnly Property ContainsKey(ByVal key As String) As Boolean
+    ReadOnly Property ContainsKey(ByVal key As String) As Boolean
         Get
             If _HT Is Nothing Then Return False
             Return _HT.ContainsKey(key)
@@ -75,7 +75,7 @@ Friend Class StringHash
         If _HT Is Nothing Then Exit Sub
         _HT.Remove(key)
     End Sub
-    Property Item(ByVal key As String, Optional ByVal DefaultValue As String = "", Optional ByVal AddNewIfNotExist As Boolean = True) As String
+    Default Property Item(ByVal key As String, Optional ByVal DefaultValue As String = "", Optional ByVal AddNewIfNotExist As Boolean = True) As String
         Get
             If Me.ContainsKey(key) Then
                 Return _HT(key)
@@ -130,18 +130,18 @@ Friend Class StringHash
                 ' Sorting the keys makes equal content always give the same text, whatever the
                 ' Hashtable order.
                 Array.Sort(r)
-                Dim strX As String = r(0) & sp_KeyValue & Converts.ToStr(_HT(r(0)), "")
+                Dim strX As String = r(0) & sp_KeyValue & BrameNix.Converts.ToStr(_HT(r(0)), "")
                 If r.Length > 1 Then
                     Dim i As Integer
                     For i = 1 To r.Length - 1
-                        strX = strX & sp_Row & r(i) & sp_KeyValue & Converts.ToStr(_HT(r(i)), "")
+                        strX = strX & sp_Row & r(i) & sp_KeyValue & BrameNix.Converts.ToStr(_HT(r(i)), "")
                     Next i
                 End If
                 Return strX
             End If
         Catch ex As Exception
             ' Any failure is reported and yields "", the same text an empty map gives.
-            Global.Zendaria.EEr.EEr.Report(ex, "StringHash.ToStrX", "")
+            mEEr.Report(ex, "StringHash.ToStrX", "")
             Return ""
         End Try
     End Function

@@ -8,20 +8,12 @@ Namespace Interfaces
     ''' Contract for a sheet. Initialize receives the host, whose only member is ShowFeedback.
     ''' </summary>
     Public Interface iSoltaVex
+        Inherits IDataGrid, IEtaCanDraw
 
         Sub Initialize(ByVal Host As IHost)
 
-        Property Infos() As MiraLio.FenriTia.StringHash
+        Property Infos() As MiraLio.EtaData.StringHash
 
-        Property Data() As DataTable
-        ''' <summary>
-        ''' This is a default property, so a sheet instance can be indexed directly by row index.
-        ''' </summary>
-        Default Property DataRow(ByVal RowIndex As Integer) As System.Data.DataRow
-        ReadOnly Property RowCount() As Integer
-        ReadOnly Property LastRowIndex() As Integer
-        Function FillData() As Boolean
-        Function GetColWidths() As Integer()
 
 
         Event CustomEvent(ByVal EventName As String, ByVal sender As Object, ByVal EventArgs As Object, ByVal Data As Object)
@@ -37,9 +29,11 @@ Namespace Interfaces
         Event BeforeRangeSelectionChanged()
         Event RangeSelectionChanged(ByVal RangeDescription As String, ByVal DR As System.Data.DataRow, ByVal Range As MiraLio.WelroVan.Range)
         'Çizgi Çek
-        Function Draw(Optional ByRef gr As System.Drawing.Graphics = Nothing) As Boolean
-        Function Preview() As Bitmap
         Sub DisposeComponents()
+        ReadOnly Property CanUndo() As Boolean
+        ReadOnly Property CanRedo() As Boolean
+        Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean
+        Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean
 
         Sub Initialize_Controls()
 

@@ -175,13 +175,13 @@ Namespace WelroVan
                                     ' Otherwise the raw text is kept, so Value can be a String
                                     ' even when ValueType says Double or Integer.
                                     If IsNumeric(strs(1)) Then
-                                        _Value = Converts.ToDbl(strs(1), 0)
+                                        _Value = BrameNix.Converts.ToDbl(strs(1), 0)
                                     Else
                                         _Value = strs(1)
                                     End If
                                 Case "Integer"
                                     If IsNumeric(strs(1)) Then
-                                        _Value = Converts.ToInt(strs(1), 0)
+                                        _Value = BrameNix.Converts.ToInt(strs(1), 0)
                                     Else
                                         _Value = strs(1)
                                     End If
@@ -197,16 +197,16 @@ Namespace WelroVan
                             If strs(3) = mFonts.BaseFonts_BaseStr Then
                                 _Font = mFonts.BaseFonts_Base
                             Else
-                                _Font = Converts.Str2Font(strs(3))
+                                _Font = BrameNix.Converts.Str2Font(strs(3))
                             End If
                         End If
 
-                        _ForeColor = Converts.Hex2Color(strs(4))
-                        _BackColor = Converts.Hex2Color(strs(5))
+                        _ForeColor = BrameNix.Converts.Hex2Color(strs(4))
+                        _BackColor = BrameNix.Converts.Hex2Color(strs(5))
                         ' Alignment and VAlignment write into _StrFormat, so it must not be
                         ' Nothing when this runs.
-                        Me.Alignment = Converts.ToInt(strs(6), 0)
-                        Me.VAlignment = Converts.ToInt(strs(7), 0)
+                        Me.Alignment = BrameNix.Converts.ToInt(strs(6), 0)
+                        Me.VAlignment = BrameNix.Converts.ToInt(strs(7), 0)
                         ' Cases 8 and 9 leave here, so the default-style reset below never runs
                         ' for them. _Format keeps whatever it held before the call.
                         Exit Sub
@@ -219,13 +219,13 @@ Namespace WelroVan
                             Select Case _ValueType
                                 Case "Double", "Single"
                                     If IsNumeric(strs(1)) Then
-                                        _Value = Converts.ToDbl(strs(1), 0)
+                                        _Value = BrameNix.Converts.ToDbl(strs(1), 0)
                                     Else
                                         _Value = strs(1)
                                     End If
                                 Case "Integer"
                                     If IsNumeric(strs(1)) Then
-                                        _Value = Converts.ToInt(strs(1), 0)
+                                        _Value = BrameNix.Converts.ToInt(strs(1), 0)
                                     Else
                                         _Value = strs(1)
                                     End If
@@ -241,14 +241,14 @@ Namespace WelroVan
                             If strs(3) = mFonts.BaseFonts_BaseStr Then
                                 _Font = mFonts.BaseFonts_Base
                             Else
-                                _Font = Converts.Str2Font(strs(3))
+                                _Font = BrameNix.Converts.Str2Font(strs(3))
                             End If
                         End If
 
-                        _ForeColor = Converts.Hex2Color(strs(4))
-                        _BackColor = Converts.Hex2Color(strs(5))
-                        Me.Alignment = Converts.ToInt(strs(6), 0)
-                        Me.VAlignment = Converts.ToInt(strs(7), 0)
+                        _ForeColor = BrameNix.Converts.Hex2Color(strs(4))
+                        _BackColor = BrameNix.Converts.Hex2Color(strs(5))
+                        Me.Alignment = BrameNix.Converts.ToInt(strs(6), 0)
+                        Me.VAlignment = BrameNix.Converts.ToInt(strs(7), 0)
                         Exit Sub
                     Case Else
                         _Value = strs(0)
@@ -313,13 +313,13 @@ Namespace WelroVan
                             Select Case _ValueType
                                 Case "Double", "Single"
                                     If IsNumeric(strs(1)) Then
-                                        _Value = Converts.ToDbl(strs(1), 0)
+                                        _Value = BrameNix.Converts.ToDbl(strs(1), 0)
                                     Else
                                         _Value = strs(1)
                                     End If
                                 Case "Integer"
                                     If IsNumeric(strs(1)) Then
-                                        _Value = Converts.ToInt(strs(1), 0)
+                                        _Value = BrameNix.Converts.ToInt(strs(1), 0)
                                     Else
                                         _Value = strs(1)
                                     End If
@@ -985,7 +985,7 @@ Namespace WelroVan
         ''' </summary>
         Private Function _ToString() As String
             Try
-                Return _ValueType & ConstDefinition.sp_iCell & _Value & ConstDefinition.sp_iCell & _Formula & ConstDefinition.sp_iCell & Converts.Font2Str(_Font) & ConstDefinition.sp_iCell & Converts.Color2Hex(_ForeColor) & ConstDefinition.sp_iCell & Converts.Color2Hex(_BackColor) & ConstDefinition.sp_iCell & Me.Alignment & ConstDefinition.sp_iCell & Me.VAlignment
+                Return _ValueType & ConstDefinition.sp_iCell & _Value & ConstDefinition.sp_iCell & _Formula & ConstDefinition.sp_iCell & BrameNix.Converts.Font2Str(_Font) & ConstDefinition.sp_iCell & BrameNix.Converts.Color2Hex(_ForeColor) & ConstDefinition.sp_iCell & BrameNix.Converts.Color2Hex(_BackColor) & ConstDefinition.sp_iCell & Me.Alignment & ConstDefinition.sp_iCell & Me.VAlignment
             Catch ex As Exception
                 mEEr.Report(ex, "Range.ToStrX", "", Nothing)
                 Return ""

@@ -1,4 +1,4 @@
-Namespace ZendariaDataTable
+Namespace EtaDataTable
 Public Module mDataTable
 
 #Region "Constants zone"

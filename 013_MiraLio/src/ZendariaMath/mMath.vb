@@ -1,6 +1,6 @@
 Imports BrameNix
 
-Namespace ZendariaMath
+Namespace EtaMath
 ''' <summary>
 ''' Functions here report failures by returning a String that starts with "Error:" instead of
 ''' throwing, so callers must check the result type.
@@ -172,7 +172,7 @@ Public Module mMath
                         ' is returned.
                         Dim a() As String = Split(strArgument, ";")
                         Dim n As Double = CDbl(EvaluateExpression(a(0)))
-                        Dim c As Integer = Converts.ToInt(a(1), 0)
+                        Dim c As Integer = BrameNix.Converts.ToInt(a(1), 0)
                         If c >= 0 Then
                             n = System.Math.Round(n, c)
                         Else
