@@ -19,7 +19,7 @@ Friend Class cDonGiaCollection
             Return _DonGia.ContainsKey(Trim(TenDG))
         End Get
     End Property
-    Default Public ReadOnly Property DonGia(Optional ByVal TenDG As String = "") As cDonGia
+    Default Public ReadOnly Property DonGia(ByVal TenDG As String) As cDonGia
         Get
             ' An empty name means the active file. The result is Nothing when no file is active or
             ' the name is unknown.

@@ -1,6 +1,6 @@
 Imports System.Drawing
 Imports Zendaria.Enums.mEnums
-Namespace Zendaria.ZendariaData
+Namespace Global.ElriNia
 ''' <summary>
 ''' Diễn giải khối lượng cho thành phần hao phí
 ''' </summary>
@@ -153,7 +153,7 @@ Friend Class cDienGiaiKL
             End If
             Return False
         Catch ex As Exception
-            Global.Zendaria.EEr.EEr.Report(ex, "cDienGiaKL.TinhGiaTriBieuThuc", "")
+            BrameNix.mEEr.Report(ex, "cDienGiaKL.TinhGiaTriBieuThuc", "")
             Return False
         End Try
     End Function
@@ -210,7 +210,7 @@ End Class
 ''' HP: Hao Phí hoặc không hao phí
 ''' </summary>
 ''' <remarks></remarks>
-Friend Class cHP
+Public Class cHP
     ''' <summary>
     ''' Every persisted value lives in this hash under the property name. Numeric getters convert
     ''' the stored text back with ToDbl.
@@ -398,7 +398,7 @@ Friend Class cHP
                 Next
                 Return J
             Catch ex As Exception
-                Global.Zendaria.EEr.EEr.Report(ex, "cHP.GiaGocTH", "")
+                BrameNix.mEEr.Report(ex, "cHP.GiaGocTH", "")
                 Return 0
             End Try
         End Get
@@ -414,7 +414,7 @@ Friend Class cHP
                 Next
                 Return J
             Catch ex As Exception
-                Global.Zendaria.EEr.EEr.Report(ex, "cHP.GiaTBTH", "")
+                BrameNix.mEEr.Report(ex, "cHP.GiaTBTH", "")
                 Return 0
             End Try
         End Get
@@ -431,7 +431,7 @@ Friend Class cHP
                 Next
                 Return J
             Catch ex As Exception
-                Global.Zendaria.EEr.EEr.Report(ex, "cHP.GiaTBTH", "")
+                BrameNix.mEEr.Report(ex, "cHP.GiaTBTH", "")
                 Return 0
             End Try
         End Get
@@ -448,7 +448,7 @@ Friend Class cHP
                 Next
                 Return J
             Catch ex As Exception
-                Global.Zendaria.EEr.EEr.Report(ex, "cHP.GiaHTTH", "")
+                BrameNix.mEEr.Report(ex, "cHP.GiaHTTH", "")
                 Return 0
             End Try
         End Get
