@@ -27,9 +27,9 @@ namespace VeltaRa
 			IEnumerator enumerator = null;
 			try
 			{
-				// This CLSID creates the shell's ShellWindows collection. Only the first window
+				// ShellWindows is the shell's collection of open windows. Only the first window
 				// whose URL holds both the host and the path fragment is used.
-				enumerator = ((ShellWindows) Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("9BA05972-F6A8-11CF-A442-00A0C90A8F39")))).GetEnumerator();
+				enumerator = new ShellWindows().GetEnumerator();
 				while (enumerator.MoveNext())
 				{
 					InternetExplorer candidate = (InternetExplorer) enumerator.Current;
@@ -219,7 +219,7 @@ namespace VeltaRa
 			IEnumerator enumerator = null;
 			try
 			{
-				enumerator = ((ShellWindows) Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("9BA05972-F6A8-11CF-A442-00A0C90A8F39")))).GetEnumerator();
+				enumerator = new ShellWindows().GetEnumerator();
 				while (enumerator.MoveNext())
 				{
 					InternetExplorer candidate = (InternetExplorer) enumerator.Current;
