@@ -126,7 +126,7 @@ Module mData
         Try
             If s = "" Then Return False ' không có dữ liệu
             Dim b() As Byte = Convert.FromBase64String(s)
-            b = FenveVia.mGZip.UnZIP(b)
+            b = GZip.mGZip.UnZIP(b)
             s = Encoding.UTF8.GetString(b)
             SuppressFinalize(b)
 
