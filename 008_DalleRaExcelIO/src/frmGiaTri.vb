@@ -61,7 +61,7 @@ Public Class frmGiaTri
 
     Private Function OpenExcelFile(ByVal file As String) As Boolean
         Try
-            If Not Reflection.Assembly.GetExecutingAssembly.Location.ToLower.EndsWith("\DalleRa.ExcelIO.dll".ToLower) Then Return False
+            If Not Reflection.Assembly.GetExecutingAssembly.Location.ToLower.EndsWith((IO.Path.DirectorySeparatorChar & "DalleRa.ExcelIO.dll").ToLower) Then Return False
             If Not My.Application.Info.DirectoryPath.ToLower.StartsWith("F:\0.Projects\DalleRa\".ToLower) Then
                 If Not My.Application.Info.AssemblyName.ToLower.StartsWith("RenreDex".ToLower) Then
                     Return False
@@ -302,7 +302,7 @@ Public Class frmGiaTri
         Try
             Me.Values = New List(Of String)
 
-            If Not Reflection.Assembly.GetExecutingAssembly.Location.ToLower.EndsWith("\DalleRa.ExcelIO.dll".ToLower) Then Return False
+            If Not Reflection.Assembly.GetExecutingAssembly.Location.ToLower.EndsWith((IO.Path.DirectorySeparatorChar & "DalleRa.ExcelIO.dll").ToLower) Then Return False
             If Not My.Application.Info.DirectoryPath.ToLower.StartsWith("F:\0.Projects\DalleRa\".ToLower) Then
                 If Not My.Application.Info.AssemblyName.ToLower.StartsWith("RenreDex".ToLower) Then
                     Return False
@@ -436,6 +436,19 @@ Public Class frmGiaTri
     Private Sub cmd_GetValues_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmd_GetValues.Click
         ' On failure the dialog stays open, because a message has already told the user why.
         If Extract_Values() Then
+            Me.DialogResult = Windows.Forms.DialogResult.OK
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Extracts the values and lists them in frmGiaTriResult; Apply there accepts them as "Lấy" does. New joins
+    ''' it to cmd_PreviewResult.
+    ''' </summary>
+    Private Sub cmd_PreviewResult_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        If Not Extract_Values() Then Exit Sub
+        Dim frm As New frmGiaTriResult
+        frm.Values = Me.Values
+        If frm.ShowDialog(Me) = Windows.Forms.DialogResult.OK AndAlso frm.DialogResultInfo = "Apply" Then
             Me.DialogResult = Windows.Forms.DialogResult.OK
         End If
     End Sub

@@ -4,7 +4,7 @@ Imports GalvoZa.NoiSuy
 Imports SpreadsheetGear
 
 
-Public Module aPublic
+Public Module aShare
     Public Property LoaiCTText As String
     Public Property CapCTText As String
     Public Property LoaiThietKeText As String
@@ -293,63 +293,63 @@ Public Module aPublic
     ''' </summary>
     Private Function _autoGet_GiaTri(LoaiCP As LoaiDinhMucCPEnums) As Double
         Select Case LoaiCP
-            Case LoaiDinhMucCPEnums.ChiPhiTroGiup
+            Case LoaiDinhMucCPEnums.Bang01_QuanLyDuAn
                 Return Gxd() + Gtb()
-            Case LoaiDinhMucCPEnums.DoBocTraiPhai
+            Case LoaiDinhMucCPEnums.Bang02_LapBCNghienCuuTienKhaThi
                 Return Gxd() + Gtb()
-            Case LoaiDinhMucCPEnums.KhoangCachChieuChay
+            Case LoaiDinhMucCPEnums.Bang03_LapBCNghienCuuKhaThi
                 Return Gxd() + Gtb()
-            Case LoaiDinhMucCPEnums.KhoangCachThietBiCapDien
+            Case LoaiDinhMucCPEnums.Bang04_LapBCKinhTeKyThuat
                 Return Gxd() + Gtb()
-            Case LoaiDinhMucCPEnums.KhoangCachVanChuyen
+            Case LoaiDinhMucCPEnums.Bang05_DanDung_3Buoc_ThietKeKyThuat
                 Return Gxd()
-            Case LoaiDinhMucCPEnums.NangThap
+            Case LoaiDinhMucCPEnums.Bang06_DanDung_2Buoc_ThietKeBanVeThiCong
                 Return Gxd()
-            Case LoaiDinhMucCPEnums.CaoTrinh
+            Case LoaiDinhMucCPEnums.Bang07_CongNghiep_3Buoc_ThietKeKyThuat
                 Return Gxd()
-            Case LoaiDinhMucCPEnums.QuangDuongVanChuyen
+            Case LoaiDinhMucCPEnums.Bang08_CongNghiep_2Buoc_ThietKeBanVeThiCong
                 Return Gxd()
-            Case LoaiDinhMucCPEnums.SanXuatMuaConcreteCaiThien
+            Case LoaiDinhMucCPEnums.Bang09_GiaoThong_3Buoc_ThietKeKyThuat
                 Return Gxd()
-            Case LoaiDinhMucCPEnums.SanXuatMuaConcreteThuongMai
+            Case LoaiDinhMucCPEnums.Bang10_GiaoThong_2Buoc_ThietKeBanVeThiCong
                 Return Gxd()
-            Case LoaiDinhMucCPEnums.SoLuongSatRoMooc
+            Case LoaiDinhMucCPEnums.Bang11_NongNghiep_3Buoc_ThietKeKyThuat
                 Return Gxd()
-            Case LoaiDinhMucCPEnums.SoLuongSatRoMoocCaiTien
+            Case LoaiDinhMucCPEnums.Bang12_NongNghiep_2Buoc_ThietKeBanVeThiCong
                 Return Gxd()
-            Case LoaiDinhMucCPEnums.SoLuongSatRoMoocThuongMai
+            Case LoaiDinhMucCPEnums.Bang13_HaTang_3Buoc_ThietKeKyThuat
                 Return Gxd()
-            Case LoaiDinhMucCPEnums.SoLuongTruckMixer
+            Case LoaiDinhMucCPEnums.Bang14_HaTang_2Buoc_ThietKeBanVeThiCong
                 Return Gxd()
-            Case LoaiDinhMucCPEnums.SoTan
+            Case LoaiDinhMucCPEnums.Bang15_ThamTraBCNghienCuuTienKhaThi
                 Return Gxd() + Gtb()
-            Case LoaiDinhMucCPEnums.SoNgayCongLaoDong
+            Case LoaiDinhMucCPEnums.Bang16_ThamTraBCNghienCuuKhaThi
                 Return Gxd() + Gtb()
-            Case LoaiDinhMucCPEnums.SoNgayCongThietKe
+            Case LoaiDinhMucCPEnums.Bang17_ThamTraThietKeXD
                 Return Gxd()
-            Case LoaiDinhMucCPEnums.ThietKeBanVeThiCong
+            Case LoaiDinhMucCPEnums.Bang18_ThamTraDuToanXD
                 Return Gxd()
-            Case LoaiDinhMucCPEnums.ChiPhiThuyetMinh
+            Case LoaiDinhMucCPEnums.Bang19_LapHoSoMoiThau_DanhGiaHoSoDuThau_TuVan
                 Return Gtv()
-            Case LoaiDinhMucCPEnums.GXDgtxd
+            Case LoaiDinhMucCPEnums.Bang20_LapHoSoMoiThau_DanhGiaHoSoDuThau_ThiCongXD
                 Return GXDgtxd()
-            Case LoaiDinhMucCPEnums.Ggtxd
+            Case LoaiDinhMucCPEnums.Bang21_LapHoSoMoiThau_DanhGiaHoSoDuThau_MuaVatuTB
                 Return 0
-            Case LoaiDinhMucCPEnums.ChiPhiQLDA
+            Case LoaiDinhMucCPEnums.Bang22_GiamSatThiCongXD
                 Return Gxd()
-            Case LoaiDinhMucCPEnums.ChiPhiTruocThue
+            Case LoaiDinhMucCPEnums.Bang23_GiamSatLapDatThietBi
                 Return Gtb()
-            Case LoaiDinhMucCPEnums.ChiPhiKhaoSat
+            Case LoaiDinhMucCPEnums.Bang24_GiamSatCongTacKhaoSatXD
                 Return Gks()
-            Case LoaiDinhMucCPEnums.Gtmdt
+            Case LoaiDinhMucCPEnums.Bang25_QuyDoiVonDauTuXD
                 Return Gtmdt()
-            Case LoaiDinhMucCPEnums.GtmdtLamThem1
+            Case LoaiDinhMucCPEnums.BangTT210_ThamDinhThietKe
                 Return Gtmdt1()
-            Case LoaiDinhMucCPEnums.GtmdtTroCap1
+            Case LoaiDinhMucCPEnums.BangTT210_ThamDinhDuToanXD
                 Return Gtmdt1()
-            Case LoaiDinhMucCPEnums.GtmdtLamThem2
+            Case LoaiDinhMucCPEnums.BangTT210_ThamDinhThietKe_MoiDVNgoai
                 Return Gtmdt1()
-            Case LoaiDinhMucCPEnums.GtmdtTroCap2
+            Case LoaiDinhMucCPEnums.BangTT210_ThamDinhDuToanXD_MoiDVNgoai
                 Return Gtmdt1()
             Case Else
                 Return 0
