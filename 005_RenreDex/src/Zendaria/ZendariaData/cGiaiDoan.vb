@@ -163,7 +163,7 @@ Namespace Zendaria.ZendariaData
             End Set
         End Property
 
-        Private Property TenHM() As String
+        Friend Property TenHM() As String
             Get
                 Return _TenGD
             End Get

@@ -1,0 +1,176 @@
+Imports System.Drawing
+Imports BrameNix
+Imports MiraLio.EtaData
+Imports RenreDex.Zendaria.EtaData
+Imports RenreDex.Zendaria.ZendariaData
+
+''' <summary>
+''' The running program's state: the open project (DA) with its works (MyCT) and settlements, the item of work on
+''' screen (CurentHM by HMIndex) and the settlement stage (MyGD by GDIndex), the settings and the drawing defaults
+''' that the grids share. Written from its callers.
+''' </summary>
+Friend Module AppMain
+
+    Friend Const AppName As String = "RenreDex"
+
+    ''' <summary>The open project.</summary>
+    Friend DA As New cDuAn
+    ''' <summary>Index of the item of work on screen in MyCT.HangMucs.</summary>
+    Friend HMIndex As Integer = 0
+    ''' <summary>Index of the settlement stage on screen in DA.QuyetToans.GiaiDoans.</summary>
+    Friend GDIndex As Integer = 0
+    Friend StartUpOK As Boolean = False
+    ''' <summary>The item editor on screen (quantities, labour, machines, summary tabs); set by the main window.</summary>
+    Friend MyHMEditor As Object
+    Friend TL_RangeSelected As MiraLio.WelroVan.Range
+    Friend cbTinhTP As New ComboBox
+
+    Friend ReadOnly Property MyCT As cCongTrinh
+        Get
+            Return DA.CongTrinh
+        End Get
+    End Property
+
+    Friend ReadOnly Property CurentHM As cHangMuc
+        Get
+            If DA.CongTrinh Is Nothing Then Return Nothing
+            If HMIndex < 0 OrElse HMIndex >= DA.CongTrinh.HangMucs.Count Then Return Nothing
+            Return DA.CongTrinh.HangMucs(HMIndex)
+        End Get
+    End Property
+
+    Friend ReadOnly Property MyGD As cGiaiDoan
+        Get
+            If DA.QuyetToans Is Nothing OrElse DA.QuyetToans.GiaiDoans Is Nothing Then Return Nothing
+            If GDIndex < 0 OrElse GDIndex >= DA.QuyetToans.GiaiDoans.Count Then Return Nothing
+            Return DA.QuyetToans.GiaiDoans(GDIndex)
+        End Get
+    End Property
+
+    ' Separators of the stored strings (BrameNix.ConstDefinition), reached as AppMain.sp_*.
+    Friend ReadOnly Property sp_iDataRow As String
+        Get
+            Return ConstDefinition.sp_iDataRow
+        End Get
+    End Property
+    Friend ReadOnly Property sp_oDataRow As String
+        Get
+            Return ConstDefinition.sp_oDataRow
+        End Get
+    End Property
+    Friend ReadOnly Property sp_iCell As String
+        Get
+            Return ConstDefinition.sp_iCell
+        End Get
+    End Property
+
+    ' Number format of the running culture.
+    Friend ReadOnly Property Derchar As String
+        Get
+            Return BrameNix.Converts.DerChar
+        End Get
+    End Property
+    Friend ReadOnly Property SepChar As String
+        Get
+            Return BrameNix.Converts.SepChar
+        End Get
+    End Property
+    Friend ReadOnly Property MyCultureInfo As Globalization.CultureInfo
+        Get
+            Return ZentaLio.GetCultureInfos
+        End Get
+    End Property
+    Friend ReadOnly Property OpenExcelCultureInfo As Globalization.CultureInfo
+        Get
+            Return ZentaLio.GetCultureInfos
+        End Get
+    End Property
+
+    ' Drawing defaults of the grids and the Excel exports.
+    Friend DefaultFontName As String = "Times New Roman"
+    Friend DefaultFontSize As Single = 11
+    Friend ColumnTitleBackColor As Color = Color.FromArgb(230, 235, 245)
+    Friend Color_ColTitleBG As Color = ColumnTitleBackColor
+    Friend Brush_ColTitleBG As New SolidBrush(ColumnTitleBackColor)
+    Friend Color_GroupBG As Color = Color.FromArgb(255, 255, 204)
+    Friend GroupColor() As Color = {Color.FromArgb(255, 255, 204), Color.FromArgb(230, 255, 230), Color.FromArgb(230, 240, 255), Color.FromArgb(255, 235, 235)}
+    Friend Color_CVTongHop_Child As Color = Color.FromArgb(0, 0, 160)
+    Friend Color_TamTinh As Color = Color.FromArgb(255, 230, 200)
+    Friend EnableCellColor As Color = Color.FromArgb(255, 255, 225)
+    Friend ErrorCellColor As Color = Color.FromArgb(255, 200, 200)
+    Friend GridPen As New Pen(Color.FromArgb(200, 200, 200))
+    Friend GridDotPen As New Pen(Color.FromArgb(200, 200, 200))
+
+    ' Headers of the printed and exported sheets.
+    Friend BeginCTHeader As String = "Công trình: "
+    Friend BeginHMHeader As String = "Hạng mục: "
+    Friend TenMauTHKPHMMacDinh As String = "Mặc định"
+
+    ' Switches of the grids.
+    Friend QuanDoiMode As Boolean = False
+    Friend QuanDoiMode_TenNhomNCThuong As String = "Nhân công thường"
+    Friend QuanDoiMode_TenNhomNCQuanDoi As String = "Nhân công quân đội"
+    Friend QuanDoiMode_TenNhomMayThuong As String = "Máy thường"
+    Friend QuanDoiMode_TenNhomMayQuanDoi As String = "Máy quân đội"
+    Friend GridTL_DienGiaiColor As Boolean = True
+    Friend GridTL_SUMTB As Boolean = False
+    Friend TL_HienThiTongNhom As Boolean = False
+    Friend DanhDauSaiLechDG_Enabled As Boolean = False
+    Friend DGTH99_GopVLCVoiVLP As Boolean = False
+    Friend LamTron_BGCM As Boolean = False
+    Friend Lock_GridData_SaveAll As Boolean = False
+    Friend PhanTichAll_CongTrinh_DangPhanTich As Boolean = False
+    Friend ExportExcel_TempFile_Time As String = ""
+
+    ' Settings: Settings.ini in the data folder, and the default values of the dialogs.
+    Friend Settings_ini As New StringHash("")
+    Friend InitialDirectorys As New Hashtable
+
+    Friend Sub Settings_ini_Save()
+        Try
+            IO.File.WriteAllText(ZentaLio.PathData & "Settings.ini", Settings_ini.ToStrX)
+        Catch ex As Exception
+            mEEr.Report(ex, "Settings_ini_Save", "", Nothing)
+        End Try
+    End Sub
+
+    Private _DefaultValues As StringHash
+    Private ReadOnly Property DefaultValues As StringHash
+        Get
+            If _DefaultValues Is Nothing Then
+                Dim f As String = ZentaLio.PathData & "DefaultValues.ini"
+                _DefaultValues = New StringHash(If(IO.File.Exists(f), IO.File.ReadAllText(f), ""))
+            End If
+            Return _DefaultValues
+        End Get
+    End Property
+
+    ''' <summary>A remembered value of a dialog; DefaultValue(key, default) = value stores one.</summary>
+    Friend Property DefaultValue(ByVal key As String, ByVal iDefault As Object) As Object
+        Get
+            If Not DefaultValues.ContainsKey(key) Then Return iDefault
+            Return DefaultValues.Item(key, "", False)
+        End Get
+        Set(value As Object)
+            DefaultValues.Item(key) = If(value Is Nothing, "", value.ToString)
+        End Set
+    End Property
+
+    Friend Sub SaveDefaultValues()
+        Try
+            IO.File.WriteAllText(ZentaLio.PathData & "DefaultValues.ini", DefaultValues.ToStrX)
+        Catch ex As Exception
+            mEEr.Report(ex, "SaveDefaultValues", "", Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>Key of a material row: the given columns joined by sp_iDataRow.</summary>
+    Friend Function GetVTKey(ByVal dr As DataRow, ByVal ParamArray Cols() As String) As String
+        Dim s As New List(Of String)
+        For Each c As String In Cols
+            s.Add(BrameNix.Converts.ToStr(dr(c), "").Trim)
+        Next
+        Return String.Join(ConstDefinition.sp_iDataRow, s.ToArray)
+    End Function
+
+End Module
