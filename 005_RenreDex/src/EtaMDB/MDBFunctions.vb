@@ -76,7 +76,7 @@ Module MDBFunctions
                 GC.SuppressFinalize(stWriter)
                 stWriter = Nothing
             End Try
-            Dim tbStr As String = MiraLio.mSystem.ReadStrFile(fName)
+            Dim tbStr As String = MiraLio.mSystem.ReadStrFile(fName, False)
 
             Try
                 ' A failed delete is only reported. The text already read is still returned.

@@ -4,7 +4,7 @@ Imports System.IO
 Imports System.Windows.Forms
 Imports BrameNix
 
-Namespace Zendaria.ZendariaData
+Namespace Zendaria.EtaData
     ''' <summary>
     ''' Freight-rate table by haul distance (CuLy), with one rate column per road class
     ''' (DuongLoai1..6). It also holds freight classes (BacHang) and vehicle types (PhuongTien).
@@ -13,17 +13,17 @@ Namespace Zendaria.ZendariaData
     Friend Class cNoiSuyCuoc89
         Friend Name As String = ""
         Friend TinhTP As String = ""
-        Friend Properties As New MiraLio.ZendariaData.StringHash("")
+        Friend Properties As New MiraLio.EtaData.StringHash("")
         Private pass As String = ""
-        Friend BacHang As New MiraLio.ZendariaData.StringHash("")
-        Friend PhuongTien As New MiraLio.ZendariaData.StringHash("")
+        Friend BacHang As New MiraLio.EtaData.StringHash("")
+        Friend PhuongTien As New MiraLio.EtaData.StringHash("")
         Private _Data As DataTable
         Friend FileName As String = ""
         Private pws() As String = {"<CVC_FILE_PASSWORD_1>", _
                                    "<CVC_FILE_PASSWORD_2>"}
         Friend Sub New()
-            Me.BacHang = New MiraLio.ZendariaData.StringHash("")
-            Me.PhuongTien = New MiraLio.ZendariaData.StringHash("")
+            Me.BacHang = New MiraLio.EtaData.StringHash("")
+            Me.PhuongTien = New MiraLio.EtaData.StringHash("")
             Me.DataClear()
         End Sub
         Friend Sub BacHangAdd(ByVal Name As String, ByVal HeSo As Double, ByVal DanhMucHang As String, ByVal DanhMucTuKhoa As String, ByVal GhiChu As String)
@@ -114,7 +114,7 @@ Namespace Zendaria.ZendariaData
                 Return 0
             End If
             If CuLy < tCuLy Then CuLy = tCuLy
-            Dim xCuLy As Integer = CInt(MiraLio.ZendariaMath.mMath.Round(CuLy, 0))
+            Dim xCuLy As Integer = CInt(MiraLio.EtaMath.mMath.Round(CuLy, 0))
             tCuLy = Converts.ToDbl(tRows(tRows.Length - 1).Item("CuLy"), 0)
             If xCuLy >= tCuLy Then
                 Return Converts.ToDbl(tRows(tRows.Length - 1).Item(CotLoaiDuong), 0)
@@ -140,7 +140,7 @@ Namespace Zendaria.ZendariaData
         Private Function NoiSuyCanTren(ByVal CuLy As Double, _
                                        ByVal CotLoaiDuong As String) As Double
             If CotLoaiDuong = "" Then Return 0
-            Dim xCuLy As Integer = CInt(MiraLio.ZendariaMath.mMath.Round(CuLy, 0))
+            Dim xCuLy As Integer = CInt(MiraLio.EtaMath.mMath.Round(CuLy, 0))
             ' Distances that round to 0 or less, such as 0.4, return 0.
             If xCuLy <= 0 Then Return 0
             If Me._Data Is Nothing Then Return 0
@@ -232,10 +232,10 @@ Namespace Zendaria.ZendariaData
                                      Me.Properties.ToStrX & sp_iHangMuc & _
                                      Me.BacHang.ToStrX & sp_iHangMuc & _
                                      Me.PhuongTien.ToStrX & sp_iHangMuc & _
-                                     RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(Me._Data)
+                                     RenreDex.EtaMDB.MDBFunctions.DataTable2Str(Me._Data)
                 Dim tByteStr() As Byte = System.Text.Encoding.UTF8.GetBytes(tStr)
                 ' Save always uses the first password. Load tries every entry in pws.
-                tByteStr = FenveVia.Compression.CompressFuns.CompressByte(tByteStr, Me.pws(0))
+                tByteStr = Global.FenveVia.Compression.CompressFuns.CompressByte(tByteStr, Me.pws(0))
                 System.IO.File.WriteAllBytes(iFileName, tByteStr)
                 Return True
             Catch ex As Exception
@@ -262,7 +262,7 @@ Namespace Zendaria.ZendariaData
                 ' attempt works on its own copy of the file bytes.
                 For XPass As Integer = 0 To Me.pws.Length - 1
                     Me.pass = Me.pws(XPass)
-                    xByteStr = FenveVia.Compression.CompressFuns.DecompressByte(tByteStr.Clone, Me.pass)
+                    xByteStr = Global.FenveVia.Compression.CompressFuns.DecompressByte(tByteStr.Clone, Me.pass)
                     If xByteStr IsNot Nothing AndAlso xByteStr.Length > 1 Then
                         Exit For
                     End If
@@ -280,10 +280,10 @@ Namespace Zendaria.ZendariaData
                 If xArr.Length >= 6 Then
                     Me.Name = xArr(0)
                     Me.TinhTP = xArr(1)
-                    Me.Properties = New MiraLio.ZendariaData.StringHash(xArr(2))
-                    Me.BacHang = New MiraLio.ZendariaData.StringHash(xArr(3))
-                    Me.PhuongTien = New MiraLio.ZendariaData.StringHash(xArr(4))
-                    Me._Data = RenreDex.ZendariaMDB.MDBFunctions.Str2DataTable(xArr(5))
+                    Me.Properties = New MiraLio.EtaData.StringHash(xArr(2))
+                    Me.BacHang = New MiraLio.EtaData.StringHash(xArr(3))
+                    Me.PhuongTien = New MiraLio.EtaData.StringHash(xArr(4))
+                    Me._Data = RenreDex.EtaMDB.MDBFunctions.Str2DataTable(xArr(5))
                     ' If the rate table cannot be parsed, it is reset to an empty table with the
                     ' standard columns.
                     If Me._Data Is Nothing Then Me.DataClear()

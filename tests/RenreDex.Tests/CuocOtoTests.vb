@@ -1,0 +1,29 @@
+Imports Xunit
+Imports BrameNix
+Imports RenreDex.Zendaria.EtaData
+
+Public Class CuocOtoTests
+
+    ' A rate table of the shape the .CVC files hold: distance (km) against rates per road class.
+    Private Shared Function Bang() As cNoiSuyCuoc89
+        Dim b As New cNoiSuyCuoc89
+        b.RowAdd("", 1, 10000, 12000, 0, 0, 0, 0, "", 0)
+        b.RowAdd("", 2, 6000, 7000, 0, 0, 0, 0, "", 1)
+        b.RowAdd("", 4, 4000, 5000, 0, 0, 0, 0, "", 2)
+        Return b
+    End Function
+
+    <Fact>
+    Public Sub NoiSuyCuoc89_BetweenTableDistances()
+        Dim b = Bang()
+        ' 3 km lies between the 2 km and 4 km rows.
+        Assert.Equal(5000.0, b.NoiSuy(3, "DuongLoai1", mEnums.PPNoiSuyEnum.TuyenTinh), 6)
+        Assert.Equal(6000.0, b.NoiSuy(3, "DuongLoai1", mEnums.PPNoiSuyEnum.Can_Duoi), 6)
+        Assert.Equal(5000.0, b.NoiSuy(3, "DuongLoai2", mEnums.PPNoiSuyEnum.Can_Tren), 6)
+        ' Beyond the table the last row holds; below it the first; no distance, no rate.
+        Assert.Equal(4000.0, b.NoiSuy(9, "DuongLoai1", mEnums.PPNoiSuyEnum.TuyenTinh), 6)
+        Assert.Equal(10000.0, b.NoiSuy(0.5, "DuongLoai1", mEnums.PPNoiSuyEnum.TuyenTinh), 6)
+        Assert.Equal(0.0, b.NoiSuy(0, "DuongLoai1", mEnums.PPNoiSuyEnum.Can_Duoi), 6)
+    End Sub
+
+End Class
