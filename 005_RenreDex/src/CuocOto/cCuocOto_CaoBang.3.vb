@@ -264,7 +264,7 @@ Partial Public Class cCuocOto_CaoBang
 
 #Region "Define ReFill Data"
 
-    Public Function _FillData() As Boolean Implements Interfaces.iSoltaVex._FillData
+    Public Function _FillData() As Boolean
         If StartUpOK = False Then Return False
         Try
             ToolBar.mToolBar.EnableSaveButton(True)

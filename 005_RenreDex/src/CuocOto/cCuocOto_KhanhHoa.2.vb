@@ -9,7 +9,6 @@ Namespace CuocOto
         Inherits cBaseSheet
         Implements iSoltaVex
 
-        Event ToolBar_Item_SelectedIndexChanged As iSoltaVex.ToolBar_Item_SelectedIndexChangedEventHandler Implements iSoltaVex.ToolBar_Item_SelectedIndexChanged
 
         ''' <summary>
         ''' Undo restores DataBefore and redo restores DataAfter. The result is False for any item

@@ -59,7 +59,7 @@ Partial Public Class cCuocOto_KhanhHoa
         Return -1
     End Function
 
-    Property ViewDataRowCount() As Integer Implements iSoltaVex.ViewDataRowCount
+    Property ViewDataRowCount() As Integer
         Get
             Return _ViewDataRowCount
         End Get

@@ -60,7 +60,7 @@ Partial Public Class cCuocOto_KhanhHoa
         gr.DrawLine(HeaderGridPen, 1, T, RowHeaderWidth - 1, T)
     End Sub
 
-    Private Function _Draw(Optional ByRef igr As Graphics = Nothing, Optional ByVal isPrintPreview As Boolean = False) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Draw
+    Private Function _Draw(Optional ByRef igr As Graphics = Nothing, Optional ByVal isPrintPreview As Boolean = False) As Boolean
         Dim LeftLinePos As Integer, TopLinePos As Integer
         Dim i As Integer
         Dim ColText As String

@@ -15,7 +15,6 @@ Namespace CuocOto
 
 
 #Region " Khai bao bien noi bo"
-        Public Event RangeSelectionChanged As iSoltaVex.RangeSelectionChangedEventHandler Implements iSoltaVex.RangeSelectionChanged
 
 #End Region
 

@@ -185,7 +185,7 @@ Partial Public Class cCuocOto_KhanhHoa
     ''' Being Private, this is reachable only through an iSoltaVex reference, not through the class
     ''' itself.
     ''' </summary>
-    Private Property UnRedo() As MiraLio.EtaUnReDo.cEtaUnReDo Implements Interfaces.iSoltaVex.UnRedo
+    Private Property UnRedo() As MiraLio.EtaUnReDo.cEtaUnReDo
         Get
             Return Me._UnRedo
         End Get

@@ -6,7 +6,6 @@ Partial Public Class cCuocOto_QuangBinh
 
 #Region "Handles chung"
 #Region "Send to parent"
-    Private Event ToolBar_Item_SelectedIndexChanged As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChanged
 #End Region
 
 #Region "UnRedo"

@@ -12,7 +12,7 @@ Namespace CuocOto
 #End Region
 
 #Region "FillData"
-        Public Function _FillData() As Boolean Implements MiraLio.Interfaces.iSoltaVex._FillData
+        Public Function _FillData() As Boolean
             If StartUpOK = False Then Return False
             ' zStep records the last stage reached and goes into the error report.
             Dim zStep As String = "AAAAAAA"

@@ -233,7 +233,7 @@ Partial Public Class cCuocOto_QuangBinh
         Return _FillData()
     End Function
 
-    Public Shadows Function GetColWidths() As Integer()
+    Public Shadows Function GetColWidths() As Integer() Implements iSoltaVex.GetColWidths
         Return ColWidths
     End Function
 #End Region
