@@ -26,4 +26,19 @@ Public Class CuocOtoTests
         Assert.Equal(0.0, b.NoiSuy(0, "DuongLoai1", mEnums.PPNoiSuyEnum.Can_Duoi), 6)
     End Sub
 
+    <Fact>
+    Public Sub NoiSuyCuoc89_RateTableFileRoundTrip()
+        Dim f As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "cuoc89_test.CVC")
+        Dim b = Bang()
+        b.Name = "Thử"
+        b.BacHangAdd("Bậc 2", 1.1, "", "", "")
+        Assert.True(b.Save(f))
+        Dim r As New cNoiSuyCuoc89
+        Assert.True(r.Load(f))
+        Assert.Equal("Thử", r.Name)
+        Assert.True(r.BacHang.ContainsKey("Bậc 2"))
+        Assert.Equal(5000.0, r.NoiSuy(3, "DuongLoai1", mEnums.PPNoiSuyEnum.TuyenTinh), 6)
+        System.IO.File.Delete(f)
+    End Sub
+
 End Class
