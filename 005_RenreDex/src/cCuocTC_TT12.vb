@@ -3,7 +3,6 @@ Imports BrameNix
 Imports BrameNix.cls
 Imports SpreadsheetGear
 Imports SpreadsheetGear.Windows.Forms
-Imports BrameNix
 
 Public Class cCuocTC_TT12
     Inherits cCuocTC
@@ -631,6 +630,7 @@ Public Class cCuocTC_TT12
 
 End Class
 
+#If False Then ' A repeat of LoaiHinhVChuyen in cCuocTC.vb, which is the copy built.
 ''' <summary>
 ''' One haulage category read from CauHinh columns B to G. HeSoQuyDoi is not read from the sheet.
 ''' GetLoaiHinhVanChuyen sets it for each material.
@@ -644,3 +644,4 @@ Class LoaiHinhVChuyen
     Public CuLyTiepTheo As Double
     Public HeSoQuyDoi As Double
 End Class
+#End If

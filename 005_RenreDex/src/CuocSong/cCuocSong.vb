@@ -4,7 +4,6 @@ Imports MiraLio.EtaStringFormat
 Imports MiraLio.EtaFonts
 Imports MiraLio.EtaPrinters
 Imports MiraLio.EtaData
-Imports MiraLio.Interfaces.iSoltaVex
 Imports MiraLio.EtaTools
 
 Namespace CuocSong
@@ -78,13 +77,13 @@ Namespace CuocSong
         Public Function GetColWidths() As Integer() Implements MiraLio.Interfaces.iSoltaVex.GetColWidths
             Return ColWidths
         End Function
-        Public Event CustomEvent(ByVal obj As Object) Implements Interfaces.iSoltaVex.CustomEvent
-        Public Event ToolBar_Item_SelectedIndexChanged(ByVal e_Name As String, ByVal e_SelectedIndex As Integer) Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChanged
-        Public Event ToolBar_Item_CheckedChanged(ByVal e_Name As String, ByVal e_Checked As Boolean) Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_CheckedChanged
-        Public Event ToolBar_Item_Click(ByVal e_Name As String) Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_Click
+        Public Event CustomEvent As MiraLio.Interfaces.iSoltaVex.CustomEventEventHandler Implements MiraLio.Interfaces.iSoltaVex.CustomEvent
+        Public Event ToolBar_Item_SelectedIndexChanged As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChanged
+        Public Event ToolBar_Item_CheckedChanged As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_CheckedChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_CheckedChanged
+        Public Event ToolBar_Item_Click As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_ClickEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_Click
         Public Property RangeSelected As MiraLio.WelroVan.Range Implements MiraLio.Interfaces.iSoltaVex.RangeSelected
-        Public Event BeforeRangeSelectionChanged(ByVal Rng As Range, ByRef Cancel As Boolean) Implements MiraLio.Interfaces.iSoltaVex.BeforeRangeSelectionChanged
-        Public Event RangeSelectionChanged(ByVal Rng As Range) Implements MiraLio.Interfaces.iSoltaVex.RangeSelectionChanged
+        Public Event BeforeRangeSelectionChanged As MiraLio.Interfaces.iSoltaVex.BeforeRangeSelectionChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.BeforeRangeSelectionChanged
+        Public Event RangeSelectionChanged As MiraLio.Interfaces.iSoltaVex.RangeSelectionChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.RangeSelectionChanged
 
         Public Function Draw(Optional ByRef gr As Graphics = Nothing) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Draw
             Return _Draw(gr)

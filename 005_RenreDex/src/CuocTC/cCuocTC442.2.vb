@@ -5,7 +5,6 @@ Namespace CuocTC
 
 #Region " Properties... "
 
-        Public Event ToolBar_Item_SelectedIndexChanged As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChanged
 
 #End Region
 

@@ -5,11 +5,6 @@ Partial Public Class cCuocTC442
     Inherits cBaseSheet
 
 #Region "Grid Events & Menus"
-    ''' <summary>
-    ''' Phương pháp nội suy giá cước
-    ''' </summary>
-    ''' <remarks></remarks>
-    Friend Property PPNoiSuy() As mEnums.PPNoiSuyEnum
     Private Sub mnu_HienDong_Click(sender As Object, e As EventArgs)
         Try
             Dim RowIndex As Integer, BottomRowIndex As Integer, DRs() As DataRow

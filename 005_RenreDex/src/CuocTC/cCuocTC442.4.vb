@@ -202,7 +202,7 @@ Partial Public Class cCuocTC442
 			_Infos.Item("ThueVAT") = value
 		End Set
 	End Property
-	Public Function _FillData() As Boolean Implements MiraLio.Interfaces.iSoltaVex._FillData
+	Public Function _FillData() As Boolean
 		Try
 			'--------------------------------------------------------------
 			'Cần kiểm tra xem có dữ liệu trong CT vật tư hay không?

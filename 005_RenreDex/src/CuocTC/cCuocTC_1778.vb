@@ -196,7 +196,7 @@ Partial Public Class cCuocTC_1778
     End Function
 
 #End Region 'Done
-    Public Function GetColWidths() As Integer()
+    Public Function GetColWidths() As Integer() Implements iSoltaVex.GetColWidths
         Return ColWidths()
     End Function
     Public Function Preview() As System.Drawing.Bitmap Implements iSoltaVex.Preview
@@ -272,14 +272,14 @@ Partial Public Class cCuocTC_1778
             Return _UnRedo
         End Get
     End Property
-    Public ReadOnly Property CanUndo() As Boolean
+    Public ReadOnly Property CanUndo() As Boolean Implements iSoltaVex.CanUndo
         Get
             ' The UnRedo setter accepts Nothing, so both checks report False instead of throwing.
             If _UnRedo Is Nothing Then Return False
             Return _UnRedo.CanUndo
         End Get
     End Property
-    Public ReadOnly Property CanRedo() As Boolean
+    Public ReadOnly Property CanRedo() As Boolean Implements iSoltaVex.CanRedo
         Get
             If _UnRedo Is Nothing Then Return False
             Return _UnRedo.CanRedo

@@ -245,7 +245,7 @@ Namespace CuocTC
         ''' Tính toán cước cho tất cả vật tư trong bảng tính, khi nạp bảng tính lên
         ''' </summary>
         ''' <remarks></remarks>
-        Public Function _FillData() As Boolean Implements MiraLio.Interfaces.iSoltaVex._FillData
+        Public Function _FillData() As Boolean
             If Not AppMain.StartUpOK Then Return False
             Try
                 Dim OKBC As Boolean = False

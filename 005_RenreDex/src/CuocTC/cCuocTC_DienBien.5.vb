@@ -426,7 +426,7 @@ Partial Public Class cCuocTC_DienBien
         Return -1
     End Function
 
-    Public Property ViewDataRowCount As Integer Implements MiraLio.Interfaces.iSoltaVex.ViewDataRowCount
+    Public Property ViewDataRowCount As Integer
         Get
             Return _ViewDataRowCount
         End Get

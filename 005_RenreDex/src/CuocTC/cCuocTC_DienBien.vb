@@ -111,11 +111,11 @@ Partial Public Class cCuocTC_DienBien
     ''' <summary>
     ''' With gr left as Nothing, the Graphics is chosen by _Draw.
     ''' </summary>
-    Public Function Draw(Optional ByRef gr As Graphics = Nothing) As Boolean
+    Public Function Draw(Optional ByRef gr As Graphics = Nothing) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Draw
         Return _Draw(gr, False)
     End Function
 
-    Public Function Preview() As Bitmap
+    Public Function Preview() As Bitmap Implements MiraLio.Interfaces.iSoltaVex.Preview
         Dim bmp As Bitmap
         ' The page orientation comes from the Landscape entry in Infos. Both sizes are A4 (8.27 by
         ' 11.69 inches) at 100 pixels per inch, swapped for landscape.
@@ -149,24 +149,24 @@ Partial Public Class cCuocTC_DienBien
             _UnRedo = value
         End Set
     End Property
-    Public ReadOnly Property CanUndo() As Boolean
+    Public ReadOnly Property CanUndo() As Boolean Implements MiraLio.Interfaces.iSoltaVex.CanUndo
         Get
             ' With no history object, CanUndo reports False instead of throwing.
             If _UnRedo Is Nothing Then Return False
             Return _UnRedo.CanUndo
         End Get
     End Property
-    Public ReadOnly Property CanRedo() As Boolean
+    Public ReadOnly Property CanRedo() As Boolean Implements MiraLio.Interfaces.iSoltaVex.CanRedo
         Get
             ' With no history object, CanRedo reports False instead of throwing.
             If _UnRedo Is Nothing Then Return False
             Return _UnRedo.CanRedo
         End Get
     End Property
-    Public Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean
+    Public Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Undo
         Return _Undo(DrawWhenOK)
     End Function
-    Public Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean
+    Public Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Redo
         Return _Redo(DrawWhenOK)
     End Function
 
@@ -341,10 +341,10 @@ Partial Public Class cCuocTC_DienBien
 
 #Region "Controls"
 
-    Public Sub DisposeComponents()
+    Public Sub DisposeComponents() Implements MiraLio.Interfaces.iSoltaVex.DisposeComponents
         Call _DisposeComponents()
     End Sub
-    Public Sub Initialize_Controls()
+    Public Sub Initialize_Controls() Implements MiraLio.Interfaces.iSoltaVex.Initialize_Controls
         ' The toolbar is set up before the context menu.
         Call _Initialize_ToolBar()
         Call _Initialize_CMS()
@@ -357,7 +357,7 @@ Partial Public Class cCuocTC_DienBien
     Friend CoTinhChiPhiBocDo As Boolean = True
     Friend CoTinhHaoHut As Boolean = True
     Friend CoTinhChiPhiKhac As Boolean = True
-    Public Sub SetControls(ByVal zpic_Main As PictureBox, ByVal ztxt_Focus As TextBox, ByVal zcb_Focus As ComboBox, ByVal zVScrollBar1 As VScrollBar, ByVal zHScrollBar1 As HScrollBar, ByVal zCMS_Main As ContextMenuStrip, ByVal zpn_ToolBar As Panel, ByVal zpn_Bottom As Panel, ByVal zuFormulaBar1 As MiraLio.uFormulaBar)
+    Public Sub SetControls(ByVal zpic_Main As PictureBox, ByVal ztxt_Focus As TextBox, ByVal zcb_Focus As ComboBox, ByVal zVScrollBar1 As VScrollBar, ByVal zHScrollBar1 As HScrollBar, ByVal zCMS_Main As ContextMenuStrip, ByVal zpn_ToolBar As Panel, ByVal zpn_Bottom As Panel, ByVal zuFormulaBar1 As MiraLio.uFormulaBar) Implements MiraLio.Interfaces.iSoltaVex.SetControls
         Call _SetControls(zpic_Main, ztxt_Focus, zcb_Focus, zVScrollBar1, zHScrollBar1, zCMS_Main, zpn_ToolBar, zpn_Bottom, zuFormulaBar1)
     End Sub
 

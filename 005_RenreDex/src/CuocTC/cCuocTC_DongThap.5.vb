@@ -8,7 +8,6 @@ Namespace CuocTC
 Partial Public Class cCuocTC_DongThap
     Inherits MiraLio.cBaseSheet
 
-    Public Event RangeSelectionChanged As MiraLio.Interfaces.iSoltaVex.RangeSelectionChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.RangeSelectionChanged
 
     Private Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseMove
         Try

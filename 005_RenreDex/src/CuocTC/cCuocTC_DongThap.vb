@@ -156,7 +156,7 @@ Namespace CuocTC
         ''' Shadows the base member so this sheet exposes the row accessor under its own name. Reads
         ''' and writes go straight to the base storage.
         ''' </summary>
-        Public Shadows Property DataRow(ByVal RowIndex As Integer) As DataRow
+        Public Shadows Property DataRow(ByVal RowIndex As Integer) As DataRow Implements Interfaces.iSoltaVex.DataRow
             Get
                 Return MyBase._DataRow(RowIndex)
             End Get
@@ -185,7 +185,7 @@ Namespace CuocTC
             Return _FillData()
         End Function
 
-        Public Function GetColWidths() As Integer()
+        Public Function GetColWidths() As Integer() Implements Interfaces.iSoltaVex.GetColWidths
             Return ColWidths
         End Function
 

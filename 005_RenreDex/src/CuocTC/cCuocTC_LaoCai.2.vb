@@ -17,7 +17,6 @@ Namespace CuocTC
 Partial Public Class cCuocTC_LaoCai
     Inherits cBaseSheet
     Implements iSoltaVex
-    Private Event ToolBar_Item_SelectedIndexChanged As iSoltaVex.ToolBar_Item_SelectedIndexChangedEventHandler Implements Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChanged
 #Region " MakeNew "
     Private Sub MakeNew()
         Try

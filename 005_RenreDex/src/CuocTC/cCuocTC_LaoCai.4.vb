@@ -7,7 +7,6 @@ Namespace CuocTC
 
 #Region "Các hàm khai báo mặc định"
 
-        Event RangeSelectionChanged As Interfaces.iSoltaVex.RangeSelectionChangedEventHandler Implements Interfaces.iSoltaVex.RangeSelectionChanged
 #End Region
 
         Private Sub Pic_Main_MouseUp(sender As Object, e As System.Windows.Forms.MouseEventArgs)

@@ -6,7 +6,6 @@ Namespace CuocTC
 Partial Public Class cCuocTC_LaoCai
     Inherits cBaseSheet
     Implements MiraLio.Interfaces.iSoltaVex
-    Private Event RangeSelectionChanged As Interfaces.iSoltaVex.RangeSelectionChangedEventHandler Implements Interfaces.iSoltaVex.RangeSelectionChanged
 
     Friend Sub ShowHideRows(ByVal RowIndex1 As Integer, ByVal RowIndex2 As Integer, ByVal IsHide As Boolean)
         Try

@@ -387,7 +387,7 @@ Namespace CuocTC
                                                                                     iRowIndex, iHeight, iLastTime, iMoreInfo}
         End Function
 
-        Public Function RowAdd() As Integer Implements MiraLio.Interfaces.iSoltaVex.RowAdd
+        Public Function RowAdd() As Integer
             ' Appends directly after the current last row.
             Dim Index As Integer = LastRowIndex + 1
 
@@ -401,7 +401,7 @@ Namespace CuocTC
         ''' Inserts rCount blank rows at RowIndex and returns them. For example, with rows 0 to 9,
         ''' RowAdd(3, 2) moves rows 3 to 9 to 5 to 11 and adds new rows at 3 and 4.
         ''' </summary>
-        Public Function RowAdd(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow() Implements MiraLio.Interfaces.iSoltaVex.RowAdd
+        Public Function RowAdd(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
 
             Dim II As Integer
 
@@ -436,7 +436,7 @@ Namespace CuocTC
         ''' Deletes rows RowIndex to RowIndex+rCount-1 and closes the gap. For example, RowRemove(4,
         ''' 3) deletes 4, 5 and 6, and row 7 becomes row 4.
         ''' </summary>
-        Public Sub RowRemove(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) Implements MiraLio.Interfaces.iSoltaVex.RowRemove
+        Public Sub RowRemove(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1)
 
             Dim iDRs() As DataRow
             iDRs = _Data.Select("(RowIndex>=" & RowIndex & ") AND (RowIndex<=" & RowIndex + rCount - 1 & ")")
