@@ -60,7 +60,7 @@ Namespace CuocOto
                 ' row.
                 RangeSelected.RowCount = 1
                 RefreshScrollMap()
-                AppMain.CurentHM.get_GridData_CuocOto(True)
+                Dim GridData = AppMain.CurentHM.GridData_CuocOto(True)
                 Draw()
 
                 _UnRedo.Store(iUnReDo, mDataTable.Clone(_Data))
@@ -172,7 +172,7 @@ Namespace CuocOto
                 If iHMIndex > AppMain.MyCT.HangMucs.Count - 1 Then Return False
                 If RangeSelected Is Nothing Then Return False
 
-                Dim dr As DataRow = get_DataRow(RangeSelected.RowIndex)
+                Dim dr As DataRow = DataRow(RangeSelected.RowIndex)
                 If dr Is Nothing Then Return False
                 Dim sMSVT As String = BrameNix.Converts.ToStr(New Range(1, 1, BrameNix.Converts.ToStr(dr.Item("MSVT"))).Value).Trim.ToUpper
                 Dim sTenVT As String = BrameNix.Converts.ToStr(New Range(1, 1, BrameNix.Converts.ToStr(dr.Item("TenVT"))).Value).Trim
@@ -182,10 +182,10 @@ Namespace CuocOto
                 If vtdrs Is Nothing Then Return False
 
                 Dim DataVT As DataTable = Nothing
-                If AppMain.MyCT.HangMucs(iHMIndex).get_GridData_CuocOto(False) Is Nothing Then Return False
+                If AppMain.MyCT.HangMucs(iHMIndex).GridData_CuocOto(False) Is Nothing Then Return False
                 ' The other work item's freight grid is stored compressed under "Data". It is
                 ' decompressed and parsed into a table before source rows are taken from it.
-                DataVT = Str2DataTable(DeCompressString(AppMain.MyCT.HangMucs(iHMIndex).get_GridData_CuocOto(False)("Data", "", True), ""))
+                DataVT = Str2DataTable(DeCompressString(AppMain.MyCT.HangMucs(iHMIndex).GridData_CuocOto(False)("Data", "", True), ""))
                 If DataVT Is Nothing Then Return False
                 Dim nguondrs() As DataRow = DataVT.Select(sCheck, "RowIndex")
                 If nguondrs Is Nothing Then Return False
@@ -260,7 +260,7 @@ Namespace CuocOto
                 If nguondrs Is Nothing Then Return
                 If nguondrs.Length = 0 Then Return
 
-                Dim dr As DataRow = get_DataRow(RangeSelected.RowIndex)
+                Dim dr As DataRow = DataRow(RangeSelected.RowIndex)
                 If dr Is Nothing Then Return
                 Dim vtdrs() As DataRow = _Data.Select("(MSVT='" & dr.Item("MSVT") & "')AND(TenVT='" & dr.Item("TenVT") & "')AND(DVTinh='" & dr.Item("DVTinh") & "')", "RowIndex")
                 If vtdrs Is Nothing Then Return
@@ -309,7 +309,7 @@ Namespace CuocOto
 
                 If RangeSelected Is Nothing Then Return
                 If RangeSelected.RowIndex < 0 Then Return
-                Dim dr As DataRow = get_DataRow(RangeSelected.RowIndex)
+                Dim dr As DataRow = DataRow(RangeSelected.RowIndex)
                 If dr Is Nothing Then Return
                 Dim sMSVT As String = BrameNix.Converts.ToStr(dr.Item("MSVT"), "").Trim.ToUpper
                 Dim sTenVT As String = BrameNix.Converts.ToStr(dr.Item("TenVT"), "").Trim

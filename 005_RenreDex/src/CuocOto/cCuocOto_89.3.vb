@@ -63,7 +63,7 @@ Namespace CuocOto
                    RangeSelected.ColumnIndex <> ColIndex_PhuongTien AndAlso _
                    RangeSelected.ColumnIndex <> ColIndex_LoaiDuong Then Exit Sub
 
-                Dim R As DataRow = get_DataRow(RangeSelected.RowIndex)
+                Dim R As DataRow = DataRow(RangeSelected.RowIndex)
                 If R Is Nothing Then Exit Sub
 
                 Dim s As String
@@ -156,14 +156,14 @@ Namespace CuocOto
                     ColWidths(ColIndex_ThanhTienBocDo) = 55
                     ' A Height of 0 on row 3 means visible at default height, because Draw_LU
                     ' skips only negative heights.
-                    get_DataRow(3)("Height") = 0
+                    DataRow(3)("Height") = 0
                 Else
                     ' A zero width hides the three loading-cost columns. The header drawing skips
                     ' them.
                     ColWidths(ColIndex_DMNCBocDo) = 0
                     ColWidths(ColIndex_CuocNangHa) = 0
                     ColWidths(ColIndex_ThanhTienBocDo) = 0
-                    get_DataRow(3)("Height") = -1
+                    DataRow(3)("Height") = -1
                 End If
                 RefreshScrollMap()
                 RefreshMe()

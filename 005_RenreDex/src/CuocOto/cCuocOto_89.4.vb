@@ -315,7 +315,7 @@ Partial Public Class cCuocOto_89
                 S = Converts.ToStr(.Item("CuocCoBan"))
                 R2.FromStr(1, 1, S) : S = R2.Value
                 X += R.Width : R = New Rectangle(X, T + 1, ColWidth(ColIndex_CuocCoBan), H - 1)
-                S = Converts.FormatDouble(Converts.ToDbl(S))
+                S = Converts.FormatDouble(Converts.ToDbl(S), 255)
                 ' Cost cells are disabled only when Nhom is blank, the formatted text is empty and
                 ' d is 0. Any total distance keeps them out of disabled shading. The test relies
                 ' on FormatDouble or FormatGiaVatTu returning "" for a value that should count as
@@ -413,7 +413,7 @@ Partial Public Class cCuocOto_89
                 R2 = New MiraLio.WelroVan.Range(1, 1, BrameNix.Converts.ToStr(.Item("GiaTB")))
                 S = R2.Value
                 X += R.Width : R = New Rectangle(X, T + 1, ColWidth(ColIndex_GiaTB), H - 1)
-                S = Converts.FormatDouble(Converts.ToDbl(S))
+                S = Converts.FormatDouble(Converts.ToDbl(S), 255)
                 If Nhom = "" And S = "" And d = 0 Then
                     gr.FillRectangle(DisableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_GiaTB) - 1, H - 1))
                 Else
@@ -448,7 +448,7 @@ Partial Public Class cCuocOto_89
                 R2 = New MiraLio.WelroVan.Range(1, 1, BrameNix.Converts.ToStr(.Item("TTHaoHut")))
                 S = R2.Value
                 X += R.Width : R = New Rectangle(X, T + 1, ColWidth(ColIndex_TTHaoHut), H - 1)
-                S = Converts.FormatDouble(Converts.ToDbl(S))
+                S = Converts.FormatDouble(Converts.ToDbl(S), 255)
                 ' This column gets no shading at all. Only text that formats as "0" is blanked.
                 If S = "0" Then S = ""
 
@@ -462,7 +462,7 @@ Partial Public Class cCuocOto_89
                 S = Converts.ToStr(.Item("ChiPhiKhac"))
                 R2.FromStr(1, 1, S) : S = R2.Value
                 X += R.Width : R = New Rectangle(X, T + 1, ColWidth(ColIndex_ChiPhiKhac), H - 1)
-                S = Converts.FormatDouble(Converts.ToDbl(S))
+                S = Converts.FormatDouble(Converts.ToDbl(S), 255)
                 If Nhom = "" And S = "" And d = 0 Then
                     gr.FillRectangle(DisableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_ChiPhiKhac) - 1, H - 1))
                 Else

@@ -12,7 +12,7 @@ Partial Public Class cCuocOto_89
     ''' Undo and redo only restore "DataTable" items. Every other type, or a snapshot that is
     ''' Nothing, falls through and returns False.
     ''' </summary>
-    Private Function FillZendariaUnReDoItem(ByVal Item As MiraLio.ZendariaUnReDo.cZendariaUnReDoItem, ByVal IsUndo As Boolean) As Boolean
+    Private Function FillZendariaUnReDoItem(ByVal Item As MiraLio.EtaUnReDo.cEtaUnReDoItem, ByVal IsUndo As Boolean) As Boolean
         Select Case Item.Type
             Case "DataTable"
                 Dim dt As DataTable
@@ -24,7 +24,7 @@ Partial Public Class cCuocOto_89
                 If dt IsNot Nothing Then
                     ' _Data is replaced with the result of Clone rather than the stored snapshot
                     ' itself.
-                    _Data = MiraLio.ZendariaDataTable.mDataTable.Clone(dt)
+                    _Data = MiraLio.EtaDataTable.mDataTable.Clone(dt)
                     Return True
                 End If
             Case "CellChanged"
@@ -59,7 +59,7 @@ Partial Public Class cCuocOto_89
 
             SheetView.SetColumns(ColWidths, RowHeaderWidth, StartColumn)
 
-            _Infos = New MiraLio.ZendariaData.StringHash
+            _Infos = New MiraLio.EtaData.StringHash
             _Infos.Add("CotTongCuoc", "Y")
 
             ' Only "Quảng Bình" changes the interpolation method. Other provinces keep PPNoiSuy as
@@ -181,7 +181,7 @@ Partial Public Class cCuocOto_89
             ' With no selection, SelectedIndex is -1, Items.Item throws, and the Catch reports it.
             Dim TenBangCuoc As String = CStr(cb_DSBangCuoc.Items.Item(cb_DSBangCuoc.SelectedIndex))
             If TenBangCuoc = "" Then Exit Sub
-            If _Infos Is Nothing Then _Infos = New MiraLio.ZendariaData.StringHash
+            If _Infos Is Nothing Then _Infos = New MiraLio.EtaData.StringHash
             ' The name is recorded even when the table file turns out to be missing below.
             _Infos.Item("TenBangCuocOto", , True) = TenBangCuoc
 
@@ -202,7 +202,7 @@ Partial Public Class cCuocOto_89
             ' 4. The BacKan table sets VAT to 0.1 (10%) only when it is still 0, so a rate the
             ' user entered is kept.
             If PathSheet.Contains("CaoBang_QD01_") Then
-                Dim r = get_DataRow(4)
+                Dim r = DataRow(4)
                 If r IsNot Nothing Then
                     r.Item(ColIndex_TongCuoc) = 0
                 End If

@@ -248,7 +248,7 @@ Partial Public Class cCuocOto_CaoBang
             ' The match is on the full path, so a name containing "CaoBang_QD01_" anywhere
             ' triggers this. The total in data row 4 is set to 0 before the new table loads.
             If BangCuoc.Contains("CaoBang_QD01_") Then
-                Dim r = get_DataRow(4)
+                Dim r = DataRow(4)
                 If r IsNot Nothing Then
                     r(ColIndex_TongCuoc) = 0
                 End If
@@ -413,7 +413,7 @@ Partial Public Class cCuocOto_CaoBang
                 RangeSelected.RowCount = 1
                 RefreshScrollMap()
                 ' The freight grid data of the current item is refreshed after the rows change.
-                AppMain.CurentHM.get_GridData_CuocOto(True)
+                Dim GridData = AppMain.CurentHM.GridData_CuocOto(True)
                 Dim g As Graphics = Nothing
                 Draw(g)
                 'ĐỂ LƯU VÔ POPUPLIST

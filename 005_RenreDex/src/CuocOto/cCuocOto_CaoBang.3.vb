@@ -519,7 +519,7 @@ Partial Public Class cCuocOto_CaoBang
                 CalcRow(RowIndex + 1)
             End If
 
-            AppMain.CurentHM.GridData_CuocOto = True
+            Dim GridData = AppMain.CurentHM.GridData_CuocOto(True)
 
             RefreshScrollMap()
             Draw()

@@ -230,7 +230,7 @@ Partial Public Class cCuocOto_CaoBangThem
             ' For this tariff family, the total charge in grid row 4 is reset to 0 before the new
             ' table is loaded.
             If Path.Contains("CaoBang_QD01_") Then
-                zRowCuocTBT = get_DataRow(4) ' hang cuoc thanh buy tai coi chung la hang dat biet nhat
+                zRowCuocTBT = DataRow(4) ' hang cuoc thanh buy tai coi chung la hang dat biet nhat
                 If zRowCuocTBT Is Nothing = False Then zRowCuocTBT(ColIndex_TongCuoc) = 0
             End If
 
@@ -414,7 +414,7 @@ Partial Public Class cCuocOto_CaoBangThem
                 RefreshScrollMap()
                 ' Grid data for the current item is refreshed after the removal and before
                 ' drawing.
-                AppMain.CurentHM.get_GridData_CuocOto(True)
+                Dim GridData = AppMain.CurentHM.GridData_CuocOto(True)
                 Draw(Nothing)
                 ' The "after" snapshot is stored only once the removal has finished, so redo
                 ' reproduces the deleted state.

@@ -196,7 +196,7 @@ Partial Public Class cCuocOto_CaoBangThem
             Dim r2 As Integer = Me.RangeSelected.BottomRowIndex
             Dim dr As DataRow
             For r As Integer = r1 To r2
-                dr = Me.get_DataRow(r)
+                dr = Me.DataRow(r)
                 If dr Is Nothing Then Continue For
 
                 VT_MSVT = ToStr((New Range(1, 1, ToStr(dr("MSVT"), "")).Value), "").Trim.ToUpper
@@ -277,7 +277,7 @@ Partial Public Class cCuocOto_CaoBangThem
             If RangeSelected Is Nothing Then Exit Sub
             If RangeSelected.RowIndex < 0 Then Exit Sub
 
-            Dim dr As DataRow = Me.get_DataRow(RangeSelected.RowIndex)
+            Dim dr As DataRow = Me.DataRow(RangeSelected.RowIndex)
             If dr Is Nothing Then Exit Sub
 
             Dim VT_MSVT As String = ToStr(dr("MSVT"), "").Trim.ToUpper

@@ -597,7 +597,7 @@ Partial Public Class cCuocOto_CaoBangThem
                 ' The scroll map is rebuilt only when rows were actually shown or hidden.
                 RefreshScrollMap()
                 Draw(Nothing)
-                AppMain.CurentHM.get_GridData_CuocOto(True)  ' có thể k cần đâu
+                Dim GridData = AppMain.CurentHM.GridData_CuocOto(True)  ' có thể k cần đâu
             End If
         Catch ex As Exception
             mEEr.Report(ex, "GridCuocOto.chk_AnVTKoTinhCuoc_CheckedChanged")

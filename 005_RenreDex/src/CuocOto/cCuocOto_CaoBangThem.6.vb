@@ -24,7 +24,7 @@ Partial Public Class cCuocOto_CaoBangThem
             If RangeSelected.RowIndex <= 5 Then Exit Sub
             If (RangeSelected.ColumnIndex <> ColIndex_BacHang) And (RangeSelected.ColumnIndex <> ColIndex_PhuongTien) And (RangeSelected.ColumnIndex <> ColIndex_LoaiDuong) Then Exit Sub
 
-            Dim dr As DataRow = get_DataRow(RangeSelected.RowIndex)
+            Dim dr As DataRow = DataRow(RangeSelected.RowIndex)
             If dr Is Nothing Then Exit Sub
 
             Dim s As String = cb_Focus.Text

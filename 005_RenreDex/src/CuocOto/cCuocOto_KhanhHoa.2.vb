@@ -189,7 +189,7 @@ Namespace CuocOto
                 ' total-freight cell of row 4 is zeroed. For BacKan the VAT rate is set to 0.1
                 ' only when it is zero, so a rate the user entered is kept.
                 If s.Contains("CaoBang_QD01_") Then
-                    Dim r As DataRow = get_DataRow(4)
+                    Dim r As DataRow = DataRow(4)
                     If r IsNot Nothing Then
                         r(ColIndex_TongCuoc) = 0
                     End If

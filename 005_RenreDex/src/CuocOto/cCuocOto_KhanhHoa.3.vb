@@ -136,9 +136,9 @@ Namespace CuocOto
                         ' The key is MSVT trimmed and upper-cased, then TenVT and DVTinh
                         ' untrimmed, joined by sp_iDataRow. The key built in the dropdown handler
                         ' uses the same form.
-                        RowIDTemp = Trim(ToStr(GetCellValue(DR_temp(i), Me.ColIndex_MSVT, "", False), "").ToUpper)
-                        RowIDTemp &= ConstDefinition.sp_iDataRow & ToStr(GetCellValue(DR_temp(i), Me.ColIndex_TenVT, "", False), "")
-                        RowIDTemp &= ConstDefinition.sp_iDataRow & ToStr(GetCellValue(DR_temp(i), Me.ColIndex_DVTinh, "", False), "")
+                        RowIDTemp = Trim(ToStr(MiraLio.Converts.GetCellValue(DR_temp(i), Me.ColIndex_MSVT, "", False), "").ToUpper)
+                        RowIDTemp &= ConstDefinition.sp_iDataRow & ToStr(MiraLio.Converts.GetCellValue(DR_temp(i), Me.ColIndex_TenVT, "", False), "")
+                        RowIDTemp &= ConstDefinition.sp_iDataRow & ToStr(MiraLio.Converts.GetCellValue(DR_temp(i), Me.ColIndex_DVTinh, "", False), "")
                         If Not htVLs.ContainsKey(RowIDTemp) Then
                             htVLs.Add(RowIDTemp, "")
                         End If
@@ -199,9 +199,9 @@ Namespace CuocOto
                 If VTDR IsNot Nothing Then
                     For i As Integer = 0 To VTDR.Length - 1
                         Dim temp As DataRow = VTDR(i)
-                        VLID = Trim(ToStr(GetCellValue(VTDR(i), Me.ColIndex_MSVT, "", False), "").ToUpper)
-                        VLID &= ConstDefinition.sp_iDataRow & ToStr(GetCellValue(VTDR(i), Me.ColIndex_TenVT, "", False), "")
-                        VLID &= ConstDefinition.sp_iDataRow & ToStr(GetCellValue(VTDR(i), Me.ColIndex_DVTinh, "", False), "")
+                        VLID = Trim(ToStr(MiraLio.Converts.GetCellValue(VTDR(i), Me.ColIndex_MSVT, "", False), "").ToUpper)
+                        VLID &= ConstDefinition.sp_iDataRow & ToStr(MiraLio.Converts.GetCellValue(VTDR(i), Me.ColIndex_TenVT, "", False), "")
+                        VLID &= ConstDefinition.sp_iDataRow & ToStr(MiraLio.Converts.GetCellValue(VTDR(i), Me.ColIndex_DVTinh, "", False), "")
                         If Not htVLs.ContainsKey(VLID) Then
                             htVLs.Add(VLID, "")
                         End If

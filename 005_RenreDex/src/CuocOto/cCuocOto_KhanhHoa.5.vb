@@ -178,7 +178,7 @@ Partial Public Class cCuocOto_KhanhHoa
                         End If
                         gr.DrawRectangle(Pens.Black, New Rectangle(X1, T, Me.ColWidths(Me.ColIndex_TongCuoc), h - 3))
 
-                        txt = Converts.FormatDouble(Converts.ToDbl(txt, 0))
+                        txt = Converts.FormatDouble(Converts.ToDbl(txt, 0), 255)
                         If txt = "" Then Exit Select
                         gr.DrawString(txt, MiraLio.mFonts.CellFont, Brushes.Black, R, MiraLio.mStringFormats.StrFormatMiddleRight)
                     Case 4

@@ -350,7 +350,7 @@ Namespace CuocOto
                     s = rg.Value
                     c += R1.Width
                     R1 = New Rectangle(c, T + 1, Me.ColWidths(ColIndex_CuocCoBan), _rowHeight - 1)
-                    s = Converts.FormatDouble(Converts.ToDbl(s))
+                    s = Converts.FormatDouble(Converts.ToDbl(s), 255)
                     ' The cell is locked only when the row is blank, the value is empty and the
                     ' total distance is zero. Otherwise the background is left unfilled, unlike
                     ' the editable cells.
@@ -463,7 +463,7 @@ Namespace CuocOto
                     s = rg.Value
                     c += R1.Width
                     R1 = New Rectangle(c, T + 1, Me.ColWidths(ColIndex_GiaTB), _rowHeight - 1)
-                    s = Converts.FormatDouble(Converts.ToDbl(s))
+                    s = Converts.FormatDouble(Converts.ToDbl(s), 255)
                     If strNhom = "" And s = "" And _culy = 0 Then
                         gr.FillRectangle(DisableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_GiaTB) - 1, _rowHeight - 1))
                     Else
@@ -501,7 +501,7 @@ Namespace CuocOto
                     c += R1.Width
 
                     R1 = New Rectangle(c, T + 1, Me.ColWidths(ColIndex_TTHaoHut), _rowHeight - 1)
-                    s = Converts.FormatDouble(Converts.ToDbl(s)) 'DO 1 la row 0
+                    s = Converts.FormatDouble(Converts.ToDbl(s), 255) 'DO 1 la row 0
                     ' TTHaoHut gets no fill at all, and a formatted "0" is blanked.
                     If s = "0" Then s = ""
                     If s <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopCenter)
@@ -516,7 +516,7 @@ Namespace CuocOto
                     s = rg.Value
                     c += R1.Width
                     R1 = New Rectangle(c, T + 1, Me.ColWidths(ColIndex_ChiPhiKhac), _rowHeight - 1)
-                    s = Converts.FormatDouble(Converts.ToDbl(s))
+                    s = Converts.FormatDouble(Converts.ToDbl(s), 255)
                     If strNhom = "" And s = "" And _culy = 0 Then
                         gr.FillRectangle(DisableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_ChiPhiKhac) - 1, _rowHeight - 1))
                     Else

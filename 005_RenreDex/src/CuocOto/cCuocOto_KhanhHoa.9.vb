@@ -69,7 +69,7 @@ Namespace CuocOto
                             Case ColIndex_LoaiDuong
                                 .Items.AddRange(LoaiDuongsArr)
                         End Select
-                        Dim vStr As String = CellValue(drFocus, RangeSelected.ColumnIndex, Nothing)
+                        Dim vStr As String = MiraLio.Converts.CellValue(drFocus, RangeSelected.ColumnIndex, Nothing)
                         .Text = vStr
                         .Location = RangeSelected.Location
                         .Size = RangeSelected.Size
@@ -206,7 +206,7 @@ Namespace CuocOto
                     vDr = vRowsVC(i)
                     Nhom = ToStr(vDr("Nhom"), "")
                     RowIndex = CInt(vDr("RowIndex"))
-                    vSTT = ToDbl(CellValue(vRowsVC(i), ColIndex_STT, 0, True), 0)
+                    vSTT = ToDbl(MiraLio.Converts.CellValue(vRowsVC(i), ColIndex_STT, 0, True), 0)
                     If Nhom = "VT" Then
                         ' Meeting a new "VT" row closes the previous group. Its total formula
                         ' covers sheet rows from the previous "VT" row up to the row just above
@@ -251,9 +251,9 @@ Namespace CuocOto
                         vTongCuocVCRowIndex = i
                         TongCuocRow = 0
 
-                        vVatTuKey = ToStr(GetCellValue(vRowsVC(i), "MSVT", ""), "").Trim.ToUpper & sp_iDataRow & _
-                                ToStr(GetCellValue(vRowsVC(i), "TenVT", ""), "").Trim.ToLower & sp_iDataRow & _
-             ToStr(GetCellValue(vRowsVC(i), "DVTinh", ""), "").Trim.ToLower
+                        vVatTuKey = ToStr(MiraLio.Converts.GetCellValue(vRowsVC(i), "MSVT", ""), "").Trim.ToUpper & sp_iDataRow & _
+                                ToStr(MiraLio.Converts.GetCellValue(vRowsVC(i), "TenVT", ""), "").Trim.ToLower & sp_iDataRow & _
+             ToStr(MiraLio.Converts.GetCellValue(vRowsVC(i), "DVTinh", ""), "").Trim.ToLower
 
                         If Not vVatTuKey Is Nothing Then
                             If Not RowMaps.ContainsKey(vVatTuKey) Then

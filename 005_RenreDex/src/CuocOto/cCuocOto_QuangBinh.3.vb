@@ -38,7 +38,7 @@ Namespace CuocOto
                     Me.RangeSelected.RowCount = 1
                     Me.RefreshScrollMap()
 
-                    AppMain.CurentHM.get_GridData_CuocOto(True)
+                    Dim GridData = AppMain.CurentHM.GridData_CuocOto(True)
 
                     Dim f As Graphics = Nothing
                     Me.Draw(f)
@@ -152,7 +152,7 @@ Namespace CuocOto
 
                 If Me.RangeSelected Is Nothing Then Return False
 
-                Dim xDR As DataRow = Me.get_DataRow(Me.RangeSelected.RowIndex)
+                Dim xDR As DataRow = Me.DataRow(Me.RangeSelected.RowIndex)
                 If xDR Is Nothing Then Return False
 
                 Dim xMSVT As String = ToStr((New WelroVan.Range(1, 1, ToStr(xDR("MSVT"), ""))).Value, "").Trim.ToUpper
@@ -163,11 +163,11 @@ Namespace CuocOto
                 If xVTDRs Is Nothing Then Return False
 
                 Dim xDataTable As DataTable = Nothing
-                If AppMain.MyCT.HangMucs(iHMIndex).get_GridData_CuocOto(False) Is Nothing Then Return False
+                If AppMain.MyCT.HangMucs(iHMIndex).GridData_CuocOto(False) Is Nothing Then Return False
                 ' The source rows come from the other work item's stored grid data, which is
                 ' decompressed and parsed into a separate table. The source sheet itself is not
                 ' changed.
-                xDataTable = EtaMDB.MDBFunctions.Str2DataTable(FenveVia.Compression.CompressFuns.DeCompressString(AppMain.MyCT.HangMucs(iHMIndex).get_GridData_CuocOto(False)("Data", "", True), ""))
+                xDataTable = EtaMDB.MDBFunctions.Str2DataTable(FenveVia.Compression.CompressFuns.DeCompressString(AppMain.MyCT.HangMucs(iHMIndex).GridData_CuocOto(False)("Data", "", True), ""))
                 If xDataTable Is Nothing Then Return False
 
                 Dim xNguonDRs() As DataRow = xDataTable.Select("(MSVT='" & xMSVT & "')AND(TenVT='" & xTenVT & "')AND(DVTinh='" & xDVTinh & "')", "RowIndex")
@@ -244,7 +244,7 @@ Namespace CuocOto
                 If xNguonDRs Is Nothing Then Exit Sub
                 If xNguonDRs.Length = 0 Then Exit Sub
 
-                Dim xDR As DataRow = Me.get_DataRow(Me.RangeSelected.RowIndex)
+                Dim xDR As DataRow = Me.DataRow(Me.RangeSelected.RowIndex)
                 If xDR Is Nothing Then Exit Sub
 
                 Dim xVTDRs() As DataRow = Me._Data.Select("(MSVT='" & xDR("MSVT") & "')AND(TenVT='" & xDR("TenVT") & "')AND(DVTinh='" & xDR("DVTinh") & "')", "RowIndex")
@@ -291,7 +291,7 @@ Namespace CuocOto
                 If Me.RangeSelected Is Nothing Then Exit Sub
                 If Me.RangeSelected.RowIndex < 0 Then Exit Sub
 
-                Dim xDR As DataRow = Me.get_DataRow(Me.RangeSelected.RowIndex)
+                Dim xDR As DataRow = Me.DataRow(Me.RangeSelected.RowIndex)
                 If xDR Is Nothing Then Exit Sub
                 Dim xMSVT As String = ToStr(xDR("MSVT"), "").Trim.ToUpper
                 Dim xTenVT As String = ToStr(xDR("TenVT"), "").Trim

@@ -246,7 +246,7 @@ Namespace CuocOto
                 zStep = "666666666"
                 CalcAll()
                 zStep = "77777777777"
-                Dim DRow = get_DataRow(10)
+                Dim DRow = DataRow(10)
                 If DRow IsNot Nothing Then
                     If MiraLio.Converts.CellValue(DRow, ColIndex_CuLy, 0, True) = 0 Then
                     End If
@@ -367,7 +367,7 @@ Namespace CuocOto
                     Next
                     CalcRow(RowIndex + 1)
                 End If
-                CurentHM.GridData_CuocOto(True)
+                Dim GridData = CurentHM.GridData_CuocOto(True)
                 RefreshScrollMap()
                 Dim zDraw As Graphics = Nothing
                 Draw(zDraw)
