@@ -341,7 +341,7 @@ Namespace CuocOto
                     RangeSelected.RowCount = 1
 
                     RefreshScrollMap()
-                    CurentHM.GET_GridData_CuocOto(True)
+                    Dim GridData = CurentHM.GridData_CuocOto(True)
                     Draw()
 
                     _UnRedo.Store(UnRedoItem, MiraLio.EtaDataTable.mDataTable.Clone(_Data))

@@ -539,7 +539,7 @@ Partial Public Class cCuocOto_KhanhHoa
             ' Totals are recalculated before changes are accepted and the sheet is redrawn.
             Me.CalcAll()
             _Data.AcceptChanges()
-            BrameNix.AppMain.DA.Changed = True
+            AppMain.DA.Changed = True
             Dim gr As Graphics = Nothing
             Me.Draw(gr)
 
@@ -550,7 +550,7 @@ Partial Public Class cCuocOto_KhanhHoa
             BrameNix.mEEr.Report(ex, "GridCuocOto.EndEdit", "", Nothing)
             Return False
         Finally
-            BrameNix.AppMain.DA.Changed = True
+            AppMain.DA.Changed = True
             Me.txt_Focus.Text = ""
 
         End Try
