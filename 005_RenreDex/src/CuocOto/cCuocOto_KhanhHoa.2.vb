@@ -189,7 +189,7 @@ Namespace CuocOto
                 ' total-freight cell of row 4 is zeroed. For BacKan the VAT rate is set to 0.1
                 ' only when it is zero, so a rate the user entered is kept.
                 If s.Contains("CaoBang_QD01_") Then
-                    Dim r As DataRow = get_DataRow(4)
+                    Dim r As DataRow = DataRow(4)
                     If r IsNot Nothing Then
                         r(ColIndex_TongCuoc) = 0
                     End If
@@ -341,7 +341,7 @@ Namespace CuocOto
                     RangeSelected.RowCount = 1
 
                     RefreshScrollMap()
-                    CurentHM.GET_GridData_CuocOto(True)
+                    Dim GridData = CurentHM.GridData_CuocOto(True)
                     Draw()
 
                     _UnRedo.Store(UnRedoItem, MiraLio.EtaDataTable.mDataTable.Clone(_Data))
