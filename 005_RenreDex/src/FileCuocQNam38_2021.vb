@@ -584,16 +584,16 @@ Partial Public Class FileCuocQNam38_2021
                 If Converts.ToStr(.Cells(X, Col_VC1_LoaiDuong).Value, "") = "" Then Continue For
 
                 Dim cc1 As New CuocUser With {
-                    .KLDonVi = Converts.ToDbl(.Cells(X, Col_KLDonVi).Value, 0),
-                    .NguonMua = Converts.ToStr(.Cells(X, Col_NguonMua).Value, "").Trim,
-                    .BacHang = Converts.ToStr(.Cells(X, Col_NhomHang).Value, "").Trim,
-                    .PTVC = Converts.ToStr(.Cells(X, Col_PhuongTien).Value, "").Trim,
-                    .CuLy = Converts.ToDbl(.Cells(X, Col_CuLyTraCuoc).Value, 0),
-                    .LoaiDuong = Converts.ToStr(.Cells(X, Col_VC1_LoaiDuong).Value, "").Trim,
-                    .CuocCongThem = Converts.ToDbl(.Cells(X, Col_CuocThem).Value, 0),
-                    .BocXepLenDinhMuc = Converts.ToDbl(.Cells(X, Col_BocXepLenDM).Value, 0),
-                    .BocXepXuongDinhMuc = Converts.ToDbl(.Cells(X, Col_BocXepXuongDM).Value, 0),
-                    .LuongNhanCong = Converts.ToDbl(.Cells(2, Col_BocXepXuongTT).Value, 0)
+                    .KLDonVi = Converts.ToDbl(WBV.ActiveWorksheet.Cells(X, Col_KLDonVi).Value, 0),
+                    .NguonMua = Converts.ToStr(WBV.ActiveWorksheet.Cells(X, Col_NguonMua).Value, "").Trim,
+                    .BacHang = Converts.ToStr(WBV.ActiveWorksheet.Cells(X, Col_NhomHang).Value, "").Trim,
+                    .PTVC = Converts.ToStr(WBV.ActiveWorksheet.Cells(X, Col_PhuongTien).Value, "").Trim,
+                    .CuLy = Converts.ToDbl(WBV.ActiveWorksheet.Cells(X, Col_CuLyTraCuoc).Value, 0),
+                    .LoaiDuong = Converts.ToStr(WBV.ActiveWorksheet.Cells(X, Col_VC1_LoaiDuong).Value, "").Trim,
+                    .CuocCongThem = Converts.ToDbl(WBV.ActiveWorksheet.Cells(X, Col_CuocThem).Value, 0),
+                    .BocXepLenDinhMuc = Converts.ToDbl(WBV.ActiveWorksheet.Cells(X, Col_BocXepLenDM).Value, 0),
+                    .BocXepXuongDinhMuc = Converts.ToDbl(WBV.ActiveWorksheet.Cells(X, Col_BocXepXuongDM).Value, 0),
+                    .LuongNhanCong = Converts.ToDbl(WBV.ActiveWorksheet.Cells(2, Col_BocXepXuongTT).Value, 0)
                 }
 
                 ' A row with a code is a material row and gets CurrentKey. The rows below it

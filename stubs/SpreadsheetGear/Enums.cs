@@ -8,7 +8,7 @@ namespace SpreadsheetGear
     public enum BordersIndex { DiagonalDown = 5, DiagonalUp = 6, EdgeLeft = 7, EdgeTop = 8, EdgeBottom = 9, EdgeRight = 10, InsideVertical = 11, InsideHorizontal = 12 }
     public enum ValidationType { InputOnly = 0, WholeNumber = 1, Decimal = 2, List = 3, Date = 4, Time = 5, TextLength = 6, Custom = 7 }
     public enum ValidationAlertStyle { Stop = 1, Warning = 2, Information = 3 }
-    public enum ValidationOperator { Between = 1, NotBetween = 2, Equal = 3, NotEqual = 4, Greater = 5, Less = 6, GreaterEqual = 7, LessEqual = 8 }
+    public enum ValidationOperator { Default = 0, Between = 1, NotBetween = 2, Equal = 3, NotEqual = 4, Greater = 5, Less = 6, GreaterEqual = 7, LessEqual = 8 }
     public enum InsertShiftDirection { Down = -4121, Right = -4161 }
     public enum DeleteShiftDirection { Up = -4162, Left = -4159 }
     public enum PageOrientation { Portrait = 1, Landscape = 2 }

@@ -70,19 +70,64 @@ Namespace CuocTC
             Return Parts(Index).Trim
         End Function
 
+        ''' <summary>Field Index of the line Key in Table as a number (a decimal comma is read too).</summary>
+        Friend Shared Function So(ByVal Table As Hashtable, ByVal Key As String, ByVal Index As Integer, ByVal DefaultValue As Double) As Double
+            Return BrameNix.Converts.ToDbl(Field(Table, Key, Index).Replace(",", "."), DefaultValue)
+        End Function
+
+        ''' <summary>The coefficient of a transport mode (1 when the table has none).</summary>
+        Friend Function HeSoHinhThucVC(ByVal HinhThucVC As String) As Double
+            Return So(HinhThucVCs, HinhThucVC, 1, 1)
+        End Function
+
+        ''' <summary>The coefficient of a terrain (1 when the table has none).</summary>
+        Friend Function HeSoDiaHinh(ByVal DiaHinh As String) As Double
+            Return So(DiaHinhs, DiaHinh, 1, 1)
+        End Function
+
+        ''' <summary>Loading norm (up and down) of one unit of the goods group.</summary>
+        Friend Function DMBocXep(ByVal NhomHang As String) As Double
+            Return So(NhomHangs, NhomHang, 2, 0)
+        End Function
+
+        ''' <summary>Norm of the first distance step of one unit of the goods group.</summary>
+        Friend Function DMCuLyDau(ByVal NhomHang As String) As Double
+            Return So(NhomHangs, NhomHang, 3, 0)
+        End Function
+
+        ''' <summary>Norm of each further distance step of one unit of the goods group.</summary>
+        Friend Function DMCuLyTiep(ByVal NhomHang As String) As Double
+            Return So(NhomHangs, NhomHang, 4, 0)
+        End Function
+
+        ''' <summary>Length of a distance step in m (10 when the table gives none).</summary>
+        Friend Function BuocCuLy(ByVal NhomHang As String) As Double
+            Dim B As Double = So(NhomHangs, NhomHang, 5, 10)
+            If B <= 0 Then B = 10
+            Return B
+        End Function
+
         ''' <summary>
-        ''' Labour norm to carry one unit of the group CuLy (m): loading, plus the first step, plus each started
-        ''' further step (Step m, 10 when the table gives none).
+        ''' Number of further steps after the first for a distance CuLy (m): every started step counts when
+        ''' RoundUp, else the exact fraction.
         ''' </summary>
-        Friend Function DinhMuc(ByVal NhomHang As String, ByVal CuLy As Double) As Double
+        Friend Function SoBuocTiep(ByVal NhomHang As String, ByVal CuLy As Double, Optional ByVal RoundUp As Boolean = True) As Double
+            Dim B As Double = BuocCuLy(NhomHang)
+            Dim n As Double = Math.Max(CuLy - B, 0) / B
+            If RoundUp Then n = Math.Ceiling(Math.Round(n, 9))
+            Return n
+        End Function
+
+        ''' <summary>
+        ''' Norm to carry one unit of the group CuLy (m): loading (when CoBocXep), plus the first step when
+        ''' CuLy > 0, plus the further steps.
+        ''' </summary>
+        Friend Function DinhMuc(ByVal NhomHang As String, ByVal CuLy As Double, Optional ByVal CoBocXep As Boolean = True, Optional ByVal RoundUp As Boolean = True) As Double
             If Not NhomHangs.ContainsKey(NhomHang) Then Return 0
-            Dim BocXep As Double = BrameNix.Converts.ToDbl(Field(NhomHangs, NhomHang, 2).Replace(",", "."), 0)
-            Dim Dau As Double = BrameNix.Converts.ToDbl(Field(NhomHangs, NhomHang, 3).Replace(",", "."), 0)
-            Dim Tiep As Double = BrameNix.Converts.ToDbl(Field(NhomHangs, NhomHang, 4).Replace(",", "."), 0)
-            Dim BuocCuLy As Double = BrameNix.Converts.ToDbl(Field(NhomHangs, NhomHang, 5).Replace(",", "."), 10)
-            If BuocCuLy <= 0 Then BuocCuLy = 10
-            If CuLy <= 0 Then Return BocXep
-            Return BocXep + Dau + Math.Ceiling(Math.Max(CuLy - BuocCuLy, 0) / BuocCuLy) * Tiep
+            Dim DM As Double = 0
+            If CoBocXep Then DM = DMBocXep(NhomHang)
+            If CuLy > 0 Then DM += DMCuLyDau(NhomHang) + SoBuocTiep(NhomHang, CuLy, RoundUp) * DMCuLyTiep(NhomHang)
+            Return DM
         End Function
     End Class
 

@@ -205,7 +205,7 @@ Namespace CuocTC
                 ' to 0 before CalcAll recalculates.
                 If zPath.Contains("CaoBang_QD01_") Then
                     Dim R As DataRow
-                    R = get_DataRow(4)
+                    R = DataRow(4)
                     If R IsNot Nothing Then
                         R.Item(ColIndex_TongCuoc) = 0
                     End If

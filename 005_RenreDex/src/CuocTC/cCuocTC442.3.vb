@@ -86,7 +86,7 @@ Partial Public Class cCuocTC442
             If iHMIndex = AppMain.HMIndex Then Return False
             If iHMIndex > AppMain.MyCT.HangMucs.Count - 1 Then Return False
             If RangeSelected Is Nothing Then Return False
-            Dim DR As DataRow = get_DataRow(RangeSelected.RowIndex)
+            Dim DR As DataRow = DataRow(RangeSelected.RowIndex)
             If DR Is Nothing Then Return False
             ' MSVT is trimmed and upper-cased, while TenVT and DVTinh are only trimmed. This
             ' follows the same rules as the keys built from the grid below.
@@ -177,7 +177,7 @@ Partial Public Class cCuocTC442
             If VTDRs Is Nothing Then Exit Sub
             If VTDRs.Length = 0 Then Exit Sub
 
-            Dim DR As DataRow = get_DataRow(RangeSelected.RowIndex)
+            Dim DR As DataRow = DataRow(RangeSelected.RowIndex)
             If DR Is Nothing Then Exit Sub
             Dim NguonDRs() As DataRow = _Data.Select("(MSVT='" & Convert.ToString(DR.Item("MSVT")).Replace("'", "''") & "')AND(TenVT='" & Convert.ToString(DR.Item("TenVT")).Replace("'", "''") & "')AND(DVTinh='" & Convert.ToString(DR.Item("DVTinh")).Replace("'", "''") & "')", "RowIndex")
             'Nếu Không phải là vật liệu, hoặc dữ liệu vật liệu click vào chưa có trong nguồn dữ liệu mới
@@ -229,7 +229,7 @@ Partial Public Class cCuocTC442
             mnu_CopyCungDuong.DropDownItems.Clear()
             If RangeSelected Is Nothing Then Exit Sub
             If RangeSelected.RowIndex < 0 Then Exit Sub
-            Dim DR As DataRow = get_DataRow(RangeSelected.RowIndex)
+            Dim DR As DataRow = DataRow(RangeSelected.RowIndex)
             If DR Is Nothing Then Exit Sub
             Dim MSVT As String = BrameNix.Converts.ToStr(DR.Item("MSVT"), "").Trim.ToUpper
             Dim TenVT As String = BrameNix.Converts.ToStr(DR.Item("TenVT"), "").Trim

@@ -99,7 +99,7 @@ Partial Public Class cCuocTC_DienBien
             If iHMIndex = RenreDex.AppMain.HMIndex Then Return False
             If iHMIndex > (RenreDex.AppMain.MyCT.HangMucs.Count - 1) Then Return False
             If RangeSelected Is Nothing Then Return False
-            Dim Row As DataRow = get_DataRow(RangeSelected.RowIndex)
+            Dim Row As DataRow = DataRow(RangeSelected.RowIndex)
             If Row Is Nothing Then Return False
             ' MSVT is trimmed and uppercased. TenVT and DVTinh are only trimmed. This matches how
             ' the menu keys are built.
@@ -184,7 +184,7 @@ Partial Public Class cCuocTC_DienBien
             If nRows Is Nothing Then Exit Sub
             If nRows.Length = 0 Then Exit Sub
 
-            Dim Row As DataRow = get_DataRow(RangeSelected.RowIndex)
+            Dim Row As DataRow = DataRow(RangeSelected.RowIndex)
             If Row Is Nothing Then Exit Sub
             If _Data.Select("(MSVT='" & Row("MSVT") & "')AND(TenVT='" & Row("TenVT") & "')AND(DVTinh='" & Row("DVTinh") & "')", "RowIndex") Is Nothing Then Exit Sub
 
@@ -235,7 +235,7 @@ Partial Public Class cCuocTC_DienBien
             If RangeSelected Is Nothing Then Exit Sub
             If RangeSelected.RowIndex < 0 Then Exit Sub
 
-            Dim Row As DataRow = get_DataRow(RangeSelected.RowIndex)
+            Dim Row As DataRow = DataRow(RangeSelected.RowIndex)
             If Row Is Nothing Then Exit Sub
             Dim MSVT As String = BrameNix.Converts.ToStr(Row("MSVT"), "").Trim.ToUpper
             Dim TenVT As String = BrameNix.Converts.ToStr(Row("TenVT"), "").Trim

@@ -44,9 +44,9 @@ Partial Public Class cCuocTC_DongThap
                             ' Rows 0 to 4 hold the title and header rows, so only data rows raise
                             ' the event. A sum of 2 means r2 is a single cell, reported as column
                             ' letters plus a 1-based row number.
-                            If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(ABCHex(RangeSelected.ColumnIndex) & RangeSelected.RowIndex + 1, get_DataRow(RangeSelected.RowIndex), RangeSelected)
+                            If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(ABCHex(RangeSelected.ColumnIndex) & RangeSelected.RowIndex + 1, DataRow(RangeSelected.RowIndex), RangeSelected)
                         ElseIf RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then
-                            RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", get_DataRow(RangeSelected.RowIndex), RangeSelected)
+                            RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", DataRow(RangeSelected.RowIndex), RangeSelected)
                         End If
                     End If
                     ' VB's AndAlso binds tighter than Or, so the null check guards only the first
@@ -89,7 +89,7 @@ Partial Public Class cCuocTC_DongThap
                 Else
                     If Not My.Computer.Keyboard.ShiftKeyDown Then
                         If Not RangeSelected Is Nothing Then
-                            RaiseEvent RangeSelectionChanged(ABCHex(RangeSelected.ColumnIndex) & RangeSelected.RowIndex + 1, get_DataRow(RangeSelected.RowIndex), RangeSelected)
+                            RaiseEvent RangeSelectionChanged(ABCHex(RangeSelected.ColumnIndex) & RangeSelected.RowIndex + 1, DataRow(RangeSelected.RowIndex), RangeSelected)
                         End If
                     End If
                 End If
@@ -334,7 +334,7 @@ Partial Public Class cCuocTC_DongThap
                 ' Title and header rows are never written from the combo.
                 If RangeSelected.RowIndex < 5 Then Exit Sub
                 If RangeSelected.ColumnIndex <> ColIndex_NhomHang AndAlso RangeSelected.ColumnIndex <> ColIndex_HinhThucVC Then Exit Sub
-                Dim R As DataRow = get_DataRow(RangeSelected.RowIndex)
+                Dim R As DataRow = DataRow(RangeSelected.RowIndex)
                 If R Is Nothing Then Exit Sub
                 Dim CellText As String = cb_Focus.Text
                 ' The chosen text is stored first. The dependent columns below are then derived

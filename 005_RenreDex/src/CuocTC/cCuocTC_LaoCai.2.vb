@@ -156,7 +156,7 @@ Partial Public Class cCuocTC_LaoCai
 
             ' Rows are filled from the table only when the sheet holds at most four rows. A longer
             ' sheet keeps its rows and is only recalculated against the new table.
-            If MyBase.RowCount <= 4 Then
+            If MyBase._RowCount <= 4 Then
                 _FillData()
             End If
             CalcAll()

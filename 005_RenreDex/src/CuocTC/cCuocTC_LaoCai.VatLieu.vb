@@ -82,7 +82,7 @@ Namespace CuocTC
                 If iHMIndex > MyCT.HangMucs.Count - 1 Then Return False
                 If RangeSelected Is Nothing Then Return False
 
-                Dim iDR As DataRow = get_DataRow(RangeSelected.RowIndex)
+                Dim iDR As DataRow = DataRow(RangeSelected.RowIndex)
                 If iDR Is Nothing Then Return False
                 ' MSVT is trimmed and upper-cased. TenVT and DVTinh are only trimmed, so those two
                 ' must match the source sheet exactly.
@@ -175,7 +175,7 @@ Namespace CuocTC
                 Dim iSourceDRs() As DataRow = _Data.Select("(MSVT='" & VTSplit(0) & "')AND(TenVT='" & VTSplit(1) & "')AND(DVTinh='" & VTSplit(2) & "')", "RowIndex")
                 If iSourceDRs Is Nothing Then Exit Sub
                 If iSourceDRs.Length = 0 Then Exit Sub
-                Dim iDR As DataRow = get_DataRow(RangeSelected.RowIndex)
+                Dim iDR As DataRow = DataRow(RangeSelected.RowIndex)
                 If iDR Is Nothing Then Exit Sub
                 Dim iDRs() As DataRow = _Data.Select("(MSVT='" & iDR.Item("MSVT") & "')" & "AND(TenVT='" _
                 & iDR.Item("TenVT") & "')AND(DVTinh='" & iDR.Item("DVTinh") & "')", "RowIndex")
@@ -238,7 +238,7 @@ Namespace CuocTC
 
                 If RangeSelected Is Nothing Then Return
                 If RangeSelected.RowIndex < 0 Then Return
-                Dim iDR As DataRow = get_DataRow(RangeSelected.RowIndex)
+                Dim iDR As DataRow = DataRow(RangeSelected.RowIndex)
                 If iDR Is Nothing Then Return
                 Dim iMSVT As String = BrameNix.Converts.ToStr(iDR.Item("MSVT"), "").Trim.ToUpper
                 Dim iTenVT As String = BrameNix.Converts.ToStr(iDR.Item("TenVT"), "").Trim
