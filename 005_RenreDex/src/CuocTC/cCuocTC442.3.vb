@@ -414,7 +414,7 @@ Partial Public Class cCuocTC442
                     ByVal iCuLy As String, iTongCuLy As String, ByVal iCuocCoBan As String, ByVal iCuocSauThue As String, ByVal iCuocTruocThue As String, _
                     ByVal iDMNCBocDo As String, iCuocNangHa As String, iThanhTienBocDo As String, ByVal iGiaTB As String, _
                     ByVal iDMHaoHut As String, ByVal iTTHaoHut As String, ByVal iChiPhiKhac As String, ByVal iTongCuoc As String, _
-                    ByVal iNhom As String, ByVal iRowStyle As String, ByVal iRowIndex As String, ByVal iHeight As String, ByVal iLastTime As String, iMoreInfo As String) As Object()
+                    ByVal iNhom As String, ByVal iRowStyle As String, ByVal iRowIndex As String, ByVal iHeight As String, Optional ByVal iLastTime As String = "", Optional iMoreInfo As String = "") As Object()
 
         ' The order of values must match the column order built in DataClear, because rows are
         ' added from this positional array. Adding, removing or moving a column means changing
