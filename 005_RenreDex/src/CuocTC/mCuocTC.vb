@@ -134,5 +134,36 @@ Namespace CuocTC
             End Try
             Return HasChanged
         End Function
+
+        ''' <summary>
+        ''' Draws one data row of a manual-transport sheet at top edge T and moves T below it: its stored Height
+        ''' (DefaultRowHeight when 0; a negative Height hides the row), the row number, then each visible column
+        ''' from StartColumn to LastColumn. Columns in NumberColumns are right-aligned numbers with Digits digits.
+        ''' </summary>
+        Friend Sub DrawDataRow(ByVal S As MiraLio.cBaseSheet, ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer, _
+                               ByVal LastColumn As Integer, ByVal NumberColumns() As Integer, Optional ByVal Digits As Integer = 2)
+            Dim vH As Integer = BrameNix.Converts.ToInt(DR("Height"), 0)
+            If vH < 0 Then Exit Sub
+            If vH = 0 Then vH = S.DefaultRowHeight
+            Dim vRowIndex As Integer = BrameNix.Converts.ToInt(DR("RowIndex"), 0)
+            gr.DrawString(CStr(vRowIndex + 1), MiraLio.mFonts.HeaderFont, Brushes.Black, New Rectangle(-2, T, S.RowHeaderWidth + 4, vH), MiraLio.mStringFormats.StrFormatBottomCenter)
+            S.SheetView.RowAdd(vRowIndex, New Rectangle(0, T, S.RowHeaderWidth, vH))
+            Dim L As Integer = S.RowHeaderWidth
+            For c As Integer = S.StartColumn To LastColumn
+                If S.ColWidths(c) <= 1 Then Continue For
+                Dim RC As New Rectangle(L, T, S.ColWidth(c), vH)
+                Dim ST As String = BrameNix.Converts.ToStr(MiraLio.Converts.GetCellValue(DR, c, "", False), "")
+                Dim SF As StringFormat = MiraLio.mStringFormats.StrFormatMiddleLeft
+                If Array.IndexOf(NumberColumns, c) >= 0 Then
+                    If ST <> "" Then ST = BrameNix.Converts.FormatDouble(BrameNix.Converts.ToDbl(ST, 0), Digits)
+                    SF = MiraLio.mStringFormats.StrFormatMiddleRight
+                End If
+                If ST <> "" Then gr.DrawString(ST, MiraLio.mFonts.CellFont, Brushes.Black, RC, SF)
+                gr.DrawLine(Pens.Black, RC.Right, RC.Top, RC.Right, RC.Bottom)
+                L = RC.Right
+            Next
+            T += vH
+            gr.DrawLine(S.GridDotPen, S.RowHeaderWidth, T, L, T)
+        End Sub
     End Module
 End Namespace
