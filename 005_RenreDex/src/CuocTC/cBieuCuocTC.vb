@@ -9,6 +9,7 @@ Namespace CuocTC
     '''   [NhomHang]    name, unit, loading norm (up+down), first-distance norm, next-distance norm, step
     '''   [HinhThucVC]  name, coefficient, marker
     '''   [DiaHinh]     name, coefficient
+    '''   [GiaCuoc]     goods group, distance, price (lines of one group in rising distance)
     ''' </summary>
     Friend MustInherit Class cBieuCuocTCBase
         ''' <summary>The table's lines as read (blank lines and "#" comments left out).</summary>
@@ -19,11 +20,13 @@ Namespace CuocTC
         Friend HinhThucVCsArr() As String
         Friend DiaHinhs As New Hashtable
         Friend DiaHinhsArr() As String
+        Private GiaCuocs As New List(Of String())
 
         Friend Function Load(ByVal FileName As String) As Boolean
             Dim Lines As New List(Of String)
             Dim Nhom As New List(Of String), HT As New List(Of String), DH As New List(Of String)
             NhomHangs = New Hashtable : HinhThucVCs = New Hashtable : DiaHinhs = New Hashtable
+            GiaCuocs = New List(Of String())
             Dim Section As String = ""
             For Each L As String In File.ReadAllLines(FileName, System.Text.Encoding.UTF8)
                 If L.Trim = "" OrElse L.TrimStart.StartsWith("#") Then Continue For
@@ -41,6 +44,8 @@ Namespace CuocTC
                         If Not HinhThucVCs.ContainsKey(Key) Then HinhThucVCs.Add(Key, L) : HT.Add(Key)
                     Case "[diahinh]"
                         If Not DiaHinhs.ContainsKey(Key) Then DiaHinhs.Add(Key, L) : DH.Add(Key)
+                    Case "[giacuoc]"
+                        If L.Split(ControlChars.Tab).Length >= 3 Then GiaCuocs.Add(L.Split(ControlChars.Tab))
                 End Select
             Next
             DataLines = Lines.ToArray
@@ -128,6 +133,36 @@ Namespace CuocTC
             If CoBocXep Then DM = DMBocXep(NhomHang)
             If CuLy > 0 Then DM += DMCuLyDau(NhomHang) + SoBuocTiep(NhomHang, CuLy, RoundUp) * DMCuLyTiep(NhomHang)
             Return DM
+        End Function
+
+        ''' <summary>
+        ''' Price of the goods group for the distance CuLy from the [GiaCuoc] lines: the price of the nearest
+        ''' distance below (Can_Duoi) or above (Can_Tren), or linear between the two (TuyenTinh); below the first
+        ''' distance the first price, beyond the last the last price; 0 for a group without lines.
+        ''' </summary>
+        Friend Function GiaCuoc(ByVal NhomHang As String, ByVal CuLy As Double, ByVal PPNoiSuy As BrameNix.mEnums.PPNoiSuyEnum) As Double
+            Dim X As New List(Of Double), Y As New List(Of Double)
+            For Each P() As String In GiaCuocs
+                If String.Compare(P(0).Trim, NhomHang.Trim, True) <> 0 Then Continue For
+                X.Add(BrameNix.Converts.ToDbl(P(1).Trim.Replace(",", "."), 0))
+                Y.Add(BrameNix.Converts.ToDbl(P(2).Trim.Replace(",", "."), 0))
+            Next
+            If X.Count = 0 Then Return 0
+            If CuLy <= X(0) Then Return Y(0)
+            If CuLy >= X(X.Count - 1) Then Return Y(X.Count - 1)
+            For i As Integer = 1 To X.Count - 1
+                If CuLy <= X(i) Then
+                    Select Case PPNoiSuy
+                        Case BrameNix.mEnums.PPNoiSuyEnum.Can_Duoi
+                            Return If(CuLy = X(i), Y(i), Y(i - 1))
+                        Case BrameNix.mEnums.PPNoiSuyEnum.Can_Tren
+                            Return Y(i)
+                        Case Else
+                            Return Y(i - 1) + (Y(i) - Y(i - 1)) * (CuLy - X(i - 1)) / (X(i) - X(i - 1))
+                    End Select
+                End If
+            Next
+            Return Y(X.Count - 1)
         End Function
     End Class
 

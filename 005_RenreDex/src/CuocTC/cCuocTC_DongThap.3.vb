@@ -276,7 +276,7 @@ Partial Public Class cCuocTC_DongThap
             ' Recalculation is skipped until both the sheet and the application have finished
             ' loading.
             If Me.MeLoadOK = False Then Exit Sub
-            If Me.AppMain.StartUpOK = False Then Exit Sub
+            If AppMain.StartUpOK = False Then Exit Sub
 
             Me.CMS_Main.Close()
             '-----------------------------------------------------
@@ -298,7 +298,7 @@ Partial Public Class cCuocTC_DongThap
         Try
 
             If Me.MeLoadOK = False Then Exit Sub
-            If Me.AppMain.StartUpOK = False Then Exit Sub
+            If AppMain.StartUpOK = False Then Exit Sub
             ' This handler acts only while the context menu is open, so Checked being set while
             ' the menu is hidden does not trigger a recalculation. Unlike the Click handler, it
             ' does not write PPNoiSuy to Infos.
