@@ -197,7 +197,7 @@ Partial Public Class cCuocTC_1778
 
 #End Region 'Done
     Public Function GetColWidths() As Integer() Implements iSoltaVex.GetColWidths
-        Return ColWidths()
+        Return ColWidths
     End Function
     Public Function Preview() As System.Drawing.Bitmap Implements iSoltaVex.Preview
         Dim bm As System.Drawing.Bitmap
