@@ -311,7 +311,7 @@ Namespace CuocTC
             End Try
         End Sub
 
-        Private Sub CMS_Main_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs)
+        Private Sub CMS_Main_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles CMS_Main.ItemClicked
             ' Separators are skipped before the cast below, which would fail for a
             ' ToolStripSeparator.
             If e.ClickedItem.GetType.ToString.Contains("ToolStripSeparator") Then Exit Sub

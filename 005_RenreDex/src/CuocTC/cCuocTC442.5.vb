@@ -112,12 +112,12 @@ Namespace CuocTC
 
 #Region " Mouse Events "
 
-        Private Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        Private Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDoubleClick
             BeginEdit(False)
             txt_Focus.TextAlign = GetAlignment(RangeSelected.RowIndex, RangeSelected.ColumnIndex)
         End Sub
 
-        Private Sub Pic_Main_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        Private Sub Pic_Main_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDown
             Try
                 If e.Button = System.Windows.Forms.MouseButtons.Right Then
                     Dim tmpRange As WelroVan.Range = GetRange(e.Location, False)
@@ -161,7 +161,7 @@ Namespace CuocTC
             End Try
         End Sub
 
-        Private Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        Private Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseMove
             Try
                 If Me.MouseMode = "Resize Column" AndAlso e.Button = Windows.Forms.MouseButtons.Left Then
                     Dim gr As Graphics = Me.Pic_Main.CreateGraphics
@@ -226,7 +226,7 @@ Namespace CuocTC
             End Try
         End Sub
 
-        Private Sub Pic_Main_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        Private Sub Pic_Main_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseUp
             Try
                 If e.Button = Windows.Forms.MouseButtons.Left Then
                     If Me.MouseMode = "Resize Column" Then
@@ -256,7 +256,7 @@ Namespace CuocTC
             End Try
         End Sub
 
-        Private Sub Pic_Main_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub Pic_Main_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Pic_Main.SizeChanged
             _Draw(Nothing, False)
         End Sub
 
@@ -264,7 +264,7 @@ Namespace CuocTC
 
 #Region " txt_Focus "
 
-        Private Sub txt_Focus_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+        Private Sub txt_Focus_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txt_Focus.KeyDown
             Try
                 Dim ii As Integer
                 Select Case e.KeyCode
@@ -395,7 +395,7 @@ Namespace CuocTC
             End Try
         End Sub
 
-        Private Sub txt_Focus_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+        Private Sub txt_Focus_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txt_Focus.KeyPress
             ' Only printable characters are filtered. Control characters such as Backspace pass
             ' through unchanged.
             If Me.txt_Focus.Tag = "Number" AndAlso e.KeyChar >= Chr(32) Then
@@ -412,7 +412,7 @@ Namespace CuocTC
             End If
         End Sub
 
-        Private Sub txt_Focus_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        Private Sub txt_Focus_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles txt_Focus.MouseWheel
             Dim newValue As Integer = Me.VScrollBar1.Value
             ' One wheel notch (Delta 120) scrolls 3 rows. A negative delta, i.e. wheel toward the
             ' user, increases the value. The result is clamped to 0..Maximum because the scrollbar
@@ -426,7 +426,7 @@ Namespace CuocTC
             Me.VScrollBar1.Value = newValue
         End Sub
 
-        Private Sub txt_Focus_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub txt_Focus_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txt_Focus.TextChanged
             Try
                 If Me._IsEditing AndAlso Me.RangeSelected IsNot Nothing AndAlso Me.RangeSelected.ColumnIndex >= 0 Then
                     With Me.txt_Focus
@@ -446,7 +446,7 @@ Namespace CuocTC
             End Try
         End Sub
 
-        Private Sub cb_Focus_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub cb_Focus_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cb_Focus.SelectedIndexChanged
             ' Skipped while Lock_cb_Focus_SelectedIndexChanged is set.
             If Not Me.Lock_cb_Focus_SelectedIndexChanged Then
                 Try

@@ -192,7 +192,7 @@ Partial Public Class cCuocTC_1778 : Inherits cBaseSheet : Implements iSoltaVex
         End Try
     End Sub
 
-    Private Sub CMS_Main_ItemClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs)
+    Private Sub CMS_Main_ItemClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles CMS_Main.ItemClicked
         ' Separators are skipped here because the cast on the next line needs a ToolStripMenuItem.
         If e.ClickedItem.GetType.ToString.Contains("ToolStripSeparator") Then Return
         Dim mnu As System.Windows.Forms.ToolStripMenuItem = e.ClickedItem

@@ -262,7 +262,7 @@ Namespace CuocTC
                 Call mEEr.Report(ex, "_Initialize_CMS")
             End Try
         End Sub
-        Private Sub CMS_Main_ItemClicked(sender As Object, e As ToolStripItemClickedEventArgs)
+        Private Sub CMS_Main_ItemClicked(sender As Object, e As ToolStripItemClickedEventArgs) Handles CMS_Main.ItemClicked
             ' Separators are not ToolStripMenuItem, so they must be filtered out before the CType
             ' below.
             If e.ClickedItem.GetType().ToString().Contains("ToolStripSeparator") Then

@@ -649,7 +649,7 @@ Namespace CuocTC
 #Region "Controls"
 
 #Region "Control Enventhandle"
-        Private Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        Private Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDoubleClick
             BeginEdit(False)
             ' The editor box takes the alignment of the cell being edited.
             txt_Focus.TextAlign = GetAlignment(RangeSelected.RowIndex, RangeSelected.ColumnIndex)

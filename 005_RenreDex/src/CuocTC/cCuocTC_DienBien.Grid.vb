@@ -433,5 +433,30 @@ Partial Public Class cCuocTC_DienBien
         Me._Data.AcceptChanges()
     End Sub
 
+
+    Private Shadows Sub VScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles VScrollBar1.ValueChanged
+        ' The lock flags are set when code assigns Value directly. That assignment has already
+        ' positioned the view, so the handler must not remap StartRow.
+        If Me.Lock_VScrollBar1_ValueChanged Then Exit Sub
+        Try
+            If Not Me.MeLoadOK Then Exit Sub
+            Me.StartRow = Me.SheetView.VScrollMap(Me.VScrollBar1.Value)
+            Me.Draw()
+        Catch ex As System.Exception
+            BrameNix.mEEr.Report(ex, "GridCuocTC.VScrollBar1_ValueChanged", "", Nothing)
+        End Try
+    End Sub
+
+    Private Shadows Sub HScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles HScrollBar1.ValueChanged
+        If Not Me.MeLoadOK Then Exit Sub
+        If Me.Lock_HScrollBar1_ValueChanged Then Exit Sub
+        Try
+            Me.StartColumn = Me.SheetView.HScrollMap(Me.HScrollBar1.Value)
+            Me.Draw()
+        Catch ex As System.Exception
+            BrameNix.mEEr.Report(ex, "GridTHNC.HScrollBar1_ValueChanged", "", Nothing)
+        End Try
+    End Sub
+
 End Class
 End Namespace

@@ -285,7 +285,7 @@ Namespace CuocTC
             End Try
         End Sub
 
-        Private Sub CMS_Main_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs)
+        Private Sub CMS_Main_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles CMS_Main.ItemClicked
             ' Separators are filtered out before the cast below, because a ToolStripSeparator is
             ' not a ToolStripMenuItem.
             If e.ClickedItem.GetType.ToString.Contains("ToolStripSeparator") Then Exit Sub

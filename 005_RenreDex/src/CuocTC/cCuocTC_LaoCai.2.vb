@@ -257,7 +257,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Sub
 
-    Private Sub CMS_Main_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs)
+    Private Sub CMS_Main_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles CMS_Main.ItemClicked
         ' Separators are filtered out here because the DirectCast to ToolStripMenuItem below would
         ' throw for them.
         If e.ClickedItem.GetType().ToString.Contains("ToolStripSeparator") Then

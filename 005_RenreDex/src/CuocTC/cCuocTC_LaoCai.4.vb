@@ -9,7 +9,7 @@ Namespace CuocTC
 
 #End Region
 
-        Private Sub Pic_Main_MouseUp(sender As Object, e As System.Windows.Forms.MouseEventArgs)
+        Private Sub Pic_Main_MouseUp(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseUp
             Try
                 If e.Button = MouseButtons.Left Then
                     If MouseMode = "Resize Column" Then
@@ -48,14 +48,14 @@ Namespace CuocTC
 
         End Sub
 
-        Private Sub Pic_Main_SizeChanged(sender As Object, e As EventArgs)
+        Private Sub Pic_Main_SizeChanged(sender As Object, e As EventArgs) Handles Pic_Main.SizeChanged
             Dim gr As System.Drawing.Graphics = Nothing
             _Draw(gr, False)
         End Sub
 
 
 #Region "Nhận sự kiện phím bấm"
-        Private Sub txt_Focus_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs)
+        Private Sub txt_Focus_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles txt_Focus.KeyDown
             Try
 
                 Select Case e.KeyCode
@@ -211,7 +211,7 @@ Namespace CuocTC
             End Try
         End Sub
 
-        Private Sub txt_Focus_KeyPress(sender As Object, e As KeyPressEventArgs)
+        Private Sub txt_Focus_KeyPress(sender As Object, e As KeyPressEventArgs) Handles txt_Focus.KeyPress
             If txt_Focus.Tag = "Number" Then
                 ' Control characters such as Backspace pass through unfiltered. Of the printable
                 ' keys, only digits and separators are kept.
@@ -231,7 +231,7 @@ Namespace CuocTC
         End Sub
 
 
-        Private Sub txt_Focus_MouseWheel(sender As Object, e As MouseEventArgs)
+        Private Sub txt_Focus_MouseWheel(sender As Object, e As MouseEventArgs) Handles txt_Focus.MouseWheel
             Dim VScroll_Value As Integer = VScrollBar1.Value
             ' Each 120-unit wheel notch moves 3 rows, and the result is clamped to 0..Maximum.
             ' Example: value 10 with delta 120 gives 7; with delta -120 it gives 13.
@@ -245,7 +245,7 @@ Namespace CuocTC
         End Sub
 
 
-        Private Sub txt_Focus_TextChanged(sender As Object, e As EventArgs)
+        Private Sub txt_Focus_TextChanged(sender As Object, e As EventArgs) Handles txt_Focus.TextChanged
             Try
                 If Me._IsEditing = False Then Exit Sub
                 If RangeSelected Is Nothing = True Then Exit Sub
@@ -269,7 +269,7 @@ Namespace CuocTC
             End Try
         End Sub
 
-        Private Sub cb_Focus_SelectedIndexChanged(sender As Object, e As EventArgs)
+        Private Sub cb_Focus_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cb_Focus.SelectedIndexChanged
             ' While this flag is set, changing the drop-down selection from code writes nothing
             ' back to the row.
             If Lock_cb_Focus_SelectedIndexChanged = True Then Exit Sub

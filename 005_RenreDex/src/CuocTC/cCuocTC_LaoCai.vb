@@ -236,10 +236,10 @@ Namespace CuocTC
         Private Sub uFormulaBar1_SearchBox_Typing(ByVal txt As String)
         End Sub
 
-        Private Sub uFormulaBar1_FindNext(ByVal keyword As String)
+        Private Sub uFormulaBar1_FindNext(ByVal keyword As String) Handles uFormulaBar1.FindNext
         End Sub
 
-        Private Sub uFormulaBar1_FindPrev(ByVal keyword As String)
+        Private Sub uFormulaBar1_FindPrev(ByVal keyword As String) Handles uFormulaBar1.FindPrev
         End Sub
 
         Private Sub ShowValueInuFormulaBar()
