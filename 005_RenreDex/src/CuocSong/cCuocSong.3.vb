@@ -20,7 +20,7 @@ Namespace CuocSong
                 If iHMIndex < 0 Then Return False
                 If iHMIndex = AppMain.HMIndex Then Return False
                 If iHMIndex > AppMain.MyCT.HangMucs.Count - 1 Then Return False
-                If MyBase.RangeSelected Is Nothing Then Return False
+                If Me.RangeSelected Is Nothing Then Return False
 
                 Dim sArr() As String
                 Dim MSVT_Selected As String
@@ -115,7 +115,7 @@ Namespace CuocSong
             Try
                 ' The context menu is closed before the table is edited and redrawn.
                 CMS_Main.Close()
-                If MyBase.RangeSelected Is Nothing Then Exit Sub
+                If Me.RangeSelected Is Nothing Then Exit Sub
                 Key = BrameNix.Converts.ToStr(e.ClickedItem.Tag, "")
                 If Key = "" Then Exit Sub
                 sArr = Split(Key, BrameNix.ConstDefinition.sp_iDataRow)
@@ -184,9 +184,9 @@ Namespace CuocSong
 
             Try
                 mnu_CopyCungDuong.DropDownItems.Clear()
-                If MyBase.RangeSelected Is Nothing Then Exit Sub
-                If MyBase.RangeSelected.RowIndex < 0 Then Exit Sub
-                iRowData = MyBase.DataRow(MyBase.RangeSelected.RowIndex)
+                If Me.RangeSelected Is Nothing Then Exit Sub
+                If Me.RangeSelected.RowIndex < 0 Then Exit Sub
+                iRowData = Me.DataRow(Me.RangeSelected.RowIndex)
                 If iRowData Is Nothing Then Exit Sub
 
                 MSVT_Selected = BrameNix.Converts.ToStr(iRowData.Item("MSVT"), "").Trim.ToUpper

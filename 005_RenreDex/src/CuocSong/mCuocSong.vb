@@ -241,7 +241,7 @@ Friend Module mCuocSong
     ''' keywords are used only when no catalog match has a usable class.
     ''' </summary>
     Friend Function AutoDetectBacHang(ByVal TenVT As String) As String
-        Dim LstVT As List(Of ElriNia.cVatTu) = ElriNia.DGCollect.FilterAllVTs(TenVT.ToLower)
+        Dim LstVT As List(Of ElriNia.cVatTu) = DGCollection.DGCollect.FilterAllVTs(TenVT.ToLower)
         If (LstVT IsNot Nothing) AndAlso (0 < LstVT.Count) Then
             Dim t As String
             For Each HG As ElriNia.cVatTu In LstVT
