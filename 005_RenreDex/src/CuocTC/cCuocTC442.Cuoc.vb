@@ -1,0 +1,17 @@
+Namespace CuocTC
+    Partial Public Class cCuocTC442
+        ''' <summary>
+        ''' Brings rate tables (.CVC, the road tables this sheet reads from PathData\CuocVC) in through the road
+        ''' sheets' dialog and refreshes the list when one came in.
+        ''' </summary>
+        Private Sub cmd_TaiBangCuoc_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmd_TaiBangCuoc.Click
+            Try
+                Dim frm As New CuocOto.frm_DownloadCVC
+                frm.ShowDialog()
+                If frm.HasChanged Then RefreshDanhMucBangCuoc()
+            Catch ex As Exception
+                mEEr.Report(ex, "cCuocTC442.cmd_TaiBangCuoc_Click")
+            End Try
+        End Sub
+    End Class
+End Namespace
