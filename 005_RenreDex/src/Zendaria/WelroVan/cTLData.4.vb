@@ -13,7 +13,7 @@ Partial Class cTLData
         If Dr1.Length <= 1 Then
             Return False
         End If
-        Dim HPCV As New ZendariaData.cHPCV("")
+        Dim HPCV As New EtaData.cHPCV("")
         Dim STT As Integer
         Dim tINH1 As Boolean = True
         Dim tINH2 As Boolean = True
@@ -25,7 +25,7 @@ Partial Class cTLData
             ' are summed.
             If STT > 0 Then Exit For
             If STT = -7 Then
-                Dim ii As New ZendariaData.cHPCV(Dr1(i).Item("VTs"))
+                Dim ii As New EtaData.cHPCV(Dr1(i).Item("VTs"))
                 If HSVL1s.Contains(ii.DinhMuc_VLC_Khac) = False _
                     Then HSVL1s.Add(ii.DinhMuc_VLC_Khac)
                 If HSM1s.Contains(ii.DinhMuc_May_Khac) = False _
@@ -36,12 +36,12 @@ Partial Class cTLData
         ' value. With a single shared value, the percentage entry is kept as its own line.
         tINH1 = HSVL1s.Count > 1
         tINH2 = HSM1s.Count > 1
-        Dim HPCVi As ZendariaData.cHPCV
+        Dim HPCVi As EtaData.cHPCV
         For i = 1 To Dr1.Length - 1
             STT = Converts.ToDbl(Dr1(i).Item("STT"), 0)
             If STT > 0 Then Exit For
             If STT = -7 Then
-                HPCVi = New ZendariaData.cHPCV(Dr1(i).Item("VTs"))
+                HPCVi = New EtaData.cHPCV(Dr1(i).Item("VTs"))
                 HPCV = CongHaoPhi(HPCV, Dr1(i), tINH1, tINH2)
             End If
         Next
@@ -49,17 +49,17 @@ Partial Class cTLData
     End Function
 
 
-    Friend Function CongHaoPhi(ByVal HPCV As ZendariaData.cHPCV, ByVal R2 As DataRow, _
-        Optional ByVal quyDoiVLKhac As Boolean = True, Optional ByVal quyDoiMayKhac As Boolean = True) As ZendariaData.cHPCV
+    Friend Function CongHaoPhi(ByVal HPCV As EtaData.cHPCV, ByVal R2 As DataRow, _
+        Optional ByVal quyDoiVLKhac As Boolean = True, Optional ByVal quyDoiMayKhac As Boolean = True) As EtaData.cHPCV
         Return CongHaoPhi(HPCV, _
             GetCellDouble(R2.Item("KL"), 0), R2.Item("VTs"), quyDoiVLKhac, quyDoiMayKhac, R2.Item("HSVL"), R2.Item("HSNC"), R2.Item("HSM"))
     End Function
 
-    Friend Function CongHaoPhi(ByVal HPCV As ZendariaData.cHPCV, ByVal KL2 As Double, ByVal VTs2 As String, _
+    Friend Function CongHaoPhi(ByVal HPCV As EtaData.cHPCV, ByVal KL2 As Double, ByVal VTs2 As String, _
         Optional ByVal quyDoiVLKhac As Boolean = True, Optional ByVal quyDoiMayKhac As Boolean = True, _
-        Optional ByVal HSVL As Double = 1, Optional ByVal HSNC As Double = 1, Optional ByVal HSM As Double = 1) As ZendariaData.cHPCV
+        Optional ByVal HSVL As Double = 1, Optional ByVal HSNC As Double = 1, Optional ByVal HSM As Double = 1) As EtaData.cHPCV
 
-        Dim HPCV2 As New ZendariaData.cHPCV(VTs2)
+        Dim HPCV2 As New EtaData.cHPCV(VTs2)
 
         ' KL1 of 1 keeps the running totals at their current quantities.
         Dim KL1 As Integer = 1

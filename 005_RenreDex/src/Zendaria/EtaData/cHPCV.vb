@@ -2,7 +2,7 @@ Option Explicit On
 
 Imports Zendaria.Enums.mEnums
 
-Namespace Zendaria.ZendariaData
+Namespace Zendaria.EtaData
 ''' <summary>
 ''' Four lists of cost items for one work item: main materials, extra materials, labour and
 ''' machines. The saved text form is four groups joined by "§¿", with items inside a group joined by

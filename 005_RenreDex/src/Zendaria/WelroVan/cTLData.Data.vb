@@ -1,0 +1,179 @@
+Imports BrameNix.ConstDefinition
+
+Namespace Zendaria.WelroVan
+''' <summary>
+''' The table behind the quantities data: one DataRow per sheet row, found by its RowIndex, with the columns of
+''' the quantities sheet (as GridTL's DataClear lays them out) and RowID. Stored by DataClass as the rows in
+''' RowIndex order joined by sp_oDataRow, each row's cells joined by sp_iDataRow; New(Str) reads that back.
+''' </summary>
+Partial Public Class cTLData
+
+    Private Shared ReadOnly IntColumns() As String = {"RowIndex", "Height", "RowID"}
+    Private Shared ReadOnly ColumnNames() As String = {"State", "STT", "MSCV", "TenCV", "DVTinh", "TenCK", "SoCK", "Dai", "Rong", "Cao",
+        "HSPhu", "KLPhu", "KL", "DGVL", "DGVLp", "DGNC", "DGM", "GTVL", "GTVLp", "GTNC", "GTM", "HSVL", "HSNC", "HSM",
+        "RowIndex", "Height", "TenTinh", "TenDG", "DG_Goc", "DG_TB", "DG_HT", "VTs", "TienDo", "DGChietTinh", "Infos",
+        "Nhom", "MoreInfo", "RowID"}
+
+    Public Sub New()
+        DataClear()
+    End Sub
+
+    ''' <summary>A table of iRowCount blank rows (RowIndex 0 .. iRowCount-1).</summary>
+    Public Sub New(ByVal iRowCount As Integer)
+        DataClear()
+        If iRowCount > 0 Then RowAdd(0, iRowCount)
+    End Sub
+
+    ''' <summary>The table written by DataClass.</summary>
+    Public Sub New(ByVal Str As String)
+        DataClear()
+        If Str = "" Then Exit Sub
+        For Each rowStr As String In Split(Str, sp_oDataRow)
+            Dim cells() As String = Split(rowStr, sp_iDataRow)
+            Dim dr As DataRow = _Data.NewRow
+            For i As Integer = 0 To Math.Min(cells.Length, ColumnNames.Length) - 1
+                If Array.IndexOf(IntColumns, ColumnNames(i)) >= 0 Then
+                    dr(i) = BrameNix.Converts.ToInt(cells(i), 0)
+                Else
+                    dr(i) = cells(i)
+                End If
+            Next
+            _Data.Rows.Add(dr)
+        Next
+        _Data.AcceptChanges()
+    End Sub
+
+    Friend Sub DataClear()
+        _Data = New DataTable()
+        For Each c As String In ColumnNames
+            If Array.IndexOf(IntColumns, c) >= 0 Then
+                _Data.Columns.Add(c, GetType(Int32))
+            Else
+                _Data.Columns.Add(c, GetType(String))
+            End If
+        Next
+    End Sub
+
+    Public Property Data() As DataTable
+        Get
+            Return _Data
+        End Get
+        Set(ByVal value As DataTable)
+            _Data = value
+        End Set
+    End Property
+
+    Friend Function DataClass() As String
+        If _Data Is Nothing Then Return ""
+        Dim rows As New List(Of String)
+        For Each dr As DataRow In _Data.Select("", "RowIndex")
+            Dim cells(ColumnNames.Length - 1) As String
+            For i As Integer = 0 To ColumnNames.Length - 1
+                cells(i) = BrameNix.Converts.ToStr(dr(ColumnNames(i)), "")
+            Next
+            rows.Add(String.Join(sp_iDataRow, cells))
+        Next
+        Return String.Join(sp_oDataRow, rows.ToArray)
+    End Function
+
+    Friend ReadOnly Property RowCount() As Integer
+        Get
+            If _Data Is Nothing Then Return 0
+            Return _Data.Rows.Count
+        End Get
+    End Property
+
+    ''' <summary>The largest RowIndex, -1 for an empty table.</summary>
+    Friend ReadOnly Property LastRowIndex() As Integer
+        Get
+            If _Data Is Nothing OrElse _Data.Rows.Count = 0 Then Return -1
+            Dim Rows() As DataRow = _Data.Select("", "RowIndex")
+            Return CInt(Rows(Rows.Length - 1)("RowIndex"))
+        End Get
+    End Property
+
+    ''' <summary>The row whose RowIndex is RowIndex, or Nothing.</summary>
+    Default Friend Property Item(ByVal RowIndex As Integer) As DataRow
+        Get
+            Return DataRow(RowIndex)
+        End Get
+        Set(ByVal value As DataRow)
+            DataRow(RowIndex) = value
+        End Set
+    End Property
+
+    Friend ReadOnly Property Row(ByVal RowIndex As Integer) As DataRow
+        Get
+            Return DataRow(RowIndex)
+        End Get
+    End Property
+
+    Friend Property DataRow(ByVal RowIndex As Integer) As DataRow
+        Get
+            If _Data Is Nothing Then Return Nothing
+            Dim Rows() As DataRow = _Data.Select("RowIndex=" & CStr(RowIndex))
+            If Rows.Length = 0 Then Return Nothing
+            Return Rows(0)
+        End Get
+        Set(ByVal value As DataRow)
+            Dim r As DataRow = DataRow(RowIndex)
+            If r Is Nothing OrElse value Is Nothing Then Exit Property
+            r.ItemArray = value.ItemArray
+            r("RowIndex") = RowIndex
+        End Set
+    End Property
+
+    ''' <summary>The stored text of a cell (ColumnIndex counts from 0, as the columns of Data).</summary>
+    Friend Property Cell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Object
+        Get
+            Dim r As DataRow = DataRow(RowIndex)
+            If r Is Nothing Then Return Nothing
+            Return r(ColumnIndex)
+        End Get
+        Set(ByVal value As Object)
+            Dim r As DataRow = DataRow(RowIndex)
+            If r Is Nothing Then Exit Property
+            r(ColumnIndex) = value
+        End Set
+    End Property
+
+    Friend Property Cell(ByVal R As DataRow, ByVal ColumnIndex As Integer) As Object
+        Get
+            If R Is Nothing Then Return Nothing
+            Return R(ColumnIndex)
+        End Get
+        Set(ByVal value As Object)
+            If R Is Nothing Then Exit Property
+            R(ColumnIndex) = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Adds rCount blank rows at RowIndex (at the end when RowIndex is -1 or past the end), shifting the rows at
+    ''' and after it down; a blank row has the coefficients HSVL, HSNC, HSM at 1. Returns the new rows.
+    ''' </summary>
+    Friend Function RowAdd(Optional ByVal RowIndex As Integer = -1, Optional ByVal rCount As Integer = 1) As DataRow()
+        Dim last As Integer = LastRowIndex
+        If RowIndex < 0 OrElse RowIndex > last Then RowIndex = last + 1
+        For Each r As DataRow In _Data.Select("RowIndex>=" & RowIndex)
+            r("RowIndex") = CInt(r("RowIndex")) + rCount
+        Next
+        Dim added As New List(Of DataRow)
+        For i As Integer = 0 To rCount - 1
+            Dim dr As DataRow = _Data.NewRow
+            For Each c As DataColumn In _Data.Columns
+                If c.DataType Is GetType(String) Then dr(c) = ""
+            Next
+            dr("HSVL") = "1" : dr("HSNC") = "1" : dr("HSM") = "1"
+            dr("RowIndex") = RowIndex + i
+            dr("Height") = 0
+            dr("RowID") = RowIndex + i
+            _Data.Rows.Add(dr)
+            added.Add(dr)
+        Next
+        _Data.AcceptChanges()
+        Return added.ToArray
+    End Function
+
+End Class
+End Namespace
