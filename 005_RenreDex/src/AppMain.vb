@@ -13,6 +13,18 @@ Friend Module AppMain
 
     Friend Const AppName As String = "RenreDex"
 
+    ''' <summary>Where a selection moves; the same members, in the same order, as BrameNix.mEnums.DirectionEnum.</summary>
+    Friend Enum DirectionEnum
+        Left
+        Right
+        Up
+        Down
+        Auto
+    End Enum
+
+    ''' <summary>Keys of other programs' project files: none is known here.</summary>
+    Friend DAPs() As String = {}
+
     ''' <summary>The open project.</summary>
     Friend DA As New cDuAn
     ''' <summary>Index of the item of work on screen in MyCT.HangMucs.</summary>
