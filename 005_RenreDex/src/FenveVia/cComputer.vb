@@ -1,6 +1,6 @@
 Imports System.Net.Sockets
 
-Namespace FenveVia
+Namespace Global.FenveVia
 Friend Class cComputer
     Public Property Name As String
     Public Property ID As String

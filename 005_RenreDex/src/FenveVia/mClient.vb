@@ -4,7 +4,7 @@ Imports RenreDex.Zendaria.Network
 Imports RenreDex.Zendaria.Network.Sockets
 
 
-Namespace FenveVia
+Namespace Global.FenveVia
 Friend Module mClient
 #Region "Bien"
 #End Region

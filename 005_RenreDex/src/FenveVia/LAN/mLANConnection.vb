@@ -3,7 +3,7 @@ Imports System.Windows
 Imports RenreDex.Zendaria.Network
 Imports RenreDex.Zendaria.Network.Sockets
 
-Namespace FenveVia.LAN
+Namespace Global.FenveVia.LAN
 Friend Module mLANConnection
 #Region "Bien"
     Friend isConnected As Boolean = False
