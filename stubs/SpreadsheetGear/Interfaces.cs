@@ -127,7 +127,7 @@ namespace SpreadsheetGear
         int CellCount { get; }
         string Address { get; }
         object Value { get; set; }
-        object Formula { get; set; }
+        string Formula { get; set; }
         string Text { get; }
         bool HasFormula { get; }
         string NumberFormat { get; set; }

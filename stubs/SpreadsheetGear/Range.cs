@@ -293,21 +293,10 @@ namespace SpreadsheetGear
             foreach (var c in All()) Enter(c, s ?? "", c.RowIndex - R1, c.ColumnIndex - C1);
             B.Changed();
         }
-        public object Formula
+        public string Formula
         {
             get { return FormulaOf(GetCell(R1, C1, false)); }
-            set
-            {
-                if (value is object[,] arr)
-                {
-                    for (int r = 0; r < Math.Min(arr.GetLength(0), RowCount); r++)
-                        for (int c = 0; c < Math.Min(arr.GetLength(1), ColumnCount); c++)
-                            Enter(GetCell(R1 + r, C1 + c, true), Convert.ToString(arr[r + arr.GetLowerBound(0), c + arr.GetLowerBound(1)], B.Culture) ?? "", 0, 0);
-                    B.Changed();
-                    return;
-                }
-                Enter(value is string s ? s : Convert.ToString(value, B.Culture));
-            }
+            set { Enter(value); }
         }
         public string Text
         {

@@ -2,7 +2,7 @@ Option Explicit On
 Imports SpreadsheetGear
 
 Namespace SG
-Module mSGFuncs
+Public Module mSGFuncs
     Friend Function GetCellUniText(ByVal cell As SpreadsheetGear.IRange) As String
         Try
             If cell Is Nothing Then Return ""
@@ -35,7 +35,7 @@ Module mSGFuncs
     ''' <param name="Col2Find1">: tên cột xét dữ liệu</param>
     ''' <param name="Col2Find2">: tên cột xét dữ liệu</param>
     ''' <returns>index dòng cuối cùng có giá trị trong 1 trong 3 cột Col2Find,Col2Find1,Col2Find2 bắt đầu từ Row "BatDau"</returns>
-    Friend Function GetLastRow(ByRef WS As SpreadsheetGear.IWorksheet, ByVal BatDau As Long, _
+    Public Function GetLastRow(ByRef WS As SpreadsheetGear.IWorksheet, ByVal BatDau As Long, _
                                Optional Col2Find As String = "A", Optional Col2Find1 As String = "B", Optional Col2Find2 As String = "C") As Long
         Dim result As Long
         Try
