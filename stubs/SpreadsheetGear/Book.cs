@@ -57,7 +57,7 @@ namespace SpreadsheetGear
             stream.CopyTo(ms);
             return OpenFromMemory(ms.ToArray());
         }
-        public IWorkbook OpenFromMemory(byte[] bytes)
+        internal IWorkbook OpenFromMemory(byte[] bytes)
         {
             N.IWorkbook w = WorkbookFactory.Create(new MemoryStream(bytes));
             if (w.NumberOfSheets == 0) w.CreateSheet("Sheet1");
@@ -107,8 +107,7 @@ namespace SpreadsheetGear
             File.WriteAllBytes(filename, b);
             FullName = Path.GetFullPath(filename);
         }
-        public void SaveToStream(Stream stream, FileFormat fileFormat) { byte[] b = SaveToMemory(fileFormat); stream.Write(b, 0, b.Length); }
-        public byte[] SaveToMemory(FileFormat fileFormat)
+        internal byte[] SaveToMemory(FileFormat fileFormat)
         {
             ConvertTo(fileFormat);
             if (W is XSSFWorkbook xw) xw.SetForceFormulaRecalculation(true);
@@ -117,7 +116,6 @@ namespace SpreadsheetGear
             return ms.ToArray();
         }
         public void Close() { Set.Books.Remove(this); }
-        public void Activate() { }
         public void Calculate() { Changed(); }
 
         // Moves the content into an NPOI workbook of the other kind when the file format asks for it.
@@ -181,8 +179,6 @@ namespace SpreadsheetGear
             _sheets.Add(ws);
             return ws;
         }
-        public IWorksheet AddAfter(ISheet sheet) { var ws = (Worksheet)Add(); W.SetSheetOrder(ws.Name, W.GetSheetIndex(((Worksheet)sheet).S) + 1); Reorder(); return ws; }
-        public IWorksheet AddBefore(ISheet sheet) { var ws = (Worksheet)Add(); W.SetSheetOrder(ws.Name, W.GetSheetIndex(((Worksheet)sheet).S)); Reorder(); return ws; }
         IEnumerator IEnumerable.GetEnumerator() { return new List<Worksheet>(_sheets).GetEnumerator(); }
 
         // INames (workbook scope)
@@ -206,8 +202,6 @@ namespace SpreadsheetGear
     internal sealed class WorkbookWindowInfo : IWorkbookWindowInfo
     {
         public bool DisplayWorkbookTabs { get; set; } = true;
-        public bool DisplayHorizontalScrollBar { get; set; } = true;
-        public bool DisplayVerticalScrollBar { get; set; } = true;
     }
 
     internal sealed class NameOf : IName

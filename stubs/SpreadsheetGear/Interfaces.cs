@@ -26,7 +26,6 @@ namespace SpreadsheetGear
         IWorkbook Add();
         IWorkbook Open(string filename);
         IWorkbook OpenFromStream(Stream stream);
-        IWorkbook OpenFromMemory(byte[] bytes);
     }
 
     public interface IWorkbook
@@ -44,25 +43,18 @@ namespace SpreadsheetGear
         void SaveAs(string filename, FileFormat fileFormat);
         void SaveAs(string filename, FileFormat fileFormat, string password);
         IWorkbookWindowInfo WindowInfo { get; }
-        void SaveToStream(Stream stream, FileFormat fileFormat);
-        byte[] SaveToMemory(FileFormat fileFormat);
         void Close();
-        void Activate();
         void Calculate();
     }
 
     public interface ISheet
     {
         string Name { get; set; }
-        int Index { get; set; }
         SheetVisibility Visible { get; set; }
         IWorkbook Workbook { get; }
         void Delete();
         void Select();
-        ISheet CopyAfter(ISheet sheet);
-        ISheet CopyBefore(ISheet sheet);
         void MoveAfter(ISheet sheet);
-        void MoveBefore(ISheet sheet);
     }
 
     public interface ISheets : System.Collections.IEnumerable
@@ -78,8 +70,6 @@ namespace SpreadsheetGear
         IWorksheet this[int index] { get; }
         IWorksheet this[string name] { get; }
         IWorksheet Add();
-        IWorksheet AddAfter(ISheet sheet);
-        IWorksheet AddBefore(ISheet sheet);
     }
 
     public interface IWorksheet : ISheet
@@ -91,13 +81,8 @@ namespace SpreadsheetGear
         ITab Tab { get; }
         IWorksheetWindowInfo WindowInfo { get; }
         INames Names { get; }
-        double StandardWidth { get; set; }
-        double StandardHeight { get; set; }
-        bool ProtectContents { get; }
         IHPageBreaks HPageBreaks { get; }
         IWorkbookSet WorkbookSet { get; }
-        void Protect(string password);
-        void Unprotect(string password);
     }
 
     public interface IRange : System.Collections.IEnumerable
@@ -114,11 +99,7 @@ namespace SpreadsheetGear
         IRange EntireRow { get; }
         IRange EntireColumn { get; }
         IRange MergeArea { get; }
-        IRange CurrentRegion { get; }
         IRange EndUp { get; }
-        IRange EndDown { get; }
-        IRange EndLeft { get; }
-        IRange EndRight { get; }
         IWorksheet Worksheet { get; }
         int Row { get; }
         int Column { get; }
@@ -138,7 +119,6 @@ namespace SpreadsheetGear
         HAlign HorizontalAlignment { get; set; }
         VAlign VerticalAlignment { get; set; }
         bool WrapText { get; set; }
-        bool MergeCells { get; set; }
         bool Hidden { get; set; }
         bool Locked { get; set; }
         double ColumnWidth { get; set; }
@@ -163,14 +143,9 @@ namespace SpreadsheetGear
         void Copy(IRange destination);
         void Copy(IRange destination, PasteType pasteType, PasteOperation pasteOperation, bool skipBlanks, bool transpose);
         void Select();
-        void Activate();
         void AutoFit();
-        IRange Offset(int rowOffset, int columnOffset);
         IRange Resize(int rowSize, int columnSize);
-        IRange Intersect(IRange range);
-        IRange Union(IRange range);
         IRange Find(object what, IRange after, FindLookIn lookIn, LookAt lookAt, SearchOrder searchOrder, SearchDirection searchDirection, bool matchCase);
-        string GetAddress(bool rowAbsolute, bool columnAbsolute, ReferenceStyle referenceStyle, bool external, IRange relativeTo);
     }
 
     public interface IFont
@@ -188,7 +163,6 @@ namespace SpreadsheetGear
     {
         Color Color { get; set; }
         int ColorIndex { get; set; }
-        Pattern Pattern { get; set; }
     }
 
     public interface IBorder
@@ -208,16 +182,6 @@ namespace SpreadsheetGear
     {
         void Add(ValidationType type, ValidationAlertStyle alertStyle, ValidationOperator op, string formula1, string formula2);
         void Delete();
-        bool InCellDropdown { get; set; }
-        bool IgnoreBlank { get; set; }
-        bool ShowError { get; set; }
-        bool ShowInput { get; set; }
-        string ErrorMessage { get; set; }
-        string ErrorTitle { get; set; }
-        string InputMessage { get; set; }
-        string InputTitle { get; set; }
-        string Formula1 { get; }
-        ValidationType Type { get; }
     }
 
     public interface IPageSetup
@@ -229,22 +193,11 @@ namespace SpreadsheetGear
         double RightMargin { get; set; }
         double TopMargin { get; set; }
         double BottomMargin { get; set; }
-        double HeaderMargin { get; set; }
-        double FooterMargin { get; set; }
         string PrintArea { get; set; }
         string PrintTitleRows { get; set; }
         bool BlackAndWhite { get; set; }
-        bool CenterHorizontally { get; set; }
-        bool CenterVertically { get; set; }
-        bool FitToPages { get; set; }
-        int FitToPagesWide { get; set; }
-        int FitToPagesTall { get; set; }
-        string LeftHeader { get; set; }
-        string CenterHeader { get; set; }
-        string RightHeader { get; set; }
         string LeftFooter { get; set; }
         string CenterFooter { get; set; }
-        string RightFooter { get; set; }
     }
 
     public interface ITab
@@ -257,21 +210,17 @@ namespace SpreadsheetGear
     {
         bool DisplayGridlines { get; set; }
         bool DisplayZeros { get; set; }
-        bool DisplayHeadings { get; set; }
         bool DisplayWorkbookTabs { get; set; }
         bool FreezePanes { get; set; }
         IRange RangeSelection { get; set; }
         int ScrollColumn { get; set; }
         int ScrollRow { get; set; }
-        int SplitRows { get; set; }
-        int SplitColumns { get; set; }
         int Zoom { get; set; }
     }
 
     public interface IName
     {
         string Name { get; }
-        string RefersTo { get; set; }
         IRange RefersToRange { get; }
         void Delete();
     }
@@ -290,17 +239,12 @@ namespace SpreadsheetGear
     public interface IWorkbookWindowInfo
     {
         bool DisplayWorkbookTabs { get; set; }
-        bool DisplayHorizontalScrollBar { get; set; }
-        bool DisplayVerticalScrollBar { get; set; }
     }
     public interface IHPageBreaks
     {
-        int Count { get; }
-        IHPageBreak this[int index] { get; }
-        IHPageBreak Add(IRange location);
-        void Reset();
+        void Add(IRange location);
     }
-    public interface IHPageBreak { IRange Location { get; } void Delete(); }
-    public interface IComment { string Text { get; set; } void Delete(); }
-    public interface IFormatConditions { int Count { get; } void Delete(); }
+    public interface IComment { }
+    public interface IFormatConditions { int Count { get; } IFormatCondition this[int index] { get; } }
+    public interface IFormatCondition { string Formula1 { get; } IFont Font { get; } }
 }

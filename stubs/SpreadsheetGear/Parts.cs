@@ -34,7 +34,6 @@ namespace SpreadsheetGear
             get { int f = _r.Key.Fill; return f == 0 ? -4142 : Styles.IndexOf(Styles.ToColor(f)); }
             set { _r.Mutate(k => k.Fill = value <= 0 ? 0 : Styles.Argb(Styles.FromIndex(value))); }
         }
-        public Pattern Pattern { get { return _r.Key.Fill == 0 ? Pattern.None : Pattern.Solid; } set { if (value == Pattern.None) _r.Mutate(k => k.Fill = 0); } }
     }
 
     // Borders of a range: all edges of every cell (index null) or one edge of the range.
@@ -208,37 +207,58 @@ namespace SpreadsheetGear
                 ct.countSpecified = true;
             }
         }
-        public bool InCellDropdown { get; set; } = true;
-        public bool IgnoreBlank { get { return Found?.EmptyCellAllowed ?? true; } set { var v = Found; if (v != null) v.EmptyCellAllowed = value; } }
-        public bool ShowError { get { return Found?.ShowErrorBox ?? true; } set { var v = Found; if (v != null) v.ShowErrorBox = value; } }
-        public bool ShowInput { get { return Found?.ShowPromptBox ?? true; } set { var v = Found; if (v != null) v.ShowPromptBox = value; } }
-        public string ErrorMessage { get { return Found?.ErrorBoxText; } set { var v = Found; if (v != null) v.CreateErrorBox(v.ErrorBoxTitle ?? "", value); } }
-        public string ErrorTitle { get { return Found?.ErrorBoxTitle; } set { var v = Found; if (v != null) v.CreateErrorBox(value, v.ErrorBoxText ?? ""); } }
-        public string InputMessage { get { return Found?.PromptBoxText; } set { var v = Found; if (v != null) v.CreatePromptBox(v.PromptBoxTitle ?? "", value); } }
-        public string InputTitle { get { return Found?.PromptBoxTitle; } set { var v = Found; if (v != null) v.CreatePromptBox(value, v.PromptBoxText ?? ""); } }
-        public string Formula1 { get { var v = Found; if (v == null) return ""; var c = v.ValidationConstraint; return c.Formula1 != null ? "=" + c.Formula1 : string.Join(",", c.ExplicitListValues ?? new string[0]); } }
-        public ValidationType Type { get { var v = Found; return v == null ? ValidationType.InputOnly : (ValidationType)v.ValidationConstraint.GetValidationType(); } }
     }
 
     internal sealed class CommentOf : IComment
     {
         readonly N.ICell _c; public CommentOf(N.ICell c) { _c = c; }
-        public string Text { get { return _c.CellComment?.String?.String ?? ""; } set { if (_c.CellComment != null) _c.CellComment.String = _c.Sheet.Workbook.GetCreationHelper().CreateRichTextString(value); } }
-        public void Delete() { _c.RemoveCellComment(); }
+        public override string ToString() => _c.CellComment?.String?.String ?? "";
     }
 
+    // The conditional formats that reach the range, each with its first formula and its font.
     internal sealed class FormatConditionsOf : IFormatConditions
     {
-        readonly Rng _r; public FormatConditionsOf(Rng r) { _r = r; }
-        public int Count => _r.WS.S.SheetConditionalFormatting.NumConditionalFormattings;
-        public void Delete()
+        readonly List<IConditionalFormattingRule> _rules = new List<IConditionalFormattingRule>();
+        readonly N.IWorkbook _w;
+        public FormatConditionsOf(Rng r)
         {
-            var cf = _r.WS.S.SheetConditionalFormatting;
-            for (int i = cf.NumConditionalFormattings - 1; i >= 0; i--)
+            _w = r.WS.B.W;
+            var cf = r.WS.S.SheetConditionalFormatting;
+            for (int i = 0; i < cf.NumConditionalFormattings; i++)
             {
-                foreach (var a in cf.GetConditionalFormattingAt(i).GetFormattingRanges())
-                    if (a.FirstRow <= _r.R2 && a.LastRow >= _r.R1 && a.FirstColumn <= _r.C2 && a.LastColumn >= _r.C1) { cf.RemoveConditionalFormatting(i); break; }
+                var f = cf.GetConditionalFormattingAt(i);
+                foreach (var a in f.GetFormattingRanges())
+                    if (a.FirstRow <= r.R2 && a.LastRow >= r.R1 && a.FirstColumn <= r.C2 && a.LastColumn >= r.C1)
+                    { for (int j = 0; j < f.NumberOfRules; j++) _rules.Add(f.GetRule(j)); break; }
             }
+        }
+        public int Count => _rules.Count;
+        public IFormatCondition this[int index] => new FormatConditionOf(_w, _rules[index]);
+    }
+
+    internal sealed class FormatConditionOf : IFormatCondition, IFont
+    {
+        readonly N.IWorkbook _w; readonly IConditionalFormattingRule _rule;
+        public FormatConditionOf(N.IWorkbook w, IConditionalFormattingRule rule) { _w = w; _rule = rule; }
+        public string Formula1 => _rule.Formula1 == null ? "" : "=" + _rule.Formula1;
+        public IFont Font => this;
+        IFontFormatting F => _rule.FontFormatting ?? _rule.CreateFontFormatting();
+        public string Name { get { return ""; } set { throw new NotSupportedException("A conditional format holds no font name."); } }
+        public double Size { get { return F.FontHeight / 20.0; } set { F.FontHeight = (int)(value * 20); } }
+        public bool Bold { get { return F.IsBold; } set { F.SetFontStyle(F.IsItalic, value); } }
+        public bool Italic { get { return F.IsItalic; } set { F.SetFontStyle(value, F.IsBold); } }
+        public UnderlineStyle Underline { get { return F.UnderlineType == FontUnderlineType.None ? UnderlineStyle.None : UnderlineStyle.Single; } set { F.UnderlineType = value == UnderlineStyle.None ? FontUnderlineType.None : FontUnderlineType.Single; } }
+        public bool Strikethrough { get { return false; } set { throw new NotSupportedException("A conditional format holds no strikethrough here."); } }
+        public Color Color
+        {
+            get
+            {
+                var c = F.FontColor;
+                if (c is XSSFColor x && x.RGB != null) return Styles.ToColor(Styles.Argb(x.RGB));
+                if (c is NPOI.HSSF.Util.HSSFColor h) return Styles.ToColor(Styles.Argb(h.RGB));
+                return Color.Black;
+            }
+            set { F.FontColorIndex = (short)Styles.IndexOf(value); }
         }
     }
 }

@@ -105,7 +105,6 @@ namespace SpreadsheetGear
             for (int i = 0; i < S.NumMergedRegions; i++) { var m = S.GetMergedRegion(i); if (m.IsInRange(r, c)) return m; }
             return null;
         }
-        public IRange CurrentRegion => this;
 
         bool Filled(int r, int c) { var x = GetCell(r, c, false); return x != null && x.CellType != CellType.Blank && !(x.CellType == CellType.String && x.StringCellValue.Length == 0); }
         IRange End(int dr, int dc)
@@ -128,9 +127,6 @@ namespace SpreadsheetGear
             return new Rng(WS, r, c, r, c);
         }
         public IRange EndUp => End(-1, 0);
-        public IRange EndDown => End(1, 0);
-        public IRange EndLeft => End(0, -1);
-        public IRange EndRight => End(0, 1);
         public IWorksheet Worksheet => WS;
         public int Row => R1;
         public int Column => C1;

@@ -91,7 +91,6 @@ namespace SpreadsheetGear
             if (CellCount > 1) S.AddMergedRegion(new CellRangeAddress(R1, R2, C1, C2));
         }
         public void UnMerge() { RemoveMerges(R1, C1, R2, C2); }
-        public bool MergeCells { get { return MergedAt(R1, C1) != null; } set { if (value) Merge(); else UnMerge(); } }
 
         // ---- rows, columns
         public bool Hidden
@@ -234,17 +233,8 @@ namespace SpreadsheetGear
 
         // ---- selection
         public void Select() { WS.Select(); WS.Selection = new Rng(WS, R1, C1, R2, C2); }
-        public void Activate() { WS.Select(); var s = WS.Selection; if (s == null || R1 < s.R1 || R1 > s.R2 || C1 < s.C1 || C1 > s.C2) WS.Selection = new Rng(WS, R1, C1, R1, C1); }
 
-        public IRange Offset(int rowOffset, int columnOffset) => new Rng(WS, R1 + rowOffset, C1 + columnOffset, R2 + rowOffset, C2 + columnOffset);
         public IRange Resize(int rowSize, int columnSize) => new Rng(WS, R1, C1, R1 + rowSize - 1, C1 + columnSize - 1);
-        public IRange Intersect(IRange range)
-        {
-            var o = (Rng)range;
-            int r1 = Math.Max(R1, o.R1), c1 = Math.Max(C1, o.C1), r2 = Math.Min(R2, o.R2), c2 = Math.Min(C2, o.C2);
-            return r1 > r2 || c1 > c2 ? null : new Rng(WS, r1, c1, r2, c2);
-        }
-        public IRange Union(IRange range) { var o = (Rng)range; return new Rng(WS, Math.Min(R1, o.R1), Math.Min(C1, o.C1), Math.Max(R2, o.R2), Math.Max(C2, o.C2)); }
         public IRange Find(object what, IRange after, FindLookIn lookIn, LookAt lookAt, SearchOrder searchOrder, SearchDirection searchDirection, bool matchCase)
         {
             string w = Convert.ToString(what, B.Culture) ?? "";
@@ -262,17 +252,6 @@ namespace SpreadsheetGear
                 if (lookAt == LookAt.Whole ? string.Equals(t, w, cmp) : t.IndexOf(w, cmp) >= 0) return new Rng(WS, c.RowIndex, c.ColumnIndex, c.RowIndex, c.ColumnIndex);
             }
             return null;
-        }
-        public string GetAddress(bool rowAbsolute, bool columnAbsolute, ReferenceStyle referenceStyle, bool external, IRange relativeTo)
-        {
-            string a = Address;
-            if (!rowAbsolute || !columnAbsolute)
-            {
-                string cs = columnAbsolute ? "$" : "", rs = rowAbsolute ? "$" : "";
-                a = cs + ColName(C1) + rs + (R1 + 1);
-                if (CellCount > 1) a += ":" + cs + ColName(C2) + rs + (R2 + 1);
-            }
-            return external ? "'" + WS.Name + "'!" + a : a;
         }
         public IEnumerator GetEnumerator()
         {

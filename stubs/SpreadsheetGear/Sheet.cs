@@ -23,7 +23,7 @@ namespace SpreadsheetGear
             get { return S.SheetName; }
             set { int i = B.W.GetSheetIndex(S); if (S.SheetName != value) B.W.SetSheetName(i, value); }
         }
-        public int Index
+        internal int Index
         {
             get { return B.W.GetSheetIndex(S); }
             set { B.W.SetSheetOrder(S.SheetName, value); B.Reorder(); }
@@ -41,22 +41,7 @@ namespace SpreadsheetGear
         public IWorkbookSet WorkbookSet => B.Set;
         public void Delete() { B.Remove(this); }
         public void Select() { B.Activate(this); }
-        public ISheet CopyAfter(ISheet sheet) { return CopyTo(((Worksheet)sheet).B, ((Worksheet)sheet).Index + 1); }
-        public ISheet CopyBefore(ISheet sheet) { return CopyTo(((Worksheet)sheet).B, ((Worksheet)sheet).Index); }
-        Worksheet CopyTo(Workbook target, int index)
-        {
-            var ws = (Worksheet)target.Add();
-            string n = Name;
-            for (int i = 2; target.W.GetSheet(n) != null; i++) n = Name + " (" + i + ")";
-            ws.Name = n;
-            ws.CopyLayoutFrom(this);
-            var ur = (Rng)UsedRange;
-            ur.CopyTo(ws, ur.R1, ur.C1, true);
-            ws.Index = index;
-            return ws;
-        }
         public void MoveAfter(ISheet sheet) { Index = ((Worksheet)sheet).Index + (Index < ((Worksheet)sheet).Index ? 0 : 1); }
-        public void MoveBefore(ISheet sheet) { Index = ((Worksheet)sheet).Index - (Index < ((Worksheet)sheet).Index ? 1 : 0); }
 
         public IRange Cells => new Rng(this, 0, 0, B.MaxRow, B.MaxCol);
         public IRange Range => Cells;
@@ -90,11 +75,6 @@ namespace SpreadsheetGear
         public ITab Tab => this;
         public IWorksheetWindowInfo WindowInfo => this;
         public INames Names => this;
-        public double StandardWidth { get { return S.DefaultColumnWidth; } set { S.DefaultColumnWidth = value; } }
-        public double StandardHeight { get { return S.DefaultRowHeightInPoints; } set { S.DefaultRowHeightInPoints = (float)value; } }
-        public bool ProtectContents => S.Protect;
-        public void Protect(string password) { S.ProtectSheet(password ?? ""); }
-        public void Unprotect(string password) { S.ProtectSheet(null); }
         public IHPageBreaks HPageBreaks => this;
 
         // Column widths, row heights, hidden state and window settings taken over from another sheet.
@@ -132,7 +112,6 @@ namespace SpreadsheetGear
         // IWorksheetWindowInfo
         public bool DisplayGridlines { get { return S.DisplayGridlines; } set { S.DisplayGridlines = value; } }
         public bool DisplayZeros { get { return S.DisplayZeros; } set { S.DisplayZeros = value; } }
-        public bool DisplayHeadings { get { return S.DisplayRowColHeadings; } set { S.DisplayRowColHeadings = value; } }
         public bool DisplayWorkbookTabs { get; set; } = true;
         public bool FreezePanes
         {
@@ -151,8 +130,6 @@ namespace SpreadsheetGear
         }
         public int ScrollColumn { get; set; }
         public int ScrollRow { get; set; }
-        public int SplitRows { get; set; }
-        public int SplitColumns { get; set; }
         public int Zoom { get; set; } = 100;
 
         // INames (sheet scope)
@@ -162,19 +139,8 @@ namespace SpreadsheetGear
         IName INames.Add(string name, string refersTo) => B.AddName(name, refersTo, Index);
         IName INames.Add(string name, string refersTo, ReferenceStyle referenceStyle) => B.AddName(name, refersTo, Index);
 
-        // IHPageBreaks
-        int IHPageBreaks.Count => S.RowBreaks.Length;
-        IHPageBreak IHPageBreaks.this[int index] => new PageBreak(this, S.RowBreaks[index]);
-        public IHPageBreak Add(IRange location) { S.SetRowBreak(((Rng)location).R1 - 1); return new PageBreak(this, ((Rng)location).R1 - 1); }
-        public void Reset() { foreach (int r in S.RowBreaks) S.RemoveRowBreak(r); }
-    }
-
-    internal sealed class PageBreak : IHPageBreak
-    {
-        readonly Worksheet _s; readonly int _row;
-        public PageBreak(Worksheet s, int row) { _s = s; _row = row; }
-        public IRange Location => new Rng(_s, _row + 1, 0, _row + 1, 0);
-        public void Delete() { _s.S.RemoveRowBreak(_row); }
+        // IHPageBreaks: a break above the location's row.
+        public void Add(IRange location) { if (((Rng)location).R1 > 0) S.SetRowBreak(((Rng)location).R1 - 1); }
     }
 
     internal sealed class PageSetup : IPageSetup
@@ -189,8 +155,6 @@ namespace SpreadsheetGear
         public double RightMargin { get { return _s.S.GetMargin(MarginType.RightMargin) * 72; } set { _s.S.SetMargin(MarginType.RightMargin, value / 72); } }
         public double TopMargin { get { return _s.S.GetMargin(MarginType.TopMargin) * 72; } set { _s.S.SetMargin(MarginType.TopMargin, value / 72); } }
         public double BottomMargin { get { return _s.S.GetMargin(MarginType.BottomMargin) * 72; } set { _s.S.SetMargin(MarginType.BottomMargin, value / 72); } }
-        public double HeaderMargin { get { return _s.S.GetMargin(MarginType.HeaderMargin) * 72; } set { _s.S.SetMargin(MarginType.HeaderMargin, value / 72); } }
-        public double FooterMargin { get { return _s.S.GetMargin(MarginType.FooterMargin) * 72; } set { _s.S.SetMargin(MarginType.FooterMargin, value / 72); } }
         public string PrintArea
         {
             get { var a = _s.B.W.GetPrintArea(_s.Index); if (a == null) return ""; int i = a.LastIndexOf('!'); return i >= 0 ? a.Substring(i + 1) : a; }
@@ -207,16 +171,7 @@ namespace SpreadsheetGear
             set { if (string.IsNullOrEmpty(value)) _s.S.RepeatingRows = null; else _s.S.RepeatingRows = CellRangeAddress.ValueOf(Workbook.StripEq(value)); }
         }
         public bool BlackAndWhite { get { return P.NoColor; } set { P.NoColor = value; } }
-        public bool CenterHorizontally { get { return _s.S.HorizontallyCenter; } set { _s.S.HorizontallyCenter = value; } }
-        public bool CenterVertically { get { return _s.S.VerticallyCenter; } set { _s.S.VerticallyCenter = value; } }
-        public bool FitToPages { get { return _s.S.FitToPage; } set { _s.S.FitToPage = value; } }
-        public int FitToPagesWide { get { return P.FitWidth; } set { P.FitWidth = (short)value; } }
-        public int FitToPagesTall { get { return P.FitHeight; } set { P.FitHeight = (short)value; } }
-        public string LeftHeader { get { return _s.S.Header.Left; } set { _s.S.Header.Left = value; } }
-        public string CenterHeader { get { return _s.S.Header.Center; } set { _s.S.Header.Center = value; } }
-        public string RightHeader { get { return _s.S.Header.Right; } set { _s.S.Header.Right = value; } }
         public string LeftFooter { get { return _s.S.Footer.Left; } set { _s.S.Footer.Left = value; } }
         public string CenterFooter { get { return _s.S.Footer.Center; } set { _s.S.Footer.Center = value; } }
-        public string RightFooter { get { return _s.S.Footer.Right; } set { _s.S.Footer.Right = value; } }
     }
 }
