@@ -12,7 +12,7 @@ Namespace ZendariaXEnde
         Private Declare Function DecryptBytes Lib "ZendariaIO.dll" (ByVal PBytesHEXStr As IntPtr, ByVal PBytesHEXPass As IntPtr) As IntPtr
 
 
-        Friend Function GetKeys(key As String) As String
+        Public Function GetKeys(key As String) As String
             If Not loadFile() Then Return Nothing
             Return Marshal.PtrToStringUni(_GetKeys(Marshal.StringToHGlobalUni(key)))
         End Function
