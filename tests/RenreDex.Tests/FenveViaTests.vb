@@ -50,5 +50,7 @@ Public Class FenveViaTests
     Assert.Equal(0, aPublic.HID)
     Assert.False(mThongTinPB.MatchThongTinPB())
     Assert.True(mChecks.CustomerInfo.IsEmpty)
+    Assert.NotEqual("OK", mInternet.RegisterKeyOnline("PC-1", "ANY-KEY"))
+    Assert.False(mInternet.CheckKeyOnline("PC-1"))
   End Sub
 End Class
