@@ -1,0 +1,40 @@
+Imports Xunit
+Imports Zendaria.Zendaria.Compression
+
+Public Class ZendariaCompressionTests
+  <Fact>
+  Public Sub CompressByteWithPasswordRoundTripsAndWrongPasswordFails()
+    Dim data(1999) As Byte
+    Call New Random(7).NextBytes(data)
+    Dim packed As Byte() = CompressFuns.CompressByte(data, "pw1")
+    Assert.Equal(data, CompressFuns.DecompressByte(packed, "pw1"))
+    Dim wrong As Byte() = CompressFuns.DecompressByte(CompressFuns.CompressByte(data, "pw1"), "pw2")
+    Assert.True(wrong Is Nothing OrElse Not wrong.SequenceEqual(data))
+  End Sub
+
+  <Fact>
+  Public Sub EncryptLeavesShortDataAsItIs()
+    Dim small As Byte() = {1, 2, 3, 4}
+    Assert.Same(small, EnCryptFunctions.ZendariaEncrypt(small, "pw"))
+  End Sub
+
+  <Fact>
+  Public Sub CompressStringRoundTrips()
+    Dim s As String = "Đơn giá " & New String("x"c, 500)
+    Assert.Equal(s, CompressFuns.DeCompressString(CompressFuns.CompressString(s, "k"), "k"))
+  End Sub
+
+  <Fact>
+  Public Sub FrmUnRARExtractsEveryFileOfTheArchive()
+    Dim dest As String = IO.Path.Combine(IO.Path.GetTempPath(), "zendaria-unrar-" & Guid.NewGuid().ToString("N"))
+    Dim rar As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(ZendariaCompressionTests).Assembly.Location), "data", "zendaria-two.rar")
+    Dim ok As Boolean
+    Dim t As New Threading.Thread(Sub() ok = mUnRAR.UnRAR(rar, dest))
+    t.SetApartmentState(Threading.ApartmentState.STA)
+    t.IsBackground = True
+    t.Start()
+    Assert.True(t.Join(60000) AndAlso ok)
+    Assert.Equal("hello rar" & vbLf, IO.File.ReadAllText(IO.Path.Combine(dest, "a.txt")))
+    Assert.Equal(220, New IO.FileInfo(IO.Path.Combine(dest, "sub", "b.txt")).Length)
+  End Sub
+End Class
