@@ -31,13 +31,39 @@ Friend Module AppMain
         End Get
     End Property
 
+    Friend ReadOnly Property sp_iDuAn As String
+        Get
+            Return ConstDefinition.sp_iDuAn
+        End Get
+    End Property
+    Friend ReadOnly Property sp_iCongTrinh As String
+        Get
+            Return ConstDefinition.sp_iCongTrinh
+        End Get
+    End Property
+    Friend ReadOnly Property sp_oHangMuc As String
+        Get
+            Return ConstDefinition.sp_oHangMuc
+        End Get
+    End Property
+    Friend ReadOnly Property sp_iHMInfos As String
+        Get
+            Return ConstDefinition.sp_iHMInfos
+        End Get
+    End Property
+    Friend ReadOnly Property sp_oHMInfos As String
+        Get
+            Return ConstDefinition.sp_oHMInfos
+        End Get
+    End Property
+
     ''' <summary>The key that the program's own compressed files go under (as MiraLio's mSystem writes it).</summary>
     Friend BasePassword As String = "COMPRESSION_KEY_PLACEHOLDER"
     ''' <summary>Keys of other programs' project files: none is known here.</summary>
     Friend DAPs() As String = {}
 
     Friend DonGia As New cDonGiaCollection
-    Friend TDVT As New EtaData.cTDVT
+    Friend TDVT As New Global.Zendaria.Zendaria.EtaData.cTDVT
 
     Friend ReadOnly Property MyCultureInfo As Globalization.CultureInfo
         Get

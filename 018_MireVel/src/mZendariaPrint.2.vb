@@ -11,7 +11,7 @@ Public Module mZendariaPrint
     ''' <summary>
     ''' PaperSize takes hundredths of an inch, so 827 by 1169 is 8.27 by 11.69 inches, portrait.
     ''' </summary>
-    Friend PrintPaperSize As New PaperSize("A4", 827, 1169)
+    Friend PrintPaperSize As New Printing.PaperSize("A4", 827, 1169)
     Public IsPrintPreview As Boolean = True
     Public ShowMarginGrids As Boolean = True
     Friend Const ColumnWidthEpsilon As Double = 7.9

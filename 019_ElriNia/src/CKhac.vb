@@ -379,13 +379,13 @@ Public Class cVatTu
     ''' <summary>
     ''' Return Info as A StringHash Object
     ''' </summary>
-    Public Property InfosStringHash As MiraLio.ZendariaData.StringHash
+    Public Property InfosStringHash As MiraLio.EtaData.StringHash
         Get
             ' A new StringHash is built on every read, so changing the returned object does not
             ' change Infos. Assign it back through the setter.
-            Return New MiraLio.ZendariaData.StringHash(Me._Infos)
+            Return New MiraLio.EtaData.StringHash(Me._Infos)
         End Get
-        Set(ByVal Value As MiraLio.ZendariaData.StringHash)
+        Set(ByVal Value As MiraLio.EtaData.StringHash)
             Me._Infos = Value.ToStrX
         End Set
     End Property
@@ -459,10 +459,10 @@ Public Class cVatTu
                            Me._MoreInfo, Me._DMKhac, Me._TenDonGia)
         ' Only Infos that hold at least one key change the cHP's Properties.
         If Not Me._Infos Is Nothing Then
-            Dim SH_Info As MiraLio.ZendariaData.StringHash = Me.InfosStringHash
+            Dim SH_Info As MiraLio.EtaData.StringHash = Me.InfosStringHash
             If SH_Info.Count > 0 Then
-                Dim SH_Properties As MiraLio.ZendariaData.StringHash = tmp.Properties
-                If SH_Properties Is Nothing Then SH_Properties = New MiraLio.ZendariaData.StringHash
+                Dim SH_Properties As MiraLio.EtaData.StringHash = tmp.Properties
+                If SH_Properties Is Nothing Then SH_Properties = New MiraLio.EtaData.StringHash
                 For Each k As String In SH_Info.Keys
                     ' Properties already on the cHP win. An Infos key is added only when the cHP
                     ' does not have it yet.

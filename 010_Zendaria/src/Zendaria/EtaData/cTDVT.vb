@@ -494,7 +494,7 @@ Namespace Zendaria.EtaData
                 Dim NewStr As String = ""
                 For i As Integer = 0 To S1.Length - 1
                     S2 = Split(S1(i), ";")
-                    HPs(i) = Me.GetVT(S2(1), TimTrongDonGiaTruoc, Converts.ToDbl(S2(2), 0), DonGia, TenDG)
+                    HPs(i) = Me.GetVT(S2(1), TimTrongDonGiaTruoc, BrameNix.Converts.ToDbl(S2(2), 0), DonGia, TenDG)
                     '        (                  MSVT,                      KL,   )
                     If HPs(i) Is Nothing Then
                         ' Nếu Có vật tư nào đó không hợp lệ -> xóa định mức đó đi.

@@ -1,3 +1,4 @@
+Imports Zendaria.Zendaria.Compression
 Namespace Zendaria.ZendariaData
 ''' <summary>
 ''' One price-book file (*.dge) of a province, as cDonGiaCollection loads it: unit prices keyed by
