@@ -78,7 +78,7 @@ Public Class cGroupHeader
             Next
             Return True
         Catch ex As Exception
-            EEr.EEr.Report(ex, "cReportHeader.CreateData", "")
+            mEEr.Report(ex, "cReportHeader.CreateData", "")
             Return False
         End Try
     End Function
@@ -92,7 +92,7 @@ Public Class cGroupHeader
             _Data.Rows.Add(Values)
             Return True
         Catch ex As Exception
-            EEr.EEr.Report(ex, "cReportHeader.RowAdd", "")
+            mEEr.Report(ex, "cReportHeader.RowAdd", "")
             Return False
         End Try
     End Function
@@ -199,7 +199,7 @@ NextCR:
             Next
             Return True
         Catch ex As Exception
-            EEr.EEr.Report(ex, "cReportHeader.InitCellsRectangle", "")
+            mEEr.Report(ex, "cReportHeader.InitCellsRectangle", "")
             Return False
         End Try
     End Function
@@ -251,7 +251,7 @@ NextCR:
             Next
 
         Catch ex As Exception
-            EEr.EEr.Report(ex, "cReportHeader.Draw", "")
+            mEEr.Report(ex, "cReportHeader.Draw", "")
         End Try
     End Sub
 End Class

@@ -130,7 +130,7 @@ Friend Class frmPrintPreview
             ' NumericUpDown throws on a value outside Minimum..Maximum, so the scale is clamped
             ' first. For example, a fit scale of 0.42 gives 42, which becomes 50, and ScaleFactor
             ' becomes 0.5.
-            Dim pct As Double = ZendariaMath.mMath.Round(ZendariaPrintPreview1.ScaleFactor * 100, 0)
+            Dim pct As Double = EtaMath.mMath.Round(ZendariaPrintPreview1.ScaleFactor * 100, 0)
             If pct < nud_Adjust.Minimum Then
                 pct = nud_Adjust.Minimum
                 ZendariaPrintPreview1.ScaleFactor = pct / 100
@@ -213,7 +213,7 @@ Friend Class frmPrintPreview
             ' Only printer, collate, copies and range are copied back. Cancelling leaves the
             ' settings untouched.
             frm.prSetting = mZendariaPrint.PrintSettings.ToPrinterSettings
-            If frm.ShowDialog = Windows.Forms.DialogResult.OK Then
+            If frm.ShowDialog = System.Windows.Forms.DialogResult.OK Then
                 With mZendariaPrint.PrintSettings
                     .PrinterName = frm.prSetting.PrinterName
                     .Collate = frm.prSetting.Collate
@@ -292,7 +292,7 @@ Friend Class frmPrintPreview
                 frm.txt_MarginBottom.Text = Converts.FormatDouble(.BottomMargin / 72, 3, True, False)
 
                 ' Exit Sub still runs Finally. Cancelling leaves the page setup unchanged.
-                If frm.ShowDialog <> Windows.Forms.DialogResult.OK Then Exit Sub
+                If frm.ShowDialog <> System.Windows.Forms.DialogResult.OK Then Exit Sub
 
                 .PrintArea = frm.PrintRangeAddr
                 If frm.Landscape Then
@@ -381,7 +381,7 @@ Friend Class frmPrintPreview
     End Sub
 
     Private Sub lb_Adjust_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lb_AdjustPer.MouseDoubleClick, lb_Adjust.MouseDoubleClick
-        If e.Button = Windows.Forms.MouseButtons.Left Then
+        If e.Button = System.Windows.Forms.MouseButtons.Left Then
             ' Resetting to 100 raises ValueChanged, which repaginates.
             nud_Adjust.Value = 100
         End If

@@ -327,7 +327,7 @@ Public Class prSGWorkSheet
                 ' Scales every width so the total fills the print width, both shrinking and
                 ' stretching. Example: a total of 1200 on an 800-wide area gives a ratio of 1.5,
                 ' so a 90 column becomes 60. A ratio that rounds to 1.000 leaves the widths alone.
-                Dim ScaleRatio As Double = MiraLio.ZendariaMath.mMath.Round(TWidth / PrintWidth, 3)
+                Dim ScaleRatio As Double = MiraLio.EtaMath.mMath.Round(TWidth / PrintWidth, 3)
                 If ScaleRatio <> 1 Then
                     For col As Integer = 0 To .Length - 1
                         ' The array is changed in place as well as returned.
