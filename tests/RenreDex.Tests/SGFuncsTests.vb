@@ -54,9 +54,9 @@ Public Class SGFuncsTests
         dst.Worksheets(0).Cells("A1").Value = "old"
         dst.SaveAs(dstFile, FileFormat.OpenXMLWorkbook)
 
-        Assert.True(Zendaria.SG.mSGFuncs.CopySheet("DG", srcFile, dstFile))
-        Assert.True(Zendaria.SG.mSGFuncs.CopySheet("DG", srcFile, dstFile, False))
-        Assert.False(Zendaria.SG.mSGFuncs.CopySheet("Missing", srcFile, dstFile))
+        Assert.True(Global.Zendaria.SG.mSGFuncs.CopySheet("DG", srcFile, dstFile))
+        Assert.True(Global.Zendaria.SG.mSGFuncs.CopySheet("DG", srcFile, dstFile, False))
+        Assert.False(Global.Zendaria.SG.mSGFuncs.CopySheet("Missing", srcFile, dstFile))
 
         Dim back = Factory.GetWorkbook(dstFile)
         Assert.Equal(2, back.Worksheets.Count)
