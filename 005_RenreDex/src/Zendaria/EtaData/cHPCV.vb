@@ -8,7 +8,7 @@ Namespace Zendaria.EtaData
 ''' machines. The saved text form is four groups joined by "§¿", with items inside a group joined by
 ''' "§¶". ToStrX writes this form and the constructor reads it.
 ''' </summary>
-Friend Class cHPCV
+Partial Friend Class cHPCV
     Friend Property VatLieuCs() As cHP()
         Get
             Return _VatLieuCs
@@ -365,7 +365,7 @@ Friend Class cHPCV
 
                 Return rVuas
             Catch ex As Exception
-                EEr.EEr.Report(ex, "cHPCV.CoVua")
+                BrameNix.mEEr.Report(ex, "cHPCV.CoVua")
                 Return Nothing
             End Try
         End Get
@@ -578,7 +578,7 @@ Friend Class cHPCV
 
             Return True
         Catch ex As Exception
-            EEr.EEr.Report(ex, "cHPs.FromMSDM")
+            BrameNix.mEEr.Report(ex, "cHPs.FromMSDM")
             Return False
         End Try
     End Function
@@ -744,7 +744,7 @@ Friend Class cHPCV
 
             Return True
         Catch ex As Exception
-            EEr.EEr.Report(ex, "cHPCV.SetGiaTBs")
+            BrameNix.mEEr.Report(ex, "cHPCV.SetGiaTBs")
             Return False
         End Try
     End Function
@@ -853,7 +853,7 @@ Friend Class cHPCV
 
             Return Re
         Catch ex As Exception
-            EEr.EEr.Report(ex, "cHPs.ToStr")
+            BrameNix.mEEr.Report(ex, "cHPs.ToStr")
             Return ""
         End Try
     End Function
