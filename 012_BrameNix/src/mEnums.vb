@@ -234,40 +234,6 @@ Public Module mEnums
     Can_Duoi
     Can_Tren
     TuyenTinh
-    ' Names the 005 freight sheets (CuocOto, CuocTC) give the same three methods: a menu's
-    ' "interpolate" tick picks TuyenTinh, no tick picks Can_Duoi.
-    CanDuoi = Can_Duoi
-    NoiSuyCanDuoi = Can_Duoi
-    Chon_CanDuoi = Can_Duoi
-    ChonCD = Can_Duoi
-    Arrays = Can_Duoi
-    CungDuong = Can_Duoi
-    GiaTB = Can_Duoi
-    None = Can_Duoi
-    gia_dinh = Can_Duoi
-    TheoVungKhongNoiSuy = Can_Duoi
-    NoiSuyCuLy = Can_Duoi
-    GanDanKhongNoiSuy = Can_Duoi
-    CanTren = Can_Tren
-    NoiSuyCanTren = Can_Tren
-    Chon_CanTren = Can_Tren
-    ChonCT = Can_Tren
-    NoiSuyTuyenTinh = TuyenTinh
-    Sau = TuyenTinh
-    NoiSuy = TuyenTinh
-    Duong = TuyenTinh
-    NoiSuy_ThuVien = TuyenTinh
-    PPTyLe = TuyenTinh
-    LinhHoat = TuyenTinh
-    Chon_TuDong = TuyenTinh
-    Loc_Yeu_Cau = TuyenTinh
-    _1D = TuyenTinh
-    Bong = TuyenTinh
-    tuong_quan = TuyenTinh
-    Lay_NoiSuy = TuyenTinh
-    NoiSuyGiaTrucTiep = TuyenTinh
-    NoiSuyGiaCuoc = TuyenTinh
-    Enum_GiaTriVao_BangPhang = TuyenTinh
   End Enum
 #End Region
 

@@ -353,11 +353,11 @@ Namespace CuocOto
                 If MeLoadOK = False Then Return
                 If AppMain.StartUpOK = False Then Return
                 CMS_Main.Close()
-                ' Checked selects the Sau interpolation method, and unchecked selects Arrays.
+                ' Checked selects linear interpolation (TuyenTinh), and unchecked the lower row (Can_Duoi).
                 If mnu_NoiSuyGiaCuoc.Checked = True Then
-                    PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.Sau
+                    PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
                 Else
-                    PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.Arrays
+                    PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.Can_Duoi
                 End If
                 ' The chosen method is written to Infos so it is kept with the sheet.
                 Infos("PPNoiSuy") = PPNoiSuy.ToString
@@ -377,9 +377,9 @@ Namespace CuocOto
                 If CMS_Main.Visible = False Then Return
                 CMS_Main.Close()
                 If mnu_NoiSuyGiaCuoc.Checked = True Then
-                    PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.Sau
+                    PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
                 Else
-                    PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.Arrays
+                    PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.Can_Duoi
                 End If
                 CalcAll()
                 Draw()

@@ -66,7 +66,7 @@ Partial Public Class cCuocOto_89
             ' it is.
             Select Case Form1.UToolBar1.cb_TinhTP.Text
                 Case "Quảng Bình"
-                    PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.None
+                    PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.Can_Duoi
             End Select
 
             MeLoadOK = True
@@ -284,7 +284,7 @@ Partial Public Class cCuocOto_89
                     .Name = "mnu_NoiSuyGiaCuoc"
                     .CheckOnClick = True
                     ' This is a comparison: the item starts checked only when PPNoiSuy is NoiSuy.
-                    .Checked = PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.NoiSuy
+                    .Checked = PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
                 End With
                 .Items.Add(mnu_NoiSuyGiaCuoc)
 

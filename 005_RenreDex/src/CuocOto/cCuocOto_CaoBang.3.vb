@@ -586,7 +586,7 @@ Partial Public Class cCuocOto_CaoBang
             LoaiDuong = "DuongLoai6"
         End If
         ' Always forces linear interpolation, overwriting any earlier PPNoiSuy choice.
-        PPNoiSuy = PPNoiSuyEnum.noisuytuyentinh
+        PPNoiSuy = PPNoiSuyEnum.TuyenTinh
         Return _BangCuoc.NoiSuy(TongCuLy, LoaiDuong, PPNoiSuy)
     End Function
 

@@ -651,7 +651,7 @@ MyExit:
 		End If
 		' Always one-dimensional interpolation over total distance. This also overwrites the
 		' PPNoiSuy field.
-		PPNoiSuy = PPNoiSuyEnum._1D
+		PPNoiSuy = PPNoiSuyEnum.TuyenTinh
 		Return _BangCuoc.NoiSuy(TongCuLy, LoaiDuong, PPNoiSuy)
 
 	End Function

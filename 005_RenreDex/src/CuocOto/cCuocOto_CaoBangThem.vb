@@ -350,7 +350,7 @@ Partial Public Class cCuocOto_CaoBangThem
     Dim OldHMIndex As Integer = 0
     Private _VLCount As Integer = 0
     Private _DSVLs As New Hashtable
-    Friend PPNoiSuy As BrameNix.mEnums.PPNoiSuyEnum = BrameNix.mEnums.PPNoiSuyEnum.Loc_Yeu_Cau
+    Friend PPNoiSuy As BrameNix.mEnums.PPNoiSuyEnum = BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
     Private _BangCuoc As New Zendaria.EtaData.cNoiSuyCuoc89
     Dim BacHangs As New Hashtable
     Dim BacHangsArr() As String

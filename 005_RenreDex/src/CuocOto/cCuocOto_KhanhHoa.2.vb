@@ -243,7 +243,7 @@ Namespace CuocOto
                     .Items.Add(New ToolStripSeparator)
                     ' The tick starts out matching PPNoiSuy, and CheckOnClick toggles it on each
                     ' click.
-                    mnu_NoiSuyGiaCuoc = New ToolStripMenuItem("Lấy giá cước theo phương pháp nội suy") With {.Name = "mnu_NoiSuyGiaCuoc", .CheckOnClick = True, .Checked = PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.NoiSuy_ThuVien}
+                    mnu_NoiSuyGiaCuoc = New ToolStripMenuItem("Lấy giá cước theo phương pháp nội suy") With {.Name = "mnu_NoiSuyGiaCuoc", .CheckOnClick = True, .Checked = PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh}
                     .Items.Add(mnu_NoiSuyGiaCuoc)
 
                     .Items.Add(New ToolStripSeparator)

@@ -274,11 +274,11 @@ Namespace CuocOto
                 If Not AppMain.StartUpOK Then Return
                 Me.CMS_Main.Close()
                 If mnu_NoiSuyGiaCuoc.Checked Then
-                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.Duong
+                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.TuyenTinh
                 Else
-                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.CungDuong
+                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.Can_Duoi
                 End If
-                ' The enum name, for example "Duong", is stored, so reading it back must parse by
+                ' The enum name, for example "TuyenTinh", is stored, so reading it back must parse by
                 ' name.
                 Infos.Item("PPNoiSuy", "", True) = Me.PPNoiSuy.ToString
 
@@ -299,9 +299,9 @@ Namespace CuocOto
                 ' Unlike the Click handler, this path does not write PPNoiSuy into Infos.
                 Me.CMS_Main.Close()
                 If mnu_NoiSuyGiaCuoc.Checked Then
-                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.Duong
+                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.TuyenTinh
                 Else
-                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.CungDuong
+                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.Can_Duoi
                 End If
                 Me.CalcAll()
                 Me.Draw()

@@ -85,9 +85,9 @@ Partial Public Class cCuocOto_QuangBinh
             _Infos = New MiraLio.EtaData.StringHash("")
             _Infos.Add("CotTongCuoc", "AL")
 
-            ' With None here, the interpolation menu item starts unchecked, because
-            ' _Initialize_CMS checks it only for LinhHoat.
-            PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.None
+            ' With Can_Duoi here, the interpolation menu item starts unchecked, because
+            ' _Initialize_CMS checks it only for TuyenTinh.
+            PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.Can_Duoi
 
             MeLoadOK = True
         Catch ex As Exception
@@ -289,7 +289,7 @@ Partial Public Class cCuocOto_QuangBinh
                     ' CheckOnClick flips the check itself. Its name has no case in
                     ' CMS_Main_ItemClicked, so nothing else runs there.
                     .CheckOnClick = True
-                    .Checked = PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.LinhHoat
+                    .Checked = PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
                 End With
                 .Items.Add(mnu_NoiSuyGiaCuoc)
                 .Items.Add(New ToolStripSeparator)

@@ -375,10 +375,10 @@ Namespace CuocOto
                 If AppMain.StartUpOK = False Then Exit Sub
                 Me.CMS_Main.Close()
                 If mnu_NoiSuyGiaCuoc.Checked Then
-                    ' Checked selects PPTyLe; unchecked selects GiaTB.
-                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.PPTyLe
+                    ' Checked selects TuyenTinh; unchecked selects Can_Duoi.
+                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.TuyenTinh
                 Else
-                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.GiaTB
+                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.Can_Duoi
                 End If
                 ' Storing the method in Infos keeps the choice with the sheet.
                 ' mnu_NoiSuyGiaCuoc_CheckedChanged changes PPNoiSuy without storing it.
@@ -402,9 +402,9 @@ Namespace CuocOto
                 If Me.CMS_Main.Visible = False Then Exit Sub
                 Me.CMS_Main.Close()
                 If mnu_NoiSuyGiaCuoc.Checked Then
-                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.PPTyLe
+                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.TuyenTinh
                 Else
-                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.GiaTB
+                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.Can_Duoi
                 End If
 
                 Me.CalcAll()

@@ -389,15 +389,15 @@ Namespace CuocOto
 
         Friend Property PPNoiSuy() As BrameNix.mEnums.PPNoiSuyEnum
             Get
-                If _Infos Is Nothing Then Return BrameNix.mEnums.PPNoiSuyEnum.Chon_TuDong
-                If _Infos.Count = 0 Then Return BrameNix.mEnums.PPNoiSuyEnum.Chon_TuDong
-                If _Infos.ContainsKey("PPNoiSuy") = False Then Return BrameNix.mEnums.PPNoiSuyEnum.Chon_TuDong
+                If _Infos Is Nothing Then Return BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
+                If _Infos.Count = 0 Then Return BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
+                If _Infos.ContainsKey("PPNoiSuy") = False Then Return BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
                 ' The stored text is matched by its ending, ignoring case. Any other value, or no
-                ' entry at all, means Chon_TuDong.
+                ' entry at all, means TuyenTinh.
                 Dim zVal As String = _Infos.Item("PPNoiSuy", "", True)
-                If zVal.ToLower.EndsWith("can_duoi") Then Return BrameNix.mEnums.PPNoiSuyEnum.Chon_CanDuoi
-                If zVal.ToLower.EndsWith("can_tren") Then Return BrameNix.mEnums.PPNoiSuyEnum.Chon_CanTren
-                Return BrameNix.mEnums.PPNoiSuyEnum.Chon_TuDong
+                If zVal.ToLower.EndsWith("can_duoi") Then Return BrameNix.mEnums.PPNoiSuyEnum.Can_Duoi
+                If zVal.ToLower.EndsWith("can_tren") Then Return BrameNix.mEnums.PPNoiSuyEnum.Can_Tren
+                Return BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
             End Get
             Set(ByVal value As BrameNix.mEnums.PPNoiSuyEnum)
                 If _Infos Is Nothing Then _Infos = New MiraLio.EtaData.StringHash("")

@@ -199,14 +199,14 @@ Namespace Zendaria.EtaData
         ''' </summary>
         Friend Function NoiSuy(ByVal CuLy As Double, _
                                ByVal CotLoaiDuong As String, _
-                               Optional ByVal PPNoiSuy As mEnums.PPNoiSuyEnum = mEnums.PPNoiSuyEnum.CanDuoi) As Double
+                               Optional ByVal PPNoiSuy As mEnums.PPNoiSuyEnum = mEnums.PPNoiSuyEnum.Can_Duoi) As Double
             Try
                 Select Case PPNoiSuy
-                    Case mEnums.PPNoiSuyEnum.CanDuoi
+                    Case mEnums.PPNoiSuyEnum.Can_Duoi
                         Return Me.NoiSuyCanDuoi(CuLy, CotLoaiDuong)
-                    Case mEnums.PPNoiSuyEnum.CanTren
+                    Case mEnums.PPNoiSuyEnum.Can_Tren
                         Return Me.NoiSuyCanTren(CuLy, CotLoaiDuong)
-                    Case mEnums.PPNoiSuyEnum.NoiSuyTuyenTinh
+                    Case mEnums.PPNoiSuyEnum.TuyenTinh
                         Return Me.NoiSuyTuyenTinh(CuLy, CotLoaiDuong)
                 End Select
             Catch ex As Exception
