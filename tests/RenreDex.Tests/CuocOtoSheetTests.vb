@@ -1,0 +1,40 @@
+Imports Xunit
+Imports BrameNix
+Imports RenreDex.CuocOto
+Imports RenreDex.Zendaria.EtaData
+
+Public Class CuocOtoSheetTests
+
+    Private Shared Function Bang() As cNoiSuyCuoc89
+        Dim b As New cNoiSuyCuoc89
+        b.RowAdd("", 1, 10000, 12000, 0, 0, 0, 0, "", 0)
+        b.RowAdd("", 2, 6000, 7000, 0, 0, 0, 0, "", 1)
+        b.RowAdd("", 4, 4000, 5000, 0, 0, 0, 0, "", 2)
+        Return b
+    End Function
+
+    Private Shared Function Value(ByVal Cell As Object) As Double
+        Return Converts.ToDbl(Split(Converts.ToStr(Cell, ""), ConstDefinition.sp_iCell)(0), 0)
+    End Function
+
+    ' Khánh Hòa: a material of 1.5 t per unit goes 2 km on a class 1 road, then 1 km on a class 2
+    ' road. Every leg takes the rate of the whole route (3 km) of its road class.
+    <Fact>
+    Public Sub KhanhHoa_RoutePricedByTotalDistance()
+        Dim s As New cCuocOto_KhanhHoa
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        t.Rows.Add(s.NewRowArr("", "1", "C1", "Cát vàng", "m3", "1.5", "Bậc 1", "1", "", "", "1", "Loại 1", "2", "", _
+                               "", "", "", "", "", "", "", "", "", "", "", "VT", "", "8", "20", "", ""))
+        t.Rows.Add(s.NewRowArr("", "", "", "", "", "", "", "", "", "", "1", "Loại 2", "1", "", _
+                               "", "", "", "", "", "", "", "", "", "", "", "", "", "9", "20", "", ""))
+        s.Data = t
+        s.BangCuoc = Bang()
+        GetType(cCuocOto_KhanhHoa).GetMethod("CalcAll", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(s, Nothing)
+        Assert.Equal(3.0, Converts.ToDbl(t.Rows(0)("TongCuLy"), 0))
+        Assert.Equal(15000.0, Value(t.Rows(0)("CuocSauThue")), 6)
+        Assert.Equal(9000.0, Value(t.Rows(1)("CuocSauThue")), 6)
+        Assert.Equal(24000.0, Value(t.Rows(0)("TongCuoc")), 6)
+    End Sub
+
+End Class
