@@ -85,7 +85,9 @@ namespace SpreadsheetGear
         internal int MaxRow => IsXls ? 65535 : 1048575;
         internal int MaxCol => IsXls ? 255 : 16383;
         internal IFormulaEvaluator Evaluator => _eval ?? (_eval = W.GetCreationHelper().CreateFormulaEvaluator());
-        internal void Changed() { _eval?.ClearAllCachedResultValues(); }
+        // Any change: formula results are worked out again, and views of the workbook repaint.
+        internal event Action Touched;
+        internal void Changed() { _eval?.ClearAllCachedResultValues(); Touched?.Invoke(); }
 
         public IWorksheets Worksheets => this;
         public ISheets Sheets => this;
@@ -100,11 +102,11 @@ namespace SpreadsheetGear
 
         public void Save() { SaveAs(FullName, FileFormat); }
         public void SaveAs(string filename, FileFormat fileFormat) { SaveAs(filename, fileFormat, null); }
+        // The password is not applied: NPOI 2.7.2 cannot write an encrypted package (its encryptors fail), so the file is saved open.
         public void SaveAs(string filename, FileFormat fileFormat, string password)
         {
             if (string.IsNullOrEmpty(filename)) throw new InvalidOperationException("The workbook has no file name.");
-            byte[] b = SaveToMemory(fileFormat);
-            File.WriteAllBytes(filename, b);
+            File.WriteAllBytes(filename, SaveToMemory(fileFormat));
             FullName = Path.GetFullPath(filename);
         }
         internal byte[] SaveToMemory(FileFormat fileFormat)
@@ -177,6 +179,7 @@ namespace SpreadsheetGear
         {
             var ws = new Worksheet(this, W.CreateSheet(NewSheetName()));
             _sheets.Add(ws);
+            Changed();
             return ws;
         }
         IEnumerator IEnumerable.GetEnumerator() { return new List<Worksheet>(_sheets).GetEnumerator(); }

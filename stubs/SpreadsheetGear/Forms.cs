@@ -61,8 +61,16 @@ namespace SpreadsheetGear.Windows.Forms
 
         public IWorkbook ActiveWorkbook
         {
-            get { if (_book == null) { _book = ActiveWorkbookSet.Workbooks.Add(); } return _book; }
-            set { HideEditor(); _book = value; if (value != null) _set = value.WorkbookSet; SyncScroll(); Invalidate(); }
+            get { if (_book == null) ActiveWorkbook = ActiveWorkbookSet.Workbooks.Add(); return _book; }
+            set
+            {
+                HideEditor();
+                if (_book is Workbook old) old.Touched -= Repaint;
+                _book = value;
+                if (value is Workbook b) b.Touched += Repaint;
+                if (value != null) _set = value.WorkbookSet;
+                SyncScroll(); Invalidate();
+            }
         }
         public IWorksheet ActiveWorksheet
         {
@@ -92,7 +100,14 @@ namespace SpreadsheetGear.Windows.Forms
         public IWorkbookWindowInfo ActiveWorkbookWindowInfo => ActiveWorkbook.WindowInfo;
         public string WorkbookSetState { get; set; }
         public void GetLock() { var s = ActiveWorkbookSet; s.GetLock(); _locks.Push(s); }
-        public void ReleaseLock() { if (_locks.Count > 0) _locks.Pop().ReleaseLock(); }
+        public void ReleaseLock() { if (_locks.Count > 0) _locks.Pop().ReleaseLock(); Repaint(); }
+        bool _dirty;
+        void Repaint()
+        {
+            if (_dirty || !IsHandleCreated || IsDisposed) return;
+            _dirty = true;
+            BeginInvoke(new Action(() => { _dirty = false; SyncScroll(); Invalidate(); }));
+        }
 
         // ---- geometry
         static int ColPx(IWorksheet ws, int c) { var r = ws.Cells[0, c].EntireColumn; return r.Hidden ? 0 : Math.Max(0, (int)Math.Round(r.ColumnWidth * 7 + 5)); }

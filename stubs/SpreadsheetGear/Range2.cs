@@ -38,6 +38,7 @@ namespace SpreadsheetGear
                     var k = B.KeyOf(row.IsFormatted ? row.RowStyle : null).Clone(); f(k, r, -1); row.RowStyle = B.StyleFor(k);
                 }
             foreach (var c in All()) { int r = c.RowIndex, cc = c.ColumnIndex; SetStyle(c, k => f(k, r, cc)); }
+            B.Changed();
         }
         internal void Mutate(Action<StyleKey> f) { Mutate((k, r, c) => f(k)); }
 
@@ -89,8 +90,9 @@ namespace SpreadsheetGear
         {
             RemoveMerges(R1, C1, R2, C2);
             if (CellCount > 1) S.AddMergedRegion(new CellRangeAddress(R1, R2, C1, C2));
+            B.Changed();
         }
-        public void UnMerge() { RemoveMerges(R1, C1, R2, C2); }
+        public void UnMerge() { RemoveMerges(R1, C1, R2, C2); B.Changed(); }
 
         // ---- rows, columns
         public bool Hidden
@@ -98,19 +100,20 @@ namespace SpreadsheetGear
             get { return AllRows ? S.IsColumnHidden(C1) : (S.GetRow(R1)?.ZeroHeight ?? false); }
             set
             {
-                if (AllRows) { for (int c = C1; c <= C2; c++) S.SetColumnHidden(c, value); return; }
+                if (AllRows) { for (int c = C1; c <= C2; c++) S.SetColumnHidden(c, value); B.Changed(); return; }
                 for (int r = R1; r <= R2; r++) { if (!value && S.GetRow(r) == null) continue; GetRow(r, true).ZeroHeight = value; }
+                B.Changed();
             }
         }
         public double ColumnWidth
         {
             get { return S.GetColumnWidth(C1) / 256.0; }
-            set { for (int c = C1; c <= C2; c++) S.SetColumnWidth(c, (int)Math.Round(Math.Max(0, Math.Min(255, value)) * 256)); }
+            set { for (int c = C1; c <= C2; c++) S.SetColumnWidth(c, (int)Math.Round(Math.Max(0, Math.Min(255, value)) * 256)); B.Changed(); }
         }
         public double RowHeight
         {
             get { var row = S.GetRow(R1); return row == null ? S.DefaultRowHeightInPoints : row.HeightInPoints; }
-            set { int r2 = AllRows ? Math.Max(S.LastRowNum, R1) : R2; for (int r = R1; r <= r2; r++) GetRow(r, true).HeightInPoints = (float)value; }
+            set { int r2 = AllRows ? Math.Max(S.LastRowNum, R1) : R2; for (int r = R1; r <= r2; r++) GetRow(r, true).HeightInPoints = (float)value; B.Changed(); }
         }
         public double Width { get { double w = 0; for (int c = C1; c <= C2; c++) w += S.GetColumnWidthInPixels(c) * 0.75; return w; } }
         public double Height { get { double h = 0; int r2 = Math.Min(R2, R1 + 65535); for (int r = R1; r <= r2; r++) h += S.GetRow(r)?.HeightInPoints ?? S.DefaultRowHeightInPoints; return h; } }
