@@ -1,0 +1,52 @@
+Imports Xunit
+Imports ElriNia
+
+Public Class ZendariaDataTests
+  <Fact>
+  Public Sub CHPTotalsItsChildrenAndKeepsThemThroughItsText()
+    Dim hp As New cHP("C", "VT1", "", "Vữa", "m3", 1, 0, 0, 0, "VL", "", "", "")
+    Dim a As New cHP("C", "A", "", "Cát", "m3", 2, 100, 50, 0, "VL", "", "", "")
+    a.HSGiaTB = 1.2
+    Dim b As New cHP("C", "B", "", "Xi", "kg", 0.5, 40, 10, 0, "VL", "", "", "")
+    hp.HP = {a, b}
+    Assert.Equal(220.0, hp.GiaGocTH, 6)
+    Assert.Equal(125.0, hp.GiaTBxHSTH, 6)
+    Dim back As New cHP(hp.ToStrX)
+    Assert.Equal(2, back.HP.Length)
+    Assert.Equal("Xi", back.HP(1).TenVT)
+    Assert.Equal(220.0, back.GiaGocTH, 6)
+    Assert.Equal(100.0, back(CType(99, BrameNix.mEnums.GiaEnum)) + back.HP(0)(BrameNix.mEnums.GiaEnum.GiaGoc))
+  End Sub
+
+  <Fact>
+  Public Sub VatTuToHPSpreadsGiaGocAndKeepsTheHPsOwnProperties()
+    Dim sp As String = BrameNix.ConstDefinition.sp_iDataRow
+    Dim infos As New MiraLio.EtaData.StringHash("")
+    infos("MSVT") = "khác"
+    infos("Nguon") = "Mỏ A"
+    Dim vt As New cVatTu(String.Join(sp, {"C", "V01", "", "Cát vàng", "m3", "VL", "120.5", "", infos.ToStrX, "", ""}))
+    Dim hp As cHP = vt.ToHP(3)
+    Assert.Equal(3.0, hp.KL)
+    Assert.Equal(120.5, hp.GiaTB)
+    Assert.Equal(120.5, hp.GiaHT)
+    Assert.Equal("V01", hp.MSVT)
+    Assert.Equal("Mỏ A", hp.Properties("Nguon"))
+    Assert.Null(New cVatTu("").ToHP())
+  End Sub
+
+  <Fact>
+  Public Sub InfoTableReadsBackItsTextAndRefusesLinesWithoutID()
+    Dim t As New Zendaria.Zendaria.ZendariaData.cInfoTable()
+    t.Name = "CT"
+    Assert.False(t.Add("", "", "", "", "x", "", "", "", "", ""))
+    Assert.True(t.Add("N", "1", "C", "TenCT", "Tên", "Nhà A", "S", "", "", ""))
+    Assert.True(t.Add("N", "2", "C", "DiaDiem", "Nơi", "Huế", "S", "", "", ""))
+    Dim back As New Zendaria.Zendaria.ZendariaData.cInfoTable(t.ToStrX)
+    Assert.Equal("CT", back.Name)
+    Assert.Equal(2, back.Count)
+    Assert.Equal("Huế", back("DiaDiem").InfoValue)
+    Assert.Null(back.InfoStr("Khac"))
+    back("Trong") = Nothing
+    Assert.Equal("", back.InfoStr("Trong"))
+  End Sub
+End Class
