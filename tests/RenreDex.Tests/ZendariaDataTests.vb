@@ -36,12 +36,12 @@ Public Class ZendariaDataTests
 
   <Fact>
   Public Sub InfoTableReadsBackItsTextAndRefusesLinesWithoutID()
-    Dim t As New Zendaria.Zendaria.ZendariaData.cInfoTable()
+    Dim t As New Global.Zendaria.Zendaria.ZendariaData.cInfoTable()
     t.Name = "CT"
     Assert.False(t.Add("", "", "", "", "x", "", "", "", "", ""))
     Assert.True(t.Add("N", "1", "C", "TenCT", "Tên", "Nhà A", "S", "", "", ""))
     Assert.True(t.Add("N", "2", "C", "DiaDiem", "Nơi", "Huế", "S", "", "", ""))
-    Dim back As New Zendaria.Zendaria.ZendariaData.cInfoTable(t.ToStrX)
+    Dim back As New Global.Zendaria.Zendaria.ZendariaData.cInfoTable(t.ToStrX)
     Assert.Equal("CT", back.Name)
     Assert.Equal(2, back.Count)
     Assert.Equal("Huế", back("DiaDiem").InfoValue)
