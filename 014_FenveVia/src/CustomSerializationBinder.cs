@@ -30,7 +30,8 @@ namespace FenveVia
             EnumStr = "FenveVia";
             if (assemblyName.Contains(EnumStr))
             {
-                assemblyName = "FenveVia, Version=1.0.0.0, Culture=neutral, PublicKeyToken=null";
+                // FenveVia's serializable classes (SaveObj) are built in this C# half, FenveVia.CSharp.
+                assemblyName = "FenveVia.CSharp, Version=1.0.0.0, Culture=neutral, PublicKeyToken=null";
             }
             EnumStr = "MiraLio";
             if (assemblyName.Contains(EnumStr))

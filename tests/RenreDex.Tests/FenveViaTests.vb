@@ -44,6 +44,12 @@ Public Class FenveViaTests
   End Sub
 
   <Fact>
+  Public Sub SerializationBinderFindsSaveObjUnderTheFenveViaName()
+    Dim b As New CustomSerializationBinder()
+    Assert.Equal(GetType(SaveObj), b.BindToType("FenveVia, Version=1.0.0.3, Culture=neutral, PublicKeyToken=null", "FenveVia.SaveObj"))
+  End Sub
+
+  <Fact>
   Public Sub LicenceCheckRefusesWithoutAKey()
     aPublic.IOMode = aPublic.IOModeEnum.Local
     Assert.NotEqual("OK", mChecks.stcuuuu())
