@@ -35,6 +35,16 @@ Public Class CuocOtoSheetTests
         Assert.Equal(15000.0, Value(t.Rows(0)("CuocSauThue")), 6)
         Assert.Equal(9000.0, Value(t.Rows(1)("CuocSauThue")), 6)
         Assert.Equal(24000.0, Value(t.Rows(0)("TongCuoc")), 6)
+
+        ' "Ẩn vật tư không tính cước": a second material with no route is hidden, the priced one
+        ' and its legs stay.
+        t.Rows.Add(s.NewRowArr("", "2", "X1", "Xi măng", "tấn", "1", "Bậc 1", "1", "", "", "1", "", "", "", _
+                               "", "", "", "", "", "", "", "", "", "", "", "VT", "", "10", "20", "", ""))
+        GetType(cCuocOto_KhanhHoa).GetMethod("CalcAll", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(s, Nothing)
+        GetType(cCuocOto_KhanhHoa).GetMethod("ShowHideVatTuKhongTinhCuoc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(s, New Object() {True})
+        Assert.Equal(0, CInt(t.Select("RowIndex=8")(0)("Height")))
+        Assert.Equal(0, CInt(t.Select("RowIndex=9")(0)("Height")))
+        Assert.Equal(-1, CInt(t.Select("RowIndex=10")(0)("Height")))
     End Sub
 
 End Class
