@@ -130,24 +130,31 @@ namespace SpreadsheetGear
             var oldSheets = new List<Worksheet>(_sheets);
             foreach (var s in oldSheets) nw.CreateSheet(s.S.SheetName);
             var target = new Workbook(Set, nw, _name, f);
+            for (int i = 0; i < old.NumberOfNames; i++)
+            {
+                var n = old.GetNameAt(i);
+                if (n.NameName.StartsWith("_xlnm")) continue;
+                try { var nn = nw.CreateName(); if (n.SheetIndex >= 0) nn.SheetIndex = n.SheetIndex; nn.NameName = n.NameName; nn.RefersToFormula = n.RefersToFormula; } catch { }
+            }
             for (int i = 0; i < oldSheets.Count; i++)
             {
                 var from = oldSheets[i]; var to = target._sheets[i];
                 to.CopyLayoutFrom(from);
+                var pa = old.GetPrintArea(i);
+                if (!string.IsNullOrEmpty(pa)) try { nw.SetPrintArea(i, pa.Substring(pa.LastIndexOf('!') + 1).Replace("$", "")); } catch { }
+                if (old.IsSheetHidden(i) || old.IsSheetVeryHidden(i)) nw.SetSheetHidden(i, old.IsSheetVeryHidden(i) ? NPOI.SS.UserModel.SheetState.VeryHidden : NPOI.SS.UserModel.SheetState.Hidden);
                 var ur = (Rng)from.UsedRange;
                 ur.CopyTo(to, ur.R1, ur.C1, true);
             }
-            for (int i = 0; i < old.NumberOfNames; i++)
-            {
-                var n = old.GetNameAt(i);
-                try { var nn = nw.CreateName(); nn.NameName = n.NameName; if (n.SheetIndex >= 0) nn.SheetIndex = n.SheetIndex; nn.RefersToFormula = n.RefersToFormula; } catch { }
-            }
             nw.SetActiveSheet(old.ActiveSheetIndex);
-            W = nw; FileFormat = f; _eval = null; StyleCache.Clear(); FontCache.Clear();
+            W = nw; FileFormat = f; _eval = null;
+            StyleCache.Clear(); FontCache.Clear(); _keys.Clear();
+            foreach (var kv in target.StyleCache) StyleCache[kv.Key] = kv.Value;
+            foreach (var kv in target.FontCache) FontCache[kv.Key] = kv.Value;
+            foreach (var kv in target._keys) _keys[kv.Key] = kv.Value;
             for (int i = 0; i < oldSheets.Count; i++) oldSheets[i].S = nw.GetSheetAt(i);
         }
 
-        internal Worksheet Wrap(N.ISheet s) { return _sheets.Find(x => x.S == s); }
         internal void Activate(Worksheet ws)
         {
             int i = W.GetSheetIndex(ws.S);

@@ -245,9 +245,17 @@ namespace SpreadsheetGear
             var cells = new List<N.ICell>(Existing());
             if (searchOrder == SearchOrder.ByColumns) cells.Sort((a, b) => a.ColumnIndex != b.ColumnIndex ? a.ColumnIndex.CompareTo(b.ColumnIndex) : a.RowIndex.CompareTo(b.RowIndex));
             if (searchDirection == SearchDirection.Previous) cells.Reverse();
+            // The search starts with the cell that follows "after" (the range's first cell when none is given) and wraps round.
             var af = (Rng)after;
-            int start = 0;
-            if (af != null) { int i = cells.FindIndex(c => c.RowIndex == af.R1 && c.ColumnIndex == af.C1); if (i >= 0) start = i + 1; }
+            int ar = af?.R1 ?? R1, ac = af?.C1 ?? C1;
+            bool byCols = searchOrder == SearchOrder.ByColumns, back = searchDirection == SearchDirection.Previous;
+            Func<N.ICell, bool> isAfter = c =>
+            {
+                int d = byCols ? (c.ColumnIndex != ac ? c.ColumnIndex.CompareTo(ac) : c.RowIndex.CompareTo(ar)) : (c.RowIndex != ar ? c.RowIndex.CompareTo(ar) : c.ColumnIndex.CompareTo(ac));
+                return back ? d < 0 : d > 0;
+            };
+            int start = cells.FindIndex(c => isAfter(c));
+            if (start < 0) start = 0;
             for (int n = 0; n < cells.Count; n++)
             {
                 var c = cells[(start + n) % cells.Count];

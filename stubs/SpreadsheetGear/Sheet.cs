@@ -89,6 +89,12 @@ namespace SpreadsheetGear
                 tr.Height = fr.Height; tr.ZeroHeight = fr.ZeroHeight;
             }
             S.DisplayGridlines = f.S.DisplayGridlines; S.DisplayZeros = f.S.DisplayZeros;
+            var p = f.S.PrintSetup;
+            S.PrintSetup.Landscape = p.Landscape; S.PrintSetup.PaperSize = p.PaperSize; S.PrintSetup.Scale = p.Scale;
+            S.PrintSetup.FitWidth = p.FitWidth; S.PrintSetup.FitHeight = p.FitHeight; S.FitToPage = f.S.FitToPage;
+            foreach (var m in new[] { MarginType.LeftMargin, MarginType.RightMargin, MarginType.TopMargin, MarginType.BottomMargin, MarginType.HeaderMargin, MarginType.FooterMargin }) S.SetMargin(m, f.S.GetMargin(m));
+            var pane = f.S.PaneInformation;
+            if (pane != null && pane.IsFreezePane()) S.CreateFreezePane(pane.VerticalSplitPosition, pane.HorizontalSplitPosition);
             TabColorCopy(f);
         }
         void TabColorCopy(Worksheet f) { if (!f._tab.IsEmpty) Color = f._tab; }
