@@ -32,7 +32,7 @@ namespace SpreadsheetGear
                     var k = B.KeyOf(S.GetColumnStyle(c)).Clone(); f(k, -1, c); S.SetDefaultColumnStyle(c, B.StyleFor(k));
                 }
             else if (AllCols)
-                for (int r = R1; r <= R2 && r <= S.LastRowNum + 1; r++)
+                for (int r = R1, last = RowCount <= 10000 ? R2 : Math.Min(R2, Math.Max(S.LastRowNum + 1, R1)); r <= last; r++)
                 {
                     var row = GetRow(r, true);
                     var k = B.KeyOf(row.IsFormatted ? row.RowStyle : null).Clone(); f(k, r, -1); row.RowStyle = B.StyleFor(k);
@@ -123,14 +123,14 @@ namespace SpreadsheetGear
             else for (int r = R1; r <= Math.Min(R2, S.LastRowNum); r++) { var row = S.GetRow(r); if (row != null) row.Height = -1; }
         }
 
-        // Moves the block of cells [r1..r2, c1..c2] by dr rows and dc columns (values, formulas, formats), clearing where it was.
+        // Moves the block of cells [r1..r2, c1..c2] by dr rows and dc columns (values, formulas as written, formats), clearing where it was.
         void MoveCells(int r1, int c1, int r2, int c2, int dr, int dc)
         {
             var src = new Rng(WS, r1, c1, r2, c2);
             var snap = new List<N.ICell>(src.Existing());
             var data = snap.ConvertAll(c => new CellCopy(this, c));
             foreach (var c in snap) c.Row.RemoveCell(c);
-            foreach (var d in data) d.WriteTo(this, d.Row + dr, d.Col + dc, dr, dc, B == B);
+            foreach (var d in data) d.WriteTo(this, d.Row + dr, d.Col + dc, 0, 0, true);
         }
         public void Insert(InsertShiftDirection shift)
         {
