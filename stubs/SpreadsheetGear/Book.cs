@@ -16,7 +16,7 @@ namespace SpreadsheetGear
     {
         public static IWorkbook GetWorkbook() { return new WorkbookSet(CultureInfo.CurrentCulture).Workbooks.Add(); }
         public static IWorkbook GetWorkbook(string filename) { return GetWorkbook(filename, CultureInfo.CurrentCulture); }
-        public static IWorkbook GetWorkbook(string filename, CultureInfo culture) { return new WorkbookSet(culture).Workbooks.Open(filename); }
+        public static IWorkbook GetWorkbook(string filename, CultureInfo culture) { return new WorkbookSet(culture).Open(filename); }
         public static IWorkbookSet GetWorkbookSet() { return new WorkbookSet(CultureInfo.CurrentCulture); }
         public static IWorkbookSet GetWorkbookSet(CultureInfo culture) { return new WorkbookSet(culture); }
     }
@@ -35,16 +35,13 @@ namespace SpreadsheetGear
         public string DefaultFontName { get; set; } = "Arial";
         public double DefaultFontSize { get; set; } = 10;
 
-        public int Count => Books.Count;
-        public IWorkbook this[int index] => Books[index];
-        public IWorkbook this[string name] => Books.Find(b => string.Equals(b.Name, name, StringComparison.OrdinalIgnoreCase));
         public IWorkbook Add()
         {
             var w = new XSSFWorkbook();
             w.CreateSheet("Sheet1");
             return Adopt(new Workbook(this, w, "Book" + (Books.Count + 1), FileFormat.OpenXMLWorkbook));
         }
-        public IWorkbook Open(string filename)
+        internal IWorkbook Open(string filename)
         {
             byte[] bytes = File.ReadAllBytes(filename);
             var b = (Workbook)OpenFromMemory(bytes);
@@ -95,12 +92,14 @@ namespace SpreadsheetGear
         public ISheet ActiveSheet => ActiveWorksheet;
         public IWorkbookSet WorkbookSet => Set;
         public INames Names => this;
-        public string Name => FullName != null ? Path.GetFileName(FullName) : _name;
-        public string FullName { get; set; }
-        public FileFormat FileFormat { get; private set; }
+        public string Name => _path != null ? Path.GetFileName(_path) : _name;
+        // The file's full path once opened or saved; the book's name before that.
+        public string FullName { get { return _path ?? _name; } set { _path = value; } }
+        string _path;
+        internal FileFormat FileFormat { get; private set; }
         public IWorkbookWindowInfo WindowInfo { get; } = new WorkbookWindowInfo();
 
-        public void Save() { SaveAs(FullName, FileFormat); }
+        public void Save() { SaveAs(_path, FileFormat); }
         public void SaveAs(string filename, FileFormat fileFormat) { SaveAs(filename, fileFormat, null); }
         // The password is not applied: NPOI 2.7.2 cannot write an encrypted package (its encryptors fail), so the file is saved open.
         public void SaveAs(string filename, FileFormat fileFormat, string password)
@@ -192,8 +191,6 @@ namespace SpreadsheetGear
         IEnumerator IEnumerable.GetEnumerator() { return new List<Worksheet>(_sheets).GetEnumerator(); }
 
         // INames (workbook scope)
-        int INames.Count => W.NumberOfNames;
-        IName INames.this[int index] => new NameOf(this, W.GetNameAt(index));
         IName INames.this[string name] { get { var n = W.GetName(name); return n == null ? null : new NameOf(this, n); } }
         IName INames.Add(string name, string refersTo) => AddName(name, refersTo, -1);
         IName INames.Add(string name, string refersTo, ReferenceStyle referenceStyle) => AddName(name, refersTo, -1);

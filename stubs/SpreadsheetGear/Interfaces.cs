@@ -20,11 +20,7 @@ namespace SpreadsheetGear
 
     public interface IWorkbooks
     {
-        int Count { get; }
-        IWorkbook this[int index] { get; }
-        IWorkbook this[string name] { get; }
         IWorkbook Add();
-        IWorkbook Open(string filename);
         IWorkbook OpenFromStream(Stream stream);
     }
 
@@ -38,7 +34,6 @@ namespace SpreadsheetGear
         INames Names { get; }
         string Name { get; }
         string FullName { get; set; }
-        FileFormat FileFormat { get; }
         void Save();
         void SaveAs(string filename, FileFormat fileFormat);
         void SaveAs(string filename, FileFormat fileFormat, string password);
@@ -227,8 +222,6 @@ namespace SpreadsheetGear
 
     public interface INames
     {
-        int Count { get; }
-        IName this[int index] { get; }
         IName this[string name] { get; }
         IName Add(string name, string refersTo);
         IName Add(string name, string refersTo, ReferenceStyle referenceStyle);

@@ -223,7 +223,7 @@ namespace SpreadsheetGear
                 case bool b: c.SetCellValue(b); break;
                 case DateTime d: c.SetCellValue(d.ToOADate()); if (B.KeyOf(c.CellStyle).Format == "General") SetStyle(c, k => k.Format = "m/d/yyyy"); break;
                 case char ch: c.SetCellValue(ch.ToString()); break;
-                case IConvertible n when !(v is Enum) || true:
+                case IConvertible n:
                     try { c.SetCellValue(Convert.ToDouble(n, CultureInfo.InvariantCulture)); } catch { c.SetCellValue(v.ToString()); }
                     break;
                 default: c.SetCellValue(v.ToString()); break;

@@ -139,8 +139,6 @@ namespace SpreadsheetGear
         public int Zoom { get; set; } = 100;
 
         // INames (sheet scope)
-        int INames.Count => System.Linq.Enumerable.Count(B.W.GetAllNames(), n => n.SheetIndex == Index);
-        IName INames.this[int index] => new NameOf(B, System.Linq.Enumerable.ToList(System.Linq.Enumerable.Where(B.W.GetAllNames(), n => n.SheetIndex == Index))[index]);
         IName INames.this[string name] { get { foreach (var n in B.W.GetNames(name)) if (n.SheetIndex == Index) return new NameOf(B, n); return null; } }
         IName INames.Add(string name, string refersTo) => B.AddName(name, refersTo, Index);
         IName INames.Add(string name, string refersTo, ReferenceStyle referenceStyle) => B.AddName(name, refersTo, Index);
