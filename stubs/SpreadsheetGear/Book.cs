@@ -159,6 +159,7 @@ namespace SpreadsheetGear
             int i = W.GetSheetIndex(ws.S);
             W.SetActiveSheet(i);
             W.SetSelectedTab(i);
+            Changed();
         }
         internal void Remove(Worksheet ws)
         {
@@ -168,7 +169,7 @@ namespace SpreadsheetGear
             W.RemoveSheetAt(i);
             Changed();
         }
-        internal void Reorder() { _sheets.Sort((a, b) => W.GetSheetIndex(a.S).CompareTo(W.GetSheetIndex(b.S))); }
+        internal void Reorder() { _sheets.Sort((a, b) => W.GetSheetIndex(a.S).CompareTo(W.GetSheetIndex(b.S))); Changed(); }
 
         string NewSheetName()
         {

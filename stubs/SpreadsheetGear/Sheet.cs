@@ -21,7 +21,7 @@ namespace SpreadsheetGear
         public string Name
         {
             get { return S.SheetName; }
-            set { int i = B.W.GetSheetIndex(S); if (S.SheetName != value) B.W.SetSheetName(i, value); }
+            set { int i = B.W.GetSheetIndex(S); if (S.SheetName != value) { B.W.SetSheetName(i, value); B.Changed(); } }
         }
         internal int Index
         {
@@ -35,6 +35,7 @@ namespace SpreadsheetGear
             {
                 int i = B.W.GetSheetIndex(S);
                 B.W.SetSheetHidden(i, value == SheetVisibility.Visible ? SheetState.Visible : value == SheetVisibility.Hidden ? SheetState.Hidden : SheetState.VeryHidden);
+                B.Changed();
             }
         }
         public IWorkbook Workbook => B;
