@@ -21,7 +21,7 @@ namespace SpreadsheetGear
         public string Name
         {
             get { return S.SheetName; }
-            set { int i = B.W.GetSheetIndex(S); if (S.SheetName != value) B.W.SetSheetName(i, value); }
+            set { int i = B.W.GetSheetIndex(S); if (S.SheetName != value) { B.W.SetSheetName(i, value); B.Changed(); } }
         }
         internal int Index
         {
@@ -35,6 +35,7 @@ namespace SpreadsheetGear
             {
                 int i = B.W.GetSheetIndex(S);
                 B.W.SetSheetHidden(i, value == SheetVisibility.Visible ? SheetState.Visible : value == SheetVisibility.Hidden ? SheetState.Hidden : SheetState.VeryHidden);
+                B.Changed();
             }
         }
         public IWorkbook Workbook => B;
@@ -89,6 +90,12 @@ namespace SpreadsheetGear
                 tr.Height = fr.Height; tr.ZeroHeight = fr.ZeroHeight;
             }
             S.DisplayGridlines = f.S.DisplayGridlines; S.DisplayZeros = f.S.DisplayZeros;
+            var p = f.S.PrintSetup;
+            S.PrintSetup.Landscape = p.Landscape; S.PrintSetup.PaperSize = p.PaperSize; S.PrintSetup.Scale = p.Scale;
+            S.PrintSetup.FitWidth = p.FitWidth; S.PrintSetup.FitHeight = p.FitHeight; S.FitToPage = f.S.FitToPage;
+            foreach (var m in new[] { MarginType.LeftMargin, MarginType.RightMargin, MarginType.TopMargin, MarginType.BottomMargin, MarginType.HeaderMargin, MarginType.FooterMargin }) S.SetMargin(m, f.S.GetMargin(m));
+            var pane = f.S.PaneInformation;
+            if (pane != null && pane.IsFreezePane()) S.CreateFreezePane(pane.VerticalSplitPosition, pane.HorizontalSplitPosition);
             TabColorCopy(f);
         }
         void TabColorCopy(Worksheet f) { if (!f._tab.IsEmpty) Color = f._tab; }
@@ -133,8 +140,6 @@ namespace SpreadsheetGear
         public int Zoom { get; set; } = 100;
 
         // INames (sheet scope)
-        int INames.Count => System.Linq.Enumerable.Count(B.W.GetAllNames(), n => n.SheetIndex == Index);
-        IName INames.this[int index] => new NameOf(B, System.Linq.Enumerable.ToList(System.Linq.Enumerable.Where(B.W.GetAllNames(), n => n.SheetIndex == Index))[index]);
         IName INames.this[string name] { get { foreach (var n in B.W.GetNames(name)) if (n.SheetIndex == Index) return new NameOf(B, n); return null; } }
         IName INames.Add(string name, string refersTo) => B.AddName(name, refersTo, Index);
         IName INames.Add(string name, string refersTo, ReferenceStyle referenceStyle) => B.AddName(name, refersTo, Index);

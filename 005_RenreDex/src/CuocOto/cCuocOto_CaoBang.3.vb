@@ -264,7 +264,7 @@ Partial Public Class cCuocOto_CaoBang
 
 #Region "Define ReFill Data"
 
-    Public Function _FillData() As Boolean Implements Interfaces.iSoltaVex._FillData
+    Public Function _FillData() As Boolean
         If StartUpOK = False Then Return False
         Try
             ToolBar.mToolBar.EnableSaveButton(True)
@@ -519,7 +519,7 @@ Partial Public Class cCuocOto_CaoBang
                 CalcRow(RowIndex + 1)
             End If
 
-            AppMain.CurentHM.GridData_CuocOto = True
+            Dim GridData = AppMain.CurentHM.GridData_CuocOto(True)
 
             RefreshScrollMap()
             Draw()
@@ -586,7 +586,7 @@ Partial Public Class cCuocOto_CaoBang
             LoaiDuong = "DuongLoai6"
         End If
         ' Always forces linear interpolation, overwriting any earlier PPNoiSuy choice.
-        PPNoiSuy = PPNoiSuyEnum.noisuytuyentinh
+        PPNoiSuy = PPNoiSuyEnum.TuyenTinh
         Return _BangCuoc.NoiSuy(TongCuLy, LoaiDuong, PPNoiSuy)
     End Function
 

@@ -9,7 +9,6 @@ Namespace CuocOto
         Inherits cBaseSheet
         Implements iSoltaVex
 
-        Event ToolBar_Item_SelectedIndexChanged As iSoltaVex.ToolBar_Item_SelectedIndexChangedEventHandler Implements iSoltaVex.ToolBar_Item_SelectedIndexChanged
 
         ''' <summary>
         ''' Undo restores DataBefore and redo restores DataAfter. The result is False for any item
@@ -190,7 +189,7 @@ Namespace CuocOto
                 ' total-freight cell of row 4 is zeroed. For BacKan the VAT rate is set to 0.1
                 ' only when it is zero, so a rate the user entered is kept.
                 If s.Contains("CaoBang_QD01_") Then
-                    Dim r As DataRow = get_DataRow(4)
+                    Dim r As DataRow = DataRow(4)
                     If r IsNot Nothing Then
                         r(ColIndex_TongCuoc) = 0
                     End If
@@ -244,7 +243,7 @@ Namespace CuocOto
                     .Items.Add(New ToolStripSeparator)
                     ' The tick starts out matching PPNoiSuy, and CheckOnClick toggles it on each
                     ' click.
-                    mnu_NoiSuyGiaCuoc = New ToolStripMenuItem("Lấy giá cước theo phương pháp nội suy") With {.Name = "mnu_NoiSuyGiaCuoc", .CheckOnClick = True, .Checked = PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.NoiSuy_ThuVien}
+                    mnu_NoiSuyGiaCuoc = New ToolStripMenuItem("Lấy giá cước theo phương pháp nội suy") With {.Name = "mnu_NoiSuyGiaCuoc", .CheckOnClick = True, .Checked = PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh}
                     .Items.Add(mnu_NoiSuyGiaCuoc)
 
                     .Items.Add(New ToolStripSeparator)
@@ -342,7 +341,7 @@ Namespace CuocOto
                     RangeSelected.RowCount = 1
 
                     RefreshScrollMap()
-                    CurentHM.GET_GridData_CuocOto(True)
+                    Dim GridData = CurentHM.GridData_CuocOto(True)
                     Draw()
 
                     _UnRedo.Store(UnRedoItem, MiraLio.EtaDataTable.mDataTable.Clone(_Data))
