@@ -293,7 +293,7 @@ Namespace CuocTC
                         .CheckOnClick = True
                         ' This is a comparison, not an assignment: the item starts checked only
                         ' when PPNoiSuy is NoiSuy.
-                        .Checked = PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.NoiSuy
+                        .Checked = PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
                     End With
                     .Items.Add(mnu_NoiSuyGiaCuoc)
 

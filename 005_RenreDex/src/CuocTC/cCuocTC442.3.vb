@@ -277,9 +277,9 @@ Partial Public Class cCuocTC442
             ' A checked item selects direct price interpolation. An unchecked item selects the
             ' banded mode with no interpolation.
             If mnu_NoiSuyGiaCuoc.Checked = True Then
-                PPNoiSuy = mEnums.PPNoiSuyEnum.NoiSuyGiaTrucTiep
+                PPNoiSuy = mEnums.PPNoiSuyEnum.TuyenTinh
             Else
-                PPNoiSuy = mEnums.PPNoiSuyEnum.TheoVungKhongNoiSuy
+                PPNoiSuy = mEnums.PPNoiSuyEnum.Can_Duoi
             End If
             ' The mode is written to Infos by its enum name.
             Infos.Item("PPNoiSuy") = PPNoiSuy.ToString()
@@ -299,9 +299,9 @@ Partial Public Class cCuocTC442
             If CMS_Main.Visible = False Then Exit Sub
             CMS_Main.Close()
             If mnu_NoiSuyGiaCuoc.Checked = True Then
-                PPNoiSuy = mEnums.PPNoiSuyEnum.NoiSuyGiaTrucTiep
+                PPNoiSuy = mEnums.PPNoiSuyEnum.TuyenTinh
             Else
-                PPNoiSuy = mEnums.PPNoiSuyEnum.TheoVungKhongNoiSuy
+                PPNoiSuy = mEnums.PPNoiSuyEnum.Can_Duoi
             End If
             CalcAll()
             Dim e1 As System.Drawing.Graphics = Nothing

@@ -453,19 +453,19 @@ Partial Public Class cCuocTC442
 #Region "1 Biến Hệ thống - ngoài vùng Hệ thống "
 	Friend Property PPNoiSuy() As mEnums.PPNoiSuyEnum
 		Get
-			' Bong is the default when nothing is stored. The setter writes the enum name, so the
+			' TuyenTinh (interpolation) is the default when nothing is stored. The setter writes the enum name, so the
 			' stored value is matched by its ending, ignoring case.
-			If (_Infos Is Nothing) Then Return mEnums.PPNoiSuyEnum.Bong
-			If (_Infos.Count = 0) Then Return mEnums.PPNoiSuyEnum.Bong
-			If (_Infos.ContainsKey("PPNoiSuy") = False) Then Return mEnums.PPNoiSuyEnum.Bong
+			If (_Infos Is Nothing) Then Return mEnums.PPNoiSuyEnum.TuyenTinh
+			If (_Infos.Count = 0) Then Return mEnums.PPNoiSuyEnum.TuyenTinh
+			If (_Infos.ContainsKey("PPNoiSuy") = False) Then Return mEnums.PPNoiSuyEnum.TuyenTinh
 			Dim PPNS As String = _Infos.Item("PPNoiSuy")
 
 			If (PPNS.ToLower.EndsWith("can_duoi")) Then
-				Return mEnums.PPNoiSuyEnum.CanDuoi
+				Return mEnums.PPNoiSuyEnum.Can_Duoi
 			ElseIf (PPNS.ToLower.EndsWith("can_tren")) Then
-				Return mEnums.PPNoiSuyEnum.CanTren
+				Return mEnums.PPNoiSuyEnum.Can_Tren
 			End If
-			Return mEnums.PPNoiSuyEnum.Bong
+			Return mEnums.PPNoiSuyEnum.TuyenTinh
 		End Get
 
 		Set(ByVal value As BrameNix.mEnums.PPNoiSuyEnum)

@@ -248,49 +248,7 @@ Partial Public Class cCuocTC_1778
             End Try
         End Function
 
-        Private Sub InitTenBangCuoc()
-            Dim DMTenBC As String = ""
-            ' The name saved on the work item takes priority. With no name, the first entry is
-            ' chosen, so the list must not be empty.
-            If AppMain.CurentHM IsNot Nothing Then
-                DMTenBC = AppMain.CurentHM.VL_TenBangCuocTC
-            End If
-            If cb_DSBangCuoc.SelectedIndex = -1 Then
-                If DMTenBC <> "" Then
-                    cb_DSBangCuoc.Text = DMTenBC
-                Else
-                    cb_DSBangCuoc.SelectedIndex = 0
-                End If
-            Else
-                If DMTenBC <> "" Then
-                    ' The comparison ignores case, so the text is reset only when the names really
-                    ' differ.
-                    If cb_DSBangCuoc.Items(cb_DSBangCuoc.SelectedIndex).ToString.ToLower <> DMTenBC.ToLower Then
-                        cb_DSBangCuoc.Text = DMTenBC
-                    End If
-                Else
-                    cb_DSBangCuoc.SelectedIndex = 0
-                End If
-            End If
 
-        End Sub
-
-        Friend Function VLCount() As Integer
-            If _Data Is Nothing Then
-                Return 0
-            Else
-                ' This counts every material line, including extra lines added for the same
-                ' material.
-                Dim DRS() As DataRow = _Data.Select("Nhom='VT'")
-                If DRS Is Nothing Then
-                    Return 0
-                Else
-                    Dim i As Integer = DRS.Length
-                    DRS = Nothing
-                    Return i
-                End If
-            End If
-        End Function
 
         Friend Function DSVLs() As Hashtable
             If _Data Is Nothing Then
@@ -376,8 +334,8 @@ Partial Public Class cCuocTC_1778
                 If _Infos.Count = 0 Then Return PPNoiSuyEnum.TuyenTinh
                 If Not _Infos.ContainsKey("PPNoiSuy") Then Return PPNoiSuyEnum.TuyenTinh
                 Dim TempStr As String = _Infos.Item("PPNoiSuy", "", True)
-                If TempStr.ToLower.EndsWith("can_duoi") Then Return PPNoiSuyEnum.ChonCD
-                If TempStr.ToLower.EndsWith("can_tren") Then Return PPNoiSuyEnum.ChonCT
+                If TempStr.ToLower.EndsWith("can_duoi") Then Return PPNoiSuyEnum.Can_Duoi
+                If TempStr.ToLower.EndsWith("can_tren") Then Return PPNoiSuyEnum.Can_Tren
                 Return PPNoiSuyEnum.TuyenTinh
             End Get
             Set(ByVal value As PPNoiSuyEnum)
@@ -390,14 +348,6 @@ Partial Public Class cCuocTC_1778
             End Set
         End Property
 
-        Friend Property BangCuoc() As cBieuCuocTC_1778
-            Get
-                Return _BangCuoc
-            End Get
-            Set(ByVal value As cBieuCuocTC_1778)
-                _BangCuoc = value
-            End Set
-        End Property
 
         Friend Sub RefreshDanhMucBangCuoc()
             Try

@@ -211,9 +211,9 @@ Namespace CuocTC
                 If AppMain.StartUpOK = False Then Exit Sub
                 CMS_Main.Close()
                 If mnu_NoiSuyGiaCuoc.Checked = True Then
-                    Me.PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.Enum_GiaTriVao_BangPhang
+                    Me.PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
                 Else
-                    Me.PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.GanDanKhongNoiSuy
+                    Me.PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.Can_Duoi
                 End If
                 ' The choice is written into Infos so it is kept with the sheet.
                 Infos.Item("PPNoiSuy", "", True) = Me.PPNoiSuy.ToString
@@ -235,9 +235,9 @@ Namespace CuocTC
                 If CMS_Main.Visible = False Then Exit Sub
                 CMS_Main.Close()
                 If mnu_NoiSuyGiaCuoc.Checked = True Then
-                    Me.PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.Enum_GiaTriVao_BangPhang
+                    Me.PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
                 Else
-                    Me.PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.GanDanKhongNoiSuy
+                    Me.PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.Can_Duoi
                 End If
                 Me.CalcAll()
                 Dim WG As Graphics = Nothing

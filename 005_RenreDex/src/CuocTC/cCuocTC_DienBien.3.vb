@@ -281,9 +281,9 @@ Partial Public Class cCuocTC_DienBien
             CMS_Main.Close()
 
             If mnu_NoiSuyGiaCuoc.Checked Then
-                PPNoiSuy = PPNoiSuyEnum.NoiSuyGiaCuoc
+                PPNoiSuy = PPNoiSuyEnum.TuyenTinh
             Else
-                PPNoiSuy = PPNoiSuyEnum.NoiSuyCuLy
+                PPNoiSuy = PPNoiSuyEnum.Can_Duoi
             End If
             Infos("PPNoiSuy") = PPNoiSuy.ToString
 
@@ -305,9 +305,9 @@ Partial Public Class cCuocTC_DienBien
             CMS_Main.Close()
 
             If mnu_NoiSuyGiaCuoc.Checked Then
-                PPNoiSuy = PPNoiSuyEnum.NoiSuyGiaCuoc
+                PPNoiSuy = PPNoiSuyEnum.TuyenTinh
             Else
-                PPNoiSuy = PPNoiSuyEnum.NoiSuyCuLy
+                PPNoiSuy = PPNoiSuyEnum.Can_Duoi
             End If
             CalcAll()
 

@@ -531,8 +531,8 @@ Namespace CuocTC
                 If _Infos.Count = 0 Then Return PPNoiSuyEnum.TuyenTinh
                 If Not _Infos.ContainsKey("PPNoiSuy") Then Return PPNoiSuyEnum.TuyenTinh
                 Dim TempStr As String = _Infos.Item("PPNoiSuy", "", True)
-                If TempStr.ToLower.EndsWith("can_duoi") Then Return PPNoiSuyEnum.ChonCD
-                If TempStr.ToLower.EndsWith("can_tren") Then Return PPNoiSuyEnum.ChonCT
+                If TempStr.ToLower.EndsWith("can_duoi") Then Return PPNoiSuyEnum.Can_Duoi
+                If TempStr.ToLower.EndsWith("can_tren") Then Return PPNoiSuyEnum.Can_Tren
                 Return PPNoiSuyEnum.TuyenTinh
             End Get
             Set(ByVal value As PPNoiSuyEnum)

@@ -272,7 +272,7 @@ Namespace CuocTC
                     .CheckOnClick = True
                     ' The initial check state follows the current PPNoiSuy. CheckOnClick only
                     ' toggles the check mark itself.
-                    .Checked = (PPNoiSuy = mEnums.PPNoiSuyEnum.Lay_NoiSuy)
+                    .Checked = (PPNoiSuy = mEnums.PPNoiSuyEnum.TuyenTinh)
                 End With
                 CMS_Main.Items.Add(mnu_NoiSuyGiaCuoc)
 

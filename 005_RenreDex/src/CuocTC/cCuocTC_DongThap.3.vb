@@ -281,9 +281,9 @@ Partial Public Class cCuocTC_DongThap
             Me.CMS_Main.Close()
             '-----------------------------------------------------
             If mnu_NoiSuyGiaCuoc.Checked = True Then
-                Me.PPNoiSuy = mEnums.PPNoiSuyEnum.tuong_quan
+                Me.PPNoiSuy = mEnums.PPNoiSuyEnum.TuyenTinh
             Else
-                Me.PPNoiSuy = mEnums.PPNoiSuyEnum.gia_dinh
+                Me.PPNoiSuy = mEnums.PPNoiSuyEnum.Can_Duoi
             End If
             Me.Infos.Item("PPNoiSuy", "", True) = Me.PPNoiSuy.ToString
             Call Me.CalcAll()
@@ -307,9 +307,9 @@ Partial Public Class cCuocTC_DongThap
             Me.CMS_Main.Close()
             '-----------------------------------------------------
             If mnu_NoiSuyGiaCuoc.Checked = True Then
-                Me.PPNoiSuy = mEnums.PPNoiSuyEnum.tuong_quan
+                Me.PPNoiSuy = mEnums.PPNoiSuyEnum.TuyenTinh
             Else
-                Me.PPNoiSuy = mEnums.PPNoiSuyEnum.gia_dinh
+                Me.PPNoiSuy = mEnums.PPNoiSuyEnum.Can_Duoi
             End If
             Call Me.CalcAll()
             '-----------------------------

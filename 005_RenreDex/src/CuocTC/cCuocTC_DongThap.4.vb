@@ -462,15 +462,15 @@ End Function
 
     Friend Property PPNoiSuy As mEnums.PPNoiSuyEnum
         Get
-            If _Infos Is Nothing Then Return mEnums.PPNoiSuyEnum.NoiSuyTuyenTinh
-            If _Infos.Count = 0 Then Return mEnums.PPNoiSuyEnum.NoiSuyTuyenTinh
-            If _Infos.ContainsKey("PPNoiSuy") = False Then Return mEnums.PPNoiSuyEnum.NoiSuyTuyenTinh
+            If _Infos Is Nothing Then Return mEnums.PPNoiSuyEnum.TuyenTinh
+            If _Infos.Count = 0 Then Return mEnums.PPNoiSuyEnum.TuyenTinh
+            If _Infos.ContainsKey("PPNoiSuy") = False Then Return mEnums.PPNoiSuyEnum.TuyenTinh
             Dim s As String = _Infos.Item("PPNoiSuy")
             ' Only values ending in "can_duoi" or "can_tren", in any case, select those methods. A
             ' missing, empty or other value falls back to linear interpolation.
-            If s.ToLower.EndsWith("can_duoi") Then Return mEnums.PPNoiSuyEnum.NoiSuyCanDuoi
-            If s.ToLower.EndsWith("can_tren") Then Return mEnums.PPNoiSuyEnum.NoiSuyCanTren
-            Return mEnums.PPNoiSuyEnum.NoiSuyTuyenTinh
+            If s.ToLower.EndsWith("can_duoi") Then Return mEnums.PPNoiSuyEnum.Can_Duoi
+            If s.ToLower.EndsWith("can_tren") Then Return mEnums.PPNoiSuyEnum.Can_Tren
+            Return mEnums.PPNoiSuyEnum.TuyenTinh
         End Get
         Set(ByVal value As mEnums.PPNoiSuyEnum)
             If _Infos Is Nothing Then _Infos = New EtaData.StringHash("")
