@@ -46,6 +46,8 @@ Public Class GridTinhGiaNC
 
 #Region "Declare With Events"
     Private WS As IWorksheet
+    ''' <summary>Culture the template workbook is opened with; New sets it.</summary>
+    Private ExcelCultureInfo As Globalization.CultureInfo
     ''' <summary>
     ''' Raised as "ThongSoTinhLuong_Changed" with the edited range after any edit below the header
     ''' rows, even when no setting changed.
@@ -54,7 +56,7 @@ Public Class GridTinhGiaNC
 #End Region
 
 #Region "Properties"
-    Public Property Infos As MiraLio.ZendariaData.StringHash
+    Public Property Infos As MiraLio.EtaData.StringHash
 #Region "Thong So - Chi Phi Nhan Cong Truc Tiep"
     Public Property LuongXayLapGoc_LuongTT1() As Double
         Get
@@ -105,7 +107,7 @@ Public Class GridTinhGiaNC
     Public Property LuongXayLapHT_PCKhuVuc() As Double
         Get
             If Infos Is Nothing Then
-                Infos = New MiraLio.ZendariaData.StringHash
+                Infos = New MiraLio.EtaData.StringHash
             End If
             Return Converts.ToDbl(Infos("LuongXayLapHT_PCKhuVuc", 0.3), 0.3)
         End Get
@@ -272,7 +274,7 @@ Public Class GridTinhGiaNC
             .TextInfo.ListSeparator = ";"
         End With
 
-        Infos = New ZendariaData.StringHash("")
+        Infos = New EtaData.StringHash("")
     End Sub
 
     Private Sub GridTinhGiaNC_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -338,7 +340,7 @@ Public Class GridTinhGiaNC
                               ByVal StartRow As Integer, _
                               ByVal NCXayLaps As List(Of cNhanCong), _
                               ByVal NCLaiMays As List(Of cNhanCong), _
-                              ByRef Infos As ZendariaData.StringHash, _
+                              ByRef Infos As EtaData.StringHash, _
                               ByRef GiaTrucTieps As Hashtable) As Boolean
         Return _FilData(WS, StartRow, NCXayLaps, NCLaiMays, Infos, GiaTrucTieps)
     End Function
@@ -347,7 +349,7 @@ Public Class GridTinhGiaNC
                               ByVal StartRow As Integer, _
                               ByVal NCXayLaps As List(Of cNhanCong), _
                               ByVal NCLaiMays As List(Of cNhanCong), _
-                              ByRef Infos As ZendariaData.StringHash, _
+                              ByRef Infos As EtaData.StringHash, _
                               ByRef GiaTrucTieps As Hashtable) As Boolean
         Return TinhGiaNC_NhanHeSo.mTinhGiaNC_NhanHeSo._FillData(WS, StartRow, NCXayLaps, NCLaiMays, Infos, GiaTrucTieps)
     End Function
