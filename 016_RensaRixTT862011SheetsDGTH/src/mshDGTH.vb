@@ -1,7 +1,7 @@
 Imports RensaRix.TT862011.DM
 Imports RensaRix.TT862011.UI
 Imports SpreadsheetGear
-Imports SG = RensaRix.TT862011.SG.mSG
+Imports SG = DalleRa.ExcelIO.SG.mSGFuncs
 
 Module mshDGTH
 
