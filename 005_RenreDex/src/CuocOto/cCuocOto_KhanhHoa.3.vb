@@ -136,9 +136,9 @@ Namespace CuocOto
                         ' The key is MSVT trimmed and upper-cased, then TenVT and DVTinh
                         ' untrimmed, joined by sp_iDataRow. The key built in the dropdown handler
                         ' uses the same form.
-                        RowIDTemp = Trim(ToStr(GetCellValue(DR_temp(i), Me.ColIndex_MSVT, "", False), "").ToUpper)
-                        RowIDTemp &= ConstDefinition.sp_iDataRow & ToStr(GetCellValue(DR_temp(i), Me.ColIndex_TenVT, "", False), "")
-                        RowIDTemp &= ConstDefinition.sp_iDataRow & ToStr(GetCellValue(DR_temp(i), Me.ColIndex_DVTinh, "", False), "")
+                        RowIDTemp = Trim(ToStr(MiraLio.Converts.GetCellValue(DR_temp(i), Me.ColIndex_MSVT, "", False), "").ToUpper)
+                        RowIDTemp &= ConstDefinition.sp_iDataRow & ToStr(MiraLio.Converts.GetCellValue(DR_temp(i), Me.ColIndex_TenVT, "", False), "")
+                        RowIDTemp &= ConstDefinition.sp_iDataRow & ToStr(MiraLio.Converts.GetCellValue(DR_temp(i), Me.ColIndex_DVTinh, "", False), "")
                         If Not htVLs.ContainsKey(RowIDTemp) Then
                             htVLs.Add(RowIDTemp, "")
                         End If
@@ -199,9 +199,9 @@ Namespace CuocOto
                 If VTDR IsNot Nothing Then
                     For i As Integer = 0 To VTDR.Length - 1
                         Dim temp As DataRow = VTDR(i)
-                        VLID = Trim(ToStr(GetCellValue(VTDR(i), Me.ColIndex_MSVT, "", False), "").ToUpper)
-                        VLID &= ConstDefinition.sp_iDataRow & ToStr(GetCellValue(VTDR(i), Me.ColIndex_TenVT, "", False), "")
-                        VLID &= ConstDefinition.sp_iDataRow & ToStr(GetCellValue(VTDR(i), Me.ColIndex_DVTinh, "", False), "")
+                        VLID = Trim(ToStr(MiraLio.Converts.GetCellValue(VTDR(i), Me.ColIndex_MSVT, "", False), "").ToUpper)
+                        VLID &= ConstDefinition.sp_iDataRow & ToStr(MiraLio.Converts.GetCellValue(VTDR(i), Me.ColIndex_TenVT, "", False), "")
+                        VLID &= ConstDefinition.sp_iDataRow & ToStr(MiraLio.Converts.GetCellValue(VTDR(i), Me.ColIndex_DVTinh, "", False), "")
                         If Not htVLs.ContainsKey(VLID) Then
                             htVLs.Add(VLID, "")
                         End If
@@ -274,11 +274,11 @@ Namespace CuocOto
                 If Not AppMain.StartUpOK Then Return
                 Me.CMS_Main.Close()
                 If mnu_NoiSuyGiaCuoc.Checked Then
-                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.Duong
+                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.TuyenTinh
                 Else
-                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.CungDuong
+                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.Can_Duoi
                 End If
-                ' The enum name, for example "Duong", is stored, so reading it back must parse by
+                ' The enum name, for example "TuyenTinh", is stored, so reading it back must parse by
                 ' name.
                 Infos.Item("PPNoiSuy", "", True) = Me.PPNoiSuy.ToString
 
@@ -299,9 +299,9 @@ Namespace CuocOto
                 ' Unlike the Click handler, this path does not write PPNoiSuy into Infos.
                 Me.CMS_Main.Close()
                 If mnu_NoiSuyGiaCuoc.Checked Then
-                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.Duong
+                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.TuyenTinh
                 Else
-                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.CungDuong
+                    Me.PPNoiSuy = mEnums.PPNoiSuyEnum.Can_Duoi
                 End If
                 Me.CalcAll()
                 Me.Draw()
