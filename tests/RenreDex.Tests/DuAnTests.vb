@@ -1,0 +1,45 @@
+Imports RenreDex.Zendaria.EtaData
+Imports RenreDex.Zendaria.WelroVan
+Imports Xunit
+
+' The project data model of 005: out of the test build until AppMain and the data model compile (they wait on
+' the sheets that cGiaiDoan names, see NAMES-core.md).
+Public Class DuAnTests
+
+  <Fact>
+  Public Sub AProjectSavedAndOpenedAgainGivesBackItsWorksItemsAndQuantities()
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "da" & Guid.NewGuid().ToString("N") & ".eta")
+    Dim da As New cDuAn
+    da.CongTrinh.TenCT = "Nhà làm việc"
+    Dim hm As cHangMuc = da.CongTrinh.HangMucs(0)
+    hm.TenHM = "Phần móng"
+    hm.TLData = New cTLData(0)
+    Dim rows() As DataRow = hm.TLData.RowAdd(-1, 2)
+    rows(0)("MSCV") = "AB.11312" : rows(0)("TenCV") = "Đào móng" : rows(0)("DVTinh") = "m3" : rows(0)("KL") = "12.5"
+    Assert.True(da.SaveAs(file))
+    Assert.Equal(file, da.FullName)
+
+    Dim back As New cDuAn
+    Assert.True(back.Open(file))
+    Assert.Equal("Nhà làm việc", back.CongTrinh.TenCT)
+    Assert.Equal(1, back.CongTrinh.HangMucs.Count)
+    Dim hm2 As cHangMuc = back.CongTrinh.HangMucs(0)
+    Assert.Equal("Phần móng", hm2.TenHM)
+    Assert.Equal(2, hm2.TLData.RowCount)
+    Assert.Equal("AB.11312", hm2.TLData(0)("MSCV"))
+    Assert.Equal("12.5", hm2.TLData(0)("KL"))
+    IO.File.Delete(file)
+  End Sub
+
+  <Fact>
+  Public Sub TheQuantityOfARowIsTheProductOfItsFilledDimensionsAndZeroWithoutAny()
+    Dim tl As New cTLData(1)
+    Dim r As DataRow = tl(0)
+    r("SoCK") = "2" : r("Dai") = "3" : r("Rong") = "0" : r("Cao") = "0.5"
+    Dim bieuThuc As String = ""
+    Assert.Equal(3.0, tl.ProductDaiRongCao(r, bieuThuc), 6)
+    Assert.Equal("2*3*0.5", bieuThuc)
+    Assert.Equal(0.0, tl.ProductDaiRongCao(tl.RowAdd()(0)))
+  End Sub
+
+End Class
