@@ -10,6 +10,7 @@ Public Class DuAnTests
   Public Sub AProjectSavedAndOpenedAgainGivesBackItsWorksItemsAndQuantities()
     Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "da" & Guid.NewGuid().ToString("N") & ".eta")
     Dim da As New cDuAn
+    da.CreateDefault()
     da.CongTrinh.TenCT = "Nhà làm việc"
     Dim hm As cHangMuc = da.CongTrinh.HangMucs(0)
     hm.TenHM = "Phần móng"

@@ -19,12 +19,12 @@ Namespace Zendaria.EtaData
         ''' <summary>Path of the project file; "" for a project never saved.</summary>
         Friend FullName As String = ""
         Friend Changed As Boolean = False
-        ''' <summary>True while no project is open (the start screen).</summary>
+        ''' <summary>True for a new project nothing has been entered in yet (the sheets clear it on the first entry).</summary>
         Friend IsEmptyDA As Boolean = True
         Friend TempPathForAutoSave As String = ""
 
+        ''' <summary>No works yet: the main window's start calls CreateDefault, or Open loads a file.</summary>
         Friend Sub New()
-            CreateDefault()
         End Sub
 
         ''' <summary>A new project: works with one item of work, an empty settlement.</summary>
@@ -37,6 +37,7 @@ Namespace Zendaria.EtaData
             QuyetToans = New cQuyetToan
             FullName = ""
             Changed = False
+            IsEmptyDA = True
         End Sub
 
         Friend Function ToStr() As String
