@@ -176,6 +176,23 @@ Friend Module AppMain
         End Try
     End Sub
 
+    ''' <summary>Codes of the fuels whose site prices a stage keeps (cGiaiDoan.GiaNLHT): electricity, petrol, diesel, fuel oil.</summary>
+    Private ReadOnly MaNhienLieus() As String = {"Đ", "X", "D", "M"}
+
+    ''' <summary>Remembers a fuel's site price as the default of new items (saved to the default values when Save).</summary>
+    Friend Sub SetDefaultValue_GiaHTNhienLieu(ByVal MSVT As String, ByVal Gia As Double, Optional ByVal Save As Boolean = False)
+        DefaultValue("GiaHTNhienLieu_" & MSVT.ToUpper, Nothing) = Gia
+        If Save Then SaveDefaultValues()
+    End Sub
+
+    ''' <summary>Gives a new item or stage the remembered default values (the fuel site prices).</summary>
+    Friend Sub SetDefaultValues_ToGD(ByVal GD As cGiaiDoan)
+        For Each ms As String In MaNhienLieus
+            Dim v As Object = DefaultValue("GiaHTNhienLieu_" & ms, Nothing)
+            If v IsNot Nothing Then GD.GiaNLHT(ms) = BrameNix.Converts.ToDbl(v, 0)
+        Next
+    End Sub
+
     ''' <summary>Key of a material row: the given columns joined by sp_iDataRow.</summary>
     Friend Function GetVTKey(ByVal dr As DataRow, ByVal ParamArray Cols() As String) As String
         Dim s As New List(Of String)
