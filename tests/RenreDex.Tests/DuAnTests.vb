@@ -43,4 +43,20 @@ Public Class DuAnTests
     Assert.Equal(0.0, tl.ProductDaiRongCao(tl.RowAdd()(0)))
   End Sub
 
+  <Fact>
+  Public Sub AGroupRunsToTheNextGroupHeaderAndCollapsesAsOne()
+    Dim tl As New cTLData(5)
+    tl(0)("MSCV") = "Ñ" : tl(3)("MSCV") = "Ñ"
+    tl.ResetGroupsLastRow()
+    Assert.Equal("2", tl(0)("DVTinh"))
+    Assert.Equal("4", tl(3)("DVTinh"))
+    Assert.Equal(0, tl.GetParentGroup(2))
+    Assert.Equal(3, tl.GetParentGroup(4))
+    tl.Collapse(1)
+    Assert.Equal(-1, tl(0)("Height"))
+    Assert.Equal(0, tl(3)("Height"))
+    tl.Expand(-1)
+    Assert.Equal(0, tl(0)("Height"))
+  End Sub
+
 End Class

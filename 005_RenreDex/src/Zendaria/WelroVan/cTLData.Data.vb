@@ -175,5 +175,58 @@ Partial Public Class cTLData
         Return added.ToArray
     End Function
 
+    ' Groups: a row whose MSCV is "Ñ" heads a group that runs to the RowIndex kept in its DVTinh; a collapsed
+    ' header (and any hidden row) has Height -1, a shown one 0 or more (as MakeScrollMap and the sheet read them).
+
+    ''' <summary>RowIndex of the group header above (or at) RowIndex whose group reaches RowIndex; -1 if none.</summary>
+    Friend Function GetParentGroup(ByVal RowIndex As Integer) As Integer
+        If _Data Is Nothing Then Return -1
+        Dim heads() As DataRow = _Data.Select("(MSCV='Ñ') AND (RowIndex<=" & RowIndex & ")", "RowIndex DESC")
+        For Each h As DataRow In heads
+            If BrameNix.Converts.ToInt(h("DVTinh"), -1) >= RowIndex Then Return CInt(h("RowIndex"))
+        Next
+        Return -1
+    End Function
+
+    ''' <summary>Collapses the group of RowIndex (the header itself or its parent group); every group for -1.</summary>
+    Friend Sub Collapse(ByVal RowIndex As Integer)
+        For Each h As DataRow In GroupHeaders(RowIndex)
+            h("Height") = -1
+        Next
+    End Sub
+
+    ''' <summary>Shows the row at RowIndex again (a collapsed header or a hidden row); every group header for -1.</summary>
+    Friend Sub Expand(ByVal RowIndex As Integer)
+        If RowIndex = -1 Then
+            For Each h As DataRow In GroupHeaders(-1)
+                h("Height") = 0
+            Next
+            Exit Sub
+        End If
+        Dim r As DataRow = DataRow(RowIndex)
+        If r IsNot Nothing AndAlso BrameNix.Converts.ToInt(r("Height"), 0) < 0 Then r("Height") = 0
+    End Sub
+
+    Private Function GroupHeaders(ByVal RowIndex As Integer) As DataRow()
+        If _Data Is Nothing Then Return New DataRow() {}
+        If RowIndex = -1 Then Return _Data.Select("MSCV='Ñ'")
+        Dim r As DataRow = DataRow(RowIndex)
+        If r IsNot Nothing AndAlso BrameNix.Converts.ToStr(r("MSCV"), "") = "Ñ" Then Return New DataRow() {r}
+        Dim p As Integer = GetParentGroup(RowIndex)
+        If p < 0 Then Return New DataRow() {}
+        Return New DataRow() {DataRow(p)}
+    End Function
+
+    ''' <summary>Sets each group header's last row (DVTinh) to the row before the next header, or the last row.</summary>
+    Friend Sub ResetGroupsLastRow()
+        If _Data Is Nothing Then Exit Sub
+        Dim heads() As DataRow = _Data.Select("MSCV='Ñ'", "RowIndex")
+        Dim last As Integer = LastRowIndex
+        For i As Integer = 0 To heads.Length - 1
+            Dim endRow As Integer = If(i < heads.Length - 1, CInt(heads(i + 1)("RowIndex")) - 1, last)
+            heads(i)("DVTinh") = CStr(endRow)
+        Next
+    End Sub
+
 End Class
 End Namespace
