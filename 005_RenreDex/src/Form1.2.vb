@@ -197,7 +197,7 @@ Partial Public Class Form1
             Dim filter As ImportData.FileFilterEnum = ImportData.FileFilterEnum.DuToan_All
             ' In EtaLAN mode, Open offers only the EtaLAN estimate filter instead of all estimate
             ' types.
-            If mThongTinPB.IOMode = aPublic.IOModeEnum.EtaLAN Then filter = ImportData.FileFilterEnum.DuToan_EtaLAN
+            If aPublic.IOMode = aPublic.IOModeEnum.LAN Then filter = ImportData.FileFilterEnum.DuToan_EtaLAN
             ImportData.Import("", filter)
         Catch ex As Exception
             BrameNix.mEEr.Report(ex, "Form1.mnu_Open_Click", "", Nothing)

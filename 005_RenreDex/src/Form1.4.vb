@@ -500,8 +500,8 @@ Partial Public Class Form1
     Private Sub mnu_TroGiup_DropDownOpening(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_TroGiup.DropDownOpening
         ' The trial registration item appears only in trial mode. The register item is hidden only
         ' under a full licence.
-        mnu_DKDungThu30Ngay.Visible = FenveVia.mThongTinPB.IOMode = FenveVia.aPublic.IOModeEnum.IOTrial
-        mnu_RegisterProduct.Visible = FenveVia.mThongTinPB.IOMode <> FenveVia.aPublic.IOModeEnum.IOFull
+        mnu_DKDungThu30Ngay.Visible = FenveVia.aPublic.IOMode = FenveVia.aPublic.IOModeEnum.Free
+        mnu_RegisterProduct.Visible = FenveVia.aPublic.IOMode <> FenveVia.aPublic.IOModeEnum.Local
     End Sub
 
 End Class

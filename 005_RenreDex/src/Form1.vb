@@ -428,7 +428,7 @@ KiemTraDonGia:
                 IsOpenFileDirect = False
                 NoteDM.mDMSuaDoiNote.DMSuaDoisINF_Load()
 
-                If mThongTinPB.IOMode = FenveVia.aPublic.IOModeEnum.eKCMode AndAlso mChecks.CustomerInfo.IsEmpty Then
+                If aPublic.IOMode = FenveVia.aPublic.IOModeEnum.Local AndAlso mChecks.CustomerInfo.IsEmpty Then
                     ' CheckInfo_KC
                     Dim aFrmLicenseInfo = New frmLicenseInfo
                     aFrmLicenseInfo.ShowDialog(Me)
@@ -445,7 +445,7 @@ KiemTraDonGia:
                     End If
                     AppMain.Settings_ini_Save()
 
-                ElseIf mThongTinPB.IOMode = FenveVia.aPublic.IOModeEnum.eFreeMode Then
+                ElseIf aPublic.IOMode = FenveVia.aPublic.IOModeEnum.Free Then
                     If Settings_ini.ContainsKey("HasKC") AndAlso Settings_ini("HasKC") = "True" Then
                         MsgBox("Bạn đang dùng " + AppName + " - Free (bản miễn phí - bị giới hạn 30 công tác)." + Chr(13) + Chr(10) + "Nếu có khóa cứng bản quyền, bạn vui lòng cắm vào máy tính để sử dụng bản thương mại." + Chr(13) + Chr(10) + "Hoặc Vào menu 'Trợ giúp' chọn 'Đăng ký dùng bản Ultimate Online' để sử dụng Bản quyền miễn phí!", MsgBoxStyle.Information)
                     End If

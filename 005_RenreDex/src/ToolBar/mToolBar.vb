@@ -1,0 +1,33 @@
+' Written for the build (the first commit names ToolBar.mToolBar and declares it nowhere): what the sheets and
+' Form1 call to keep the commands in step with the open project, in its plainest working form.
+Imports System.Windows.Forms
+
+Namespace ToolBar
+    Friend Module mToolBar
+
+        ''' <summary>Lists the last ten projects (MySettings "RecentProject1".."RecentProject10") under File > Recent projects.</summary>
+        Friend Sub RecentProjects_Init()
+            With Form1
+                Dim mnus() As ToolStripMenuItem = {.mnu_Recent1, .mnu_Recent2, .mnu_Recent3, .mnu_Recent4, .mnu_Recent5, .mnu_Recent6, .mnu_Recent7, .mnu_Recent8, .mnu_Recent9, .mnu_Recent10}
+                For i As Integer = 0 To mnus.Length - 1
+                    Dim f As String = MySettings.Item("RecentProject" & (i + 1), "")
+                    mnus(i).Text = f
+                    mnus(i).Visible = f <> ""
+                Next
+            End With
+        End Sub
+
+        ''' <summary>Undo and redo are offered only while the quantities sheet has something to undo or redo.</summary>
+        Friend Sub ResetUndoRedoEnable()
+            With Form1
+                Dim G = .UMainContents1.UHMEditor1.UTienLuong1.GridTL1
+                .mnu_Undo.Enabled = G.UnRedo.CanUndo
+                .mnu_Redo.Enabled = G.UnRedo.CanRedo
+            End With
+        End Sub
+
+        Friend Sub EnableSaveButton(ByVal Enable As Boolean)
+            Form1.mnu_Save.Enabled = Enable
+        End Sub
+    End Module
+End Namespace

@@ -1,0 +1,95 @@
+' Written for the build (the first commit has no uHMEditor): the editor of one item of the project (AppMain.MyHMEditor),
+' in its plainest working form, from what Form1 and the sheets call on it. TabControl_Content holds the item's
+' screens: 0 quantities (UTienLuong1), 1 materials (UVatLieu1), 2 labour (UNhanCong1), 3 machines (UMay1),
+' 4 bid unit prices (UDuThau1), 5 item cost summary (UTHKPHM1), 6 materials summary (UTongHopVT1).
+Imports System.Windows.Forms
+
+Public Class uHMEditor
+    Inherits System.Windows.Forms.UserControl
+
+    Friend WithEvents TabControl_Content As TabControl
+    Friend WithEvents UTienLuong1 As uTienLuong
+    Friend WithEvents UVatLieu1 As uVatLieu
+    Friend WithEvents UNhanCong1 As uNhanCong
+    Friend WithEvents UMay1 As uMay
+    Friend WithEvents UDuThau1 As uDuThau
+    Friend WithEvents UTHKPHM1 As uTHKPHM
+    Friend WithEvents UTongHopVT1 As uTongHopVT
+
+    Private _HM As Zendaria.EtaData.cHangMuc
+
+    Public Sub New()
+        TabControl_Content = New TabControl With {.Dock = DockStyle.Fill, .Alignment = TabAlignment.Bottom}
+        UTienLuong1 = New uTienLuong
+        UVatLieu1 = New uVatLieu
+        UNhanCong1 = New uNhanCong
+        UMay1 = New uMay
+        UDuThau1 = New uDuThau
+        UTHKPHM1 = New uTHKPHM
+        UTongHopVT1 = New uTongHopVT
+        AddPage("Tiên lượng", UTienLuong1)
+        AddPage("Vật liệu", UVatLieu1)
+        AddPage("Nhân công", UNhanCong1)
+        AddPage("Máy thi công", UMay1)
+        AddPage("Đơn giá dự thầu", UDuThau1)
+        AddPage("Tổng hợp kinh phí hạng mục", UTHKPHM1)
+        AddPage("Tổng hợp vật tư", UTongHopVT1)
+        Controls.Add(TabControl_Content)
+    End Sub
+
+    Private Sub AddPage(ByVal Text As String, ByVal c As Control)
+        Dim tp As New TabPage(Text)
+        c.Dock = DockStyle.Fill
+        tp.Controls.Add(c)
+        TabControl_Content.TabPages.Add(tp)
+    End Sub
+
+    ''' <summary>The item on screen; setting it shows that item's quantities.</summary>
+    Friend Property HM() As Zendaria.EtaData.cHangMuc
+        Get
+            Return _HM
+        End Get
+        Set(ByVal value As Zendaria.EtaData.cHangMuc)
+            _HM = value
+            TabControl_Content.SelectedIndex = 0
+            UTienLuong1.GridTL1.Draw()
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Reads the editor's fields back into the item before another item is shown. This editor shows the item
+    ''' only through its sheets, which the item saves itself (cGiaiDoan.GridData_SaveAll): there is no field to read.
+    ''' </summary>
+    Friend Sub GetInfos()
+    End Sub
+
+    ''' <summary>Fills the sheet on screen from the item's data where it has not been filled yet.</summary>
+    Friend Sub FillDataIfNeed()
+        If _HM Is Nothing OrElse _HM.ActiveSheet Is Nothing Then Exit Sub
+        Try
+            _HM.ActiveSheet.FillDataIfNeed()
+        Catch ex As MissingMemberException
+            ' A sheet without FillDataIfNeed fills itself when drawn.
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Analyses the whole item: every screen of the editor is shown in turn, so each fills its sheets from the
+    ''' quantities, then the quantities come back on screen. The progress bar and label, when given, follow it.
+    ''' </summary>
+    Friend Sub PhanTichAll_HangMuc(Optional ByVal ProgChild As ProgressBar = Nothing, Optional ByVal lbChild As Label = Nothing)
+        Dim n As Integer = TabControl_Content.TabCount
+        If ProgChild IsNot Nothing Then
+            ProgChild.Value = 0
+            ProgChild.Maximum = n
+        End If
+        For i As Integer = 1 To n - 1
+            If lbChild IsNot Nothing Then lbChild.Text = TabControl_Content.TabPages(i).Text : lbChild.Refresh()
+            TabControl_Content.SelectedIndex = i
+            Application.DoEvents()
+            If ProgChild IsNot Nothing Then ProgChild.Value = i : ProgChild.Refresh()
+        Next
+        TabControl_Content.SelectedIndex = 0
+        If ProgChild IsNot Nothing Then ProgChild.Value = n
+    End Sub
+End Class
