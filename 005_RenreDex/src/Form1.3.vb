@@ -32,7 +32,7 @@ Partial Public Class Form1
         ' always restarts.
         TimerRealTimeTick.Enabled = False
         Try
-            DateTime.mOwnDateTime.HasNewUpdate()
+            BrameNix.DateTime.mOwnDateTime.HasNewUpdate()
             Note.HasUpdate(Me)
             Note.Flash()
         Catch ex As Exception

@@ -48,7 +48,7 @@ Partial Public Class Form1
             _RefreshTitle()
         End If
         MyBase.WndProc(m)
-        Dim a = ZentaLio.CheckInternetConnection
+        ZentaLio.CheckInternetConnection()
     End Sub
     Friend Sub RefreshTitle()
         _RefreshTitle()
@@ -298,7 +298,7 @@ retry:
                             Dim a = jd.ShowDialog(Me)
                             If a = Windows.Forms.DialogResult.OK Then
                                 If File.Exists(ZentaLio.PathDataTinhTP + "temp_" + nameEngDVF + ".rar") Then
-                                    Zendaria.EtaData.UpdateDonGia.mUpdateDonGia.udddgfrr((ZentaLio.PathDataTinhTP + "temp_" + nameEngDVF + ".rar"), True)
+                                    Zendaria.ZendariaData.UpdateDonGia.mUpdateDonGia.udddgfrr((ZentaLio.PathDataTinhTP + "temp_" + nameEngDVF + ".rar"), True)
                                 End If
                                 Call AppMain.Refresh_cb_TinhTP()
                                 GoTo retry
