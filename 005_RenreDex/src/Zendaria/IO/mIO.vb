@@ -1,46 +1,43 @@
-' Written for the build (the first commit names mIO and declares it nowhere): the program's edition mode and the
-' saving of the open project, in their plainest working form, from the callers (Form1, mInternetMode).
-Imports System.Windows.Forms
-
 Namespace Zendaria.IO
-    Friend Module mIO
 
-        ''' <summary>The edition mode, kept in FenveVia.aPublic (one copy for the whole program).</summary>
-        Friend Property IOMode() As FenveVia.aPublic.IOModeEnum
+    ''' <summary>Saving the open project from the File menu, and the program's input/output mode.</summary>
+    Friend Module mIO
+        ''' <summary>The input/output mode (FenveVia.aPublic.IOMode).</summary>
+        Friend Property IOMode As FenveVia.aPublic.IOModeEnum
             Get
                 Return FenveVia.aPublic.IOMode
             End Get
-            Set(ByVal value As FenveVia.aPublic.IOModeEnum)
+            Set(value As FenveVia.aPublic.IOModeEnum)
                 FenveVia.aPublic.IOMode = value
             End Set
         End Property
 
         ''' <summary>
-        ''' Looks for the licence key again (at start, and when a device is plugged in or out): with a key found
-        ''' the program runs on it (Local) and FenveVia's check reads the edition from it; with none it runs as
-        ''' the free edition.
+        ''' Saves AppMain.DA: in place, or under a name the user picks when SaveAs is True or the project has
+        ''' no file yet. Returns False when the user cancels or the file can't be written.
         ''' </summary>
-        Friend Sub iiiomm()
-            If FenveVia.mChecks.ghuikX() Then
-                IOMode = FenveVia.aPublic.IOModeEnum.Local
-                FenveVia.mChecks.stcuuuu()
-            Else
-                IOMode = FenveVia.aPublic.IOModeEnum.Free
-            End If
-        End Sub
-
-        ''' <summary>Saves the open project (SaveAs: under a name the user picks), then shows its name in the title.</summary>
-        Friend Sub SaveDA(ByVal SaveAs As Boolean)
-            If SaveAs Then
-                Using dlg As New SaveFileDialog
-                    dlg.Filter = "Dự toán (*.eta)|*.eta"
-                    If dlg.ShowDialog() <> DialogResult.OK Then Exit Sub
-                    AppMain.DA.SaveAs(dlg.FileName, False, True, False)
-                End Using
-            Else
-                AppMain.DA.Save()
-            End If
-            Form1.RefreshTitle()
-        End Sub
+        Friend Function SaveDA(ByVal SaveAs As Boolean) As Boolean
+            If Not SaveAs Then Return AppMain.DA.Save() = DialogResult.OK
+            Using dlg As New SaveFileDialog
+                dlg.Filter = "Dự toán (*.eta)|*.eta"
+                dlg.FileName = System.IO.Path.GetFileName(AppMain.DA.FullName)
+                If dlg.ShowDialog() <> DialogResult.OK Then Return False
+                Return AppMain.DA.SaveAs(dlg.FileName, False, True, False)
+            End Using
+        End Function
     End Module
+
+    ''' <summary>System.IO.StreamWriter under the name the files inside namespace Zendaria write (IO.StreamWriter).</summary>
+    Friend Class StreamWriter
+        Inherits System.IO.StreamWriter
+        Friend Sub New(ByVal path As String)
+            MyBase.New(path)
+        End Sub
+    End Class
+
+    ''' <summary>System.IO.MemoryStream under the name the files inside namespace Zendaria write (IO.MemoryStream).</summary>
+    Friend Class MemoryStream
+        Inherits System.IO.MemoryStream
+    End Class
+
 End Namespace
