@@ -27,7 +27,7 @@ Friend Class uTienLuong
             UFormulaBar1.Formular = Formula
         Catch ex As Exception
             ' Errors are reported and swallowed, so a bad cell never breaks selection.
-            EEr.EEr.Report(ex, "GridTL1_RangeSelectionChanged", "")
+            BrameNix.mEEr.Report(ex, "GridTL1_RangeSelectionChanged", "")
         End Try
     End Sub
 #Region "Timf kieems"
