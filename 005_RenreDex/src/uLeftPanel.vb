@@ -104,8 +104,4 @@ Public Class uLeftPanel
         If e.Node Is Nothing Then Exit Sub
         RaiseEvent NodeMouseClick(e.Node.Name, HMIndexOf(e.Node), e)
     End Sub
-
-    Private Sub TreeView1_MouseDoubleClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles TreeView1.MouseDoubleClick
-        OnMouseDoubleClick(e)
-    End Sub
 End Class
