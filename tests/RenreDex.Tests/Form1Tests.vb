@@ -34,7 +34,7 @@ Public Class Form1Tests
   End Sub
 
   <Fact>
-  Public Sub SaveWritesTheProjectThatOpenReadsBack()
+  Public Sub SaveWritesTheProjectThatOpenReadsBackAndListsAsRecent()
     Dim f = Started()
     Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "form1_" & Now.Ticks & ".eta")
     AppMain.MyCT.TenCT = "Nhà A"
@@ -47,6 +47,7 @@ Public Class Form1Tests
     Assert.True(Zendaria.ImportData.ImportData.Import(file, Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All))
     Assert.Equal("Nhà A", AppMain.MyCT.TenCT)
     Assert.Contains(file, f.Text)
+    Assert.Equal(file, f.mnu_Recent1.Text)
     f.Dispose()
   End Sub
 

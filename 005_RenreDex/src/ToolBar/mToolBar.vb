@@ -5,7 +5,10 @@ Imports System.Windows.Forms
 Namespace ToolBar
     Friend Module mToolBar
 
-        ''' <summary>Lists the last ten projects (MySettings "RecentProject1".."RecentProject10") under File > Recent projects.</summary>
+        ''' <summary>
+        ''' Lists the last ten projects opened (MySettings "RecentProject1".."RecentProject10") under File > Recent
+        ''' projects; a click opens that one.
+        ''' </summary>
         Friend Sub RecentProjects_Init()
             With Form1
                 Dim mnus() As ToolStripMenuItem = {.mnu_Recent1, .mnu_Recent2, .mnu_Recent3, .mnu_Recent4, .mnu_Recent5, .mnu_Recent6, .mnu_Recent7, .mnu_Recent8, .mnu_Recent9, .mnu_Recent10}
@@ -13,8 +16,27 @@ Namespace ToolBar
                     Dim f As String = MySettings.Item("RecentProject" & (i + 1), "")
                     mnus(i).Text = f
                     mnus(i).Visible = f <> ""
+                    RemoveHandler mnus(i).Click, AddressOf mnu_Recent_Click
+                    AddHandler mnus(i).Click, AddressOf mnu_Recent_Click
                 Next
             End With
+        End Sub
+
+        Private Sub mnu_Recent_Click(ByVal sender As Object, ByVal e As EventArgs)
+            Zendaria.ImportData.ImportData.Import(CType(sender, ToolStripMenuItem).Text, Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All)
+        End Sub
+
+        ''' <summary>Puts FileName first in the recent projects (once), keeping ten.</summary>
+        Friend Sub RecentProjects_Add(ByVal FileName As String)
+            Dim Files As New List(Of String) From {FileName}
+            For i As Integer = 1 To 10
+                Dim f As String = MySettings.Item("RecentProject" & i, "")
+                If f <> "" AndAlso f.ToLower <> FileName.ToLower Then Files.Add(f)
+            Next
+            For i As Integer = 1 To 10
+                MySettings.Item("RecentProject" & i) = If(i <= Files.Count, Files(i - 1), "")
+            Next
+            RecentProjects_Init()
         End Sub
 
         ''' <summary>Undo and redo are offered only while the quantities sheet has something to undo or redo.</summary>

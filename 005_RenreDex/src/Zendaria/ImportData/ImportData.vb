@@ -82,6 +82,7 @@ Namespace Zendaria.ImportData
                     .UMainContents1.UHMEditor1.UTienLuong1.GridTL1.Draw()
                     .RefreshTitle()
                 End With
+                ToolBar.mToolBar.RecentProjects_Add(FileName)
                 Return True
             Catch ex As Exception
                 BrameNix.mEEr.Report(ex, "ImportData.Import", FileName, Nothing)
