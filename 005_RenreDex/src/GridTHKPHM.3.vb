@@ -86,7 +86,7 @@ Partial Public Class GridTHKPHM
     ''' BeforeRangeSelectionChanged is raised before any check, so it fires even when the move then
     ''' fails and False is returned. Any exception is reported and also gives False.
     ''' </summary>
-    Private Function MoveSelection(Optional ByVal Direction As MiraLio.AppMain.DirectionEnum = AppMain.DirectionEnum.Auto, Optional ByVal RaiseEventBeforeRangeSelectionChanged As Boolean = True) As Boolean
+    Private Function MoveSelection(Optional ByVal Direction As AppMain.DirectionEnum = AppMain.DirectionEnum.Auto, Optional ByVal RaiseEventBeforeRangeSelectionChanged As Boolean = True) As Boolean
         Try
             If RaiseEventBeforeRangeSelectionChanged Then
                 RaiseEvent BeforeRangeSelectionChanged()

@@ -14,8 +14,8 @@ Partial Public Class GridTHKPHM
     Private _IsEditing As Boolean
     Private InSelectCellIntoFormulaMode As Boolean
 
-    Friend Delegate Sub BeforeRangeSelectionChangedEventHandler()
-    Friend Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As System.Data.DataRow, ByVal ColumnIndex As Integer)
+    Public Delegate Sub BeforeRangeSelectionChangedEventHandler()
+    Public Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As System.Data.DataRow, ByVal ColumnIndex As Integer)
 
     Private Function DSMau2ContextMenu(ByRef TSMI As ToolStripMenuItem) As Boolean
         Try

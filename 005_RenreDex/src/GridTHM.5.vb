@@ -26,8 +26,8 @@ Partial Public Class GridTHM
 
     Friend ColIndex_TTCLGiaHT As Integer
 
-    Friend Delegate Sub BeforeRangeSelectionChangedEventHandler()
-    Friend Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As System.Data.DataRow, ByVal RangeSeleted As MiraLio.WelroVan.Range)
+    Public Delegate Sub BeforeRangeSelectionChangedEventHandler()
+    Public Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As System.Data.DataRow, ByVal RangeSeleted As MiraLio.WelroVan.Range)
 
     ''' <summary>
     ''' Each preset sets every checkbox with StartUpOK False, then sets it True before the widths

@@ -215,8 +215,8 @@ Partial Public Class GridTHMQT
     End Function
 
 #Region " CÁC THUỘC TÍNH  "
-    Friend Delegate Sub BeforeRangeSelectionChangedEventHandler()
-    Friend Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal RangeSeleted As Range)
+    Public Delegate Sub BeforeRangeSelectionChangedEventHandler()
+    Public Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal RangeSeleted As Range)
   
     Private Sub mnu_ChiHienVTCoCL_Click(sender As Object, e As EventArgs) Handles mnu_ChiHienVTCoCL.Click
         Me.ChiHienVTCoCL = mnu_ChiHienVTCoCL.Checked

@@ -26,8 +26,8 @@ Partial Public Class GridTHVLQT
 
 #End Region
 
-    Friend Delegate Sub BeforeRangeSelectionChangedEventHandler()
-    Friend Delegate Sub RangeSelectionChangedEventHandler(RangeDescription As String, DR As DataRow, RangeSeleted As MiraLio.WelroVan.Range)
+    Public Delegate Sub BeforeRangeSelectionChangedEventHandler()
+    Public Delegate Sub RangeSelectionChangedEventHandler(RangeDescription As String, DR As DataRow, RangeSeleted As MiraLio.WelroVan.Range)
 
 #Region " --- MENU CÁC BẢNG "
     Private Sub mnu_BangGiaTB_Click(sender As System.Object, e As System.EventArgs) Handles mnu_BangGiaTB.Click

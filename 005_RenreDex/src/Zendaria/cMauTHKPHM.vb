@@ -182,7 +182,7 @@ Namespace Zendaria
                     isPercent = True
                     Formula = Formula.Replace("%", "/100")
                 End If
-                Dim xValue As String = BrameNix.Converts.ToDbl(MiraLio.ZendariaMath.ZendariaMath.EvaluateExpression(Formula, Nothing), 0)
+                Dim xValue As String = BrameNix.Converts.ToDbl(MiraLio.EtaMath.EtaMath.EvaluateExpression(Formula, Nothing), 0)
                 If isPercent Then
                     xValue = (100 * BrameNix.Converts.ToDbl(xValue, 0)) & "%"
                 End If
@@ -337,7 +337,7 @@ Namespace Zendaria
         Public Function Open(Optional ByVal File As String = "") As Boolean
             Try
                 If File = "" Then File = _Path
-                If Not IO.File.Exists(File) Then Return False
+                If Not System.IO.File.Exists(File) Then Return False
                 ' Rates and lines are cleared before reading, so a failed read leaves them empty
                 ' while the name fields keep their old values.
                 _HeSo = New Hashtable
@@ -422,7 +422,7 @@ Namespace Zendaria
             If ParentHM Is Nothing Then Return False
             ' A work item without a property store gets an empty one, then every rate is written
             ' over the item's existing value.
-            If ParentHM.getProperties Is Nothing Then ParentHM.setProperties(New MiraLio.ZendariaData.StringHash(""))
+            If ParentHM.getProperties Is Nothing Then ParentHM.setProperties(New MiraLio.EtaData.StringHash(""))
             Dim HKeys(_HeSo.Count - 1) As String
             _HeSo.Keys.CopyTo(HKeys, 0)
             With ParentHM
