@@ -414,7 +414,7 @@ Partial Public Class GridPTVTQT
                 StartX += Me(i)
                 gr.DrawLine(HeaderGridPen, StartX, 1, StartX, ColumnHeaderHeight - 1)
                 ColHeaderRect = New Rectangle(StartX - Me(i), 0, Me(i), ColumnHeaderHeight)
-                gr.DrawString(Zendaria.Utils.mMath.ABCHex(i), HeaderFont, Brushes.Black, ColHeaderRect, StrFormatMiddleCenter)
+                gr.DrawString(mMath.ABCHex(i), HeaderFont, Brushes.Black, ColHeaderRect, StrFormatMiddleCenter)
             Next
         Catch ex As Exception
             mEEr.Report(ex, "GridGiaVL.Draw")

@@ -3,13 +3,10 @@ Option Explicit On
 
 Imports System.ComponentModel
 
-Partial Public Class GridPTVT
+Partial Public Class GridPTVTQT
     Inherits UserControl
 
     Friend RowHeaderWidth As Integer
-    Public ColWidths As Integer()
-    Private SheetView As MiraLio.cSheetView
-    Public StartColumn As Integer
     Friend TenBangPTVT As String
 
     Friend WithEvents mnu_HienVL As ToolStripMenuItem
