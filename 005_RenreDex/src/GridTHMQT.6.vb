@@ -102,7 +102,7 @@ Partial Public Class GridTHMQT
     ''' </summary>
     Private Sub Label2_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Label2.MouseMove
         Try
-            If e.Button = Windows.Forms.MouseButtons.Left Then
+            If e.Button = System.Windows.Forms.MouseButtons.Left Then
                 Dim yy As Integer = pn_ShowHideColumns.Top + e.Y - AnHienCot_MD.Y
                 Dim xx As Integer = pn_ShowHideColumns.Left + e.X - AnHienCot_MD.X
                 If yy < 0 Then
@@ -227,7 +227,7 @@ Partial Public Class GridTHMQT
     Private Sub DoRangeSelectionChanged()
         Try
             If RangeSelected Is Nothing Then Exit Sub
-            RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", get_DataRow(RangeSelected.RowIndex), RangeSelected)
+            RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", DataRow(RangeSelected.RowIndex), RangeSelected)
         Catch ex As Exception
         End Try
     End Sub

@@ -69,7 +69,7 @@ Partial Public Class GridTHMQT
         End Set
     End Property
 
-    Private ReadOnly Property ColWidth(ByVal index As Integer) As Integer
+    Friend Default ReadOnly Property ColWidth(ByVal index As Integer) As Integer
         Get
             ' A zero width is returned unchanged so a hidden column stays hidden. Any other width
             ' gets cColumn.hightScreen added: with 80 and an addition of 4, the result is 84.
