@@ -90,7 +90,7 @@ Partial Public Class GridTHNC
     End Sub
     Private Sub Label2_MouseMove(sender As Object, e As MouseEventArgs)
         Try
-            If e.Button = Windows.Forms.MouseButtons.Left Then
+            If e.Button = System.Windows.Forms.MouseButtons.Left Then
                 Dim nY As Integer = pn_ShowHideColumns.Top + e.Y - AnHienCot_MD.Y
                 Dim nL As Integer = pn_ShowHideColumns.Left + e.X - AnHienCot_MD.X
                 ' The panel's top is kept between 0 and 20 px above the parent's bottom, so the
