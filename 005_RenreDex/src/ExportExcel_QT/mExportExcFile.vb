@@ -199,16 +199,16 @@ Module mExportExcFile
             Prog.Value = 11
             lb_Status.Text = "Xuất sheet Tính giá máy..."
             lb_Status.Refresh()
-            Write_TinhGiaM(dHMDatas, dWBV)
+            WeltaFen.mExport_TinhGiaM.ExportVatLieu(dHMDatas, dWBV)
             '-----
             Prog.Value = 12
             lb_Status.Text = "Xuất sheet Bù giá ca máy..."
             lb_Status.Refresh()
-            Write_BGCM(dHMDatas, dWBV)
+            wbgcm(dHMDatas, dWBV)
             '-
-            Write_THNL(dHMDatas, dWBV)
+            WeltaFen.mExport_THNL.wthnsxfm(dHMDatas, dWBV)
             '-
-            Write_THTL(dHMDatas, dWBV)
+            WeltaFen.methtklcx.wthtklcx(dHMDatas, dWBV)
             '-
             Prog.Value = 13
             lb_Status.Text = "Xuất sheet Giá máy..."
@@ -248,7 +248,7 @@ Module mExportExcFile
             lb_Status.Text = "Xuất sheet Đơn giá tổng hợp..."
             lb_Status.Refresh()
 
-            Write_DGTH(dHMDatas, dWBV)
+            wdthboB(dHMDatas, dWBV)
             '-
             Prog.Value = 26
             lb_Status.Text = "Xuất sheet Quyết toán PL03a..."
@@ -534,7 +534,7 @@ Module mExportExcFile
                     With WBV
                         If dHeSos.Equals("") = True Then
                         Else
-                            Write_THKPHM(.ActiveWorkbook, dHeSos, iHM)
+                            Write_HSCP(.ActiveWorkbook, dHeSos, iHM)
                         End If
                     End With
                 End If

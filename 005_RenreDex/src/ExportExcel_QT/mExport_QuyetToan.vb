@@ -24,7 +24,7 @@ Namespace ExportExcel_QT
             Catch ex As Exception
             End Try
 
-            Dim const_ As Zendaria.EtaData.cQuyetToan = AppMain.DA.QuyetToans
+            Dim const_ As Zendaria.ZendariaData.cQuyetToan = AppMain.DA.QuyetToans
 
             Dim tmp As String = ""
             ' Collects the zero-based indexes of phases flagged LaHangMucKhaoSat as a semicolon
@@ -117,7 +117,7 @@ Namespace ExportExcel_QT
                 End While
 
                 b = System.Text.Encoding.UTF8.GetBytes(cUnits)
-                b = CompressFuns.CompressByte(b, "YOUR_COMPRESSION_PASSWORD")
+                b = CompressFuns.CompressByte(b, "alkjsgdauhsdvfuga")
                 ' A failed compression aborts after the template copy is already on disk.
                 If b Is Nothing Then
                     Return False
@@ -165,7 +165,7 @@ Namespace ExportExcel_QT
                 Write_QuyetToan_PL03a("GridQTKLHT", HMDatas, WBV)
                 Write_QuyetToan_PL03a("GridQTKLPS", HMDatas, WBV)
             Catch ex As Exception
-                mEEr.Report(ex)
+                mEEr.Report(ex, "mExport_QuyetToan._Export")
             End Try
         End Function
 
@@ -338,7 +338,7 @@ Namespace ExportExcel_QT
                 Next
 
             Catch ex As Exception
-                mEEr.Report(ex)
+                mEEr.Report(ex, "mExport_QuyetToan.Write_QuyetToan_PL03a")
             End Try
         End Function
 #End Region

@@ -24,7 +24,7 @@ Module mExport_QuyetToanTotal
         ' Only sheets named "QT_..." are copied; the writers below expect QT_PL03a and QT_PL08b
         ' among them.
         If s2.Name.StartsWith("QT_") Then
-          CopySheetWB2WB(s2.Name, wbvTemplate.ActiveWorkbook, WBV.ActiveWorkbook, False, True)
+          Global.Zendaria.SG.mSGFuncs.CopySheetWB2WB(s2.Name, wbvTemplate.ActiveWorkbook, WBV.ActiveWorkbook, False, True)
         End If
       Next
       Dim lstData As List(Of String) = _GetQTDataFromDGTH(WBV.ActiveWorkbook.Worksheets("ĐGTH"))

@@ -6,14 +6,14 @@ Namespace SG
     ''' </summary>
     Friend Module mSGFunctions
 
-        Friend Sub SetBorders(ByVal Rng As IRange, Optional ByVal Weight As BorderWeight = BorderWeight.Thin, Optional ByVal Style As LineStyle = LineStyle.Continuous)
+        Friend Sub SetBorders(ByVal Rng As IRange, Optional ByVal BorderWeight As SpreadsheetGear.BorderWeight = SpreadsheetGear.BorderWeight.Thin, Optional ByVal LineStyle As SpreadsheetGear.LineStyle = SpreadsheetGear.LineStyle.Continuous)
             If Rng Is Nothing Then Exit Sub
             For Each i As BordersIndex In New BordersIndex() {BordersIndex.EdgeLeft, BordersIndex.EdgeTop, BordersIndex.EdgeBottom, BordersIndex.EdgeRight, BordersIndex.InsideVertical}
-                Rng.Borders(i).LineStyle = LineStyle.Continuous
-                Rng.Borders(i).Weight = BorderWeight.Thin
+                Rng.Borders(i).LineStyle = SpreadsheetGear.LineStyle.Continuous
+                Rng.Borders(i).Weight = SpreadsheetGear.BorderWeight.Thin
             Next
-            Rng.Borders(BordersIndex.InsideHorizontal).LineStyle = Style
-            Rng.Borders(BordersIndex.InsideHorizontal).Weight = Weight
+            Rng.Borders(BordersIndex.InsideHorizontal).LineStyle = LineStyle
+            Rng.Borders(BordersIndex.InsideHorizontal).Weight = BorderWeight
         End Sub
 
         Friend Sub SetBorders_All(ByVal Rng As IRange)

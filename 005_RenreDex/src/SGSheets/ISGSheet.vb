@@ -14,7 +14,7 @@ Namespace SGSheets
 
         Sub Initialize(ByVal Host As MiraLio.Interfaces.IHost)
         Property WBV() As SpreadsheetGear.Windows.Forms.WorkbookView
-        Property Infos() As MiraLio.ZendariaData.StringHash
+        Property Infos() As MiraLio.EtaData.StringHash
         Function FillData(ByVal oldDataStr As String) As Boolean
         Function ToStrX() As String
 
