@@ -89,7 +89,7 @@ Module mExport_PTVT
                 If Keys.Length = 0 Then Return -1
                 If Keys.Length = 1 Then iIndex = PTVT_Map.Item(Keys(0)) : Return iIndex
                 For i As Integer = 0 To Keys.Length - 1
-                    If Not Zendaria.StringFunctions.StringFunctions.StartsWith(Keys(i), Nhom & sp_iDataRow) Then
+                    If Not StringFunctions.StringFunctions.StartsWith(Keys(i), Nhom & sp_iDataRow) Then
                         ' The placeholder has no separator, so the Filter on sp_iDataRow below
                         ' drops it. Together this turns the substring match above into an exact
                         ' match on the first field.
