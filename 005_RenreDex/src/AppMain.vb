@@ -202,4 +202,19 @@ Friend Module AppMain
         Return String.Join(ConstDefinition.sp_iDataRow, s.ToArray)
     End Function
 
+    ''' <summary>
+    ''' Builds the materials/labour/machines list (CTVT) of the item on screen and of the stage in work again from their
+    ''' quantities (after norms, prices or quantities changed).
+    ''' </summary>
+    Friend Sub TaoCTVT()
+        If CurentHM IsNot Nothing Then
+            CurentHM.CTVT = Nothing
+            Dim ct As cCTVT = CurentHM.CTVT
+        End If
+        If MyGD IsNot Nothing AndAlso MyGD IsNot CurentHM Then
+            MyGD.CTVT = Nothing
+            Dim ct As cCTVT = MyGD.CTVT
+        End If
+    End Sub
+
 End Module
