@@ -28,12 +28,7 @@ Public Class ZendariaCompressionTests
   Public Sub FrmUnRARExtractsEveryFileOfTheArchive()
     Dim dest As String = IO.Path.Combine(IO.Path.GetTempPath(), "zendaria-unrar-" & Guid.NewGuid().ToString("N"))
     Dim rar As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(ZendariaCompressionTests).Assembly.Location), "data", "zendaria-two.rar")
-    Dim ok As Boolean
-    Dim t As New Threading.Thread(Sub() ok = mUnRAR.UnRAR(rar, dest))
-    t.SetApartmentState(Threading.ApartmentState.STA)
-    t.IsBackground = True
-    t.Start()
-    Assert.True(t.Join(60000) AndAlso ok)
+    Assert.True(mUnRAR.UnRAR(rar, dest))
     Assert.Equal("hello rar" & vbLf, IO.File.ReadAllText(IO.Path.Combine(dest, "a.txt")))
     Assert.Equal(220, New IO.FileInfo(IO.Path.Combine(dest, "sub", "b.txt")).Length)
   End Sub
