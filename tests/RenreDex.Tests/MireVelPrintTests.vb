@@ -30,12 +30,18 @@ Public Class MireVelPrintTests
 
   <Fact>
   Public Sub PrintPreviewOpensOnASheet()
-    Dim f As New MireVel.frmPrintPreview
-    f.prPage = New MireVel.prSGWorkSheet(Sheet(120))
-    f.Show()
-    System.Windows.Forms.Application.DoEvents()
-    Assert.True(f.prPage.PageCount > 1)
-    Assert.NotNull(f.prPage.PreView(0))
-    f.Close()
+    Dim shown As MireVel.frmPrintPreview = Nothing
+    Dim tm As New System.Windows.Forms.Timer With {.Interval = 300}
+    AddHandler tm.Tick,
+      Sub()
+        For Each f As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms
+          If TypeOf f Is MireVel.frmPrintPreview AndAlso f.Visible AndAlso f.Modal Then shown = f : f.Close() : Exit For
+        Next
+      End Sub
+    tm.Start()
+    Assert.True(MireVel.mZendariaPrint.ShowPreview(Sheet(120)))
+    tm.Stop()
+    Assert.NotNull(shown)
+    Assert.True(shown.prPage.PageCount > 1)
   End Sub
 End Class
