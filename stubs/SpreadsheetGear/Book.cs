@@ -16,7 +16,7 @@ namespace SpreadsheetGear
     {
         public static IWorkbook GetWorkbook() { return new WorkbookSet(CultureInfo.CurrentCulture).Workbooks.Add(); }
         public static IWorkbook GetWorkbook(string filename) { return GetWorkbook(filename, CultureInfo.CurrentCulture); }
-        public static IWorkbook GetWorkbook(string filename, CultureInfo culture) { return new WorkbookSet(culture).Workbooks.Open(filename); }
+        public static IWorkbook GetWorkbook(string filename, CultureInfo culture) { return new WorkbookSet(culture).Open(filename); }
         public static IWorkbookSet GetWorkbookSet() { return new WorkbookSet(CultureInfo.CurrentCulture); }
         public static IWorkbookSet GetWorkbookSet(CultureInfo culture) { return new WorkbookSet(culture); }
     }
@@ -35,16 +35,13 @@ namespace SpreadsheetGear
         public string DefaultFontName { get; set; } = "Arial";
         public double DefaultFontSize { get; set; } = 10;
 
-        public int Count => Books.Count;
-        public IWorkbook this[int index] => Books[index];
-        public IWorkbook this[string name] => Books.Find(b => string.Equals(b.Name, name, StringComparison.OrdinalIgnoreCase));
         public IWorkbook Add()
         {
             var w = new XSSFWorkbook();
             w.CreateSheet("Sheet1");
             return Adopt(new Workbook(this, w, "Book" + (Books.Count + 1), FileFormat.OpenXMLWorkbook));
         }
-        public IWorkbook Open(string filename)
+        internal IWorkbook Open(string filename)
         {
             byte[] bytes = File.ReadAllBytes(filename);
             var b = (Workbook)OpenFromMemory(bytes);
@@ -85,7 +82,9 @@ namespace SpreadsheetGear
         internal int MaxRow => IsXls ? 65535 : 1048575;
         internal int MaxCol => IsXls ? 255 : 16383;
         internal IFormulaEvaluator Evaluator => _eval ?? (_eval = W.GetCreationHelper().CreateFormulaEvaluator());
-        internal void Changed() { _eval?.ClearAllCachedResultValues(); }
+        // Any change: formula results are worked out again, and views of the workbook repaint.
+        internal event Action Touched;
+        internal void Changed() { _eval?.ClearAllCachedResultValues(); Touched?.Invoke(); }
 
         public IWorksheets Worksheets => this;
         public ISheets Sheets => this;
@@ -93,18 +92,20 @@ namespace SpreadsheetGear
         public ISheet ActiveSheet => ActiveWorksheet;
         public IWorkbookSet WorkbookSet => Set;
         public INames Names => this;
-        public string Name => FullName != null ? Path.GetFileName(FullName) : _name;
-        public string FullName { get; set; }
-        public FileFormat FileFormat { get; private set; }
+        public string Name => _path != null ? Path.GetFileName(_path) : _name;
+        // The file's full path once opened or saved; the book's name before that.
+        public string FullName { get { return _path ?? _name; } set { _path = value; } }
+        string _path;
+        internal FileFormat FileFormat { get; private set; }
         public IWorkbookWindowInfo WindowInfo { get; } = new WorkbookWindowInfo();
 
-        public void Save() { SaveAs(FullName, FileFormat); }
+        public void Save() { SaveAs(_path, FileFormat); }
         public void SaveAs(string filename, FileFormat fileFormat) { SaveAs(filename, fileFormat, null); }
+        // The password is not applied: NPOI 2.7.2 cannot write an encrypted package (its encryptors fail), so the file is saved open.
         public void SaveAs(string filename, FileFormat fileFormat, string password)
         {
             if (string.IsNullOrEmpty(filename)) throw new InvalidOperationException("The workbook has no file name.");
-            byte[] b = SaveToMemory(fileFormat);
-            File.WriteAllBytes(filename, b);
+            File.WriteAllBytes(filename, SaveToMemory(fileFormat));
             FullName = Path.GetFullPath(filename);
         }
         internal byte[] SaveToMemory(FileFormat fileFormat)
@@ -128,29 +129,37 @@ namespace SpreadsheetGear
             var oldSheets = new List<Worksheet>(_sheets);
             foreach (var s in oldSheets) nw.CreateSheet(s.S.SheetName);
             var target = new Workbook(Set, nw, _name, f);
+            for (int i = 0; i < old.NumberOfNames; i++)
+            {
+                var n = old.GetNameAt(i);
+                if (n.NameName.StartsWith("_xlnm")) continue;
+                try { var nn = nw.CreateName(); if (n.SheetIndex >= 0) nn.SheetIndex = n.SheetIndex; nn.NameName = n.NameName; nn.RefersToFormula = n.RefersToFormula; } catch { }
+            }
             for (int i = 0; i < oldSheets.Count; i++)
             {
                 var from = oldSheets[i]; var to = target._sheets[i];
                 to.CopyLayoutFrom(from);
+                var pa = old.GetPrintArea(i);
+                if (!string.IsNullOrEmpty(pa)) try { nw.SetPrintArea(i, pa.Substring(pa.LastIndexOf('!') + 1).Replace("$", "")); } catch { }
+                if (old.IsSheetHidden(i) || old.IsSheetVeryHidden(i)) nw.SetSheetHidden(i, old.IsSheetVeryHidden(i) ? NPOI.SS.UserModel.SheetState.VeryHidden : NPOI.SS.UserModel.SheetState.Hidden);
                 var ur = (Rng)from.UsedRange;
                 ur.CopyTo(to, ur.R1, ur.C1, true);
             }
-            for (int i = 0; i < old.NumberOfNames; i++)
-            {
-                var n = old.GetNameAt(i);
-                try { var nn = nw.CreateName(); nn.NameName = n.NameName; if (n.SheetIndex >= 0) nn.SheetIndex = n.SheetIndex; nn.RefersToFormula = n.RefersToFormula; } catch { }
-            }
             nw.SetActiveSheet(old.ActiveSheetIndex);
-            W = nw; FileFormat = f; _eval = null; StyleCache.Clear(); FontCache.Clear();
+            W = nw; FileFormat = f; _eval = null;
+            StyleCache.Clear(); FontCache.Clear(); _keys.Clear();
+            foreach (var kv in target.StyleCache) StyleCache[kv.Key] = kv.Value;
+            foreach (var kv in target.FontCache) FontCache[kv.Key] = kv.Value;
+            foreach (var kv in target._keys) _keys[kv.Key] = kv.Value;
             for (int i = 0; i < oldSheets.Count; i++) oldSheets[i].S = nw.GetSheetAt(i);
         }
 
-        internal Worksheet Wrap(N.ISheet s) { return _sheets.Find(x => x.S == s); }
         internal void Activate(Worksheet ws)
         {
             int i = W.GetSheetIndex(ws.S);
             W.SetActiveSheet(i);
             W.SetSelectedTab(i);
+            Changed();
         }
         internal void Remove(Worksheet ws)
         {
@@ -160,7 +169,7 @@ namespace SpreadsheetGear
             W.RemoveSheetAt(i);
             Changed();
         }
-        internal void Reorder() { _sheets.Sort((a, b) => W.GetSheetIndex(a.S).CompareTo(W.GetSheetIndex(b.S))); }
+        internal void Reorder() { _sheets.Sort((a, b) => W.GetSheetIndex(a.S).CompareTo(W.GetSheetIndex(b.S))); Changed(); }
 
         string NewSheetName()
         {
@@ -177,13 +186,12 @@ namespace SpreadsheetGear
         {
             var ws = new Worksheet(this, W.CreateSheet(NewSheetName()));
             _sheets.Add(ws);
+            Changed();
             return ws;
         }
         IEnumerator IEnumerable.GetEnumerator() { return new List<Worksheet>(_sheets).GetEnumerator(); }
 
         // INames (workbook scope)
-        int INames.Count => W.NumberOfNames;
-        IName INames.this[int index] => new NameOf(this, W.GetNameAt(index));
         IName INames.this[string name] { get { var n = W.GetName(name); return n == null ? null : new NameOf(this, n); } }
         IName INames.Add(string name, string refersTo) => AddName(name, refersTo, -1);
         IName INames.Add(string name, string refersTo, ReferenceStyle referenceStyle) => AddName(name, refersTo, -1);

@@ -32,12 +32,13 @@ namespace SpreadsheetGear
                     var k = B.KeyOf(S.GetColumnStyle(c)).Clone(); f(k, -1, c); S.SetDefaultColumnStyle(c, B.StyleFor(k));
                 }
             else if (AllCols)
-                for (int r = R1; r <= R2 && r <= S.LastRowNum + 1; r++)
+                for (int r = R1, last = RowCount <= 10000 ? R2 : Math.Min(R2, Math.Max(S.LastRowNum + 1, R1)); r <= last; r++)
                 {
                     var row = GetRow(r, true);
                     var k = B.KeyOf(row.IsFormatted ? row.RowStyle : null).Clone(); f(k, r, -1); row.RowStyle = B.StyleFor(k);
                 }
             foreach (var c in All()) { int r = c.RowIndex, cc = c.ColumnIndex; SetStyle(c, k => f(k, r, cc)); }
+            B.Changed();
         }
         internal void Mutate(Action<StyleKey> f) { Mutate((k, r, c) => f(k)); }
 
@@ -89,8 +90,9 @@ namespace SpreadsheetGear
         {
             RemoveMerges(R1, C1, R2, C2);
             if (CellCount > 1) S.AddMergedRegion(new CellRangeAddress(R1, R2, C1, C2));
+            B.Changed();
         }
-        public void UnMerge() { RemoveMerges(R1, C1, R2, C2); }
+        public void UnMerge() { RemoveMerges(R1, C1, R2, C2); B.Changed(); }
 
         // ---- rows, columns
         public bool Hidden
@@ -98,19 +100,20 @@ namespace SpreadsheetGear
             get { return AllRows ? S.IsColumnHidden(C1) : (S.GetRow(R1)?.ZeroHeight ?? false); }
             set
             {
-                if (AllRows) { for (int c = C1; c <= C2; c++) S.SetColumnHidden(c, value); return; }
+                if (AllRows) { for (int c = C1; c <= C2; c++) S.SetColumnHidden(c, value); B.Changed(); return; }
                 for (int r = R1; r <= R2; r++) { if (!value && S.GetRow(r) == null) continue; GetRow(r, true).ZeroHeight = value; }
+                B.Changed();
             }
         }
         public double ColumnWidth
         {
             get { return S.GetColumnWidth(C1) / 256.0; }
-            set { for (int c = C1; c <= C2; c++) S.SetColumnWidth(c, (int)Math.Round(Math.Max(0, Math.Min(255, value)) * 256)); }
+            set { for (int c = C1; c <= C2; c++) S.SetColumnWidth(c, (int)Math.Round(Math.Max(0, Math.Min(255, value)) * 256)); B.Changed(); }
         }
         public double RowHeight
         {
             get { var row = S.GetRow(R1); return row == null ? S.DefaultRowHeightInPoints : row.HeightInPoints; }
-            set { int r2 = AllRows ? Math.Max(S.LastRowNum, R1) : R2; for (int r = R1; r <= r2; r++) GetRow(r, true).HeightInPoints = (float)value; }
+            set { int r2 = AllRows ? Math.Max(S.LastRowNum, R1) : R2; for (int r = R1; r <= r2; r++) GetRow(r, true).HeightInPoints = (float)value; B.Changed(); }
         }
         public double Width { get { double w = 0; for (int c = C1; c <= C2; c++) w += S.GetColumnWidthInPixels(c) * 0.75; return w; } }
         public double Height { get { double h = 0; int r2 = Math.Min(R2, R1 + 65535); for (int r = R1; r <= r2; r++) h += S.GetRow(r)?.HeightInPoints ?? S.DefaultRowHeightInPoints; return h; } }
@@ -120,14 +123,14 @@ namespace SpreadsheetGear
             else for (int r = R1; r <= Math.Min(R2, S.LastRowNum); r++) { var row = S.GetRow(r); if (row != null) row.Height = -1; }
         }
 
-        // Moves the block of cells [r1..r2, c1..c2] by dr rows and dc columns (values, formulas, formats), clearing where it was.
+        // Moves the block of cells [r1..r2, c1..c2] by dr rows and dc columns (values, formulas as written, formats), clearing where it was.
         void MoveCells(int r1, int c1, int r2, int c2, int dr, int dc)
         {
             var src = new Rng(WS, r1, c1, r2, c2);
             var snap = new List<N.ICell>(src.Existing());
             var data = snap.ConvertAll(c => new CellCopy(this, c));
             foreach (var c in snap) c.Row.RemoveCell(c);
-            foreach (var d in data) d.WriteTo(this, d.Row + dr, d.Col + dc, dr, dc, B == B);
+            foreach (var d in data) d.WriteTo(this, d.Row + dr, d.Col + dc, 0, 0, true);
         }
         public void Insert(InsertShiftDirection shift)
         {
@@ -242,9 +245,17 @@ namespace SpreadsheetGear
             var cells = new List<N.ICell>(Existing());
             if (searchOrder == SearchOrder.ByColumns) cells.Sort((a, b) => a.ColumnIndex != b.ColumnIndex ? a.ColumnIndex.CompareTo(b.ColumnIndex) : a.RowIndex.CompareTo(b.RowIndex));
             if (searchDirection == SearchDirection.Previous) cells.Reverse();
+            // The search starts with the cell that follows "after" (the range's first cell when none is given) and wraps round.
             var af = (Rng)after;
-            int start = 0;
-            if (af != null) { int i = cells.FindIndex(c => c.RowIndex == af.R1 && c.ColumnIndex == af.C1); if (i >= 0) start = i + 1; }
+            int ar = af?.R1 ?? R1, ac = af?.C1 ?? C1;
+            bool byCols = searchOrder == SearchOrder.ByColumns, back = searchDirection == SearchDirection.Previous;
+            Func<N.ICell, bool> isAfter = c =>
+            {
+                int d = byCols ? (c.ColumnIndex != ac ? c.ColumnIndex.CompareTo(ac) : c.RowIndex.CompareTo(ar)) : (c.RowIndex != ar ? c.RowIndex.CompareTo(ar) : c.ColumnIndex.CompareTo(ac));
+                return back ? d < 0 : d > 0;
+            };
+            int start = cells.FindIndex(c => isAfter(c));
+            if (start < 0) start = 0;
             for (int n = 0; n < cells.Count; n++)
             {
                 var c = cells[(start + n) % cells.Count];

@@ -44,11 +44,19 @@ Public Class FenveViaTests
   End Sub
 
   <Fact>
+  Public Sub SerializationBinderFindsSaveObjUnderTheFenveViaName()
+    Dim b As New CustomSerializationBinder()
+    Assert.Equal(GetType(SaveObj), b.BindToType("FenveVia, Version=1.0.0.3, Culture=neutral, PublicKeyToken=null", "FenveVia.SaveObj"))
+  End Sub
+
+  <Fact>
   Public Sub LicenceCheckRefusesWithoutAKey()
     aPublic.IOMode = aPublic.IOModeEnum.Local
     Assert.NotEqual("OK", mChecks.stcuuuu())
     Assert.Equal(0, aPublic.HID)
     Assert.False(mThongTinPB.MatchThongTinPB())
     Assert.True(mChecks.CustomerInfo.IsEmpty)
+    Assert.NotEqual("OK", mInternet.RegisterKeyOnline("PC-1", "ANY-KEY"))
+    Assert.False(mInternet.CheckKeyOnline("PC-1"))
   End Sub
 End Class

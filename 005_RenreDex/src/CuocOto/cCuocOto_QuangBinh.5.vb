@@ -12,7 +12,7 @@ Namespace CuocOto
 #End Region
 
 #Region "FillData"
-        Public Function _FillData() As Boolean Implements MiraLio.Interfaces.iSoltaVex._FillData
+        Public Function _FillData() As Boolean
             If StartUpOK = False Then Return False
             ' zStep records the last stage reached and goes into the error report.
             Dim zStep As String = "AAAAAAA"
@@ -246,7 +246,7 @@ Namespace CuocOto
                 zStep = "666666666"
                 CalcAll()
                 zStep = "77777777777"
-                Dim DRow = get_DataRow(10)
+                Dim DRow = DataRow(10)
                 If DRow IsNot Nothing Then
                     If MiraLio.Converts.CellValue(DRow, ColIndex_CuLy, 0, True) = 0 Then
                     End If
@@ -367,7 +367,7 @@ Namespace CuocOto
                     Next
                     CalcRow(RowIndex + 1)
                 End If
-                CurentHM.GridData_CuocOto(True)
+                Dim GridData = CurentHM.GridData_CuocOto(True)
                 RefreshScrollMap()
                 Dim zDraw As Graphics = Nothing
                 Draw(zDraw)
@@ -389,15 +389,15 @@ Namespace CuocOto
 
         Friend Property PPNoiSuy() As BrameNix.mEnums.PPNoiSuyEnum
             Get
-                If _Infos Is Nothing Then Return BrameNix.mEnums.PPNoiSuyEnum.Chon_TuDong
-                If _Infos.Count = 0 Then Return BrameNix.mEnums.PPNoiSuyEnum.Chon_TuDong
-                If _Infos.ContainsKey("PPNoiSuy") = False Then Return BrameNix.mEnums.PPNoiSuyEnum.Chon_TuDong
+                If _Infos Is Nothing Then Return BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
+                If _Infos.Count = 0 Then Return BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
+                If _Infos.ContainsKey("PPNoiSuy") = False Then Return BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
                 ' The stored text is matched by its ending, ignoring case. Any other value, or no
-                ' entry at all, means Chon_TuDong.
+                ' entry at all, means TuyenTinh.
                 Dim zVal As String = _Infos.Item("PPNoiSuy", "", True)
-                If zVal.ToLower.EndsWith("can_duoi") Then Return BrameNix.mEnums.PPNoiSuyEnum.Chon_CanDuoi
-                If zVal.ToLower.EndsWith("can_tren") Then Return BrameNix.mEnums.PPNoiSuyEnum.Chon_CanTren
-                Return BrameNix.mEnums.PPNoiSuyEnum.Chon_TuDong
+                If zVal.ToLower.EndsWith("can_duoi") Then Return BrameNix.mEnums.PPNoiSuyEnum.Can_Duoi
+                If zVal.ToLower.EndsWith("can_tren") Then Return BrameNix.mEnums.PPNoiSuyEnum.Can_Tren
+                Return BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
             End Get
             Set(ByVal value As BrameNix.mEnums.PPNoiSuyEnum)
                 If _Infos Is Nothing Then _Infos = New MiraLio.EtaData.StringHash("")

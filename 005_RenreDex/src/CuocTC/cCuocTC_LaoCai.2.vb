@@ -17,7 +17,6 @@ Namespace CuocTC
 Partial Public Class cCuocTC_LaoCai
     Inherits cBaseSheet
     Implements iSoltaVex
-    Private Event ToolBar_Item_SelectedIndexChanged As iSoltaVex.ToolBar_Item_SelectedIndexChangedEventHandler Implements Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChanged
 #Region " MakeNew "
     Private Sub MakeNew()
         Try
@@ -157,7 +156,7 @@ Partial Public Class cCuocTC_LaoCai
 
             ' Rows are filled from the table only when the sheet holds at most four rows. A longer
             ' sheet keeps its rows and is only recalculated against the new table.
-            If MyBase.RowCount <= 4 Then
+            If MyBase._RowCount <= 4 Then
                 _FillData()
             End If
             CalcAll()
@@ -258,7 +257,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Sub
 
-    Private Sub CMS_Main_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs)
+    Private Sub CMS_Main_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles CMS_Main.ItemClicked
         ' Separators are filtered out here because the DirectCast to ToolStripMenuItem below would
         ' throw for them.
         If e.ClickedItem.GetType().ToString.Contains("ToolStripSeparator") Then
