@@ -49,4 +49,30 @@ Public Class ZendariaDataTests
     back("Trong") = Nothing
     Assert.Equal("", back.InfoStr("Trong"))
   End Sub
+  Private Shared Sub WriteDge(ByVal File As String, ByVal MSVT As String)
+    Dim ir As String = BrameNix.ConstDefinition.sp_iDataRow, tb As String = BrameNix.ConstDefinition.sp_oDataTable
+    Dim s As String = "DG" & tb & "C" & ir & "AA.1111" & ir & "Đào đất" & tb & "C" & ir & MSVT & ir & "Cát" & tb & "AA.1111:;" & MSVT & ";2"
+    IO.File.WriteAllBytes(File, Global.Zendaria.Zendaria.Compression.CompressFuns.CompressByte(System.Text.Encoding.UTF8.GetBytes(s), "COMPRESSION_KEY_PLACEHOLDER"))
+  End Sub
+
+  <Fact>
+  Public Sub DonGiaCollectionLoadsTheSiblingFilesAndActivatesTheOneAsked()
+    ' The program names price books with "\" (MONO_IOMAP maps it); Load splits the name on it.
+    Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "zendaria-dge-" & Guid.NewGuid().ToString("N"))
+    IO.Directory.CreateDirectory(dir)
+    WriteDge(dir & "\HaNoi_XD_DG12.dge", "V01")
+    WriteDge(dir & "\HaNoi_LD_DG12.dge", "V02")
+    Dim c As New Global.Zendaria.Zendaria.ZendariaData.cDonGiaCollection
+    ' Load reports a failure in a message box: run it where a hang fails the test instead of the run.
+    Dim ok As Boolean
+    Dim t As New Threading.Thread(Sub() ok = c.Load(dir & "\HaNoi_XD_DG12.dge")) With {.IsBackground = True}
+    t.Start()
+    Assert.True(t.Join(30000) AndAlso ok)
+    Assert.Equal(2, c.Count)
+    Assert.Equal("HaNoi", c.TenTinh)
+    Assert.True(c.VTs.ContainsKey("V01"))
+    Dim ten As String = ""
+    Assert.NotEqual("", c.GetVTs("V02", ten))
+    Assert.Equal("HaNoi_LD_DG12", ten)
+  End Sub
 End Class

@@ -142,9 +142,9 @@ Friend Class cDonGiaCollection
                             Dim DGColl As New cDonGia
                             For i = 0 To dgs.Length - 1
                                 ' The requested file is loaded if it is among the matches (full
-                                ' path, case-insensitive); otherwise the last match is loaded
+                                ' path, case-insensitive, either slash); otherwise the last match is loaded
                                 ' instead.
-                                If dgs(i).ToLower = DGEFile.ToLower Then
+                                If dgs(i).Replace("/", "\").ToLower = DGEFile.Replace("/", "\").ToLower Then
                                     DGColl.Load(dgs(i))
                                     Exit For
                                 End If
@@ -160,7 +160,7 @@ Friend Class cDonGiaCollection
                                 ' last match. _ActiveDonGia is not cleared at the start of Load,
                                 ' so otherwise it keeps a value from an earlier group or an
                                 ' earlier load.
-                                If dgs(dgs.Length - 1).ToLower = DGEFile.ToLower Then
+                                If dgs(dgs.Length - 1).Replace("/", "\").ToLower = DGEFile.Replace("/", "\").ToLower Then
                                     _ActiveDonGia = DGColl.TenDG
                                 End If
                             End If
@@ -177,7 +177,7 @@ Friend Class cDonGiaCollection
                         If dgs.Length > 0 Then
                             Dim DGColl As New cDonGia
                             For i = 0 To dgs.Length - 1
-                                If dgs(i).ToLower = DGEFile.ToLower Then
+                                If dgs(i).Replace("/", "\").ToLower = DGEFile.Replace("/", "\").ToLower Then
                                     DGColl.Load(dgs(i))
                                     Exit For
                                 End If
@@ -187,7 +187,7 @@ Friend Class cDonGiaCollection
                                 Add(DGColl)
                                 TryLoadDefault = True
                                 _TenTinh = DGColl.TenTinh
-                                If dgs(dgs.Length - 1).ToLower = DGEFile.ToLower Then
+                                If dgs(dgs.Length - 1).Replace("/", "\").ToLower = DGEFile.Replace("/", "\").ToLower Then
                                     _ActiveDonGia = DGColl.TenDG
                                 End If
                             End If
@@ -204,7 +204,7 @@ Friend Class cDonGiaCollection
                         If dgs.Length > 0 Then
                             Dim DGColl As New cDonGia
                             For i = 0 To dgs.Length - 1
-                                If dgs(i).ToLower = DGEFile.ToLower Then
+                                If dgs(i).Replace("/", "\").ToLower = DGEFile.Replace("/", "\").ToLower Then
                                     DGColl.Load(dgs(i))
                                     Exit For
                                 End If
@@ -214,7 +214,7 @@ Friend Class cDonGiaCollection
                                 Add(DGColl)
                                 TryLoadDefault = True
                                 _TenTinh = DGColl.TenTinh
-                                If dgs(dgs.Length - 1).ToLower = DGEFile.ToLower Then
+                                If dgs(dgs.Length - 1).Replace("/", "\").ToLower = DGEFile.Replace("/", "\").ToLower Then
                                     _ActiveDonGia = DGColl.TenDG
                                 End If
                             End If
@@ -231,7 +231,7 @@ Friend Class cDonGiaCollection
                         If dgs.Length > 0 Then
                             Dim DGColl As New cDonGia
                             For i = 0 To dgs.Length - 1
-                                If dgs(i).ToLower = DGEFile.ToLower Then
+                                If dgs(i).Replace("/", "\").ToLower = DGEFile.Replace("/", "\").ToLower Then
                                     DGColl.Load(dgs(i))
                                     Exit For
                                 End If
@@ -241,7 +241,7 @@ Friend Class cDonGiaCollection
                                 Add(DGColl)
                                 TryLoadDefault = True
                                 _TenTinh = DGColl.TenTinh
-                                If dgs(dgs.Length - 1).ToLower = DGEFile.ToLower Then
+                                If dgs(dgs.Length - 1).Replace("/", "\").ToLower = DGEFile.Replace("/", "\").ToLower Then
                                     _ActiveDonGia = DGColl.TenDG
                                 End If
                             End If
