@@ -217,4 +217,77 @@ Friend Module AppMain
         End If
     End Sub
 
+    ''' <summary>The province chosen (its name as the province box shows it, e.g. "Nghệ An").</summary>
+    Friend ReadOnly Property TinhTP_UniName As String
+        Get
+            If cbTinhTP Is Nothing Then Return ""
+            Return BrameNix.Converts.ToStr(cbTinhTP.Text, "").Trim
+        End Get
+    End Property
+
+    ''' <summary>The province's name without diacritics and spaces (e.g. "BacNinh"), as the data site and the code name it.</summary>
+    Friend ReadOnly Property TinhTP_FolderName As String
+        Get
+            Return BrameNix.Converts.ChuyenSangKhongDau(TinhTP_UniName).Replace(" ", "")
+        End Get
+    End Property
+
+    ''' <summary>The province's data folder (PathDataTinhTP\&lt;province&gt;\, the folders the province box lists).</summary>
+    Friend ReadOnly Property TinhTP_Path As String
+        Get
+            Return ZentaLio.PathDataTinhTP() & TinhTP_UniName & "\"
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Lists the provinces that have a data folder in the province box (keeping the choice); once the main window is
+    ''' up, cbTinhTP is its tool bar's province box.
+    ''' </summary>
+    Friend Sub Refresh_cb_TinhTP()
+        For Each f As Form In Application.OpenForms
+            If TypeOf f Is Form1 Then cbTinhTP = CType(f, Form1).UToolBar1.cb_TinhTP
+        Next
+        Dim chon As String = cbTinhTP.Text
+        cbTinhTP.Items.Clear()
+        Dim ds As New List(Of String)
+        For Each d As String In IO.Directory.GetDirectories(ZentaLio.PathDataTinhTP())
+            ds.Add(IO.Path.GetFileName(d))
+        Next
+        ds.Sort()
+        cbTinhTP.Items.AddRange(ds.ToArray)
+        cbTinhTP.Text = chon
+    End Sub
+
+    ''' <summary>The unit-price books loaded (DGCollection.DGCollect).</summary>
+    Friend ReadOnly Property DonGia As Zendaria.EtaData.cDonGiaCollection
+        Get
+            Return DGCollection.DGCollect
+        End Get
+    End Property
+
+    ''' <summary>The circulars on cost rates (PathData\ThongTu.edb, read on first use).</summary>
+    Friend ThongTus As New Zendaria.ThongTuHeSoChiPhi.cThongTuCollection
+
+    ''' <summary>The cost summary templates of an item (PathData\MauTHKPHM\*.kphm), sorted.</summary>
+    Friend Function DSFileMauTHKPHM() As String()
+        Dim p As String = ZentaLio.PathData() & "MauTHKPHM"
+        If Not IO.Directory.Exists(p) Then Return New String() {}
+        Dim fs() As String = IO.Directory.GetFiles(p, "*.kphm")
+        Array.Sort(fs)
+        Return fs
+    End Function
+
+    ''' <summary>True for a work code that a loaded unit-price book holds.</summary>
+    Friend Function IsMSCVChuan(ByVal MSCV As String) As Boolean
+        If MSCV Is Nothing OrElse MSCV.Trim = "" Then Return False
+        Return DGCollection.DGCollect.GetDGs(MSCV.Trim) <> ""
+    End Function
+
+    ''' <summary>This computer's hardware id (FenveVia's).</summary>
+    Friend ReadOnly Property HexHID As String
+        Get
+            Return FenveVia.aPublic.HexHID
+        End Get
+    End Property
+
 End Module
