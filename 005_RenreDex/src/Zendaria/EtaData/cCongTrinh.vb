@@ -38,6 +38,16 @@ Namespace Zendaria.EtaData
             End Set
         End Property
 
+        ''' <summary>The grade of the works (as the project information names it).</summary>
+        Friend Property CapCongTrinh() As String
+            Get
+                Return Infos("CapCongTrinh")
+            End Get
+            Set(ByVal value As String)
+                Infos("CapCongTrinh") = value
+            End Set
+        End Property
+
         Friend Property TenLoaiCongTrinh() As String
             Get
                 If Not Infos.ContainsKey("TenLoaiCongTrinh") Then Return Nothing

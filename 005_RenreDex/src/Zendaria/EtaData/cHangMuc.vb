@@ -116,6 +116,29 @@ Namespace Zendaria.EtaData
             Next
             Return st
         End Function
+        ''' <summary>
+        ''' Which column of PathData\mapMaMayTT.txt gives the machine codes shown (MapFileMaMayTT.GetMaTT): 0 = the codes
+        ''' of the norms themselves; kept in the item's properties.
+        ''' </summary>
+        Friend Property MaMayTheoTT() As Integer
+            Get
+                Return BrameNix.Converts.ToInt(getProperties().Item("MaMayTheoTT", "0", False), 0)
+            End Get
+            Set(ByVal value As Integer)
+                getProperties().Item("MaMayTheoTT", "", True) = value.ToString
+            End Set
+        End Property
+
+        ''' <summary>The VAT rate of transport in percent (the freight sheets add it), kept in the item's properties; 10 unless set.</summary>
+        Friend Property ThueVAT_VC() As Double
+            Get
+                Return BrameNix.Converts.ToDbl(getProperties().Item("ThueVAT_VC", "10", False), 10)
+            End Get
+            Set(ByVal value As Double)
+                getProperties().Item("ThueVAT_VC", "", True) = value.ToString
+            End Set
+        End Property
+
     End Class
 
 End Namespace
