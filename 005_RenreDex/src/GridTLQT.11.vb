@@ -150,7 +150,7 @@ Partial Public Class GridTLQT
         Me._UnRedo.Store(U, MiraLio.EtaDataTable.mDataTable.Clone(Me.TLData.Data, "GridTLQT"))
     End Sub
 
-    Private Sub mnu_ChuyenDoiPC_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnu_ChuyenDoiPC_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu_DoiPCVua.Click, mnu_DoiPCVua222.Click
         AppMain.MyGD.VL_CuocOto588_HasLoaded = False
         ToolBar.mToolBar.GridTL_mnu_ChuyenDoiPC_Click()
         Me.DoRangeSelectionChanged()

@@ -5,7 +5,6 @@ Imports MiraLio.EtaUnReDo
 Partial Public Class GridTLQT
     Inherits System.Windows.Forms.UserControl
 
-    Friend Property TLData As RenreDex.Zendaria.WelroVan.cTLData
 
     '=============================
     'Copy - Paste

@@ -248,7 +248,6 @@ Partial Public Class GridTLQT
     Friend ShowTenDG As Boolean = False
     Friend GhiChuDMSuaDoi As Boolean = True
     Friend StartRow As Integer = 5
-    Friend ViewDataRowCount As Integer = 0
     Friend StartColumn As Integer = 0
     Friend FrontX As Integer = -1
     Friend MouseDownColumn As Integer = -1
@@ -270,7 +269,6 @@ Partial Public Class GridTLQT
     Friend frmFindAndReplaceLocation As New Point(-1, -1)
     Friend CurrentLastRowIndex As Integer = 0
     Friend CurrentLastColumnIndex As Integer = 0
-    Friend OldDMNoteInitRowIndex As Integer = 0
     ''' <summary>
     ''' Each index here must name the same column as the same index in Columns.
     ''' </summary>

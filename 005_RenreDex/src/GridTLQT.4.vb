@@ -83,19 +83,19 @@ Partial Public Class GridTLQT
     End Sub
     Public Property CellValue(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer)
         Get
-            Return TLData(RowIndex).Values(ColumnIndex)
+            Return TLData(RowIndex).Item(ColumnIndex)
         End Get
         Set(ByVal value)
-            TLData(RowIndex).Values(ColumnIndex) = value
+            TLData(RowIndex).Item(ColumnIndex) = value
         End Set
     End Property
 
     Friend Property CellValue(ByVal Range As Range)
         Get
-            Return TLData(Range.RowIndex).Values(Range.ColumnIndex)
+            Return TLData(Range.RowIndex).Item(Range.ColumnIndex)
         End Get
         Set(ByVal value)
-            TLData(Range.RowIndex).Values(Range.ColumnIndex) = value
+            TLData(Range.RowIndex).Item(Range.ColumnIndex) = value
         End Set
     End Property
 
