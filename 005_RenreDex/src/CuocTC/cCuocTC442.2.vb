@@ -205,7 +205,7 @@ Namespace CuocTC
                 ' to 0 before CalcAll recalculates.
                 If zPath.Contains("CaoBang_QD01_") Then
                     Dim R As DataRow
-                    R = get_DataRow(4)
+                    R = DataRow(4)
                     If R IsNot Nothing Then
                         R.Item(ColIndex_TongCuoc) = 0
                     End If
@@ -293,7 +293,7 @@ Namespace CuocTC
                         .CheckOnClick = True
                         ' This is a comparison, not an assignment: the item starts checked only
                         ' when PPNoiSuy is NoiSuy.
-                        .Checked = PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.NoiSuy
+                        .Checked = PPNoiSuy = BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
                     End With
                     .Items.Add(mnu_NoiSuyGiaCuoc)
 
@@ -311,7 +311,7 @@ Namespace CuocTC
             End Try
         End Sub
 
-        Private Sub CMS_Main_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs)
+        Private Sub CMS_Main_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles CMS_Main.ItemClicked
             ' Separators are skipped before the cast below, which would fail for a
             ' ToolStripSeparator.
             If e.ClickedItem.GetType.ToString.Contains("ToolStripSeparator") Then Exit Sub

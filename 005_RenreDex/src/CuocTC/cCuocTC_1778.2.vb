@@ -192,7 +192,7 @@ Partial Public Class cCuocTC_1778 : Inherits cBaseSheet : Implements iSoltaVex
         End Try
     End Sub
 
-    Private Sub CMS_Main_ItemClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs)
+    Private Sub CMS_Main_ItemClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles CMS_Main.ItemClicked
         ' Separators are skipped here because the cast on the next line needs a ToolStripMenuItem.
         If e.ClickedItem.GetType.ToString.Contains("ToolStripSeparator") Then Return
         Dim mnu As System.Windows.Forms.ToolStripMenuItem = e.ClickedItem
@@ -255,7 +255,7 @@ Partial Public Class cCuocTC_1778 : Inherits cBaseSheet : Implements iSoltaVex
             ' After deletion the selection collapses to a single row.
             Me.RangeSelected.RowCount = 1
             Me.RefreshScrollMap()
-            AppMain.CurentHM.get_GridData_CuocTC(True)
+            AppMain.CurentHM.GridData_CuocTC(True)
             Dim g As Graphics = Nothing
             Me.Draw(g)
             Me._UnRedo.Store(mUnRedoItem, EtaDataTable.mDataTable.Clone(Me._Data, ""))

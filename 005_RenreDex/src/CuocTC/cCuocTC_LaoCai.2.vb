@@ -156,7 +156,7 @@ Partial Public Class cCuocTC_LaoCai
 
             ' Rows are filled from the table only when the sheet holds at most four rows. A longer
             ' sheet keeps its rows and is only recalculated against the new table.
-            If MyBase.RowCount <= 4 Then
+            If MyBase._RowCount <= 4 Then
                 _FillData()
             End If
             CalcAll()
@@ -257,7 +257,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Sub
 
-    Private Sub CMS_Main_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs)
+    Private Sub CMS_Main_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles CMS_Main.ItemClicked
         ' Separators are filtered out here because the DirectCast to ToolStripMenuItem below would
         ' throw for them.
         If e.ClickedItem.GetType().ToString.Contains("ToolStripSeparator") Then
