@@ -51,5 +51,29 @@ Namespace ToolBar
         Friend Sub EnableSaveButton(ByVal Enable As Boolean)
             Form1.mnu_Save.Enabled = Enable
         End Sub
+
+        ''' <summary>
+        ''' "Đổi PC vữa...": converts the mortar of the selected works (or of every work) of the quantities sheet
+        ''' to the grade chosen in frmChuyenDoiPC, recalculates the sheet and keeps the step for undo.
+        ''' </summary>
+        Friend Sub GridTL_mnu_ChuyenDoiPC_Click()
+            Try
+                Dim G As GridTLQT = AppMain.MyHMEditor.UTienLuong1.GridTL1
+                If G Is Nothing OrElse G.TLData Is Nothing OrElse G.RangeSelected Is Nothing Then Exit Sub
+                Dim frm As New frmChuyenDoiPC
+                If frm.ShowDialog() <> DialogResult.OK Then Exit Sub
+                Dim rg As MiraLio.WelroVan.Range = G.RangeSelected
+                If frm.DoiPCVuaAllCV Then rg = New MiraLio.WelroVan.Range(5, 0, G.TLData.LastRowIndex - 4, 1)
+                Dim U As New MiraLio.EtaUnReDo.cEtaUnReDoItem("", "DataTable", "", "", MiraLio.EtaDataTable.mDataTable.Clone(G.TLData.Data, "GridTLQT"), Nothing, Nothing)
+                If G.TLData.ChuyenDoiPC_CongTac(rg, frm.ToPC) Then
+                    G.TLData.CalcSheet(-1)
+                    G.UnRedo.Store(U, MiraLio.EtaDataTable.mDataTable.Clone(G.TLData.Data, "GridTLQT"))
+                    AppMain.DA.Changed = True
+                    G.Draw()
+                End If
+            Catch ex As Exception
+                BrameNix.mEEr.Report(ex, "mToolBar.GridTL_mnu_ChuyenDoiPC_Click", "", Nothing)
+            End Try
+        End Sub
     End Module
 End Namespace
