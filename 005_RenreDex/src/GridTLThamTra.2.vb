@@ -386,7 +386,7 @@ Partial Class GridTLThamTra
         VScrollBar1.Value = V
     End Sub
 
-    Private Sub VScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub VScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles VScrollBar1.ValueChanged
         If Lock_VScrollBar1_ValueChanged Then Return
 
         Try
@@ -402,7 +402,7 @@ Partial Class GridTLThamTra
         End Try
     End Sub
 
-    Private Sub HScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub HScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles HScrollBar1.ValueChanged
         Try
             StartColumn = HScrollBar1.Value
             Draw()

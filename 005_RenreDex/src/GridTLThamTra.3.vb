@@ -56,7 +56,7 @@ Partial Class GridTLThamTra
     End Sub
 
 
-    Private Sub pn_Bottom_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
+    Private Sub pn_Bottom_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pn_Bottom.Paint
         e.Graphics.DrawLine(Pens.Silver, 0, 0, pn_Bottom.Width, 0)
     End Sub
 

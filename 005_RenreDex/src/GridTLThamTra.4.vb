@@ -359,7 +359,7 @@ Cont:
         End Try
     End Sub
 
-    Private Sub chkHienCV_Dung_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub chkHienCV_Dung_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkHienCV_Dung.CheckedChanged
         Try
             If _Data Is Nothing Then Exit Sub
             If _Data.Rows.Count = 0 Then Exit Sub
@@ -380,7 +380,7 @@ Cont:
             BrameNix.mEEr.Report(ex, "chkHienCV_Dung_CheckedChanged", "", Nothing)
         End Try
     End Sub
-    Private Sub chkHienCV_Sai_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub chkHienCV_Sai_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkHienCV_Sai.CheckedChanged
         Try
             If _Data Is Nothing Then Exit Sub
             If _Data.Rows.Count = 0 Then Exit Sub
@@ -399,7 +399,7 @@ Cont:
             BrameNix.mEEr.Report(ex, "chkHienCV_Sai_CheckedChanged", "", Nothing)
         End Try
     End Sub
-    Private Sub chkHienCV_ChuaTD_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub chkHienCV_ChuaTD_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkHienCV_ChuaTD.CheckedChanged
         Try
             If _Data Is Nothing Then Exit Sub
             If _Data.Rows.Count = 0 Then Exit Sub

@@ -301,7 +301,6 @@ Partial Friend Class GridTLThamTra
     ''' </summary>
     Dim StartRow As Integer = 5
 
-    Dim ViewDataRowCount As Integer = 0
     Dim StartColumn As Integer = 0
 
     Dim GiaGoc_Brush As SolidBrush = Brushes.Black
