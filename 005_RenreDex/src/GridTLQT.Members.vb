@@ -97,8 +97,10 @@ Partial Public Class GridTLQT
         Dim w As Integer = Math.Max(ColumnRight(Columns.Length - 1) - RowHeaderWidth, 0)
         rTieuDeBang = New Range(0, 0, 1, Columns.Length, RowHeaderWidth, RowTops(0), w, RowHeights(0), txt_TieuDeBang, "", mFonts.TieuDeBangFont, mStringFormats.StrFormatMiddleCenter)
         Dim TenCT As String = "", TenHM As String = ""
-        If AppMain.MyCT IsNot Nothing Then TenCT = AppMain.MyCT.TenCT
-        If AppMain.MyGD IsNot Nothing Then TenHM = AppMain.MyGD.TenHM
+        If AppMain.DA IsNot Nothing Then
+            If AppMain.MyCT IsNot Nothing Then TenCT = AppMain.MyCT.TenCT
+            If AppMain.MyGD IsNot Nothing Then TenHM = AppMain.MyGD.TenHM
+        End If
         rTenCongTrinh = New Range(1, 0, 1, Columns.Length, RowHeaderWidth, RowTops(1), w, RowHeights(1), "Công trình: " & TenCT, "", mFonts.TenCongTrinhFont, mStringFormats.StrFormatMiddleLeft)
         rTenHangMuc = New Range(2, 0, 1, Columns.Length, RowHeaderWidth, RowTops(2), w, RowHeights(2), "Hạng mục: " & TenHM, "", mFonts.TenHMFont, mStringFormats.StrFormatMiddleLeft)
         rDienGiaiKL = HeaderGroup(5, 10, txt_DienGiaiKL)
