@@ -9,6 +9,7 @@ Partial Class GridTLThamTra
     Private components As System.ComponentModel.IContainer
 
     Public Sub New()
+        mStringFormats.MakeStrFormat()
         ColWidths = New Integer() {40, 35, 85, 540, 65, 0, 0, 0, 0, 0, 0, 0, 85, 80, 0, 80, 80, 0, 0, 0, 0, 0, 0, 0}
         HeaderFont = New Font("Arial", 10.0!, FontStyle.Regular, GraphicsUnit.Point)
         HeaderGridPen = New Pen(Color.FromArgb(126, 125, 104))
