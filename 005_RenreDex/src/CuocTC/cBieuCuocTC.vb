@@ -9,6 +9,7 @@ Namespace CuocTC
     '''   [NhomHang]    name, unit, loading norm (up+down), first-distance norm, next-distance norm, step
     '''   [HinhThucVC]  name, coefficient, marker
     '''   [DiaHinh]     name, coefficient
+    '''   [GiaCuoc]     goods group, distance, price (lines of one group in rising distance)
     ''' </summary>
     Friend MustInherit Class cBieuCuocTCBase
         ''' <summary>The table's lines as read (blank lines and "#" comments left out).</summary>
@@ -19,11 +20,13 @@ Namespace CuocTC
         Friend HinhThucVCsArr() As String
         Friend DiaHinhs As New Hashtable
         Friend DiaHinhsArr() As String
+        Private GiaCuocs As New List(Of String())
 
         Friend Function Load(ByVal FileName As String) As Boolean
             Dim Lines As New List(Of String)
             Dim Nhom As New List(Of String), HT As New List(Of String), DH As New List(Of String)
             NhomHangs = New Hashtable : HinhThucVCs = New Hashtable : DiaHinhs = New Hashtable
+            GiaCuocs = New List(Of String())
             Dim Section As String = ""
             For Each L As String In File.ReadAllLines(FileName, System.Text.Encoding.UTF8)
                 If L.Trim = "" OrElse L.TrimStart.StartsWith("#") Then Continue For
@@ -41,6 +44,8 @@ Namespace CuocTC
                         If Not HinhThucVCs.ContainsKey(Key) Then HinhThucVCs.Add(Key, L) : HT.Add(Key)
                     Case "[diahinh]"
                         If Not DiaHinhs.ContainsKey(Key) Then DiaHinhs.Add(Key, L) : DH.Add(Key)
+                    Case "[giacuoc]"
+                        If L.Split(ControlChars.Tab).Length >= 3 Then GiaCuocs.Add(L.Split(ControlChars.Tab))
                 End Select
             Next
             DataLines = Lines.ToArray
@@ -70,19 +75,94 @@ Namespace CuocTC
             Return Parts(Index).Trim
         End Function
 
+        ''' <summary>Field Index of the line Key in Table as a number (a decimal comma is read too).</summary>
+        Friend Shared Function So(ByVal Table As Hashtable, ByVal Key As String, ByVal Index As Integer, ByVal DefaultValue As Double) As Double
+            Return BrameNix.Converts.ToDbl(Field(Table, Key, Index).Replace(",", "."), DefaultValue)
+        End Function
+
+        ''' <summary>The coefficient of a transport mode (1 when the table has none).</summary>
+        Friend Function HeSoHinhThucVC(ByVal HinhThucVC As String) As Double
+            Return So(HinhThucVCs, HinhThucVC, 1, 1)
+        End Function
+
+        ''' <summary>The coefficient of a terrain (1 when the table has none).</summary>
+        Friend Function HeSoDiaHinh(ByVal DiaHinh As String) As Double
+            Return So(DiaHinhs, DiaHinh, 1, 1)
+        End Function
+
+        ''' <summary>Loading norm (up and down) of one unit of the goods group.</summary>
+        Friend Function DMBocXep(ByVal NhomHang As String) As Double
+            Return So(NhomHangs, NhomHang, 2, 0)
+        End Function
+
+        ''' <summary>Norm of the first distance step of one unit of the goods group.</summary>
+        Friend Function DMCuLyDau(ByVal NhomHang As String) As Double
+            Return So(NhomHangs, NhomHang, 3, 0)
+        End Function
+
+        ''' <summary>Norm of each further distance step of one unit of the goods group.</summary>
+        Friend Function DMCuLyTiep(ByVal NhomHang As String) As Double
+            Return So(NhomHangs, NhomHang, 4, 0)
+        End Function
+
+        ''' <summary>Length of a distance step in m (10 when the table gives none).</summary>
+        Friend Function BuocCuLy(ByVal NhomHang As String) As Double
+            Dim B As Double = So(NhomHangs, NhomHang, 5, 10)
+            If B <= 0 Then B = 10
+            Return B
+        End Function
+
         ''' <summary>
-        ''' Labour norm to carry one unit of the group CuLy (m): loading, plus the first step, plus each started
-        ''' further step (Step m, 10 when the table gives none).
+        ''' Number of further steps after the first for a distance CuLy (m): every started step counts when
+        ''' RoundUp, else the exact fraction.
         ''' </summary>
-        Friend Function DinhMuc(ByVal NhomHang As String, ByVal CuLy As Double) As Double
+        Friend Function SoBuocTiep(ByVal NhomHang As String, ByVal CuLy As Double, Optional ByVal RoundUp As Boolean = True) As Double
+            Dim B As Double = BuocCuLy(NhomHang)
+            Dim n As Double = Math.Max(CuLy - B, 0) / B
+            If RoundUp Then n = Math.Ceiling(Math.Round(n, 9))
+            Return n
+        End Function
+
+        ''' <summary>
+        ''' Norm to carry one unit of the group CuLy (m): loading (when CoBocXep), plus the first step when
+        ''' CuLy > 0, plus the further steps.
+        ''' </summary>
+        Friend Function DinhMuc(ByVal NhomHang As String, ByVal CuLy As Double, Optional ByVal CoBocXep As Boolean = True, Optional ByVal RoundUp As Boolean = True) As Double
             If Not NhomHangs.ContainsKey(NhomHang) Then Return 0
-            Dim BocXep As Double = BrameNix.Converts.ToDbl(Field(NhomHangs, NhomHang, 2).Replace(",", "."), 0)
-            Dim Dau As Double = BrameNix.Converts.ToDbl(Field(NhomHangs, NhomHang, 3).Replace(",", "."), 0)
-            Dim Tiep As Double = BrameNix.Converts.ToDbl(Field(NhomHangs, NhomHang, 4).Replace(",", "."), 0)
-            Dim BuocCuLy As Double = BrameNix.Converts.ToDbl(Field(NhomHangs, NhomHang, 5).Replace(",", "."), 10)
-            If BuocCuLy <= 0 Then BuocCuLy = 10
-            If CuLy <= 0 Then Return BocXep
-            Return BocXep + Dau + Math.Ceiling(Math.Max(CuLy - BuocCuLy, 0) / BuocCuLy) * Tiep
+            Dim DM As Double = 0
+            If CoBocXep Then DM = DMBocXep(NhomHang)
+            If CuLy > 0 Then DM += DMCuLyDau(NhomHang) + SoBuocTiep(NhomHang, CuLy, RoundUp) * DMCuLyTiep(NhomHang)
+            Return DM
+        End Function
+
+        ''' <summary>
+        ''' Price of the goods group for the distance CuLy from the [GiaCuoc] lines: the price of the nearest
+        ''' distance below (Can_Duoi) or above (Can_Tren), or linear between the two (TuyenTinh); below the first
+        ''' distance the first price, beyond the last the last price; 0 for a group without lines.
+        ''' </summary>
+        Friend Function GiaCuoc(ByVal NhomHang As String, ByVal CuLy As Double, ByVal PPNoiSuy As BrameNix.mEnums.PPNoiSuyEnum) As Double
+            Dim X As New List(Of Double), Y As New List(Of Double)
+            For Each P() As String In GiaCuocs
+                If String.Compare(P(0).Trim, NhomHang.Trim, True) <> 0 Then Continue For
+                X.Add(BrameNix.Converts.ToDbl(P(1).Trim.Replace(",", "."), 0))
+                Y.Add(BrameNix.Converts.ToDbl(P(2).Trim.Replace(",", "."), 0))
+            Next
+            If X.Count = 0 Then Return 0
+            If CuLy <= X(0) Then Return Y(0)
+            If CuLy >= X(X.Count - 1) Then Return Y(X.Count - 1)
+            For i As Integer = 1 To X.Count - 1
+                If CuLy <= X(i) Then
+                    Select Case PPNoiSuy
+                        Case BrameNix.mEnums.PPNoiSuyEnum.Can_Duoi
+                            Return If(CuLy = X(i), Y(i), Y(i - 1))
+                        Case BrameNix.mEnums.PPNoiSuyEnum.Can_Tren
+                            Return Y(i)
+                        Case Else
+                            Return Y(i - 1) + (Y(i) - Y(i - 1)) * (CuLy - X(i - 1)) / (X(i) - X(i - 1))
+                    End Select
+                End If
+            Next
+            Return Y(X.Count - 1)
         End Function
     End Class
 

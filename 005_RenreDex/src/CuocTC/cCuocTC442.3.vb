@@ -86,7 +86,7 @@ Partial Public Class cCuocTC442
             If iHMIndex = AppMain.HMIndex Then Return False
             If iHMIndex > AppMain.MyCT.HangMucs.Count - 1 Then Return False
             If RangeSelected Is Nothing Then Return False
-            Dim DR As DataRow = get_DataRow(RangeSelected.RowIndex)
+            Dim DR As DataRow = DataRow(RangeSelected.RowIndex)
             If DR Is Nothing Then Return False
             ' MSVT is trimmed and upper-cased, while TenVT and DVTinh are only trimmed. This
             ' follows the same rules as the keys built from the grid below.
@@ -177,7 +177,7 @@ Partial Public Class cCuocTC442
             If VTDRs Is Nothing Then Exit Sub
             If VTDRs.Length = 0 Then Exit Sub
 
-            Dim DR As DataRow = get_DataRow(RangeSelected.RowIndex)
+            Dim DR As DataRow = DataRow(RangeSelected.RowIndex)
             If DR Is Nothing Then Exit Sub
             Dim NguonDRs() As DataRow = _Data.Select("(MSVT='" & Convert.ToString(DR.Item("MSVT")).Replace("'", "''") & "')AND(TenVT='" & Convert.ToString(DR.Item("TenVT")).Replace("'", "''") & "')AND(DVTinh='" & Convert.ToString(DR.Item("DVTinh")).Replace("'", "''") & "')", "RowIndex")
             'Nếu Không phải là vật liệu, hoặc dữ liệu vật liệu click vào chưa có trong nguồn dữ liệu mới
@@ -229,7 +229,7 @@ Partial Public Class cCuocTC442
             mnu_CopyCungDuong.DropDownItems.Clear()
             If RangeSelected Is Nothing Then Exit Sub
             If RangeSelected.RowIndex < 0 Then Exit Sub
-            Dim DR As DataRow = get_DataRow(RangeSelected.RowIndex)
+            Dim DR As DataRow = DataRow(RangeSelected.RowIndex)
             If DR Is Nothing Then Exit Sub
             Dim MSVT As String = BrameNix.Converts.ToStr(DR.Item("MSVT"), "").Trim.ToUpper
             Dim TenVT As String = BrameNix.Converts.ToStr(DR.Item("TenVT"), "").Trim
@@ -277,9 +277,9 @@ Partial Public Class cCuocTC442
             ' A checked item selects direct price interpolation. An unchecked item selects the
             ' banded mode with no interpolation.
             If mnu_NoiSuyGiaCuoc.Checked = True Then
-                PPNoiSuy = mEnums.PPNoiSuyEnum.NoiSuyGiaTrucTiep
+                PPNoiSuy = mEnums.PPNoiSuyEnum.TuyenTinh
             Else
-                PPNoiSuy = mEnums.PPNoiSuyEnum.TheoVungKhongNoiSuy
+                PPNoiSuy = mEnums.PPNoiSuyEnum.Can_Duoi
             End If
             ' The mode is written to Infos by its enum name.
             Infos.Item("PPNoiSuy") = PPNoiSuy.ToString()
@@ -299,9 +299,9 @@ Partial Public Class cCuocTC442
             If CMS_Main.Visible = False Then Exit Sub
             CMS_Main.Close()
             If mnu_NoiSuyGiaCuoc.Checked = True Then
-                PPNoiSuy = mEnums.PPNoiSuyEnum.NoiSuyGiaTrucTiep
+                PPNoiSuy = mEnums.PPNoiSuyEnum.TuyenTinh
             Else
-                PPNoiSuy = mEnums.PPNoiSuyEnum.TheoVungKhongNoiSuy
+                PPNoiSuy = mEnums.PPNoiSuyEnum.Can_Duoi
             End If
             CalcAll()
             Dim e1 As System.Drawing.Graphics = Nothing
@@ -414,7 +414,7 @@ Partial Public Class cCuocTC442
                     ByVal iCuLy As String, iTongCuLy As String, ByVal iCuocCoBan As String, ByVal iCuocSauThue As String, ByVal iCuocTruocThue As String, _
                     ByVal iDMNCBocDo As String, iCuocNangHa As String, iThanhTienBocDo As String, ByVal iGiaTB As String, _
                     ByVal iDMHaoHut As String, ByVal iTTHaoHut As String, ByVal iChiPhiKhac As String, ByVal iTongCuoc As String, _
-                    ByVal iNhom As String, ByVal iRowStyle As String, ByVal iRowIndex As String, ByVal iHeight As String, ByVal iLastTime As String, iMoreInfo As String) As Object()
+                    ByVal iNhom As String, ByVal iRowStyle As String, ByVal iRowIndex As String, ByVal iHeight As String, Optional ByVal iLastTime As String = "", Optional iMoreInfo As String = "") As Object()
 
         ' The order of values must match the column order built in DataClear, because rows are
         ' added from this positional array. Adding, removing or moving a column means changing
