@@ -123,15 +123,15 @@ Partial Class GridGiaMQT
                         Dim MyGiaHopLy As String = ""
                         '-------------
                         Select Case MyGD.May_CachTinhGiaMay
-                            Case BrameNix.mEnums.CachTinhGiaMayEnum.DuToanEntry
+                            Case BrameNix.mEnums.CachTinhGiaMayEnum.TinhTheoBuGia
                                 If MyGD.May_BuGias.Count = 0 Then
                                     _MyParent.GridBGCM1.FillData()
                                 End If
-                            Case BrameNix.mEnums.CachTinhGiaMayEnum.HeSoBu
+                            Case BrameNix.mEnums.CachTinhGiaMayEnum.NhanHeSoVaBuGia
                                 If MyGD.May_BuGias.Count = 0 Then
                                     _MyParent.GridBGCM1.FillData()
                                 End If
-                            Case BrameNix.mEnums.CachTinhGiaMayEnum.GiaTrucTiep
+                            Case BrameNix.mEnums.CachTinhGiaMayEnum.TinhTrucTiepTuNguyenGia
                                 If MyGD.May_GiaTrucTieps.Count = 0 Then
                                     _MyParent.GridTinhGiaM1.FillData()
                                 End If
@@ -197,10 +197,10 @@ Partial Class GridGiaMQT
                                         BuGia_NC = 0
                                         BuGia_NL = 0
                                         Select Case MyGD.May_CachTinhGiaMay
-                                            Case BrameNix.mEnums.CachTinhGiaMayEnum.GiaDayDu
+                                            Case BrameNix.mEnums.CachTinhGiaMayEnum.NhapTay
                                                 S = Rows(iR).Item("GiaTB")
                                                 MyGiaHopLy = "=H" & RowNum + 1
-                                            Case BrameNix.mEnums.CachTinhGiaMayEnum.DuToanEntry 'bu nhung khong nhay
+                                            Case BrameNix.mEnums.CachTinhGiaMayEnum.TinhTheoBuGia 'bu nhung khong nhay
                                                 Dim HSBGs As String()
                                                 ' The looked-up string splits on ";" as: 0 machine
                                                 ' supplement, 1 cell on sheet 'Bù giá ca máy', 2 NG,
@@ -223,7 +223,7 @@ Partial Class GridGiaMQT
                                                 ' gives 105000 here and 125000 in HeSoBu.
                                                 S = ctGiaTB + BuGia_GiaMay
                                                 MyGiaHopLy = "=H" & RowNum + 1 & "+N" & RowNum + 1
-                                            Case BrameNix.mEnums.CachTinhGiaMayEnum.GiaTrucTiep 'bu nhung khong nhay
+                                            Case BrameNix.mEnums.CachTinhGiaMayEnum.TinhTrucTiepTuNguyenGia 'bu nhung khong nhay
                                                 BuGia_GiaMay = 0
                                                 Dim HSBGs As String()
                                                 If MyGD.May_GiaTrucTieps.ContainsKey(MSVT & sp_iDataRow & TenVatTu & sp_iDataRow & DVTinh) Then
@@ -236,13 +236,13 @@ Partial Class GridGiaMQT
                                                 Else
                                                     S = 0
                                                 End If
-                                            Case BrameNix.mEnums.CachTinhGiaMayEnum.HeSoBu_NhanGiaMTren  'Bù nhân nhảy
+                                            Case BrameNix.mEnums.CachTinhGiaMayEnum.NhanHeSo  'Bù nhân nhảy
                                                 ' This method uses no supplement, so the supplement
                                                 ' columns stay at their reset value of 0.
                                                 S = tt_GiaTB
                                                 ttNC_Bu = "=H" & RowNum + 1 & "*I" & RowNum + 1
                                                 MyGiaHopLy = "=H" & RowNum + 1 & "*I" & RowNum + 1
-                                            Case BrameNix.mEnums.CachTinhGiaMayEnum.HeSoBu ' "Bù nhân nhảy"
+                                            Case BrameNix.mEnums.CachTinhGiaMayEnum.NhanHeSoVaBuGia ' "Bù nhân nhảy"
                                                 Dim HSBGs As String()
                                                 If MyGD.May_BuGias.ContainsKey(MSVT & sp_iDataRow & TenVatTu & sp_iDataRow & DVTinh) Then
                                                     HSBGs = Split(MyGD.May_BuGias.Item(MSVT & sp_iDataRow & TenVatTu & sp_iDataRow & DVTinh), ";")
@@ -346,12 +346,8 @@ Partial Class GridGiaMQT
         End Set
     End Property
 
-    Friend ColIndex_State, ColIndex_STT, ColIndex_MSVT, ColIndex_MSDM, ColIndex_TenVT, _
-    ColIndex_DVTinh, ColIndex_GiaGoc, ColIndex_GiaTB, ColIndex_HSGiaTB, _
-    ColIndex_GiaTBxHS, _
-    ColIndex_BuGiaNG, ColIndex_BuGiaNC, ColIndex_BuGiaNL, _
-    ColIndex_BuGia As Integer, _
-    ColIndex_GiaHT, ColIndex_LoaiHP, ColIndex_LVL As Integer
+    Friend ColIndex_State As Integer, _
+    ColIndex_LoaiHP, ColIndex_LVL As Integer
     Private _ViewDataRowCount As Integer
     Public Property ViewDataRowCount() As Integer
         Get

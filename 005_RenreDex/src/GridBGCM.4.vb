@@ -32,8 +32,8 @@ Partial Public Class GridBGCM
     Friend WithEvents ucs_LuongNCs As uComboSelect
 
 #Region "Tu dong noi suy NC"
-    Friend Delegate Sub BeforeRangeSelectionChangedEventHandler()
-    Friend Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal RangeSeleted As MiraLio.WelroVan.Range)
+    Public Delegate Sub BeforeRangeSelectionChangedEventHandler()
+    Public Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal RangeSeleted As MiraLio.WelroVan.Range)
 #End Region
 
 #Region "Lay ra gia NL tu mot bang gia nao do"

@@ -325,7 +325,7 @@ Partial Public Class GridBGCMQT
 
     End Sub
 
-    Friend Delegate Sub BeforeRangeSelectionChangedEventHandler()
-    Friend Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal RangeSeleted As MiraLio.WelroVan.Range)
+    Public Delegate Sub BeforeRangeSelectionChangedEventHandler()
+    Public Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal RangeSeleted As MiraLio.WelroVan.Range)
 
 End Class

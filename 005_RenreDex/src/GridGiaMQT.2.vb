@@ -28,7 +28,7 @@ Partial Public Class GridGiaMQT
 #Region "Col Info"
     Friend RowHeights() As Integer
     Public ColWidths() As Integer
-    Private ReadOnly Property ColWidth(ByVal index As Integer) As Integer
+    Friend Default ReadOnly Property ColWidth(ByVal index As Integer) As Integer
         Get
             ' A zero width is returned unchanged, so a hidden column stays hidden instead of
             ' gaining the screen adjustment.
@@ -52,11 +52,6 @@ Partial Public Class GridGiaMQT
     End Property
 #End Region
 #Region "Data"
-    ''' <summary>
-    ''' The compiler backs this auto-property with the field _Data, which the members below use
-    ''' directly.
-    ''' </summary>
-    Public Property Data As DataTable
 
     Private Sub DataClear()
         ' Rebuilding replaces the whole table, so rows in the old one are dropped. Every value

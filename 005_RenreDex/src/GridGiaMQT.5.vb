@@ -1,7 +1,6 @@
 Imports System.Drawing.Drawing2D
 Imports BrameNix
 Imports MiraLio
-Imports BrameNix
 Imports RenreDex.Zendaria.EtaData
 Imports RenreDex.Zendaria.WelroVan
 Imports RenreDex.Zendaria.TelteTro
@@ -400,22 +399,22 @@ Partial Public Class GridGiaMQT
         ' Under these pricing methods GiaHT is computed from other columns, so it cannot be
         ' edited.
         Select Case AppMain.MyGD.May_CachTinhGiaMay
-            Case CachTinhGiaMayEnum.MoiNguyenGiombo_Thap_CoBuGia, CachTinhGiaMayEnum.MoiGiamThap_CoBuGia_CoBuChi
+            Case CachTinhGiaMayEnum.TinhTheoBuGia, CachTinhGiaMayEnum.NhanHeSoVaBuGia
                 If ColumnIndex = ColIndex_BuGia Then
                     Return True
                 End If
                 If ColumnIndex = ColIndex_GiaHT Then
                     Return True
                 End If
-            Case CachTinhGiaMayEnum.CotDung_buChinhGia_QuyDoi
+            Case CachTinhGiaMayEnum.TinhTrucTiepTuNguyenGia
                 If ColumnIndex = ColIndex_GiaHT Then
                     Return True
                 End If
-            Case CachTinhGiaMayEnum.MoiGiamThap_KhongBu_QuyDoi
+            Case CachTinhGiaMayEnum.NhanHeSo
                 If ColumnIndex = ColIndex_GiaHT Then
                     Return True
                 End If
-            Case CachTinhGiaMayEnum.MoiGiam_Thap_KoCoGiaGoc
+            Case CachTinhGiaMayEnum.NhapTay
         End Select
 
         Return False
@@ -605,11 +604,11 @@ Partial Public Class GridGiaMQT
                         ' The dependent columns are recalculated according to the chosen pricing
                         ' method.
                         Select Case AppMain.MyGD.May_CachTinhGiaMay
-                            Case CachTinhGiaMayEnum.MoiGiam_Thap_KoCoGiaGoc
+                            Case CachTinhGiaMayEnum.NhapTay
                                 If RangeSelected.ColumnIndex = ColIndex_GiaTB Then
                                     .Item(ColIndex_GiaHT) = Checks.GetCellDouble(.Item(ColIndex_GiaTB), 0)
                                 End If
-                            Case CachTinhGiaMayEnum.MoiGiamThap_KhongBu_QuyDoi
+                            Case CachTinhGiaMayEnum.NhanHeSo
                                 Select Case RangeSelected.ColumnIndex
                                     Case ColIndex_GiaTB, ColIndex_HSGiaTB
                                         ' For example, GiaTB 200000 with HSGiaTB 1.1 gives
@@ -617,13 +616,13 @@ Partial Public Class GridGiaMQT
                                         .Item(ColIndex_GiaTBxHS) = Checks.GetCellDouble(.Item(ColIndex_HSGiaTB), 0) * Checks.GetCellDouble(.Item(ColIndex_GiaTB), 0)
                                         .Item(ColIndex_GiaHT) = Checks.GetCellDouble(.Item(ColIndex_GiaTBxHS), 0)
                                 End Select
-                            Case CachTinhGiaMayEnum.MoiNguyenGiombo_Thap_CoBuGia
+                            Case CachTinhGiaMayEnum.TinhTheoBuGia
                                 If RangeSelected.ColumnIndex = ColIndex_GiaTB Then
                                     ' For example, GiaTB 200000 plus BuGia 15000 gives GiaHT
                                     ' 215000.
                                     .Item(ColIndex_GiaHT) = Checks.GetCellDouble(.Item(ColIndex_GiaTB), 0) + Checks.GetCellDouble(.Item(ColIndex_BuGia), 0)
                                 End If
-                            Case CachTinhGiaMayEnum.CotDung_buChinhGia_QuyDoi
+                            Case CachTinhGiaMayEnum.TinhTrucTiepTuNguyenGia
                                 If RangeSelected.ColumnIndex = ColIndex_GiaHT Then
                                     ' Under this method GiaHT is the typed price, and GiaTB
                                     ' follows it.

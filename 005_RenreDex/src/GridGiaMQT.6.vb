@@ -295,7 +295,7 @@ Partial Public Class GridGiaMQT
             If Not MeLoadOK Then Exit Sub
             ' Scroll position 0 maps to the first data row, after the header rows.
             StartRow = VScrollBar1.Value + StartDataRow
-            Dim _start As DateTime = Now
+            Dim _start As System.DateTime = Now
             Draw()
             Debug.Print("Tổng thời gian: " & (Now - _start).TotalMilliseconds)
         Catch ex As Exception
@@ -635,7 +635,7 @@ Partial Public Class GridGiaMQT
             Next
             Rs = Nothing
 
-            If MyGD.May_CachTinhGiaMay = mEnums.CachTinhGiaMayEnum.BuGia Then
+            If MyGD.May_CachTinhGiaMay = mEnums.CachTinhGiaMayEnum.TinhTheoBuGia Then
                 ' In the BuGia method the manually entered price table is also cleared.
                 BangGiaNhapTay = ""
             End If

@@ -174,22 +174,22 @@ Partial Public Class GridGiaMQT
                 BuGia = Converts.ToDbl(R.Value, Nothing)
 
                 Select Case CachTinhGiaM
-                    Case CachTinhGiaMayEnum.eCHTienTrong
+                    Case CachTinhGiaMayEnum.NhapTay
                         ' Each price cell is stored as the computed value, then sp_iCell, then a
                         ' formula whose row is RI + 1 because RowIndex counts from zero. For
                         ' example, with RI = 4, GiaTB = 100 and HSGiaTB = 1.2, GiaTBxHS becomes
                         ' "120" & sp_iCell & "=J5*K5".
                         .Item("GiaHT") = (GiaTB & sp_iCell & "=H" & (RI + 1))
 
-                    Case CachTinhGiaMayEnum.eCHBuGiaChiTiet, _
-                         CachTinhGiaMayEnum.eCHBuGia
+                    Case CachTinhGiaMayEnum.TinhTheoBuGia, _
+                         CachTinhGiaMayEnum.TinhTheoBuGia
                         .Item("GiaHT") = (GiaTB + BuGia & sp_iCell & "=J" & (RI + 1) & "+N" & (RI + 1))
 
-                    Case CachTinhGiaMayEnum.eCHNhanHeSo
+                    Case CachTinhGiaMayEnum.NhanHeSo
                         .Item("GiaTBxHS") = (GiaTB * HSGiaTB & sp_iCell & "=J" & (RI + 1) & "*K" & (RI + 1))
                         .Item("GiaHT") = (GiaTB * HSGiaTB & sp_iCell & "=J" & (RI + 1) & "*K" & (RI + 1))
 
-                    Case CachTinhGiaMayEnum.eCHNhanHeSoVaBuGia
+                    Case CachTinhGiaMayEnum.NhanHeSoVaBuGia
                         .Item("GiaTBxHS") = (GiaTB * HSGiaTB & sp_iCell & "=J" & (RI + 1) & "*K" & (RI + 1))
                         .Item("GiaHT") = (GiaTB * HSGiaTB + BuGia & sp_iCell & "=J" & (RI + 1) & "+N" & (RI + 1))
 
@@ -219,14 +219,14 @@ Partial Public Class GridGiaMQT
             If MyGD Is Nothing Then Exit Sub
             ' While the method is still manual entry, the whole table is saved as a string before
             ' switching. A later return to manual entry can then restore the hand-typed prices.
-            If MyGD.May_CachTinhGiaMay = CachTinhGiaMayEnum.eCHTienTrong Then
+            If MyGD.May_CachTinhGiaMay = CachTinhGiaMayEnum.NhapTay Then
                 BangGiaNhapTay = mDataTable.DataTable2Str(_Data)
             End If
 
             If opt_NhapTay.Checked Then
                 ColWidths(ColIndex_GiaHT) = 0
 
-                MyGD.May_CachTinhGiaMay = CachTinhGiaMayEnum.eCHTienTrong
+                MyGD.May_CachTinhGiaMay = CachTinhGiaMayEnum.NhapTay
                 If BangGiaNhapTay <> "" Then
                     Dim dt As DataTable
                     dt = mDataTable.DataTableFromStr(BangGiaNhapTay)
@@ -259,7 +259,7 @@ Partial Public Class GridGiaMQT
                 End If
 
             ElseIf opt_BuGia.Checked Then
-                MyGD.May_CachTinhGiaMay = CachTinhGiaMayEnum.eCHBuGiaChiTiet
+                MyGD.May_CachTinhGiaMay = CachTinhGiaMayEnum.TinhTheoBuGia
 
                 'Hiện bù giá chi tiết
                 If mnu_HienBuGiaChiTiet.Checked Then
@@ -277,16 +277,16 @@ Partial Public Class GridGiaMQT
 
             ElseIf opt_TrucTiep.Checked Then
                 ColWidths(ColIndex_GiaTB) = 0
-                MyGD.May_CachTinhGiaMay = CachTinhGiaMayEnum.eCHTrucTiep
+                MyGD.May_CachTinhGiaMay = CachTinhGiaMayEnum.TinhTrucTiepTuNguyenGia
                 _MyParent.FillData("Tab_BangTinhGiaM")
                 FillData()
 
             ElseIf opt_NhanHeSo.Checked Then '"Đơn giá trung bình * Hệ số TB"
-                MyGD.May_CachTinhGiaMay = CachTinhGiaMayEnum.eCHNhanHeSo
+                MyGD.May_CachTinhGiaMay = CachTinhGiaMayEnum.NhanHeSo
                 ColWidths(ColIndex_HSGiaTB) = 80
                 FillData()
             ElseIf opt_NhanHeSoVaBuGia.Checked Then '"(Đơn giá trung bình * Hệ số TB) + bù giá"
-                MyGD.May_CachTinhGiaMay = CachTinhGiaMayEnum.eCHNhanHeSoVaBuGia
+                MyGD.May_CachTinhGiaMay = CachTinhGiaMayEnum.NhanHeSoVaBuGia
                 ColWidths(ColIndex_HSGiaTB) = 80
                 ColWidths(ColIndex_GiaTBxHS) = 95
                 If mnu_HienBuGiaChiTiet.Checked Then

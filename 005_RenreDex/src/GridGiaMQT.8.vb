@@ -232,8 +232,8 @@ Partial Public Class GridGiaMQT
         End Try
     End Sub
 
-    Friend Delegate Sub BeforeRangeSelectionChangedEventHandler()
-    Friend Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal RangeSeleted As MiraLio.WelroVan.Range)
+    Public Delegate Sub BeforeRangeSelectionChangedEventHandler()
+    Public Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal RangeSeleted As MiraLio.WelroVan.Range)
     Private Sub cmdEnableSuggestGiaTB_Click(ByVal sender As Object, ByVal e As System.EventArgs)
 
     End Sub

@@ -246,7 +246,7 @@ Partial Public Class GridGiaNC
 #End Region
 
 
-    Friend Delegate Sub BeforeRangeSelectionChangedEventHandler()
-    Friend Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal ColumnIndex As Integer)
+    Public Delegate Sub BeforeRangeSelectionChangedEventHandler()
+    Public Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal ColumnIndex As Integer)
 
 End Class

@@ -9,8 +9,8 @@ Imports ElriNia
 Partial Public Class GridGiaNCQT
     Inherits System.Windows.Forms.UserControl
 
-    Friend Delegate Sub BeforeRangeSelectionChangedEventHandler()
-    Friend Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal ColumnIndex As Integer)
+    Public Delegate Sub BeforeRangeSelectionChangedEventHandler()
+    Public Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal ColumnIndex As Integer)
 
 #Region "MENU chun"
     Private Sub mnu_ThayNCKhac_Click(sender As Object, e As EventArgs) Handles mnu_ThayNCKhac.Click

@@ -8,7 +8,7 @@ Partial Public Class GridGiaVL
     Public RangeSelected As Range
     Public WithEvents txt_Focus As System.Windows.Forms.TextBox
 
-    Friend Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As System.Data.DataRow, ByVal RangeSeleted As Range)
+    Public Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As System.Data.DataRow, ByVal RangeSeleted As Range)
 
 #Region " Event "
 
@@ -34,6 +34,6 @@ Partial Public Class GridGiaVL
     End Sub
 #End Region
 
-    Friend Delegate Sub BeforeRangeSelectionChangedEventHandler()
+    Public Delegate Sub BeforeRangeSelectionChangedEventHandler()
 
 End Class
