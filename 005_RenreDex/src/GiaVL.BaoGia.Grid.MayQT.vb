@@ -23,7 +23,7 @@ Partial Class GridGiaMQT
         Try
             ' The parent is resolved lazily from the form instance on first use.
             If _MyParent Is Nothing Then
-                _MyParent = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UMay1
+                _MyParent = AppMain.MyHMEditor.UMay1
             End If
             '
             Dim MayThuong As Boolean = False

@@ -146,14 +146,14 @@ Partial Public Class GridBGCM
             Dim frm As New frmTinhGiaGocNCLM
             ' The dialog is pre-filled with the allowance rates stored in the price collection,
             ' with 0 where none is set.
-            frm.PCKhuVuc = DGCollect("").PhuCap(PhuCapNCEnum.KhuVuc, 0)
-            frm.PCLuuDong = DGCollect("").PhuCap(PhuCapNCEnum.LuuDong, 0)
-            frm.PCTrachNhiem = DGCollect("").PhuCap(PhuCapNCEnum.TrachNhiem, 0)
-            frm.PCDocHai = DGCollect("").PhuCap(PhuCapNCEnum.DocHai, 0)
-            frm.PCLuongPhu = DGCollect("").PhuCap(PhuCapNCEnum.LuongPhu, 0)
-            frm.PCKhoanTT = DGCollect("").PhuCap(PhuCapNCEnum.KhoanThangThuong, 0)
-            frm.PCKoODSX = DGCollect("").PhuCap(PhuCapNCEnum.KhongODSX, 0)
-            frm.PCThuHut = DGCollect("").PhuCap(PhuCapNCEnum.ThuHut, 0)
+            frm.PCKhuVuc = DGCollect("").PhuCap(PhuCapNCEnum.xPCKhuVuc, 0)
+            frm.PCLuuDong = DGCollect("").PhuCap(PhuCapNCEnum.xPCLuuDong, 0)
+            frm.PCTrachNhiem = DGCollect("").PhuCap(PhuCapNCEnum.xPCTrachNhiem, 0)
+            frm.PCDocHai = DGCollect("").PhuCap(PhuCapNCEnum.xPCDocHai, 0)
+            frm.PCLuongPhu = DGCollect("").PhuCap(PhuCapNCEnum.yLuongPhu, 0)
+            frm.PCKhoanTT = DGCollect("").PhuCap(PhuCapNCEnum.yPCKhoanTT, 0)
+            frm.PCKoODSX = DGCollect("").PhuCap(PhuCapNCEnum.yPCKoOnDinhSX, 0)
+            frm.PCThuHut = DGCollect("").PhuCap(PhuCapNCEnum.yPCThuHut, 0)
             If frm.ShowDialog(Me) <> DialogResult.OK Then
                 Exit Sub
             End If

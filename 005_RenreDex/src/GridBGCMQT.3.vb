@@ -143,7 +143,7 @@ loop1:
 											GoTo loop1
 										End If
 									ElseIf RangeSelected.Description = "Group" Then
-										RangeSelected = GetRange(New Point(RangeSelected.Left + ColumnWidths(1) + 2, RangeSelected.Bottom + 2), False)
+										RangeSelected = GetRange(New Point(RangeSelected.Left + ColWidths(1) + 2, RangeSelected.Bottom + 2), False)
 									Else
 										RangeSelected = GetRange(New Point(RangeSelected.Left + 2, RangeSelected.Bottom + 2), False)
 									End If

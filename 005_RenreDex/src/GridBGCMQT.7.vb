@@ -64,7 +64,7 @@ Partial Public Class GridBGCMQT
             frm.HeSoChia = hsChia
             frm.LePhiNL = LePhiNL
             frm.PhiLapQuyBOGNL = PhiLapQuyBOGNL
-            If Not frm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then Exit Sub
+            If Not frm.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then Exit Sub
 
             ' The write order must match the read order above, or the next read will swap the
             ' values.
@@ -81,7 +81,7 @@ Partial Public Class GridBGCMQT
         Try
             Dim frm As New frmCachTinhGiaHTTL
             frm.CachTinhGiaHTNCLaiMay = AppMain.MyGD.CachTinhGiaHTNCLaiMay
-            If frm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
+            If frm.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
                 AppMain.MyGD.CachTinhGiaHTNCLaiMay = frm.CachTinhGiaHTNCLaiMay
                 Me._FillData()
                 Me._Draw()
@@ -99,16 +99,16 @@ Partial Public Class GridBGCMQT
             If cRow = 0 Then MsgBox("Chưa có nhân công lái máy nào trong bảng bù giá hiện tại", MsgBoxStyle.Information) : Exit Sub
 
             Dim frm As New frmTinhGiaGocNCLM
-            frm.PCKhuVuc = DGCollect("").PhuCap(PhuCapNCEnum.KhuVuc, 0)
-            frm.PCLuuDong = DGCollect("").PhuCap(PhuCapNCEnum.LuuDong, 0)
-            frm.PCTrachNhiem = DGCollect("").PhuCap(PhuCapNCEnum.TrachNhiem, 0)
-            frm.PCDocHai = DGCollect("").PhuCap(PhuCapNCEnum.DocHai, 0)
+            frm.PCKhuVuc = DGCollect("").PhuCap(PhuCapNCEnum.xPCKhuVuc, 0)
+            frm.PCLuuDong = DGCollect("").PhuCap(PhuCapNCEnum.xPCLuuDong, 0)
+            frm.PCTrachNhiem = DGCollect("").PhuCap(PhuCapNCEnum.xPCTrachNhiem, 0)
+            frm.PCDocHai = DGCollect("").PhuCap(PhuCapNCEnum.xPCDocHai, 0)
 
-            frm.PCLuongPhu = DGCollect("").PhuCap(PhuCapNCEnum.LuongPhu, 0)
-            frm.PCKhoanTT = DGCollect("").PhuCap(PhuCapNCEnum.KhoanTienThu, 0)
-            frm.PCKoODSX = DGCollect("").PhuCap(PhuCapNCEnum.KhongODSX, 0)
-            frm.PCThuHut = DGCollect("").PhuCap(PhuCapNCEnum.ThuHut, 0)
-            If Not frm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then Exit Sub
+            frm.PCLuongPhu = DGCollect("").PhuCap(PhuCapNCEnum.yLuongPhu, 0)
+            frm.PCKhoanTT = DGCollect("").PhuCap(PhuCapNCEnum.yPCKhoanTT, 0)
+            frm.PCKoODSX = DGCollect("").PhuCap(PhuCapNCEnum.yPCKoOnDinhSX, 0)
+            frm.PCThuHut = DGCollect("").PhuCap(PhuCapNCEnum.yPCThuHut, 0)
+            If Not frm.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then Exit Sub
 
             Dim MSNC As String
             '---------------------------------------------
@@ -247,7 +247,7 @@ Partial Public Class GridBGCMQT
 
         saveFile.InitialDirectory = saveDir
         saveFile.Filter = "File giá nhiên liệu(*.GNL)|*.GNL"
-        If Not saveFile.ShowDialog = Windows.Forms.DialogResult.OK Then Exit Sub
+        If Not saveFile.ShowDialog = System.Windows.Forms.DialogResult.OK Then Exit Sub
 
         ' If there are no fuel rows, nothing is written, even after a file name was chosen.
         Dim rws As DataRow() = _Data.Select("LoaiHP='NL'")

@@ -278,7 +278,7 @@ Partial Public Class GridGiaMQT
                         Dim Replace As Boolean = False
                         row = Me.DataRow(RangeSelected.RowIndex)
                         If row Is Nothing Then Exit Sub
-                        Dim msvtcu As String = BrameNix.Converts.ToStr(GetCellValue(row, ColIndex_MSVT, "", False), "").Trim.ToUpper
+                        Dim msvtcu As String = BrameNix.Converts.ToStr(MiraLio.Converts.GetCellValue(row, ColIndex_MSVT, "", False), "").Trim.ToUpper
                         Dim msvtmoi As String
                         ' This switches the item code between its two forms. For example, "QM001"
                         ' becomes "M001", and "M001" becomes "QM001".
@@ -306,7 +306,7 @@ Partial Public Class GridGiaMQT
                                     cHP = New cHPCV(row2.Item(31))
                                     ' Column 31 of a linked row holds the serialized cHPCV. It is
                                     ' written back only when at least one code was replaced.
-                                    If cHP.ThayMSVT(msvtcu, msvtmoi, LoaiHPEnum.VatTu, 2) > 0 Then
+                                    If cHP.ThayMSVT(msvtcu, msvtmoi, LoaiHPEnum.M, 2) > 0 Then
                                         row2.Item(31) = cHP.ToStrX()
                                         Replace = True
                                     End If
@@ -743,7 +743,7 @@ Partial Public Class GridGiaMQT
                             For c = RangeSelected.ColumnIndex To RangeSelected.ColumnIndex + RangeSelected.ColumnCount - 1
                                 ' Columns are joined with tabs and rows with CRLF. The separator
                                 ' in front of each string is then removed.
-                                s += vbTab & GetCellValue(_Data.Rows(r - StartDataRow), c, Nothing, False)
+                                s += vbTab & MiraLio.Converts.GetCellValue(_Data.Rows(r - StartDataRow), c, Nothing, False)
                             Next
                             s = s.Substring(vbTab.Length)
 

@@ -433,7 +433,7 @@ Partial Public Class GridGiaMQT
                     ' prices.
                     HPCV.TinhGiaMayKhac(GiaEnum.GiaTB)
                     HPCV.TinhGiaMayKhac(GiaEnum.GiaHT)
-                    HPCV.TinhGiaMayKhac(GiaEnum.GiaNC)
+                    HPCV.TinhGiaMayKhac(GiaEnum.GiaGoc)
 
                     ' The updated work-item composition is written back into column 31 of the
                     ' TLData row.

@@ -180,7 +180,7 @@ Partial Public Class GridGiaMQT
             Return False
         End If
 
-        ApDungGiaTB_2HST(HstNewGiaTB, TenCongTac, "GiaTB")
+        ApDungBangGiaTB(HstNewGiaTB, TenCongTac, "GiaTB")
         ' Only when the selected province is "Bình Định" and the file name starts with this prefix
         ' (compared case-insensitively) are these four fixed special prices written, after the
         ' list itself is applied. Any other file or province leaves SpecialGia untouched.
@@ -221,7 +221,7 @@ Partial Public Class GridGiaMQT
             BeginEdit(False)
             txt_Focus.Text = GiaTB
             EndEdit()
-            Dim dr As DataRow = get_DataRow(RangeSelected.RowIndex)
+            Dim dr As DataRow = DataRow(RangeSelected.RowIndex)
             If dr Is Nothing Then Exit Sub
             ToStr(dr("MSVT") & ConstDefinition.sp_iDataRow & dr("TenVT") & ConstDefinition.sp_iDataRow & dr("DVTinh"))
             ' Puts the user's selected column back as it was before the edit.

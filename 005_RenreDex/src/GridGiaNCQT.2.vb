@@ -316,7 +316,7 @@ Partial Public Class GridGiaNCQT
                 End If
             Next
             pnTinhGiaNC.Visible = False
-            If AppMain.MyGD.NC_CachTinhGiaNC = mEnums.CachTinhGiaNCEnum.TinhGiaNC_TieuChuan AndAlso AppMain.MyGD.CTVT.HasCVCongIchDoThi Then
+            If AppMain.MyGD.NC_CachTinhGiaNC = mEnums.CachTinhGiaNCEnum.TinhTrucTiep AndAlso AppMain.MyGD.CTVT.HasCVCongIchDoThi Then
                 L = RowHeaderWidth
                 ' The panel is placed just right of the average price column, from the total of
                 ' Me(0) through Me(ColIndex_GiaTB).
@@ -326,7 +326,7 @@ Partial Public Class GridGiaNCQT
                 pnTinhGiaNC.Left = L + 5
                 pnTinhGiaNC.Visible = True
             End If
-            If AppMain.MyGD.NC_CachTinhGiaNC <> mEnums.CachTinhGiaNCEnum.TinhGiaNC_TheoTT27_2015 Then
+            If AppMain.MyGD.NC_CachTinhGiaNC <> mEnums.CachTinhGiaNCEnum.TinhTrucTiep Then
                 ' The link sits to the right of the average price column, just below row 2.
                 lkTT262015.Left = SheetView.ColRight(ColIndex_GiaTB, -1) + 3
                 lkTT262015.Top = SheetView.RowBottom(2, -1) + 2
@@ -352,7 +352,7 @@ Partial Public Class GridGiaNCQT
             If DR Is Nothing Then Return ""
             Dim s As String = ""
             With AppMain.MyGD
-                If col = ColIndex_GiaHT And .NC_CachTinhGiaNC = mEnums.CachTinhGiaNCEnum.TinhGiaNC_TheoTT27_2015 Then
+                If col = ColIndex_GiaHT And .NC_CachTinhGiaNC = mEnums.CachTinhGiaNCEnum.TinhTrucTiep Then
                     ' Only MSVT is trimmed and uppercased. TenVT and DVTinh must match the
                     ' dictionary key exactly.
                     Dim KeyHLcode As String = Converts.ToStr(DR("MSVT")).Trim.ToUpper _

@@ -168,10 +168,10 @@ Partial Public Class GridGiaNCQT
                     Select Case _LoaiGia
                         ' With this method the value shown is the average price alone, not
                         ' multiplied by the coefficient.
-                        Case mEnums.CachTinhGiaNCEnum.GiaNhanCongTB_Nhan_HSGiaTB
+                        Case mEnums.CachTinhGiaNCEnum.NhapTay
                             SLCL = GiaTB
                             GiaTri = SLCL
-                        Case mEnums.CachTinhGiaNCEnum.TinhGia_NC_QT
+                        Case mEnums.CachTinhGiaNCEnum.TinhTrucTiep
                             GiaTri = ""
                             Dim SLCL_SL As String
                             Dim GT() As String
@@ -203,7 +203,7 @@ Partial Public Class GridGiaNCQT
                                     End If
                                 End If
                             End With
-                        Case mEnums.CachTinhGiaNCEnum.Gia_NhanCongQuyDoi_HSQD
+                        Case mEnums.CachTinhGiaNCEnum.NhanHeSo
                             'Giá nhân công quy đổi = Giá TB x Hệ số
                             SLCL = ThanhTien
                             GiaTri = SLCL
@@ -237,11 +237,11 @@ Partial Public Class GridGiaNCQT
                         ' Military rows use no direct-price lookup. Under TinhGia_NC_QT they keep
                         ' their average price.
                         Select Case _LoaiGia
-                            Case mEnums.CachTinhGiaNCEnum.GiaNhanCongTB_Nhan_HSGiaTB
+                            Case mEnums.CachTinhGiaNCEnum.NhapTay
                                 SLCL = GiaTB
-                            Case mEnums.CachTinhGiaNCEnum.TinhGia_NC_QT
+                            Case mEnums.CachTinhGiaNCEnum.TinhTrucTiep
                                 SLCL = GiaTB
-                            Case mEnums.CachTinhGiaNCEnum.Gia_NhanCongQuyDoi_HSQD
+                            Case mEnums.CachTinhGiaNCEnum.NhanHeSo
                                 SLCL = ThanhTien
                         End Select
 

@@ -64,7 +64,7 @@ Partial Public Class GridGiaNCQT
                 If e.Y < ColumnHeaderHeight AndAlso Pic_Main.Cursor = MiraLio.Skins.Cursors.mCursors.Cursor_VE_SIZEB Then
                     MouseMode = "Resize Column"
                     MouseDownColumn = MouseInColumnRight(e.Location)
-                    MouseDownColumnLeft = E.WelroVan.GridFunctions.ColumnLeft(MouseDownColumn, ColWidths, RowHeaderWidth, StartColumn)
+                    MouseDownColumnLeft = Zendaria.WelroVan.GridFunctions.ColumnLeft(MouseDownColumn, ColWidths, RowHeaderWidth, StartColumn)
                     Exit Sub
                 Else
                     RangeSelected = GetRange(e.Location, False)
@@ -291,7 +291,7 @@ Partial Public Class GridGiaNCQT
                         Changed = False
                         Dim Drow As DataRow = DataRow(RangeSelected.RowIndex)
                         If Drow Is Nothing Then Exit Sub
-                        Dim MSVT As String = ToStr(GetCellValue(Drow, ColIndex_MSVT, "", False), "").Trim.ToUpper
+                        Dim MSVT As String = ToStr(MiraLio.Converts.GetCellValue(Drow, ColIndex_MSVT, "", False), "").Trim.ToUpper
                         Dim Nhom As String
                         ' Toggles the group prefix. "QN01" becomes "N01" and "N01" becomes "QN01".
                         ' MSVT has already been trimmed and uppercased, so case does not matter.
@@ -307,7 +307,7 @@ Partial Public Class GridGiaNCQT
                         Dim TLRowIndexes As String() = Split(sTLRowIndexes, ",")
                         Dim TLRowIndex As Integer
                         Dim TLDRow As DataRow
-                        Dim HP As E.EtaData.cHPCV
+                        Dim HP As Zendaria.EtaData.cHPCV
                         With AppMain.MyGD.TLData
                             For idx As Integer = 0 To TLRowIndexes.Length - 1
                                 TLRowIndex = ToDbl(TLRowIndexes(idx), 0)
@@ -343,7 +343,7 @@ Partial Public Class GridGiaNCQT
                         e.SuppressKeyPress = True
                         Dim DRow As DataRow = Me.DataRow(RangeSelected.RowIndex)
                         If DRow Is Nothing Then Exit Sub
-                        E.WelroVan.GridFunctions.GotoGridCell(GetMyGridCellFormula(DRow, RangeSelected.ColumnIndex))
+                        Zendaria.WelroVan.GridFunctions.GotoGridCell(GetMyGridCellFormula(DRow, RangeSelected.ColumnIndex))
                     End If
                     ' Exit Sub runs even without Ctrl, so '[' never starts an edit.
                     Exit Sub
@@ -401,7 +401,7 @@ Partial Public Class GridGiaNCQT
             If RowIndex < StartRow Then Return False
             If ColumnIndex <= 2 Then Return True
             If ColumnIndex = ColIndex_GiaTBxHS Then Return True
-            If ColumnIndex = ColIndex_GiaHT AndAlso AppMain.MyGD.NC_CachTinhGiaNC <> mEnums.CachTinhGiaNCEnum.Khong Then
+            If ColumnIndex = ColIndex_GiaHT AndAlso AppMain.MyGD.NC_CachTinhGiaNC <> mEnums.CachTinhGiaNCEnum.NhapTay Then
                 If ToStr(DataRow(RowIndex)("Nhom"), "") = "NCQ" Then Return False
                 Return True
             End If
@@ -426,7 +426,7 @@ Partial Public Class GridGiaNCQT
                     RangeSelected.ColumnCount = 1 AndAlso
                     RangeSelected.ColumnIndex = ColIndex_GiaHT AndAlso
                     RangeSelected.RowIndex >= 4 AndAlso
-                    AppMain.MyGD.NC_CachTinhGiaNC = mEnums.CachTinhGiaNCEnum.CongThuc Then
+                    AppMain.MyGD.NC_CachTinhGiaNC = mEnums.CachTinhGiaNCEnum.TinhTrucTiep Then
                     AppMain.MyHMEditor.UNhanCong1.Tab_Main.SelectedIndex = 2
                 End If
                 Return False

@@ -76,7 +76,7 @@ Partial Public Class GridGiaNCQT
 
                             Select Case RangeSelected.ColumnIndex
                                 Case ColIndex_GiaGoc
-                                    If MyGD.NC_CachTinhGiaNC = CachTinhGiaNCEnum.HeSoDieuChinhTheoNhom Then
+                                    If MyGD.NC_CachTinhGiaNC = CachTinhGiaNCEnum.NhanHeSo Then
                                         ' Only in group-factor mode, both values are rederived.
                                         ' For example, GiaTB 100000 × HSGiaTB 1.2 puts 120000 into
                                         ' GiaTBxHS and GiaHT.
@@ -85,7 +85,7 @@ Partial Public Class GridGiaNCQT
                                     End If
                                     DGCollection.DGCollect.UpdateGiaGocIfZero(MSVT, CDbl(NewValue))
                                 Case ColIndex_HSGiaTB
-                                    If MyGD.NC_CachTinhGiaNC = CachTinhGiaNCEnum.HeSoDieuChinhTheoNhom Then
+                                    If MyGD.NC_CachTinhGiaNC = CachTinhGiaNCEnum.NhanHeSo Then
                                         .Item(ColIndex_GiaTBxHS) = BrameNix.Converts.ToDbl(.Item(ColIndex_GiaTB), 0) * BrameNix.Converts.ToDbl(.Item(ColIndex_HSGiaTB), 0)
                                         .Item(ColIndex_GiaHT) = BrameNix.Converts.ToDbl(.Item(ColIndex_GiaTBxHS), 0)
                                     End If
@@ -213,7 +213,7 @@ Partial Public Class GridGiaNCQT
                             Next
                             ' Drops the leading tab. ColumnCount is at least 1, so one is always
                             ' present.
-                            RowText = RowText.Substring(Chr(9).Length)
+                            RowText = RowText.Substring(Chr(9).ToString.Length)
                             Result = Result & vbCrLf & RowText
                         Next
 
@@ -512,9 +512,9 @@ Partial Public Class GridGiaNCQT
 
                 ' Modes other than these two leave the row unchanged.
                 Select Case CachTinhGiaNC
-                    Case CachTinhGiaNCEnum.GiaThiTruong
+                    Case CachTinhGiaNCEnum.NhapTay
                         .Item("GiaHT") = GiaTB
-                    Case CachTinhGiaNCEnum.HeSoDieuChinhTheoNhom
+                    Case CachTinhGiaNCEnum.NhanHeSo
                         .Item("GiaTBxHS") = GiaTB * HSGiaDC
                         .Item("GiaHT") = GiaTB * HSGiaDC
                 End Select

@@ -384,7 +384,7 @@ Partial Public Class GridGiaNCQT
             If opt_NhapTay.Checked Then
                 lkTT262015.Visible = True
 
-                MyGD.NC_CachTinhGiaNC = CachTinhGiaNCEnum.TuyChon
+                MyGD.NC_CachTinhGiaNC = CachTinhGiaNCEnum.NhapTay
                 MyGD.GridData_GiaNC(False).Item("CachTinh", "", True) = "NhapTay"
 
 
@@ -416,7 +416,7 @@ Partial Public Class GridGiaNCQT
                 FillData()
 
             ElseIf opt_NhanHeSo.Checked Then
-                MyGD.NC_CachTinhGiaNC = CachTinhGiaNCEnum.NhanHeSoVaLamTron
+                MyGD.NC_CachTinhGiaNC = CachTinhGiaNCEnum.NhanHeSo
                 MyGD.GridData_GiaNC(False).Item("CachTinh", "", True) = "NhanHeSo"
                 ColWidths(ColIndex_HSGiaTB) = 80
                 ColWidths(ColIndex_GiaHT) = 80
@@ -550,7 +550,7 @@ Partial Public Class GridGiaNCQT
             ' Tag holds the target code set by InitMnuThayNhom_Line. The last argument comes from
             ' project info key GiuLaiGiaNCGocKhiChuyenNhomNC and defaults to False.
             If MyGD.TLData.ThayVatTu(MSVT, _
-                                     sender.Tag, LoaiHPEnum.HPThayThe, "", -1, _
+                                     sender.Tag, LoaiHPEnum.NC, "", -1, _
                                      Converts.ToBool(DA.QuyetToans.Infos("GiuLaiGiaNCGocKhiChuyenNhomNC", CStr(False), False), False)) Then
                 MyGD.CTVT = Nothing
 

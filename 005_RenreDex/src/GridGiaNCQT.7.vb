@@ -36,10 +36,10 @@ Partial Public Class GridGiaNCQT
 
             ' The grid is refreshed only when the swap reports success. CTVT is cleared before
             ' refilling.
-            If (MyGD.TLData.ThayVatTu(msvtTiem, nc.MSVT, mEnums.LoaiHPEnum.LaoDong, "", -1, False)) Then
+            If (MyGD.TLData.ThayVatTu(msvtTiem, nc.MSVT, mEnums.LoaiHPEnum.NC, "", -1, False)) Then
                 MyGD.CTVT = Nothing
                 ' The recomputation grid is refilled only under the GiaGocBTNhanh pricing method.
-                If (MyGD.NC_CachTinhGiaNC = mEnums.CachTinhGiaNCEnum.GiaGocBTNhanh) Then
+                If (MyGD.NC_CachTinhGiaNC = mEnums.CachTinhGiaNCEnum.TinhTrucTiep) Then
                     Me._MyParent.GridTinhGiaNC_FillData()
                 End If
                 Me.FillData()
@@ -189,7 +189,7 @@ Partial Public Class GridGiaNCQT
 #End Region
 
     Private WithEvents UApGiaTBList As frmZendariaGiaTBMay
-    Private Sub mnuGiaTBFromZendariaCloud_Click(sender As System.Object, e As System.EventArgs) Handles mnuGiaTBFromZendariaCloud.Click
+    Private Sub mnuGiaTBFromZendariaCloud_Click(sender As System.Object, e As System.EventArgs) Handles mnuGiaTBFromEtaCloud.Click
         ' The price dialog is offered only when the grid holds at least one code.
         If (Me.AllMSVTs IsNot Nothing) AndAlso (Me.AllMSVTs.Count > 0) Then
             Me.UApGiaTBList = New frmZendariaGiaTBMay()
@@ -225,7 +225,7 @@ Partial Public Class GridGiaNCQT
                         .CachTinhGiaHTNCLaiMay = "TheoGiaTBNC: " & IO.Path.GetFileNameWithoutExtension(file)
                     End With
                 End If
-                ffaudgbsnn(GiaTBNCTiems, Password, "GiaTB")
+                ApplyGiaTBs(GiaTBNCTiems, Password, "GiaTB")
             End If
         End If
     End Sub
@@ -247,7 +247,7 @@ Partial Public Class GridGiaNCQT
                 .CachTinhGiaHTNCLaiMay = "TheoGiaTBNC: " & "TT262015"
             End With
         End If
-        ffaudgbsnn(xGiaTBs, "MSVT", "GiaTB")
+        ApplyGiaTBs(xGiaTBs, "MSVT", "GiaTB")
     End Sub
     Private Sub UGiaTBSuggest1_ApGiaTBALL(ByVal VanBanId As Integer)
     End Sub

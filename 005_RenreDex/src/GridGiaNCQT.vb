@@ -26,7 +26,6 @@ Partial Public Class GridGiaNCQT
     Friend WithEvents mnu_DatGiaGocBangGiaHT As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnu_LoadGiaFromDGE As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnu_TraLaiGiaGoc As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents mnuGiaTBFromZendariaCloud As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents lkTT262015 As System.Windows.Forms.LinkLabel
     Friend WithEvents pnTinhGiaNC As System.Windows.Forms.Panel
 

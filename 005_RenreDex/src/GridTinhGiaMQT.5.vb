@@ -163,7 +163,7 @@ Partial Public Class GridTinhGiaMQT
             End If
             ' The recovery coefficient is read from HSPhu two rows below the machine row, and
             ' defaults to 1 when empty.
-            Dim MRIH As Double = Converts.ToDbl(get_DataRow(MRI + 2)(ColIndex_HSPhu), 1)
+            Dim MRIH As Double = Converts.ToDbl(DataRow(MRI + 2)(ColIndex_HSPhu), 1)
             If CapNhatHeSoVaoTDVT Then
                 DGCollect.VTInfos(MSVT, "HSThuHoi") = MRIH
             End If
@@ -338,7 +338,7 @@ Partial Public Class GridTinhGiaMQT
                 Case Keys.OemOpenBrackets
                     If Not (My.Computer.Keyboard.CtrlKeyDown And Not _IsEditing) Then Exit Select
                     e.SuppressKeyPress = True
-                    Dim dr As DataRow = get_DataRow(RangeSelected.RowIndex)
+                    Dim dr As DataRow = DataRow(RangeSelected.RowIndex)
                     If dr Is Nothing Then Exit Select
                     ' Ctrl+[ jumps to the cell that the formula of the selected cell refers to.
                     GotoGridCell(Me.GetMyGridCellFormula(dr, RangeSelected.ColumnIndex))
@@ -456,7 +456,7 @@ Partial Public Class GridTinhGiaMQT
             txt_Focus.Focus()
             Dim stt As Integer = SheetView.GetRowIndexFromY(e.Y, -1)
             If _Data.Rows.Count > 0 Then
-                RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", get_DataRow(RangeSelected.RowIndex), RangeSelected)
+                RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", DataRow(RangeSelected.RowIndex), RangeSelected)
             End If
         Catch ex As Exception
             mEEr.Report(ex, "GridChietTinh.Pic_Main_MouseDown", "", Nothing)
@@ -490,10 +490,10 @@ Partial Public Class GridTinhGiaMQT
                         ' its size, such as "3R x 2C".
                         If R1.ColumnCount + R1.RowCount = 2 Then
                             If Me.RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then
-                                RaiseEvent RangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & (RangeSelected.RowIndex + 1), get_DataRow(RangeSelected.RowIndex), RangeSelected)
+                                RaiseEvent RangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & (RangeSelected.RowIndex + 1), DataRow(RangeSelected.RowIndex), RangeSelected)
                             End If
                         ElseIf Me.RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then
-                            RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", get_DataRow(RangeSelected.RowIndex), RangeSelected)
+                            RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", DataRow(RangeSelected.RowIndex), RangeSelected)
                         End If
                         If RangeSelected IsNot Nothing AndAlso _
                             (R1.RowIndex <> RangeSelected.RowIndex Or _

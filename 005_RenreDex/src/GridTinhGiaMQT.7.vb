@@ -82,9 +82,9 @@ Partial Public Class GridTinhGiaMQT
         ' For BacNinh with MaTT62010, the machine norm strings are cleared only once per project.
         ' The "True" marker kept in Infos stops later selections from clearing them again.
         If AppMain.TinhTP_FolderName = EtaConst.BacNinh AndAlso Key = EtaConst.MaTT62010 Then
-            If AppMain.MyCT.Infos.Items(EtaConst.ChuoiDinhMucMay_Cleared) = "" Then
+            If AppMain.MyCT.Infos(EtaConst.ChuoiDinhMucMay_Cleared, "", True) = "" Then
                 AppMain.MyCT.ChuoiDinhMucMay_Clear()
-                AppMain.MyCT.Infos.Items(EtaConst.ChuoiDinhMucMay_Cleared) = "True"
+                AppMain.MyCT.Infos(EtaConst.ChuoiDinhMucMay_Cleared, "", True) = "True"
             End If
         End If
         _FillData()

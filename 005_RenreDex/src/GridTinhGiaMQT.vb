@@ -12,7 +12,7 @@ Partial Public Class GridTinhGiaMQT
     Public ColWidths() As Integer
 
 #Region "    Property: ColWidth  "
-    Private ReadOnly Property ColWidth(index As Integer) As Integer
+    Friend Default ReadOnly Property Item(index As Integer) As Integer
         Get
             ' A zero width stays zero so a hidden column stays hidden. Every other width gets
             ' cColumn.hightScreen added.

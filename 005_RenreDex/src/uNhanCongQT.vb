@@ -36,15 +36,14 @@ Public Class uNhanCongQT
 
     ''' <summary>Fills the labour price calculation sheet from the item and draws it.</summary>
     Friend Sub GridTinhGiaNC_FillData()
-        GridTinhGiaNC1.FillData()
-        GridTinhGiaNC1.Draw()
+        GridTinhGiaNC1.FillAndDraw()
     End Sub
 
     ''' <summary>Fills the sheet of the tab named TabName from the item.</summary>
     Friend Sub FillData(ByVal TabName As String)
         Select Case TabName
             Case "Tab_GiaNC" : GridGiaNC1.FillData() : GridGiaNC1.Draw()
-            Case "Tab_THNC" : GridTHNC1.FillData() : GridTHNC1.Draw()
+            Case "Tab_THNC" : GridTHNC1.Refresh()
             Case "Tab_BangTinhGiaNC" : GridTinhGiaNC_FillData()
         End Select
     End Sub

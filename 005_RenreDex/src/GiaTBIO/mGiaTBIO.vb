@@ -315,7 +315,7 @@ Namespace GiaTBIO
                             ' part of the key, so small differences in the stored number still
                             ' give the same key.
                             If KeyCols(j).Trim.ToLower = "giagoc" Then
-                                val = MiraLio.ZendariaMath.mMath.Round(Converts.ToDbl(m.Value, 0), 1)
+                                val = MiraLio.EtaMath.mMath.Round(Converts.ToDbl(m.Value, 0), 1)
                                 Info = val.ToString
                             End If
 

@@ -1,4 +1,4 @@
-Partial Public Class GridTinhGiaM
+Partial Public Class GridTinhGiaMQT
     Inherits System.Windows.Forms.UserControl
 
     'Required by the Windows Form Designer
@@ -318,34 +318,6 @@ Partial Public Class GridTinhGiaM
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents pn_Bottom As System.Windows.Forms.Panel
-    Public WithEvents HScrollBar1 As System.Windows.Forms.HScrollBar
-    Public WithEvents txt_Focus As System.Windows.Forms.TextBox
-    Friend WithEvents pn_Right As System.Windows.Forms.Panel
-    Public WithEvents VScrollBar1 As System.Windows.Forms.VScrollBar
-    Friend WithEvents CMS_Grid As System.Windows.Forms.ContextMenuStrip
-    Friend WithEvents Pic_Main As System.Windows.Forms.PictureBox
-    Friend WithEvents Panel1 As System.Windows.Forms.Panel
-    Friend WithEvents mnu_NCThem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents mnu_NCXoa As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents mnu_NLThem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents mnu_NLXoa As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents chk_HienMSVT As System.Windows.Forms.CheckBox
-    Friend WithEvents chk_TuTinhGiaNC As System.Windows.Forms.CheckBox
-    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
-    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents mnu_TDNL As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents mnu_SP As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents mnu_ReportErr As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents mnu_CopyDMMay As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents mnu_PasteDMMay As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents mnu_CachTinhGiaHTTL As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ucs_LuongNCs As RenreDex.uComboSelect
-    Friend WithEvents ucs_DMHaoPhi As RenreDex.uComboSelect
-    Friend WithEvents chk_ApDungTT062016TTBXD As System.Windows.Forms.CheckBox
-    Friend WithEvents mnu_LoadGiaNL As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnu_GiaNCFromEtaCloud As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnu_GiaMFromEtaCloud As System.Windows.Forms.ToolStripMenuItem
 

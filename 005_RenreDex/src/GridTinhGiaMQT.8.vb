@@ -9,7 +9,7 @@ Imports DalleRa.ExcelIO
 Imports Eta.NhanCongs.LuongCB
 Imports UnRARNET
 
-Partial Public Class GridTinhGiaM
+Partial Public Class GridTinhGiaMQT
     Inherits System.Windows.Forms.UserControl
 
 #Region " Inner Method "
@@ -65,7 +65,7 @@ Partial Public Class GridTinhGiaM
                 If Nhom = "TH" Then
 
                     strVal = .Item("STT")
-                    oCellKLDM = Me.get_Cell(DR, ColIndex_STT, strVal)
+                    oCellKLDM = Me.Cell(DR, ColIndex_STT, strVal)
 
                     strVal = oCellKLDM.Value
 
@@ -94,7 +94,7 @@ Partial Public Class GridTinhGiaM
                         Dim dH As Integer = 0
 
                         strVal = .Item("TenVT")
-                        _Cell = Me.get_Cell(DR, ColIndex_TenVT, strVal)
+                        _Cell = Me.Cell(DR, ColIndex_TenVT, strVal)
 
                         strVal = _Cell.Value
                         If strVal <> "" Then
@@ -107,7 +107,7 @@ Partial Public Class GridTinhGiaM
                         If H > dH Then dH = H
 
                         strVal = .Item("DVTinh")
-                        _Cell = Me.get_Cell(DR, ColIndex_DVTinh, strVal)
+                        _Cell = Me.Cell(DR, ColIndex_DVTinh, strVal)
 
                         strVal = _Cell.Value
                         If strVal <> "" Then
@@ -117,7 +117,7 @@ Partial Public Class GridTinhGiaM
                         If H > dH Then dH = H
 
                         strVal = .Item("DinhMuc")
-                        _Cell = Me.get_Cell(DR, ColIndex_DinhMuc, strVal)
+                        _Cell = Me.Cell(DR, ColIndex_DinhMuc, strVal)
 
                         strVal = _Cell.Value
                         If strVal <> "" Then
@@ -127,7 +127,7 @@ Partial Public Class GridTinhGiaM
                         If H > dH Then dH = H
 
                         strVal = .Item("Gia")
-                        _Cell = Me.get_Cell(DR, ColIndex_Gia, strVal)
+                        _Cell = Me.Cell(DR, ColIndex_Gia, strVal)
 
                         strVal = _Cell.Value
                         If strVal <> "" Then
@@ -137,7 +137,7 @@ Partial Public Class GridTinhGiaM
                         If H > dH Then dH = H
 
                         strVal = .Item("SoCaTrenNam")
-                        _Cell = Me.get_Cell(DR, ColIndex_SoCaTrenNam, strVal)
+                        _Cell = Me.Cell(DR, ColIndex_SoCaTrenNam, strVal)
 
                         strVal = _Cell.Value
                         If strVal <> "" Then
@@ -147,7 +147,7 @@ Partial Public Class GridTinhGiaM
                         If H > dH Then dH = H
 
                         strVal = .Item("ThanhTien")
-                        _Cell = Me.get_Cell(DR, ColIndex_ThanhTien, strVal)
+                        _Cell = Me.Cell(DR, ColIndex_ThanhTien, strVal)
 
                         strVal = _Cell.Value
                         If strVal <> "" Then
@@ -161,7 +161,7 @@ Partial Public Class GridTinhGiaM
                     ElseIf H = 0 Then
 
                         strVal = .Item("TenVT")
-                        _Cell = Me.get_Cell(DR, ColIndex_TenVT, strVal)
+                        _Cell = Me.Cell(DR, ColIndex_TenVT, strVal)
 
                         strVal = _Cell.Value
                         If strVal <> "" Then
@@ -200,7 +200,7 @@ Partial Public Class GridTinhGiaM
                     'STT
                     If ColWidths(ColIndex_STT) > 0 Then
                         strVal = .Item("STT")
-                        _Cell = Me.get_Cell(DR, ColIndex_STT, strVal)
+                        _Cell = Me.Cell(DR, ColIndex_STT, strVal)
                         strVal = _Cell.Value
                         ' Each column advances L by the width of the previous _drawRect. That is
                         ' why every block ends by resetting _drawRect to the full cell; the inset
@@ -228,7 +228,7 @@ Partial Public Class GridTinhGiaM
                     MSVT = BrameNix.Converts.ToStr(.Item("MSVT"), "")
                     If ColWidths(ColIndex_MSVT) > 0 Then
                         strVal = MSVT
-                        _Cell = Me.get_Cell(DR, ColIndex_MSVT, strVal)
+                        _Cell = Me.Cell(DR, ColIndex_MSVT, strVal)
                         strVal = _Cell.Value
                         L += _drawRect.Width
                         _drawRect = New Rectangle(L + 3, T + 1, Me.Item(ColIndex_MSVT) - 3, H - 1)
@@ -251,7 +251,7 @@ Partial Public Class GridTinhGiaM
                     'TenVT
                     If ColWidths(ColIndex_TenVT) > 0 Then
                         strVal = .Item("TenVT")
-                        _Cell = Me.get_Cell(DR, ColIndex_TenVT, strVal)
+                        _Cell = Me.Cell(DR, ColIndex_TenVT, strVal)
                         strVal = _Cell.Value
                         L += _drawRect.Width
                         _drawRect = New Rectangle(L + 3, T + 1, Me.Item(ColIndex_TenVT) - 3, H - 2)
@@ -273,7 +273,7 @@ Partial Public Class GridTinhGiaM
                     'DVTinh
                     If ColWidths(ColIndex_DVTinh) > 0 Then
                         strVal = .Item("DVTinh")
-                        _Cell = Me.get_Cell(DR, ColIndex_DVTinh, strVal)
+                        _Cell = Me.Cell(DR, ColIndex_DVTinh, strVal)
                         strVal = _Cell.Value
                         L += _drawRect.Width
                         _drawRect = New Rectangle(L, T + 1, Me.Item(ColIndex_DVTinh), H - 1)
@@ -295,7 +295,7 @@ Partial Public Class GridTinhGiaM
                     'DinhMuc
                     If ColWidths(ColIndex_DinhMuc) > 0 Then
                         strVal = .Item("DinhMuc")
-                        _Cell = Me.get_Cell(DR, ColIndex_DinhMuc, strVal)
+                        _Cell = Me.Cell(DR, ColIndex_DinhMuc, strVal)
                         strVal = _Cell.Value
                         L += _drawRect.Width
                         _drawRect = New Rectangle(L, T + 1, Me.Item(ColIndex_DinhMuc), H - 1)
@@ -331,7 +331,7 @@ Partial Public Class GridTinhGiaM
                     'Don Gia
                     If ColWidths(ColIndex_Gia) > 0 Then
                         strVal = .Item("Gia")
-                        _Cell = Me.get_Cell(DR, ColIndex_Gia, strVal)
+                        _Cell = Me.Cell(DR, ColIndex_Gia, strVal)
                         strVal = _Cell.Value
                         ' Unlike the other columns, the price is formatted to 0 decimals before
                         ' the empty/"0" check, so the check sees the formatted text.
@@ -385,7 +385,7 @@ Partial Public Class GridTinhGiaM
                     'SoCaTrenNam
                     If ColWidths(ColIndex_SoCaTrenNam) > 0 Then
                         strVal = .Item("SoCaTrenNam")
-                        _Cell = Me.get_Cell(DR, ColIndex_SoCaTrenNam, strVal)
+                        _Cell = Me.Cell(DR, ColIndex_SoCaTrenNam, strVal)
                         strVal = _Cell.Value
                         L += _drawRect.Width
                         _drawRect = New Rectangle(L, T + 1, Me.Item(ColIndex_SoCaTrenNam), H - 1)
@@ -416,7 +416,7 @@ Partial Public Class GridTinhGiaM
                     'HSPhu
                     If ColWidths(ColIndex_HSPhu) > 0 Then
                         strVal = .Item("HSPhu")
-                        _Cell = Me.get_Cell(DR, ColIndex_HSPhu, strVal)
+                        _Cell = Me.Cell(DR, ColIndex_HSPhu, strVal)
                         strVal = _Cell.Value
                         L += _drawRect.Width
                         _drawRect = New Rectangle(L, T + 1, Me.Item(ColIndex_HSPhu), H - 1)
@@ -461,7 +461,7 @@ Partial Public Class GridTinhGiaM
                     'ThanhTien
                     If ColWidths(ColIndex_ThanhTien) > 0 Then
                         strVal = .Item("ThanhTien")
-                        _Cell = Me.get_Cell(DR, ColIndex_ThanhTien, strVal)
+                        _Cell = Me.Cell(DR, ColIndex_ThanhTien, strVal)
                         strVal = _Cell.Value
                         L += _drawRect.Width
                         _drawRect = New Rectangle(L, T + 1, Me.Item(ColIndex_ThanhTien), H - 1)
