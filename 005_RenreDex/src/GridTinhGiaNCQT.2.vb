@@ -150,7 +150,7 @@ Partial Class GridTinhGiaNCQT
         Dim HSLuong As Double = Zendaria.NhanCongs.mNhanCongs.GetHSLuong(strMSVT, _VanBanTinhGiaNC)
 
         'Kiểm tra-> thành lập để tính toán
-        Dim gd As Zendaria.EtaData.cGiaiDoan = AppMain.MyGD
+        Dim gd As Zendaria.ZendariaData.cGiaiDoan = AppMain.MyGD
         Dim LuongTTC As Double = LuongTTChung
         ' When the option is set, the flat allowances are based on the regional wage instead of
         ' the general wage.

@@ -53,7 +53,7 @@ Partial Public Class GridTinhGiaNCQT
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
         components = New System.ComponentModel.Container()
-        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(GridTinhGiaNC))
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(GridTinhGiaNCQT))
         pn_Bottom = New Panel()
         HScrollBar1 = New HScrollBar()
         chk_PC_ThuHut = New CheckBox()

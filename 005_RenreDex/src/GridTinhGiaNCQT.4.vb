@@ -5,7 +5,7 @@ Imports BrameNix.GridData
 Imports RenreDex.Zendaria.EtaData
 Imports RenreDex.Zendaria.TelteTro
 
-Partial Public Class GridTinhGiaNC
+Partial Public Class GridTinhGiaNCQT
     Inherits System.Windows.Forms.UserControl
 
     ''' <summary>
@@ -397,121 +397,5 @@ Partial Public Class GridTinhGiaNC
         End If
 
     End Function
-
-    ''' <summary>
-    ''' Shows (Height 0) or hides (Height -1) every row of a labour group, including its NC0 or NCL0
-    ''' header row. Returns False for an empty group name, no table or no matching rows.
-    ''' </summary>
-    Private Function AnHienNhomNhanCong(ByVal Nhom As String, ByVal isShow As Boolean) As Boolean
-        Try
-            If Nhom = "" Then Return False
-            If _Data Is Nothing Then Return False
-
-            Dim lsstr As String = "(Nhom='" & Nhom & "')"
-            If Nhom = "NC" Then
-                lsstr = lsstr & "OR(Nhom='NC0')"
-            ElseIf Nhom = "NCLaiMay" Then
-                lsstr = lsstr & "OR(Nhom='NCL0')"
-            End If
-            Dim rows() As DataRow = _Data.Select(lsstr)
-            If rows Is Nothing Then Return False
-            If rows.Length = 0 Then Return False
-            Dim rowheight As Integer = IIf(isShow, 0, -1)
-            For i As Integer = 0 To rows.Length - 1
-                rows(i)("Height") = rowheight
-            Next
-            Return True
-        Catch ex As Exception
-            mEEr.Report(ex, "GridTinhGiaNC.AnHienNhomNhanCong", "", Nothing)
-            Return False
-        End Try
-    End Function
-
-
-    ''' <summary>
-    ''' Under TT01/TT05 only the area allowance can be toggled. All other allowance menus and
-    ''' checkboxes are disabled.
-    ''' </summary>
-    Private Sub _ShowHideColumns()
-        mnu_PCLuuDongTheoLuongTTVung.Enabled = Not isTT012015orTT052016
-        mnu_HienPCLD.Enabled = Not isTT012015orTT052016
-        mnu_HienPCKV.Enabled = Not isTT012015orTT052016
-        mnu_HienPCTN.Enabled = Not isTT012015orTT052016
-        mnu_HienPCDH.Enabled = Not isTT012015orTT052016
-        mnu_HienLuongPhu.Enabled = Not isTT012015orTT052016
-        mnu_HienKhoanTT.Enabled = Not isTT012015orTT052016
-        mnu_HienPCKoOnDinhSX.Enabled = Not isTT012015orTT052016
-        mnu_HienPCThuHut.Enabled = Not isTT012015orTT052016
-
-        chk_PC_KhuVuc.Enabled = True
-        If isTT012015orTT052016 Then
-            chk_PC_KhuVuc.BackColor = Color.Yellow
-            chk_PC_KhuVuc.Checked = _PCKhuVuc_TT012015 > 0
-        Else
-            chk_PC_KhuVuc.BackColor = Color.Transparent
-            chk_PC_KhuVuc.Checked = Converts.ToInt(CurentHM.getProperties.Item("GridTinhGiaNC_ColWidth_PCKhuVuc", 0), 0) > 0
-        End If
-        chk_PC_LuuDong.Enabled = Not isTT012015orTT052016
-        chk_PC_TrachNhiem.Enabled = Not isTT012015orTT052016
-        chk_PC_DocHai.Enabled = Not isTT012015orTT052016
-        chk_PC_LuongPhu.Enabled = Not isTT012015orTT052016
-        chk_PC_KhoanTT.Enabled = Not isTT012015orTT052016
-        chk_PC_KhongOnDinhSX.Enabled = Not isTT012015orTT052016
-        chk_PC_ThuHut.Enabled = Not isTT012015orTT052016
-
-        ' Width 0 hides a column. The loops rely on LuongCB through PCThuHut having consecutive
-        ' indexes.
-        If isTT012015orTT052016 Then
-            If _PCKhuVuc_TT012015 > 0 Then
-                ' With an area allowance, only base wage and area allowance stay visible; without
-                ' one the whole range is hidden.
-                ColWidths(ColIndex_LuongCB) = 80
-                ColWidths(ColIndex_PCKhuVuc) = 70
-                For i As Integer = ColIndex_PCLuuDong To ColIndex_PCThuHut
-                    ColWidths(i) = 0
-                Next
-            Else
-                For i As Integer = ColIndex_LuongCB To ColIndex_PCThuHut
-                    ColWidths(i) = 0
-                Next
-            End If
-        Else
-            With CurentHM
-                ' Otherwise widths come from the item's saved properties, and the second argument
-                ' is used when a value is missing or not a number.
-                ColWidths(ColIndex_LuongCB) = Converts.ToInt(CurentHM.getProperties.Item("GridTinhGiaNC_ColWidth_LuongCB", 80), 80)
-                ColWidths(ColIndex_PCKhuVuc) = Converts.ToInt(CurentHM.getProperties.Item("GridTinhGiaNC_ColWidth_PCKhuVuc", 0), 0)
-                ColWidths(ColIndex_PCLuuDong) = Converts.ToInt(CurentHM.getProperties.Item("GridTinhGiaNC_ColWidth_LuuDong", 70), 70)
-                ColWidths(ColIndex_TrachNhiem) = Converts.ToInt(CurentHM.getProperties.Item("GridTinhGiaNC_ColWidth_TrachNhiem", 0), 0)
-                ColWidths(ColIndex_DocHai) = Converts.ToInt(CurentHM.getProperties.Item("GridTinhGiaNC_ColWidth_DocHai", 0), 0)
-                ColWidths(ColIndex_LuongPhu) = Converts.ToInt(CurentHM.getProperties.Item("GridTinhGiaNC_ColWidth_LuongPhu", 70), 70)
-                ColWidths(ColIndex_KhoanTrucTiep) = Converts.ToInt(CurentHM.getProperties.Item("GridTinhGiaNC_ColWidth_KhoanTrucTiep", 70), 70)
-                ColWidths(ColIndex_KhongOnDinhSX) = Converts.ToInt(CurentHM.getProperties.Item("GridTinhGiaNC_ColWidth_KhongOnDinhSX", 70), 70)
-                ColWidths(ColIndex_PCThuHut) = Converts.ToInt(CurentHM.getProperties.Item("GridTinhGiaNC_ColWidth_PCThuHut", 0), 0)
-            End With
-        End If
-    End Sub
-
-
-    Friend Event BeforeRangeSelectionChanged As BeforeRangeSelectionChangedEventHandler
-    Friend Event RangeSelectionChanged As RangeSelectionChangedEventHandler
-
-    Friend Property TachNhomNC_XayLap_LaiMay As Boolean
-        Get
-            ' Splitting is the default when there is no current item or the stored value cannot be
-            ' read as a boolean.
-            If CurentHM Is Nothing Then Return True
-            Return Converts.ToBool(CurentHM.getProperties.Item("GridTinhGiaNC.TachNhomNC_XayLap_LaiMay", "True", False), True)
-        End Get
-        Set(ByVal value As Boolean)
-            If CurentHM Is Nothing Then Return
-            CurentHM.getProperties.Item("GridTinhGiaNC.TachNhomNC_XayLap_LaiMay") = value
-        End Set
-    End Property
-    Private Sub mnu_TachNCXLvaLM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu_TachNCXLvaLM.Click
-        ' Stores the menu's state on the item and rebuilds the sheet so the grouping takes effect.
-        TachNhomNC_XayLap_LaiMay = mnu_TachNCXLvaLM.Checked
-        FillAndDraw()
-    End Sub
 
 End Class

@@ -1,0 +1,270 @@
+Imports MiraLio
+Imports MiraLio.WelroVan
+Imports MiraLio.mFonts
+Imports MiraLio.mStringFormats
+
+''' <summary>
+''' Written for the build from the rest of GridTinhGiaNCQT (the first commit has no part with these): the labour price
+''' calculation sheet's set-up (column indexes in DataClear's order, widths, pens, its SheetView), its drawing, its
+''' scrolling and mouse selection, the allowance check boxes and menus (each shows or hides its allowance column,
+''' kept with the item as GridTinhGiaNC_ColWidth_*) and the region choice (the base wage of the chosen region
+''' becomes the item's regional minimum wage).
+''' </summary>
+Partial Public Class GridTinhGiaNCQT
+
+    Private components As System.ComponentModel.IContainer
+    Public Delegate Sub BeforeRangeSelectionChangedEventHandler()
+    Public Delegate Sub RangeSelectionChangedEventHandler(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal ColumnIndex As Integer)
+
+    Private _Data As DataTable
+    Public ColWidths() As Integer
+    Private StartDataRow As Integer = 0
+    Public StartColumn As Integer
+    Private PicSize As Size
+    Private GridPen, GridDotPen, HeaderGridPen As Pen
+    Friend RowHeaderWidth As Integer = 27
+    Friend ColumnHeaderHeight As Integer = 20
+    Friend ColIndex_State, ColIndex_TenVT, ColIndex_DVTinh, ColIndex_HSLuong, ColIndex_LuongCB, ColIndex_PCLuuDong, _
+        ColIndex_TrachNhiem, ColIndex_DocHai, ColIndex_LuongPhu, ColIndex_KhoanTrucTiep, ColIndex_KhongOnDinhSX, _
+        ColIndex_Nhom, ColIndex_RowIndex, ColIndex_Height, ColIndex_LastTime, ColIndex_MoreInfo As Integer
+    Private _VanBanTinhGiaNC As String = ""
+    Friend txt_TieuDeBang As String = "BẢNG TÍNH GIÁ NHÂN CÔNG"
+    ''' <summary>Area allowance coefficient of the item under TT01/2015 and TT05/2016, and its column title.</summary>
+    Private _PCKhuVuc_TT012015 As Double
+    Private _PCKhuVuc_TT012015_ColText As String = ""
+    Private Lock_ucs_LuongNCs_SelectedIndexChanged As Boolean
+    Private MeLoadOK As Boolean
+    Private ReadOnly ColTitles() As String = {"", "STT", "Mã hiệu", "Tên nhân công", "Đơn vị", "Hệ số lương", "Lương cơ bản", _
+        "PC khu vực", "PC lưu động", "PC trách nhiệm", "PC độc hại", "Lương phụ", "Khoán trực tiếp", "PC không ổn định SX", _
+        "PC thu hút", "Tổng lương", "Lương ngày công", "Nhóm", "RowIndex", "Height", "LastTime", "MoreInfo"}
+
+    Public Sub New()
+        InitializeComponent()
+        ColIndex_State = 0 : ColIndex_STT = 1 : ColIndex_MSVT = 2 : ColIndex_TenVT = 3 : ColIndex_DVTinh = 4 : ColIndex_HSLuong = 5
+        ColIndex_LuongCB = 6 : ColIndex_PCKhuVuc = 7 : ColIndex_PCLuuDong = 8 : ColIndex_TrachNhiem = 9 : ColIndex_DocHai = 10
+        ColIndex_LuongPhu = 11 : ColIndex_KhoanTrucTiep = 12 : ColIndex_KhongOnDinhSX = 13 : ColIndex_PCThuHut = 14
+        ColIndex_TongLuong = 15 : ColIndex_LuongNgayCong = 16 : ColIndex_Nhom = 17 : ColIndex_RowIndex = 18 : ColIndex_Height = 19
+        ColIndex_LastTime = 20 : ColIndex_MoreInfo = 21
+        ColWidths = New Integer() {0, 35, 70, 250, 50, 60, 80, 0, 70, 0, 0, 70, 70, 70, 0, 90, 90, 0, 0, 0, 0, 0}
+        RowHeights = New Integer() {20}
+        GridPen = New Pen(Color.Silver)
+        GridDotPen = New Pen(Color.Gray) With {.DashStyle = Drawing2D.DashStyle.Dot}
+        HeaderGridPen = New Pen(Color.FromArgb(172, 168, 153))
+        RangeSelected = New Range(0, ColIndex_MSVT, 1, 1)
+        SheetView = New cSheetView
+        SheetView.MyParent = Me
+        DataClear()
+        AddHandler Me.Load, AddressOf GridTinhGiaNC_Load
+        AddHandler Me.SizeChanged, AddressOf GridTinhGiaNC_SizeChanged
+        For Each c As CheckBox In New CheckBox() {chk_PC_KhuVuc, chk_PC_LuuDong, chk_PC_TrachNhiem, chk_PC_DocHai, chk_PC_LuongPhu, _
+                                                 chk_PC_KhoanTT, chk_PC_KhongOnDinhSX, chk_PC_ThuHut}
+            AddHandler c.CheckedChanged, AddressOf chk_PC_CheckedChanged
+        Next
+        For Each m As ToolStripMenuItem In New ToolStripMenuItem() {mnu_HienPCKV, mnu_HienPCLD, mnu_HienPCTN, mnu_HienPCDH, _
+                                                                   mnu_HienLuongPhu, mnu_HienKhoanTT, mnu_HienPCKoOnDinhSX, mnu_HienPCThuHut}
+            AddHandler m.Click, AddressOf mnu_HienPC_Click
+        Next
+    End Sub
+
+    ''' <summary>Width of column index, 0 for a hidden one.</summary>
+    Friend Default ReadOnly Property Item(ByVal index As Integer) As Integer
+        Get
+            Return ColWidth(index)
+        End Get
+    End Property
+
+    Private Sub GridTinhGiaNC_Load(ByVal sender As Object, ByVal e As EventArgs)
+        txt_Focus.Left = -txt_Focus.Width - 3
+        SheetView.RowHeaderWidth = RowHeaderWidth
+        SheetView.ColumnHeaderHeight = ColumnHeaderHeight
+        SheetView.StartDataRow = StartDataRow
+        SheetView.SetColumns(ColWidths, RowHeaderWidth, StartColumn)
+        MeLoadOK = AppMain.StartUpOK
+    End Sub
+
+    Private Sub GridTinhGiaNC_SizeChanged(ByVal sender As Object, ByVal e As EventArgs)
+        If MeLoadOK Then Draw()
+    End Sub
+
+#Region "Draw"
+    ''' <summary>Paints the column titles and the rows from StartRow on (rows of Height -1 are hidden groups).</summary>
+    Public Function Draw() As Boolean
+        Try
+            If Pic_Main.Width <= 0 OrElse Pic_Main.Height <= 0 Then Return False
+            PicSize = Pic_Main.Size
+            Dim bmp As New Bitmap(PicSize.Width, PicSize.Height)
+            gr = Graphics.FromImage(bmp)
+            gr.Clear(Color.White)
+            Dim back As New SolidBrush(AppMain.ColumnTitleBackColor)
+            Dim sf As New StringFormat With {.LineAlignment = StringAlignment.Center, .Trimming = StringTrimming.EllipsisCharacter}
+            ' Column titles.
+            Dim x As Integer = RowHeaderWidth
+            gr.FillRectangle(back, 0, 0, PicSize.Width, ColumnHeaderHeight)
+            For c As Integer = StartColumn To ColIndex_MoreInfo
+                Dim w As Integer = Me(c)
+                If w <= 0 Then Continue For
+                Dim r As New Rectangle(x, 0, w, ColumnHeaderHeight)
+                gr.DrawRectangle(HeaderGridPen, r)
+                gr.DrawString(ColTitles(c), TieuDeCotFont, Brushes.Black, r, StrFormatMiddleCenter)
+                x += w
+            Next
+            ' Rows.
+            Dim y As Integer = ColumnHeaderHeight
+            Dim shown As Integer = 0
+            If _Data IsNot Nothing Then
+                For Each DR As DataRow In _Data.Select("RowIndex>=" & StartRow, "RowIndex")
+                    Dim h As Integer = BrameNix.Converts.ToInt(DR(ColIndex_Height), 0)
+                    If h < 0 Then Continue For
+                    If h = 0 Then h = 20
+                    Dim ri As Integer = BrameNix.Converts.ToInt(DR(ColIndex_RowIndex), 0)
+                    gr.FillRectangle(back, 0, y, RowHeaderWidth, h)
+                    gr.DrawRectangle(HeaderGridPen, 0, y, RowHeaderWidth, h)
+                    gr.DrawString(CStr(ri + 1), CellFont, Brushes.Black, New Rectangle(0, y, RowHeaderWidth, h), StrFormatMiddleCenter)
+                    x = RowHeaderWidth
+                    For c As Integer = StartColumn To ColIndex_MoreInfo
+                        Dim w As Integer = Me(c)
+                        If w <= 0 Then Continue For
+                        Dim r As New Rectangle(x, y, w, h)
+                        If RangeSelected IsNot Nothing AndAlso RangeSelected.RowIndex = ri AndAlso RangeSelected.ColumnIndex = c Then
+                            gr.FillRectangle(Brushes.LightSteelBlue, r)
+                        End If
+                        gr.DrawRectangle(GridDotPen, r)
+                        Dim v As Object = DR(c)
+                        Dim s As String = BrameNix.Converts.ToStr(v, "")
+                        Dim d As Double
+                        If c > ColIndex_DVTinh AndAlso Double.TryParse(s, d) Then
+                            sf.Alignment = StringAlignment.Far
+                            s = BrameNix.Converts.FormatDouble(d, If(c = ColIndex_HSLuong, 2, 0))
+                        Else
+                            sf.Alignment = StringAlignment.Near
+                        End If
+                        gr.DrawString(s, CellFont, Brushes.Black, r, sf)
+                        x += w
+                    Next
+                    y += h
+                    shown += 1
+                    If y >= PicSize.Height Then Exit For
+                Next
+            End If
+            ViewDataRowCount = shown
+            Pic_Main.Image = bmp
+            Return True
+        Catch ex As Exception
+            mEEr.Report(ex, "GridTinhGiaNC.Draw")
+            Return False
+        End Try
+    End Function
+
+    Private Sub VScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles VScrollBar1.ValueChanged
+        If Lock_VScrollBar1_ValueChanged Then Exit Sub
+        StartRow = StartDataRow + VScrollBar1.Value
+        Draw()
+    End Sub
+
+    Private Sub HScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles HScrollBar1.ValueChanged
+        StartColumn = HScrollBar1.Value
+        Draw()
+    End Sub
+
+    Private Sub Pic_Main_MouseWheel(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseWheel, txt_Focus.MouseWheel
+        Dim v As Integer = VScrollBar1.Value - e.Delta \ 40
+        VScrollBar1.Value = Math.Max(VScrollBar1.Minimum, Math.Min(VScrollBar1.Maximum, v))
+    End Sub
+
+    Private Sub Pic_Main_SizeChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Pic_Main.SizeChanged
+        If MeLoadOK Then Draw()
+    End Sub
+
+    ''' <summary>A click selects the cell under the mouse.</summary>
+    Private Sub Pic_Main_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseDown
+        Dim R As Range = GetRange(e.Location, False)
+        If R IsNot Nothing AndAlso R.RowIndex >= 0 Then
+            RangeSelected = R
+            txt_Focus.Focus()
+            Draw()
+        End If
+    End Sub
+#End Region
+
+#Region "Allowances, region"
+    ''' <summary>"Has machine operators" / "has construction labour": shows or hides that labour group's rows.</summary>
+    Private Sub mnu_CoNCLM_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_CoNCLM.Click
+        If sender IsNot Nothing Then mnu_CoNCLM.Checked = Not mnu_CoNCLM.Checked
+        AnHienNhomNhanCong("NCLaiMay", mnu_CoNCLM.Checked)
+        If sender IsNot Nothing Then Draw()
+    End Sub
+
+    Private Sub mnu_CoNCXL_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_CoNCXL.Click
+        If sender IsNot Nothing Then mnu_CoNCXL.Checked = Not mnu_CoNCXL.Checked
+        AnHienNhomNhanCong("NC", mnu_CoNCXL.Checked)
+        If sender IsNot Nothing Then Draw()
+    End Sub
+
+    ''' <summary>The vertical bar runs over the sheet's rows, the horizontal one over its columns.</summary>
+    Private Sub InitScrollBars()
+        Lock_VScrollBar1_ValueChanged = True
+        VScrollBar1.Minimum = 0
+        VScrollBar1.Maximum = Math.Max(0, RowCount - 1)
+        If VScrollBar1.Value > VScrollBar1.Maximum Then VScrollBar1.Value = VScrollBar1.Maximum
+        Lock_VScrollBar1_ValueChanged = False
+        HScrollBar1.Minimum = 0
+        HScrollBar1.Maximum = ColIndex_MoreInfo
+    End Sub
+
+    ''' <summary>Allowance column of each check box, and the item setting that keeps its width.</summary>
+    Private Function PCColumn(ByVal chk As CheckBox, ByRef Key As String) As Integer
+        Select Case chk.Name
+            Case "chk_PC_KhuVuc" : Key = "PCKhuVuc" : Return ColIndex_PCKhuVuc
+            Case "chk_PC_LuuDong" : Key = "LuuDong" : Return ColIndex_PCLuuDong
+            Case "chk_PC_TrachNhiem" : Key = "TrachNhiem" : Return ColIndex_TrachNhiem
+            Case "chk_PC_DocHai" : Key = "DocHai" : Return ColIndex_DocHai
+            Case "chk_PC_LuongPhu" : Key = "LuongPhu" : Return ColIndex_LuongPhu
+            Case "chk_PC_KhoanTT" : Key = "KhoanTrucTiep" : Return ColIndex_KhoanTrucTiep
+            Case "chk_PC_KhongOnDinhSX" : Key = "KhongOnDinhSX" : Return ColIndex_KhongOnDinhSX
+            Case Else : Key = "PCThuHut" : Return ColIndex_PCThuHut
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' Ticking an allowance shows its column (70 wide unless it already has a width), clearing it hides the column;
+    ''' the width is kept with the item, where _ShowHideColumns reads it back.
+    ''' </summary>
+    Private Sub chk_PC_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Dim chk As CheckBox = CType(sender, CheckBox)
+        Dim Key As String = ""
+        Dim col As Integer = PCColumn(chk, Key)
+        If chk.Checked Then
+            If ColWidths(col) <= 0 Then ColWidths(col) = 70
+        Else
+            ColWidths(col) = 0
+        End If
+        If CurentHM IsNot Nothing Then CurentHM.getProperties.Item("GridTinhGiaNC_ColWidth_" & Key) = ColWidths(col)
+        SheetView.SetColumns(ColWidths, RowHeaderWidth, StartColumn)
+        If MeLoadOK Then Draw()
+    End Sub
+
+    ''' <summary>The "show allowance" menus tick or clear the allowance's check box.</summary>
+    Private Sub mnu_HienPC_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim chk As CheckBox
+        Select Case CType(sender, ToolStripMenuItem).Name
+            Case "mnu_HienPCKV" : chk = chk_PC_KhuVuc
+            Case "mnu_HienPCLD" : chk = chk_PC_LuuDong
+            Case "mnu_HienPCTN" : chk = chk_PC_TrachNhiem
+            Case "mnu_HienPCDH" : chk = chk_PC_DocHai
+            Case "mnu_HienLuongPhu" : chk = chk_PC_LuongPhu
+            Case "mnu_HienKhoanTT" : chk = chk_PC_KhoanTT
+            Case "mnu_HienPCKoOnDinhSX" : chk = chk_PC_KhongOnDinhSX
+            Case Else : chk = chk_PC_ThuHut
+        End Select
+        If chk.Enabled Then chk.Checked = Not chk.Checked
+    End Sub
+
+    ''' <summary>The base wage of the region chosen in the selector becomes the item's regional minimum wage.</summary>
+    Private Sub cbLuongCBSelector_SelectedChanged(ByVal txt As String, ByVal MucLuong As Double) Handles cbLuongCBSelector.SelectedChanged
+        If CurentHM Is Nothing OrElse MucLuong <= 0 Then Exit Sub
+        CurentHM.LuongTTVung = MucLuong
+        DA.Changed = True
+        FillAndDraw()
+    End Sub
+#End Region
+End Class
