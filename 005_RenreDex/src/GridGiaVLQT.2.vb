@@ -23,8 +23,8 @@ Partial Public Class GridGiaVLQT
                                ByVal iCuocSucNguoi As String, ByVal iCuocVCNoiBo As String, ByVal iCuocTemp1 As String,
                                ByVal iCuocTemp2 As String, ByVal iCuocKhac As String, ByVal iTongCuocVC As String,
                                ByVal iGiaHT As String, ByVal iLoaiHP As String, ByVal iLVL As String, ByVal iNhom As String,
-                               ByVal iRowIndex As Integer, ByVal iHeight As Integer, ByVal iLastTime As String,
-                               ByVal iMoreInfo As String, ByVal iTLRowIndexes As String) As Object()
+                               ByVal iRowIndex As Integer, ByVal iHeight As Integer, Optional ByVal iLastTime As String = "",
+                               Optional ByVal iMoreInfo As String = "", Optional ByVal iTLRowIndexes As String = "") As Object()
         ' Values are placed by position, 30 in all: index 25 is RowIndex and 26 is Height.
         ' Reordering the parameters shifts every later element.
         Return New Object() {
@@ -121,11 +121,11 @@ Partial Public Class GridGiaVLQT
     ''' </summary>
     Private Sub CheckPPTinhGiaVLANDopts()
         Select Case AppMain.MyGD.VL_CachTinhGiaVL
-            Case BrameNix.mEnums.CachTinhGiaVLEnum.NhapGiaVT
+            Case BrameNix.mEnums.CachTinhGiaVLEnum.NhapTay
                 ' Checked is set only when it is off, so a button that is already on is not
                 ' touched.
                 If opt_NhapTay.Checked = False Then opt_NhapTay.Checked = True
-            Case BrameNix.mEnums.CachTinhGiaVLEnum.TinhCuocVC
+            Case BrameNix.mEnums.CachTinhGiaVLEnum.CongCuocVC
                 If opt_CuocVC.Checked = False Then opt_CuocVC.Checked = True
             Case BrameNix.mEnums.CachTinhGiaVLEnum.NhanHeSo
                 If opt_NhanHeSo.Checked = False Then opt_NhanHeSo.Checked = True

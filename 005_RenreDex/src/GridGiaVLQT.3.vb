@@ -57,7 +57,7 @@ Partial Public Class GridGiaVLQT
             ' The parent editor is looked up from the main form only once; the freight columns
             ' and freight tables below are all read from it.
             If _MyParent Is Nothing Then
-                _MyParent = FrmQuyetToan.getInstance.UMainContentsQT1.UGDEditor1.UVatLieu1
+                _MyParent = AppMain.MyHMEditor.UVatLieu1
             End If
             Me.CheckPPTinhGiaVLANDopts()
 
@@ -229,7 +229,7 @@ Partial Public Class GridGiaVLQT
                                             CuocTemp2 = 0
                                             CuocKhac = 0
                                             TongCuocVC = 0
-                                            If CuocOtoLinkToGiaHT = False AndAlso MyGD.VL_CachTinhGiaVL <> mEnums.CachTinhGiaVLEnum.ByGiaKCT Then 'chí ko cộng cước ở dòng KCT, dòng TT
+                                            If CuocOtoLinkToGiaHT = False AndAlso MyGD.VL_CachTinhGiaVL <> mEnums.CachTinhGiaVLEnum.NhanHeSo Then 'chí ko cộng cước ở dòng KCT, dòng TT
                                                 Cuoc_VC_NoiBo = 0
                                                 CuocTemp1 = 0
                                                 CuocTemp3 = 0
@@ -257,10 +257,10 @@ Partial Public Class GridGiaVLQT
                                                 ' material pricing method. ByGiaKCT never adds
                                                 ' freight.
                                                 Select Case .VL_CachTinhGiaVL
-                                                    Case mEnums.CachTinhGiaVLEnum.ByGiaTB
+                                                    Case mEnums.CachTinhGiaVLEnum.CongCuocVC
                                                         t_TongCuocVC = GiaHT & sp_iCell & "=J" & (RowIndex + 1) & "+U" & (RowIndex + 1)
 
-                                                    Case mEnums.CachTinhGiaVLEnum.ByGiaBQ
+                                                    Case mEnums.CachTinhGiaVLEnum.NhapTay
                                                         Dim MaVT As String = GetVTKey(aRs(i), "MSVT", "TenVT", "DVTinh")
                                                         ' In linked mode the total price comes straight from
                                                         ' VL_CuocOto. The entry must have the form
@@ -387,14 +387,14 @@ Partial Public Class GridGiaVLQT
                                                     ' No freight is added. The total is the
                                                     ' coefficient-adjusted price, and its formula
                                                     ' multiplies J by K.
-                                                    Case mEnums.CachTinhGiaVLEnum.ByGiaKCT
+                                                    Case mEnums.CachTinhGiaVLEnum.NhanHeSo
                                                         GiaHT = GiaBQ
                                                         t_TongCuocVC = GiaHT & sp_iCell & "=J" & (RowIndex + 1) & "*K" & (RowIndex + 1)
 
                                                     ' These lookups do not check CuocOtoLinkToGiaHT. In
                                                     ' linked mode, though, the three value tables are
                                                     ' Nothing, so this method then adds no freight.
-                                                    Case mEnums.CachTinhGiaVLEnum.ByGiaTT
+                                                    Case mEnums.CachTinhGiaVLEnum.NhanHeSoVaCongCuocVC
                                                         Dim MaVT As String = GetVTKey(aRs(i), "MSVT", "TenVT", "DVTinh")
                                                         If CuocOtoColTotal <> "" AndAlso CuocOtoValues IsNot Nothing Then
                                                             If CuocOtoValues.ContainsKey(MaVT) = False Then

@@ -108,7 +108,7 @@ Partial Public Class GridGiaVLQT
             Dim ColName As String = _Data.Columns(RangeSelected.ColumnIndex).ColumnName
 
             'Gọi hàm để tùy chọn cập nhật giá trị.
-            FillAndUpdateGiaTris(giaTris, KieuDuLieu, ColName)
+            ffaudgbsnn(giaTris, KieuDuLieu, ColName)
 
         Catch ex As Exception
             mEEr.Report(ex, "GridGiaVL.LoadGiaTriFromExcel")
@@ -192,7 +192,7 @@ Partial Public Class GridGiaVLQT
                 ColWidths(ColIndex_GiaHT) = 80
 
             ElseIf opt_CuocVC.Checked Then
-                AppMain.MyGD.VL_CachTinhGiaVL = mEnums.CachTinhGiaVLEnum.CuocVC
+                AppMain.MyGD.VL_CachTinhGiaVL = mEnums.CachTinhGiaVLEnum.CongCuocVC
                 ColWidths(ColIndex_CuocOto) = 80
                 ColWidths(ColIndex_CuocDuongSong) = 80
                 ColWidths(ColIndex_CuocSucNguoi) = 75
@@ -203,7 +203,7 @@ Partial Public Class GridGiaVLQT
                 ' column and data refresh below.
                 Try
                     If _MyParent Is Nothing Then
-                        _MyParent = FrmQuyetToan.getInstance.uMainContentsQT1.UGDEditor1.UVatLieu1
+                        _MyParent = AppMain.MyHMEditor.UVatLieu1
                     End If
                     _MyParent.es_CuocOto.FillData()
                 Catch ex As Exception
@@ -217,7 +217,7 @@ Partial Public Class GridGiaVLQT
                 ColWidths(ColIndex_GiaHT) = 90
 
             ElseIf opt_NhanHeSoVaCongCuocVC.Checked Then
-                AppMain.MyGD.VL_CachTinhGiaVL = mEnums.CachTinhGiaVLEnum.HeSoVaCongCuocVC
+                AppMain.MyGD.VL_CachTinhGiaVL = mEnums.CachTinhGiaVLEnum.NhanHeSoVaCongCuocVC
                 ColWidths(ColIndex_HSGiaTB) = 80
                 ColWidths(ColIndex_GiaTBxHS) = 95
                 ColWidths(ColIndex_TongCuocVC) = 90
@@ -225,7 +225,7 @@ Partial Public Class GridGiaVLQT
                 ColWidths(ColIndex_GiaHT) = 90
                 Try
                     If _MyParent Is Nothing Then
-                        _MyParent = FrmQuyetToan.getInstance.uMainContentsQT1.UGDEditor1.UVatLieu1
+                        _MyParent = AppMain.MyHMEditor.UVatLieu1
                     End If
                     _MyParent.es_CuocOto.FillData()
                     _MyParent.es_CuocSong.FillData()
@@ -339,7 +339,7 @@ Partial Public Class GridGiaVLQT
     Private Sub mnu_ColumnHide_Click(sender As Object, e As EventArgs) Handles mnu_ColumnHide.Click
         Try
             If RangeSelected Is Nothing Then Exit Sub
-            Dim gd As RenreDex.Zendaria.EtaData.cGiaiDoan = AppMain.MyGD
+            Dim gd As RenreDex.Zendaria.ZendariaData.cGiaiDoan = AppMain.MyGD
             For i As Integer = RangeSelected.ColumnIndex To RangeSelected.RightColumnIndex
                 ' Only columns before GiaHT can be hidden, so the site price column stays visible.
                 If i < ColIndex_GiaHT Then
@@ -362,7 +362,7 @@ Partial Public Class GridGiaVLQT
     Private Sub mnu_ColumnShow_Click(sender As Object, e As EventArgs) Handles mnu_ColumnShow.Click
         Try
             If RangeSelected Is Nothing Then Exit Sub
-            Dim gd As RenreDex.Zendaria.EtaData.cGiaiDoan = AppMain.MyGD
+            Dim gd As RenreDex.Zendaria.ZendariaData.cGiaiDoan = AppMain.MyGD
             For i As Integer = RangeSelected.ColumnIndex To RangeSelected.RightColumnIndex
                 ' Showing includes GiaHT itself and always uses a fixed width of 75.
                 If i <= ColIndex_GiaHT Then

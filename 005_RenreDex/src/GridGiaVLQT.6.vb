@@ -184,7 +184,7 @@ Partial Public Class GridGiaVLQT
                 Exit Sub
             End If
 
-            Dim r As DataRow = get_DataRow(RangeSelected.RowIndex)
+            Dim r As DataRow = DataRow(RangeSelected.RowIndex)
             If r Is Nothing Then
                 Exit Sub
             End If
@@ -495,7 +495,7 @@ Valid1:
             txt_Focus.Text = GiaTB
             EndEdit()
 
-            Dim r As DataRow = get_DataRow(RangeSelected.RowIndex)
+            Dim r As DataRow = DataRow(RangeSelected.RowIndex)
             If r Is Nothing Then
                 Exit Sub
             End If
@@ -505,7 +505,7 @@ Valid1:
 
             Draw()
         Catch ex As Exception
-            Report(ex)
+            mEEr.Report(ex, "GridGiaVL.UGiaTBSuggest1_GiaTBSelected")
         End Try
     End Sub
 

@@ -45,7 +45,7 @@ Partial Class GridGiaVLQT
     Friend WithEvents txt_Comment As System.Windows.Forms.TextBox
     Friend WithEvents mnu_Comment As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnu_ShowCol_MoreInfo As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents mnuGiaTBFromGalmeVio As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuGiaTBFromEtaCloud As System.Windows.Forms.ToolStripMenuItem
 
 #Region "Properties"
     Friend Property MyParent As uVatLieuQT
@@ -63,7 +63,7 @@ Partial Class GridGiaVLQT
             AppMain.MyGD.getProperties.Item("SapXepTheoTenVT", , True) = value
         End Set
     End Property
-    Private ReadOnly Property ColWidth(ByVal index As Integer) As Integer
+    Friend Default ReadOnly Property ColWidth(ByVal index As Integer) As Integer
         Get
             ' A zero width is returned unchanged so hidden columns stay hidden. Any other width
             ' gets hightScreen added, for example 80 becomes 80 + hightScreen.

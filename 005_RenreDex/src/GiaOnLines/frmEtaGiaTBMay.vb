@@ -43,7 +43,8 @@ Public Class frmEtaGiaTBList
 
     Public Event ApGiaMinEvent(ByVal file As String)
     Public Event ApGiaMaxEvent(ByVal file As String)
-    Public Event ApGiaSelectedEvent(ByVal file As String)
+    ''' <summary>Average prices by material code, chosen one by one.</summary>
+    Public Event ApGiaSelectedEvent(ByVal htGiaTBs As Hashtable)
 
     ''' <summary>Codes of the materials the sheet wants priced.</summary>
     Friend MSVTs As List(Of String)
