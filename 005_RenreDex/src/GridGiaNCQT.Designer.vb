@@ -7,7 +7,7 @@ Partial Class GridGiaNCQT
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
-        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(GridGiaNC))
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(GridGiaNCQT))
         Me.Pic_Main = New System.Windows.Forms.PictureBox()
         Me.CMS_Grid = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.mnu_Cut = New System.Windows.Forms.ToolStripMenuItem()

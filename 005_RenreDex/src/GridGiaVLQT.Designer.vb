@@ -7,7 +7,7 @@ Partial Class GridGiaVLQT
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
-        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(GridGiaVL))
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(GridGiaVLQT))
         Me.CMS_Grid = New System.Windows.Forms.ContextMenuStrip(Me.components)
         Me.mnu_Cut = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnu_Copy = New System.Windows.Forms.ToolStripMenuItem()

@@ -10,7 +10,7 @@ Partial Public Class GridTinhGiaMQT
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
-        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(GridTinhGiaM))
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(GridTinhGiaMQT))
         Me.txt_Focus = New System.Windows.Forms.TextBox()
         Me.pn_Right = New System.Windows.Forms.Panel()
         Me.VScrollBar1 = New System.Windows.Forms.VScrollBar()
