@@ -79,6 +79,7 @@ Partial Public Class GridTinhGiaNCQT
         SheetView.ColumnHeaderHeight = ColumnHeaderHeight
         SheetView.StartDataRow = StartDataRow
         SheetView.SetColumns(ColWidths, RowHeaderWidth, StartColumn)
+        If AppMain.cbTinhTP IsNot Nothing Then cbLuongCBSelector.TinhTP = AppMain.cbTinhTP.Text
         MeLoadOK = AppMain.StartUpOK
     End Sub
 
@@ -257,6 +258,34 @@ Partial Public Class GridTinhGiaNCQT
             Case Else : chk = chk_PC_ThuHut
         End Select
         If chk.Enabled Then chk.Checked = Not chk.Checked
+    End Sub
+
+    ''' <summary>The wage document chosen in the list becomes the item's; the sheet is worked out again by it.</summary>
+    Private Sub ucs_LuongNCs_SelectedIndexChanged() Handles ucs_LuongNCs.SelectedIndexChanged
+        If Lock_ucs_LuongNCs_SelectedIndexChanged OrElse AppMain.MyGD Is Nothing Then Exit Sub
+        Dim Key As String = Zendaria.NhanCongs.mNhanCongs.VanbanGiaNCs_GetKey(ucs_LuongNCs.Text)
+        If Key = "" OrElse Key = VanBanTinhGiaNC Then Exit Sub
+        VanBanTinhGiaNC = Key
+        DA.Changed = True
+        FillAndDraw()
+    End Sub
+
+    ''' <summary>Flat allowances on the regional instead of the general minimum wage, or back.</summary>
+    Private Sub mnu_PCLuuDongTheoLuongTTVung_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_PCLuuDongTheoLuongTTVung.Click
+        If AppMain.MyGD Is Nothing Then Exit Sub
+        AppMain.MyGD.PCLuuDongTheoLuongTTVung = Not AppMain.MyGD.PCLuuDongTheoLuongTTVung
+        DA.Changed = True
+        FillAndDraw()
+    End Sub
+
+    ''' <summary>The menus show the state of the allowance columns and settings.</summary>
+    Private Sub CMS_Grid_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles CMS_Grid.Opening
+        mnu_HienPCKV.Checked = chk_PC_KhuVuc.Checked : mnu_HienPCLD.Checked = chk_PC_LuuDong.Checked
+        mnu_HienPCTN.Checked = chk_PC_TrachNhiem.Checked : mnu_HienPCDH.Checked = chk_PC_DocHai.Checked
+        mnu_HienLuongPhu.Checked = chk_PC_LuongPhu.Checked : mnu_HienKhoanTT.Checked = chk_PC_KhoanTT.Checked
+        mnu_HienPCKoOnDinhSX.Checked = chk_PC_KhongOnDinhSX.Checked : mnu_HienPCThuHut.Checked = chk_PC_ThuHut.Checked
+        If AppMain.MyGD IsNot Nothing Then mnu_PCLuuDongTheoLuongTTVung.Checked = AppMain.MyGD.PCLuuDongTheoLuongTTVung
+        mnu_TachNCXLvaLM.Checked = TachNhomNC_XayLap_LaiMay
     End Sub
 
     ''' <summary>The base wage of the region chosen in the selector becomes the item's regional minimum wage.</summary>
