@@ -51,6 +51,7 @@ Partial Public Class GridGiaNCQT
         DataClear()
         AddHandler Me.Load, AddressOf GridGiaNC_Load
         AddHandler Me.SizeChanged, AddressOf GridGiaNC_SizeChanged
+        AddHandler Pic_Main.Click, AddressOf Pic_Main_Click
     End Sub
 
     ''' <summary>Lists the other items of the project under "take average prices from item ...".</summary>
