@@ -1,7 +1,6 @@
 Imports System.Drawing.Drawing2D
 Imports BrameNix
 Imports MiraLio
-Imports BrameNix
 Imports RenreDex.Zendaria.EtaData
 Imports RenreDex.Zendaria.WelroVan
 Imports RenreDex.Zendaria.TelteTro
@@ -279,7 +278,7 @@ Partial Public Class GridGiaMQT
                         Dim Replace As Boolean = False
                         row = Me.DataRow(RangeSelected.RowIndex)
                         If row Is Nothing Then Exit Sub
-                        Dim msvtcu As String = BrameNix.Converts.ToStr(GetCellValue(row, ColIndex_MSVT, "", False), "").Trim.ToUpper
+                        Dim msvtcu As String = BrameNix.Converts.ToStr(MiraLio.Converts.GetCellValue(row, ColIndex_MSVT, "", False), "").Trim.ToUpper
                         Dim msvtmoi As String
                         ' This switches the item code between its two forms. For example, "QM001"
                         ' becomes "M001", and "M001" becomes "QM001".
@@ -307,7 +306,7 @@ Partial Public Class GridGiaMQT
                                     cHP = New cHPCV(row2.Item(31))
                                     ' Column 31 of a linked row holds the serialized cHPCV. It is
                                     ' written back only when at least one code was replaced.
-                                    If cHP.ThayMSVT(msvtcu, msvtmoi, LoaiHPEnum.VatTu, 2) > 0 Then
+                                    If cHP.ThayMSVT(msvtcu, msvtmoi, LoaiHPEnum.M, 2) > 0 Then
                                         row2.Item(31) = cHP.ToStrX()
                                         Replace = True
                                     End If
@@ -400,22 +399,22 @@ Partial Public Class GridGiaMQT
         ' Under these pricing methods GiaHT is computed from other columns, so it cannot be
         ' edited.
         Select Case AppMain.MyGD.May_CachTinhGiaMay
-            Case CachTinhGiaMayEnum.MoiNguyenGiombo_Thap_CoBuGia, CachTinhGiaMayEnum.MoiGiamThap_CoBuGia_CoBuChi
+            Case CachTinhGiaMayEnum.TinhTheoBuGia, CachTinhGiaMayEnum.NhanHeSoVaBuGia
                 If ColumnIndex = ColIndex_BuGia Then
                     Return True
                 End If
                 If ColumnIndex = ColIndex_GiaHT Then
                     Return True
                 End If
-            Case CachTinhGiaMayEnum.CotDung_buChinhGia_QuyDoi
+            Case CachTinhGiaMayEnum.TinhTrucTiepTuNguyenGia
                 If ColumnIndex = ColIndex_GiaHT Then
                     Return True
                 End If
-            Case CachTinhGiaMayEnum.MoiGiamThap_KhongBu_QuyDoi
+            Case CachTinhGiaMayEnum.NhanHeSo
                 If ColumnIndex = ColIndex_GiaHT Then
                     Return True
                 End If
-            Case CachTinhGiaMayEnum.MoiGiam_Thap_KoCoGiaGoc
+            Case CachTinhGiaMayEnum.NhapTay
         End Select
 
         Return False
@@ -605,11 +604,11 @@ Partial Public Class GridGiaMQT
                         ' The dependent columns are recalculated according to the chosen pricing
                         ' method.
                         Select Case AppMain.MyGD.May_CachTinhGiaMay
-                            Case CachTinhGiaMayEnum.MoiGiam_Thap_KoCoGiaGoc
+                            Case CachTinhGiaMayEnum.NhapTay
                                 If RangeSelected.ColumnIndex = ColIndex_GiaTB Then
                                     .Item(ColIndex_GiaHT) = Checks.GetCellDouble(.Item(ColIndex_GiaTB), 0)
                                 End If
-                            Case CachTinhGiaMayEnum.MoiGiamThap_KhongBu_QuyDoi
+                            Case CachTinhGiaMayEnum.NhanHeSo
                                 Select Case RangeSelected.ColumnIndex
                                     Case ColIndex_GiaTB, ColIndex_HSGiaTB
                                         ' For example, GiaTB 200000 with HSGiaTB 1.1 gives
@@ -617,13 +616,13 @@ Partial Public Class GridGiaMQT
                                         .Item(ColIndex_GiaTBxHS) = Checks.GetCellDouble(.Item(ColIndex_HSGiaTB), 0) * Checks.GetCellDouble(.Item(ColIndex_GiaTB), 0)
                                         .Item(ColIndex_GiaHT) = Checks.GetCellDouble(.Item(ColIndex_GiaTBxHS), 0)
                                 End Select
-                            Case CachTinhGiaMayEnum.MoiNguyenGiombo_Thap_CoBuGia
+                            Case CachTinhGiaMayEnum.TinhTheoBuGia
                                 If RangeSelected.ColumnIndex = ColIndex_GiaTB Then
                                     ' For example, GiaTB 200000 plus BuGia 15000 gives GiaHT
                                     ' 215000.
                                     .Item(ColIndex_GiaHT) = Checks.GetCellDouble(.Item(ColIndex_GiaTB), 0) + Checks.GetCellDouble(.Item(ColIndex_BuGia), 0)
                                 End If
-                            Case CachTinhGiaMayEnum.CotDung_buChinhGia_QuyDoi
+                            Case CachTinhGiaMayEnum.TinhTrucTiepTuNguyenGia
                                 If RangeSelected.ColumnIndex = ColIndex_GiaHT Then
                                     ' Under this method GiaHT is the typed price, and GiaTB
                                     ' follows it.
@@ -744,7 +743,7 @@ Partial Public Class GridGiaMQT
                             For c = RangeSelected.ColumnIndex To RangeSelected.ColumnIndex + RangeSelected.ColumnCount - 1
                                 ' Columns are joined with tabs and rows with CRLF. The separator
                                 ' in front of each string is then removed.
-                                s += vbTab & GetCellValue(_Data.Rows(r - StartDataRow), c, Nothing, False)
+                                s += vbTab & MiraLio.Converts.GetCellValue(_Data.Rows(r - StartDataRow), c, Nothing, False)
                             Next
                             s = s.Substring(vbTab.Length)
 
