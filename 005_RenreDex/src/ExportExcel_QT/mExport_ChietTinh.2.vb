@@ -8,7 +8,7 @@ Partial Module mExport_ChietTinh
     ''' <summary>
     ''' Each cell's text is parsed through a Range before its value is used.
     ''' </summary>
-    Private Function fndmyrn(ByVal DR As DataRow, ByVal iHMIndex As Integer) As Integer
+    Friend Function fndmyrn(ByVal DR As DataRow, ByVal iHMIndex As Integer) As Integer
         Try
             If DR Is Nothing Then
                 Return -1
@@ -70,7 +70,7 @@ Partial Module mExport_ChietTinh
     ''' <summary>
     ''' Unlike fndmyrn, this lookup is not cached.
     ''' </summary>
-    Private Function fndpvtrn(ByVal DR As DataRow, ByVal iHMIndex As Integer, ByVal iextlrinxd As Integer) As Integer
+    Friend Function fndpvtrn(ByVal DR As DataRow, ByVal iHMIndex As Integer, ByVal iextlrinxd As Integer) As Integer
         Try
             If DR Is Nothing Then
                 Return -1
@@ -111,7 +111,7 @@ Partial Module mExport_ChietTinh
         Dim ksLen As Integer = ks.Length
         Return Converts.ToInt(mExport_THM.txmcmckchdx8(ks(0)), 0)
     End Function
-    Private Sub EndNhomVT(ByRef WS As SpreadsheetGear.IWorksheet, ByVal OldNhom As String, ByVal ngvtrindx As Integer, ByVal RowIndex As Integer)
+    Friend Sub EndNhomVT(ByRef WS As SpreadsheetGear.IWorksheet, ByVal OldNhom As String, ByVal ngvtrindx As Integer, ByVal RowIndex As Integer)
         Try
             ' A header row of zero or below means no group is open, so nothing is written.
             If ngvtrindx <= 0 Then
@@ -151,7 +151,7 @@ Partial Module mExport_ChietTinh
     ''' Rewrites a formula written for OldRowIndex so that its row numbers point relative to
     ''' NewRowIndex. A1 rows are the zero-based index plus one.
     ''' </summary>
-    Private Function dcardcthjx(ByVal OldFormula As String, ByVal OldRowIndex As Integer, ByVal NewRowIndex As Integer) As String
+    Friend Function dcardcthjx(ByVal OldFormula As String, ByVal OldRowIndex As Integer, ByVal NewRowIndex As Integer) As String
         Try
             If OldFormula = "" Then
                 Return OldFormula

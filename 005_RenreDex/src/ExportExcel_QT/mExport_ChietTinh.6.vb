@@ -11,7 +11,7 @@ Namespace ExportExcel_QT
     Partial Module mExport_ChietTinh
 
 
-        Private Sub EndCV_Of_ChietTinhNgang_HSDCDoc(ByRef WS As IWorksheet, ByVal CVDataRow As DataRow, ByVal CVRow As Integer, ByVal HSCPRow As Integer, ByVal RowNhomVLC As Integer, ByVal RowNhomVLP As Integer, ByVal RowNhomNC As Integer, ByVal RowNhomM As Integer)
+        Friend Sub EndCV_Of_ChietTinhNgang_HSDCDoc(ByRef WS As IWorksheet, ByVal CVDataRow As DataRow, ByVal CVRow As Integer, ByVal HSCPRow As Integer, ByVal RowNhomVLC As Integer, ByVal RowNhomVLP As Integer, ByVal RowNhomNC As Integer, ByVal RowNhomM As Integer)
             Try
                 ' A CVRow of zero or below means there is no work-item row, so nothing is written.
                 If CVRow <= 0 Then Exit Sub

@@ -4,7 +4,7 @@ Imports MivaTix
 
 Namespace ExportExcel_QT
     Partial Module mExport_ChietTinh
-        Dim nbgrinx As Integer
+        Friend nbgrinx As Integer
         Private ctmpfdst As New Hashtable
         Private KieuChietTinh As String = ""
         Friend CoBuGiaCM As Boolean = False
@@ -16,7 +16,7 @@ Namespace ExportExcel_QT
         Private yesptbghz As Boolean = True '' CoDungPhuongPhapTinhNoiSuy
         Private nxhsbefhsok As Boolean = False '' Không Cho Phép Tự Động Gán Giá VL, NC, Máy/1000V
 
-        Private ggctsamtt1 As Boolean = True '' Giống ChietTinh
+        Friend ggctsamtt1 As Boolean = True '' Giống ChietTinh
 
         Private PercentageRows As New List(Of Integer)
 
@@ -25,7 +25,7 @@ Namespace ExportExcel_QT
         Private CotGiaNC As String = "K"
         Private CotGiaM As String = "O"
 
-        Private khrii1cx As New Hashtable
+        Friend khrii1cx As New Hashtable
 
         Private amcalrdg_VL As Boolean = False
         Private amcalrdg_VLp As Boolean = False
@@ -248,7 +248,7 @@ Namespace ExportExcel_QT
             End Try
         End Function
 
-        Private Function fndhxparx(ByRef WB As SpreadsheetGear.IWorkbook, ByVal KyHieu As String, ByVal iHMIndex As Integer) As String
+        Friend Function fndhxparx(ByRef WB As SpreadsheetGear.IWorkbook, ByVal KyHieu As String, ByVal iHMIndex As Integer) As String
             Dim wsKQKT As SpreadsheetGear.IWorksheet = WB.Worksheets("Thông tin")
             If wsKQKT Is Nothing Then
                 Return KyHieu
@@ -398,7 +398,7 @@ Namespace ExportExcel_QT
         End Function
 
 
-        Private Function Findextlrinxd(ByVal iHMIndex As Integer, ByVal MSCV As String, ByVal TenCV As String, ByVal DVTinh As String) As Integer
+        Friend Function Findextlrinxd(ByVal iHMIndex As Integer, ByVal MSCV As String, ByVal TenCV As String, ByVal DVTinh As String) As Integer
             Try
                 Dim ioSRC As New MiraLio.WelroVan.Range(-1, -1, 0, 0)
 
@@ -439,7 +439,7 @@ Namespace ExportExcel_QT
             End Try
         End Function
 
-        Private Function FindVLRow(ByVal DR As DataRow, Optional ByVal iHMIndex As Integer = -1) As Integer
+        Friend Function FindVLRow(ByVal DR As DataRow, Optional ByVal iHMIndex As Integer = -1) As Integer
             Try
                 If DR Is Nothing Then
                     Return -1
@@ -492,7 +492,7 @@ Namespace ExportExcel_QT
         End Function
 
 
-        Private Function FindNCRow(ByVal DR As DataRow, Optional ByVal iHMIndex As Integer = -1) As Integer
+        Friend Function FindNCRow(ByVal DR As DataRow, Optional ByVal iHMIndex As Integer = -1) As Integer
             Try
                 If DR Is Nothing Then
                     Return -1
