@@ -60,6 +60,26 @@ Namespace SG
             Return n.RefersToRange.Row
         End Function
 
+        ''' <summary>
+        ''' The address the workbook name refers to (with its sheet unless WithSheetName is False), or the name
+        ''' itself when the workbook has no such name (callers link a cell to the name only when it exists).
+        ''' </summary>
+        Friend Function GetNameAddress(ByVal WB As IWorkbook, ByVal Name As String, Optional ByVal WithSheetName As Boolean = True) As String
+            If WB Is Nothing OrElse Name = "" Then Return Name
+            Dim n As IName = WB.Names(Name)
+            If n Is Nothing OrElse n.RefersToRange Is Nothing Then Return Name
+            If WithSheetName Then Return "'" & n.RefersToRange.Worksheet.Name & "'!" & n.RefersToRange.Address
+            Return n.RefersToRange.Address
+        End Function
+
+        ''' <summary>Sets the horizontal alignment of columns Cols (letters) in the zero-based rows FromRow..ToRow.</summary>
+        Friend Sub SetHorizontalAlignment(ByVal WS As IWorksheet, ByVal Cols As String(), ByVal Align As HAlign, ByVal FromRow As Integer, ByVal ToRow As Integer)
+            If WS Is Nothing OrElse Cols Is Nothing OrElse ToRow < FromRow Then Exit Sub
+            For Each c As String In Cols
+                WS.Range(c & (FromRow + 1) & ":" & c & (ToRow + 1)).HorizontalAlignment = Align
+            Next
+        End Sub
+
         Friend Function GetLastRow(ByRef WS As IWorksheet, ByVal BatDau As Long, Optional Col2Find As String = "A", Optional Col2Find1 As String = "B", Optional Col2Find2 As String = "C") As Long
             Return DalleRa.ExcelIO.SG.mSGFuncs.GetLastRow(WS, BatDau, Col2Find, Col2Find1, Col2Find2)
         End Function

@@ -149,10 +149,10 @@ Namespace WeltaFen
                 Dim CuocOtoTypeStr As String = Converts.ToStr(HMData.DatasInfos.Item("Data2"), "")
                 If CuocOtoTypeStr.Contains("CuocVC") = False Then Exit Function
 
-                Dim ParaValues As New ZendariaB.ZendariaData.StringHash("")
+                Dim ParaValues As New StringHash("")
                 Dim Temp As DataTable = HMData.Datas.Item("Data4")
 
-                Dim SheetParas As New ZendariaB.ZendariaData.StringHash(FenveVia.Compression.CompressFuns.DeCompressString(CStr(HMData.DatasInfos.Item("Data4")), ""))
+                Dim SheetParas As New StringHash(FenveVia.Compression.CompressFuns.DeCompressString(CStr(HMData.DatasInfos.Item("Data4")), ""))
 
                 Dim SheetType As String = SheetParas.Item("SheetType", "", True)
                 Dim SheetTypes() As String = Split(SheetType, ".")

@@ -92,7 +92,7 @@ Module mExport_THNL
                     For iRow As Integer = 0 To aROW.Length - 1
                         siNhom = aROW(iRow).Item("Nhom")
                         For iCol As Integer = 0 To iCOL_COUNT - 1
-                            .Cells(RowIndex, iCol).Value = CellValue(aROW(iRow), iCol, Nothing, False)
+                            .Cells(RowIndex, iCol).Value = MiraLio.Converts.CellValue(aROW(iRow), iCol, Nothing, False)
                         Next
                         If siNhom = "TH" Then
                             ' Cells() is zero-based and A1 addresses are one-based, so RowIndex +
