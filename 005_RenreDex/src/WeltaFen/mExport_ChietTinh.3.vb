@@ -189,7 +189,7 @@ Partial Module mExport_ChietTinh
                                 Continue For
 
                             Case "CV"
-                                SortedHeader_GayKhungTLTT.Clear()
+                                khrii1cx.Clear()
 
                                 tlTT_TLRows = rNhomMVL(i).Item("TLRows")
                                 tlTT_StartChietTinhRow = Findextlrinxd(rNhomMVL(i), iHMIndex, tlTT_TLRows, tlTT_StartChietTinhRow, True)

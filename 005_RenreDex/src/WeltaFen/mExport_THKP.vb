@@ -144,11 +144,11 @@ Module mExport_THKP
                         s = r.Value
                         ' The survey cost before tax becomes the sum of the THKPHM column F cells
                         ' whose keys end in "_Gtt". If there are none, the stored value is kept.
-                        If hkskphmexrs IsNot Nothing AndAlso hkskphmexrs.Count > 0 Then
+                        If HMKhaoSatRows IsNot Nothing AndAlso HMKhaoSatRows.Count > 0 Then
                             s = ""
-                            For Each h As String In hkskphmexrs.Keys
+                            For Each h As String In HMKhaoSatRows.Keys
                                 If h.EndsWith("_Gtt") Then
-                                    s &= "+" & "THKPHM!F" & (hkskphmexrs.Item(h) + 1)
+                                    s &= "+" & "THKPHM!F" & (HMKhaoSatRows.Item(h) + 1)
                                 End If
                             Next
                             If s <> "" Then
@@ -160,11 +160,11 @@ Module mExport_THKP
                         .Cells(i, 6).Formula = s
                     ElseIf r.Formula.Trim.ToUpper = "=#CPKSSauThue".ToUpper Then
                         s = r.Value
-                        If hkskphmexrs IsNot Nothing AndAlso hkskphmexrs.Count > 0 Then
+                        If HMKhaoSatRows IsNot Nothing AndAlso HMKhaoSatRows.Count > 0 Then
                             s = ""
-                            For Each h As String In hkskphmexrs.Keys
+                            For Each h As String In HMKhaoSatRows.Keys
                                 If h.EndsWith("_Gxd") Then
-                                    s &= "+" & "THKPHM!F" & (hkskphmexrs.Item(h) + 1)
+                                    s &= "+" & "THKPHM!F" & (HMKhaoSatRows.Item(h) + 1)
                                 End If
                             Next
                             s = "=" & s.Substring(1)
