@@ -7,7 +7,7 @@ Namespace DCR
 Module mGetStandard_DBF
     Friend Function GetStandard_DBF(ByVal file As String) As Byte()
 
-        Dim dt As DateTime = Now
+        Dim dt As Date = Now
 
         Try
             Dim lFileContent As Byte() = System.IO.File.ReadAllBytes(file)

@@ -14,7 +14,7 @@ Friend Module mGetStandard_HCE
     Private sp_oVatTu As String = "ž"
     Private sp_iVatTu As String = "~"
     Friend Function GetStandard_HCE(ByVal file As String) As Byte()
-        Dim ddt As DateTime = Now()
+        Dim ddt As Date = Now()
         Try
             Dim bytes() As Byte = System.IO.File.ReadAllBytes(file)
             Dim s As String = System.Text.Encoding.Default.GetString(bytes)
