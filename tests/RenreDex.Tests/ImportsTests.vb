@@ -1,0 +1,66 @@
+Imports Xunit
+
+' The readers of other programs' estimate files (005 DCR) and the rules of places and formula ids.
+Public Class ImportsTests
+
+  ' A reader's packed rows, as the program's import unpacks them: rows split by sp_oDataRow, fields by sp_iDataRow.
+  Private Shared Function Rows(ByVal b() As Byte) As String()()
+    Assert.NotNull(b)
+    Dim s As String = System.Text.Encoding.UTF8.GetString(FenveVia.Compression.CompressFuns.DecompressByte(b, FenveVia.Paende.PAEnde.GS("")))
+    Return Split(s, BrameNix.ConstDefinition.sp_oDataRow).Select(Function(r) Split(r, BrameNix.ConstDefinition.sp_iDataRow)).ToArray()
+  End Function
+
+  Private Shared Function TempFile(ByVal ext As String, ByVal b() As Byte) As String
+    Dim f As String = IO.Path.Combine(IO.Path.GetTempPath(), "imp" & Guid.NewGuid().ToString("N") & ext)
+    IO.File.WriteAllBytes(f, b)
+    Return f
+  End Function
+
+  ' A G8 row: 29 fields split by "Œ", each after the first three led by its kind (T text, N number).
+  Private Shared Function G8Row(ByVal ma As String, ByVal ten As String, ByVal dvt As String, ByVal kl As String, ByVal dgvl As String, ByVal dgnc As String) As String
+    Dim f(28) As String
+    For i As Integer = 0 To 28 : f(i) = "" : Next
+    f(3) = "T" & ma : f(4) = "T" & ten : f(5) = "T" & dvt
+    f(6) = "N2" : f(7) = "N3"
+    f(12) = "N" & kl : f(13) = "N" & dgvl : f(15) = "N" & dgnc
+    Return String.Join("Œ", f)
+  End Function
+
+  <Fact>
+  Public Sub G8FileGivesItsWorksAndQuantities()
+    Dim txt As String = "Ten cong trinh : Nhà A" & vbCrLf &
+      "Dong tien luong dau tien :10" & vbCrLf & "Dong tien luong cuoi cung :11" & vbCrLf &
+      "Cot tien luong cuoi cung :30" & vbCrLf &
+      G8Row("AB.11111", "Đào đất", "m3", "12.5", "1000", "250") & vbCrLf &
+      "ŒŒshort row" & vbCrLf &
+      G8Row("AF.22222", "Bê tông", "m3", "3", "900000", "80000") & vbCrLf &
+      "Dong He thong cuoi cung :5" & vbCrLf
+    Dim f As String = TempFile(".hce", System.Text.Encoding.UTF8.GetBytes(txt))
+    Try
+      Dim r = Rows(RenreDex.DCR.GetStandard_HCE(f))
+      Assert.Equal(2, r.Length)
+      Assert.Equal({"AB.11111", "Đào đất", "m3", "2", "3", "0", "0", "0", "12.5", "1000", "0", "250", "0", "1", "1", "1", ""}, r(0))
+      Assert.Equal("AF.22222", r(1)(0))
+      Assert.Equal("3", r(1)(8))
+      Assert.Equal("900000", r(1)(9))
+    Finally
+      IO.File.Delete(f)
+    End Try
+    Assert.Null(RenreDex.DCR.GetStandard_HCE("/nonexistent.hce"))
+  End Sub
+
+  <Fact>
+  Public Sub PlaceGivesItsRegion()
+    ' The prefix "Thành phố"/"Thị xã" becomes tp/tx, "Huyện" goes: the names are then looked up in the province.
+    Assert.Equal(1, RenreDex.DiaDiem.GetVung("Bà Rịa - Vũng Tàu", "Thành phố Vũng Tàu"))
+    Assert.Equal(2, RenreDex.DiaDiem.GetVung("Bà Rịa - Vũng Tàu", "Huyện Tân Thành"))
+    Assert.Equal(4, RenreDex.DiaDiem.GetVung("Bà Rịa - Vũng Tàu", "Huyện Long Sơn"))
+    Assert.Equal(3, RenreDex.DiaDiem.GetVung("Bình Định", "Thành phố Qui Nhơn"))
+    Assert.Equal(1, RenreDex.DiaDiem.GetVung("Hà Nội", "Quận Hoàn Kiếm"))
+    Assert.Equal(1, RenreDex.DiaDiem.GetVung("Hà Nội", "Huyện Gia Lâm"))
+    Assert.Equal(2, RenreDex.DiaDiem.GetVung("Hà Nội", "Huyện Ba Vì"))
+    Assert.Equal(3, RenreDex.DiaDiem.GetVung("Yên Bái", "Thành phố Yên Bái"))
+    Assert.Equal(3, RenreDex.DiaDiem.GetVung("Tỉnh lạ", "Huyện X"))
+  End Sub
+
+End Class
