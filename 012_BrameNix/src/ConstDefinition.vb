@@ -19,10 +19,11 @@ Public Module ConstDefinition
     Public sp_iHPs As String = Chr(150) & Chr(&HAC)
 
     ''' <summary>
-    ''' The addresses of the maker's web site and data service. The first commit does not hold them, so they
-    ''' stay empty: a download or page that needs one fails as it does offline.
+    ''' The addresses of the maker's web site and data service. The first commit does not hold them, so the
+    ''' site's stay empty: a page that needs one fails as it does offline.
     ''' </summary>
     Public ReadOnly HomePage As String = ""
     Public ReadOnly HomePageForum As String = ""
-    Public ReadOnly DataETAvn As String = ""
+    ' The data service: the setting DataETAvn of the program's .config (the update server stand-in, stubs/UpdateServer).
+    Public ReadOnly DataETAvn As String = If(System.Configuration.ConfigurationManager.AppSettings("DataETAvn"), "")
 End Module

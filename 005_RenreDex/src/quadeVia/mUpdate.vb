@@ -19,7 +19,7 @@ Module mUpdate
     Friend Function checkUpdate() As String
         Try
 
-            If ZentaLio.IsNetworkAvailable() = False Then Return ""
+            If ZentaLio.IsNetworkAvailable = False Then Return ""
 
             If Not (Directory.Exists(ZentaLio.PathApp & "Update")) Then MkDir(ZentaLio.PathApp & "Update")
 
@@ -151,7 +151,7 @@ Module mUpdate
 
     Private Sub updateApp(downFileCode As Stack(Of ThongTinFileDownload))
 
-        If ZentaLio.IsNetworkAvailable() = False Then
+        If ZentaLio.IsNetworkAvailable = False Then
             MsgBox("Không có kết nối internet.", MsgBoxStyle.Exclamation)
             Return
         End If
