@@ -63,4 +63,32 @@ Public Class ImportsTests
     Assert.Equal(3, RenreDex.DiaDiem.GetVung("Tỉnh lạ", "Huyện X"))
   End Sub
 
+  <Fact>
+  Public Sub ExcelFileGivesItsWorksAndQuantities()
+    Dim wb As New NPOI.HSSF.UserModel.HSSFWorkbook()
+    Dim ws = wb.CreateSheet("Tiên lượng")
+    wb.CreateSheet("Khác")
+    ws.CreateRow(0).CreateCell(1).SetCellValue("Mã hiệu")
+    Dim data As Object()() = {New Object() {"AB.11111", "Đào đất", "m3", 12.5, 1000.0, 250.0}, Nothing, New Object() {"", "Ghi chú", "", 0.0, 0.0, 0.0}}
+    For r As Integer = 0 To data.Length - 1
+      If data(r) Is Nothing Then Continue For
+      Dim row = ws.CreateRow(r + 1)
+      For c As Integer = 0 To 2 : row.CreateCell(c + 1).SetCellValue(CStr(data(r)(c))) : Next
+      For c As Integer = 3 To 5 : row.CreateCell(c + 3).SetCellValue(CDbl(data(r)(c))) : Next
+    Next
+    Dim ms As New IO.MemoryStream()
+    wb.Write(ms)
+    Dim f As String = TempFile(".xls", ms.ToArray())
+    Try
+      ' Code B, name C, unit D, quantity G, material price H, labour price I; data from the second row.
+      Dim Mau As New RenreDex.DCR.MauExcelStructure("", "", "", 1, "B", "C", "D", "H", "0", "I", "0", "0", "0", "0", "0", "0", "0", "G", "0", "0", "0", "Tiên lượng", False, 0)
+      Dim r = Rows(New RenreDex.DCR.cGetStandard With {.Filename = f}.Read(Mau))
+      Assert.Equal(2, r.Length)
+      Assert.Equal({"AB.11111", "Đào đất", "m3", "", "", "", "", "", "12.5", "1000", "", "250", "", "1", "1", "1"}, r(0))
+      Assert.Equal("Ghi chú", r(1)(1))
+    Finally
+      IO.File.Delete(f)
+    End Try
+  End Sub
+
 End Class

@@ -117,7 +117,7 @@ Namespace Zendaria.ImportData
                 Case ".dtc" : Return DCR.GetStandard_DTC(FileName)
                 Case ".dtc8", ".dtc9" : Return DCR.GetStandard_DTC8(FileName, Form1)
                 Case ".dbf" : Return DCR.GetStandard_DBF(FileName)
-                Case ".etax" : Return DCR.GetStandard_ETAX(FileName)
+                Case ".etax" : Return Global.Zendaria.DCR.GetStandard_ETAX(FileName)
                 Case ".telraren" : Return DCR.GetStandard_ETA(FileName)
                 Case ".xls", ".xlsx" : Return DCR.GetStandard_Excel(FileName, Form1)
                 Case Else : Return Nothing
