@@ -5,7 +5,7 @@ Namespace Zendaria.IO.Internet
         Friend DGETokenPasswords As String
         Friend Function CheckInternetMode() As Boolean
             If FenveVia.mInternet.DetectInternetMode(MiraLio.mSystem.GetComputerID()) Then
-                mIO.IOMode = FenveVia.aPublic.IOModeEnum.InternetMode
+                mIO.IOMode = FenveVia.aPublic.IOModeEnum.Internet
                 Return True
             End If
             Return False
@@ -38,7 +38,7 @@ Namespace Zendaria.IO.Internet
                 Dim ss = FenveVia.Paende.PAEnde.GS("") & Token _
                             & FenveVia.Paende.PAEnde.GS("") & kDGE & _
                          "&ver=" & MiraLio.mSystem.MyVersion() & "&mxm=" & mxmSsd
-                ss = MiraLio.Internet.mInternet.GetWebSource(ss, 2 * 60 * 1000)
+                ss = MiraLio.Internet.mInternet.GetWebSource(ss, System.Text.Encoding.UTF8, 2 * 60 * 1000)
                 If ss <> "" Then ss = FenveVia.Compression.CompressFuns.DeCompressString(ss, FenveVia.Paende.PAEnde.GS(""))
                 Return ss
             Catch ex As Exception
