@@ -1,0 +1,14 @@
+' Written for the build (the first commit has no uTHCPTB): the settlement's equipment cost summary page
+' (UMainContentsQT1.UTHCPTB1): its sheet GridTHCPTB1 under the print switches of uTHSheetPanel.
+Imports System.Windows.Forms
+
+Public Class uTHCPTB
+    Inherits uTHSheetPanel
+    Friend WithEvents GridTHCPTB1 As GridTHCPTB
+
+    Public Sub New()
+        MyBase.New()
+        GridTHCPTB1 = New GridTHCPTB With {.MyParent = Me}
+        AddSheet(GridTHCPTB1)
+    End Sub
+End Class
