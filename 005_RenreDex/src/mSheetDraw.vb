@@ -1,7 +1,7 @@
 ' Written for the build (the first commit has no such module): the drawing the summary sheets GridTHCPTB, GridTHNC,
-' GridTHKP and GridTHKPHM share and their first-commit files call (Draw): column headers (letters and titles), then
-' the table's rows in RowIndex order, each cell holding a Range string (Range.ToStrX) whose value is shown; every row
-' drawn is registered in the sheet's cSheetView so the files' own hit-testing and selection work on it.
+' GridTHKP and GridTHKPHM share and their first-commit files call (Draw): the letter row, the table's rows in
+' RowIndex order (a cell holds a number or a Range string, Range.ToStrX, whose value is shown); every row drawn is
+' registered in the sheet's cSheetView, so the files' own hit-testing and selection work on it.
 Imports System.Drawing
 Imports System.Windows.Forms
 
@@ -11,62 +11,53 @@ Friend Module mSheetDraw
     Private ReadOnly fmtC As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center, .Trimming = StringTrimming.EllipsisCharacter}
     Private ReadOnly fmtR As New StringFormat With {.Alignment = StringAlignment.Far, .LineAlignment = StringAlignment.Center, .Trimming = StringTrimming.EllipsisCharacter}
 
-    ''' <summary>The shown text of a cell that holds a Range string: numbers with thousands separators.</summary>
+    ''' <summary>The shown text of a cell: a number of a Double column with thousands separators (0 blank), else the
+    ''' value of the Range string the cell holds.</summary>
     Friend Function CellText(ByVal DR As DataRow, ByVal ColumnIndex As Integer) As String
-        Dim v As Object = New MiraLio.WelroVan.Range(0, ColumnIndex, BrameNix.Converts.ToStr(DR(ColumnIndex), "")).Value
-        If v IsNot Nothing AndAlso Not TypeOf v Is String AndAlso IsNumeric(v) Then Return CDbl(v).ToString("#,##0.###")
-        Return BrameNix.Converts.ToStr(v, "")
+        If DR.IsNull(ColumnIndex) Then Return ""
+        If DR.Table.Columns(ColumnIndex).DataType Is GetType(Double) Then
+            Dim d As Double = CDbl(DR(ColumnIndex))
+            Return If(d = 0, "", d.ToString("#,##0.###"))
+        End If
+        Return BrameNix.Converts.ToStr(New MiraLio.WelroVan.Range(0, ColumnIndex, BrameNix.Converts.ToStr(DR(ColumnIndex), "")).Value, "")
     End Function
 
+    ''' <summary>Paints the letter row (A, B, ...) of the columns StartColumn..LastColumn with a width above 0.</summary>
+    Friend Sub DrawLetters(ByVal gr As Graphics, ByVal SheetView As MiraLio.cSheetView, ByVal ColWidths() As Integer,
+                           ByVal RowHeaderWidth As Integer, ByVal ColumnHeaderHeight As Integer, ByVal StartColumn As Integer,
+                           ByVal LastColumn As Integer, ByVal W As Integer, ByVal fnt As Font)
+        Using HeaderBrush As New SolidBrush(SheetView.HeaderBackColor), HeaderPen As New Pen(SheetView.HeaderGridColor)
+            gr.FillRectangle(HeaderBrush, 0, 0, W, ColumnHeaderHeight)
+            Dim x As Integer = RowHeaderWidth
+            For c As Integer = StartColumn To Math.Min(LastColumn, ColWidths.Length - 1)
+                If ColWidths(c) <= 0 Then Continue For
+                Dim rc As New Rectangle(x, 0, ColWidths(c), ColumnHeaderHeight)
+                gr.DrawString(mMath.ABCHex(c), fnt, Brushes.Black, rc, fmtC)
+                gr.DrawRectangle(HeaderPen, rc)
+                x += ColWidths(c)
+                If x > W Then Exit For
+            Next
+        End Using
+    End Sub
+
     ''' <summary>
-    ''' Paints the sheet on Pic_Main: the letter row, one title row (ColTitles, by column index) and the rows from
-    ''' StartRow on (rows with a negative Height are hidden). Columns from StartColumn to LastColumn with a width
-    ''' above 0 are drawn. Align gives a cell's alignment (Nothing: text left, numbers right). Returns the rows drawn.
+    ''' Paints the table's rows from StartRow on, in RowIndex order, from Top down (a row with a negative Height is
+    ''' hidden, 0 takes DefaultRowHeight), registering each in SheetView. Columns StartColumn..LastColumn with a width
+    ''' above 0 are drawn. Align gives a cell's alignment (Nothing: numbers right, text left). Returns the rows drawn.
     ''' </summary>
-    Friend Function DrawTable(ByVal Pic_Main As PictureBox, ByRef gr As Graphics, ByVal SheetView As MiraLio.cSheetView,
-                              ByVal Data As DataTable, ByVal ColWidths() As Integer, ByVal ColTitles() As String,
-                              ByVal RowHeaderWidth As Integer, ByVal ColumnHeaderHeight As Integer, ByVal DefaultRowHeight As Integer,
-                              ByVal StartRow As Integer, ByVal StartColumn As Integer, ByVal LastColumn As Integer,
-                              Optional ByVal Align As Func(Of Integer, Integer, HorizontalAlignment) = Nothing,
-                              Optional ByVal Filter As String = "") As Integer
-        If Pic_Main Is Nothing OrElse Pic_Main.Width < 1 OrElse Pic_Main.Height <= ColumnHeaderHeight Then Return 0
-        Dim img As Image = Pic_Main.Image
-        BitmapUtil.GetGraphics(gr, img, Pic_Main.Size)
-        Dim W As Integer = Pic_Main.Width, H As Integer = Pic_Main.Height
+    Friend Function DrawRows(ByVal gr As Graphics, ByVal SheetView As MiraLio.cSheetView, ByVal Data As DataTable,
+                             ByVal ColWidths() As Integer, ByVal RowHeaderWidth As Integer, ByVal DefaultRowHeight As Integer,
+                             ByVal StartRow As Integer, ByVal StartColumn As Integer, ByVal LastColumn As Integer,
+                             ByVal Top As Integer, ByVal W As Integer, ByVal H As Integer, ByVal fnt As Font,
+                             Optional ByVal Align As Func(Of Integer, Integer, HorizontalAlignment) = Nothing,
+                             Optional ByVal Filter As String = "") As Integer
+        If Data Is Nothing OrElse Not Data.Columns.Contains("RowIndex") Then Return 0
         LastColumn = Math.Min(LastColumn, ColWidths.Length - 1)
-        SheetView.RowHeaderWidth = RowHeaderWidth
-        SheetView.ColumnHeaderHeight = ColumnHeaderHeight
-        SheetView.SetColumns(ColWidths, RowHeaderWidth, StartColumn)
-        SheetView.RowClear()
-        Dim HeaderBrush As New SolidBrush(SheetView.HeaderBackColor)
-        Dim HeaderPen As New Pen(SheetView.HeaderGridColor)
-        Dim fnt As Font = Pic_Main.Font
-
-        ' letters and titles
-        gr.FillRectangle(HeaderBrush, 0, 0, W, ColumnHeaderHeight)
-        Dim TitleH As Integer = If(ColTitles Is Nothing, 0, DefaultRowHeight * 2)
-        Dim x As Integer = RowHeaderWidth
-        For c As Integer = StartColumn To LastColumn
-            If ColWidths(c) <= 0 Then Continue For
-            Dim rc As New Rectangle(x, 0, ColWidths(c), ColumnHeaderHeight)
-            gr.DrawString(mMath.ABCHex(c), fnt, Brushes.Black, rc, fmtC)
-            gr.DrawRectangle(HeaderPen, rc)
-            If TitleH > 0 Then
-                Dim rt As New Rectangle(x, ColumnHeaderHeight, ColWidths(c), TitleH)
-                gr.FillRectangle(SheetView.ColumnTitleBGBrush, rt)
-                If c < ColTitles.Length Then gr.DrawString(ColTitles(c), fnt, Brushes.Black, rt, fmtC)
-                gr.DrawRectangle(Pens.Gray, rt)
-            End If
-            x += ColWidths(c)
-            If x > W Then Exit For
-        Next
-
-        ' rows
         Dim n As Integer = 0
-        Dim y As Integer = ColumnHeaderHeight + TitleH
-        If Data IsNot Nothing AndAlso Data.Columns.Contains("RowIndex") Then
-            Dim DK As String = "(RowIndex>=" & StartRow & ")"
-            If Filter <> "" Then DK &= "AND(" & Filter & ")"
+        Dim y As Integer = Top
+        Dim DK As String = "(RowIndex>=" & StartRow & ")"
+        If Filter <> "" Then DK &= "AND(" & Filter & ")"
+        Using HeaderBrush As New SolidBrush(SheetView.HeaderBackColor), HeaderPen As New Pen(SheetView.HeaderGridColor)
             For Each DR As DataRow In Data.Select(DK, "RowIndex")
                 Dim rh As Integer = DefaultRowHeight
                 If Data.Columns.Contains("Height") Then
@@ -79,21 +70,20 @@ Friend Module mSheetDraw
                 gr.FillRectangle(HeaderBrush, rHead)
                 gr.DrawString(CStr(RowIndex + 1), fnt, Brushes.Black, rHead, fmtC)
                 gr.DrawRectangle(HeaderPen, rHead)
-                x = RowHeaderWidth
+                Dim x As Integer = RowHeaderWidth
                 For c As Integer = StartColumn To LastColumn
                     If ColWidths(c) <= 0 Then Continue For
                     Dim rc As New Rectangle(x, y, ColWidths(c), rh)
-                    Dim s As String = CellText(DR, c)
                     Dim f As StringFormat = fmtL
                     If Align IsNot Nothing Then
                         Select Case Align(RowIndex, c)
                             Case HorizontalAlignment.Center : f = fmtC
                             Case HorizontalAlignment.Right : f = fmtR
                         End Select
-                    ElseIf s <> "" AndAlso IsNumeric(s) Then
+                    ElseIf DR.Table.Columns(c).DataType Is GetType(Double) Then
                         f = fmtR
                     End If
-                    gr.DrawString(s, fnt, Brushes.Black, rc, f)
+                    gr.DrawString(CellText(DR, c), fnt, Brushes.Black, rc, f)
                     gr.DrawRectangle(Pens.LightGray, rc)
                     x += ColWidths(c)
                     If x > W Then Exit For
@@ -103,8 +93,46 @@ Friend Module mSheetDraw
                 y += rh
                 If y > H Then Exit For
             Next
+        End Using
+        Return n
+    End Function
+
+    ''' <summary>
+    ''' Paints a whole sheet on Pic_Main: the letter row, one row of column titles (ColTitles by column index; none
+    ''' when Nothing) and the rows (DrawRows). Returns the rows drawn.
+    ''' </summary>
+    Friend Function DrawTable(ByVal Pic_Main As PictureBox, ByRef gr As Graphics, ByVal SheetView As MiraLio.cSheetView,
+                              ByVal Data As DataTable, ByVal ColWidths() As Integer, ByVal ColTitles() As String,
+                              ByVal RowHeaderWidth As Integer, ByVal ColumnHeaderHeight As Integer, ByVal DefaultRowHeight As Integer,
+                              ByVal StartRow As Integer, ByVal StartColumn As Integer, ByVal LastColumn As Integer,
+                              Optional ByVal Align As Func(Of Integer, Integer, HorizontalAlignment) = Nothing,
+                              Optional ByVal Filter As String = "") As Integer
+        If Pic_Main Is Nothing OrElse Pic_Main.Width < 1 OrElse Pic_Main.Height <= ColumnHeaderHeight Then Return 0
+        Dim img As Image = Pic_Main.Image
+        BitmapUtil.GetGraphics(gr, img, Pic_Main.Size)
+        Dim W As Integer = Pic_Main.Width, H As Integer = Pic_Main.Height
+        Dim fnt As Font = Pic_Main.Font
+        LastColumn = Math.Min(LastColumn, ColWidths.Length - 1)
+        SheetView.RowHeaderWidth = RowHeaderWidth
+        SheetView.ColumnHeaderHeight = ColumnHeaderHeight
+        SheetView.SetColumns(ColWidths, RowHeaderWidth, StartColumn)
+        SheetView.RowClear()
+        DrawLetters(gr, SheetView, ColWidths, RowHeaderWidth, ColumnHeaderHeight, StartColumn, LastColumn, W, fnt)
+        Dim TitleH As Integer = If(ColTitles Is Nothing, 0, DefaultRowHeight * 2)
+        If TitleH > 0 Then
+            Dim x As Integer = RowHeaderWidth
+            For c As Integer = StartColumn To LastColumn
+                If ColWidths(c) <= 0 Then Continue For
+                Dim rt As New Rectangle(x, ColumnHeaderHeight, ColWidths(c), TitleH)
+                gr.FillRectangle(SheetView.ColumnTitleBGBrush, rt)
+                If c < ColTitles.Length Then gr.DrawString(ColTitles(c), fnt, Brushes.Black, rt, fmtC)
+                gr.DrawRectangle(Pens.Gray, rt)
+                x += ColWidths(c)
+                If x > W Then Exit For
+            Next
         End If
-        HeaderBrush.Dispose() : HeaderPen.Dispose()
+        Dim n As Integer = DrawRows(gr, SheetView, Data, ColWidths, RowHeaderWidth, DefaultRowHeight, StartRow, StartColumn,
+                                    LastColumn, ColumnHeaderHeight + TitleH, W, H, fnt, Align, Filter)
         Pic_Main.Image = img
         Pic_Main.Refresh()
         Return n
