@@ -2,7 +2,8 @@
 ' the formula helpers of the project's cost summary (GridTHKP). A line's amount is a formula over the symbols of
 ' lines already worked out (Gxd, Gtb, Gtmdt ...), over cells (G5, SUM(G5:G9)) and over fee rates that are
 ' interpolated from the rate tables of 017 (GalvoZa.NoiSuy.NormInterpolator) by a function "ns<table>(<key>;<value>)",
-' whose key joins the project's parameters #LoaiCT, #LoaiTK, #CapCT with "&" (e.g. nsTKKT(#LoaiCT& - &#LoaiTK;Gxd)).
+' whose key joins the project's parameters #LoaiCT, #LoaiTK, #CapCT with "&" (e.g. nsTKKT(#LoaiCT& - &#LoaiTK;Gxd)),
+' and over the project's totals named with "#" (#CPTBThue ...).
 Imports System.Text
 Imports GalvoZa.NoiSuy
 
@@ -160,20 +161,40 @@ Namespace Zendaria.CalcFormula
         End Function
 
         ''' <summary>
-        ''' A formula with the project's parameters (#...) in it: each interpolation function whose value is a plain
-        ''' amount is replaced by its rate (percent text), so the formula can be worked out.
+        ''' The project's totals that a cost summary line names with "#" (as the Excel export links them to the other
+        ''' summary sheets): #CPXDTruocThue (also #ChiPhiXDTruocThue) construction before tax, #CPLanTrai temporary
+        ''' works, #CPHMChungTruocThue general items, #CPTBTruocThue / #CPTBThue equipment before tax / its tax.
+        ''' Other # names (survey costs, contingency) stay as they are, so their line stays unresolved.
         ''' </summary>
         Friend Function tbnnhe1(ByVal Formula As String) As String
-            If String.IsNullOrEmpty(Formula) OrElse Not Formula.Contains("#") Then Return Formula
-            Dim t As String = oCellLone(Formula)
-            Dim n As Integer = 0
-            Do While t <> "" AndAlso n < 20
-                Dim v As Object = Calc_HamNoiSuy(t, Nothing)
-                If v Is Nothing OrElse Not IsNumeric(v) Then Exit Do
-                Formula = Formula.Replace(t, BrameNix.Converts.ToPercentStr(CDbl(v), 3, True))
-                t = oCellLone(Formula) : n += 1
+            If String.IsNullOrEmpty(Formula) OrElse Not Formula.Contains("#") OrElse MyCT Is Nothing Then Return Formula
+            Dim sb As New StringBuilder
+            Dim i As Integer = 0
+            Do While i < Formula.Length
+                If Formula(i) = "#"c Then
+                    Dim j As Integer = i + 1
+                    Do While j < Formula.Length AndAlso IsNameChar(Formula(j))
+                        j += 1
+                    Loop
+                    Dim v As Object = Nothing
+                    Select Case Formula.Substring(i + 1, j - i - 1).ToLower
+                        Case "cpxdtruocthue", "chiphixdtruocthue" : v = MyCT.ChiPhiXayDungTruocThue
+                        Case "cplantrai" : v = MyCT.ChiPhiXayDungLanTrai
+                        Case "cphmchungtruocthue" : v = MyCT.ChiPhiHMChungTruocThue
+                        Case "cptbtruocthue" : v = MyCT.ChiPhiThietBiTruocThue
+                        Case "cptbthue" : v = MyCT.ChiPhiThietBiThue
+                    End Select
+                    If v Is Nothing Then
+                        sb.Append(Formula, i, j - i)
+                    Else
+                        sb.Append("(").Append(CDbl(v).ToString(Globalization.CultureInfo.InvariantCulture)).Append(")")
+                    End If
+                    i = j
+                Else
+                    sb.Append(Formula(i)) : i += 1
+                End If
             Loop
-            Return Formula
+            Return sb.ToString
         End Function
     End Module
 End Namespace
