@@ -795,4 +795,11 @@ ThoatDeTim:
         ' Throws if the text is shorter than 18 characters.
         Return tempTienBangChu.Chars(17)
     End Function
+    ''' <summary>
+    ''' A formula with cell addresses worked out over the sheet's cells (cTLData's Cells), as MiraLio's EtaMath does it:
+    ''' a Double, or a String when it can't be worked out.
+    ''' </summary>
+    Friend Function EvaluateExpression(ByVal expression As String, ByVal Cells(,) As MiraLio.WelroVan.Range) As Object
+        Return MiraLio.EtaMath.EtaMath.EvaluateExpression(expression, Cells)
+    End Function
 End Module
