@@ -94,6 +94,11 @@ Partial Public Class cTLData
 
     ''' <summary>Sets the unit-price formulas (base x coefficient) of every work row again, e.g. after the rounding settings changed.</summary>
     Friend Sub dlctxhsyhcx5tcAll()
+        ResetCongThucDonGiaNhanHeSo()
+    End Sub
+
+    ''' <summary>Sets the unit-price formulas (base x coefficient) of every work row again (calcocelasda on DGVL..DGM).</summary>
+    Friend Sub ResetCongThucDonGiaNhanHeSo()
         For Each r As DataRow In WorkRows(-1)
             For c As Integer = 13 To 16
                 If Converts.ToStr(r(c), "") <> "" Then calcocelasda(CInt(r("RowIndex")), c)
