@@ -91,4 +91,20 @@ Public Class ImportsTests
     End Try
   End Sub
 
+  <Fact>
+  Public Sub TableToTextAndBack()
+    ' Tables of more than 20 rows go through a temporary file; columns keep their types.
+    Dim t As New DataTable
+    t.Columns.Add("MSCV", GetType(String))
+    t.Columns.Add("KL", GetType(Double))
+    For i As Integer = 1 To 25 : t.Rows.Add("AB." & i, i * 1.5) : Next
+    Dim back As DataTable = RenreDex.EtaMDB.MDBFunctions.Str2DataTable(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(t))
+    Assert.Equal(25, back.Rows.Count)
+    Assert.Equal(GetType(Double), back.Columns("KL").DataType)
+    Assert.Equal("AB.25", back.Rows(24)("MSCV"))
+    Assert.Equal(37.5, back.Rows(24)("KL"))
+    ' A table of one column doesn't come back.
+    Assert.Null(RenreDex.EtaMDB.MDBFunctions.Str2DataTable("MSCV;System.String"))
+  End Sub
+
 End Class
