@@ -189,12 +189,12 @@ NextStep:
             NeedSaveDonGia = False
             If AppMain.MyGD Is Nothing Then Exit Sub
 
-            _VanBanTinhGiaTL_Goc = RenreDex.Zendaria.DGCollection.DGCollect("").VanBanTinhGiaNCLaiMay
+            _VanBanTinhGiaTL_Goc = DGCollection.DGCollect("").VanBanTinhGiaNCLaiMay
             _VanBanTinhGiaTL_HT = AppMain.MyGD.VanBanTinhGiaNCLaiMay
-            _VanBanTinhGiaCM_Goc = RenreDex.Zendaria.DGCollection.DGCollect("").VanBanTinhGiaCM
+            _VanBanTinhGiaCM_Goc = DGCollection.DGCollect("").VanBanTinhGiaCM
             _VanBanTinhGiaCM_HT = AppMain.MyGD.VanBanTinhGiaCM
 
-            Dim tmpTenDG As String = RenreDex.Zendaria.DGCollection.DGCollect.TenDG
+            Dim tmpTenDG As String = DGCollection.DGCollect.TenDG
             ' When the price collection names no wage document, it is inferred from TenDG. The
             ' years 2006 to 2030 are tried in ascending order and the first "_yyyy" match decides.
             ' "X_2017" gives TT052016 and "X_2010" keeps ND2052004. "A_2010_2018" also keeps
@@ -229,8 +229,8 @@ NextStep:
             ' Runs once per control instance. Fuel prices are copied from entry 0 of the
             ' collection only while the project's electricity price is 0. IsFirstTime is cleared
             ' either way.
-            If IsFirstTime AndAlso RenreDex.Zendaria.DGCollection.DGCollect("") IsNot Nothing Then
-                With RenreDex.Zendaria.DGCollection.DGCollect("")
+            If IsFirstTime AndAlso DGCollection.DGCollect("") IsNot Nothing Then
+                With DGCollection.DGCollect("")
                     If AppMain.MyGD.GiaNLHT_Dien = 0 Then
                         AppMain.MyGD.GiaNLHT_Dien = .GiaDien(0)
                         AppMain.MyGD.GiaNLHT_Xang = .GiaXang(0)
@@ -329,7 +329,7 @@ NextStep:
         Finally
             If NeedSaveDonGia Then
                 NeedSaveDonGia = False
-                RenreDex.Zendaria.DGCollection.DGCollect.Save("", True)
+                DGCollection.DGCollect.Save("", True)
             End If
         End Try
     End Sub

@@ -78,7 +78,7 @@ Partial Public Class GridGiaNCQT
                                     If Not NCs.ContainsNC(MSVT, ND, DVTinh, GiaGoc, GiaTB, HSGiaTB, -1, "XL") Then
                                         NCs.NCs.Add(New Zendaria.NhanCongs.cNhanCong(MSVT, ND, DVTinh, GiaGoc, GiaTB, HSGiaTB, -1, "XL"))
                                     Else
-                                        NCs.NCs.Find(Function(nc As Zendaria.NhanCongs.cNhanCong) nc.MSVT = MSVT)
+                                        NCs.NCs.Find(Function(nc As Zendaria.NhanCongs.cNhanCong) nc.MaHieu = MSVT)
                                     End If
 
                                     'Giá trị so sánh
@@ -140,7 +140,7 @@ Partial Public Class GridGiaNCQT
                             If Not NCs.ContainsNC(MSVT, ND, DVTinh, GiaGoc, GiaTB, HSGiaTB, SLCL, "TL") Then
                                 NCs.NCs.Add(New Zendaria.NhanCongs.cNhanCong(MSVT, ND, DVTinh, GiaGoc, GiaTB, HSGiaTB, SLCL, "TL"))
                             Else
-                                NCs.NCs.Find(Function(nc As Zendaria.NhanCongs.cNhanCong) nc.MSVT = MSVT)
+                                NCs.NCs.Find(Function(nc As Zendaria.NhanCongs.cNhanCong) nc.MaHieu = MSVT)
                             End If
 
                             ND &= " (lái máy)"

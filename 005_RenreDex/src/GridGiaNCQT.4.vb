@@ -317,7 +317,7 @@ Partial Public Class GridGiaNCQT
                                         ' Column 31 of a linked row holds the formula text. It is
                                         ' written back only when ThayMSVT reports at least one
                                         ' replacement.
-                                        HP = New E.EtaData.cHPCV(TLDRow(31))
+                                        HP = New Zendaria.EtaData.cHPCV(TLDRow(31))
                                         If HP.ThayMSVT(MSVT, Nhom) > 0 Then
                                             TLDRow(31) = HP.ToStrX
                                             Changed = True
