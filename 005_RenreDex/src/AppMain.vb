@@ -290,4 +290,26 @@ Friend Module AppMain
         End Get
     End Property
 
+    ''' <summary>The estimating methods AutoPhuongPhapTinhDuToan names: price differences added, site prices, indirect.</summary>
+    Friend Const PPTD_BuGia As String = "BuGia"
+    Friend Const PPTD_TrucTiep As String = "TrucTiep"
+    Friend Const PPTD_GianTiep As String = "GianTiep"
+
+    ''' <summary>
+    ''' The estimating method of the stage in work (else the item on screen), read from its cost summary template as
+    ''' the template files name it ("... BuGia", "... truc tiep", "... gian tiep"; the kinds cGiaiDoan looks for when it
+    ''' opens one): PPTD_BuGia, PPTD_TrucTiep, PPTD_GianTiep, or "" when the template names none.
+    ''' </summary>
+    Friend Function AutoPhuongPhapTinhDuToan() As String
+        Dim gd As cGiaiDoan = If(MyGD, CType(CurentHM, cGiaiDoan))
+        If gd Is Nothing Then Return ""
+        Dim m As Zendaria.cMauTHKPHM = gd.MauTHKPHM(True)
+        If m Is Nothing Then Return ""
+        Dim ten As String = BrameNix.Converts.ChuyenSangKhongDau(m.TenMau & " " & IO.Path.GetFileNameWithoutExtension(If(m.Path, ""))).ToLower.Replace("_", " ")
+        If ten.Contains("bugia") OrElse ten.Contains("bu gia") Then Return PPTD_BuGia
+        If ten.Contains("tructiep") OrElse ten.Contains("truc tiep") Then Return PPTD_TrucTiep
+        If ten.Contains("giantiep") OrElse ten.Contains("gian tiep") Then Return PPTD_GianTiep
+        Return ""
+    End Function
+
 End Module
