@@ -1,0 +1,8 @@
+Namespace WeltaFen.exCuocTC
+''' <summary>The hand haulage table of an item on the "Cước TC" sheet (cCuocTC_1778).</summary>
+Friend Module exCuocTC_1778
+    Friend Function Write_CuocTC_1778_HM(ByVal HMData As cHMData, ByVal WS As SpreadsheetGear.IWorksheet, ByRef RowIndex As Integer, ByVal CuocTC_VTMap As Hashtable, ByVal iHMIndex As Integer) As Boolean
+        Return exCuocTable.Write_CuocTable_HM(HMData, exCuocTable.CuocTable(HMData, "GridCuocBo", "Data6"), WS, RowIndex, CuocTC_VTMap, iHMIndex)
+    End Function
+End Module
+End Namespace
