@@ -8,7 +8,7 @@ Public Class WeltaFenExportTests
 
     Private Shared Function NewExportView(ByVal File As String, ByVal ParamArray Sheets() As String) As SpreadsheetGear.Windows.Forms.WorkbookView
         Dim v As New SpreadsheetGear.Windows.Forms.WorkbookView
-        v.ActiveWorkbook = Factory.GetWorkbook()
+        v.ActiveWorkbook = Factory.GetWorkbookSet(ZentaLio.GetCultureInfos).Workbooks.Add()
         For Each s As String In Sheets
             v.ActiveWorkbook.Worksheets.Add().Name = s
         Next
@@ -18,7 +18,7 @@ Public Class WeltaFenExportTests
 
     Private Shared Function SaveAndOpen(ByVal v As SpreadsheetGear.Windows.Forms.WorkbookView, ByVal File As String) As IWorkbook
         v.ActiveWorkbook.SaveAs(File, FileFormat.OpenXMLWorkbook)
-        Return Factory.GetWorkbook(File)
+        Return Factory.GetWorkbook(File, ZentaLio.GetCultureInfos)
     End Function
 
     ' One item as the export data holds it: its name, then the machine price table (GridGiaM) with its pricing method.
