@@ -59,6 +59,48 @@ Public Class WeltaFenExportTests
         Assert.Equal(-1, RenreDex.ExportExcel_QT.mExport_GiaM.GiaM_Map_Find(0, "M999", "", "", -1, -1, -1, -1, -1, -1, -1, -1, -1))
     End Sub
 
+    ' The machine summary (THM) of an item: the machine's row takes its prices from its row of the machine price sheet
+    ' and its quantity from the works that use it, each linked to its work on the quantities sheet; the item total
+    ' row is what the cost summary reads, and the unit price analyses find the machine's row by work row.
+    <Fact>
+    Public Sub THM_LinksPriceSheetAndQuantities()
+        Dim f As String = IO.Path.Combine(IO.Path.GetTempPath(), "WeltaFen_THM.xlsx")
+        Dim v = NewExportView(f, "Tiên lượng", "Giá Máy", "THM")
+        Dim tl As New DataTable
+        For Each c As String In New String() {"State", "STT", "MSCV", "TenCV", "DVTinh", "TenCK", "SoCK", "Dai", "Rong", "Cao",
+                "HSPhu", "KLPhu", "KL", "DGVL", "DGVLp", "DGNC", "DGM", "GTVL", "GTVLp", "GTNC", "GTM", "HSVL", "HSNC", "HSM", "RowIndex"}
+            tl.Columns.Add(c, GetType(String))
+        Next
+        Dim w As DataRow = tl.Rows.Add() : w("STT") = "1" : w("MSCV") = "AF.11111" : w("TenCV") = "Bê tông móng" : w("DVTinh") = "m3" : w("KL") = "10" : w("RowIndex") = "0"
+        Dim thm As New DataTable
+        For Each c As String In New String() {"State", "STT", "MSVT", "TenVT", "DVTinh", "F", "KLTC", "KLDM", "HS", "KLVT", "GiaGoc", "L", "GiaTB", "N", "O", "P",
+                "HSGiaTB", "R", "S", "T", "U", "V", "W", "GiaHT", "Y", "Z", "AA", "TLRowIndex", "RowIndex"}
+            thm.Columns.Add(c, GetType(String))
+        Next
+        Dim m As DataRow = thm.Rows.Add() : m("MSVT") = "M101" : m("TenVT") = "Máy trộn 250l" : m("DVTinh") = "ca" : m("KLVT") = "0.95" : m("GiaGoc") = "400000" : m("GiaHT") = "550000" : m("TLRowIndex") = "-1" : m("RowIndex") = "0"
+        Dim d As DataRow = thm.Rows.Add() : d("MSVT") = "AF.11111" : d("KLDM") = "0.095" : d("KLTC") = "10" : d("TLRowIndex") = "0" : d("RowIndex") = "1"
+        Dim enc = Function(t As DataTable) FenveVia.Compression.CompressFuns.CompressString(MiraLio.EtaDataTable.mDataTable.DataTable2Str(t))
+        Dim hm As New RenreDex.Zendaria.EtaData.cHMData("Móng" _
+            & ConstDefinition.sp_oHMInfos & "GridTL" & ConstDefinition.sp_iHMInfos & "" & ConstDefinition.sp_iHMInfos & enc(tl) _
+            & ConstDefinition.sp_oHMInfos & "GridTHM" & ConstDefinition.sp_iHMInfos & "" & ConstDefinition.sp_iHMInfos & enc(thm))
+        Dim gm = Item("Móng", "NhapTay", New String() {"M101", "Máy trộn 250l", "400000", "500000", "1", "550000"})
+        hm.Datas.Add("GridGiaM", gm.Datas("GridGiaM")) : hm.DatasInfos.Add("GridGiaM", "NhapTay")
+        Dim hms() As RenreDex.Zendaria.EtaData.cHMData = {hm}
+        Assert.True(RenreDex.mExport_TienLuong.Write_TienLuong(hms, v))
+        Assert.True(RenreDex.ExportExcel_QT.mExport_GiaM.Write_GiaM(hms, v))
+        Assert.True(RenreDex.mExport_THM.Write_THM(hms, v))
+        Dim ws As IWorksheet = SaveAndOpen(v, f).Worksheets("THM")
+        ' Title on row 6, the machine on row 7, the work that uses it on row 8, the item total on row 9.
+        Assert.Equal("M101", CStr(ws.Cells("C7").Value))
+        Assert.Equal("='Giá Máy'!G5", ws.Cells("K7").Formula)
+        Assert.Equal("='Giá Máy'!O5", ws.Cells("X7").Formula)
+        Assert.Equal("=SUM(J8:J8)", ws.Cells("J7").Formula)
+        Assert.Equal("='Tiên lượng'!M7", ws.Cells("G8").Formula)
+        Assert.Equal("CỘNG HẠNG MỤC", CStr(ws.Cells("E9").Value))
+        Assert.Equal(8, CInt(RenreDex.mExport_THM.THM_Map("THM0")))
+        Assert.Equal(6, CInt(RenreDex.mExport_THM.txmcmckchdx8("0>M101>0")))
+    End Sub
+
     ' The equipment cost summary (THCPTB) lists the equipment rows (group TB) from row 12, totals columns I..K of
     ' the rows that have a unit below them and, in an .xlsx workbook, writes the amount in words the data carries.
     <Fact>
