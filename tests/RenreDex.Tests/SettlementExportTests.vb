@@ -1,0 +1,60 @@
+Imports Xunit
+Imports BrameNix
+Imports SpreadsheetGear
+Imports RenreDex
+Imports RenreDex.Zendaria.ZendariaData
+
+' Form1's export to Excel of a settlement (issues 15/16): the phases' saved sheet tables become the export data
+' (AllHM2Str), the progress form fills a copy of the shipped template (Data\Export.xls) with it, and the workbook,
+' opened again, holds each phase's works under its name with its total, and the project's details.
+Public Class SettlementExportTests
+
+    ' A phase whose quantities sheet saved one work: quantity KL at the materials unit price DGVL.
+    Private Shared Function Phase(ByVal Name As String, ByVal MSCV As String, ByVal KL As String, ByVal DGVL As String) As cGiaiDoan
+        Dim gd As New cGiaiDoan()
+        gd.TenHM = Name
+        Dim tl As New RenreDex.Zendaria.WelroVan.cTLData(1)
+        Dim r As DataRow = tl.Data.Rows(0)
+        r("STT") = "1" : r("MSCV") = MSCV : r("TenCV") = "Bê tông " & MSCV : r("DVTinh") = "m3" : r("KL") = KL : r("DGVL") = DGVL
+        gd.GridData_TienLuong.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(tl.Data), "")
+        Return gd
+    End Function
+
+    ' The shipped template, as the build puts it beside the tests (Data\ next to their folder).
+    Private Shared Function Template(ByVal Name As String) As String
+        Return IO.Path.Combine(IO.Path.GetDirectoryName(GetType(SettlementExportTests).Assembly.Location), "..", "Data", Name)
+    End Function
+
+    <Fact>
+    Public Sub TwoPhases_ExportedWithTheirTotalsAndTheProjectDetails()
+        AppMain.DA = New cDuAn
+        AppMain.DA.CreateDefault()
+        AppMain.DA.CongTrinh.TenCT = "Trường tiểu học"
+        AppMain.DA.CongTrinh.ChuDauTu = "UBND xã"
+        AppMain.DA.QuyetToans.GiaiDoans = New List(Of cGiaiDoan) From {Phase("Giai đoạn 1", "AF.11111", "10", "1000"), Phase("Giai đoạn 2", "AF.22222", "2.5", "400000")}
+        AppMain.GDIndex = -1
+        Dim HMs As String = ExportExcel_QT.mHangMuc2Str.AllHM2Str()
+        Assert.Equal(2, Split(HMs, ConstDefinition.sp_oDataRow).Length)
+        ' The export data as Export2ExcelMotFile packs it: the project's details, then the phases.
+        Dim s As String = AppMain.DA.CongTrinh.TenCT & ConstDefinition.sp_iDataRow & AppMain.DA.CongTrinh.ChuDauTu & ConstDefinition.sp_oDataRow & HMs
+        Dim b() As Byte = FenveVia.Compression.CompressFuns.CompressByte(System.Text.Encoding.UTF8.GetBytes(s), "alkjsgdauhsdvfuga")
+        Dim f As String = IO.Path.Combine(IO.Path.GetTempPath(), "SettlementExport.xls")
+        IO.File.Copy(Template("Export.xls"), f, True)
+        Assert.True(New Eta3ExcelIO.cEta3ExcelIO().WriteExport(b, f, BrameNix.mEnums.MauExcelExportEnum.KeSachMT))
+
+        Dim wb As IWorkbook = Factory.GetWorkbook(f, ZentaLio.GetCultureInfos)
+        wb.WorkbookSet.Calculate()
+        Dim tl As IWorksheet = wb.Worksheets("Tiên lượng")
+        ' Phase 1: title row 6, its work on row 7, its total row 8; phase 2 two rows lower.
+        Assert.Equal("HẠNG MỤC: Giai đoạn 1", CStr(tl.Cells("D6").Value))
+        Assert.Equal("AF.11111", CStr(tl.Cells("C7").Value))
+        Assert.Equal("CỘNG HẠNG MỤC", CStr(tl.Cells("D8").Value))
+        Assert.Equal(10000.0, Converts.ToDbl(tl.Cells("R8").Value, 0), 3)
+        Assert.Equal("HẠNG MỤC: Giai đoạn 2", CStr(tl.Cells("D10").Value))
+        Assert.Equal("AF.22222", CStr(tl.Cells("C11").Value))
+        Assert.Equal(1000000.0, Converts.ToDbl(tl.Cells("R12").Value, 0), 3)
+        Dim tt As IWorksheet = wb.Worksheets("Thông tin")
+        Assert.Equal("Trường tiểu học", CStr(tt.Cells("E5").Value))
+        Assert.Equal("UBND xã", CStr(tt.Cells("E7").Value))
+    End Sub
+End Class
