@@ -40,7 +40,7 @@ Module mHangMuc2Str
       Add(s, "GridCuocOto", .GridData_CuocOto.Item("Infos", "", False), .GridData_CuocOto)
       Add(s, "GridCuocSong", .GridData_CuocSong.Item("Infos", "", False), .GridData_CuocSong)
       Add(s, "GridCuocBo", .GridData_CuocTC.Item("Infos", "", False), .GridData_CuocTC)
-      Add(s, "GridGiaNC", CStr(.NC_CachTinhGiaNC), .GridData_GiaNC)
+      Add(s, "GridGiaNC", .NC_CachTinhGiaNC.ToString, .GridData_GiaNC)
       Add(s, "GridTHNC", "", .GridData_THNC)
       ' Labour price calculation: "TT01/2015 applies|column widths".
       sh = .GridData_TinhGiaNC
