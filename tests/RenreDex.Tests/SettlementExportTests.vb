@@ -5,7 +5,7 @@ Imports RenreDex
 Imports RenreDex.Zendaria.ZendariaData
 
 ' Form1's export to Excel of a settlement (issues 15/16): the phases' saved sheet tables become the export data
-' (AllHM2Str), the progress form fills a copy of the shipped template (Data\Export.xls) with it, and the workbook,
+' (AllHM2Str), the export's progress form fills a copy of the shipped template (Data\Export.xls) with it, and the workbook,
 ' opened again, holds each phase's works under its name with its total, and the project's details.
 Public Class SettlementExportTests
 
@@ -40,7 +40,9 @@ Public Class SettlementExportTests
         Dim b() As Byte = FenveVia.Compression.CompressFuns.CompressByte(System.Text.Encoding.UTF8.GetBytes(s), "alkjsgdauhsdvfuga")
         Dim f As String = IO.Path.Combine(IO.Path.GetTempPath(), "SettlementExport.xls")
         IO.File.Copy(Template("Export.xls"), f, True)
-        Assert.True(New Eta3ExcelIO.cEta3ExcelIO().WriteExport(b, f, BrameNix.mEnums.MauExcelExportEnum.KeSachMT))
+        ' The progress form cEta3ExcelIO.WriteExport shows (its owner, Form1, left out): it writes the workbook when shown.
+        Dim frm As New frmExportExcelProgress With {.Data = b, .Filename = f}
+        Assert.Equal(System.Windows.Forms.DialogResult.OK, frm.ShowDialog())
 
         Dim wb As IWorkbook = Factory.GetWorkbook(f, ZentaLio.GetCultureInfos)
         wb.WorkbookSet.Calculate()
