@@ -21,7 +21,7 @@ Partial Public Class cChietTinhDoc
     ''' overhead, income, VAT, optional traffic-safety cost and total. Returns False on error. iSTT
     ''' is the running sequence number and is advanced per work item.
     ''' </summary>
-    Private Function FillDataRow(ByVal DR As DataRow, ByRef iSTT As Integer) As Boolean
+    Protected Overrides Function FillDataRow(ByVal DR As DataRow, ByRef iSTT As Integer) As Boolean
         Dim DGChietTinh_LastRowIndex As Integer
         Dim DGrRI As Integer
         Dim ThanhTien_VL, ThanhTien_VLP, ThanhTien_NC, ThanhTien_M As Double
@@ -57,8 +57,8 @@ Partial Public Class cChietTinhDoc
                 Dim iRowT As Integer = CInt(.Item("RowIndex"))
                 CurDongTL = iRowT
                 Dim bDaChietTinh As Boolean = False
-                ' The duplicate cache is used only when Data(False) is true.
-                If Me.Data(False) Then
+                ' The duplicate cache is used only when the item merges like works (ChietTinh_GopCacCongTacGiongNhau).
+                If hmOrgd.ChietTinh_GopCacCongTacGiongNhau Then
                     sCVKey = GetCVKey(DR, GopCV_CVKey_HasTenCV(True))
                     ' A work item whose key was already broken down reuses the cached DGChietTinh.
                     ' Its bill of quantities row is appended to TLRows of the first header row for
@@ -821,7 +821,7 @@ Partial Public Class cChietTinhDoc
             ' Runs on success and on failure. Only the first result per key is stored, so later
             ' duplicates never overwrite it.
             Try
-                If Me.Data(False) Then
+                If hmOrgd.ChietTinh_GopCacCongTacGiongNhau Then
                     If sCVKey <> "" Then
                         If DSCVDaChietTinh Is Nothing Then
                             DSCVDaChietTinh = New Hashtable

@@ -7,8 +7,6 @@ Partial Public Class cChietTinhTheoTHKPHM
 #End Region
 
 #Region "Dinh nghia Grid"
-  Public txt_TieuDeBang As String
-  Public txt_TieuDeCot() As String
 
   ''' <summary>
   ''' StartDuoiLineIndex is the template line where the overhead lines begin. -1 means not found.
@@ -36,7 +34,7 @@ Partial Public Class cChietTinhTheoTHKPHM
   ''' subtotals. It returns False if the template is missing or empty, if no overhead start line is
   ''' found, if the item is locked, or on any exception.
   ''' </summary>
-  Private Function _FillData() As Boolean
+  Protected Overrides Function _FillData() As Boolean
     If AppMain.StartUpOK = False Then Return False
     If MeLoadOK = False Then Return False
 

@@ -266,7 +266,7 @@ Namespace WeltaFen
                     ' Forced to True only while this item is written, then set back on the line
                     ' after the write.
                     CurentHM.getProperties.Item("ChiTinhCPVatTu") = True
-                    Form1.UMainContents1.UHMEditor1.UDuThau1.GridChietTinh1.setBangChietTinh = New cChietTinhDoc(CTDT)
+                    Form1.UMainContents1.UHMEditor1.UDuThau1.GridChietTinh1.setBangChietTinh = New cChietTinhDoc()
                     With Form1.UMainContents1.UHMEditor1.UDuThau1.GridChietTinh1.BangChietTinh
                         .MeLoadOK = True
                         .InitTieuDeCot()
