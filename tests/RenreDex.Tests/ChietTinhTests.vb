@@ -1,0 +1,45 @@
+Imports RenreDex.Zendaria.EtaData
+Imports RenreDex.Zendaria.WelroVan
+Imports Xunit
+
+' The unit price breakdown (cChietTinhDoc on cBaseChietTinh): out of the test build until AppMain and the data
+' model compile (they wait on the sheets that cGiaiDoan names, see NAMES-core.md).
+Public Class ChietTinhTests
+
+  Private Shared Function Amount(ByVal ct As cChietTinhDoc, ByVal Nhom As String) As Double
+    Dim rows() As DataRow = ct.Data.Select("Nhom='" & Nhom & "'")
+    Assert.Single(rows)
+    Return CDbl(Split(CStr(rows(0)("ThanhTien")), BrameNix.ConstDefinition.sp_iCell)(0))
+  End Function
+
+  <Fact>
+  Public Sub AWorkAtUnitPricesAddsOverheadIncomeAndVatOnItsDirectCostWithTheLabourCoefficient()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim hm As cHangMuc = AppMain.CurentHM
+    hm.TLData = New cTLData(1)
+    hm.TLData(0)("MSCV") = "AF.11111" : hm.TLData(0)("TenCV") = "Bê tông lót" : hm.TLData(0)("DVTinh") = "m3"
+    hm.TLData(0)("KL") = "2" : hm.TLData(0)("DGVL") = "1000" : hm.TLData(0)("DGNC") = "500"
+    Dim ct As New cChietTinhDoc()
+    ct.HeSoCP = New Hashtable From {{"hsCPC", "6,5%Æchung"}, {"hsTLTTT", "5,5%Æthuế tính trước"}, {"hsVAT", "10%ÆVAT"},
+                                    {"hsRNC", "1,2Æriêng nhân công"}}
+    ct.MeLoadOK = True
+    Assert.True(ct.FillData())
+
+    Assert.Equal(1.2, CDbl(ct.Data.Select("Nhom='HSCP:hsRNC'")(0)("DinhMuc")), 6)
+    Assert.Equal(1600.0, Amount(ct, "CPTrucTiep"), 6)
+    Assert.Equal(104.0, Amount(ct, "HSCP:hsCPC"), 6)
+    Assert.Equal(93.72, Amount(ct, "HSCP:hsTLTTT"), 6)
+    Assert.Equal(1797.72, Amount(ct, "CPTruocThue"), 6)
+    Assert.Equal(179.772, Amount(ct, "HSCP:hsVAT"), 6)
+    Assert.Equal(1977.492, Amount(ct, "TongCP"), 6)
+    Assert.Equal(0, ct.Data.Select("Nhom='NhomM'").Length)
+    Dim total As DataRow = ct.Data.Select("Nhom='TongCP'")(0)
+    Dim saved() As String = Split(CStr(hm.TLData(0)("DGChietTinh")), ";")
+    Assert.Equal(CStr(total("RowIndex")), saved(0))
+    Assert.Equal(1977.492, CDbl(saved(1)), 6)
+    Assert.Equal(CStr(ct.Data.Select("Nhom='CV'")(0)("RowIndex")), saved(2))
+  End Sub
+
+End Class
