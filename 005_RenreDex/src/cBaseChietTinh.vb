@@ -42,7 +42,7 @@ Public Class cBaseChietTinh
     Public Event RangeSelectionChanged(ByVal sender As Object, ByVal e As EventArgs)
 
     Public Sub New()
-        hmOrgd = AppMain.CurentHM
+        If AppMain.DA IsNot Nothing Then hmOrgd = AppMain.CurentHM
         If hmOrgd IsNot Nothing Then
             With hmOrgd
                 GiaVTTheo = .ChietTinh_GiaVTTheo
@@ -53,7 +53,7 @@ Public Class cBaseChietTinh
                 HienChiTietBuGia = .ChietTinh_HienChiTietBuGiaCM : HienMSVT = .ChietTinh_HienMSVT
             End With
         End If
-        If AppMain.MyCT IsNot Nothing Then
+        If AppMain.DA IsNot Nothing AndAlso AppMain.MyCT IsNot Nothing Then
             Round_DinhMuc = AppMain.MyCT.Round_KLDM : Round_DonGia = AppMain.MyCT.Round_DonGia : Round_HeSo = AppMain.MyCT.Round_HeSo
         End If
         Pic_Main = New PictureBox With {.BackColor = Color.White}
@@ -396,7 +396,7 @@ Public Class cBaseChietTinh
             DSCVDaChietTinh = New Hashtable
             CTRowIndexByCVKey = New Hashtable
             DataClear()
-            Dim Titles() As String = {txt_TieuDeBang, If(AppMain.MyCT IsNot Nothing, AppMain.BeginCTHeader & AppMain.MyCT.TenCT, ""),
+            Dim Titles() As String = {txt_TieuDeBang, If(AppMain.DA IsNot Nothing AndAlso AppMain.MyCT IsNot Nothing, AppMain.BeginCTHeader & AppMain.MyCT.TenCT, ""),
                                       AppMain.BeginHMHeader & hmOrgd.TenHM, ""}
             For i As Integer = 0 To Titles.Length - 1
                 _Data.Rows.Add(NewRowArr("", Titles(i), "", "", "", "", "", "", "", "", "", "TH", i, If(i = 0, 26, 20), "", ""))
