@@ -488,6 +488,17 @@ Public Class cBaseChietTinh
     Public Function GetRectangle(ByVal Range As MiraLio.WelroVan.Range) As Rectangle
         Return SheetView.GetRectangle(Range)
     End Function
+
+    Private Sub Pic_Main_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Pic_Main.Resize
+        Draw()
+    End Sub
+
+    ''' <summary>The scroll bars move the first row shown (by the scroll map: hidden rows are skipped) and column.</summary>
+    Private Sub ScrollBars_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles VScrollBar1.ValueChanged, HScrollBar1.ValueChanged
+        If SheetView.VScrollMapLength > 0 Then StartRow = SheetView.VScrollMap(Math.Min(VScrollBar1.Value, SheetView.VScrollMapLength - 1))
+        If SheetView.HScrollMapLength > 0 Then StartColumn = SheetView.HScrollMap(Math.Min(HScrollBar1.Value, SheetView.HScrollMapLength - 1))
+        Draw()
+    End Sub
 #End Region
 
 End Class
