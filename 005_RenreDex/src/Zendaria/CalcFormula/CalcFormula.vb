@@ -196,5 +196,89 @@ Namespace Zendaria.CalcFormula
             Loop
             Return sb.ToString
         End Function
+
+        ''' <summary>
+        ''' An item's totals that its cost summary names (the tokens the THKPHM export links to the item's sheets),
+        ''' worked out from the item's CTVT (quantity x price of every material, labour and machine row):
+        ''' TienLuong.GTVL / GTVLC / GTVLP / GTNC / GTM (the quantities sheet's values at base price, optionally
+        ''' (State='x') or (State&lt;&gt;'x')), and THVL. / THNC. / THM. with TTGiaGoc, TTGiaTB, TTGiaHT, TTGiaTBxHS,
+        ''' TTCLGiaTB, TTCLGiaHT (THVL also .VLC / .VLP). Other tokens (TienLuong.GTTB ...) stay as they are.
+        ''' </summary>
+        Friend Function ThayThamChieuHM(ByVal Formula As String, ByVal HM As cGiaiDoan) As String
+            If String.IsNullOrEmpty(Formula) OrElse HM Is Nothing Then Return Formula
+            If Not (Formula.Contains("TienLuong.") OrElse Formula.Contains("THVL.") OrElse Formula.Contains("THNC.") OrElse Formula.Contains("THM.")) Then Return Formula
+            If HM.CTVT Is Nothing OrElse HM.CTVT.Data Is Nothing Then Return Formula
+            Dim CTVT As DataTable = HM.CTVT.Data
+            Dim sb As New StringBuilder
+            Dim i As Integer = 0
+            Do While i < Formula.Length
+                If IsNameChar(Formula(i)) AndAlso (i = 0 OrElse Not IsNameChar(Formula(i - 1))) Then
+                    Dim j As Integer = i
+                    Do While j < Formula.Length AndAlso IsNameChar(Formula(j))
+                        j += 1
+                    Loop
+                    Dim name As String = Formula.Substring(i, j - i)
+                    Dim Filter As String = ""
+                    If j < Formula.Length AndAlso Formula(j) = "("c AndAlso name.StartsWith("TienLuong.") Then
+                        Dim e As Integer = Formula.IndexOf(")"c, j)
+                        If e > j Then Filter = Formula.Substring(j + 1, e - j - 1) : j = e + 1
+                    End If
+                    Dim v As Object = TongHM(CTVT, name, Filter)
+                    If v Is Nothing Then
+                        sb.Append(Formula, i, j - i)
+                    Else
+                        sb.Append("(").Append(CDbl(v).ToString(Globalization.CultureInfo.InvariantCulture)).Append(")")
+                    End If
+                    i = j
+                Else
+                    sb.Append(Formula(i)) : i += 1
+                End If
+            Loop
+            Return sb.ToString
+        End Function
+
+        Private Function TongHM(ByVal CTVT As DataTable, ByVal Name As String, ByVal Filter As String) As Object
+            Dim p() As String = Name.Split("."c)
+            If p.Length < 2 Then Return Nothing
+            Dim LoaiHP As String, Col As String
+            Select Case p(0)
+                Case "TienLuong"
+                    Col = "TTGiaGoc"
+                    Select Case p(1)
+                        Case "GTVL" : LoaiHP = "(LoaiHP='VL' OR LoaiHP='VLP')"
+                        Case "GTVLC" : LoaiHP = "(LoaiHP='VL')"
+                        Case "GTVLP" : LoaiHP = "(LoaiHP='VLP')"
+                        Case "GTNC" : LoaiHP = "(LoaiHP='NC')"
+                        Case "GTM" : LoaiHP = "(LoaiHP='M')"
+                        Case Else : Return Nothing
+                    End Select
+                Case "THVL", "THNC", "THM"
+                    LoaiHP = If(p(0) = "THNC", "(LoaiHP='NC')", If(p(0) = "THM", "(LoaiHP='M')", "(LoaiHP='VL' OR LoaiHP='VLP')"))
+                    If p.Length > 2 AndAlso p(0) = "THVL" Then
+                        If p(2) = "VLC" Then LoaiHP = "(LoaiHP='VL')" Else If p(2) = "VLP" Then LoaiHP = "(LoaiHP='VLP')" Else Return Nothing
+                    End If
+                    Col = p(1)
+                Case Else
+                    Return Nothing
+            End Select
+            Dim DK As String = LoaiHP & "AND(VTGroup<>'TT')"
+            If Filter <> "" Then DK &= "AND(" & Filter & ")"
+            Dim Tong As Double = 0
+            For Each r As DataRow In CTVT.Select(DK)
+                Dim kl As Double = BrameNix.Converts.ToDbl(r("KL"), 0)
+                Dim goc As Double = BrameNix.Converts.ToDbl(r("GiaGoc"), 0), tb As Double = BrameNix.Converts.ToDbl(r("GiaTB"), 0)
+                Dim ht As Double = BrameNix.Converts.ToDbl(r("GiaHT"), 0), hs As Double = BrameNix.Converts.ToDbl(r("HSGiaTB"), 1)
+                Select Case Col
+                    Case "TTGiaGoc" : Tong += kl * goc
+                    Case "TTGiaTB" : Tong += kl * tb
+                    Case "TTGiaHT" : Tong += kl * ht
+                    Case "TTGiaTBxHS" : Tong += kl * tb * hs
+                    Case "TTCLGiaTB" : Tong += kl * (tb - goc)
+                    Case "TTCLGiaHT" : Tong += kl * (ht - goc)
+                    Case Else : Return Nothing
+                End Select
+            Next
+            Return Tong
+        End Function
     End Module
 End Namespace
