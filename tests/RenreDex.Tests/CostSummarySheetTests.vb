@@ -1,0 +1,48 @@
+Imports Xunit
+Imports BrameNix
+
+' The project's cost summary (GridTHKP) and equipment cost summary (GridTHCPTB): out of the test build until the
+' 005 block compiles (they wait on the core, see NAMES-sheets2.md).
+Public Class CostSummarySheetTests
+
+    Private Shared Function Cell(ByVal Formula As String) As String
+        Dim r As New MiraLio.WelroVan.Range(0, 0, "")
+        r.Formula = Formula
+        Return r.ToStrX
+    End Function
+
+    Private Shared Function Value(ByVal Cell As Object) As Double
+        Return Converts.ToDbl(New MiraLio.WelroVan.Range(0, 0, Converts.ToStr(Cell, "")).Value, 0)
+    End Function
+
+    ' A line whose amount is a formula over another line's symbol (Gtb = Gxd x 10%) and a line summing cells of
+    ' column G (SUM(G5:G6)) are worked out from the line given as a value.
+    <Fact>
+    Public Sub THKP_LinesAreWorkedOutFromSymbolsAndCellSums()
+        If RenreDex.AppMain.MyCT Is Nothing Then RenreDex.AppMain.DA.CreateDefault()
+        Dim g As New GridTHKP
+        g.Data.Rows.Add("", "1", "Chi phí xây dựng", "Gxd", "", "", "1000", "", "", "", 0, 4, "")
+        g.Data.Rows.Add("", "2", "Chi phí thiết bị", "Gtb", "", "", Cell("=Gxd x 10%"), "", "", "", 0, 5, "")
+        g.Data.Rows.Add("", "", "Tổng cộng", "Gtc", "", "", Cell("=SUM(G5:G6)"), "", "", "", 0, 6, "")
+        g.RefreshMe()
+        Assert.Equal(100.0, Value(g(5)("ThanhTien")), 6)
+        Assert.Equal(1100.0, Value(g(6)("ThanhTien")), 6)
+    End Sub
+
+    ' An equipment line kept with the project (2 pumps at 100 before tax, tax =F12*10% of its own price) gives its
+    ' amounts, and the total row and the project get the sums.
+    <Fact>
+    Public Sub THCPTB_EquipmentLineGivesItsAmountsAndTheProjectTotals()
+        If RenreDex.AppMain.MyCT Is Nothing Then RenreDex.AppMain.DA.CreateDefault()
+        Dim sp As String = ConstDefinition.sp_iDataRow
+        RenreDex.AppMain.MyCT.Infos.Item("CPTBs", "", True) = String.Join(sp, New String() {"011", "", "1", "Máy bơm", "cái", "2", "100",
+            Cell("=F12*10%"), "", "", "", "", "TB", "11", "0", ""})
+        Dim g As New GridTHCPTB
+        g.FillAndDraw()
+        Dim line As DataRow = g.Data.Rows.Find(11)
+        Assert.Equal(10.0, Value(line("DGVAT")), 6)
+        Assert.Equal(200.0, Value(line("TTTT")), 6)
+        Assert.Equal(220.0, Value(line("TTST")), 6)
+        Assert.Equal(220.0, RenreDex.AppMain.MyCT.ChiPhiThietBiSauThue, 6)
+    End Sub
+End Class
