@@ -275,4 +275,35 @@ Partial Public Class GridTHNC
         pn_ShowHideColumns.Visible = Not pn_ShowHideColumns.Visible
         If pn_ShowHideColumns.Visible Then pn_ShowHideColumns.BringToFront()
     End Sub
+    Private Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseMove
+        If e.Button <> MouseButtons.Left OrElse RangeSelected Is Nothing Then Exit Sub
+        Dim r As Integer = SheetView.GetRowIndexFromY(e.Y, -1)
+        Dim c As Integer = SheetView.GetColumnIndexFromX(e.X, -1)
+        If r < StartDataRow OrElse c < 0 Then Exit Sub
+        Dim R0 As Integer = RangeSelected.RowIndex, C0 As Integer = RangeSelected.ColumnIndex
+        Dim N As New Range(Math.Min(R0, r), Math.Min(C0, c), Math.Abs(r - R0) + 1, Math.Abs(c - C0) + 1)
+        If N.RowIndex = RangeSelected.RowIndex AndAlso N.RowCount = RangeSelected.RowCount AndAlso N.ColumnCount = RangeSelected.ColumnCount Then Exit Sub
+        N.Rectangle = SheetView.GetRectangle(N)
+        RangeSelected = N
+        Draw()
+    End Sub
+
+    Private Sub Pic_Main_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseUp
+        If e.Button = MouseButtons.Left Then DoRangeSelectionChanged()
+    End Sub
+
+    ''' <summary>A double click on the title changes the sheet's title (kept with the item).</summary>
+    Private Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseDoubleClick
+        If SheetView.GetRowIndexFromY(e.Y, -1) <> 0 Then Exit Sub
+        Dim s As String = InputBox("Tiêu đề bảng:", "Tổng hợp nhân công", txt_TieuDeBang)
+        If s = "" Then Exit Sub
+        Zendaria.TelteTro.mTelteTro.TieuDeBang(Me.GetType.Name) = s
+        txt_TieuDeBang = s
+        DA.Changed = True
+        Draw()
+    End Sub
+
+    Private Sub pn_ShowHideColumns_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles pn_ShowHideColumns.Paint
+        e.Graphics.DrawRectangle(Pens.Gray, New Rectangle(0, 0, pn_ShowHideColumns.Width - 1, pn_ShowHideColumns.Height - 1))
+    End Sub
 End Class
