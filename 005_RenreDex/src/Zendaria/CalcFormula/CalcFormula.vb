@@ -123,7 +123,7 @@ Namespace Zendaria.CalcFormula
             If MyCT Is Nothing Then Return Key
             Key = Key.Replace("#LoaiCT", BrameNix.Converts.ToStr(MyCT.TenLoaiCongTrinh, ""))
             Key = Key.Replace("#LoaiTK", BrameNix.mEnums.LoaiThietKeText(CStr(CInt(MyCT.LoaiThietKe))))
-            Key = Key.Replace("#CapCT", "")
+            Key = Key.Replace("#CapCT", BrameNix.Converts.ToStr(MyCT.CapCongTrinh, ""))
             Return Key.Replace("&", "")
         End Function
 
@@ -145,7 +145,8 @@ Namespace Zendaria.CalcFormula
 
             Dim LoaiCT As String = If(MyCT Is Nothing, "", BrameNix.Converts.ToStr(MyCT.TenLoaiCongTrinh, ""))
             Dim LoaiTK As String = If(MyCT Is Nothing, "", BrameNix.mEnums.LoaiThietKeText(CStr(CInt(MyCT.LoaiThietKe))))
-            GalvoZa.aShare.LoaiCTText = LoaiCT : GalvoZa.aShare.CapCTText = "" : GalvoZa.aShare.LoaiThietKeText = LoaiTK
+            Dim CapCT As String = If(MyCT Is Nothing, "", BrameNix.Converts.ToStr(MyCT.CapCongTrinh, ""))
+            GalvoZa.aShare.LoaiCTText = LoaiCT : GalvoZa.aShare.CapCTText = CapCT : GalvoZa.aShare.LoaiThietKeText = LoaiTK
             Dim Bang As LoaiDinhMucCPEnums
             Select Case Name.ToLower
                 Case "bcktkt" : Bang = LoaiDinhMucCPEnums.Bang04_LapBCKinhTeKyThuat
@@ -157,7 +158,7 @@ Namespace Zendaria.CalcFormula
                 Case Else : Bang = NormInterpolator.autoGetLoaiDinhMucCP("G" & Name.ToLower)
             End Select
             If Bang = LoaiDinhMucCPEnums.Other Then Return Nothing
-            Return NormInterpolator.NoiSuy(CDbl(GiaTri), Bang, LoaiCT, "", LoaiTK)
+            Return NormInterpolator.NoiSuy(CDbl(GiaTri), Bang, LoaiCT, CapCT, LoaiTK)
         End Function
 
         ''' <summary>
