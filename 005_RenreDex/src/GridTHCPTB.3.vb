@@ -1,7 +1,8 @@
 ' Written for the build: the members of GridTHCPTB (the equipment cost summary) that its first-commit files call and
 ' the first commit lacks: set-up (controls, table, column layout), the table's accessors, the page (MyParent,
 ' uTHCPTB, whose print switches cGiaiDoan saves), FillData/FillAndDraw (Form1.4 calls FillAndDraw on the active
-' sheet) and Draw through the summary sheets' shared mSheetDraw.
+' sheet), Draw through the summary sheets' shared mSheetDraw, and selecting and editing its equipment lines (mouse, keys,
+' cSheetEdit).
 ' Columns (A = State): STT, TenTB, DVTinh, KL, DGTT (unit price before tax), DGVAT (its tax, e.g. =F12*10%),
 ' DGST (after tax), TTTT, TTVAT, TTST (amounts, K), then Nhom (TH title, TB equipment, SUM total, @TT total in
 ' words), RowIndex, Height, MoreInfo. Equipment rows start at row 12 (RowIndex 11), as the total's =SUM(K12:K..) says.
@@ -138,4 +139,81 @@ Partial Public Class GridTHCPTB
                              DefaultRowHeight, StartRow, StartColumn, ColIndex_TTST, AddressOf GetAlignment)
         If RangeSelected IsNot Nothing AndAlso RangeSelected.RangeOK Then SheetView.DrawRangeSelected(Pic_Main, gr, RangeSelected, StartRow)
     End Sub
+#Region "Selecting and editing"
+    Private Edit As cSheetEdit
+    Private IsEditing As Boolean
+
+    Private Function EditOK(ByVal R As MiraLio.WelroVan.Range) As Boolean
+        If R Is Nothing OrElse R.RowIndex < 0 OrElse R.ColumnIndex < 2 OrElse R.ColumnIndex > ColIndex_DGVAT Then Return False
+        Dim DR As DataRow = DataRow(R.RowIndex)
+        Return DR IsNot Nothing AndAlso BrameNix.Converts.ToStr(DR("Nhom"), "") = "TB"
+    End Function
+
+    Private Sub Pic_Main_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseDown
+        If IsEditing Then EndEdit()
+        txt_Focus.Focus()
+        Dim R As MiraLio.WelroVan.Range = GetRange(e.Location)
+        If R.RowIndex < 0 OrElse R.ColumnIndex < 0 Then Exit Sub
+        RaiseEvent BeforeRangeSelectionChanged()
+        RangeSelected = R
+        Draw()
+        RaiseEvent RangeSelectionChanged(R.RowCount & "R x " & R.ColumnCount & "C", DataRow(R.RowIndex), R.ColumnIndex)
+    End Sub
+
+    Private Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseDoubleClick
+        BeginEdit(False)
+    End Sub
+
+    Private Sub BeginEdit(ByVal ClearText As Boolean)
+        If Not EditOK(RangeSelected) Then Exit Sub
+        If Edit Is Nothing Then Edit = New cSheetEdit(Function() _Data, Sub(t) _Data = t)
+        IsEditing = Edit.BeginEdit(txt_Focus, RangeSelected, GetRectangle(RangeSelected), ClearText, Not ClearText)
+    End Sub
+
+    ''' <summary>The edited cell goes into the table; the sheet is worked out again (a changed tax also goes to the works).</summary>
+    Private Sub EndEdit()
+        IsEditing = False
+        If Not Edit.EndEdit(txt_Focus) Then Exit Sub
+        If RangeSelected.ColumnIndex = ColIndex_DGVAT Then UpdateThueVAT(RangeSelected.RowIndex)
+        Calc_Sheet()
+        _Data.AcceptChanges()
+        Draw()
+        txt_Focus.Focus()
+    End Sub
+
+    ''' <summary>
+    ''' Keys: arrows move, Enter or F2 or typing edits (Enter ends, Esc cancels), Insert adds an equipment line above,
+    ''' F8 deletes the selected equipment lines.
+    ''' </summary>
+    Private Sub txt_Focus_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles txt_Focus.KeyDown
+        If IsEditing Then
+            If e.KeyCode = Keys.Enter Then e.SuppressKeyPress = True : EndEdit()
+            If e.KeyCode = Keys.Escape Then e.SuppressKeyPress = True : IsEditing = False : Edit.CancelEdit(txt_Focus)
+            Exit Sub
+        End If
+        If RangeSelected Is Nothing Then Exit Sub
+        Select Case e.KeyCode
+            Case Keys.Up, Keys.Down
+                e.SuppressKeyPress = True
+                Dim Rows() As DataRow = _Data.Select("RowIndex" & If(e.KeyCode = Keys.Up, "<", ">") & RangeSelected.RowIndex, "RowIndex" & If(e.KeyCode = Keys.Up, " DESC", ""))
+                If Rows.Length > 0 Then GotoCell(CInt(Rows(0)("RowIndex")), RangeSelected.ColumnIndex)
+            Case Keys.Left, Keys.Right
+                e.SuppressKeyPress = True
+                Dim c As Integer = RangeSelected.ColumnIndex
+                Do
+                    c += If(e.KeyCode = Keys.Left, -1, 1)
+                Loop While c > 0 AndAlso c < ColWidths.Length AndAlso ColWidths(c) <= 0
+                If c > 0 AndAlso c <= ColIndex_TTST Then GotoCell(RangeSelected.RowIndex, c)
+            Case Keys.Enter, Keys.F2 : e.SuppressKeyPress = True : BeginEdit(False)
+            Case Keys.Insert
+                e.SuppressKeyPress = True
+                If EditOK(New MiraLio.WelroVan.Range(RangeSelected.RowIndex, 2, 1, 1)) Then RowInsert(RangeSelected.RowIndex) : RefreshScrollMap() : Draw()
+            Case Keys.F8
+                e.SuppressKeyPress = True
+                RowRemove(RangeSelected.RowIndex, RangeSelected.RowCount) : RefreshScrollMap() : Draw()
+            Case Else
+                If Not e.Control AndAlso Not e.Alt AndAlso Char.IsLetterOrDigit(ChrW(e.KeyValue)) Then BeginEdit(True)
+        End Select
+    End Sub
+#End Region
 End Class
