@@ -3,6 +3,7 @@
 ' settlement export and the settlement sheets, in its plainest working form: the contents UMainContentsQT1 with the
 ' phase editor UGDEditor1 (quantities, materials, labour, machines, unit prices, material analysis, completed and
 ' extra quantities) and the project summaries (tender price, construction costs, equipment costs, cost summary).
+' The plain sheets of the phase and the summaries show the copies the phase keeps of them (SavedData).
 Imports System.Windows.Forms
 
 Public Class FrmQuyetToan
@@ -42,6 +43,8 @@ Public Class uMainContentsQT
         AddPage(TabControl_Content, "Tổng hợp chi phí xây dựng", UTHCPXD1)
         AddPage(TabControl_Content, "Tổng hợp chi phí thiết bị", UTHCPTB1)
         AddPage(TabControl_Content, "Tổng hợp kinh phí", UTHKP1)
+        UTHGiaDuThau1.GridTHGiaDuThau1.SavedData = Function() If(MyGD Is Nothing, Nothing, MyGD.GridData_THGiaDuThau)
+        UTHCPXD1.GridTHCPXD1.SavedData = Function() If(MyGD Is Nothing, Nothing, MyGD.GridData_THCPXD)
         Controls.Add(TabControl_Content)
     End Sub
 
@@ -108,6 +111,8 @@ Public Class uDuThauQT
         uMainContentsQT.AddPage(InvTabControl1, "Chiết tính", GridChietTinh1)
         uMainContentsQT.AddPage(InvTabControl1, "Đơn giá tổng hợp", GridDGTH1)
         uMainContentsQT.AddPage(InvTabControl1, "Đơn giá tổng hợp (2)", GridDGTH991)
+        GridDGTH1.SavedData = Function() If(MyGD Is Nothing, Nothing, MyGD.GridData_DGTH)
+        GridDGTH991.SavedData = Function() If(MyGD Is Nothing, Nothing, MyGD.GridData_DGTH99)
         Controls.Add(InvTabControl1)
     End Sub
 End Class
@@ -128,6 +133,7 @@ Public Class uQTKLHThanh
     Friend WithEvents GridQTKLHT1 As New GridQTKLHT With {.Dock = DockStyle.Fill}
 
     Public Sub New()
+        GridQTKLHT1.SavedData = Function() If(MyGD Is Nothing, Nothing, MyGD.GridData_QTKLHT)
         Controls.Add(GridQTKLHT1)
     End Sub
 End Class
@@ -138,6 +144,7 @@ Public Class uQTKLPSinh
     Friend WithEvents GridQTKLPS1 As New GridQTKLPS With {.Dock = DockStyle.Fill}
 
     Public Sub New()
+        GridQTKLPS1.SavedData = Function() If(MyGD Is Nothing, Nothing, MyGD.GridData_QTKLPS)
         Controls.Add(GridQTKLPS1)
     End Sub
 End Class

@@ -28,4 +28,14 @@ Public Class GridQTKLHT
         cb.Items.AddRange(New Object() {"Thông tư 09_2016_TT-BTC", "Nghị định 11_2020_NĐ-CP"})
         Return cb
     End Function
+
+    ''' <summary>The template kept with the phase's copy is chosen again when the sheet comes into view.</summary>
+    Protected Overrides Sub OnVisibleChanged(ByVal e As System.EventArgs)
+        MyBase.OnVisibleChanged(e)
+        If Not Visible OrElse SavedData Is Nothing Then Exit Sub
+        Dim sh As StringHash = SavedData()
+        If sh Is Nothing OrElse Not sh.ContainsKey("TenMau") Then Exit Sub
+        Dim i As Integer = cb_DSBangCuoc.Items.IndexOf(sh.Item("TenMau", "", False))
+        If i >= 0 Then cb_DSBangCuoc.SelectedIndex = i
+    End Sub
 End Class

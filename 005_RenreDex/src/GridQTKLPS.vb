@@ -21,4 +21,14 @@ Public Class GridQTKLPS
         End Get
     End Property
 
+
+    ''' <summary>The template kept with the phase's copy is chosen again when the sheet comes into view.</summary>
+    Protected Overrides Sub OnVisibleChanged(ByVal e As System.EventArgs)
+        MyBase.OnVisibleChanged(e)
+        If Not Visible OrElse SavedData Is Nothing Then Exit Sub
+        Dim sh As StringHash = SavedData()
+        If sh Is Nothing OrElse Not sh.ContainsKey("TenMau") Then Exit Sub
+        Dim i As Integer = cb_DSBangCuoc.Items.IndexOf(sh.Item("TenMau", "", False))
+        If i >= 0 Then cb_DSBangCuoc.SelectedIndex = i
+    End Sub
 End Class

@@ -2,7 +2,8 @@
 ' sheets named by cGiaiDoan share (GridTHNLQT, GridTHTLQT, GridTHTL, GridDGTH, GridDGTH99, GridQTKLHT, GridQTKLPS,
 ' GridTHCPXD, GridTHGiaDuThau): a DataTable (Data) drawn on Pic_Main with its column headers, row numbers and
 ' scroll bars. Rows are drawn in RowIndex order where the table has that column; a "Height" column gives a row's
-' height (negative: hidden). ColWidths holds one width per column of Data (0 hides it).
+' height (negative: hidden). ColWidths holds one width per column of Data (0 hides it). A sheet given the phase's
+' kept copy (SavedData) shows it when it comes into view.
 Imports System.Drawing
 Imports System.Windows.Forms
 
@@ -163,5 +164,23 @@ Public Class GridSheetBase
         If LockScroll Then Return
         StartColumn = HScrollBar1.Value
         Draw()
+    End Sub
+    ''' <summary>
+    ''' The phase's kept copy of this sheet (a GridData_* of cGiaiDoan: "Data" the compressed table text, "ColWidths"),
+    ''' set by the page that holds the sheet; the sheet shows it when it comes into view.
+    ''' </summary>
+    Friend SavedData As Func(Of StringHash)
+
+    Protected Overrides Sub OnVisibleChanged(ByVal e As EventArgs)
+        MyBase.OnVisibleChanged(e)
+        If Not Visible OrElse SavedData Is Nothing Then Return
+        Dim sh As StringHash = SavedData()
+        If sh Is Nothing OrElse Not sh.ContainsKey("Data") Then Return
+        Dim s As String = sh.Item("Data", "", False)
+        If s = "" Then Return
+        Dim t As DataTable = EtaMDB.MDBFunctions.Str2DataTable(FenveVia.Compression.CompressFuns.DeCompressString(s, ""))
+        If t Is Nothing Then Return
+        If sh.ContainsKey("ColWidths") Then ColWidths = Converts.Str2IntArray(sh.Item("ColWidths", "", False), ",")
+        Data = t
     End Sub
 End Class
