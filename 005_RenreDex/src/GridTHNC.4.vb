@@ -130,41 +130,7 @@ Partial Public Class GridTHNC
         If CurentHM Is Nothing Then Return False
         If CurentHM.CTVT Is Nothing OrElse CurentHM.CTVT.Data Is Nothing OrElse CurentHM.CTVT.Data.Rows.Count = 0 Then TaoCTVT()
         If CurentHM.CTVT Is Nothing OrElse CurentHM.CTVT.Data Is Nothing Then Return False
-        Dim Kinds As New List(Of String), Rows As New Dictionary(Of String, DataRow)
-        Dim RowIndex As Integer = StartDataRow
-        For Each vt As DataRow In CurentHM.CTVT.Data.Select("(LoaiHP='NC')AND(VTGroup<>'TT')", "MSVT")
-            Dim key As String = vt("MSVT") & vbTab & vt("TenVT") & vbTab & vt("DVTinh")
-            Dim r As DataRow = Nothing
-            If Not Rows.TryGetValue(key, r) Then
-                r = _Data.NewRow
-                r("State") = "" : r("MSVT") = vt("MSVT") : r("TenVT") = vt("TenVT") : r("DVTinh") = vt("DVTinh") : r("LoaiHP") = "NC"
-                For Each c As String In New String() {"GiaGoc", "GiaTB", "HSGiaTB", "GiaHT"}
-                    r(c) = BrameNix.Converts.ToDbl(vt(c), 0)
-                Next
-                r("KLVT") = 0.0 : r("RowIndex") = RowIndex : r("Height") = 0 : r("TLRowIndex") = 0 : r("STT") = Rows.Count + 1
-                RowIndex += 1
-                Rows.Add(key, r) : _Data.Rows.Add(r)
-            End If
-            r("KLVT") = CDbl(r("KLVT")) + BrameNix.Converts.ToDbl(vt("KL"), 0)
-        Next
-        Dim Tong As DataRow = _Data.NewRow
-        Tong("MSVT") = "SUMVT" : Tong("TenVT") = "Tổng cộng" : Tong("RowIndex") = RowIndex : Tong("Height") = 0 : Tong("TLRowIndex") = 0
-        For Each c As String In New String() {"TTGiaGoc", "TTGiaTB", "TTCLGiaTB", "TTGiaHT", "TTCLGiaHT"}
-            Tong(c) = 0.0
-        Next
-        For Each r As DataRow In Rows.Values
-            Dim kl As Double = CDbl(r("KLVT"))
-            r("TTGiaGoc") = kl * CDbl(r("GiaGoc"))
-            r("TTGiaTB") = kl * CDbl(r("GiaTB"))
-            r("CLGiaTB") = CDbl(r("GiaTB")) - CDbl(r("GiaGoc")) : r("TTCLGiaTB") = kl * CDbl(r("CLGiaTB"))
-            r("TTGiaHT") = kl * CDbl(r("GiaHT"))
-            r("CLGiaHT") = CDbl(r("GiaHT")) - CDbl(r("GiaGoc")) : r("TTCLGiaHT") = kl * CDbl(r("CLGiaHT"))
-            For Each c As String In New String() {"TTGiaGoc", "TTGiaTB", "TTCLGiaTB", "TTGiaHT", "TTCLGiaHT"}
-                Tong(c) = CDbl(Tong(c)) + CDbl(r(c))
-            Next
-        Next
-        _Data.Rows.Add(Tong)
-        _Data.AcceptChanges()
+        mTongHopVT.Fill(_Data, CurentHM.CTVT.Data, StartDataRow, New String()() {New String() {"LoaiHP='NC'", ""}}, False, False)
         If ChiHienVTCoCL Then mnu_ChiHienVTCoCL_Click(Nothing, Nothing)
         VScrollBar1.Maximum = Math.Max(0, _Data.Rows.Count - 1)
         HScrollBar1.Maximum = ColIndex_MoreInfo

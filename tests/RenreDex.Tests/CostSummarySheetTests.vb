@@ -45,4 +45,31 @@ Public Class CostSummarySheetTests
         Assert.Equal(220.0, Value(line("TTST")), 6)
         Assert.Equal(220.0, RenreDex.AppMain.MyCT.ChiPhiThietBiSauThue, 6)
     End Sub
+    ' The materials summary: two CTVT rows of one sand (3 and 2 m3 at base 100, site 120) become one row of 5 m3
+    ' with its amounts and difference; a directly priced work (VTGroup TT) is left out; the total row follows.
+    <Fact>
+    Public Sub THVL_MaterialsAreAddedUpPerKindWithAmountsAndTotal()
+        Dim ctvt As New DataTable
+        For Each c As String In New String() {"LoaiHP", "MSVT", "MSDM", "TenVT", "DVTinh", "LVL", "VTGroup"}
+            ctvt.Columns.Add(c, GetType(String))
+        Next
+        For Each c As String In New String() {"KL", "GiaGoc", "GiaTB", "HSGiaTB", "GiaHT"}
+            ctvt.Columns.Add(c, GetType(Double))
+        Next
+        ctvt.Rows.Add("VL", "A01", "", "Cát vàng", "m3", "", "", 3.0, 100.0, 110.0, 1.0, 120.0)
+        ctvt.Rows.Add("VL", "A01", "", "Cát vàng", "m3", "", "", 2.0, 100.0, 110.0, 1.0, 120.0)
+        ctvt.Rows.Add("VL", "A02", "", "Đá", "m3", "", "TT", 9.0, 50.0, 50.0, 1.0, 50.0)
+        Dim g As New GridTHVLQT
+        Dim data As DataTable = g.Data.Clone
+        Dim h As New Hashtable From {{"StartDataRow", 5}}
+        Assert.True(Telraren.THVL.mTHVL.FillData(data, h, Nothing, ctvt, Nothing))
+        Dim rows() As DataRow = data.Select("", "RowIndex")
+        Assert.Equal(2, rows.Length)
+        Assert.Equal("A01", rows(0)("MSVT"))
+        Assert.Equal(5.0, Converts.ToDbl(rows(0)("KLVT"), 0), 6)
+        Assert.Equal(600.0, CDbl(rows(0)("TTGiaHT")), 6)
+        Assert.Equal(100.0, CDbl(rows(0)("TTCLGiaHT")), 6)
+        Assert.Equal("SUMVT", rows(1)("MSVT"))
+        Assert.Equal(500.0, CDbl(rows(1)("TTGiaGoc")), 6)
+    End Sub
 End Class

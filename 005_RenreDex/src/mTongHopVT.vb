@@ -1,0 +1,136 @@
+' Written for the build (the first commit calls mTHVL.FillData and mTHM.FillData and has them nowhere): the filling
+' of the item's summary sheets of materials (GridTHVLQT), machines (GridTHMQT) and labour (GridTHNC) from the item's
+' CTVT (one row for each norm item of each work: LoaiHP, MSVT, name, unit, KL, prices): one row per item kind (MSVT,
+' name, unit) with its quantity (KLVT = sum of KL), its prices (GiaGoc base, GiaTB announced, HSGiaTB, GiaHT site),
+' each amount = quantity x price and each difference = price - base price, then a total row (MSVT "SUMVT").
+' Works priced directly (VTGroup "TT") are left out, as the price sheets leave them out.
+Imports System.Globalization
+
+Friend Module mTongHopVT
+
+    Private Sub SetCell(ByVal r As DataRow, ByVal Col As String, ByVal v As Object)
+        If Not r.Table.Columns.Contains(Col) Then Return
+        Dim t As Type = r.Table.Columns(Col).DataType
+        If t Is GetType(String) AndAlso TypeOf v Is Double Then
+            r(Col) = CDbl(v).ToString(CultureInfo.InvariantCulture)
+        Else
+            r(Col) = v
+        End If
+    End Sub
+
+    Private Function Num(ByVal r As DataRow, ByVal Col As String) As Double
+        If Not r.Table.Columns.Contains(Col) Then Return 0
+        Return BrameNix.Converts.ToDbl(r(Col), 0)
+    End Function
+
+    ''' <summary>
+    ''' Fills Data (the sheet's empty table) from CTVT rows matching LoaiHPFilter, from row StartDataRow on, sorted by
+    ''' name (SapXepTheoTenVT) or code. Groups: for each (Filter, title) pair of Groups a heading row (State "Nhom")
+    ''' precedes its rows; Nothing for no headings. ChiHienVTCoCL hides (Height -1) rows without a site price difference.
+    ''' </summary>
+    Friend Function Fill(ByVal Data As DataTable, ByVal CTVT As DataTable, ByVal StartDataRow As Integer,
+                         ByVal Groups()() As String, ByVal SapXepTheoTenVT As Boolean, ByVal ChiHienVTCoCL As Boolean) As Boolean
+        If Data Is Nothing OrElse CTVT Is Nothing Then Return False
+        Dim RowIndex As Integer = StartDataRow, STT As Integer = 0
+        Dim Tong As New Dictionary(Of String, Double)
+        For Each c As String In New String() {"TTGiaGoc", "TTGiaTB", "TTCLGiaTB", "TTGiaTBxHS", "TTCLGiaTBxHS", "TTGiaHT", "TTCLGiaHT"}
+            Tong(c) = 0
+        Next
+        For Each G() As String In Groups
+            Dim Kinds As New List(Of DataRow), ByKey As New Dictionary(Of String, DataRow)
+            For Each vt As DataRow In CTVT.Select("(" & G(0) & ")AND(VTGroup<>'TT')", If(SapXepTheoTenVT, "TenVT", "MSVT"))
+                Dim key As String = vt("MSVT") & vbTab & vt("TenVT") & vbTab & vt("DVTinh")
+                Dim r As DataRow = Nothing
+                If Not ByKey.TryGetValue(key, r) Then
+                    r = Data.NewRow
+                    SetCell(r, "State", "") : SetCell(r, "MSVT", vt("MSVT")) : SetCell(r, "MSDM", vt("MSDM"))
+                    SetCell(r, "TenVT", vt("TenVT")) : SetCell(r, "DVTinh", vt("DVTinh")) : SetCell(r, "LoaiHP", vt("LoaiHP"))
+                    SetCell(r, "LVL", vt("LVL"))
+                    For Each c As String In New String() {"GiaGoc", "GiaTB", "HSGiaTB", "GiaHT"}
+                        SetCell(r, c, Num(vt, c))
+                    Next
+                    If Num(vt, "HSGiaTB") = 0 Then SetCell(r, "HSGiaTB", 1.0)
+                    SetCell(r, "KLVT", 0.0)
+                    ByKey.Add(key, r) : Kinds.Add(r)
+                End If
+                SetCell(r, "KLVT", Num(r, "KLVT") + Num(vt, "KL"))
+            Next
+            If Kinds.Count = 0 Then Continue For
+            If G(1) <> "" Then
+                Dim h As DataRow = Data.NewRow
+                SetCell(h, "State", "Nhom") : SetCell(h, "TenVT", G(1)) : SetCell(h, "MSVT", "")
+                SetCell(h, "RowIndex", RowIndex) : SetCell(h, "Height", 0) : SetCell(h, "TLRowIndex", 0)
+                Data.Rows.Add(h) : RowIndex += 1
+            End If
+            For Each r As DataRow In Kinds
+                Dim kl As Double = Num(r, "KLVT"), goc As Double = Num(r, "GiaGoc"), tb As Double = Num(r, "GiaTB")
+                Dim hs As Double = Num(r, "HSGiaTB"), ht As Double = Num(r, "GiaHT")
+                STT += 1
+                SetCell(r, "STT", STT)
+                SetCell(r, "TTGiaGoc", kl * goc)
+                SetCell(r, "TTGiaTB", kl * tb) : SetCell(r, "CLGiaTB", tb - goc) : SetCell(r, "TTCLGiaTB", kl * (tb - goc))
+                SetCell(r, "GiaTBxHS", tb * hs) : SetCell(r, "TTGiaTBxHS", kl * tb * hs)
+                SetCell(r, "CLGiaTBxHS", tb * hs - goc) : SetCell(r, "TTCLGiaTBxHS", kl * (tb * hs - goc))
+                SetCell(r, "TTGiaHT", kl * ht) : SetCell(r, "CLGiaHT", ht - goc) : SetCell(r, "TTCLGiaHT", kl * (ht - goc))
+                SetCell(r, "RowIndex", RowIndex) : SetCell(r, "TLRowIndex", 0)
+                SetCell(r, "Height", If(ChiHienVTCoCL AndAlso ht = goc, -1, 0))
+                Data.Rows.Add(r) : RowIndex += 1
+                For Each c As String In New List(Of String)(Tong.Keys)
+                    Tong(c) += Num(r, c)
+                Next
+            Next
+        Next
+        Dim s As DataRow = Data.NewRow
+        SetCell(s, "MSVT", "SUMVT") : SetCell(s, "TenVT", "Tổng cộng") : SetCell(s, "State", "")
+        For Each c As String In Tong.Keys
+            SetCell(s, c, Tong(c))
+        Next
+        SetCell(s, "RowIndex", RowIndex) : SetCell(s, "Height", 0) : SetCell(s, "TLRowIndex", 0)
+        Data.Rows.Add(s)
+        Data.AcceptChanges()
+        Return True
+    End Function
+
+    Private Function Opt(ByVal h As Hashtable, ByVal key As String) As Boolean
+        Return h IsNot Nothing AndAlso h.ContainsKey(key) AndAlso BrameNix.Converts.ToBool(h(key), False)
+    End Function
+
+    Friend Function StartRowOf(ByVal h As Hashtable, ByVal DefaultRow As Integer) As Integer
+        If h Is Nothing OrElse Not h.ContainsKey("StartDataRow") Then Return DefaultRow
+        Return BrameNix.Converts.ToInt(h("StartDataRow"), DefaultRow)
+    End Function
+
+    ''' <summary>The machines' summary (LoaiHP M).</summary>
+    Friend Function FillTHM(ByVal Data As DataTable, ByVal h As Hashtable, ByVal CTVT As DataTable) As Boolean
+        Return Fill(Data, CTVT, StartRowOf(h, 5), New String()() {New String() {"LoaiHP='M'", ""}}, False, Opt(h, "ChiHienVTCoCL"))
+    End Function
+
+    ''' <summary>The materials' summary (LoaiHP VL and VLP; split into main and auxiliary materials with CoTachVLChinhPhu).</summary>
+    Friend Function FillTHVL(ByVal Data As DataTable, ByVal h As Hashtable, ByVal CTVT As DataTable) As Boolean
+        Dim Groups()() As String
+        If Opt(h, "CoTachVLChinhPhu") Then
+            Groups = New String()() {New String() {"LoaiHP='VL'", "Vật liệu chính"}, New String() {"LoaiHP='VLP'", "Vật liệu phụ"}}
+        Else
+            Groups = New String()() {New String() {"LoaiHP='VL' OR LoaiHP='VLP'", ""}}
+        End If
+        Return Fill(Data, CTVT, StartRowOf(h, 5), Groups, Opt(h, "SapXepTheoTenVT"), Opt(h, "ChiHienVTCoCL"))
+    End Function
+End Module
+
+''' <summary>The machines' summary filling GridTHMQT calls (mTHM.FillData).</summary>
+Friend Module mTHM
+    Friend Function FillData(ByVal Data As DataTable, ByVal h As Hashtable, ByVal TLData As DataTable, ByVal CTVT As DataTable,
+                             ByVal Properties As MiraLio.EtaData.StringHash) As Boolean
+        Return mTongHopVT.FillTHM(Data, h, CTVT)
+    End Function
+End Module
+
+Namespace Global.Telraren.THVL
+    ''' <summary>The materials' summary filling GridTHVLQT calls (Imports Telraren.THVL: mTHVL.FillData).</summary>
+    Friend Module mTHVL
+        Friend Function FillData(ByVal Data As DataTable, ByVal h As Hashtable, ByVal TLData As DataTable, ByVal CTVT As DataTable,
+                                 ByVal Properties As MiraLio.EtaData.StringHash) As Boolean
+            Return RenreDex.mTongHopVT.FillTHVL(Data, h, CTVT)
+        End Function
+    End Module
+End Namespace
