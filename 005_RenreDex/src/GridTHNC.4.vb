@@ -130,41 +130,7 @@ Partial Public Class GridTHNC
         If CurentHM Is Nothing Then Return False
         If CurentHM.CTVT Is Nothing OrElse CurentHM.CTVT.Data Is Nothing OrElse CurentHM.CTVT.Data.Rows.Count = 0 Then TaoCTVT()
         If CurentHM.CTVT Is Nothing OrElse CurentHM.CTVT.Data Is Nothing Then Return False
-        Dim Kinds As New List(Of String), Rows As New Dictionary(Of String, DataRow)
-        Dim RowIndex As Integer = StartDataRow
-        For Each vt As DataRow In CurentHM.CTVT.Data.Select("(LoaiHP='NC')AND(VTGroup<>'TT')", "MSVT")
-            Dim key As String = vt("MSVT") & vbTab & vt("TenVT") & vbTab & vt("DVTinh")
-            Dim r As DataRow = Nothing
-            If Not Rows.TryGetValue(key, r) Then
-                r = _Data.NewRow
-                r("State") = "" : r("MSVT") = vt("MSVT") : r("TenVT") = vt("TenVT") : r("DVTinh") = vt("DVTinh") : r("LoaiHP") = "NC"
-                For Each c As String In New String() {"GiaGoc", "GiaTB", "HSGiaTB", "GiaHT"}
-                    r(c) = BrameNix.Converts.ToDbl(vt(c), 0)
-                Next
-                r("KLVT") = 0.0 : r("RowIndex") = RowIndex : r("Height") = 0 : r("TLRowIndex") = 0 : r("STT") = Rows.Count + 1
-                RowIndex += 1
-                Rows.Add(key, r) : _Data.Rows.Add(r)
-            End If
-            r("KLVT") = CDbl(r("KLVT")) + BrameNix.Converts.ToDbl(vt("KL"), 0)
-        Next
-        Dim Tong As DataRow = _Data.NewRow
-        Tong("MSVT") = "SUMVT" : Tong("TenVT") = "Tổng cộng" : Tong("RowIndex") = RowIndex : Tong("Height") = 0 : Tong("TLRowIndex") = 0
-        For Each c As String In New String() {"TTGiaGoc", "TTGiaTB", "TTCLGiaTB", "TTGiaHT", "TTCLGiaHT"}
-            Tong(c) = 0.0
-        Next
-        For Each r As DataRow In Rows.Values
-            Dim kl As Double = CDbl(r("KLVT"))
-            r("TTGiaGoc") = kl * CDbl(r("GiaGoc"))
-            r("TTGiaTB") = kl * CDbl(r("GiaTB"))
-            r("CLGiaTB") = CDbl(r("GiaTB")) - CDbl(r("GiaGoc")) : r("TTCLGiaTB") = kl * CDbl(r("CLGiaTB"))
-            r("TTGiaHT") = kl * CDbl(r("GiaHT"))
-            r("CLGiaHT") = CDbl(r("GiaHT")) - CDbl(r("GiaGoc")) : r("TTCLGiaHT") = kl * CDbl(r("CLGiaHT"))
-            For Each c As String In New String() {"TTGiaGoc", "TTGiaTB", "TTCLGiaTB", "TTGiaHT", "TTCLGiaHT"}
-                Tong(c) = CDbl(Tong(c)) + CDbl(r(c))
-            Next
-        Next
-        _Data.Rows.Add(Tong)
-        _Data.AcceptChanges()
+        mTongHopVT.Fill(_Data, CurentHM.CTVT.Data, StartDataRow, New String()() {New String() {"LoaiHP='NC'", ""}}, False, False)
         If ChiHienVTCoCL Then mnu_ChiHienVTCoCL_Click(Nothing, Nothing)
         VScrollBar1.Maximum = Math.Max(0, _Data.Rows.Count - 1)
         HScrollBar1.Maximum = ColIndex_MoreInfo
@@ -274,5 +240,36 @@ Partial Public Class GridTHNC
     Private Sub pic_AnHienCot_Click(ByVal sender As Object, ByVal e As EventArgs) Handles pic_AnHienCot.Click
         pn_ShowHideColumns.Visible = Not pn_ShowHideColumns.Visible
         If pn_ShowHideColumns.Visible Then pn_ShowHideColumns.BringToFront()
+    End Sub
+    Private Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseMove
+        If e.Button <> MouseButtons.Left OrElse RangeSelected Is Nothing Then Exit Sub
+        Dim r As Integer = SheetView.GetRowIndexFromY(e.Y, -1)
+        Dim c As Integer = SheetView.GetColumnIndexFromX(e.X, -1)
+        If r < StartDataRow OrElse c < 0 Then Exit Sub
+        Dim R0 As Integer = RangeSelected.RowIndex, C0 As Integer = RangeSelected.ColumnIndex
+        Dim N As New Range(Math.Min(R0, r), Math.Min(C0, c), Math.Abs(r - R0) + 1, Math.Abs(c - C0) + 1)
+        If N.RowIndex = RangeSelected.RowIndex AndAlso N.RowCount = RangeSelected.RowCount AndAlso N.ColumnCount = RangeSelected.ColumnCount Then Exit Sub
+        N.Rectangle = SheetView.GetRectangle(N)
+        RangeSelected = N
+        Draw()
+    End Sub
+
+    Private Sub Pic_Main_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseUp
+        If e.Button = MouseButtons.Left Then DoRangeSelectionChanged()
+    End Sub
+
+    ''' <summary>A double click on the title changes the sheet's title (kept with the item).</summary>
+    Private Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseDoubleClick
+        If SheetView.GetRowIndexFromY(e.Y, -1) <> 0 Then Exit Sub
+        Dim s As String = InputBox("Tiêu đề bảng:", "Tổng hợp nhân công", txt_TieuDeBang)
+        If s = "" Then Exit Sub
+        Zendaria.TelteTro.mTelteTro.TieuDeBang(Me.GetType.Name) = s
+        txt_TieuDeBang = s
+        DA.Changed = True
+        Draw()
+    End Sub
+
+    Private Sub pn_ShowHideColumns_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles pn_ShowHideColumns.Paint
+        e.Graphics.DrawRectangle(Pens.Gray, New Rectangle(0, 0, pn_ShowHideColumns.Width - 1, pn_ShowHideColumns.Height - 1))
     End Sub
 End Class
