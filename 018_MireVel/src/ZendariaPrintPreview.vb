@@ -108,7 +108,7 @@ Friend Class ZendariaPrintPreview
     ''' </summary>
     Private Function MouseInColumnRight(p As Point) As Integer
         Dim ini As Integer = _prPage.ContentArea.Left
-        Dim ww() As Double = _prPage.ColWidths
+        Dim ww() As Integer = _prPage.ColWidths
         If p.X < ini Then
             Return -1
         End If

@@ -157,7 +157,7 @@ Public Class cReportHeader
     End Property
     Private _Data As New DataTable
     Private DefaultRowHeight As Integer = 20
-    Public Function CreateData(ByVal ColumnNames() As String) As Boolean
+    Public Function CreateData(ByVal ParamArray ColumnNames() As String) As Boolean
         Try
             _Data = New DataTable
             If ColumnNames Is Nothing Then Return False
@@ -173,7 +173,7 @@ Public Class cReportHeader
             Return False
         End Try
     End Function
-    Public Function RowAdd(ByVal Values() As Object) As Boolean
+    Public Function RowAdd(ByVal ParamArray Values() As Object) As Boolean
         Try
             If Values Is Nothing Then MsgBox("Values is nothing.") : Return False
             If Values.Length <> _Data.Columns.Count Then MsgBox("Độ dài Values không hợp lệ.") : Return False

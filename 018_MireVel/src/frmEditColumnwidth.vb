@@ -4,7 +4,7 @@ Imports BrameNix.ZentaLio
 Friend Class frmEditColumnwidth
     Private _MyParent As Object = Nothing
     Private _Changed As Boolean = False
-    Public ColWidths() As Double
+    Public ColWidths() As Integer
 
     Public Property MyParent() As Object
         Get

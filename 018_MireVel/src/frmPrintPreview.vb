@@ -336,7 +336,7 @@ Friend Class frmPrintPreview
     End Sub
 
 
-    Public Sub SelColwidths(ByVal NewColwidths() As Double)
+    Public Sub SelColwidths(ByVal NewColwidths() As Integer)
         ZendariaPrintPreview1.prPage.ColWidths = NewColwidths
     End Sub
 

@@ -49,8 +49,22 @@ Public Class cPrintBase
         End Set
     End Property
 
-    Public ColWidths() As Double   ' so điểm của mỗi cột
+    Public ColWidths() As Integer   ' so điểm của mỗi cột
     Public RowHeights() As Double   ' so điểm của mỗi dòng
+    ''' <summary>
+    ''' The table a report lays out (one row per printed line, ordered by its RowIndex column), for the
+    ''' reports that print a sheet's table rather than a worksheet.
+    ''' </summary>
+    Public Data As DataTable
+    ''' <summary>
+    ''' The largest RowIndex in Data, -1 when Data is Nothing or empty.
+    ''' </summary>
+    Friend ReadOnly Property LastRowIndex() As Integer
+        Get
+            If Data Is Nothing OrElse Data.Rows.Count = 0 Then Return -1
+            Return CInt(Data.Compute("MAX(RowIndex)", ""))
+        End Get
+    End Property
     Friend DefaultRowHeight As Integer = 20
 
     ''' <summary>
@@ -398,6 +412,21 @@ Public Class cPrintBase
             mEEr.Report(ex, "cPrintBase.ColumnAutoWith", "", Nothing)
             Return MinWidth
         End Try
+    End Function
+
+    ''' <summary>
+    ''' Each report pages, draws and prints its own content: PagesBreak returns the page count
+    ''' (0 when nothing could be laid out), PreView the image of a page (the current one for -1),
+    ''' Print whether the print job started. The base lays out nothing.
+    ''' </summary>
+    Public Overridable Function PagesBreak(Optional ByVal ReAutoCelWidth As Boolean = True) As Integer
+        Return 0
+    End Function
+    Public Overridable Function PreView(Optional ByVal iPageIndex As Integer = -1) As Bitmap
+        Return Nothing
+    End Function
+    Public Overridable Function Print() As Boolean
+        Return False
     End Function
 
 #Region "Margin and Printable grids"

@@ -111,7 +111,7 @@ Public Class prSGWorkSheet
     ''' <summary>
     ''' Returns the page count, or 0 if paging failed.
     ''' </summary>
-    Public Function PagesBreak(Optional ByVal ReAutoCelWidth As Boolean = True) As Integer
+    Public Overrides Function PagesBreak(Optional ByVal ReAutoCelWidth As Boolean = True) As Integer
         Return _PagesBreak(ReAutoCelWidth)
     End Function
     Private Function _PagesBreak(Optional ByVal ReAutoCelWidth As Boolean = True) As Integer
@@ -315,7 +315,7 @@ Public Class prSGWorkSheet
         Next
         Return H
     End Function
-    Friend Function AutoColWidths(ByVal GridColWidths() As Double) As Double()
+    Friend Function AutoColWidths(ByVal GridColWidths() As Integer) As Integer()
         Try
             Dim PrintWidth As Double = PrintSettings.PrintArea.Width / ScaleFactor
             With GridColWidths
@@ -663,7 +663,7 @@ Public Class prSGWorkSheet
 
 #Region "...Preview"
 
-    Public Function PreView(Optional ByVal iPageIndex As Integer = -1) As Bitmap
+    Public Overrides Function PreView(Optional ByVal iPageIndex As Integer = -1) As Bitmap
         Return _PreView(iPageIndex)
     End Function
     Private Function _PreView(Optional ByVal iPageIndex As Integer = -1) As Bitmap
@@ -685,7 +685,7 @@ Public Class prSGWorkSheet
         End Try
     End Function
 
-    Public Function Print() As Boolean
+    Public Overrides Function Print() As Boolean
         Return _Print()
     End Function
     Private Function _Print() As Boolean

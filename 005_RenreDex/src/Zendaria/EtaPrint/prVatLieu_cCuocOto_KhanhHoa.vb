@@ -891,10 +891,10 @@ NextRow:        If Height > 0 Then T += Height
                 Dim aPageIndex As Integer = 0, aToPage As Integer = 0
                 PrintDoc.PrinterSettings = mEtaPrint.PrintSettings.ToPrinterSettings
                 Select Case PrintDoc.PrinterSettings.PrintRange
-                    Case PrintRange.AllPages : aPageIndex = 0 : aToPage = PageCount - 1 'print all
+                    Case Printing.PrintRange.AllPages : aPageIndex = 0 : aToPage = PageCount - 1 'print all
                     ' The current page and the selection both print only the page now shown.
-                    Case PrintRange.CurrentPage, PrintRange.Selection : aPageIndex = PageIndex : aToPage = PageIndex 'TU DONG QUA TRANG KE TIEP
-                    Case PrintRange.SomePages : aPageIndex = PrintDoc.PrinterSettings.FromPage : aToPage = PrintDoc.PrinterSettings.ToPage
+                    Case Printing.PrintRange.CurrentPage, Printing.PrintRange.Selection : aPageIndex = PageIndex : aToPage = PageIndex 'TU DONG QUA TRANG KE TIEP
+                    Case Printing.PrintRange.SomePages : aPageIndex = PrintDoc.PrinterSettings.FromPage : aToPage = PrintDoc.PrinterSettings.ToPage
                 End Select
                 ' Print output uses a thin solid grid line, while the preview uses a dotted one.
                 GridDotPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Solid

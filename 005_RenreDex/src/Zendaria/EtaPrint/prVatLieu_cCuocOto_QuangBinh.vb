@@ -156,7 +156,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
                 ' value is decoded. "0" counts as empty. Only rows with a positive number get
                 ' their name measured; all other rows keep their stored Height.
                 If STR <> "" And Not IsNumber(STR) Then
-                    STR = CStr(New WelroVan.Range(1, 1, STR).Value)
+                    STR = CStr(New MiraLio.WelroVan.Range(1, 1, STR).Value)
                 End If
                 If STR = "0" Then STR = ""
                 Dim nSTT As Integer = ToInt(STR, 0)
@@ -212,7 +212,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
                     If RowHeight >= 0 Then
                         STR = ToStr(dRs(Index + 1).Item("STT"), "")
                         If STR <> "" And Not IsNumber(STR) Then
-                            STR = CStr(New WelroVan.Range(1, 1, STR).Value)
+                            STR = CStr(New MiraLio.WelroVan.Range(1, 1, STR).Value)
                         End If
                         If STR = "0" Then STR = ""
                         Dim nSTT_Next As Integer = ToInt(STR, 0)
@@ -369,7 +369,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
     ''' </summary>
     Private Sub Draw_TieuDeBang(ByRef gr As Graphics, ByRef T As Integer)
         Dim RowHeight As Integer
-        Dim R As WelroVan.Range
+        Dim R As MiraLio.WelroVan.Range
         Dim STR As String
         Dim RowIndex As Integer, RTB_Width As Integer
         Dim RRowHeights(2) As Integer
@@ -389,7 +389,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             If RowHeight < 0 Then Continue For
 
             STR = ToStr(dR.Item("STT"), "")
-            R = New WelroVan.Range(-1, -1, 0, 0)
+            R = New MiraLio.WelroVan.Range(-1, -1, 0, 0)
             R.FromStr(1, 1, STR)
             STR = CStr(R.Value)
 
@@ -419,7 +419,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
     ''' </summary>
     Private Sub Draw_LU(ByRef gr As Graphics, ByRef T As Integer)
         Dim i As Integer, LU_Width As Integer, RowHeight As Integer
-        Dim R As WelroVan.Range
+        Dim R As MiraLio.WelroVan.Range
         Dim STR As String
         Dim RowIndex As Integer
         Dim Rec As Rectangle
@@ -733,7 +733,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
     ''' </summary>
     Private Sub DrawDataRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
         Dim STR As String
-        Dim R0 As New WelroVan.Range(-1, -1, 0, 0)
+        Dim R0 As New MiraLio.WelroVan.Range(-1, -1, 0, 0)
         Dim RowIndex As Integer
         Dim RowHeight As Integer
         Dim rec As Rectangle
@@ -860,7 +860,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
 
 
             If ColWidths(sheet.ColIndex_NguonMua) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("NguonMua"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("NguonMua"), ""))
                 STR = ToStr(R0.Value, "")
                 L = L + rec.Width
                 rec = New Rectangle(L, T + 1, ColWidths(Me.sheet.ColIndex_NguonMua), RowHeight - 1)
@@ -872,7 +872,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(sheet.ColIndex_GiaMua) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("GiaMua"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("GiaMua"), ""))
                 STR = FormatDouble(R0.Value, 0)
                 L = L + rec.Width
                 rec = New Rectangle(L, T + 1, ColWidths(Me.sheet.ColIndex_GiaMua), RowHeight - 1)
@@ -940,7 +940,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(sheet.ColIndex_CuLy) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("CuLy"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("CuLy"), ""))
                 STR = CStr(ToDbl(R0.Value, 0))
                 L = L + rec.Width
                 rec = New Rectangle(L, T + 1, ColWidths(Me.sheet.ColIndex_CuLy), RowHeight - 1)
@@ -955,7 +955,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
 
             ' TongCuLy is decoded even when its column is hidden; it is only drawn when the column
             ' is visible.
-            R0 = New WelroVan.Range(1, 1, ToStr(.Item("TongCuLy"), ""))
+            R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("TongCuLy"), ""))
             aD = ToDbl(R0.Value, 0)
             If ColWidths(Me.sheet.ColIndex_TongCuLy) > 1 Then
                 STR = CStr(aD)
@@ -985,7 +985,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_CPKhac) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("CPKhac"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("CPKhac"), ""))
                 STR = FormatDouble(ToDbl(R0.Value, 0), 0)
                 L = L + rec.Width
                 rec = New Rectangle(L, T + 1, ColWidths(Me.sheet.ColIndex_CPKhac), RowHeight - 1)
@@ -997,7 +997,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_ThanhTienVC) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("ThanhTienVC"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("ThanhTienVC"), ""))
                 STR = FormatDouble(ToDbl(R0.Value, 0), 0)
                 L = L + rec.Width
                 rec = New Rectangle(L, T + 1, ColWidths(Me.sheet.ColIndex_ThanhTienVC), RowHeight - 1)
@@ -1009,7 +1009,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_TongChiPhiVC) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("TongChiPhiVC"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("TongChiPhiVC"), ""))
                 STR = FormatDouble(ToDbl(R0.Value, 0), 0)
                 L = L + rec.Width
                 rec = New Rectangle(L, T + 1, ColWidths(Me.sheet.ColIndex_TongChiPhiVC), RowHeight - 1)
@@ -1022,7 +1022,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             '''''''''''''''''''''
 
             If ColWidths(Me.sheet.ColIndex_TC_DMBocXep) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("TC_DMBocXep"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("TC_DMBocXep"), ""))
                 STR = ToStr(R0.Value, "").Replace(".", AppMain.Derchar)
                 If STR = "0" Then STR = ""
                 L = L + rec.Width
@@ -1035,7 +1035,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_TC_TTBocXep) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("TC_TTBocXep"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("TC_TTBocXep"), ""))
                 STR = FormatDouble(ToDbl(R0.Value, 0), 0)
                 L = L + rec.Width
                 rec = New Rectangle(L, T + 1, ColWidths(Me.sheet.ColIndex_TC_TTBocXep), RowHeight - 1)
@@ -1047,7 +1047,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_TC_DMHaoHut) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("TC_DMHaoHut"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("TC_DMHaoHut"), ""))
                 STR = ToPercentStr(ToDbl(R0.Value, 0), 3, False)
                 ' A zero rate prints blank instead of "0%".
                 If STR = "0%" Then STR = ""
@@ -1061,7 +1061,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_TC_TTHaoHut) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("TC_TTHaoHut"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("TC_TTHaoHut"), ""))
                 STR = FormatDouble(ToDbl(R0.Value, 0), 0)
                 L = L + rec.Width
                 rec = New Rectangle(L, T + 1, ColWidths(Me.sheet.ColIndex_TC_TTHaoHut), RowHeight - 1)
@@ -1073,7 +1073,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_TC_TongCP) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("TC_TongCP"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("TC_TongCP"), ""))
                 STR = FormatDouble(ToDbl(R0.Value, 0), 0)
                 L = L + rec.Width
                 rec = New Rectangle(L, T + 1, ColWidths(Me.sheet.ColIndex_TC_TongCP), RowHeight - 1)
@@ -1085,7 +1085,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_GiaVLDenChanCT) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("GiaVLDenChanCT"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("GiaVLDenChanCT"), ""))
                 STR = FormatDouble(ToDbl(R0.Value, 0), 0)
                 L = L + rec.Width
                 rec = New Rectangle(L, T + 1, ColWidths(Me.sheet.ColIndex_GiaVLDenChanCT), RowHeight - 1)
@@ -1097,7 +1097,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_GiaVLBQDenChanCT) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("GiaVLBQDenChanCT"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("GiaVLBQDenChanCT"), ""))
                 STR = FormatDouble(ToDbl(R0.Value, 0), 0)
                 L = L + rec.Width
                 rec = New Rectangle(L, T + 1, ColWidths(Me.sheet.ColIndex_GiaVLBQDenChanCT), RowHeight - 1)
@@ -1109,7 +1109,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_HT_DMBocXep) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("HT_DMBocXep"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("HT_DMBocXep"), ""))
                 STR = ToStr(R0.Value, "").Replace(".", AppMain.Derchar)
                 If STR = "0" Then STR = ""
                 L = L + rec.Width
@@ -1122,7 +1122,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_HT_TTBocXep) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("HT_TTBocXep"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("HT_TTBocXep"), ""))
                 STR = FormatDouble(ToDbl(R0.Value, 0), 0)
                 L = L + rec.Width
                 rec = New Rectangle(L, T + 1, ColWidths(Me.sheet.ColIndex_HT_TTBocXep), RowHeight - 1)
@@ -1134,7 +1134,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_HT_DMHaoHut) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("HT_DMHaoHut"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("HT_DMHaoHut"), ""))
                 STR = ToPercentStr(ToDbl(R0.Value, 0), 3, False)
                 If STR = "0%" Then STR = ""
                 L = L + rec.Width
@@ -1147,7 +1147,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_HT_TTHaoHut) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("HT_TTHaoHut"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("HT_TTHaoHut"), ""))
                 STR = FormatDouble(ToDbl(R0.Value, 0), 0)
                 L = L + rec.Width
                 rec = New Rectangle(L, T + 1, ColWidths(Me.sheet.ColIndex_HT_TTHaoHut), RowHeight - 1)
@@ -1159,7 +1159,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_HT_HinhThuc) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("HT_HinhThuc"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("HT_HinhThuc"), ""))
                 STR = ToStr(R0.Value, "")
                 L = L + rec.Width
                 rec = New Rectangle(L, T + 1, ColWidths(Me.sheet.ColIndex_HT_HinhThuc), RowHeight - 1)
@@ -1171,7 +1171,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_HT_CuLy) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("HT_CuLy"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("HT_CuLy"), ""))
                 STR = ToDbl(R0.Value, 0).ToString.Replace(".", AppMain.Derchar)
                 If STR = "0" Then STR = ""
                 L = L + rec.Width
@@ -1184,7 +1184,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_HT_DM10mDau) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("HT_DM10mDau"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("HT_DM10mDau"), ""))
                 STR = ToDbl(R0.Value, 0).ToString.Replace(".", AppMain.Derchar)
                 If STR = "0" Then STR = ""
                 L = L + rec.Width
@@ -1197,7 +1197,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_HT_DM10mTiep) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("HT_DM10mTiep"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("HT_DM10mTiep"), ""))
                 STR = ToDbl(R0.Value, 0).ToString.Replace(".", AppMain.Derchar)
                 If STR = "0" Then STR = ""
                 L = L + rec.Width
@@ -1210,7 +1210,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_HT_ThanhTien) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("HT_ThanhTien"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("HT_ThanhTien"), ""))
                 STR = FormatDouble(ToDbl(R0.Value, 0), 0)
                 L = L + rec.Width
                 rec = New Rectangle(L, T + 1, ColWidths(Me.sheet.ColIndex_HT_ThanhTien), RowHeight - 1)
@@ -1222,7 +1222,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_HT_CongCP) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("HT_CongCP"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("HT_CongCP"), ""))
                 STR = FormatDouble(ToDbl(R0.Value, 0), 0)
                 L = L + rec.Width
                 rec = New Rectangle(L, T + 1, ColWidths(Me.sheet.ColIndex_HT_CongCP), RowHeight - 1)
@@ -1234,7 +1234,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             End If
 
             If ColWidths(Me.sheet.ColIndex_GiaVLDenHT) > 1 Then
-                R0 = New WelroVan.Range(1, 1, ToStr(.Item("GiaVLDenHT"), ""))
+                R0 = New MiraLio.WelroVan.Range(1, 1, ToStr(.Item("GiaVLDenHT"), ""))
                 STR = FormatGiaVatTu(ToDbl(R0.Value, 0))
                 L = L + rec.Width
                 rec = New Rectangle(L, T + 1, ColWidths(Me.sheet.ColIndex_GiaVLDenHT), RowHeight - 1)

@@ -75,7 +75,7 @@ Public Class prTienLuong
         Me.Data = iData
         ' Column widths start from the form's grid GridTL1; PagesBreak reads them from the grid
         ' again.
-        Me.gTL = Form1.UTienLuong1.GridTL1
+        Me.gTL = Form1.UMainContents1.UHMEditor1.UTienLuong1.GridTL1
 
         PagesBreak()
 
@@ -101,7 +101,7 @@ Public Class prTienLuong
             '-----------------------------------------------------
             '-----------------------------------------------------
             '-----------------------------------------------------
-            Dim Range As New WelroVan.Range(-1, -1, 0, 0)
+            Dim Range As New MiraLio.WelroVan.Range(-1, -1, 0, 0)
             Dim Str As String
             Dim strMCV As String
             '--------------------------
@@ -166,9 +166,9 @@ Public Class prTienLuong
         Try
             BreakIndexs = Nothing
             '-----------------------------------------
-            ReDim ColWidths(0 To Form1.UTienLuong1.GridTL1.ColWidths.Length - 1)
-            For I As Integer = 0 To Form1.UTienLuong1.GridTL1.ColWidths.Length - 1
-                ColWidths(I) = Form1.UTienLuong1.GridTL1.ColWidths(I)
+            ReDim ColWidths(0 To Form1.UMainContents1.UHMEditor1.UTienLuong1.GridTL1.ColWidths.Length - 1)
+            For I As Integer = 0 To Form1.UMainContents1.UHMEditor1.UTienLuong1.GridTL1.ColWidths.Length - 1
+                ColWidths(I) = Form1.UMainContents1.UHMEditor1.UTienLuong1.GridTL1.ColWidths(I)
             Next
             ' Column 0 (State) is never printed. Setting it to 0 here also makes AutoColWidths
             ' treat it as hidden.
@@ -196,7 +196,7 @@ Public Class prTienLuong
             '-----------------------------------------
             Draw_TieuDeBang(gr, T)
             '-----------------------------------------
-            Dim Range As New WelroVan.Range(-1, -1, 0, 0)
+            Dim Range As New MiraLio.WelroVan.Range(-1, -1, 0, 0)
             Dim FstStrPagi As Boolean = True
             Dim RowIndex As Integer = 5
             '-----------------------------------------
@@ -369,7 +369,7 @@ Public Class prTienLuong
     Private Sub Draw_TieuDeBang(ByRef gr As Graphics, ByRef T As Integer)
         Try
             Dim RowHeight As Integer
-            Dim Range As New WelroVan.Range(-1, -1, 0, 0)
+            Dim Range As New MiraLio.WelroVan.Range(-1, -1, 0, 0)
             Dim Str As String
             '--------------------------------
             Dim Rows() As DataRow = Me.Data.Select("(Nhom='TH')", "RowIndex")
@@ -431,7 +431,7 @@ Public Class prTienLuong
         If Rows Is Nothing OrElse Rows.Length = 0 Then Exit Sub
         '--------------------------------
         Dim H, H1, H2 As Integer
-        Dim Range As New WelroVan.Range(-1, -1, 0, 0)
+        Dim Range As New MiraLio.WelroVan.Range(-1, -1, 0, 0)
         Dim Str As String
         Dim W As Integer
         Dim R As Rectangle
@@ -738,7 +738,7 @@ Public Class prTienLuong
     Private Sub DrawDataRow(ByRef gr As Graphics,
     ByRef DR As DataRow, ByRef T As Integer, ByVal IsLastRowIndex As Boolean)
         Try
-            Dim Range As New WelroVan.Range(-1, -1, 0, 0)
+            Dim Range As New MiraLio.WelroVan.Range(-1, -1, 0, 0)
             Dim Str As String
             Dim arrStr() As String
             Dim H, FillColorIndex, L, RowIndex As Integer
@@ -751,8 +751,8 @@ Public Class prTienLuong
             Dim Color As Color = System.Drawing.Color.FromArgb(255, 255, 255)
             Dim R As Rectangle
             '--------------------------------
-            With mZendariaPrint
-                R = .PrintSettings.PrintArea
+            With mZendariaPrint.PrintSettings
+                R = .PrintArea
             End With
             L = R.Left
             With DR
@@ -1444,10 +1444,10 @@ SkipThanhTienXX:
         With Me
             ' ContentArea is rebuilt for every page, whereas PagesBreak laid out the pages against
             ' the full print area.
-            .ContentArea = New Rectangle(.mZendariaPrint.PrintSettings.PrintArea.Left,
+            .ContentArea = New Rectangle(mZendariaPrint.PrintSettings.PrintArea.Left,
                                          .PageHeader.Rectangle.Bottom,
-                                         .mZendariaPrint.PrintSettings.PrintArea.Width,
-                                         .mZendariaPrint.PrintSettings.PrintArea.Height _
+                                         mZendariaPrint.PrintSettings.PrintArea.Width,
+                                         mZendariaPrint.PrintSettings.PrintArea.Height _
                                          - IIf(.ReportFooter.Visible, .ReportFooter.Height, 0) _
                                          - .GroupHeader.Rectangle.Bottom)
         End With
@@ -1543,17 +1543,17 @@ SkipThanhTienXX:
             vFromPage = 0
             vToPage = 0
             '----------------------------
-            Me.PrintDoc.PrinterSettings = Me.mZendariaPrint.PrintSettings.ToPrinterSettings
+            Me.PrintDoc.PrinterSettings = mZendariaPrint.PrintSettings.ToPrinterSettings
             '----------------------------
-            Select Case Me.mZendariaPrint.PrintSettings.PrintRange
-                Case PrintRange.AllPages
+            Select Case mZendariaPrint.PrintSettings.PrintRange
+                Case Printing.PrintRange.AllPages
                     vFromPage = 0
                     vToPage = Me.PageCount - 1
                 ' Selection is handled the same way as CurrentPage.
-                Case PrintRange.CurrentPage, PrintRange.Selection
+                Case Printing.PrintRange.CurrentPage, Printing.PrintRange.Selection
                     vFromPage = Me.PageIndex
                     vToPage = Me.PageIndex
-                Case PrintRange.SomePages
+                Case Printing.PrintRange.SomePages
                     vFromPage = Me.PrintDoc.PrinterSettings.FromPage
                     vToPage = Me.PrintDoc.PrinterSettings.ToPage
             End Select
