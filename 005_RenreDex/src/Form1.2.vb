@@ -29,7 +29,7 @@ Partial Public Class Form1
     ''' </summary>
     Friend Sub ULeftPanel1_DockingModeChanged(ByVal DockingMode As BrameNix.mEnums.DockingModeEnum) Handles ULeftPanel1.DockingModeChanged
         Try
-            If DockingMode = BrameNix.mEnums.DockingModeEnum.Auto_hide Then
+            If DockingMode = BrameNix.mEnums.DockingModeEnum.AutoHide Then
                 UDockBar1.Width = 20
                 ULeftPanel1.Dock = DockStyle.None
                 ULeftPanel1.Left = UDockBar1.Right
@@ -276,7 +276,7 @@ Partial Public Class Form1
                     tldata.XoaDuLieuThua()
                     tldata.ResetGroupsLastRow()
                     tldata.updateColKLuong()
-                    tldata.ttctt619ef(BrameNix.mEnums.LoaiDGEnum._Tron, -1)
+                    tldata.ttctt619ef(BrameNix.mEnums.LoaiDGEnum.All, -1)
                     tldata.CalcSheet(-1)
                     .InitHeaderRanges()
                     .InitScrollBar(-1)
@@ -397,7 +397,7 @@ Partial Public Class Form1
     Friend Sub mnu_ShowHideProjectTree_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu_ShowHideProjectTree.Click
         If StartUpOK Then
             If mnu_ShowHideProjectTree.Checked Then
-                ULeftPanel1.DockingMode = mEnums.DockingModeEnum.Normal
+                ULeftPanel1.DockingMode = mEnums.DockingModeEnum.Fix
                 UDockBar1.Width = 0
                 UDockBarBottom1.BringToFront()
                 UMainContents1.BringToFront()
@@ -408,7 +408,7 @@ Partial Public Class Form1
                 ULeftPanel1.Dock = DockStyle.Left
 
             Else
-                ULeftPanel1.DockingMode = mEnums.DockingModeEnum.Auto_hide
+                ULeftPanel1.DockingMode = mEnums.DockingModeEnum.AutoHide
                 UDockBar1.Width = 20
                 ULeftPanel1.Width = 0
                 ULeftPanel1.Dock = DockStyle.None
@@ -429,7 +429,7 @@ Partial Public Class Form1
         If StartUpOK Then
             Try
                 If mnu_ShowHideDMW.Checked Then
-                    UMainContents1.UHMEditor1.UTienLuong1.pnDinhMuc.DockingMode = mEnums.DockingModeEnum.Auto_hide
+                    UMainContents1.UHMEditor1.UTienLuong1.pnDinhMuc.DockingMode = mEnums.DockingModeEnum.AutoHide
                 Else
                     ' A remembered height under 40 is replaced by 80 before the panel is docked
                     ' normally.
@@ -437,7 +437,7 @@ Partial Public Class Form1
                         UMainContents1.UHMEditor1.UTienLuong1.pnDinhMuc.OldHeight = 80
                         UMainContents1.UHMEditor1.UTienLuong1.pnDinhMuc.Height = 80
                     End If
-                    UMainContents1.UHMEditor1.UTienLuong1.pnDinhMuc.DockingMode = mEnums.DockingModeEnum.Normal
+                    UMainContents1.UHMEditor1.UTienLuong1.pnDinhMuc.DockingMode = mEnums.DockingModeEnum.Fix
                 End If
                 UMainContents1.UHMEditor1.UTienLuong1.pnDinhMuc.cmd_DockingMode_MouseDown(Nothing, Nothing)
             Catch ex As Exception
@@ -450,8 +450,8 @@ Partial Public Class Form1
     Private Sub mnu_HienThi_DropDownOpening(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu_HienThi.DropDownOpening
         ' The checks are re-read from the live panels each time the menu opens, so changes made
         ' through the panels' own buttons show up here.
-        mnu_ShowHideProjectTree.Checked = ULeftPanel1.DockingMode = mEnums.DockingModeEnum.Normal
-        mnu_ShowHideDMW.Checked = UMainContents1.UHMEditor1.UTienLuong1.pnDinhMuc.DockingMode = mEnums.DockingModeEnum.Normal
+        mnu_ShowHideProjectTree.Checked = ULeftPanel1.DockingMode = mEnums.DockingModeEnum.Fix
+        mnu_ShowHideDMW.Checked = UMainContents1.UHMEditor1.UTienLuong1.pnDinhMuc.DockingMode = mEnums.DockingModeEnum.Fix
         mnu_ShowHideFormulaBar.Checked = FormulaBar_Visible
         mnu_ShowHideStatusBar.Checked = UBottomPanel1.Visible
 
@@ -573,7 +573,7 @@ Partial Public Class Form1
             Dim mData = CurentHM.TLData
             mData.updateColKLuong()
             mData.dlctxhsyhcx5tcAll()
-            mData.ttctt619ef(BrameNix.mEnums.LoaiDGEnum._Tron, -1)
+            mData.ttctt619ef(BrameNix.mEnums.LoaiDGEnum.All, -1)
             mData.CalcSheet(-1)
             UMainContents1.UHMEditor1.UTienLuong1.GridTL1.Draw()
         Catch ex As Exception

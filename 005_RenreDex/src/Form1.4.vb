@@ -445,8 +445,8 @@ Partial Public Class Form1
                 With AppMain.CurentHM
                     ' Adjustments are made only while no district wage level has been chosen.
                     If .MucLuongDauVao_QuanHuyen = "" Then
-                        If .NC_CachTinhGiaNC = BrameNix.mEnums.CachTinhGiaNCEnum.Chon_Bang_Luong Then
-                            .NC_CachTinhGiaNC = BrameNix.mEnums.CachTinhGiaNCEnum.Chon_Vung
+                        If .NC_CachTinhGiaNC = BrameNix.mEnums.CachTinhGiaNCEnum.NhapTay Then
+                            .NC_CachTinhGiaNC = BrameNix.mEnums.CachTinhGiaNCEnum.TinhTrucTiep
                             With AppMain.MyHMEditor
                                 ' Opens the labour tab and the price-calculation grid, highlights
                                 ' the region cell and drops the list open so the user can pick a
@@ -462,8 +462,8 @@ Partial Public Class Form1
                             End With
                         End If
 
-                        If .May_CachTinhGiaMay = BrameNix.mEnums.CachTinhGiaMayEnum.Bang_Gia_May_Truc_Tiep Then
-                            .May_CachTinhGiaMay = BrameNix.mEnums.CachTinhGiaMayEnum.Theo_Don_Gia_Ca_May
+                        If .May_CachTinhGiaMay = BrameNix.mEnums.CachTinhGiaMayEnum.NhapTay Then
+                            .May_CachTinhGiaMay = BrameNix.mEnums.CachTinhGiaMayEnum.TinhTrucTiepTuNguyenGia
                         End If
                     End If
                 End With

@@ -1,6 +1,6 @@
 ' Written for the build (the first commit has no uHMEditor): the editor of one item of the project (AppMain.MyHMEditor),
 ' in its plainest working form, from what Form1 and the sheets call on it. TabControl_Content holds the item's
-' screens: 0 quantities (UTienLuong1), 1 materials (UVatLieu1), 2 labour (UNhanCong1), 3 machines (UMay1),
+' screens: 0 quantities (UTienLuong1), 1 materials (UVatLieu1 As uVatLieuQT), 2 labour (UNhanCong1 As uNhanCongQT), 3 machines (UMay1 As uMayQT),
 ' 4 bid unit prices (UDuThau1), 5 item cost summary (UTHKPHM1), 6 materials summary (UTongHopVT1).
 Imports System.Windows.Forms
 
@@ -9,9 +9,9 @@ Public Class uHMEditor
 
     Friend WithEvents TabControl_Content As TabControl
     Friend WithEvents UTienLuong1 As uTienLuong
-    Friend WithEvents UVatLieu1 As uVatLieu
-    Friend WithEvents UNhanCong1 As uNhanCong
-    Friend WithEvents UMay1 As uMay
+    Friend WithEvents UVatLieu1 As uVatLieuQT
+    Friend WithEvents UNhanCong1 As uNhanCongQT
+    Friend WithEvents UMay1 As uMayQT
     Friend WithEvents UDuThau1 As uDuThau
     Friend WithEvents UTHKPHM1 As uTHKPHM
     Friend WithEvents UTongHopVT1 As uTongHopVT
@@ -21,9 +21,9 @@ Public Class uHMEditor
     Public Sub New()
         TabControl_Content = New TabControl With {.Dock = DockStyle.Fill, .Alignment = TabAlignment.Bottom}
         UTienLuong1 = New uTienLuong
-        UVatLieu1 = New uVatLieu
-        UNhanCong1 = New uNhanCong
-        UMay1 = New uMay
+        UVatLieu1 = New uVatLieuQT
+        UNhanCong1 = New uNhanCongQT
+        UMay1 = New uMayQT
         UDuThau1 = New uDuThau
         UTHKPHM1 = New uTHKPHM
         UTongHopVT1 = New uTongHopVT

@@ -13,7 +13,7 @@ Public Class uLeftPanel
     Public Event NodeMouseClick(ByVal NodeName As String, ByVal iHMIndex As Integer, ByVal e As TreeViewEventArgs)
 
     Friend OldWidth As Integer = 200
-    Private _DockingMode As BrameNix.mEnums.DockingModeEnum = BrameNix.mEnums.DockingModeEnum.Normal
+    Private _DockingMode As BrameNix.mEnums.DockingModeEnum = BrameNix.mEnums.DockingModeEnum.Fix
     Private _Step As Integer
 
     Public Sub New()
@@ -35,18 +35,18 @@ Public Class uLeftPanel
 
     ''' <summary>The panel's own pin button switches between docked and auto-hide; Form1 lays out the rest.</summary>
     Private Sub cmd_DockingMode_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmd_DockingMode.Click
-        If _DockingMode = BrameNix.mEnums.DockingModeEnum.Normal Then
+        If _DockingMode = BrameNix.mEnums.DockingModeEnum.Fix Then
             OldWidth = Width
-            _DockingMode = BrameNix.mEnums.DockingModeEnum.Auto_hide
+            _DockingMode = BrameNix.mEnums.DockingModeEnum.AutoHide
         Else
-            _DockingMode = BrameNix.mEnums.DockingModeEnum.Normal
+            _DockingMode = BrameNix.mEnums.DockingModeEnum.Fix
         End If
         RaiseEvent DockingModeChanged(_DockingMode)
     End Sub
 
     ''' <summary>In auto-hide the panel slides open (positive step) or shut (negative step) by Step pixels a tick.</summary>
     Friend Sub StartShowing(ByVal [Step] As Integer, ByVal Interval As Integer)
-        If _DockingMode <> BrameNix.mEnums.DockingModeEnum.Auto_hide Then Exit Sub
+        If _DockingMode <> BrameNix.mEnums.DockingModeEnum.AutoHide Then Exit Sub
         If [Step] < 0 AndAlso Width = 0 Then Exit Sub
         If [Step] > 0 AndAlso Width >= OldWidth Then Exit Sub
         _Step = [Step]

@@ -404,11 +404,11 @@ Module mExport_GiaVL
                         Select Case CachTinhGiaVL
                             Case CachTinhGiaVLEnum.NhanHeSo.ToString
                                 iStr = "=Jz+Uz".Replace("z", RowIndex + 1)
-                            Case CachTinhGiaVLEnum.CuocVC.ToString
+                            Case CachTinhGiaVLEnum.CongCuocVC.ToString
                                 iStr = "=L" & RowIndex + 1
                             Case CachTinhGiaVLEnum.NhapTay.ToString
                                 iStr = "=Lz+Uz".Replace("z", RowIndex + 1)
-                            Case CachTinhGiaVLEnum.Mac_Dinh.ToString
+                            Case CachTinhGiaVLEnum.NhanHeSoVaCongCuocVC.ToString
                                 iStr = "=Jz+Uz".Replace("z", RowIndex + 1)
                             Case Else
                                 iStr = "=Lz+Uz".Replace("z", RowIndex + 1)

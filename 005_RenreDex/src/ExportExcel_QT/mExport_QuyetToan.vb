@@ -125,7 +125,7 @@ Namespace ExportExcel_QT
 
                 Dim mExcel As New Eta3ExcelIO.cEta3ExcelIO
 
-                If mExcel.WriteExport(b, FileName, MauExcelExportEnum.KeSachMT, sSheets) Then
+                If mExcel.WriteExport(b, FileName, MauExcelExportEnum.QuyetToan, sSheets) Then
                     Threading.Thread.Sleep(400)
                     If MsgBox("Xuất Excel thành công. Bạn có muốn mở file Excel ngay bây giờ hay không?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                         Try
