@@ -1,4 +1,4 @@
-Imports Zendaria.EEr
+Imports BrameNix
 Imports System.Drawing.Printing
 Namespace Zendaria.EtaPrint
 Friend Module mEtaPrint
@@ -35,7 +35,7 @@ Friend Module mEtaPrint
             Ppv.Close()
             InitPrintOK = True
         Catch ex As Exception
-            EEr.EEr.Report(ex, "mEtaPrint.InitPrint", "")
+            mEEr.Report(ex, "mEtaPrint.InitPrint", "")
         End Try
     End Sub
     Friend Function ShowPreview() As Boolean
@@ -52,7 +52,7 @@ Friend Module mEtaPrint
             ppv.ShowDialog()
             Return True
         Catch ex As Exception
-            EEr.EEr.Report(ex, "mEtaPrint.Preview", "")
+            mEEr.Report(ex, "mEtaPrint.Preview", "")
             Return False
         End Try
     End Function
@@ -62,7 +62,7 @@ Friend Module mEtaPrint
             pv.ShowDialog()
             Return True
         Catch ex As Exception
-            EEr.EEr.Report(ex, "mEtaPrint.ShowPrintDialog", "")
+            mEEr.Report(ex, "mEtaPrint.ShowPrintDialog", "")
             Return False
         End Try
     End Function
@@ -80,7 +80,7 @@ Friend Module mEtaPrint
             Printing.PrinterSettings.InstalledPrinters.CopyTo(PI, 0)
             Return PI
         Catch ex As Exception
-            EEr.EEr.Report(ex, "ListPrinters", "")
+            mEEr.Report(ex, "ListPrinters", "")
             Return Nothing
         End Try
     End Function
