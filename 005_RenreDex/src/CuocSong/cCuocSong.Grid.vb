@@ -212,8 +212,8 @@ Partial Public Class cCuocSong
                         CalcRow(RowIndex + 1)
                     End If
                 End If
-                ' This flag marks the transport-charge grid of the work item as changed.
-                AppMain.CurentHM.GridData_CuocTC = True
+                ' The work item takes the river freight grid's data again.
+                Dim sh As StringHash = AppMain.CurentHM.GridData_CuocSong(True)
                 RefreshScrollMap()
                 Dim g As Graphics = Nothing
                 Draw(g)

@@ -255,7 +255,7 @@ Partial Public Class cCuocTC_1778 : Inherits cBaseSheet : Implements iSoltaVex
             ' After deletion the selection collapses to a single row.
             Me.RangeSelected.RowCount = 1
             Me.RefreshScrollMap()
-            AppMain.CurentHM.GridData_CuocTC(True)
+            AppMain.CurentHM.get_GridData_CuocTC(True)
             Dim g As Graphics = Nothing
             Me.Draw(g)
             Me._UnRedo.Store(mUnRedoItem, EtaDataTable.mDataTable.Clone(Me._Data, ""))

@@ -336,7 +336,7 @@ Namespace CuocTC
                     ' up.
                     RangeSelected.RowCount = 1
                     RefreshScrollMap()
-                    CurentHM.GridData_CuocTC = True
+                    CurentHM.get_GridData_CuocTC(True)
                     Call Draw()
 
                     ' The after-snapshot is stored only after the removal and redraw; redo

@@ -114,7 +114,7 @@ Partial Public Class cCuocTC_DienBien
             If RenreDex.AppMain.MyCT.HangMucs(iHMIndex).GridData_CuocTC Is Nothing Then Return False
             ' The other work item's freight grid is stored compressed. It is decompressed and
             ' parsed into a separate table, so that table is only read here.
-            HMdt = RenreDex.EtaMDB.MDBFunctions.Str2DataTable(DeCompressString(RenreDex.AppMain.MyCT.HangMucs(iHMIndex).GridData_CuocTC("Data", "", True)))
+            HMdt = RenreDex.EtaMDB.MDBFunctions.Str2DataTable(DeCompressString(RenreDex.AppMain.MyCT.HangMucs(iHMIndex).GridData_CuocTC.Item("Data", "", True)))
             If HMdt Is Nothing Then Return False
             Dim HMRows() As DataRow = HMdt.Select("(MSVT='" & MSVT & "')AND(TenVT='" & TenVT & "')AND(DVTinh='" & DVTinh & "')", "RowIndex")
             If HMRows Is Nothing Then Return False

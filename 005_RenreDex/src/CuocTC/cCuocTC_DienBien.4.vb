@@ -492,8 +492,8 @@ Namespace CuocTC
                         CalcRow(RowIndex + 1)
                     End If
                 End If
-                ' This flag marks the transport-charge grid of the work item as changed.
-                AppMain.CurentHM.GridData_CuocTC = True
+                ' The work item takes the transport-charge grid's data again.
+                AppMain.CurentHM.get_GridData_CuocTC(True)
                 RefreshScrollMap()
                 Dim g As Graphics = Nothing
                 Draw(g)

@@ -434,7 +434,7 @@ End Function
                 End If
             End If
 
-            AppMain.CurentHM.GridData_CuocTC(True)
+            AppMain.CurentHM.get_GridData_CuocTC(True)
             RefreshScrollMap()
             Dim gr As System.Drawing.Graphics = Nothing
             Draw(gr)
