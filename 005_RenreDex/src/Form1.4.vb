@@ -179,7 +179,7 @@ Partial Public Class Form1
                 If AppMain.MyHMEditor.UTHKPHM1.GridTHKPHM1.MauTHKPHM.ThongTuLoaiCT IsNot Nothing Then
                     Dim _strDinhMuc = AppMain.MyHMEditor.UTHKPHM1.GridTHKPHM1.MauTHKPHM.ThongTuLoaiCT("hsCPC")
                     Dim _as = AppMain.ThongTus.CalculateDinhMuc(cHM.ChiPhiTrucTiep, _strDinhMuc) / 100
-                    cHM.MauTHKPHM.Item("hsCPC", 0, True, "Nội suy trên giá trị " & FormatDouble(cHM.ChiPhiTrucTiep, 5, False, True) & " là chi phí trực tiếp.") = _as
+                    cHM.MauTHKPHM.HeSoValue("hsCPC", 0, True, "Nội suy trên giá trị " & FormatDouble(cHM.ChiPhiTrucTiep, 5, False, True) & " là chi phí trực tiếp.") = _as
                 End If
             End If
         Next
@@ -277,7 +277,7 @@ Partial Public Class Form1
             For Each hm As cHangMuc In AppMain.MyCT.HangMucs
                 _GXDTT = _GXDTT + hm.GiaTriXDTruocThue
                 _list_ChiPhiTrucTiep.Add(hm.ChiPhiTrucTiep)
-                _list_TyLeTLTT.Add(hm.MauTHKPHM.Item("hsTLTTT", 0.055, False, ""))
+                _list_TyLeTLTT.Add(hm.MauTHKPHM.HeSoValue("hsTLTTT", 0.055, False, ""))
             Next
             ' The rate depends on the pre-tax construction value, and that value depends on the
             ' rate. The loop repeats until the total changes by less than 1 between rounds, or
@@ -335,8 +335,8 @@ Partial Public Class Form1
         For Each cHM As cHangMuc In AppMain.MyCT.HangMucs
             ' Only packages whose rate differs are rewritten. This keeps the result False when
             ' nothing changed and avoids a needless second pass.
-            If cHM.MauTHKPHM.Item("hsCPC", 0, False, "") <> _muTP Then
-                cHM.MauTHKPHM.Item("hsCPC", 0, True, "Nội suy trên giá trị " & FormatDouble(_GXDTT, 5, False, True) & " là CPXD trước thuế trong tổng mức đầu tư.") = _muTP
+            If cHM.MauTHKPHM.HeSoValue("hsCPC", 0, False, "") <> _muTP Then
+                cHM.MauTHKPHM.HeSoValue("hsCPC", 0, True, "Nội suy trên giá trị " & FormatDouble(_GXDTT, 5, False, True) & " là CPXD trước thuế trong tổng mức đầu tư.") = _muTP
                 result = True
                 cHM.MauTHKPHM.SetHeSosToParentHangMuc()
             End If
@@ -346,7 +346,7 @@ Partial Public Class Form1
             With AppMain.MyHMEditor.UTHKPHM1.GridTHKPHM1
                 ' The grid on screen holds its own template, so it is updated as well and then
                 ' redrawn.
-                .MauTHKPHM.Item("hsCPC", 0, True, "Nội suy trên giá trị " & FormatDouble(_GXDTT, 5, False, True) & " là CPXD trước thuế trong tổng mức đầu tư.") = _muTP
+                .MauTHKPHM.HeSoValue("hsCPC", 0, True, "Nội suy trên giá trị " & FormatDouble(_GXDTT, 5, False, True) & " là CPXD trước thuế trong tổng mức đầu tư.") = _muTP
                 .RefreshMe()
             End With
         End If
