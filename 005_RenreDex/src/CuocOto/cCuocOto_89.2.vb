@@ -24,9 +24,9 @@ Namespace CuocOto
 #Region "Nhung Column Quan trong, can map"
         Private _UnRedo As cEtaUnReDo
         Private MeLoadOK As Boolean
-        Friend ColIndex_MSVT As Integer
-        Friend ColIndex_TenVT As Integer
-        Friend ColIndex_DVTinh As Integer
+        Friend ColIndex_MSVT As Integer = 2
+        Friend ColIndex_TenVT As Integer = 3
+        Friend ColIndex_DVTinh As Integer = 4
         Friend RowMaps As Hashtable
 
 
