@@ -174,7 +174,7 @@ Partial Public Class Form1
             If MyCT IsNot Nothing AndAlso MyCT.ActiveSheet IsNot Nothing Then
                 ' This compares the exact type name of the active sheet, so only a GridTL sheet
                 ' enables the Excel-to-quantity-sheet import.
-                EnableTL = MyCT.ActiveSheet.GetType().Name = "GridTL"
+                EnableTL = MyCT.ActiveSheet.GetType().Name = "GridTLQT"
             End If
             mnu_OpenExcelToCurTienLuong.Enabled = EnableTL
         Catch ex As Exception
@@ -256,7 +256,7 @@ Partial Public Class Form1
     Private Sub mnu_OpenExcelToCurTienLuong_Click(sender As Object, e As EventArgs) Handles mnu_OpenExcelToCurTienLuong.Click
         Try
             With UMainContents1.UHMEditor1.UTienLuong1.GridTL1
-                If ImportData.ImportExcelToHM("", .Data) Then
+                If ImportData.ImportExcelToHM("", .TLData.Data) Then
                     Dim msg As New MsgBoxYesNo()
                     msg.setTitle("Dự toán Eta")
                     msg.setLabel("Đã lấy dữ liệu từ vào thành công" & vbNewLine & "Vui lòng lựa chọn bước tiếp theo")
@@ -320,7 +320,7 @@ Partial Public Class Form1
             ' Format Cells is enabled only for a work-item node whose active sheet's full type
             ' name ends in GridTL.
             If MyCT.ActiveNodeType = "HM" AndAlso CurentHM.ActiveSheet IsNot Nothing Then
-                EnableFormatCell = CurentHM.ActiveSheet.GetType.ToString.EndsWith("GridTL")
+                EnableFormatCell = CurentHM.ActiveSheet.GetType.ToString.EndsWith("GridTLQT")
             End If
             mnu_FormatCells.Enabled = EnableFormatCell
         Catch ex As Exception

@@ -377,7 +377,7 @@ Partial Public Class Form1
             mnu_CoPhanTichMayKhac.Checked = CurentHM.CoPhanTich_MayKhac
             ' Enabled only when the active sheet's type name is exactly "GridTL". If there is no
             ' active sheet, the previous state is kept.
-            If CurentHM.ActiveSheet IsNot Nothing Then mnu_remHgasncaudhas.Enabled = CurentHM.ActiveSheet.GetType.Name = "GridTL"
+            If CurentHM.ActiveSheet IsNot Nothing Then mnu_remHgasncaudhas.Enabled = CurentHM.ActiveSheet.GetType.Name = "GridTLQT"
         Catch
         Finally
             ' The flag is reset in Finally so a failed sync cannot leave every CheckedChanged
@@ -506,7 +506,7 @@ Partial Public Class Form1
             If CurentHM.ActiveSheet Is Nothing Then Exit Sub
             ' Works only when the active sheet's type name ends with "GridTL". Other sheets are
             ' ignored without a message.
-            If CurentHM.ActiveSheet.GetType.ToString.EndsWith("GridTL") Then
+            If CurentHM.ActiveSheet.GetType.ToString.EndsWith("GridTLQT") Then
                 Dim count As Integer = Me.UMainContents1.UHMEditor1.UTienLuong1.GridTL1.AutoFixSelectedMSCVs(True)
                 If count > 0 Then
                     MsgBox(count & " MSCV trong vùng được chọn đã được sửa lại.", MsgBoxStyle.Information)

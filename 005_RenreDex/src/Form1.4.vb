@@ -44,7 +44,7 @@ Partial Public Class Form1
                 If .ShowDialog(Me) <> Windows.Forms.DialogResult.OK Then
                     Exit Sub
                 End If
-                Dim G As GridTL = UMainContents1.UHMEditor1.UTienLuong1.GridTL1
+                Dim G As GridTLQT = UMainContents1.UHMEditor1.UTienLuong1.GridTL1
                 AppMain.CurentHM.TLData.remHgasncaudhas(.chk_VL.Checked, .chk_VL.Checked, .chk_NC.Checked, .chk_M.Checked)
                 ' Re-marks unit-price differences in the quantity grid after the items are
                 ' removed.

@@ -23,7 +23,7 @@ Partial Class uTienLuong
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(uTienLuong))
-        Me.GridTL1 = New GridTL
+        Me.GridTL1 = New GridTLQT
         Me.UFormulaBar1 = New uFormulaBar
         Me.SuspendLayout()
         '
@@ -59,6 +59,6 @@ Partial Class uTienLuong
 
     End Sub
     Friend WithEvents UFormulaBar1 As uFormulaBar
-    Friend WithEvents GridTL1 As GridTL = New GridTL
+    Friend WithEvents GridTL1 As GridTLQT = New GridTLQT
 
 End Class
