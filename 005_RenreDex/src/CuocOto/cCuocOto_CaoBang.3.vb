@@ -595,15 +595,15 @@ Partial Public Class cCuocOto_CaoBang
             ' Stops the SelectedIndexChanged handler from reacting while the list is rebuilt.
             Lock_cb_DSBangCuoc_SelectedIndexChanged = True
             cb_DSBangCuoc.Items.Clear()
-            If Not IO.Directory.Exists(BrameNix.ZentaLio.PathData & "CuocVC") Then MkDir(BrameNix.ZentaLio.PathData & "CuocVC")
-            Dim FileNames() As String = IO.Directory.GetFiles(BrameNix.ZentaLio.PathData & "CuocVC", "*.CVC")
+            If Not System.IO.Directory.Exists(BrameNix.ZentaLio.PathData & "CuocVC") Then MkDir(BrameNix.ZentaLio.PathData & "CuocVC")
+            Dim FileNames() As String = System.IO.Directory.GetFiles(BrameNix.ZentaLio.PathData & "CuocVC", "*.CVC")
             If FileNames Is Nothing Then Exit Sub
             If FileNames.Length = 0 Then Exit Sub
 
             ' Sorted so the list is alphabetical regardless of file system order.
             Array.Sort(FileNames)
             For i As Integer = 0 To FileNames.Length - 1
-                cb_DSBangCuoc.Items.Add(IO.Path.GetFileNameWithoutExtension(FileNames(i)))
+                cb_DSBangCuoc.Items.Add(System.IO.Path.GetFileNameWithoutExtension(FileNames(i)))
             Next
             Lock_cb_DSBangCuoc_SelectedIndexChanged = False
             If _Infos Is Nothing Then
