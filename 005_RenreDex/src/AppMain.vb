@@ -265,6 +265,9 @@ Friend Module AppMain
         End Get
     End Property
 
+    ''' <summary>The master table of materials and norms (Zendaria.EtaData.cTDVT).</summary>
+    Friend TDVT As New Zendaria.EtaData.cTDVT
+
     ''' <summary>The circulars on cost rates (PathData\ThongTu.edb, read on first use).</summary>
     Friend ThongTus As New Zendaria.ThongTuHeSoChiPhi.cThongTuCollection
 

@@ -1,5 +1,5 @@
 Imports Zendaria.Zendaria.Compression
-Namespace Zendaria.ZendariaData
+Namespace Zendaria.EtaData
 ''' <summary>
 ''' One price-book file (*.dge) of a province, as cDonGiaCollection loads it: unit prices keyed by
 ''' work code (DGs), materials keyed by material code (VTs) and norms keyed by norm code (DMs).
@@ -28,12 +28,12 @@ Friend Class cDonGia
         Try
             DGs.Clear() : VTs.Clear() : DMs.Clear()
             DGArr = Nothing : VTArr = Nothing
-            If IO.File.Exists(DGEFile) = False Then Return False
-            Dim Bytes() As Byte = CompressFuns.DecompressByte(IO.File.ReadAllBytes(DGEFile), AppMain.BasePassword)
+            If System.IO.File.Exists(DGEFile) = False Then Return False
+            Dim Bytes() As Byte = CompressFuns.DecompressByte(System.IO.File.ReadAllBytes(DGEFile), "COMPRESSION_KEY_PLACEHOLDER")
             If Bytes Is Nothing Then Return False
             Dim Strs() As String = Split(System.Text.Encoding.UTF8.GetString(Bytes), sp_oDataTable)
             If Strs.Length <> 4 Then Return False
-            TenDG = IO.Path.GetFileNameWithoutExtension(DGEFile)
+            TenDG = System.IO.Path.GetFileNameWithoutExtension(DGEFile)
             TenTinh = Split(TenDG, "_")(0)
             DGArr = LoadRows(Strs(1), DGs)
             VTArr = LoadRows(Strs(2), VTs)

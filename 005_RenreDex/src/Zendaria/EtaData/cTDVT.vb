@@ -81,11 +81,11 @@ Namespace Zendaria.EtaData
                 Me.DMs.Clear()
                 Me.CapVuaPC30s.Clear()
                 Me.CapVuaPC40s.Clear()
-                If IO.File.Exists(EDBFile) = False Then
+                If System.IO.File.Exists(EDBFile) = False Then
                     Return False
                 End If
 
-                Dim Bytes() As Byte = IO.File.ReadAllBytes(EDBFile)
+                Dim Bytes() As Byte = System.IO.File.ReadAllBytes(EDBFile)
 
                 ' This must use the same key string as the CompressByte call in Save.
                 Bytes = CompressFuns.DecompressByte(Bytes, "COMPRESSION_KEY_PLACEHOLDER")
@@ -238,9 +238,9 @@ Namespace Zendaria.EtaData
 
                 End Using
 
-                Dim Bytes() As Byte = IO.File.ReadAllBytes(File & ".temp")
+                Dim Bytes() As Byte = System.IO.File.ReadAllBytes(File & ".temp")
                 Bytes = CompressFuns.CompressByte(Bytes, "COMPRESSION_KEY_PLACEHOLDER")
-                IO.File.WriteAllBytes(File, Bytes)
+                System.IO.File.WriteAllBytes(File, Bytes)
 
                 ' A failure to delete the side file is ignored, and Save still returns True.
                 Try

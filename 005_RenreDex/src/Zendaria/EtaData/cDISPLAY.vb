@@ -1,4 +1,4 @@
-Namespace Zendaria.ZendariaData
+Namespace Zendaria.EtaData
 ''' <summary>
 ''' Files are keyed by their TenDG. At most one is active, and it is used wherever a file name is
 ''' left empty.
@@ -131,11 +131,11 @@ Friend Class cDonGiaCollection
                     Dim dgefolder As String = FolderParent(DGEFile)
                     ' When nothing matches the prefix, the search widens to every XD_DG file in
                     ' the folder, whatever its prefix.
-                    dgs = IO.Directory.GetFiles(dgefolder, pref + "XD_DG" + version + "*.dge")
+                    dgs = System.IO.Directory.GetFiles(dgefolder, pref + "XD_DG" + version + "*.dge")
                     If dgs Is Nothing Then
-                        dgs = IO.Directory.GetFiles(dgefolder, "*XD_DG*.dge")
+                        dgs = System.IO.Directory.GetFiles(dgefolder, "*XD_DG*.dge")
                     ElseIf dgs.Length = 0 Then
-                        dgs = IO.Directory.GetFiles(dgefolder, "*XD_DG*.dge")
+                        dgs = System.IO.Directory.GetFiles(dgefolder, "*XD_DG*.dge")
                     End If
                     If dgs IsNot Nothing Then
                         If dgs.Length > 0 Then
@@ -167,11 +167,11 @@ Friend Class cDonGiaCollection
                         End If
                     End If
                     
-                    dgs = IO.Directory.GetFiles(dgefolder, pref + "LD_DG" + version + "*.dge")
+                    dgs = System.IO.Directory.GetFiles(dgefolder, pref + "LD_DG" + version + "*.dge")
                     If dgs Is Nothing Then
-                        dgs = IO.Directory.GetFiles(dgefolder, "*LD_DG*.dge")
+                        dgs = System.IO.Directory.GetFiles(dgefolder, "*LD_DG*.dge")
                     ElseIf dgs.Length = 0 Then
-                        dgs = IO.Directory.GetFiles(dgefolder, "*LD_DG*.dge")
+                        dgs = System.IO.Directory.GetFiles(dgefolder, "*LD_DG*.dge")
                     End If
                     If dgs IsNot Nothing Then
                         If dgs.Length > 0 Then
@@ -194,11 +194,11 @@ Friend Class cDonGiaCollection
                         End If
                     End If
 
-                    dgs = IO.Directory.GetFiles(dgefolder, pref + "SC_DG" + version + "*.dge")
+                    dgs = System.IO.Directory.GetFiles(dgefolder, pref + "SC_DG" + version + "*.dge")
                     If dgs Is Nothing Then
-                        dgs = IO.Directory.GetFiles(dgefolder, "*SC_DG*.dge")
+                        dgs = System.IO.Directory.GetFiles(dgefolder, "*SC_DG*.dge")
                     ElseIf dgs.Length = 0 Then
-                        dgs = IO.Directory.GetFiles(dgefolder, "*SC_DG*.dge")
+                        dgs = System.IO.Directory.GetFiles(dgefolder, "*SC_DG*.dge")
                     End If
                     If dgs IsNot Nothing Then
                         If dgs.Length > 0 Then
@@ -221,11 +221,11 @@ Friend Class cDonGiaCollection
                         End If
                     End If
 
-                    dgs = IO.Directory.GetFiles(dgefolder, pref + "KS_DG" + version + "*.dge")
+                    dgs = System.IO.Directory.GetFiles(dgefolder, pref + "KS_DG" + version + "*.dge")
                     If dgs Is Nothing Then
-                        dgs = IO.Directory.GetFiles(dgefolder, "*KS_DG*.dge")
+                        dgs = System.IO.Directory.GetFiles(dgefolder, "*KS_DG*.dge")
                     ElseIf dgs.Length = 0 Then
-                        dgs = IO.Directory.GetFiles(dgefolder, "*KS_DG*.dge")
+                        dgs = System.IO.Directory.GetFiles(dgefolder, "*KS_DG*.dge")
                     End If
                     If dgs IsNot Nothing Then
                         If dgs.Length > 0 Then

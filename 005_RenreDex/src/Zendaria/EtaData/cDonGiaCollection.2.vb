@@ -1,4 +1,4 @@
-Namespace Zendaria.ZendariaData
+Namespace Zendaria.EtaData
 Partial Friend Class cDonGiaCollection
     ''' <summary>
     ''' cTDVT reaches a price book of the collection as Item(TenDG): the same as the default DonGia.
