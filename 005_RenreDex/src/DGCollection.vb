@@ -1,4 +1,4 @@
-Public Module DGCollection
+Friend Module DGCollection
     Dim DonGiaCln As Zendaria.EtaData.cDonGiaCollection
     Public Property DGCollect As Zendaria.EtaData.cDonGiaCollection
         Set(value As Zendaria.EtaData.cDonGiaCollection)
