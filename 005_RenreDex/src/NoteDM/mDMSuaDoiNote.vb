@@ -543,13 +543,13 @@ Module mDMSuaDoiNote
                     End If
                     ' Materials without a row price take GiaGoc from the active DonGia, defaulting
                     ' to 0, and use the same value for GiaM.
-                    If DonGia.DGCollect.ActiveDonGia IsNot Nothing Then
-                        If DonGia.DGCollect.ActiveDonGia <> "" Then
+                    If DGCollection.DGCollect.ActiveDonGia IsNot Nothing Then
+                        If DGCollection.DGCollect.ActiveDonGia <> "" Then
                             If HPCVt.GiaVTs IsNot Nothing Then
-                                If DonGia.DGCollect(DonGia.DGCollect.ActiveDonGia) IsNot Nothing Then
+                                If DGCollection.DGCollect(DGCollection.DGCollect.ActiveDonGia) IsNot Nothing Then
                                     For Each MSVT As String In HPCVt.GiaVTs.Keys
                                         If Not GVT.ContainsKey(MSVT) Then
-                                            GiaVL = DonGia.DGCollect(DonGia.DGCollect.ActiveDonGia).GiaGoc(MSVT, 0)
+                                            GiaVL = DGCollection.DGCollect(DGCollection.DGCollect.ActiveDonGia).GiaGoc(MSVT, 0)
                                             GiaM = GiaVL
 
                                             HPCVt.SetGiaVT(MSVT, GiaVL, GiaM)

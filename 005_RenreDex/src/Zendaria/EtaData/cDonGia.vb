@@ -6,7 +6,7 @@ Namespace Zendaria.EtaData
 ''' The file has the layout of the master table that cTDVT saves: text compressed with
 ''' CompressFuns, tables split by sp_oDataTable (a header, then unit prices, materials, norms),
 ''' rows split by sp_oDataRow; a unit-price or material row is keyed by its field 1, a norm row
-''' is "code:detail". TenDG is the file's name without extension, TenTinh its part before "_".
+''' is "code:detail"; the header is an ElriNia.cInfoTable (Infos). TenDG is the file's name without extension, TenTinh its part before "_".
 ''' </summary>
 Friend Class cDonGia
     Public TenDG As String = ""
@@ -16,6 +16,10 @@ Friend Class cDonGia
     Public DMs As New Hashtable
     Public DGArr() As String
     Public VTArr() As String
+    ''' <summary>The book's header table (wage levels, allowances, regulations, rounding), as named info lines.</summary>
+    Public Infos As New ElriNia.cInfoTable
+    ''' <summary>The file the book was loaded from (Save("") writes it back there).</summary>
+    Public FilePath As String = ""
 
     ''' <summary>Number of unit prices and materials loaded.</summary>
     Public ReadOnly Property Count() As Integer
@@ -35,6 +39,8 @@ Friend Class cDonGia
             If Strs.Length <> 4 Then Return False
             TenDG = System.IO.Path.GetFileNameWithoutExtension(DGEFile)
             TenTinh = Split(TenDG, "_")(0)
+            FilePath = DGEFile
+            Infos = New ElriNia.cInfoTable(Strs(0))
             DGArr = LoadRows(Strs(1), DGs)
             VTArr = LoadRows(Strs(2), VTs)
             For Each Row As String In Split(Strs(3), sp_oDataRow)
