@@ -27,12 +27,12 @@ Module mDMSuaDoiNote
             End If
             '3. InputFile DMSuaDois
             Dim DMSuaDoisB() As Byte = System.IO.File.ReadAllBytes(PathRoot() & "Data\DMSuaDois.edb")
-            DMSuaDoisB = Compression.CompressFuns.DecompressByte(DMSuaDoisB, "ajsdh76t7agshd")
+            DMSuaDoisB = Global.Zendaria.Zendaria.Compression.CompressFuns.DecompressByte(DMSuaDoisB, "ajsdh76t7agshd")
             ' Nothing means the first decompression failed; the file is read again and tried once
             ' more before giving up.
             If DMSuaDoisB Is Nothing Then
                 DMSuaDoisB = System.IO.File.ReadAllBytes(PathRoot() & "Data\DMSuaDois.edb")
-                DMSuaDoisB = Compression.CompressFuns.DecompressByte(DMSuaDoisB, "ajsdh76t7agshd""")
+                DMSuaDoisB = Global.Zendaria.Zendaria.Compression.CompressFuns.DecompressByte(DMSuaDoisB, "ajsdh76t7agshd""")
             End If
             If DMSuaDoisB Is Nothing Then Return False 'Error
             Dim DMSuaDoisTs() As String = Split(System.Text.Encoding.UTF8.GetString(DMSuaDoisB), vbCrLf)
@@ -85,7 +85,7 @@ Module mDMSuaDoiNote
             Next
             '4. Bin
             Dim DMSuaDoisB() As Byte = System.Text.Encoding.UTF8.GetBytes(Data)
-            DMSuaDoisB = Compression.CompressFuns.CompressByte(DMSuaDoisB, "ajsdh76t7agshd")
+            DMSuaDoisB = Global.Zendaria.Zendaria.Compression.CompressFuns.CompressByte(DMSuaDoisB, "ajsdh76t7agshd")
             '5. Save
             System.IO.File.WriteAllBytes(PathRoot() & "Data\DMSuaDois.edb", DMSuaDoisB)
             '6. Free

@@ -519,7 +519,7 @@ nextkey:
             Return ""
         End Try
     End Function
-    Public Function GetVT(ByVal MSVT As String, Optional ByVal KL As Double = 0.0, Optional ByVal TenDG As String = "") As cHP
+    Public Function GetVT(ByVal MSVT As String, ByVal KL As Double, Optional ByVal TenDG As String = "") As cHP
         Try
             If MSVT = "" Then Return Nothing
 

@@ -192,7 +192,11 @@ Partial Friend Class cDonGiaCollection
         Return l
     End Function
 
-    ''' <summary>The material as a cost line of quantity KL (GetVT).</summary>
+    ''' <summary>The material (GetVatTuFromAll); GetHP gives it as a cost line.</summary>
+    Public Function GetVT(ByVal MSVT As String) As ElriNia.cVatTu
+        Return GetVatTuFromAll(MSVT)
+    End Function
+    ''' <summary>The material as a cost line of quantity KL (GetVT(MSVT, KL, TenDG)).</summary>
     Public Function GetHP(ByVal MSVT As String, Optional ByVal KL As Double = 0, Optional ByVal TenDG As String = "") As cHP
         Return GetVT(MSVT, KL, TenDG)
     End Function

@@ -144,7 +144,7 @@ Partial Public Class cTLData
         If OldMSVT = "" OrElse NewMSVT = "" Then Return False
         Dim moi As ElriNia.cHP = Nothing
         Try
-            moi = DGCollection.DGCollect.GetVT(NewMSVT)
+            moi = DGCollection.DGCollect.GetHP(NewMSVT)
         Catch ex As Exception
             moi = Nothing
         End Try
