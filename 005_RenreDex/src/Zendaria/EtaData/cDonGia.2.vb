@@ -2,6 +2,12 @@
 ' lookups and edits over the book's tables (DGs, VTs, DMs) and the values of its header table (Infos).
 Namespace Zendaria.EtaData
 Partial Friend Class cDonGia
+    ''' <summary>Load(DGEFile); a province folder name given as TinhTP (a String) becomes the book's TenTinh.</summary>
+    Public Function Load(ByVal DGEFile As String, ByVal TinhTP As Object) As Boolean
+        If Not Load(DGEFile) Then Return False
+        If TypeOf TinhTP Is String AndAlso CStr(TinhTP) <> "" Then TenTinh = CStr(TinhTP)
+        Return True
+    End Function
     ''' <summary>True when the book lists the material (or labour, machine) code.</summary>
     Public Function ContainsVT(ByVal MSVT As String) As Boolean
         Return MSVT <> "" AndAlso VTs.ContainsKey(MSVT)
