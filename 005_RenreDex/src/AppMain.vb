@@ -5,9 +5,9 @@ Imports RenreDex.Zendaria.EtaData
 Imports RenreDex.Zendaria.ZendariaData
 
 ''' <summary>
-''' The running program's state: the open project (DA) with its works (MyCT) and settlements, the item of work on
-''' screen (CurentHM by HMIndex) and the settlement stage (MyGD by GDIndex), the settings and the drawing defaults
-''' that the grids share. Written from its callers.
+''' The running program's state: the open project (DA) with its works (MyCT, which is also DA.QuyetToans), the item
+''' of work on screen (CurentHM by HMIndex; MyGD is the same item, as the item's sheets name it), the settings and the
+''' drawing defaults that the grids share. Written from its callers.
 ''' </summary>
 Friend Module AppMain
 
@@ -29,8 +29,12 @@ Friend Module AppMain
     Friend DA As New cDuAn
     ''' <summary>Index of the item of work on screen in MyCT.HangMucs.</summary>
     Friend HMIndex As Integer = 0
-    ''' <summary>Index of the settlement stage on screen in DA.QuyetToans.GiaiDoans.</summary>
-    Friend GDIndex As Integer = 0
+    ''' <summary>Index of the item on screen in DA.QuyetToans.GiaiDoans (the works' items): HMIndex.</summary>
+    Friend ReadOnly Property GDIndex As Integer
+        Get
+            Return HMIndex
+        End Get
+    End Property
     Friend StartUpOK As Boolean = False
     ''' <summary>The item editor on screen (quantities, labour, machines, summary tabs); set by the main window.</summary>
     Friend MyHMEditor As Object
@@ -51,11 +55,10 @@ Friend Module AppMain
         End Get
     End Property
 
+    ''' <summary>The item on screen as the item's sheets (GridTLQT, the price sheets, ...) read and write it: CurentHM.</summary>
     Friend ReadOnly Property MyGD As cGiaiDoan
         Get
-            If DA.QuyetToans Is Nothing OrElse DA.QuyetToans.GiaiDoans Is Nothing Then Return Nothing
-            If GDIndex < 0 OrElse GDIndex >= DA.QuyetToans.GiaiDoans.Count Then Return Nothing
-            Return DA.QuyetToans.GiaiDoans(GDIndex)
+            Return CurentHM
         End Get
     End Property
 
@@ -135,6 +138,8 @@ Friend Module AppMain
     Friend ExportExcel_TempFile_Time As String = ""
 
     ' Settings: Settings.ini in the data folder, and the default values of the dialogs.
+    ''' <summary>The program's settings file (PathData\EtaSettings.ess), read at start and written on close.</summary>
+    Friend MySettings As New cEtaSettings
     Friend Settings_ini As New StringHash("")
     Friend InitialDirectorys As New Hashtable
 
@@ -203,17 +208,13 @@ Friend Module AppMain
     End Function
 
     ''' <summary>
-    ''' Builds the materials/labour/machines list (CTVT) of the item on screen and of the stage in work again from their
-    ''' quantities (after norms, prices or quantities changed).
+    ''' Builds the materials/labour/machines list (CTVT) of the item on screen again from its quantities (after norms,
+    ''' prices or quantities changed).
     ''' </summary>
     Friend Sub TaoCTVT()
         If CurentHM IsNot Nothing Then
             CurentHM.CTVT = Nothing
             Dim ct As cCTVT = CurentHM.CTVT
-        End If
-        If MyGD IsNot Nothing AndAlso MyGD IsNot CurentHM Then
-            MyGD.CTVT = Nothing
-            Dim ct As cCTVT = MyGD.CTVT
         End If
     End Sub
 
@@ -296,12 +297,12 @@ Friend Module AppMain
     Friend Const PPTD_GianTiep As String = "GianTiep"
 
     ''' <summary>
-    ''' The estimating method of the stage in work (else the item on screen), read from its cost summary template as
+    ''' The estimating method of the item on screen, read from its cost summary template as
     ''' the template files name it ("... BuGia", "... truc tiep", "... gian tiep"; the kinds cGiaiDoan looks for when it
     ''' opens one): PPTD_BuGia, PPTD_TrucTiep, PPTD_GianTiep, or "" when the template names none.
     ''' </summary>
     Friend Function AutoPhuongPhapTinhDuToan() As String
-        Dim gd As cGiaiDoan = If(MyGD, CType(CurentHM, cGiaiDoan))
+        Dim gd As cGiaiDoan = CurentHM
         If gd Is Nothing Then Return ""
         Dim m As Zendaria.cMauTHKPHM = gd.MauTHKPHM(True)
         If m Is Nothing Then Return ""
@@ -311,5 +312,27 @@ Friend Module AppMain
         If ten.Contains("giantiep") OrElse ten.Contains("gian tiep") Then Return PPTD_GianTiep
         Return ""
     End Function
+
+    ''' <summary>
+    ''' True for a survey work code (the survey norms' codes: "C" and a letter, e.g. CA.01101), whose labour the
+    ''' circulars on labour prices put in group 1.
+    ''' </summary>
+    Friend Function IsMSCVKhaoSat(ByVal MSCV As String) As Boolean
+        If MSCV Is Nothing Then Return False
+        Return MSCV.Trim.ToUpper Like "C[A-Z][.0-9]*"
+    End Function
+
+    ''' <summary>
+    ''' Opens the material dictionary (frmTDVT) on page Tab: 0 materials, 1 labour, 2 machines, 3 fuels. The master
+    ''' table (Zendaria's TDVT) is read from PathData\TDVT.edb on first use.
+    ''' </summary>
+    Friend Sub ShowForms_TDVT(Optional ByVal Tab As Integer = 0)
+        Dim TDVT = Global.Zendaria.AppMain.TDVT
+        If TDVT.VTArr Is Nothing Then TDVT.Load(ZentaLio.PathData() & "TDVT.edb")
+        Using f As New frmTDVT
+            If Tab >= 0 AndAlso Tab < f.TabControl1.TabCount Then f.TabControl1.SelectedIndex = Tab
+            f.ShowDialog()
+        End Using
+    End Sub
 
 End Module

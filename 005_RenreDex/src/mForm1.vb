@@ -5,8 +5,6 @@ Imports System.Windows.Forms
 
 Friend Module mForm1
 
-    ''' <summary>The program's settings file (PathData\EtaSettings.ess), read at start and written on close.</summary>
-    Friend MySettings As New cEtaSettings
     ''' <summary>Set when the main window has begun to close.</summary>
     Friend AppClosing As Boolean = False
     ''' <summary>Minutes between automatic saves; 0 turns them off.</summary>

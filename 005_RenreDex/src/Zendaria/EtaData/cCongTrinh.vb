@@ -29,6 +29,16 @@ Namespace Zendaria.EtaData
             End Set
         End Property
 
+        ''' <summary>The items as the settlement's stages (DA.QuyetToans.GiaiDoans): a new list of the same items on each read.</summary>
+        Friend Overrides Property GiaiDoans() As List(Of cGiaiDoan)
+            Get
+                Return _HangMucs.ConvertAll(Function(hm) CType(hm, cGiaiDoan))
+            End Get
+            Set(ByVal value As List(Of cGiaiDoan))
+                _HangMucs = If(value Is Nothing, New List(Of cHangMuc), value.ConvertAll(Function(gd) CType(gd, cHangMuc)))
+            End Set
+        End Property
+
         Friend Property LoaiCongTrinh() As String
             Get
                 Return Infos("LoaiCongTrinh")

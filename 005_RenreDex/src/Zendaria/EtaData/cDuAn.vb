@@ -5,9 +5,8 @@ Imports RenreDex.Zendaria.ZendariaData
 Namespace Zendaria.EtaData
 
     ''' <summary>
-    ''' The open project (AppMain.DA): the works with their items of work, and the settlement. Stored in one file
-    ''' (ZendariaFileIO) as UTF-8 text: a header, sp_iDuAn, the works (cCongTrinh.ToStr), sp_iDuAn, the
-    ''' settlement's settings.
+    ''' The open project (AppMain.DA): the works with their items of work. Stored in one file (ZendariaFileIO) as UTF-8
+    ''' text: a header, sp_iDuAn, the works (cCongTrinh.ToStr).
     ''' </summary>
     Friend Class cDuAn
         ''' <summary>Key the project files are written under (the maker's key is not known here).</summary>
@@ -15,6 +14,7 @@ Namespace Zendaria.EtaData
         Private Const Header As String = "RenreDex.DA.1"
 
         Friend CongTrinh As cCongTrinh
+        ''' <summary>The works again, as the settlement the item sheets read (settings, rounding; GiaiDoans = the items).</summary>
         Friend QuyetToans As cQuyetToan
         ''' <summary>Path of the project file; "" for a project never saved.</summary>
         Friend FullName As String = ""
@@ -27,21 +27,21 @@ Namespace Zendaria.EtaData
         Friend Sub New()
         End Sub
 
-        ''' <summary>A new project: works with one item of work, an empty settlement.</summary>
+        ''' <summary>A new project: works with one item of work.</summary>
         Friend Sub CreateDefault()
             CongTrinh = New cCongTrinh
             CongTrinh.TenCT = "Công trình"
             Dim hm As New cHangMuc("")
             hm.TenHM = "Hạng mục 1"
             CongTrinh.HangMucs.Add(hm)
-            QuyetToans = New cQuyetToan
+            QuyetToans = CongTrinh
             FullName = ""
             Changed = False
             IsEmptyDA = True
         End Sub
 
         Friend Function ToStr() As String
-            Return Header & sp_iDuAn & CongTrinh.ToStr() & sp_iDuAn & QuyetToans.Infos.ToStrX
+            Return Header & sp_iDuAn & CongTrinh.ToStr()
         End Function
 
         ''' <summary>Saves to FullName, asking for a name when the project has none.</summary>
@@ -89,8 +89,7 @@ Namespace Zendaria.EtaData
                 Dim s() As String = Split(System.Text.Encoding.UTF8.GetString(b), sp_iDuAn)
                 If s.Length < 2 Then Return False
                 CongTrinh = New cCongTrinh(s(1))
-                QuyetToans = New cQuyetToan
-                If s.Length > 2 Then QuyetToans.Infos = New MiraLio.EtaData.StringHash(s(2))
+                QuyetToans = CongTrinh
                 FullName = FileName
                 Changed = False
                 IsEmptyDA = False

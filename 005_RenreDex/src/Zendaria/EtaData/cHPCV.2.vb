@@ -146,5 +146,35 @@ Partial Friend Class cHPCV
             If hp.TenVT.Trim.ToLower.StartsWith("vữa") Then hp.LoaiHP = "V"
         Next
     End Sub
+
+    ''' <summary>
+    ''' Sets the kind columns of the norm items from the list each one is in: main materials LVL "C", extra materials
+    ''' LVL "P" (both LoaiHP "VL", a mortar's "V" kept), labour LoaiHP "NC", machines LoaiHP "M" (as FromMSDM and
+    ''' ToDMs keep them), so the prices and the mortar analysis read the right kind after a norm was changed.
+    ''' </summary>
+    Friend Sub UpdateColHaoPhi()
+        For Each hps As cHP() In New cHP()() {VatLieuCs, VatLieuPs}
+            If hps Is Nothing Then Continue For
+            Dim lvl As String = If(hps Is VatLieuPs, "P", "C")
+            For Each hp As cHP In hps
+                If hp Is Nothing Then Continue For
+                hp.LVL = lvl
+                If hp.LoaiHP <> "V" Then hp.LoaiHP = "VL"
+            Next
+        Next
+        For Each hp As cHP In AllHPs(False, True, False)
+            hp.LoaiHP = "NC"
+        Next
+        For Each hp As cHP In AllHPs(False, False, True)
+            hp.LoaiHP = "M"
+        Next
+    End Sub
+
+    ''' <summary>UpdateColHaoPhi for a file of an older version, which did not mark its mortar items (LoaiHP "V") either.</summary>
+    Friend Sub UpdateColHaoPhiOldFile()
+        UpdateColHaoPhi()
+        RepairLoaiHP_Vua()
+    End Sub
+
 End Class
 End Namespace

@@ -47,11 +47,12 @@ Partial Friend Class cHPCV
     Private _Mays() As cHP
 
     ''' <summary>
-    ''' Default property, so obj(GE) gives this total. It sums the main materials' unit prices for
-    ''' one price kind. Nothing items are skipped and a missing list gives 0. An item that has
-    ''' components and is flagged to show them adds DonGiaTH instead of DonGia.
+    ''' It sums the main materials' unit prices for one price kind (not the default member: a default
+    ''' property needs a required parameter, and the sheets call it without one). Nothing items are skipped and a missing list gives 0. An item that has
+    ''' components and is flagged to show them adds DonGiaTH instead of DonGia. Without GE (here and in
+    ''' TinhGiaVLKC/VLKP/MayKhac) the base prices, GiaGoc, which the quantities sheet's unit prices start from.
     ''' </summary>
-    Default Public ReadOnly Property DGVL(ByVal GE As GiaEnum) As Double
+    Public ReadOnly Property DGVL(Optional ByVal GE As GiaEnum = GiaEnum.GiaGoc) As Double
         Get
             Dim Re As Double = 0
 
@@ -77,7 +78,7 @@ Partial Friend Class cHPCV
     ''' <summary>
     ''' Same rule as DGVL, over the extra materials.
     ''' </summary>
-    Public ReadOnly Property DGVLp(ByVal GE As GiaEnum) As Double
+    Public ReadOnly Property DGVLp(Optional ByVal GE As GiaEnum = GiaEnum.GiaGoc) As Double
         Get
             Dim Re As Double = 0
 
@@ -103,7 +104,7 @@ Partial Friend Class cHPCV
     ''' <summary>
     ''' Same rule as DGVL, over labour.
     ''' </summary>
-    Public ReadOnly Property DGNC(ByVal GE As GiaEnum) As Double
+    Public ReadOnly Property DGNC(Optional ByVal GE As GiaEnum = GiaEnum.GiaGoc) As Double
         Get
             Dim Re As Double = 0
 
@@ -129,7 +130,7 @@ Partial Friend Class cHPCV
     ''' <summary>
     ''' Same rule as DGVL, over machines.
     ''' </summary>
-    Public ReadOnly Property DGM(ByVal GE As GiaEnum) As Double
+    Public ReadOnly Property DGM(Optional ByVal GE As GiaEnum = GiaEnum.GiaGoc) As Double
         Get
             Dim Re As Double = 0
 
@@ -587,7 +588,7 @@ Partial Friend Class cHPCV
     ''' summed as in DGVL. Example: if the others total 250,000, ZV999 gets 2,500. ZV999 is left out
     ''' of its own total, and with no ZV999 nothing changes. Matching is case-insensitive here.
     ''' </summary>
-    Friend Sub TinhGiaVLKC(ByVal GE As GiaEnum)
+    Friend Sub TinhGiaVLKC(Optional ByVal GE As GiaEnum = GiaEnum.GiaGoc)
         Dim dblValue As Double = 0
         Dim iZV999 As Integer = -1
 
@@ -616,7 +617,7 @@ Partial Friend Class cHPCV
     ''' <summary>
     ''' Same rule as TinhGiaVLKC, over the extra materials.
     ''' </summary>
-    Friend Sub TinhGiaVLKP(ByVal GE As GiaEnum)
+    Friend Sub TinhGiaVLKP(Optional ByVal GE As GiaEnum = GiaEnum.GiaGoc)
         Dim dblValue As Double = 0
         Dim iZV999 As Integer = -1
 
@@ -646,7 +647,7 @@ Partial Friend Class cHPCV
     ''' Same rule over machines, with ZM999 as the target, except every item adds DonGia and
     ''' components are not used.
     ''' </summary>
-    Friend Sub TinhGiaMayKhac(ByVal GE As GiaEnum)
+    Friend Sub TinhGiaMayKhac(Optional ByVal GE As GiaEnum = GiaEnum.GiaGoc)
         Dim dblValue As Double = 0
         Dim iZV999 As Integer = -1
 

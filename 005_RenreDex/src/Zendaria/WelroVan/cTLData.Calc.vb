@@ -227,5 +227,56 @@ Partial Public Class cTLData
         If hm IsNot Nothing Then AutoSTT(hm)
     End Sub
 
+    ''' <summary>
+    ''' The value of a formula typed into the sheet ("=3*2,5+M7"): numbers with either decimal mark, cell addresses
+    ''' of this table (A = column 0, row = RowIndex + 1); 0 when it can't be worked out. CalcSheet works it out
+    ''' again with the other cells' formulas.
+    ''' </summary>
+    Friend Function cflasuchc8s(ByVal Formula As String) As Double
+        Try
+            If Formula Is Nothing OrElse Formula.Trim = "" Then Return 0
+            PrepareCalcSheet()
+            Dim f As String = Converts.ToStr(FixFormula(Formula), "")
+            If f = "" Then Return 0
+            Dim o As Object = mMath.EvaluateExpression(f, Cells)
+            Dim s As String = Converts.ToStr(o, "").Replace(",", ".")
+            If Not MiraLio.IsNumber(s) Then Return 0
+            Return Converts.ToDbl(s, 0)
+        Catch ex As Exception
+            Return 0
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Follows the sheet's dimension columns (TenCK, SoCK, Dai, Rong, Cao: 5-10) being shown (Hien) or hidden. Hidden:
+    ''' each detail row (no MSCV) whose quantity comes from its dimensions shows them in its name instead,
+    ''' "name: expression = value" (the name from TenCK), and TenCK keeps name &amp; sp_iCell &amp; "expression = value",
+    ''' the mark by which the sheet tells such a text from a typed one (a name column typed by hand is left). Shown:
+    ''' those rows get their name back in TenCK and an empty name column (their dimensions are on view again).
+    ''' </summary>
+    Friend Sub InitDaiRongCao(ByVal Hien As Boolean)
+        If _Data Is Nothing Then Exit Sub
+        For Each r As DataRow In _Data.Select("MSCV=''", "RowIndex")
+            Dim ck() As String = Split(Converts.ToStr(r("TenCK"), ""), sp_iCell)
+            Dim cv As String = Converts.ToStr(r("TenCV"), "")
+            Dim DaDanhDau As Boolean = ck.Length = 2 AndAlso ck(1) <> "" AndAlso cv.EndsWith(ck(1))
+            If Hien Then
+                If DaDanhDau Then
+                    r("TenCK") = ck(0)
+                    r("TenCV") = ""
+                End If
+            Else
+                ' A name column typed by hand stays as it is.
+                If cv <> "" AndAlso Not DaDanhDau Then Continue For
+                Dim bt As String = ""
+                Dim v As Double = ProductDaiRongCao(r, bt)
+                If v = 0 OrElse bt = "" Then Continue For
+                Dim duoi As String = bt & " = " & Converts.FormatDouble(v, 4, True, False)
+                r("TenCK") = ck(0) & sp_iCell & duoi
+                r("TenCV") = If(ck(0).Trim = "", duoi, ck(0).Trim & ": " & duoi)
+            End If
+        Next
+    End Sub
+
 End Class
 End Namespace

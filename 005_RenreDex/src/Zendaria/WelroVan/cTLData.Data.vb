@@ -228,5 +228,63 @@ Partial Public Class cTLData
         Next
     End Sub
 
+    ''' <summary>
+    ''' Removes rCount rows from RowIndex on; the rows after them move up (the reverse of RowAdd). The group rows'
+    ''' last rows are set again by ResetGroupsLastRow, as after RowAdd.
+    ''' </summary>
+    Friend Sub RowRemove(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1)
+        If _Data Is Nothing OrElse RowIndex < 0 OrElse rCount < 1 Then Exit Sub
+        For Each r As DataRow In _Data.Select("(RowIndex>=" & RowIndex & ")AND(RowIndex<" & (RowIndex + rCount) & ")")
+            _Data.Rows.Remove(r)
+        Next
+        For Each r As DataRow In _Data.Select("RowIndex>=" & (RowIndex + rCount))
+            r("RowIndex") = CInt(r("RowIndex")) - rCount
+        Next
+        _Data.AcceptChanges()
+    End Sub
+
+    ''' <summary>Empties the row at RowIndex: a blank row as RowAdd makes it (coefficients 1), its RowIndex and RowID kept.</summary>
+    Friend Sub RowClear(ByVal RowIndex As Integer)
+        Dim dr As DataRow = DataRow(RowIndex)
+        If dr Is Nothing Then Exit Sub
+        For Each c As DataColumn In _Data.Columns
+            If c.DataType Is GetType(String) Then dr(c) = ""
+        Next
+        dr("HSVL") = "1" : dr("HSNC") = "1" : dr("HSM") = "1"
+        dr("Height") = 0
+    End Sub
+
+    ''' <summary>
+    ''' The formula of a cell (the part after sp_iCell; "" for none). Setting a formula ("=...") stores it with its
+    ''' worked-out value before it ("value" &amp; sp_iCell &amp; "=formula"; a cell in the full Range layout keeps
+    ''' its font and colours); any other text is stored as the cell's value.
+    ''' </summary>
+    Friend Property CellFormula(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As String
+        Get
+            Dim dr As DataRow = DataRow(RowIndex)
+            If dr Is Nothing Then Return ""
+            Return New MiraLio.WelroVan.Range(RowIndex, ColumnIndex, BrameNix.Converts.ToStr(dr(ColumnIndex), "")).Formula
+        End Get
+        Set(ByVal value As String)
+            Dim dr As DataRow = DataRow(RowIndex)
+            If dr Is Nothing Then Exit Property
+            If value Is Nothing OrElse Not value.Trim.StartsWith("=") Then
+                dr(ColumnIndex) = If(value, "")
+                Exit Property
+            End If
+            value = value.Trim
+            Dim v As Double = cflasuchc8s(value)
+            Dim s As String = BrameNix.Converts.ToStr(dr(ColumnIndex), "")
+            If Split(s, sp_iCell).Length >= 8 Then
+                Dim rg As New MiraLio.WelroVan.Range(RowIndex, ColumnIndex, s)
+                rg.Value = v
+                rg.Formula = value
+                dr(ColumnIndex) = rg.ToStrX
+            Else
+                dr(ColumnIndex) = v & sp_iCell & value
+            End If
+        End Set
+    End Property
+
 End Class
 End Namespace

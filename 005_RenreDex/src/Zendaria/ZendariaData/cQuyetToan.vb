@@ -271,7 +271,7 @@ Namespace Zendaria.ZendariaData
         End Property
 
         'Su dung mang Array
-        Friend Property GiaiDoans() As List(Of cGiaiDoan)
+        Friend Overridable Property GiaiDoans() As List(Of cGiaiDoan)
             Get
                 Return _GiaiDoans
             End Get

@@ -50,7 +50,7 @@ Public Class prChietTinhDoc_Chuan
     ''' Row values are laid out as 0, a height from grid row 3, an empty string, then one header
     ''' cell per column from 0 to ColIndex_LoaiHP.
     ''' </summary>
-    Private Sub CreatGroupHeader(ByVal gChietTinh As GridGiaM)
+    Private Sub CreatGroupHeader(ByVal gChietTinh As GridGiaMQT)
         Try
             With gChietTinh
                 Dim HeaderText(.ColIndex_LoaiHP) As String
