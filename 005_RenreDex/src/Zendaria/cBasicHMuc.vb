@@ -13,8 +13,8 @@ Namespace Zendaria
     ''' </summary>
     Public Interface cBasicHMuc
 
-        Function getProperties() As MiraLio.ZendariaData.StringHash
-        Sub setProperties(ByVal sh As MiraLio.ZendariaData.StringHash)
+        Function getProperties() As MiraLio.EtaData.StringHash
+        Sub setProperties(ByVal sh As MiraLio.EtaData.StringHash)
         Property CanPhanTichLai() As Boolean
         Property May_CoBuNguyenGia() As Boolean
         Property May_CoBuGiaNC() As Boolean

@@ -7,7 +7,7 @@ Namespace Zendaria
     ''' prices, amounts and coefficients that the quantities data (cTLData) applies. Kept in CTInfos, which
     ''' cCongTrinh points at its own Infos so that they are saved with the works.
     ''' </summary>
-    <Serializable()> Friend Class cBasicCTrinh
+    <Serializable()> Public Class cBasicCTrinh
         Private _CTInfos As New StringHash("")
         Protected Overridable ReadOnly Property CTInfos() As StringHash
             Get

@@ -88,24 +88,6 @@ Partial Friend Class cHPCV
         End Get
     End Property
 
-    ''' <summary>
-    ''' Replaces code OldMSVT by NewMSVT among the items of LoaiHP (see ListsOf), at most SoLan of them (0: all);
-    ''' the number of items changed.
-    ''' </summary>
-    Friend Function ThayMSVT(ByVal OldMSVT As String, ByVal NewMSVT As String, Optional ByVal LoaiHP As LoaiHPEnum = LoaiHPEnum.All, Optional ByVal SoLan As Integer = 0) As Integer
-        Dim coVL, coNC, coM As Boolean
-        ListsOf(LoaiHP, coVL, coNC, coM)
-        Dim n As Integer = 0
-        For Each hp As cHP In AllHPs(coVL, coNC, coM)
-            If hp.MSVT.Trim.ToUpper = OldMSVT.Trim.ToUpper Then
-                hp.MSVT = NewMSVT
-                n += 1
-                If SoLan > 0 AndAlso n >= SoLan Then Exit For
-            End If
-        Next
-        Return n
-    End Function
-
     ''' <summary>True when a material of the work has no base price (the unit price leaves its cost out).</summary>
     Friend ReadOnly Property CoGiaVTBangKhong() As Boolean
         Get

@@ -570,6 +570,36 @@ Friend Module GridFunctions
         End With
 
     End Function
+    ''' <summary>Selects a cell of the unit price tab (page 4 of the item editor): the breakdown table or the unit price summary.</summary>
+    Private Function _GotoGridCell_DuThau(sheetName As String, cell As String) As Boolean
+        With MyHMEditor
+            .TabControl_Content.SelectedIndex = 4
+            Dim eGrid As Object = Nothing
+            Select Case sheetName.ToLower
+                Case "Chiết tính".ToLower : eGrid = .UDuThau1.GridChietTinh1.BangChietTinh
+                Case "ĐG tổng hợp".ToLower : eGrid = .UDuThau1.GridDGTH1
+            End Select
+            Dim pp As Point = _GetCellRowCol(cell)
+            If eGrid Is Nothing OrElse pp.X < 0 OrElse pp.Y < 0 Then Return False
+            With eGrid
+                .RangeSelected = New Range(pp.X, pp.Y)
+                If ContainsMethodOrProperty(eGrid, "ViewDataRowCount") Then
+                    If .StartRow + .ViewDataRowCount <= pp.X Then
+                        .StartRow = Math.Max(5, pp.X - .ViewDataRowCount + 2)
+                    End If
+                End If
+                .Draw()
+            End With
+            Return True
+        End With
+    End Function
+
+    ''' <summary>True when the object's class has a member (property, method or field) of that name, for the late-bound grids.</summary>
+    Private Function ContainsMethodOrProperty(ByVal o As Object, ByVal Name As String) As Boolean
+        If o Is Nothing Then Return False
+        Return o.GetType.GetMember(Name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic).Length > 0
+    End Function
+
     Private Function _GotoGridCell_THKPHM(sheetName As String, cell As String) As Boolean
 
     End Function

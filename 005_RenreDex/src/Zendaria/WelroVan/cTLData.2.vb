@@ -5,7 +5,7 @@ Imports SpreadsheetGear
 
 Imports MiraLio
 Imports RenreDex.Zendaria.WelroVan
-Imports RenreDex.Zendaria.StringFunctions
+Imports MiraLio.StringFunctions
 Imports BrameNix
 Imports BrameNix.mEnums
 Imports BrameNix.ConstDefinition

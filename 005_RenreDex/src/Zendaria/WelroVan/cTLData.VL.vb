@@ -422,7 +422,7 @@ Namespace Zendaria.WelroVan
                 Dim id As Boolean = False
 
                 Dim hp As New cHPCV(CVDataRow.Item("VTs"))
-                Dim i As cVatTu
+                Dim i As cHP
                 If hp.VatLieuCs IsNot Nothing Then
                     For x As Integer = 0 To hp.VatLieuCs.Length - 1
                         i = hp.VatLieuCs(x)

@@ -526,7 +526,7 @@ Namespace Zendaria.ZendariaData
                 If ReGetFromGrid = True Then
                     _GridData_TienLuong = New StringHash("")
                     Dim g As GridTLQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UTienLuong1.GridTL1
-                    _GridData_TienLuong.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.TLData.Data), "")
+                    _GridData_TienLuong.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.TLData.Data), "")
                     _GridData_TienLuong.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     g = Nothing
                 End If
@@ -544,7 +544,7 @@ Namespace Zendaria.ZendariaData
                 If ReGetFromGrid = True Then
                     _GridData_GiaVL = New StringHash("")
                     Dim g As GridGiaVLQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UVatLieu1.GridGiaVL1
-                    _GridData_GiaVL.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_GiaVL.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_GiaVL.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     ' The material price method is saved with the grid as the enum member name.
                     ' DataClass saves the same value as an integer.
@@ -565,7 +565,7 @@ Namespace Zendaria.ZendariaData
                 If ReGetFromGrid = True Then
                     _GridData_THVL = New StringHash("")
                     Dim g As GridTHVLQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UVatLieu1.GridTHVL1
-                    _GridData_THVL.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_THVL.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THVL.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     ' Whether the quantity detail is shown is kept with the snapshot.
                     _GridData_THVL.Item("HienChiTietKL", "", True) = g.HienChiTietKL.ToString
@@ -595,7 +595,7 @@ Namespace Zendaria.ZendariaData
                     ' first.
                     If g.Sheet IsNot Nothing AndAlso g.Data IsNot Nothing Then
                         _GridData_CuocOto = New StringHash("")
-                        _GridData_CuocOto.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                        _GridData_CuocOto.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                         _GridData_CuocOto.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.Sheet.GetColWidths, ",")
                         'Bắt đầu 04.11.2014 chỉnh sửa ColWidth ngay ở mục .Infos để lưu vào file mdb hiện tại, để khi Upload lên trình chủ sẽ không bị lỗi ngược version
                         If g.Infos IsNot Nothing Then
@@ -633,7 +633,7 @@ Namespace Zendaria.ZendariaData
                     ' its data is missing.
                     If g.Sheet IsNot Nothing AndAlso g.Data IsNot Nothing Then
                         _GridData_CuocSong = New StringHash("")
-                        _GridData_CuocSong.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                        _GridData_CuocSong.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                         _GridData_CuocSong.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.Sheet.GetColWidths, ",")
                         'Bắt đầu 04.11.2014 chỉnh sửa ColWidth ngay ở mục .Infos để lưu vào file mdb hiện tại, để khi Upload lên trình chủ sẽ không bị lỗi ngược version
                         If g.Infos IsNot Nothing Then
@@ -668,7 +668,7 @@ Namespace Zendaria.ZendariaData
                     ' its data is missing.
                     If g.Sheet IsNot Nothing AndAlso g.Data IsNot Nothing Then
                         _GridData_CuocTC = New StringHash("")
-                        _GridData_CuocTC.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                        _GridData_CuocTC.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                         _GridData_CuocTC.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.Sheet.GetColWidths, ",")
                         'Bắt đầu 04.11.2014 chỉnh sửa ColWidth ngay ở mục .Infos để lưu vào file mdb hiện tại, để khi Upload lên trình chủ sẽ không bị lỗi ngược version
                         If g.Infos IsNot Nothing Then
@@ -694,7 +694,7 @@ Namespace Zendaria.ZendariaData
                 If ReGetFromGrid = True Then
                     _GridData_GiaNC = New StringHash("")
                     Dim g As GridGiaNCQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UNhanCong1.GridGiaNC1
-                    _GridData_GiaNC.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_GiaNC.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_GiaNC.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     ' The labour price method is stored as the raw field value.
                     _GridData_GiaNC.Item("CachTinhGiaNC", "", True) = NC_CachTinhGiaNC
@@ -714,7 +714,7 @@ Namespace Zendaria.ZendariaData
                 If ReGetFromGrid = True Then
                     _GridData_THNC = New StringHash("")
                     Dim g As GridTHNC = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UNhanCong1.GridTHNC1
-                    _GridData_THNC.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_THNC.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THNC.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     _GridData_THVL.Item("HienChiTietKL", "", True) = g.HienChiTietKL.ToString
                     g = Nothing
@@ -742,7 +742,7 @@ Namespace Zendaria.ZendariaData
                         t = Nothing
                     Else
                         Dim t As GridTinhGiaNCQT = g.GridTinhGiaNC1
-                        _GridData_TinhGiaNC.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(t.Data), "")
+                        _GridData_TinhGiaNC.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(t.Data), "")
                         _GridData_TinhGiaNC.Item("ColWidths", "", True) = Converts.ArrayInt2Str(t.ColWidths, ",")
                         t = Nothing
                     End If
@@ -762,7 +762,7 @@ Namespace Zendaria.ZendariaData
                 If ReGetFromGrid = True Then
                     _GridData_GiaM = New StringHash("")
                     Dim g As GridGiaMQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UMay1.GridGiaM1
-                    _GridData_GiaM.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_GiaM.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_GiaM.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     g = Nothing
                 End If
@@ -780,7 +780,7 @@ Namespace Zendaria.ZendariaData
                 If ReGetFromGrid = True Then
                     _GridData_THM = New StringHash("")
                     Dim g As GridTHMQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UMay1.GridTHM1
-                    _GridData_THM.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_THM.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THM.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     _GridData_THVL.Item("HienChiTietKL", "", True) = g.HienChiTietKL.ToString
                     g = Nothing
@@ -799,7 +799,7 @@ Namespace Zendaria.ZendariaData
                 If ReGetFromGrid = True Then
                     _GridData_BuGiaCM = New StringHash("")
                     Dim g As GridBGCMQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UMay1.GridBGCM1
-                    _GridData_BuGiaCM.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_BuGiaCM.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_BuGiaCM.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     ' Taken from AppMain.MyGD, the phase open in the editor, not from Me.
                     _GridData_BuGiaCM.Item("CachTinhGiaHTNCLaiMay", "", True) = AppMain.MyGD.CachTinhGiaHTNCLaiMay
@@ -820,7 +820,7 @@ Namespace Zendaria.ZendariaData
                 If ReGetFromGrid = True Then
                     _GridData_TinhGiaM = New StringHash("")
                     Dim g As GridTinhGiaMQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UMay1.GridTinhGiaM1
-                    _GridData_TinhGiaM.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_TinhGiaM.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_TinhGiaM.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     g = Nothing
                 End If
@@ -838,7 +838,7 @@ Namespace Zendaria.ZendariaData
                 If ReGetFromGrid = True Then
                     _GridData_THNL = New StringHash("")
                     Dim g As GridTHNLQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UMay1.GridTHNL1
-                    _GridData_THNL.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_THNL.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THNL.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     g = Nothing
                 End If
@@ -856,7 +856,7 @@ Namespace Zendaria.ZendariaData
                 If ReGetFromGrid = True Then
                     _GridData_THTL = New StringHash("")
                     Dim g As GridTHTLQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UMay1.GridTHTL1
-                    _GridData_THTL.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_THTL.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THTL.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     g = Nothing
                 End If
@@ -876,7 +876,7 @@ Namespace Zendaria.ZendariaData
                     Dim g As GridChietTinhQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UDuThau1.GridChietTinh1
                     ' With no table built, the snapshot stays empty after the reset above.
                     If g.BangChietTinh IsNot Nothing Then
-                        _GridData_ChietTinh.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.BangChietTinh.Data), "")
+                        _GridData_ChietTinh.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.BangChietTinh.Data), "")
                         _GridData_ChietTinh.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.BangChietTinh.ColWidths(), ",")
                         ' The runtime type name of the table is saved alongside its settings.
                         _GridData_ChietTinh.Item("BangChietTinh", "", True) = g.BangChietTinh.GetType.ToString
@@ -901,7 +901,7 @@ Namespace Zendaria.ZendariaData
                 If ReGetFromGrid = True Then
                     _GridData_DGTH = New StringHash("")
                     Dim g As GridDGTH = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UDuThau1.GridDGTH1
-                    _GridData_DGTH.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_DGTH.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_DGTH.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     g = Nothing
                 End If
@@ -919,7 +919,7 @@ Namespace Zendaria.ZendariaData
                 If ReGetFromGrid = True Then
                     _GridData_DGTH99 = New StringHash("")
                     Dim g As GridDGTH99 = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UDuThau1.GridDGTH991
-                    _GridData_DGTH99.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_DGTH99.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_DGTH99.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     g = Nothing
                 End If
@@ -940,7 +940,7 @@ Namespace Zendaria.ZendariaData
                     ' Draw runs before Data is read, so the snapshot holds the table as last
                     ' drawn.
                     g.Draw()
-                    _GridData_QTKLHT.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_QTKLHT.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     If g.MauQTKLHT IsNot Nothing Then
                         ' Template name; "" when no template is chosen.
                         _GridData_QTKLHT.Item("TenMau", "", True) = g.MauQTKLHT
@@ -965,7 +965,7 @@ Namespace Zendaria.ZendariaData
                     _GridData_QTKLPS = New StringHash("")
                     Dim g As GridQTKLPS = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UQTKLPSinh1.GridQTKLPS1
                     g.Draw()
-                    _GridData_QTKLPS.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_QTKLPS.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     If g.MauQTKLPS IsNot Nothing Then
                         _GridData_QTKLPS.Item("TenMau", "", True) = g.MauQTKLPS
                     Else
@@ -990,7 +990,7 @@ Namespace Zendaria.ZendariaData
                     Dim g As GridPTVTQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UPTVT1.GridPTVT1
                     ' FillData runs first, so Data holds freshly filled rows.
                     g.FillData()
-                    _GridData_PTVT.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_PTVT.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_PTVT.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     _GridData_PTVT.Item("TenBangPTVT", "", True) = g.TenBangPTVT
                     g = Nothing
@@ -1009,7 +1009,7 @@ Namespace Zendaria.ZendariaData
                 If ReGetFromGrid = True Then
                     _GridData_THGiaDuThau = New StringHash("")
                     Dim g As GridTHGiaDuThau = FrmQuyetToan.getInstance().UMainContentsQT1.UTHGiaDuThau1.GridTHGiaDuThau1
-                    _GridData_THGiaDuThau.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_THGiaDuThau.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THGiaDuThau.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     ' The print checkboxes are read only when the grid has a parent panel.
                     ' Otherwise these keys are absent from the new snapshot.
@@ -1033,7 +1033,7 @@ Namespace Zendaria.ZendariaData
                 If ReGetFromGrid = True Then
                     _GridData_THCPXD = New StringHash("")
                     Dim g As GridTHCPXD = FrmQuyetToan.getInstance().UMainContentsQT1.UTHCPXD1.GridTHCPXD1
-                    _GridData_THCPXD.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_THCPXD.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THCPXD.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     If g.MyParent IsNot Nothing Then
                         _GridData_THCPXD.Item("CoInQuocHieu", "", True) = Converts.ToStr(g.MyParent.chk_CoInQuocHieu.Checked, "")
@@ -1055,7 +1055,7 @@ Namespace Zendaria.ZendariaData
                 If ReGetFromGrid = True Then
                     _GridData_THCPTB = New StringHash("")
                     Dim g As GridTHCPTB = FrmQuyetToan.getInstance().UMainContentsQT1.UTHCPTB1.GridTHCPTB1
-                    _GridData_THCPTB.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_THCPTB.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THCPTB.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     If g.MyParent IsNot Nothing Then
                         _GridData_THCPTB.Item("CoInQuocHieu", "", True) = Converts.ToStr(g.MyParent.chk_CoInQuocHieu.Checked, "")
@@ -1077,7 +1077,7 @@ Namespace Zendaria.ZendariaData
                 If ReGetFromGrid = True Then
                     _GridData_THKP = New StringHash("")
                     Dim g As GridTHKP = FrmQuyetToan.getInstance().UMainContentsQT1.UTHKP1.GridTHKP1
-                    _GridData_THKP.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.ZendariaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    _GridData_THKP.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THKP.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     ' Here the signature print flag comes from the grid itself.
                     _GridData_THKP.Item("CoInChuKy", "", True) = Converts.ToStr(g.CoInChuKy, "")

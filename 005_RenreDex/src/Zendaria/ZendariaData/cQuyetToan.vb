@@ -1,5 +1,5 @@
 Imports MiraLio.ZendariaData
-Imports MiraLio.ZendariaDataTable.mDataTable
+Imports MiraLio.EtaDataTable.mDataTable
 Imports BrameNix.ConstDefinition
 Imports FenveVia.Compression
 Imports RenreDex.Zendaria.WelroVan

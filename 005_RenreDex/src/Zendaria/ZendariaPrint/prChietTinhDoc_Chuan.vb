@@ -5,7 +5,7 @@ Imports BrameNix
 Imports BrameNix.ConstDefinition
 Imports BrameNix.Converts
 Imports FenveVia.Compression.CompressFuns
-Imports RenreDex.ZendariaMDB.MDBFunctions
+Imports RenreDex.EtaMDB.MDBFunctions
 Namespace Zendaria.ZendariaPrint
 Public Class prChietTinhDoc_Chuan
     Inherits cPrintBase
