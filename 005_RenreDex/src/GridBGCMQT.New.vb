@@ -111,6 +111,14 @@ Partial Public Class GridBGCMQT
                              zRowIndex, zHeight, zLastTime, zMoreInfo}
     End Function
 
+    ''' <summary>The sheet's table (the item keeps a copy of it: cGiaiDoan.GridData_BuGiaCM).</summary>
+    Friend ReadOnly Property Data As DataTable
+        Get
+            Return _Data
+        End Get
+    End Property
+
+
     ''' <summary>The row whose RowIndex is RowIndex, Nothing when there is none.</summary>
     Friend ReadOnly Property DataRow(ByVal RowIndex As Integer) As DataRow
         Get

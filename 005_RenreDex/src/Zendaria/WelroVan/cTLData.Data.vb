@@ -6,7 +6,7 @@ Namespace Zendaria.WelroVan
 ''' the quantities sheet (as GridTL's DataClear lays them out) and RowID. Stored by DataClass as the rows in
 ''' RowIndex order joined by sp_oDataRow, each row's cells joined by sp_iDataRow; New(Str) reads that back.
 ''' </summary>
-Partial Public Class cTLData
+<Serializable()> Partial Public Class cTLData
 
     Private Shared ReadOnly IntColumns() As String = {"RowIndex", "Height", "RowID"}
     Private Shared ReadOnly ColumnNames() As String = {"State", "STT", "MSCV", "TenCV", "DVTinh", "TenCK", "SoCK", "Dai", "Rong", "Cao",

@@ -1,6 +1,7 @@
 Imports System
 Imports System.IO
 Imports BrameNix
+Imports Zendaria.Zendaria.Compression
 
 Namespace Zendaria.ZendariaData.UpdateDonGia
     Module mUpdateDonGia
