@@ -40,4 +40,11 @@ Namespace Zendaria.IO
         Inherits System.IO.MemoryStream
     End Class
 
+    ''' <summary>System.IO.File's Exists under the name the files inside namespace Zendaria write (IO.File.Exists).</summary>
+    Friend NotInheritable Class File
+        Friend Shared Function Exists(ByVal path As String) As Boolean
+            Return System.IO.File.Exists(path)
+        End Function
+    End Class
+
 End Namespace

@@ -11,6 +11,8 @@ Namespace Zendaria.Mays
 ''' rows joined by "\\\". Each row is split by ";", with field 1 the code and field 2 the quantity.
 ''' </summary>
 Module mMays
+    ''' <summary>The comparison Filter is called with below: text, case ignored (VB6's name for CompareMethod.Text).</summary>
+    Private Const vbText As CompareMethod = CompareMethod.Text
 #Region "Văn bản giá ca máy"
     ''' <summary>
     ''' Each entry is key, sp_iDataRow, display name. The code compares keys such as "QD11342015".

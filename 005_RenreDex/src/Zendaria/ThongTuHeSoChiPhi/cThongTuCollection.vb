@@ -95,7 +95,7 @@ Namespace Zendaria.ThongTuHeSoChiPhi
                     dmTile = (nhohon.DinhMucTiLe - lonhon.DinhMucTiLe) / (lonhon.TongMucDauTu - nhohon.TongMucDauTu) * (chiPhiXD - nhohon.TongMucDauTu)
                     dmTile = nhohon.DinhMucTiLe - dmTile
 
-                    Return MiraLio.ZendariaMath.mMath.Round(dmTile, 2)
+                    Return MiraLio.EtaMath.mMath.Round(dmTile, 2)
                 End If
                 ' A cost above the last bound takes the last band's rate.
                 If i = hesoTTs.Count - 1 AndAlso chiPhiXD >= hesoTTs(i).TongMucDauTu Then
