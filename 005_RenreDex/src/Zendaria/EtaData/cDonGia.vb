@@ -1,12 +1,12 @@
 Imports Zendaria.Zendaria.Compression
-Namespace Zendaria.ZendariaData
+Namespace Zendaria.EtaData
 ''' <summary>
 ''' One price-book file (*.dge) of a province, as cDonGiaCollection loads it: unit prices keyed by
 ''' work code (DGs), materials keyed by material code (VTs) and norms keyed by norm code (DMs).
 ''' The file has the layout of the master table that cTDVT saves: text compressed with
 ''' CompressFuns, tables split by sp_oDataTable (a header, then unit prices, materials, norms),
 ''' rows split by sp_oDataRow; a unit-price or material row is keyed by its field 1, a norm row
-''' is "code:detail". TenDG is the file's name without extension, TenTinh its part before "_".
+''' is "code:detail"; the header is an ElriNia.cInfoTable (Infos). TenDG is the file's name without extension, TenTinh its part before "_".
 ''' </summary>
 Friend Class cDonGia
     Public TenDG As String = ""
@@ -16,6 +16,10 @@ Friend Class cDonGia
     Public DMs As New Hashtable
     Public DGArr() As String
     Public VTArr() As String
+    ''' <summary>The book's header table (wage levels, allowances, regulations, rounding), as named info lines.</summary>
+    Public Infos As New ElriNia.cInfoTable
+    ''' <summary>The file the book was loaded from (Save("") writes it back there).</summary>
+    Public FilePath As String = ""
 
     ''' <summary>Number of unit prices and materials loaded.</summary>
     Public ReadOnly Property Count() As Integer
@@ -28,13 +32,15 @@ Friend Class cDonGia
         Try
             DGs.Clear() : VTs.Clear() : DMs.Clear()
             DGArr = Nothing : VTArr = Nothing
-            If IO.File.Exists(DGEFile) = False Then Return False
-            Dim Bytes() As Byte = CompressFuns.DecompressByte(IO.File.ReadAllBytes(DGEFile), AppMain.BasePassword)
+            If System.IO.File.Exists(DGEFile) = False Then Return False
+            Dim Bytes() As Byte = CompressFuns.DecompressByte(System.IO.File.ReadAllBytes(DGEFile), "COMPRESSION_KEY_PLACEHOLDER")
             If Bytes Is Nothing Then Return False
             Dim Strs() As String = Split(System.Text.Encoding.UTF8.GetString(Bytes), sp_oDataTable)
             If Strs.Length <> 4 Then Return False
-            TenDG = IO.Path.GetFileNameWithoutExtension(DGEFile)
+            TenDG = System.IO.Path.GetFileNameWithoutExtension(DGEFile)
             TenTinh = Split(TenDG, "_")(0)
+            FilePath = DGEFile
+            Infos = New ElriNia.cInfoTable(Strs(0))
             DGArr = LoadRows(Strs(1), DGs)
             VTArr = LoadRows(Strs(2), VTs)
             For Each Row As String In Split(Strs(3), sp_oDataRow)
