@@ -1,33 +1,33 @@
-' Written for the build (the first commit names these members of cHP and declares them nowhere): the keys by which
-' the item's sheets tell norm items apart, and Clone.
+' Written for the build: the keys of a cost item that the program (005) reads (cGiaiDoan, cTLData, the material
+' price sheets), fields joined by sp_iDataRow. Key4 is the key of the average prices (cGiaiDoan.gtxgbsfmn), which the
+' price sheets match on "MSVT,TenVT,DVTinh,GiaGoc" (mGiaTBIO.FillGiaTris: the base price rounded to 1 decimal).
+' Key5/Key6 hold IsSame's fields: code, name and unit first (the program splits Key6 into fields and reads code,
+' name, unit from 0..2 and the average price from 5), then the kind and the norm code; no price in Key5, so it keeps
+' one entry for rows that differ only in price. Clone is a deep copy.
 Partial Public Class cHP
-    ''' <summary>
-    ''' Code, name, unit and base price (rounded to 1 decimal) joined by sp_iDataRow: the key of the average-price
-    ''' tables (cGiaiDoan.gtxgbsfmn), matched as mGiaTBIO.FillGiaTris builds the key of "MSVT,TenVT,DVTinh,GiaGoc".
-    ''' </summary>
+    ''' <summary>MSVT, TenVT, DVTinh, GiaGoc rounded to 1 decimal (the key of the average prices, GiaTBs).</summary>
     Public ReadOnly Property Key4() As String
         Get
-            Return MSVT.Trim & ConstDefinition.sp_iDataRow & TenVT.Trim & ConstDefinition.sp_iDataRow & DVTinh.Trim &
-                ConstDefinition.sp_iDataRow & MiraLio.EtaMath.mMath.Round(GiaGoc, 1).ToString
+            Return String.Join(BrameNix.ConstDefinition.sp_iDataRow, New String() {MSVT, TenVT, DVTinh, MiraLio.EtaMath.mMath.Round(GiaGoc, 1).ToString})
         End Get
     End Property
 
-    ''' <summary>Key4 and the kind (LoaiHP): one item of the item's list, whose quantities add up (cTLData.CongHaoPhi).</summary>
+    ''' <summary>MSVT, TenVT, DVTinh, LoaiHP, MSDM: the fields IsSame compares besides prices.</summary>
     Public ReadOnly Property Key5() As String
         Get
-            Return Key4 & ConstDefinition.sp_iDataRow & LoaiHP
+            Return String.Join(BrameNix.ConstDefinition.sp_iDataRow, New String() {MSVT, TenVT, DVTinh, LoaiHP, MSDM})
         End Get
     End Property
 
-    ''' <summary>Key5 and the average price (field 5), the line cGiaiDoan._VTs_FromTLData lists.</summary>
+    ''' <summary>Key5 and the average price (field 5).</summary>
     Public ReadOnly Property Key6() As String
         Get
-            Return Key5 & ConstDefinition.sp_iDataRow & GiaTB.ToString
+            Return Key5 & BrameNix.ConstDefinition.sp_iDataRow & GiaTB
         End Get
     End Property
 
-    ''' <summary>A copy with its own properties and components (through ToStrX).</summary>
+    ''' <summary>A copy with its own properties and children (through ToStrX).</summary>
     Public Function Clone() As cHP
-        Return New cHP(ToStrX)
+        Return New cHP(ToStrX())
     End Function
 End Class

@@ -177,18 +177,18 @@ KO_CHAP_NHAN_COMMA_DOT:
         ' generic evaluation below runs for them.
         Select Case ColumnIndex
             Case 17
-                ttctt619ef(LoaiDGEnum.Vua_PCVua, -1)
+                ttctt619ef(LoaiDGEnum.DGVL, -1)
                 Exit Sub
             Case 18
-                ttctt619ef(LoaiDGEnum.NhanCong, -1)
+                ttctt619ef(LoaiDGEnum.DGNC, -1)
                 Exit Sub
 
             Case 19
-                ttctt619ef(LoaiDGEnum.May, -1)
+                ttctt619ef(LoaiDGEnum.DGM, -1)
                 Exit Sub
 
             Case 20
-                ttctt619ef(LoaiDGEnum.VatLieuPhu, -1)
+                ttctt619ef(LoaiDGEnum.DGVLp, -1)
                 Exit Sub
         End Select
 

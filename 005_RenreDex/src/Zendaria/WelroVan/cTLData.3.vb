@@ -190,20 +190,20 @@ Namespace Zendaria.WelroVan
                     TenCV = TenCV.Replace("PC30", "PC40")
                 End If
 
-                ' Prices are recomputed for current, list and foreign-currency pricing before the
+                ' Prices are recomputed for the site, base and average prices before the
                 ' row is serialized. The name is written only when something changed.
                 If DoiPC Then
-                    HPCV.TinhGiaVLKC(mEnums.GiaEnum.CurrentGia)
-                    HPCV.TinhGiaVLKP(mEnums.GiaEnum.CurrentGia)
-                    HPCV.TinhGiaMayKhac(mEnums.GiaEnum.CurrentGia)
+                    HPCV.TinhGiaVLKC(mEnums.GiaEnum.GiaHT)
+                    HPCV.TinhGiaVLKP(mEnums.GiaEnum.GiaHT)
+                    HPCV.TinhGiaMayKhac(mEnums.GiaEnum.GiaHT)
 
-                    HPCV.TinhGiaVLKC(mEnums.GiaEnum.ListGia)
-                    HPCV.TinhGiaVLKP(mEnums.GiaEnum.ListGia)
-                    HPCV.TinhGiaMayKhac(mEnums.GiaEnum.ListGia)
+                    HPCV.TinhGiaVLKC(mEnums.GiaEnum.GiaGoc)
+                    HPCV.TinhGiaVLKP(mEnums.GiaEnum.GiaGoc)
+                    HPCV.TinhGiaMayKhac(mEnums.GiaEnum.GiaGoc)
 
-                    HPCV.TinhGiaVLKC(mEnums.GiaEnum.NguyenTe)
-                    HPCV.TinhGiaVLKP(mEnums.GiaEnum.NguyenTe)
-                    HPCV.TinhGiaMayKhac(mEnums.GiaEnum.NguyenTe)
+                    HPCV.TinhGiaVLKC(mEnums.GiaEnum.GiaTB)
+                    HPCV.TinhGiaVLKP(mEnums.GiaEnum.GiaTB)
+                    HPCV.TinhGiaMayKhac(mEnums.GiaEnum.GiaTB)
 
                     CVDataRow("VTs") = HPCV.ToStrX
                     CVDataRow("TenCV") = TenCV
@@ -414,14 +414,14 @@ Namespace Zendaria.WelroVan
                         With HPCV
                             ' Norms of every component type are scaled by the inverse factor, then
                             ' prices are recomputed so the stored totals match.
-                            .NhanDinhMucVoiSo(HSQuyDoi, mEnums.LoaiHPEnum.AllLoaiHP, True)
-                            .TinhGiaVLKC(mEnums.GiaEnum.CurrentGia)
-                            .TinhGiaVLKC(mEnums.GiaEnum.ListGia)
-                            .TinhGiaVLKC(mEnums.GiaEnum.NguyenTe)
+                            .NhanDinhMucVoiSo(HSQuyDoi, mEnums.LoaiHPEnum.All, True)
+                            .TinhGiaVLKC(mEnums.GiaEnum.GiaHT)
+                            .TinhGiaVLKC(mEnums.GiaEnum.GiaGoc)
+                            .TinhGiaVLKC(mEnums.GiaEnum.GiaTB)
 
-                            .TinhGiaMayKhac(mEnums.GiaEnum.CurrentGia)
-                            .TinhGiaMayKhac(mEnums.GiaEnum.ListGia)
-                            .TinhGiaMayKhac(mEnums.GiaEnum.NguyenTe)
+                            .TinhGiaMayKhac(mEnums.GiaEnum.GiaHT)
+                            .TinhGiaMayKhac(mEnums.GiaEnum.GiaGoc)
+                            .TinhGiaMayKhac(mEnums.GiaEnum.GiaTB)
                             CVDR("VTs") = .ToStrX
                         End With
                     End If

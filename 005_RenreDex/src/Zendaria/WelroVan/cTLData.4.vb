@@ -71,14 +71,14 @@ Partial Class cTLData
 
         ' Prices of the "other" lines are recomputed after merging, for all three price kinds.
         HPCV.TinhGiaVLKC(GiaEnum.GiaGoc)
-        HPCV.TinhGiaVLKC(GiaEnum.GiaDuToan)
-        HPCV.TinhGiaVLKC(GiaEnum.GiaThanhToan)
+        HPCV.TinhGiaVLKC(GiaEnum.GiaTB)
+        HPCV.TinhGiaVLKC(GiaEnum.GiaHT)
         HPCV.TinhGiaVLKP(GiaEnum.GiaGoc)
-        HPCV.TinhGiaVLKP(GiaEnum.GiaDuToan)
-        HPCV.TinhGiaVLKP(GiaEnum.GiaThanhToan)
+        HPCV.TinhGiaVLKP(GiaEnum.GiaTB)
+        HPCV.TinhGiaVLKP(GiaEnum.GiaHT)
         HPCV.TinhGiaMayKhac(GiaEnum.GiaGoc)
-        HPCV.TinhGiaMayKhac(GiaEnum.GiaDuToan)
-        HPCV.TinhGiaMayKhac(GiaEnum.GiaThanhToan)
+        HPCV.TinhGiaMayKhac(GiaEnum.GiaTB)
+        HPCV.TinhGiaMayKhac(GiaEnum.GiaHT)
         Return HPCV
 
     End Function

@@ -103,11 +103,11 @@ Namespace Zendaria.WelroVan
 
 
                         Select Case GE
-                            Case GiaEnum.VatLieuGoc
+                            Case GiaEnum.GiaGoc
                                 .Item(28) = gia
-                            Case GiaEnum.GiaThanhTinh
+                            Case GiaEnum.GiaTB
                                 .Item(29) = gia
-                            Case GiaEnum.GiaTuChon
+                            Case GiaEnum.GiaHT
                                 .Item(30) = gia
                         End Select
 
@@ -186,7 +186,7 @@ Namespace Zendaria.WelroVan
                         HSNC = Converts.ToDbl(.Item("HSNC"), 0)
                         HSMay = Converts.ToDbl(.Item("HSM"), 0)
 
-                        If GE = GiaEnum.VatLieuGoc Then
+                        If GE = GiaEnum.GiaGoc Then
                             DGVL = hpCV.DGVL(GE)
                             DGVLc = hpCV.DGVLp(GE)
                             DGNC = hpCV.DGNC(GE)
@@ -221,11 +221,11 @@ Namespace Zendaria.WelroVan
                         hpCV = Nothing
 
                         Select Case GE
-                            Case GiaEnum.VatLieuGoc
+                            Case GiaEnum.GiaGoc
                                 .Item(28) = gia
-                            Case GiaEnum.GiaThanhTinh
+                            Case GiaEnum.GiaTB
                                 .Item(29) = gia
-                            Case GiaEnum.GiaTuChon
+                            Case GiaEnum.GiaHT
                                 .Item(30) = gia
                         End Select
 
@@ -373,7 +373,7 @@ Namespace Zendaria.WelroVan
             If frm.ShowDialog <> Windows.Forms.DialogResult.OK Then Return False
 
             ' When neither option is checked, CoDinh applies, and every material is switched.
-            Dim nv As NhomVuaEnum = NhomVuaEnum.CoDinh
+            Dim nv As NhomVuaEnum = NhomVuaEnum.All
             If frm.opt_VuaXayTrat.Checked Then
                 nv = NhomVuaEnum.XayTrat
             ElseIf frm.opt_VuaBeTong.Checked Then
@@ -392,7 +392,7 @@ Namespace Zendaria.WelroVan
         ''' </summary>
         Friend Function PhanTichVua(ByVal FromRowIndex As Integer, ByVal ToRowIndex As Integer, _
                                     Optional ByVal PhanTich As Boolean = True, _
-                                    Optional ByVal NhomVua As NhomVuaEnum = NhomVuaEnum.CoDinh) As Boolean
+                                    Optional ByVal NhomVua As NhomVuaEnum = NhomVuaEnum.All) As Boolean
             Try
                 Dim CVDatas As DataRow() = Me._Data.Select("(RowIndex>=" & FromRowIndex & ")" & _
                     "AND(RowIndex<=" & ToRowIndex & ")" & _
@@ -415,7 +415,7 @@ Namespace Zendaria.WelroVan
         ''' XayTrat picks only codes starting with "B", BeTong only "C", and CoDinh every material.
         ''' </summary>
         Friend Function PhanTichVua(ByVal CVDataRow As DataRow, Optional ByVal PhanTich As Boolean = True, _
-                                    Optional ByVal NhomVua As NhomVuaEnum = NhomVuaEnum.CoDinh) As Boolean
+                                    Optional ByVal NhomVua As NhomVuaEnum = NhomVuaEnum.All) As Boolean
             Try
                 If CVDataRow Is Nothing Then Return False
 
@@ -438,7 +438,7 @@ Namespace Zendaria.WelroVan
                                     id = i.MSVT.StartsWith("C")
                                 End If
 
-                            Case NhomVuaEnum.CoDinh
+                            Case NhomVuaEnum.All
                                 id = True
                         End Select
 
@@ -462,7 +462,7 @@ Namespace Zendaria.WelroVan
                                     id = i.MSVT.StartsWith("C")
                                 End If
 
-                            Case NhomVuaEnum.CoDinh
+                            Case NhomVuaEnum.All
                                 id = True
                         End Select
 
@@ -479,7 +479,7 @@ Namespace Zendaria.WelroVan
             End Try
         End Function
         Friend Function PhanTichVua(ByVal AnyRowIndex As Integer, Optional ByVal PhanTich As Boolean = True, _
-                                    Optional ByVal NhomVua As NhomVuaEnum = NhomVuaEnum.CoDinh) As Boolean
+                                    Optional ByVal NhomVua As NhomVuaEnum = NhomVuaEnum.All) As Boolean
             ' A Nothing row from GetPrevCV makes the call return False.
             Return PhanTichVua(Me.GetPrevCV(AnyRowIndex), PhanTich, NhomVua)
         End Function

@@ -281,7 +281,7 @@ Partial Public Class cTLData
         Next
         If CoChon = False Then Return False
 
-        Return TinhLaiDG_All(ctrinh, mEnums.GiaEnum.AllGiaAll,
+        Return TinhLaiDG_All(ctrinh, mEnums.GiaEnum.GiaGoc,
                              Converts.ToBool(Strs(0), False),
                              Converts.ToBool(Strs(1), False),
                              Converts.ToBool(Strs(2), False),

@@ -109,7 +109,7 @@ Namespace Zendaria.ZendariaData
                     Return _PCKhuVuc
                 Else
                     Try
-                        Return DGCollection.DGCollect("").PhuCap(PhuCapNCEnum.KhuVuc, 0)
+                        Return DGCollection.DGCollect("").PhuCap(PhuCapNCEnum.xPCKhuVuc, 0)
                     Catch ex As Exception
                         mEEr.Report(ex, "PCKhuVuc", "", Nothing)
                         Return 0
@@ -127,7 +127,7 @@ Namespace Zendaria.ZendariaData
                     Return _PCLuuDong
                 Else
                     Try
-                        Return DGCollection.DGCollect("").PhuCap(PhuCapNCEnum.LuuDong, 0)
+                        Return DGCollection.DGCollect("").PhuCap(PhuCapNCEnum.xPCLuuDong, 0)
                     Catch ex As Exception
                         mEEr.Report(ex, "PCLuuDong", "", Nothing)
                         Return 0
@@ -145,7 +145,7 @@ Namespace Zendaria.ZendariaData
                     Return _TrachNhiem
                 Else
                     Try
-                        Return DGCollection.DGCollect("").PhuCap(PhuCapNCEnum.TrachNhiem, 0)
+                        Return DGCollection.DGCollect("").PhuCap(PhuCapNCEnum.xPCTrachNhiem, 0)
                     Catch ex As Exception
                         mEEr.Report(ex, "TrachNhiem", "", Nothing)
                         Return 0
@@ -163,7 +163,7 @@ Namespace Zendaria.ZendariaData
                     Return _PCDocHai
                 Else
                     Try
-                        Return DGCollection.DGCollect("").PhuCap(PhuCapNCEnum.DocHai, 0)
+                        Return DGCollection.DGCollect("").PhuCap(PhuCapNCEnum.xPCDocHai, 0)
                     Catch ex As Exception
                         mEEr.Report(ex, "PCDocHai", "", Nothing)
                         Return 0
@@ -181,7 +181,7 @@ Namespace Zendaria.ZendariaData
                     Return _LuongPhu
                 Else
                     Try
-                        Return DGCollection.DGCollect("").PhuCap(PhuCapNCEnum.LuongPhu, 0)
+                        Return DGCollection.DGCollect("").PhuCap(PhuCapNCEnum.yLuongPhu, 0)
                     Catch ex As Exception
                         mEEr.Report(ex, "_LuongPhu", "", Nothing)
                         Return 0
@@ -199,7 +199,7 @@ Namespace Zendaria.ZendariaData
                     Return _PCKhoanTT
                 Else
                     Try
-                        Return DGCollection.DGCollect("").PhuCap(PhuCapNCEnum.KhoanTrucTiep, 0)
+                        Return DGCollection.DGCollect("").PhuCap(PhuCapNCEnum.yPCKhoanTT, 0)
                     Catch ex As Exception
                         mEEr.Report(ex, "_KhoanTrucTiep", "", Nothing)
                         Return 0
@@ -217,7 +217,7 @@ Namespace Zendaria.ZendariaData
                     Return _PCKoOnDinhSX
                 Else
                     Try
-                        Return DGCollection.DGCollect("").PhuCap(PhuCapNCEnum.KhongOnDinhSX, 0)
+                        Return DGCollection.DGCollect("").PhuCap(PhuCapNCEnum.yPCKoOnDinhSX, 0)
                     Catch ex As Exception
                         mEEr.Report(ex, "KhongOnDinhSX", "", Nothing)
                         Return 0
@@ -235,7 +235,7 @@ Namespace Zendaria.ZendariaData
                     Return _PCThuHut
                 Else
                     Try
-                        Return DGCollection.DGCollect("").PhuCap(PhuCapNCEnum.ThuHut, 0)
+                        Return DGCollection.DGCollect("").PhuCap(PhuCapNCEnum.yPCThuHut, 0)
                     Catch ex As Exception
                         mEEr.Report(ex, "_PCThuHut", "", Nothing)
                         Return 0

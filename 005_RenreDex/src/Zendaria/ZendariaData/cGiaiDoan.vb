@@ -1433,9 +1433,9 @@ Namespace Zendaria.ZendariaData
                     Select Case NC_CachTinhGiaNC
                         Case CachTinhGiaNCEnum.NhapTay
                             g.opt_NhapTay.Checked = True
-                        Case CachTinhGiaNCEnum.NhanHeSoVaCongCuoc
+                        Case CachTinhGiaNCEnum.NhanHeSo
                             g.opt_NhanHeSo.Checked = True
-                        Case CachTinhGiaNCEnum.TrucTiep
+                        Case CachTinhGiaNCEnum.TinhTrucTiep
                             g.opt_TrucTiep.Checked = True
                     End Select
                     g = Nothing
@@ -1450,11 +1450,11 @@ Namespace Zendaria.ZendariaData
                     Select Case May_CachTinhGiaMay
                         Case CachTinhGiaMayEnum.NhapTay
                             g.opt_NhapTay.Checked = True
-                        Case CachTinhGiaMayEnum.BuGia
+                        Case CachTinhGiaMayEnum.TinhTheoBuGia
                             g.opt_BuGia.Checked = True
-                        Case CachTinhGiaMayEnum.TrucTiep
+                        Case CachTinhGiaMayEnum.TinhTrucTiepTuNguyenGia
                             g.opt_TrucTiep.Checked = True
-                        Case CachTinhGiaMayEnum.NhanHeSoVaoNguyenGia
+                        Case CachTinhGiaMayEnum.NhanHeSo
                             g.opt_NhanHeSo.Checked = True
                         Case CachTinhGiaMayEnum.NhanHeSoVaBuGia
                             g.opt_NhanHeSoVaBuGia.Checked = True
@@ -1834,7 +1834,7 @@ Namespace Zendaria.ZendariaData
             End Set
         End Property
 
-        Dim _ChietTinh_GiaVTTheo As GiaEnum = GiaEnum.GiaHienTruong
+        Dim _ChietTinh_GiaVTTheo As GiaEnum = GiaEnum.GiaHT
 
         Dim _ChietTinh_HienMSVT As Boolean = False
 

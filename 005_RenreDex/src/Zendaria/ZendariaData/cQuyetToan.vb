@@ -371,7 +371,7 @@ Namespace Zendaria.ZendariaData
         Private Sub Clear()
             Infos.Clear()
             _GiaiDoans = Nothing
-            Infos.Add("LoaiThietKe", BrameNix.mEnums.LoaiThietKeEnum.LoaiThietKe_MauSo1)
+            Infos.Add("LoaiThietKe", BrameNix.mEnums.LoaiThietKeEnum.TK_1Buoc)
         End Sub
 
         Friend Sub New()
