@@ -327,10 +327,9 @@ Friend Module AppMain
 
     ''' <summary>
     ''' Opens the material dictionary (frmTDVT) on page Tab: 0 materials, 1 labour, 2 machines, 3 fuels. The master
-    ''' table (Zendaria's TDVT) is read from PathData\TDVT.edb on first use.
+    ''' table (TDVT) is read from PathData\TDVT.edb on first use.
     ''' </summary>
     Friend Sub ShowForms_TDVT(Optional ByVal Tab As Integer = 0)
-        Dim TDVT = Global.Zendaria.AppMain.TDVT
         If TDVT.VTArr Is Nothing Then TDVT.Load(ZentaLio.PathData() & "TDVT.edb")
         Using f As New frmTDVT
             If Tab >= 0 AndAlso Tab < f.TabControl1.TabCount Then f.TabControl1.SelectedIndex = Tab

@@ -1,5 +1,5 @@
 ' Written for the build (the first commit opens it through AppMain.ShowForms_TDVT and declares it nowhere): the
-' material dictionary, in its plainest working form. One page per kind of the master table (Zendaria's TDVT):
+' material dictionary, in its plainest working form. One page per kind of the master table (AppMain.TDVT):
 ' materials (VL), labour (NC), machines (M), fuels (NL); each lists code, name, unit and base price, and a name,
 ' unit or price typed in goes to the table (TDVT.VT_Update), which is saved when the window closes.
 Imports System.Windows.Forms
@@ -37,7 +37,7 @@ Friend Class frmTDVT
     ''' <summary>Fills the pages from the master table.</summary>
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         MyBase.OnLoad(e)
-        Dim TDVT = Global.Zendaria.AppMain.TDVT
+        Dim TDVT = AppMain.TDVT
         For i As Integer = 0 To Loais.Length - 1
             Dim g As DataGridView = CType(TabControl1.TabPages(i).Controls(0), DataGridView)
             g.Rows.Clear()
@@ -56,13 +56,13 @@ Friend Class frmTDVT
         If e.RowIndex < 0 OrElse e.ColumnIndex < 1 Then Exit Sub
         Dim msvt As String = BrameNix.Converts.ToStr(g.Rows(e.RowIndex).Cells(0).Value, "")
         Dim v As Object = g.Rows(e.RowIndex).Cells(e.ColumnIndex).Value
-        If Global.Zendaria.AppMain.TDVT.VT_Update(msvt, Cots(e.ColumnIndex), BrameNix.Converts.ToStr(v, "")) Then Changed = True
+        If AppMain.TDVT.VT_Update(msvt, Cots(e.ColumnIndex), BrameNix.Converts.ToStr(v, "")) Then Changed = True
     End Sub
 
     Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
         If Changed Then
-            Global.Zendaria.AppMain.TDVT.VTs2VTArr()
-            Global.Zendaria.AppMain.TDVT.Save()
+            AppMain.TDVT.VTs2VTArr()
+            AppMain.TDVT.Save()
         End If
         MyBase.OnFormClosed(e)
     End Sub
