@@ -735,7 +735,7 @@ KO_CHAP_NHAN_COMMA_DOT:
     End Function
 
     Public Function TraLaiDM(ByVal FromRowIndex As Integer, ByVal ToRowIndex As Integer,
-                             Optional ByVal PC As PCVuaEnum = PCVuaEnum.TheoMacDinh,
+                             Optional ByVal PC As PCVuaEnum = PCVuaEnum.Complex,
                              Optional ByVal GiaTBs As Hashtable = Nothing) As Boolean
         Try
             Dim drs() As DataRow _
@@ -767,7 +767,7 @@ KO_CHAP_NHAN_COMMA_DOT:
         End Try
     End Function
 
-    Public Function TraLaiDM_All(Optional ByVal PC As PCVuaEnum = PCVuaEnum.TheoMacDinh,
+    Public Function TraLaiDM_All(Optional ByVal PC As PCVuaEnum = PCVuaEnum.Complex,
                                  Optional ByVal GiaTBs As Hashtable = Nothing) As Boolean
         Return TraLaiDM(0, LastRowIndex, PC, GiaTBs)
     End Function
