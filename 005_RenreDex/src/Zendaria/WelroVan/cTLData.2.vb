@@ -5,7 +5,7 @@ Imports SpreadsheetGear
 
 Imports MiraLio
 Imports RenreDex.Zendaria.WelroVan
-Imports RenreDex.Zendaria.StringFunctions
+Imports MiraLio.StringFunctions
 Imports BrameNix
 Imports BrameNix.mEnums
 Imports BrameNix.ConstDefinition
@@ -177,18 +177,18 @@ KO_CHAP_NHAN_COMMA_DOT:
         ' generic evaluation below runs for them.
         Select Case ColumnIndex
             Case 17
-                ttctt619ef(LoaiDGEnum.Vua_PCVua, -1)
+                ttctt619ef(LoaiDGEnum.DGVL, -1)
                 Exit Sub
             Case 18
-                ttctt619ef(LoaiDGEnum.NhanCong, -1)
+                ttctt619ef(LoaiDGEnum.DGNC, -1)
                 Exit Sub
 
             Case 19
-                ttctt619ef(LoaiDGEnum.May, -1)
+                ttctt619ef(LoaiDGEnum.DGM, -1)
                 Exit Sub
 
             Case 20
-                ttctt619ef(LoaiDGEnum.VatLieuPhu, -1)
+                ttctt619ef(LoaiDGEnum.DGVLp, -1)
                 Exit Sub
         End Select
 
@@ -735,7 +735,7 @@ KO_CHAP_NHAN_COMMA_DOT:
     End Function
 
     Public Function TraLaiDM(ByVal FromRowIndex As Integer, ByVal ToRowIndex As Integer,
-                             Optional ByVal PC As PCVuaEnum = PCVuaEnum.TheoMacDinh,
+                             Optional ByVal PC As PCVuaEnum = PCVuaEnum.Complex,
                              Optional ByVal GiaTBs As Hashtable = Nothing) As Boolean
         Try
             Dim drs() As DataRow _
@@ -767,7 +767,7 @@ KO_CHAP_NHAN_COMMA_DOT:
         End Try
     End Function
 
-    Public Function TraLaiDM_All(Optional ByVal PC As PCVuaEnum = PCVuaEnum.TheoMacDinh,
+    Public Function TraLaiDM_All(Optional ByVal PC As PCVuaEnum = PCVuaEnum.Complex,
                                  Optional ByVal GiaTBs As Hashtable = Nothing) As Boolean
         Return TraLaiDM(0, LastRowIndex, PC, GiaTBs)
     End Function
