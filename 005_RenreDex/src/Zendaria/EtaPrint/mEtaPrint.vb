@@ -29,7 +29,7 @@ Friend Module mEtaPrint
         Try
             Dim Ppv As New frmPrintPreview
             PrintSettings.Landscape = True
-            Ppv.prPage = New prTienLuong(Form1.UMainContents1.UHMEditor1.UTienLuong1.GridTL1.Data)
+            Ppv.prPage = New prTienLuong(Form1.UMainContents1.UHMEditor1.UTienLuong1.GridTL1.TLData.Data)
             Ppv.WindowState = FormWindowState.Minimized
             Ppv.Show()
             Ppv.Close()
@@ -44,7 +44,7 @@ Friend Module mEtaPrint
             Dim ppv As New frmPrintPreview
             ' Landscape is forced on every preview, overriding any earlier setting.
             PrintSettings.Landscape = True
-            ppv.prPage = New prTienLuong(Form1.UMainContents1.UHMEditor1.UTienLuong1.GridTL1.Data)
+            ppv.prPage = New prTienLuong(Form1.UMainContents1.UHMEditor1.UTienLuong1.GridTL1.TLData.Data)
             If Not ppv.prPage Is Nothing Then
                 ' Keeps the settings' page count in step with the document just built.
                 PrintSettings.PageCount = ppv.prPage.PageCount

@@ -44,8 +44,8 @@ Public Class prMay_THTL
         Else
             ' The stored Data string is decompressed before it is parsed into a table, and
             ' ColWidths is stored as an integer list.
-            Data = RenreDex.EtaMDB.MDBFunctions.Str2DataTable(CompressFuns.DeCompressString(iSH("Data")))
-            ColWidths = RenreDex.BrameNix.Converts.Str2IntArray(iSH("ColWidths"))
+            Data = RenreDex.EtaMDB.MDBFunctions.Str2DataTable(Global.FenveVia.Compression.CompressFuns.DeCompressString(iSH("Data")))
+            ColWidths = BrameNix.Converts.Str2IntArray(iSH("ColWidths"))
         End If
 
         ' Heading text, row heights, header height and every ColIndex_* are read from this grid,

@@ -5,7 +5,7 @@ Imports System.Drawing.Drawing2D
 Namespace Zendaria.ZendariaPrint
 Public Class prTienLuong
     Inherits cPrintBase
-    Private gTL As GridTL
+    Private gTL As GridTLQT
     Private BreakIndexs As Integer()
 
     ''' <summary>
