@@ -160,9 +160,9 @@ Public Class prTienLuong
     ''' Recomputes the column widths and splits the data rows into pages, storing each page's first
     ''' RowIndex in BreakIndexs. Data rows are those with RowIndex 5 or more and Height not
     ''' negative. Returns the page count, or 0 on failure. The drawing happens on a scratch bitmap
-    ''' and only serves to measure.
+    ''' and only serves to measure. The widths are recomputed whatever the preview passes as ReAutoCelWidth.
     ''' </summary>
-    Public Function PagesBreak() As Integer
+    Public Overrides Function PagesBreak(Optional ByVal ReAutoCelWidth As Boolean = True) As Integer
         Try
             BreakIndexs = Nothing
             '-----------------------------------------
@@ -1508,7 +1508,7 @@ SkipThanhTienXX:
     Private Sub PrintDoc_EndPrint(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs) Handles PrintDoc.EndPrint
     End Sub
 #End Region
-    Public Function PreView(Optional ByVal iPageIndex As Integer = -1) As Bitmap
+    Public Overrides Function PreView(Optional ByVal iPageIndex As Integer = -1) As Bitmap
         Try
             Dim _PageIndex As Integer
             ' -1 means the page currently held in PageIndex.
@@ -1535,7 +1535,7 @@ SkipThanhTienXX:
     ''' Works out the page range from PrintSettings as indexes into BreakIndexs, then prints pages
     ''' PrintingPageIndex to PrintingToPage through PrintDoc.
     ''' </summary>
-    Public Function Print() As Boolean
+    Public Overrides Function Print() As Boolean
         Dim vFromPage As Integer
         Dim vToPage As Integer
 
