@@ -29,11 +29,14 @@ Friend Module AppMain
     Friend DA As New cDuAn
     ''' <summary>Index of the item of work on screen in MyCT.HangMucs.</summary>
     Friend HMIndex As Integer = 0
-    ''' <summary>Index of the item on screen in DA.QuyetToans.GiaiDoans (the works' items): HMIndex.</summary>
-    Friend ReadOnly Property GDIndex As Integer
+    ''' <summary>Index of the item on screen in DA.QuyetToans.GiaiDoans (the works' items): HMIndex itself.</summary>
+    Friend Property GDIndex As Integer
         Get
             Return HMIndex
         End Get
+        Set(ByVal value As Integer)
+            HMIndex = value
+        End Set
     End Property
     Friend StartUpOK As Boolean = False
     ''' <summary>The item editor on screen (quantities, labour, machines, summary tabs); set by the main window.</summary>
@@ -55,10 +58,15 @@ Friend Module AppMain
         End Get
     End Property
 
-    ''' <summary>The item on screen as the item's sheets (GridTLQT, the price sheets, ...) read and write it: CurentHM.</summary>
+    ''' <summary>
+    ''' The item on screen as the item's sheets (GridTLQT, the price sheets, ...) read and write it: stage GDIndex of
+    ''' DA.QuyetToans, which are the works' items (CurentHM) unless stages were given to it.
+    ''' </summary>
     Friend ReadOnly Property MyGD As cGiaiDoan
         Get
-            Return CurentHM
+            If DA.QuyetToans Is Nothing OrElse DA.QuyetToans.GiaiDoans Is Nothing Then Return Nothing
+            If GDIndex < 0 OrElse GDIndex >= DA.QuyetToans.GiaiDoans.Count Then Return Nothing
+            Return DA.QuyetToans.GiaiDoans(GDIndex)
         End Get
     End Property
 
@@ -208,13 +216,17 @@ Friend Module AppMain
     End Function
 
     ''' <summary>
-    ''' Builds the materials/labour/machines list (CTVT) of the item on screen again from its quantities (after norms,
-    ''' prices or quantities changed).
+    ''' Builds the materials/labour/machines list (CTVT) of the item on screen (and of MyGD when stages were given
+    ''' to the settlement) again from its quantities (after norms, prices or quantities changed).
     ''' </summary>
     Friend Sub TaoCTVT()
         If CurentHM IsNot Nothing Then
             CurentHM.CTVT = Nothing
             Dim ct As cCTVT = CurentHM.CTVT
+        End If
+        If MyGD IsNot Nothing AndAlso MyGD IsNot CurentHM Then
+            MyGD.CTVT = Nothing
+            Dim ct As cCTVT = MyGD.CTVT
         End If
     End Sub
 
@@ -300,12 +312,12 @@ Friend Module AppMain
     Friend Const PPTD_GianTiep As String = "GianTiep"
 
     ''' <summary>
-    ''' The estimating method of the item on screen, read from its cost summary template as
+    ''' The estimating method of the item on screen (MyGD, else CurentHM), read from its cost summary template as
     ''' the template files name it ("... BuGia", "... truc tiep", "... gian tiep"; the kinds cGiaiDoan looks for when it
     ''' opens one): PPTD_BuGia, PPTD_TrucTiep, PPTD_GianTiep, or "" when the template names none.
     ''' </summary>
     Friend Function AutoPhuongPhapTinhDuToan() As String
-        Dim gd As cGiaiDoan = CurentHM
+        Dim gd As cGiaiDoan = If(MyGD, CType(CurentHM, cGiaiDoan))
         If gd Is Nothing Then Return ""
         Dim m As Zendaria.cMauTHKPHM = gd.MauTHKPHM(True)
         If m Is Nothing Then Return ""

@@ -29,13 +29,17 @@ Namespace Zendaria.EtaData
             End Set
         End Property
 
-        ''' <summary>The items as the settlement's stages (DA.QuyetToans.GiaiDoans): a new list of the same items on each read.</summary>
+        ''' <summary>
+        ''' The settlement's stages (DA.QuyetToans.GiaiDoans): the items (a new list of the same items on each read),
+        ''' unless a list of stages was set.
+        ''' </summary>
         Friend Overrides Property GiaiDoans() As List(Of cGiaiDoan)
             Get
+                If MyBase.GiaiDoans IsNot Nothing Then Return MyBase.GiaiDoans
                 Return _HangMucs.ConvertAll(Function(hm) CType(hm, cGiaiDoan))
             End Get
             Set(ByVal value As List(Of cGiaiDoan))
-                _HangMucs = If(value Is Nothing, New List(Of cHangMuc), value.ConvertAll(Function(gd) CType(gd, cHangMuc)))
+                MyBase.GiaiDoans = value
             End Set
         End Property
 
