@@ -354,10 +354,9 @@ Public Class cPrintBase
         Get
             Dim V As Integer = mZendariaPrint.PrintSettings.LeftMargin
             For i As Integer = 0 To col - 1
-                ' V is an Integer, so the total is rounded after every column and the rounding
-                ' errors add up. For example, LeftMargin 78.72 becomes 79, then 79 + 50.4 gives
-                ' 129, then + 60.6 gives 190. ColWidths must hold at least col entries, or the
-                ' loop throws.
+                ' V is an Integer: LeftMargin is rounded once (78.72 becomes 79), then the whole
+                ' column widths add up, e.g. 79 + 50 gives 129, then + 61 gives 190. ColWidths must
+                ' hold at least col entries, or the loop throws.
                 V = V + ColWidths(i)
             Next
             Return V
@@ -367,7 +366,7 @@ Public Class cPrintBase
     Public ReadOnly Property RowTop(ByVal Row As Integer) As Double
         Get
             Dim V As Integer = mZendariaPrint.PrintSettings.TopMargin
-            ' Rounds after every row in the same way as ColLeft. RowHeights must hold at least Row
+            ' V is an Integer, so it is rounded after every row. RowHeights must hold at least Row
             ' entries.
             For i As Integer = 0 To Row - 1
                 V = V + RowHeights(i)
