@@ -1,19 +1,21 @@
 ' Written for the build: the keys of a cost item that the program (005) reads (cGiaiDoan, cTLData, the material
-' price sheets), with the fields of IsSame joined by sp_iDataRow: code, name and unit first (the program splits
-' Key6 into fields and reads code, name, unit from 0..2 and the average price from 5), then the kind and the norm
-' code; prices come last, so Key5 keeps one entry for rows that differ only in price. Clone is a deep copy.
+' price sheets), fields joined by sp_iDataRow. Key4 is the key of the average prices (cGiaiDoan.gtxgbsfmn), which the
+' price sheets match on "MSVT,TenVT,DVTinh,GiaGoc" (mGiaTBIO.FillGiaTris: the base price rounded to 1 decimal).
+' Key5/Key6 hold IsSame's fields: code, name and unit first (the program splits Key6 into fields and reads code,
+' name, unit from 0..2 and the average price from 5), then the kind and the norm code; no price in Key5, so it keeps
+' one entry for rows that differ only in price. Clone is a deep copy.
 Partial Public Class cHP
-    ''' <summary>MSVT, TenVT, DVTinh, LoaiHP (the key of the average prices, GiaTBs).</summary>
+    ''' <summary>MSVT, TenVT, DVTinh, GiaGoc rounded to 1 decimal (the key of the average prices, GiaTBs).</summary>
     Public ReadOnly Property Key4() As String
         Get
-            Return String.Join(BrameNix.ConstDefinition.sp_iDataRow, New String() {MSVT, TenVT, DVTinh, LoaiHP})
+            Return String.Join(BrameNix.ConstDefinition.sp_iDataRow, New String() {MSVT, TenVT, DVTinh, MiraLio.EtaMath.mMath.Round(GiaGoc, 1).ToString})
         End Get
     End Property
 
-    ''' <summary>Key4 and MSDM: the fields IsSame compares besides prices.</summary>
+    ''' <summary>MSVT, TenVT, DVTinh, LoaiHP, MSDM: the fields IsSame compares besides prices.</summary>
     Public ReadOnly Property Key5() As String
         Get
-            Return Key4 & BrameNix.ConstDefinition.sp_iDataRow & MSDM
+            Return String.Join(BrameNix.ConstDefinition.sp_iDataRow, New String() {MSVT, TenVT, DVTinh, LoaiHP, MSDM})
         End Get
     End Property
 
