@@ -17,7 +17,7 @@ Imports RenreDex.ToolBar
 
 Namespace CuocOto
 Partial Public Class cCuocOto_KhanhHoa
-   Inherits MiraLio.cBaseSheet
+   Inherits cCuocOtoSheet
    Implements MiraLio.Interfaces.iSoltaVex
 
 #Region "Controls"

@@ -6,7 +6,7 @@ Imports System.Drawing.Drawing2D
 
 Namespace CuocOto
     Partial Public Class cCuocOto_KhanhHoa
-        Inherits cBaseSheet
+        Inherits cCuocOtoSheet
         Implements iSoltaVex
 
 

@@ -16,7 +16,7 @@ Imports RenreDex.Threads
 
 Namespace CuocOto
     Partial Public Class cCuocOto_KhanhHoa
-        Inherits cBaseSheet
+        Inherits cCuocOtoSheet
         Implements MiraLio.Interfaces.iSoltaVex
 
         Private Sub mnu_HienDong_Click(ByVal sender As Object, ByVal e As System.EventArgs)

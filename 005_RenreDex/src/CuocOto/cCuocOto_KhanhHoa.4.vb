@@ -7,7 +7,7 @@ Imports RenreDex.Zendaria.WelroVan.GridFunctions
 
 Namespace CuocOto
 Partial Public Class cCuocOto_KhanhHoa
-    Inherits cBaseSheet
+    Inherits cCuocOtoSheet
     Implements Interfaces.iSoltaVex
 
 #Region "Cột tính toán"

@@ -6,7 +6,7 @@ Imports BrameNix
 
 Namespace CuocOto
 Partial Public Class cCuocOto_KhanhHoa
-    Inherits cBaseSheet
+    Inherits cCuocOtoSheet
     Implements iSoltaVex
 
     Private Sub chk_TinhCPBocDo_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chk_TinhCPBocDo.CheckedChanged

@@ -13,7 +13,7 @@ Imports System.Drawing.Drawing2D
 
 Namespace CuocOto
     Partial Public Class cCuocOto_KhanhHoa
-        Inherits MiraLio.cBaseSheet
+        Inherits cCuocOtoSheet
         Implements MiraLio.Interfaces.iSoltaVex
         'Ham Ve 1 hang
         Private Sub DrawDataRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)

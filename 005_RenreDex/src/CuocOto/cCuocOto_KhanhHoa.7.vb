@@ -9,7 +9,7 @@ Imports System.Windows.Forms
 
 Namespace CuocOto
 Partial Public Class cCuocOto_KhanhHoa
-    Inherits MiraLio.cBaseSheet
+    Inherits cCuocOtoSheet
     Implements MiraLio.Interfaces.iSoltaVex
 
     Private Sub DrawData(ByRef gr As Graphics, ByRef T As Integer)
@@ -207,7 +207,7 @@ Partial Public Class cCuocOto_KhanhHoa
         End Get
     End Property
 
-    Friend Function IsReadOnlyCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Boolean
+    Friend Overrides Function IsReadOnlyCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Boolean
         Try
             ' Row layout: rows 0-2 are editable in every column. Rows 3-5 are editable only in
             ' ChiPhiKhac and TongCuoc. Rows 6-7 are editable everywhere. Rows above 7 are data
@@ -450,7 +450,7 @@ Partial Public Class cCuocOto_KhanhHoa
 
     End Function
 
-    Private Function EndEdit() As Boolean
+    Friend Overrides Function EndEdit() As Boolean
         If Not _IsEditing Then Return False
         Try
             Dim DR As DataRow
@@ -644,12 +644,12 @@ Partial Public Class cCuocOto_KhanhHoa
 
     End Sub
 
-    Private Sub ClearCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer)
+    Friend Overrides Sub ClearCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer)
         Dim DR As DataRow = DataRow(RowIndex)
         Me.ClearCell(DR, ColumnIndex)
     End Sub
 
-    Private Sub ClearCell(ByRef DR As DataRow, ByVal ColumnIndex As Integer)
+    Private Overloads Sub ClearCell(ByRef DR As DataRow, ByVal ColumnIndex As Integer)
         If DR Is Nothing Then Exit Sub
         If ColumnIndex < 0 Then Exit Sub
         Dim CellValue As String

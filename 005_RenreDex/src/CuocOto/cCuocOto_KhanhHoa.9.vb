@@ -10,7 +10,7 @@ Imports MiraLio.Interfaces
 
 Namespace CuocOto
     Partial Public Class cCuocOto_KhanhHoa
-        Inherits cBaseSheet
+        Inherits cCuocOtoSheet
         Implements iSoltaVex
 
 
@@ -20,7 +20,7 @@ Namespace CuocOto
 
 #Region "Events of Spread Control"
 
-        Private Sub DoRangeSelectionChanged()
+        Friend Overrides Sub DoRangeSelectionChanged()
             RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", _
                                      Me.DataRow(RangeSelected.RowIndex), RangeSelected)
             Dim vIsShowCombo As Boolean = False

@@ -1,7 +1,7 @@
 Imports MiraLio.Deletgate
 Namespace CuocOto
 Partial Public Class cCuocOto_KhanhHoa
-    Inherits MiraLio.cBaseSheet
+    Inherits cCuocOtoSheet
     Implements MiraLio.Interfaces.iSoltaVex
 
 End Class

@@ -12,7 +12,7 @@ Namespace CuocOto
 
 
 Partial Public Class cCuocOto_KhanhHoa
-    Inherits cBaseSheet
+    Inherits cCuocOtoSheet
     Implements Interfaces.iSoltaVex
 
     Private objHost As Interfaces.IHost
@@ -51,7 +51,7 @@ Partial Public Class cCuocOto_KhanhHoa
         End Set
     End Property
 
-    Public Shadows Property DataRow(ByVal RowIndex As Integer) As DataRow Implements Interfaces.iSoltaVex.DataRow
+    Public Overrides Property DataRow(ByVal RowIndex As Integer) As DataRow Implements Interfaces.iSoltaVex.DataRow
         Get
             Return Me._DataRow(RowIndex)
         End Get
@@ -59,13 +59,13 @@ Partial Public Class cCuocOto_KhanhHoa
             Me._DataRow(RowIndex) = value
         End Set
     End Property
-    Public Shadows ReadOnly Property RowCount() As Integer Implements Interfaces.iSoltaVex.RowCount
+    Public Overrides ReadOnly Property RowCount() As Integer Implements Interfaces.iSoltaVex.RowCount
         Get
             Return Me._RowCount
         End Get
     End Property
 
-    Public Shadows ReadOnly Property LastRowIndex() As Integer Implements Interfaces.iSoltaVex.LastRowIndex
+    Public Overrides ReadOnly Property LastRowIndex() As Integer Implements Interfaces.iSoltaVex.LastRowIndex
         Get
             Return Me._LastRowIndex
         End Get
@@ -86,7 +86,7 @@ Partial Public Class cCuocOto_KhanhHoa
     Public Event ToolBar_Item_CheckedChanged As Interfaces.iSoltaVex.ToolBar_Item_CheckedChangedEventHandler Implements Interfaces.iSoltaVex.ToolBar_Item_CheckedChanged
     Public Event ToolBar_Item_Click As Interfaces.iSoltaVex.ToolBar_Item_ClickEventHandler Implements Interfaces.iSoltaVex.ToolBar_Item_Click
 
-    Public Shadows Property RangeSelected As MiraLio.WelroVan.Range Implements Interfaces.iSoltaVex.RangeSelected
+    Public Overrides Property RangeSelected As MiraLio.WelroVan.Range Implements Interfaces.iSoltaVex.RangeSelected
 
     Public Shadows Event BeforeRangeSelectionChanged As Interfaces.iSoltaVex.BeforeRangeSelectionChangedEventHandler Implements Interfaces.iSoltaVex.BeforeRangeSelectionChanged
     Public Shadows Event RangeSelectionChanged As Interfaces.iSoltaVex.RangeSelectionChangedEventHandler Implements Interfaces.iSoltaVex.RangeSelectionChanged
@@ -97,7 +97,7 @@ Partial Public Class cCuocOto_KhanhHoa
 
 #Region "ROW HEIGHT"
 
-    Public Function Draw(Optional ByRef gr As System.Drawing.Graphics = Nothing) As Boolean Implements Interfaces.iSoltaVex.Draw
+    Public Overrides Function Draw(Optional ByRef gr As System.Drawing.Graphics = Nothing) As Boolean Implements Interfaces.iSoltaVex.Draw
         Return Me._Draw(gr, False)
     End Function
 
@@ -251,54 +251,7 @@ Partial Public Class cCuocOto_KhanhHoa
 #End Region
 
 #Region "Khai bao trong bao gia"
-    Private MeLoadOK As Boolean = False
-
-    Private _UnRedo As New MiraLio.EtaUnReDo.cEtaUnReDo
-
     Private CachTinhCuocOto As String = "Khánh Hòa"
-
-    ' Khai bao cot
-    Friend ColIndex_State As Integer = 0
-    ''' <summary>
-    ''' Column indexes run 0 to 30 in order, with no gaps or repeats. Inserting a column means
-    ''' shifting every index after it.
-    ''' </summary>
-    Friend ColIndex_STT As Integer = 1
-    Friend ColIndex_MSVT As Integer = 2
-    Friend ColIndex_TenVT As Integer = 3
-    Friend ColIndex_DVTinh As Integer = 4
-    Friend ColIndex_KLDonVi As Integer = 5
-
-    Friend ColIndex_BacHang As Integer = 6
-    Friend ColIndex_HSBacHang As Integer = 7
-    Friend ColIndex_NguonMua As Integer = 8
-    Friend ColIndex_PhuongTien As Integer = 9
-    Friend ColIndex_HSPhuongTien As Integer = 10
-    Friend ColIndex_LoaiDuong As Integer = 11
-    Friend ColIndex_CuLy As Integer = 12
-    Friend ColIndex_TongCuLy As Integer = 13
-    Friend ColIndex_CuocCoBan As Integer = 14
-    Friend ColIndex_CuocSauThue As Integer = 15
-    Friend ColIndex_CuocTruocThue As Integer = 16
-    Friend ColIndex_DMNCBocDo As Integer = 17
-    Friend ColIndex_CuocNangHa As Integer = 18
-    Friend ColIndex_ThanhTienBocDo As Integer = 19
-    Friend ColIndex_GiaTB As Integer = 20
-    Friend ColIndex_DMHaoHut As Integer = 21
-    Friend ColIndex_TTHaoHut As Integer = 22
-    Friend ColIndex_ChiPhiKhac As Integer = 23
-
-    ''' <summary>
-    ''' TongCuoc is the last cost column. Everything from Nhom on holds row bookkeeping, not freight
-    ''' figures.
-    ''' </summary>
-    Friend ColIndex_TongCuoc As Integer = 24
-    Friend ColIndex_Nhom As Integer = 25
-    Friend ColIndex_RowStyle As Integer = 26
-    Friend ColIndex_RowIndex As Integer = 27
-    Friend ColIndex_Height As Integer = 28
-    Friend ColIndex_LastTime As Integer = 29
-    Friend ColIndex_MoreInfo As Integer = 30
 
 #End Region
 
@@ -337,8 +290,6 @@ Partial Public Class cCuocOto_KhanhHoa
     Private GridRec As Drawing.Rectangle
 
     Private _ViewDataRowCount As Integer
-    Friend LastViewColumn As Integer = -1
-    Friend LastVisibleColumn As Integer = -1
 
     Friend ViewDataRowCountMax As Integer = 10
 
@@ -352,10 +303,7 @@ Partial Public Class cCuocOto_KhanhHoa
     ''' settings.
     ''' </summary>
     Friend DisableCellBrush As New System.Drawing.SolidBrush(System.Drawing.Color.FromArgb(214, 214, 214))
-    Dim _IsEditing As Boolean = False
     Dim BeginEditValue As String
-    Dim Lock_VScrollBar1_ValueChanged As Boolean = False
-    Dim Lock_HScrollBar1_ValueChanged As Boolean = False
 
 
 

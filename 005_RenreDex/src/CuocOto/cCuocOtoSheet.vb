@@ -2,7 +2,7 @@ Imports MiraLio.WelroVan
 Imports BrameNix
 
 Namespace CuocOto
-Partial Public Class cCuocOto_KhanhHoa
+Partial Public MustInherit Class cCuocOtoSheet
     Inherits MiraLio.cBaseSheet
 
 #Region "Clear Cells"
@@ -70,7 +70,7 @@ Partial Public Class cCuocOto_KhanhHoa
         End Try
     End Sub
 
-    Private Sub ResetSTT()
+    Friend Sub ResetSTT()
         If _Data Is Nothing Then Return
 
         ' Only VT rows still shown (Height>=0) are numbered, in RowIndex order, starting at 1. For
@@ -97,7 +97,7 @@ Partial Public Class cCuocOto_KhanhHoa
     ''' Returns False when there is no table or no row to change, and True after heights and
     ''' numbering are updated.
     ''' </summary>
-    Private Function ShowHideVatTuKhongTinhCuoc(IsHide As Boolean) As Boolean
+    Friend Function ShowHideVatTuKhongTinhCuoc(IsHide As Boolean) As Boolean
         Try
             If _Data Is Nothing Then Return False
 
@@ -156,7 +156,7 @@ Partial Public Class cCuocOto_KhanhHoa
 
 #End Region
 
-    Private Sub VScrollBar1_ValueChanged(sender As Object, e As EventArgs) Handles VScrollBar1.ValueChanged
+    Friend Sub VScrollBar1_ValueChanged(sender As Object, e As EventArgs) Handles VScrollBar1.ValueChanged
         ' Set while code moves the bar itself, so the caller draws once instead of this handler
         ' drawing too.
         If Lock_VScrollBar1_ValueChanged Then Return
@@ -172,7 +172,7 @@ Partial Public Class cCuocOto_KhanhHoa
         End Try
     End Sub
 
-    Private Sub HScrollBar1_ValueChanged(sender As Object, e As EventArgs) Handles HScrollBar1.ValueChanged
+    Friend Sub HScrollBar1_ValueChanged(sender As Object, e As EventArgs) Handles HScrollBar1.ValueChanged
         If Not MeLoadOK Then Return
         If Lock_HScrollBar1_ValueChanged Then Return
         Try
@@ -186,7 +186,7 @@ Partial Public Class cCuocOto_KhanhHoa
     End Sub
 
 #Region "HScrollMap, VScrollMap"
-    Private Sub RefreshScrollMap()
+    Friend Sub RefreshScrollMap()
         Try
             If VScrollBar1 Is Nothing Then Return
             If HScrollBar1 Is Nothing Then Return
@@ -237,7 +237,7 @@ Partial Public Class cCuocOto_KhanhHoa
 
 #Region "Goto Cell Left up, Right down..."
 
-    Private Sub GotoCell_Home()
+    Friend Sub GotoCell_Home()
         Try
             If _IsEditing Then EndEdit()
 
@@ -266,7 +266,7 @@ Partial Public Class cCuocOto_KhanhHoa
         End Try
     End Sub
 
-    Private Sub GotoCell_End()
+    Friend Sub GotoCell_End()
         Try
             If _IsEditing Then EndEdit()
 
@@ -297,7 +297,7 @@ Partial Public Class cCuocOto_KhanhHoa
         End Try
     End Sub
 
-    Private Sub GotoCell_FirstRow()
+    Friend Sub GotoCell_FirstRow()
         Try
             If _IsEditing Then EndEdit()
 
@@ -318,7 +318,7 @@ Partial Public Class cCuocOto_KhanhHoa
         End Try
     End Sub
 
-    Private Sub GotoCell_LastRow()
+    Friend Sub GotoCell_LastRow()
         Try
             If _IsEditing Then EndEdit()
 
@@ -340,7 +340,7 @@ Partial Public Class cCuocOto_KhanhHoa
         End Try
     End Sub
 
-    Private Sub GotoCell_Left()
+    Friend Sub GotoCell_Left()
         Try
             If _IsEditing Then EndEdit()
 
@@ -369,7 +369,7 @@ Partial Public Class cCuocOto_KhanhHoa
             mEEr.Report(ex, "GridTHM.GotoCell_Left", "", Nothing)
         End Try
     End Sub
-    Private Sub GotoCell_Right()
+    Friend Sub GotoCell_Right()
         Try
             If _IsEditing Then EndEdit()
 
@@ -403,7 +403,7 @@ Partial Public Class cCuocOto_KhanhHoa
             mEEr.Report(ex, "GridTHM.GotoCell_Right", "", Nothing)
         End Try
     End Sub
-    Private Sub GotoCell_Up()
+    Friend Sub GotoCell_Up()
         Try
             If _IsEditing Then EndEdit()
 
@@ -444,7 +444,7 @@ Partial Public Class cCuocOto_KhanhHoa
             mEEr.Report(ex, "GridTHM.GotoCell_Up", "", Nothing)
         End Try
     End Sub
-    Private Sub GotoCell_Down()
+    Friend Sub GotoCell_Down()
         Try
             If _IsEditing Then EndEdit()
 
@@ -491,7 +491,7 @@ Partial Public Class cCuocOto_KhanhHoa
         End Try
     End Sub
 
-    Private Sub GotoCell_FirstColumn()
+    Friend Sub GotoCell_FirstColumn()
         Try
             If _IsEditing Then EndEdit()
 
@@ -511,7 +511,7 @@ Partial Public Class cCuocOto_KhanhHoa
             DoRangeSelectionChanged()
         End Try
     End Sub
-    Private Sub GotoCell_LastColumn()
+    Friend Sub GotoCell_LastColumn()
         Try
             If _IsEditing Then EndEdit()
 
@@ -535,7 +535,7 @@ Partial Public Class cCuocOto_KhanhHoa
 #End Region
 
 #Region "Get Range"
-    Private Function GetRange(p As Point, Optional Moving As Boolean = False) As MiraLio.WelroVan.Range
+    Friend Function GetRange(p As Point, Optional Moving As Boolean = False) As MiraLio.WelroVan.Range
         Dim R As New MiraLio.WelroVan.Range(-1, -1, 1, 1)
         R.RowIndex = SheetView.GetRowIndexFromY(p.Y, IIf(Moving, -1, 0))
 
@@ -592,7 +592,7 @@ Partial Public Class cCuocOto_KhanhHoa
         Return R
     End Function
 
-    Private Function GetRange(R1 As Range, R2 As Range) As Range
+    Friend Function GetRange(R1 As Range, R2 As Range) As Range
         If Not R1.RangeOK Then Return R2
         If Not R2.RangeOK Then Return R1
 
@@ -608,7 +608,7 @@ Partial Public Class cCuocOto_KhanhHoa
         Return R
     End Function
 
-    Private Function GetRectangle(Range As MiraLio.WelroVan.Range) As Rectangle
+    Friend Function GetRectangle(Range As MiraLio.WelroVan.Range) As Rectangle
         ' Nothing for a Rectangle is Rectangle.Empty, so callers get an empty rectangle rather
         ' than a null.
         If Range Is Nothing Then Return Nothing
