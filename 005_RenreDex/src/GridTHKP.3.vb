@@ -135,7 +135,7 @@ Partial Public Class GridTHKP
                 r = New WelroVan.Range(1, 1, Converts.ToStr(dtK(k)(ColIndex_DienGiaiCongThuc), ""))
                 Formula = r.Formula
 
-                If MyCT.LoaiThietKe.Contains(enumLoaiThietKe.KTTKTC_2i) Then
+                If MyCT.LoaiThietKe = BrameNix.mEnums.LoaiThietKeEnum.TK_1Buoc Then
 
                     ' The swap needs an exact text match, including the "& - &" joins. Any
                     ' difference in spacing leaves the formula unchanged.
@@ -160,7 +160,7 @@ Partial Public Class GridTHKP
                 r = New WelroVan.Range(1, 1, Converts.ToStr(dtK(k)(ColIndex_ThanhTien), ""))
                 Formula = r.Formula
 
-                If MyCT.LoaiThietKe.Contains(enumLoaiThietKe.KTTKTC_2i) Then
+                If MyCT.LoaiThietKe = BrameNix.mEnums.LoaiThietKeEnum.TK_1Buoc Then
                     'thiết kế kỹ thuật thi công
                     If Formula = "=Gxd x nsTKKT(#LoaiCT& - &#LoaiTK& - &#CapCT;Gxd)" Then
                         r.Formula = "=Gxd x nsBCKTKT(#LoaiCT;Gxd)"
@@ -184,7 +184,7 @@ Partial Public Class GridTHKP
                 If FoundOK = True Then
                     r = New WelroVan.Range(1, 1, Converts.ToStr(dtK(k)(ColIndex_KMCP), ""))
                     _nTenChiPhi = r.Value
-                    If MyCT.LoaiThietKe.Contains(enumLoaiThietKe.KTTKTC_2i) Then
+                    If MyCT.LoaiThietKe = BrameNix.mEnums.LoaiThietKeEnum.TK_1Buoc Then
                         'KT: TKTC
                         'TKKT: KT
                         If _nTenChiPhi.ToLower.Contains("thiết kế kỹ thuật") Then

@@ -352,11 +352,11 @@ Partial Class GridTHKPHM
                     End If
                 End If
                 If IsUseDefine Then
-                    ' Method C_ picks a label from the price-difference flags, and both flags or
+                    ' Method TinhTheoBuGia picks a label from the price-difference flags, and both flags or
                     ' neither give "Bù giá ca máy". Every other method gives "Chênh lệch máy thi
                     ' công".
                     Select Case .May_CachTinhGiaMay
-                        Case mEnums.CachTinhGiaMayEnum.C_
+                        Case mEnums.CachTinhGiaMayEnum.TinhTheoBuGia
                             If .May_CoBuGiaNC And .May_CoBuGiaNL Then
                                 Return StrAdd & "Bù giá ca máy"
                             ElseIf .May_CoBuGiaNC Then

@@ -333,9 +333,9 @@ Partial Public Class GridTHMQT
             End If
 
             ' The bù giá presets can be chosen only when machine prices are computed by
-            ' Chuong2400. The full site-price preset also shows the bù giá columns, so it follows
+            ' TinhTheoBuGia. The full site-price preset also shows the bù giá columns, so it follows
             ' the same rule.
-            mnu_BangBuGia.Enabled = AppMain.MyGD.May_CachTinhGiaMay = BrameNix.mEnums.CachTinhGiaMayEnum.Chuong2400
+            mnu_BangBuGia.Enabled = AppMain.MyGD.May_CachTinhGiaMay = BrameNix.mEnums.CachTinhGiaMayEnum.TinhTheoBuGia
             mnu_BangGiaHTDayDu.Enabled = mnu_BangBuGia.Enabled
             mnu_ChiHienVTCoCL.Checked = ChiHienVTCoCL
         Catch ex As Exception

@@ -121,8 +121,8 @@ Partial Public Class GridTHMQT
             chk_HienGG_GiaGoc.Checked = True
             chk_HienGG_TT.Checked = True
             ' Price-adjustment columns appear in the full table only when the machine price method
-            ' is Bu_Gia.
-            If MyGD.May_CachTinhGiaMay = mEnums.CachTinhGiaMayEnum.Bu_Gia Then
+            ' is TinhTheoBuGia.
+            If MyGD.May_CachTinhGiaMay = mEnums.CachTinhGiaMayEnum.TinhTheoBuGia Then
                 chk_HienBuGia.Checked = True
                 chk_HienBuGia_BG.Checked = True
                 chk_HienBuGia_TT.Checked = True

@@ -304,8 +304,8 @@ Partial Public Class GridTHNC
                 mnu_BangKhac.Checked = True
             End If
             ' The detailed site-price view is enabled only when labour price is calculated by the
-            ' TTHong method.
-            mnu_bangGiaHTChiTiet.Enabled = (CurentHM.NC_CachTinhGiaNC = CachTinhGiaNCEnum.TTHong)
+            ' TinhTrucTiep method.
+            mnu_bangGiaHTChiTiet.Enabled = (CurentHM.NC_CachTinhGiaNC = CachTinhGiaNCEnum.TinhTrucTiep)
         Catch ex As Exception
             mEEr.Report(ex, "GridTHNC.CMS_Grid_Opening", "", Nothing)
         End Try

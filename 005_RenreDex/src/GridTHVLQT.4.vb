@@ -593,9 +593,9 @@ Partial Public Class GridTHVLQT
     End Function
 
     Friend Function ColWidths_FromMyGD() As Boolean
-        If (AppMain.mygd IsNot Nothing) AndAlso (AppMain.mygd.properties IsNot Nothing) Then
+        If (AppMain.mygd IsNot Nothing) AndAlso (AppMain.mygd.getProperties IsNot Nothing) Then
             ' This key must match the one written by ColWidths_Save.
-            If AppMain.mygd.properties.ContainsKey("GridTHVL.ColWidths") Then
+            If AppMain.mygd.getProperties.ContainsKey("GridTHVL.ColWidths") Then
                 Dim sRet As String = AppMain.mygd.properties("GridTHVL.ColWidths")
                 ' Saved widths are used only when the text holds a ";", parses to at least 4
                 ' numbers, and at least one of them is above 10. "5;8;10;12" is accepted, while

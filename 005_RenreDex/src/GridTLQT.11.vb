@@ -192,7 +192,7 @@ Partial Public Class GridTLQT
                                  Me.ThayTenCVKhiTraLaiCV, True, True, True, True)
                 .TLData.TraLaiDM(Me.RangeSelected.RowIndex, _
                                  Me.RangeSelected.BottomRowIndex, _
-                                 BrameNix.PCVuaEnum.KhongDoi, _
+                                 BrameNix.PCVuaEnum.TheoMacDinh, _
                                  AppMain.MyGD.GiaTBs)
 
                 .TLData.ttctt619ef(BrameNix.LoaiDGEnum.All, -1)
@@ -284,9 +284,9 @@ Partial Public Class GridTLQT
                 ' Nothing is passed in place of the saved averages.
                 If f.chk_TraLaiDM.Checked Then
                     If f.chk_GiuLaiGiaTB.Checked Then
-                        .TLData.TraLaiDM_All(BrameNix.PCVuaEnum.KhongDoi, .GiaTBs)
+                        .TLData.TraLaiDM_All(BrameNix.PCVuaEnum.TheoMacDinh, .GiaTBs)
                     Else
-                        .TLData.TraLaiDM_All(BrameNix.PCVuaEnum.KhongDoi, Nothing)
+                        .TLData.TraLaiDM_All(BrameNix.PCVuaEnum.TheoMacDinh, Nothing)
                     End If
                 End If
 
@@ -367,7 +367,7 @@ Partial Public Class GridTLQT
 
             If Me.TLData.TraLaiDM(Me.RangeSelected.RowIndex, _
                                   Me.RangeSelected.BottomRowIndex, _
-                                  BrameNix.PCVuaEnum.KhongDoi, _
+                                  BrameNix.PCVuaEnum.TheoMacDinh, _
                                   AppMain.MyGD.GiaTBs) Then
 
                 Me.DoRangeSelectionChanged()
@@ -393,7 +393,7 @@ Partial Public Class GridTLQT
                 U = New MiraLio.EtaUnReDo.cEtaUnReDoItem("", "DataTable", "", "", MiraLio.EtaDataTable.mDataTable.Clone(Me.TLData.Data, "GridTLQT"), Nothing, Nothing)
             End If
 
-            If Me.TLData.TraLaiDM_All(BrameNix.PCVuaEnum.KhongDoi, _
+            If Me.TLData.TraLaiDM_All(BrameNix.PCVuaEnum.TheoMacDinh, _
                                       AppMain.MyGD.GiaTBs) Then
 
                 Me.DoRangeSelectionChanged()
@@ -468,9 +468,9 @@ Partial Public Class GridTLQT
             Dim F As New frmTinhLaiDG
             Dim D As DialogResult = F.ShowDialog
             If D = Windows.Forms.DialogResult.OK Then
-                ' The price source defaults to GiaTT. opt_GiaTB is tested before opt_GiaHT, so it
+                ' The price source defaults to GiaGoc (opt_GiaTT, the announced price). opt_GiaTB is tested before opt_GiaHT, so it
                 ' takes precedence.
-                Dim DG As BrameNix.GiaEnum = BrameNix.GiaEnum.GiaTT
+                Dim DG As BrameNix.GiaEnum = BrameNix.GiaEnum.GiaGoc
                 If F.opt_GiaTB.Checked Then
                     DG = BrameNix.GiaEnum.GiaTB
                 ElseIf F.opt_GiaHT.Checked Then
@@ -570,10 +570,10 @@ Partial Public Class GridTLQT
 
     Private Sub mnu_DungPC30_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnu_DungPC30.Click
         Try
-            ' PC30 maps to DungVuaX1 and PC40 to DungVuaX2. The selection handlers pass True and
+            ' The selection handlers pass True and
             ' the "All" handlers pass False. VL_CuocOto588_HasLoaded is reset only when the
             ' conversion reports a change.
-            If Me.TLData.ChuyenDoiPC_CongTac(Me.RangeSelected, BrameNix.PCVuaEnum.DungVuaX1, True) Then
+            If Me.TLData.ChuyenDoiPC_CongTac(Me.RangeSelected, BrameNix.PCVuaEnum.PC30, True) Then
 
                 Me.DanhDauSaiLechDG(False, 0)
                 Me.Draw()
@@ -588,7 +588,7 @@ Partial Public Class GridTLQT
 
     Private Sub mnu_DungPC40_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnu_DungPC40.Click
         Try
-            If Me.TLData.ChuyenDoiPC_CongTac(Me.RangeSelected, BrameNix.PCVuaEnum.DungVuaX2, True) Then
+            If Me.TLData.ChuyenDoiPC_CongTac(Me.RangeSelected, BrameNix.PCVuaEnum.PC40, True) Then
 
                 Me.DanhDauSaiLechDG(False, 0)
                 Me.Draw()
@@ -606,7 +606,7 @@ Partial Public Class GridTLQT
         ' The third argument is the count of rows from 5 to LastRowIndex inclusive. For example,
         ' LastRowIndex 20 gives 16, and LastRowIndex 4 gives 0.
         Dim r As New Range(5, 0, LastRowIndex - 5 + 1, 1)
-        If Me.TLData.ChuyenDoiPC_CongTac(r, BrameNix.PCVuaEnum.DungVuaX1, False) Then
+        If Me.TLData.ChuyenDoiPC_CongTac(r, BrameNix.PCVuaEnum.PC30, False) Then
 
             Me.DanhDauSaiLechDG(False, 0)
             Me.Draw()
@@ -620,7 +620,7 @@ Partial Public Class GridTLQT
         Dim LastRowIndex As Integer = Me.TLData.LastRowIndex
         Dim r As New Range(5, 0, LastRowIndex - 5 + 1, 1)
 
-        If Me.TLData.ChuyenDoiPC_CongTac(r, BrameNix.PCVuaEnum.DungVuaX2, False) Then
+        If Me.TLData.ChuyenDoiPC_CongTac(r, BrameNix.PCVuaEnum.PC40, False) Then
 
             Me.DanhDauSaiLechDG(False, 0)
             Me.Draw()

@@ -265,10 +265,10 @@ Partial Public Class GridTLQT
             ' '%CD%').
             arr = Split(KeyWords, ",")
             Select Case Match
-                Case BrameNix.mEnums.FindMatchEnum.Equal
+                Case BrameNix.mEnums.FindMatchEnum.Equals
                     ' Equal compares the whole keyword, commas included.
                     Return "(" & TenCot & " = '" & KeyWords & "')"
-                Case BrameNix.mEnums.FindMatchEnum.StartWith
+                Case BrameNix.mEnums.FindMatchEnum.BeginWith
                     KeyWordsToSQL = "(" & TenCot & " LIKE '" & arr(0) & "%')"
                     If arr.Length > 1 Then
                         For i As Integer = 1 To arr.Length - 1
@@ -277,7 +277,7 @@ Partial Public Class GridTLQT
                             End If
                         Next i
                     End If
-                Case BrameNix.mEnums.FindMatchEnum.Contains
+                Case BrameNix.mEnums.FindMatchEnum.Containts
                     KeyWordsToSQL = "(" & TenCot & " LIKE '%" & arr(0) & "%')"
                     If arr.Length > 1 Then
                         For i As Integer = 1 To arr.Length - 1
@@ -358,9 +358,9 @@ TimLai:
             ' Results are sorted by RowIndex, so the nearest match is the last one when searching
             ' up and the first one when searching down.
             R = TLData.Data.Select(tempSQL, "RowIndex")
-            ' None searches below the current row first. If nothing is found, it restarts once
-            ' from row 0 going Down. The second pass is no longer None, so the jump cannot repeat.
-            If Direction = BrameNix.mEnums.VDirectionEnum.None Then
+            ' All searches below the current row first. If nothing is found, it restarts once
+            ' from row 0 going Down. The second pass is no longer All, so the jump cannot repeat.
+            If Direction = BrameNix.mEnums.VDirectionEnum.All Then
                 If CurrentRowIndex > 0 Then
                     If R Is Nothing Then
                         CurrentRowIndex = 0
@@ -427,7 +427,7 @@ TimLai:
             Dim ActualRowIndex As Integer
 
 Iamere:
-            ActualRowIndex = Me.FindNext(keyword, RangeSelected.ColumnIndex, tempRI, BrameNix.mEnums.FindMatchEnum.Contains, Direction)
+            ActualRowIndex = Me.FindNext(keyword, RangeSelected.ColumnIndex, tempRI, BrameNix.mEnums.FindMatchEnum.Containts, Direction)
             If ActualRowIndex < 0 Then
                 If Count_TimLai = 0 Then
                     Count_TimLai += 1

@@ -91,7 +91,7 @@ Partial Public Class GridTLQT
     ''' the column groups (row 3) and the column titles (row 4; columns outside a group span rows 3
     ''' and 4).
     ''' </summary>
-    Private Sub InitHeaderRanges()
+    Friend Sub InitHeaderRanges()
         If RowTops Is Nothing Then GetRowTops()
         TaoMangTieuDeCot()
         Dim w As Integer = Math.Max(ColumnRight(Columns.Length - 1) - RowHeaderWidth, 0)

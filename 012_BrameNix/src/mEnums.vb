@@ -157,6 +157,7 @@ Public Module mEnums
     PC30
     PC40
     Complex
+    TheoMacDinh ' the norm's own mortar, left as it is (cTLData.TraLaiDM)
   End Enum
   Public Enum DVTinhTienEnum
     Dong

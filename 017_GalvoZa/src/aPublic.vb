@@ -32,7 +32,8 @@ Public Module aShare
     Public Sub Fill_HeSoNoiSuy(ByRef WS As IWorksheet)
         _Fill_HeSoNoiSuy(WS)
     End Sub
-    Public Function Write2Excel(ByRef exWB As IWorkbook, wbTHKP As IWorkbook) As Boolean
+    ''' <summary>isKD: the caller's template is a ".kd" one (005 WeltaFen THKP); both kinds are copied the same way.</summary>
+    Public Function Write2Excel(ByRef exWB As IWorkbook, wbTHKP As IWorkbook, Optional isKD As Boolean = False) As Boolean
         Return mWrite2Excel.Write2Excel(exWB, wbTHKP)
     End Function
 

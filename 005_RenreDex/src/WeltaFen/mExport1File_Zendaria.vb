@@ -214,14 +214,14 @@ Module mExport1File_Zendaria
 
             Prog.Value = 11
             lb_Status.Text = "Xuất sheet Tính giá máy..." : lb_Status.Refresh()
-            Write_TinhGiaM(HM, v)
+            WeltaFen.mExport_TinhGiaM.ExportVatLieu(HM, v)
 
             Prog.Value = 12
             lb_Status.Text = "Xuất sheet Bù giá ca máy..." : lb_Status.Refresh()
-            Write_BGCM(HM, v)
+            wbgcm(HM, v)
 
-            Write_THNL(HM, v)
-            Write_THKLCX(HM, v)
+            WeltaFen.mExport_THNL.wthnsxfm(HM, v)
+            WeltaFen.methtklcx.wthtklcx(HM, v)
 
             Prog.Value = 13
             lb_Status.Text = "Xuất sheet Giá máy..." : lb_Status.Refresh()
@@ -261,7 +261,7 @@ Module mExport1File_Zendaria
 
             Prog.Value = 21
             lb_Status.Text = "Xuất sheet Đơn giá tổng hợp..." : lb_Status.Refresh()
-            Write_DGTH(HM, v)
+            wdthboB(HM, v)
 
             Prog.Value = 22
             lb_Status.Text = "Xuất chiết tính rút gọn..." : lb_Status.Refresh()
