@@ -158,14 +158,14 @@ Partial Public Class cChietTinhDoc
                                 JThanhTien_BuGiaNL = JThanhTien_BuGiaNL + "+PRODUCT(G" + (rowI + 1).ToString() + "; I" + (rowI + 1).ToString() + "; 'Giá ca máy'!M" + CStr(CDbl(SCM(1)) + 1) + ")"
                             End If
                         End If
-                        If hmOrgd.CachTinhGiaMay = BrameNix.mEnums.CachTinhGiaMayEnum.GiaMay_TheoChanCongTrinh And CoPhanTichBuGia Then
-                            If GiaVTTheo = BrameNix.mEnums.GiaEnum.G4_TBCT_Rieng_Rieng Then
+                        If hmOrgd.CachTinhGiaMay = BrameNix.mEnums.CachTinhGiaMayEnum.TinhTheoBuGia And CoPhanTichBuGia Then
+                            If GiaVTTheo = BrameNix.mEnums.GiaEnum.GiaTB Then
                                 GiaVT = .GiaTB
-                                AddressGiaVT = .AddressGia(BrameNix.mEnums.GiaEnum.G2_TheoDonGia)
+                                AddressGiaVT = .AddressGia(BrameNix.mEnums.GiaEnum.GiaGoc)
                             End If
 
-                        ElseIf hmOrgd.CachTinhGiaMay = BrameNix.mEnums.CachTinhGiaMayEnum.G4_TBCT_DieuChinh_Rieng_Rieng And CoPhanTichBuGia Then
-                            If GiaVTTheo = BrameNix.mEnums.GiaEnum.G4_TBCT_Rieng_Rieng Then
+                        ElseIf hmOrgd.CachTinhGiaMay = BrameNix.mEnums.CachTinhGiaMayEnum.NhanHeSoVaBuGia And CoPhanTichBuGia Then
+                            If GiaVTTheo = BrameNix.mEnums.GiaEnum.GiaTB Then
                                 GiaVT = .GiaTB * .HSGiaTB
                                 ' An empty address leaves the price cell as a plain value with
                                 ' no link to a price sheet.

@@ -32,11 +32,11 @@ Partial Public Class cChietTinhTheoTHKPHM
             ''----------------------------------------------------------------
             If LoaiHP <> "M" Then Exit Sub
             If Not CoPhanTichBuGia Then Exit Sub
-            If GiaVTTheo <> GiaEnum.Gia3 Then Exit Sub
+            If GiaVTTheo <> GiaEnum.GiaHT Then Exit Sub
             ''----------------------------------------------------------------
             Dim hm As Zendaria.cBasicHMuc = Me.hmOrgd
-            ' Only the two newer machine-price methods produce adjustment rows.
-            If hm.CachTinhGiaMay = CachTinhGiaMayEnum.CachMoi_TinhTheoThanhPhan Or hm.CachTinhGiaMay = CachTinhGiaMayEnum.CachMoi_LayBuNguyen Then
+            ' Only the two machine-price methods with bù giá produce adjustment rows.
+            If hm.CachTinhGiaMay = CachTinhGiaMayEnum.TinhTheoBuGia Or hm.CachTinhGiaMay = CachTinhGiaMayEnum.NhanHeSoVaBuGia Then
                 Dim DemCoBu As Integer = 0
                 Dim TotalBuGia As Double = 0
                 If hm.May_CoBuNguyenGia = True Then

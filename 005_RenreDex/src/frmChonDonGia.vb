@@ -99,8 +99,8 @@ Public Class frmChonDonGia
             End If
 
             ' The names are joined with ", " so BindingData can match them again on the next load.
-            mForm1.MySettings.Add("DonGia", String.Join(", ", selectDG.ToArray()))
-            mForm1.MySettings.Save(ZentaLio.PathData() & "EtaSettings.ess")
+            AppMain.MySettings.Add("DonGia", String.Join(", ", selectDG.ToArray()))
+            AppMain.MySettings.Save(ZentaLio.PathData() & "EtaSettings.ess")
             Me.Close()
         Catch ex As Exception
             mEEr.Report(ex, "", "", Nothing)
