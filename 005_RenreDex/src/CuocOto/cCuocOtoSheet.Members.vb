@@ -7,15 +7,23 @@ Namespace CuocOto
 Partial Public MustInherit Class cCuocOtoSheet
     Inherits MiraLio.cBaseSheet
 
+    Friend MustOverride Function MouseInColumnRight(ByVal p As System.Drawing.Point) As Integer
+    Friend MustOverride Sub Draw_TieuDeBang(ByRef gr As Graphics, ByRef T As Integer)
+    Friend MustOverride Sub Draw_LU(ByRef gr As Graphics, ByRef T As Integer)
+    Friend MustOverride Sub Draw_TieuDeCot(ByRef gr As Graphics, ByRef T As Integer)
+    Friend MustOverride Sub DrawDataRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
+    Friend MustOverride Sub DataClear()
+    Friend MustOverride Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Integer) As Boolean
+    Public MustOverride Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean
+    Public MustOverride Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean
+    ''' <summary>Raises the sheet's RangeSelectionChanged (an event can only be raised by the class that declares it).</summary>
+    Friend MustOverride Sub RaiseRangeSelectionChanged(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal Range As MiraLio.WelroVan.Range)
+    Public MustOverride Function FillData() As Boolean
     Public MustOverride Property DataRow(ByVal RowIndex As Integer) As DataRow
     Public MustOverride ReadOnly Property RowCount() As Integer
     Public MustOverride ReadOnly Property LastRowIndex() As Integer
     Public MustOverride Property RangeSelected As MiraLio.WelroVan.Range
     Public MustOverride Function Draw(Optional ByRef gr As System.Drawing.Graphics = Nothing) As Boolean
-    Friend MustOverride Function IsReadOnlyCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Boolean
-    Friend MustOverride Function EndEdit() As Boolean
-    Friend MustOverride Sub ClearCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer)
-    Friend MustOverride Sub DoRangeSelectionChanged()
 
     Friend MeLoadOK As Boolean = False
 
@@ -68,6 +76,51 @@ Partial Public MustInherit Class cCuocOtoSheet
     Friend _IsEditing As Boolean = False
     Friend Lock_VScrollBar1_ValueChanged As Boolean = False
     Friend Lock_HScrollBar1_ValueChanged As Boolean = False
+
+    Friend Lock_cb_DSBangCuoc_SelectedIndexChanged As Boolean = False
+    Friend RowMaps As Collections.Hashtable
+    Friend VTDaTinhCuoc As New Collections.Hashtable
+    Friend OldHMIndex As Integer = 0
+    Friend _VLCount As Integer = 0
+    Friend _DSVLs As New Collections.Hashtable
+    Friend _BangCuoc As New RenreDex.Zendaria.EtaData.cNoiSuyCuoc89
+    Friend BacHangs As New Collections.Hashtable
+    Friend BacHangsArr() As String
+    Friend PhuongTiens As New Collections.Hashtable
+    Friend PhuongTiensArr() As String
+    Friend LoaiDuongs As New Collections.Hashtable
+    Friend LoaiDuongsArr() As String
+    Public txt_TieuDeBang As String = "BẢNG TÍNH CƯỚC VẬN CHUYỂN VẬT LIỆU BẰNG Ô TÔ"
+    Public txt_LuongNCBocXep As String = "Lương nhân công bốc xếp: "
+    Public txt_ThueVAT As String = "Thuế VAT:"
+    Public txt_HSDieuChinhGiaCuoc As String = "Hệ số điều chỉnh giá cước:"
+    Public txt_TieuDeCot() As String
+    Public Lock_cb_Focus_SelectedIndexChanged As Boolean = False
+    Friend FrontX As Integer = -1
+    Friend MouseDownColumn As Integer = -1
+    Friend MouseDownColumnLeft As Integer
+    Friend GridRec As Drawing.Rectangle
+    Friend _ViewDataRowCount As Integer
+    Friend ViewDataRowCountMax As Integer = 10
+    Friend ColumnTitleBGBrush As New System.Drawing.SolidBrush(AppMain.ColumnTitleBackColor)
+    Friend EnableCellBrush As New System.Drawing.SolidBrush(AppMain.EnableCellColor)
+    Friend ErrorCellBrush As New System.Drawing.SolidBrush(AppMain.ErrorCellColor)
+    ''' <summary>
+    ''' Unlike the other brushes, this grey is fixed and does not follow the AppMain colour
+    ''' settings.
+    ''' </summary>
+    Friend DisableCellBrush As New System.Drawing.SolidBrush(System.Drawing.Color.FromArgb(214, 214, 214))
+    Friend BeginEditValue As String
+    Friend StartSelectedCell As New MiraLio.WelroVan.Range(-1, -1, 1, 1)
+    Friend MouseDownPoint As New System.Drawing.Point
+    Friend MouseMode As String = ""
+    ''' <summary>
+    ''' All three charge groups default to included, so loading and unloading, losses and other
+    ''' charges are counted unless switched off.
+    ''' </summary>
+    Friend CoTinhChiPhiBocDo As Boolean = True
+    Friend CoTinhHaoHut As Boolean = True
+    Friend CoTinhChiPhiKhac As Boolean = True
 
 End Class
 End Namespace

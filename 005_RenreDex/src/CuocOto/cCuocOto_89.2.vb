@@ -18,16 +18,13 @@ Imports BrameNix.ConstDefinition
 Imports SpreadsheetGear.Advanced.Cells
 Namespace CuocOto
     Partial Public Class cCuocOto_89
-        Inherits cBaseSheet
+        Inherits cCuocOtoSheet
         Implements iSoltaVex
 
 #Region "Nhung Column Quan trong, can map"
-        Private _UnRedo As cEtaUnReDo
-        Private MeLoadOK As Boolean
         Friend ColIndex_MSVT As Integer = 2
         Friend ColIndex_TenVT As Integer = 3
         Friend ColIndex_DVTinh As Integer = 4
-        Friend RowMaps As Hashtable
 
 
         Private Sub mnu_ChenDong_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -72,7 +69,7 @@ Namespace CuocOto
         Private Sub mnu_AnDong_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
             Try
                 If RangeSelected Is Nothing Then Return
-                ShowHideRows(RangeSelected.RowIndex, RangeSelected.RowIndex + RangeSelected.RowCount - 1)
+                ShowHideRows(RangeSelected.RowIndex, RangeSelected.RowIndex + RangeSelected.RowCount - 1, True)
                 RefreshScrollMap()
                 Draw()
             Catch ex As Exception
@@ -162,7 +159,7 @@ Namespace CuocOto
             End Try
         End Sub
 
-        Private Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Integer) As Boolean
+        Friend Overrides Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Integer) As Boolean
             Try
                 'Kiem tra xem hang muc chon co phai la hang muc hien tai khong
                 If iHMIndex < 0 Then Return False
@@ -442,7 +439,7 @@ Namespace CuocOto
         ''' Rebuilds _Data with an empty schema. The column order here must match NewRowArr and the
         ''' other DataClear overload, because row arrays are filled by position.
         ''' </summary>
-        Private Sub DataClear() 'Chi co luc khoi dong hoac tao ra tieu de SHow
+        Friend Overloads Overrides Sub DataClear() 'Chi co luc khoi dong hoac tao ra tieu de SHow
             _Data = New DataTable
             With _Data.Columns
                 'Ser cac thong tin anh huong den phan Tinh va Show
@@ -496,7 +493,7 @@ Namespace CuocOto
         ''' Builds the same schema into the table passed in, leaving _Data untouched. It must stay
         ''' column-for-column identical to the private overload.
         ''' </summary>
-        Friend Sub DataClear(ByRef iData As DataTable)
+        Friend Overloads Sub DataClear(ByRef iData As DataTable)
             iData = New DataTable
             With iData.Columns
                 'Ser cac thong tin anh huong den phan Tinh va Show
@@ -547,7 +544,7 @@ Namespace CuocOto
         ''' Returns the 31 values in column order, ready to use as a row's item array. iRowIndex and
         ''' iHeight must be numeric text, because they go into Int32 columns.
         ''' </summary>
-        Friend Function NewRowArr(ByVal iState As String, ByVal iSTT As String, ByVal iMSVT As String, ByVal iTenVT As String, ByVal iDVTinh As String, ByVal iKLDonVi As String, ByVal iBacHang As String, ByVal iHSBacHang As String, ByVal iNguonMua As String, ByVal iPhuongTien As String, ByVal iHSPhuongTien As String, ByVal iLoaiDuong As String, ByVal iCuLy As String, ByVal iTongCuLy As String, ByVal iCuocCoBan As String, ByVal iCuocSauThue As String, ByVal iCuocTruocThue As String, ByVal iDMNCBocDo As String, ByVal iCuocNangHa As String, ByVal iThanhTienBocDo As String, ByVal iGiaTB As String, ByVal iDMHaoHut As String, ByVal iTTHaoHut As String, ByVal iChiPhiKhac As String, ByVal iTongCuoc As String, ByVal iNhom As String, ByVal iRowStyle As String, ByVal iRowIndex As String, ByVal iHeight As String, ByVal iLastTime As String, ByVal iMoreInfo As String) As Object()
+        Friend Overrides Function NewRowArr(ByVal iState As String, ByVal iSTT As String, ByVal iMSVT As String, ByVal iTenVT As String, ByVal iDVTinh As String, ByVal iKLDonVi As String, ByVal iBacHang As String, ByVal iHSBacHang As String, ByVal iNguonMua As String, ByVal iPhuongTien As String, ByVal iHSPhuongTien As String, ByVal iLoaiDuong As String, ByVal iCuLy As String, ByVal iTongCuLy As String, ByVal iCuocCoBan As String, ByVal iCuocSauThue As String, ByVal iCuocTruocThue As String, ByVal iDMNCBocDo As String, ByVal iCuocNangHa As String, ByVal iThanhTienBocDo As String, ByVal iGiaTB As String, ByVal iDMHaoHut As String, ByVal iTTHaoHut As String, ByVal iChiPhiKhac As String, ByVal iTongCuoc As String, ByVal iNhom As String, ByVal iRowStyle As String, ByVal iRowIndex As String, ByVal iHeight As String, ByVal iLastTime As String, ByVal iMoreInfo As String) As Object()
             Return New Object() {iState, iSTT, iMSVT, iTenVT, iDVTinh, iKLDonVi, iBacHang, iHSBacHang, iNguonMua, iPhuongTien, iHSPhuongTien, iLoaiDuong, iCuLy, iTongCuLy, iCuocCoBan, iCuocSauThue, iCuocTruocThue, iDMNCBocDo, iCuocNangHa, iThanhTienBocDo, iGiaTB, iDMHaoHut, iTTHaoHut, iChiPhiKhac, iTongCuoc, iNhom, iRowStyle, iRowIndex, iHeight, iLastTime, iMoreInfo}
         End Function
 

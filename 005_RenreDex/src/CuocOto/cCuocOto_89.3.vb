@@ -14,7 +14,7 @@ Imports BrameNix.GridUtils
 
 Namespace CuocOto
     Partial Public Class cCuocOto_89
-        Inherits MiraLio.cBaseSheet
+        Inherits cCuocOtoSheet
         Implements MiraLio.Interfaces.iSoltaVex
 
 #Region "Data Members"
@@ -34,17 +34,12 @@ Namespace CuocOto
         Friend ColIndex_TongCuoc As Integer = 24
         Friend ColIndex_MoreInfo As Integer = 30
 
-        Dim BacHangs As Hashtable
         ''' <summary>
         ''' Maps a vehicle name to a number, to "number*Lk" text, or to list text.
         ''' </summary>
-        Dim PhuongTiens As Hashtable
         ''' <summary>
         ''' Indexes 0 to 5 hold the road types for suffixes L1 to L6.
         ''' </summary>
-        Dim LoaiDuongsArr() As String
-        Public Lock_cb_Focus_SelectedIndexChanged As Boolean
-        Friend CoTinhChiPhiBocDo As Boolean
 
         ''' <summary>
         ''' Loại duong và Phượng Tiện có thể là "List"
@@ -136,7 +131,7 @@ Namespace CuocOto
                 If ShowHideVatTuKhongTinhCuoc(chk_AnVTKoTinhCuoc.Checked) Then
                     RefreshScrollMap()
                     Draw()
-                    AppMain.CurentHM.GridData_CuocOto(True)
+                    AppMain.CurentHM.get_GridData_CuocOto(True)
                 End If
             Catch ex As Exception
                 mEEr.Report(ex, "GridCuocOto.chk_AnVTKoTinhCuoc_CheckedChanged", "", Nothing)
@@ -178,7 +173,7 @@ Namespace CuocOto
         ''' or -1. For example, with RowHeaderWidth 40 and widths 50 and 60, the edges are at 90 and
         ''' 150, so x=148 gives the second column.
         ''' </summary>
-        Private Function MouseInColumnRight(p As Point) As Integer
+        Friend Overrides Function MouseInColumnRight(p As Point) As Integer
             If p.Y > ColumnHeaderHeight Then Return -1
             If p.X < RowHeaderWidth Then Return -1
             Dim T As Integer = RowHeaderWidth
@@ -194,10 +189,7 @@ Namespace CuocOto
 #End Region
 
         Public Property ViewDataRowCount As Integer
-        Friend ColumnTitleBGBrush As SolidBrush
-        Friend EnableCellBrush As SolidBrush
-        Friend ErrorCellBrush As SolidBrush
-        Private Sub Draw_TieuDeBang(ByRef gr As Graphics, ByRef T As Integer)
+        Friend Overrides Sub Draw_TieuDeBang(ByRef gr As Graphics, ByRef T As Integer)
             ' Title rows are 0 to 2, so nothing is drawn once they have scrolled off.
             If StartRow > 2 Then Exit Sub
             Dim H1 As Integer
@@ -263,7 +255,7 @@ Namespace CuocOto
 
         End Sub
 
-        Private Sub Draw_LU(ByRef gr As Graphics, ByRef T As Integer)
+        Friend Overrides Sub Draw_LU(ByRef gr As Graphics, ByRef T As Integer)
             Dim H As Integer
             Dim s As String
             Dim L As Integer
@@ -368,7 +360,7 @@ Next_r:
 
         End Sub
 
-        Private Sub Draw_TieuDeCot(ByRef gr As Graphics, ByRef T As Integer)
+        Friend Overrides Sub Draw_TieuDeCot(ByRef gr As Graphics, ByRef T As Integer)
             If StartRow > 7 Then Exit Sub
             Dim s As String
             Dim RowIdx As Integer

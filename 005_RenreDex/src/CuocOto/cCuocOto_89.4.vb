@@ -4,14 +4,14 @@ Imports BrameNix
 Imports RenreDex.CuocOto
 Namespace CuocOto
 Partial Public Class cCuocOto_89
-    Inherits cBaseSheet
+    Inherits cCuocOtoSheet
     Implements iSoltaVex
    
     ''' <summary>
     ''' Draws one data row at top T. Column states are a blank Nhom for disabled, missing or zero
     ''' required input for error, and otherwise enabled. On return T points below the row.
     ''' </summary>
-    Private Sub DrawDataRow(ByRef gr As System.Drawing.Graphics, ByVal DR As DataRow, ByRef T As Integer)
+    Friend Overrides Sub DrawDataRow(ByRef gr As System.Drawing.Graphics, ByVal DR As DataRow, ByRef T As Integer)
         Dim S As String
         Dim R As Rectangle
         Dim H, X, RowIndex As Integer

@@ -2,7 +2,7 @@ Imports MiraLio
 Imports MiraLio.Interfaces
 
 Namespace CuocOto
-    Partial Public Class cCuocOto_89 : Inherits cBaseSheet : Implements iSoltaVex
+    Partial Public Class cCuocOto_89 : Inherits cCuocOtoSheet : Implements iSoltaVex
 
     End Class
 End Namespace

@@ -36,7 +36,7 @@ Partial Public Class cCuocOto_89
         End Set
     End Property
 
-    Public Property DataRow(ByVal RowIndex As Integer) As System.Data.DataRow Implements MiraLio.Interfaces.iSoltaVex.DataRow
+    Public Overrides Property DataRow(ByVal RowIndex As Integer) As System.Data.DataRow Implements MiraLio.Interfaces.iSoltaVex.DataRow
         Get
             Return _DataRow(RowIndex)
         End Get
@@ -45,19 +45,19 @@ Partial Public Class cCuocOto_89
         End Set
     End Property
 
-    Public ReadOnly Property RowCount() As Integer Implements MiraLio.Interfaces.iSoltaVex.RowCount
+    Public Overrides ReadOnly Property RowCount() As Integer Implements MiraLio.Interfaces.iSoltaVex.RowCount
         Get
             Return _RowCount
         End Get
     End Property
 
-    Public ReadOnly Property LastRowIndex() As Integer Implements MiraLio.Interfaces.iSoltaVex.LastRowIndex
+    Public Overrides ReadOnly Property LastRowIndex() As Integer Implements MiraLio.Interfaces.iSoltaVex.LastRowIndex
         Get
             Return _LastRowIndex
         End Get
     End Property
 
-    Public Function FillData() As Boolean Implements MiraLio.Interfaces.iSoltaVex.FillData
+    Public Overrides Function FillData() As Boolean Implements MiraLio.Interfaces.iSoltaVex.FillData
         Return _FillData()
     End Function
 
@@ -69,10 +69,10 @@ Partial Public Class cCuocOto_89
     Public Event ToolBar_Item_SelectedIndexChanged As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChanged
     Public Event ToolBar_Item_CheckedChanged As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_CheckedChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_CheckedChanged
     Public Event ToolBar_Item_Click As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_ClickEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_Click
-    Public Property RangeSelected() As MiraLio.WelroVan.Range Implements MiraLio.Interfaces.iSoltaVex.RangeSelected
+    Public Overrides Property RangeSelected() As MiraLio.WelroVan.Range Implements MiraLio.Interfaces.iSoltaVex.RangeSelected
     Public Event BeforeRangeSelectionChanged As MiraLio.Interfaces.iSoltaVex.BeforeRangeSelectionChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.BeforeRangeSelectionChanged
     Public Event RangeSelectionChanged As MiraLio.Interfaces.iSoltaVex.RangeSelectionChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.RangeSelectionChanged
-    Public Function Draw(Optional ByRef gr As System.Drawing.Graphics = Nothing) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Draw
+    Public Overrides Function Draw(Optional ByRef gr As System.Drawing.Graphics = Nothing) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Draw
         Return _Draw(gr)
     End Function
 
@@ -124,14 +124,14 @@ Partial Public Class cCuocOto_89
     ''' Replays the last stored step backwards (Undo) or forwards (Redo); False when there is none
     ''' or it could not be applied.
     ''' </summary>
-    Public Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Undo
+    Public Overrides Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Undo
         Dim Item As MiraLio.EtaUnReDo.cEtaUnReDoItem = _UnRedo.Undo()
         If Item Is Nothing OrElse Not FillZendariaUnReDoItem(Item, True) Then Return False
         If DrawWhenOK Then Draw()
         Return True
     End Function
 
-    Public Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Redo
+    Public Overrides Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Redo
         Dim Item As MiraLio.EtaUnReDo.cEtaUnReDoItem = _UnRedo.Redo()
         If Item Is Nothing OrElse Not FillZendariaUnReDoItem(Item, False) Then Return False
         If DrawWhenOK Then Draw()

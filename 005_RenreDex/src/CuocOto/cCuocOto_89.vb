@@ -4,7 +4,7 @@ Imports ZENDARIA.Forms
 
 Namespace CuocOto
 Partial Public Class cCuocOto_89
-    Inherits MiraLio.cBaseSheet
+    Inherits cCuocOtoSheet
     Implements MiraLio.Interfaces.iSoltaVex
 
 #Region " Form Events "
@@ -81,7 +81,6 @@ Partial Public Class cCuocOto_89
 #Region " ToolBar"
 
     Private WithEvents cb_CachTinhCuocOto As ComboBox
-    Private WithEvents cb_DSBangCuoc As ComboBox
     Private WithEvents cmd_SuaBangCuoc As Button
     Private WithEvents cmd_TaiBangCuoc As Button
     Private WithEvents chk_AnVTKoTinhCuoc As CheckBox
@@ -228,7 +227,6 @@ Partial Public Class cCuocOto_89
 
 #Region "CMS"
 
-    Private WithEvents mnu_CopyCuoctuHM As ToolStripMenuItem
     Private WithEvents mnu_CopyCungDuong As ToolStripMenuItem
     Private WithEvents mnu_NoiSuyGiaCuoc As ToolStripMenuItem
     Private WithEvents mnu_GiuNguyenGiaCuocCacVLDaTinhCuoc As ToolStripMenuItem

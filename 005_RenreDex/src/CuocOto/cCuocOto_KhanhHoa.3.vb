@@ -105,7 +105,7 @@ Namespace CuocOto
         ''' the selection. It returns False for the current item, an index out of range, or a
         ''' material the other item lacks.
         ''' </summary>
-        Private Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Integer) As Boolean
+        Friend Overrides Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Integer) As Boolean
             Dim VLID() As String
             Try
                 If iHMIndex < 0 Then Return False
@@ -346,7 +346,7 @@ Namespace CuocOto
         ''' This column list must stay identical to the one in the ByRef overload and in the same
         ''' order as NewRowArr.
         ''' </summary>
-        Private Overloads Sub DataClear()
+        Friend Overloads Overrides Sub DataClear()
             Me._Data = New DataTable
             Me._Data.Columns.Add("State", System.Type.GetType("System.String"))
             Me._Data.Columns.Add("STT", System.Type.GetType("System.String"))
@@ -423,83 +423,6 @@ Namespace CuocOto
 
             iData.PrimaryKey = New DataColumn() {iData.Columns("RowIndex")}
         End Sub
-        Friend Overloads Function NewRowArr(ByVal iState As String, ByVal iSTT As String, ByVal iMSVT As String, ByVal iTenVT As String, ByVal iDVTinh As String, ByVal iKLDonVi As String, ByVal iBacHang As String, ByVal iHSBacHang As String _
-                                            , ByVal iNguonMua As String, ByVal iPhuongTien As String, ByVal iHSPhuongTien As String, ByVal iLoaiDuong As String _
-                                            , ByVal iCuLy As String, ByVal iTongCuLy As String _
-                                            , ByVal iCuocCoBan As String, ByVal iCuocSauThue As String, ByVal iCuocTruocThue As String _
-                                            , ByVal iDMNCBocDo As String, ByVal iCuocNangHa As String, ByVal iThanhTienBocDo As String, ByVal iGiaTB As String, ByVal iDMHaoHut As String, ByVal iTTHaoHut As String, ByVal iChiPhiKhac As String, ByVal iTongCuoc As String _
-                                            , ByVal iNhom As String, ByVal iRowStyle As String, ByVal iRowIndex As String, ByVal iHeight As String _
-                                            , ByVal iLastTime As String, ByVal iMoreInfo As String) As Object()
-            ' DataRow values are taken by position, so this order must match the column order in
-            ' DataClear, 31 values in all. RowIndex and Height arrive as strings and are converted
-            ' to Int32 by the table.
-            Return New Object() _
-                                        {iState, iSTT, iMSVT, iTenVT, iDVTinh, iKLDonVi, iBacHang, iHSBacHang _
-                                            , iNguonMua, iPhuongTien, iHSPhuongTien, iLoaiDuong _
-                                            , iCuLy, iTongCuLy _
-                                            , iCuocCoBan, iCuocSauThue, iCuocTruocThue _
-                                            , iDMNCBocDo, iCuocNangHa, iThanhTienBocDo, iGiaTB, iDMHaoHut, iTTHaoHut, iChiPhiKhac, iTongCuoc _
-                                            , iNhom, iRowStyle, iRowIndex, iHeight _
-                                            , iLastTime, iMoreInfo}
-        End Function
-        ''' <summary>
-        ''' Appends one blank row after the last row, with Height 0, and returns its index.
-        ''' </summary>
-        Public Overloads Function RowAdd() As Integer
-            Dim iRowIndex As Integer = Me.LastRowIndex + 1
-            Me._Data.Rows.Add(Me.NewRowArr("", "", "", "", "", _
-                                            "", "", "", _
-                                            "", "", "", "", _
-                                            "", "", _
-                                            "", "", "", _
-                                            "", "", "", "", "", "", "", "", _
-                                            "", "", iRowIndex, 0, "", ""))
-            Me._Data.AcceptChanges()
-            Return iRowIndex
-        End Function
-        ''' <summary>
-        ''' Opens a gap of rCount indexes at RowIndex and fills it with blank rows of Height 0,
-        ''' returned in index order.
-        ''' </summary>
-        Public Overloads Function RowAdd(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
-            Dim DataRows() As DataRow = Nothing
-            If Me._Data.Rows.Count > 0 Then
-                Dim tmpDRs() As DataRow = Me._Data.Select("RowIndex>=" & RowIndex)
-                If Not tmpDRs Is Nothing Then
-                    Dim tmp As DataRow
-                    ' Rows are shifted from the highest RowIndex down because RowIndex is the
-                    ' primary key. Moving a row onto a value another row still holds would break
-                    ' the key. For example, inserting one row at 5 over rows 5, 6, 7 moves 7→8,
-                    ' then 6→7, then 5→6; going upward, 5→6 would collide with the existing 6.
-                    For i As Integer = tmpDRs.Length - 1 To 0 Step -1
-                        tmp = tmpDRs(i)
-                        With tmp
-                            tmp("RowIndex") += rCount
-                        End With
-                    Next
-                    tmpDRs = Nothing
-                End If
-            End If
-            ' The insert point is clamped to just past the last row, so a large index appends
-            ' instead of leaving a gap.
-            If RowIndex > LastRowIndex Then
-                RowIndex = LastRowIndex + 1
-            End If
-            ' With rCount 0 this gives an empty array and no rows are added.
-            ReDim DataRows(rCount - 1)
-            For ri As Integer = 1 To rCount
-                DataRows(ri - 1) = Me._Data.Rows.Add(Me.NewRowArr("", "", "", "", "", _
-                                                "", "", "", _
-                                                "", "", "", "", _
-                                                "", "", _
-                                                "", "", "", _
-                                                "", "", "", "", "", "", "", "", _
-                                                "", "", RowIndex, 0, "", ""))
-                RowIndex += 1
-            Next
-            Me._Data.AcceptChanges()
-            Return DataRows
-        End Function
 
     End Class
 End Namespace

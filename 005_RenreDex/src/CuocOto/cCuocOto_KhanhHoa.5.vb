@@ -42,7 +42,7 @@ Partial Public Class cCuocOto_KhanhHoa
         End If
     End Sub
 
-    Private Function MouseInColumnRight(ByVal p As System.Drawing.Point) As Integer
+    Friend Overrides Function MouseInColumnRight(ByVal p As System.Drawing.Point) As Integer
         'trả lại chỉ số cột có chứa p
         If p.Y > Me.ColumnHeaderHeight Then Return -1
         If p.X < Me.RowHeaderWidth Then Return -1
@@ -59,17 +59,9 @@ Partial Public Class cCuocOto_KhanhHoa
         Return -1
     End Function
 
-    Property ViewDataRowCount() As Integer
-        Get
-            Return _ViewDataRowCount
-        End Get
-        Set(ByVal Value As Integer)
-            _ViewDataRowCount = Value
-        End Set
-    End Property
 
 
-    Private Sub Draw_TieuDeBang(ByRef gr As Graphics, ByRef T As Integer)
+    Friend Overrides Sub Draw_TieuDeBang(ByRef gr As Graphics, ByRef T As Integer)
         '=========================================================================================
         If StartRow > 2 Then Exit Sub
         '=========================================================================================
@@ -129,7 +121,7 @@ Partial Public Class cCuocOto_KhanhHoa
             End If
         Next
     End Sub
-    Private Sub Draw_LU(ByRef gr As Graphics, ByRef T As Integer)
+    Friend Overrides Sub Draw_LU(ByRef gr As Graphics, ByRef T As Integer)
         '=========================================================================================
         If StartRow > 5 Then Exit Sub
         '=========================================================================================
@@ -223,7 +215,7 @@ Partial Public Class cCuocOto_KhanhHoa
     End Sub
 
     ' dòng Tiêu đề cột
-    Private Sub Draw_TieuDeCot(ByRef gr As Graphics, ByRef T As Integer)
+    Friend Overrides Sub Draw_TieuDeCot(ByRef gr As Graphics, ByRef T As Integer)
         '=========================================================================================
         If StartRow > 7 Then Exit Sub
         '=========================================================================================

@@ -16,7 +16,7 @@ Namespace CuocOto
         Inherits cCuocOtoSheet
         Implements MiraLio.Interfaces.iSoltaVex
         'Ham Ve 1 hang
-        Private Sub DrawDataRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
+        Friend Overrides Sub DrawDataRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
             Dim s As String, R1 As Rectangle, c As Integer, RowIndex As Integer
             Dim DisableBrush As New SolidBrush(Color.FromArgb(238, 238, 238))
             Dim strFormat As New StringFormat

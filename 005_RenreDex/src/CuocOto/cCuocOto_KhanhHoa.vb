@@ -71,7 +71,7 @@ Partial Public Class cCuocOto_KhanhHoa
         End Get
     End Property
 
-    Public Function FillData() As Boolean Implements Interfaces.iSoltaVex.FillData
+    Public Overrides Function FillData() As Boolean Implements Interfaces.iSoltaVex.FillData
         Return Me._FillData()
     End Function
 
@@ -210,10 +210,10 @@ Partial Public Class cCuocOto_KhanhHoa
             Return Me._UnRedo.CanRedo
         End Get
     End Property
-    Public Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements Interfaces.iSoltaVex.Undo
+    Public Overrides Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements Interfaces.iSoltaVex.Undo
         Return _Undo(DrawWhenOK)
     End Function
-    Public Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements Interfaces.iSoltaVex.Redo
+    Public Overrides Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements Interfaces.iSoltaVex.Redo
         Return _Redo(DrawWhenOK)
     End Function
 
@@ -257,71 +257,27 @@ Partial Public Class cCuocOto_KhanhHoa
 
 #Region "Khai bao trong bang tinh chuoc oto"
 
-    Private Lock_cb_DSBangCuoc_SelectedIndexChanged As Boolean = False
 
-    Friend RowMaps As Collections.Hashtable
-    Private VTDaTinhCuoc As New Collections.Hashtable
 
-    Private OldHMIndex As Integer = 0
 
-    Dim _VLCount As Integer = 0
-    Dim _DSVLs As New Collections.Hashtable
-    Dim _BangCuoc As New RenreDex.Zendaria.EtaData.cNoiSuyCuoc89
-    Dim BacHangs As New Collections.Hashtable
-    Dim BacHangsArr() As String
-    Dim PhuongTiens As New Collections.Hashtable
-    Dim PhuongTiensArr() As String
-    Dim LoaiDuongs As New Collections.Hashtable
-    Dim LoaiDuongsArr() As String
 
-    Public txt_TieuDeBang As String = "BẢNG TÍNH CƯỚC VẬN CHUYỂN VẬT LIỆU BẰNG Ô TÔ"
-    Public txt_LuongNCBocXep As String = "Lương nhân công bốc xếp: "
-    Public txt_ThueVAT As String = "Thuế VAT:"
-    Public txt_HSDieuChinhGiaCuoc As String = "Hệ số điều chỉnh giá cước:"
-    Public txt_TieuDeCot() As String
 #End Region
 
 #Region "Khai bao trong bang tinh"
-    Public Lock_cb_Focus_SelectedIndexChanged As Boolean = False
 
-    Private FrontX As Integer = -1
-    Private MouseDownColumn As Integer = -1
-    Private MouseDownColumnLeft As Integer
-    Private GridRec As Drawing.Rectangle
 
-    Private _ViewDataRowCount As Integer
 
-    Friend ViewDataRowCountMax As Integer = 10
 
 
     'Các Brush thường dùng
-    Friend ColumnTitleBGBrush As New System.Drawing.SolidBrush(AppMain.ColumnTitleBackColor)
-    Friend EnableCellBrush As New System.Drawing.SolidBrush(AppMain.EnableCellColor)
-    Friend ErrorCellBrush As New System.Drawing.SolidBrush(AppMain.ErrorCellColor)
-    ''' <summary>
-    ''' Unlike the other brushes, this grey is fixed and does not follow the AppMain colour
-    ''' settings.
-    ''' </summary>
-    Friend DisableCellBrush As New System.Drawing.SolidBrush(System.Drawing.Color.FromArgb(214, 214, 214))
-    Dim BeginEditValue As String
 
 
 
-    Friend StartSelectedCell As New MiraLio.WelroVan.Range(-1, -1, 1, 1)
-    Dim MouseDownPoint As New System.Drawing.Point
-    Dim MouseMode As String = ""
 
 #End Region
 
 #End Region
 
-    ''' <summary>
-    ''' All three charge groups default to included, so loading and unloading, losses and other
-    ''' charges are counted unless switched off.
-    ''' </summary>
-    Friend CoTinhChiPhiBocDo As Boolean = True
-    Friend CoTinhHaoHut As Boolean = True
-    Friend CoTinhChiPhiKhac As Boolean = True
 
 End Class
 

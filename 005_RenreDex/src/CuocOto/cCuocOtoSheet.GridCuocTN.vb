@@ -16,13 +16,12 @@ Imports RenreDex.ToolBar
 #End Region
 
 Namespace CuocOto
-Partial Public Class cCuocOto_KhanhHoa
-   Inherits cCuocOtoSheet
-   Implements MiraLio.Interfaces.iSoltaVex
+Partial Public MustInherit Class cCuocOtoSheet
+   Inherits MiraLio.cBaseSheet
 
 #Region "Controls"
-   Private WithEvents cb_DSBangCuoc As System.Windows.Forms.ComboBox
-   Private WithEvents mnu_CopyCuoctuHM As System.Windows.Forms.ToolStripMenuItem
+   Friend WithEvents cb_DSBangCuoc As System.Windows.Forms.ComboBox
+   Friend WithEvents mnu_CopyCuoctuHM As System.Windows.Forms.ToolStripMenuItem
 #End Region
 
 #Region "Private Variable"
@@ -70,7 +69,7 @@ Partial Public Class cCuocOto_KhanhHoa
    ''' Returns the nearest material ('VT') row at or above RowIndex, or Nothing if there is none.
    ''' The descending sort puts the closest row first.
    ''' </summary>
-   Private Function PrevVLRow(ByVal RowIndex As Integer) As DataRow
+   Friend Function PrevVLRow(ByVal RowIndex As Integer) As DataRow
       If _Data Is Nothing Then Return Nothing
 
       Dim DRs() As DataRow
@@ -96,7 +95,7 @@ Partial Public Class cCuocOto_KhanhHoa
    ''' added. If lines were saved for the same material, they are reused instead of rebuilding a
    ''' default row.
    ''' </summary>
-   Private Function FillDataRow(ByVal DR As DataRow, ByVal STT As Integer, ByRef RowIndex As Integer) As Boolean
+   Friend Function FillDataRow(ByVal DR As DataRow, ByVal STT As Integer, ByRef RowIndex As Integer) As Boolean
       Try
          Dim MSVT As String
          Dim TenVT As String
@@ -228,7 +227,7 @@ Partial Public Class cCuocOto_KhanhHoa
    ''' first row gets the STT number. Every row gets the current GiaTB and the next RowIndex. An
    ''' empty string adds nothing and returns False.
    ''' </summary>
-   Private Function FillDataRow_CuocLines(ByVal CuocLines As String, ByVal STT As Integer, ByRef RowIndex As Integer, ByVal GiaTB As Double) As Boolean
+   Friend Function FillDataRow_CuocLines(ByVal CuocLines As String, ByVal STT As Integer, ByRef RowIndex As Integer, ByVal GiaTB As Double) As Boolean
       Try
          If CuocLines = "" Then Return False
          Dim oDataRows() As String
@@ -253,7 +252,7 @@ Partial Public Class cCuocOto_KhanhHoa
    ''' Snapshots the current freight lines for each material before the grid is cleared, so
    ''' _FillData can restore them. The key is MSVT (upper-cased), TenVT and DVTinh.
    ''' </summary>
-   Private Sub LuuLaiVTDaTinhCuoc()
+   Friend Sub LuuLaiVTDaTinhCuoc()
 
       Try
 
@@ -334,7 +333,7 @@ Partial Public Class cCuocOto_KhanhHoa
    ''' labour wage, 1 for the adjustment factor and 0 for VAT. Setting any of them creates _Infos if
    ''' needed.
    ''' </summary>
-   Private Property LuongNCBocXep As Double
+   Friend Property LuongNCBocXep As Double
       Get
          If _Infos Is Nothing Then Return 0
          Return ToDbl(_Infos.Item("LuongNCBocXep", CStr(0), False), 0)
@@ -345,7 +344,7 @@ Partial Public Class cCuocOto_KhanhHoa
       End Set
    End Property
 
-   Private Property HSDieuChinhGiaCuoc As Double
+   Friend Property HSDieuChinhGiaCuoc As Double
       Get
          If _Infos Is Nothing Then Return 1
          Return ToDbl(_Infos.Item("HSDieuChinhGiaCuoc", CStr(1)), 1)
@@ -356,7 +355,7 @@ Partial Public Class cCuocOto_KhanhHoa
       End Set
    End Property
 
-   Private Property ThueVAT As Double
+   Friend Property ThueVAT As Double
       Get
          If _Infos Is Nothing Then Return 0
          Return ToDbl(_Infos.Item("ThueVAT", CStr(0)), 0)
@@ -748,7 +747,7 @@ Partial Public Class cCuocOto_KhanhHoa
    ''' Makes the rate-table combo show the item's saved table name. If the item has none, the first
    ''' entry is selected.
    ''' </summary>
-   Private Sub InitTenBangCuoc()
+   Friend Sub InitTenBangCuoc()
       Dim VL_TenBangCuocOto As String = ""
       If AppMain.CurentHM IsNot Nothing Then
          VL_TenBangCuocOto = AppMain.CurentHM.VL_TenBangCuocOto
@@ -824,7 +823,7 @@ Partial Public Class cCuocOto_KhanhHoa
    ''' nearest material row at or above RowIndex. If there is no such row, nothing changes and the
    ''' result is False.
    ''' </summary>
-   Private Function ThemDongCuoc(ByVal RowIndex As Integer, Optional ByVal UnReDo As Boolean = True) As Boolean
+   Friend Function ThemDongCuoc(ByVal RowIndex As Integer, Optional ByVal UnReDo As Boolean = True) As Boolean
       Try
          Dim DR As DataRow
          Dim DRs() As DataRow

@@ -8,11 +8,10 @@ Imports BrameNix.Converts
 Imports System.Windows.Forms
 
 Namespace CuocOto
-Partial Public Class cCuocOto_KhanhHoa
-    Inherits cCuocOtoSheet
-    Implements MiraLio.Interfaces.iSoltaVex
+Partial Public MustInherit Class cCuocOtoSheet
+    Inherits MiraLio.cBaseSheet
 
-    Private Sub DrawData(ByRef gr As Graphics, ByRef T As Integer)
+    Friend Sub DrawData(ByRef gr As Graphics, ByRef T As Integer)
         Dim i As Integer, RowLast As Integer
         Dim arrR() As DataRow
         Dim LeftX As Integer
@@ -44,7 +43,7 @@ Partial Public Class cCuocOto_KhanhHoa
         End Try
     End Sub
 
-    Private Sub DrawHeaders()
+    Friend Sub DrawHeaders()
         'Ve o tren goc ben trai
         Dim R As New Rectangle(0, 0, PicSize.Width, ColumnHeaderHeight)
         gr.FillRectangle(New SolidBrush(HeaderBackColor), R)
@@ -60,7 +59,7 @@ Partial Public Class cCuocOto_KhanhHoa
         gr.DrawLine(HeaderGridPen, 1, T, RowHeaderWidth - 1, T)
     End Sub
 
-    Private Function _Draw(Optional ByRef igr As Graphics = Nothing, Optional ByVal isPrintPreview As Boolean = False) As Boolean
+    Friend Function _Draw(Optional ByRef igr As Graphics = Nothing, Optional ByVal isPrintPreview As Boolean = False) As Boolean
         Dim LeftLinePos As Integer, TopLinePos As Integer
         Dim i As Integer
         Dim ColText As String
@@ -207,7 +206,7 @@ Partial Public Class cCuocOto_KhanhHoa
         End Get
     End Property
 
-    Friend Overrides Function IsReadOnlyCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Boolean
+    Friend Overridable Function IsReadOnlyCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Boolean
         Try
             ' Row layout: rows 0-2 are editable in every column. Rows 3-5 are editable only in
             ' ChiPhiKhac and TongCuoc. Rows 6-7 are editable everywhere. Rows above 7 are data
@@ -243,7 +242,7 @@ Partial Public Class cCuocOto_KhanhHoa
             Return True
         End Try
     End Function
-    Private Function BeginEdit(Optional ByVal EmptyCellValue As Boolean = False) As Boolean
+    Friend Function BeginEdit(Optional ByVal EmptyCellValue As Boolean = False) As Boolean
 
         Try
             Dim CellValue As String
@@ -379,7 +378,7 @@ Partial Public Class cCuocOto_KhanhHoa
         End Try
     End Function
 
-    Private Function CancelEdit() As Boolean
+    Friend Function CancelEdit() As Boolean
         ' The editor is hidden by moving it past the left edge rather than by Visible.
         txt_Focus.Left = -txt_Focus.Width - 3
         _IsEditing = False
@@ -387,7 +386,7 @@ Partial Public Class cCuocOto_KhanhHoa
         txt_Focus.Text = ""
     End Function
 
-    Private Function GetCellValueFromText(ByVal txt As String, ByVal Range As WelroVan.Range) As Object
+    Friend Function GetCellValueFromText(ByVal txt As String, ByVal Range As WelroVan.Range) As Object
         If Range Is Nothing Then Return Nothing
         If Range.RowIndex < 0 Then Return Nothing
         If Range.RowIndex <= 2 Then Return txt
@@ -450,7 +449,7 @@ Partial Public Class cCuocOto_KhanhHoa
 
     End Function
 
-    Friend Overrides Function EndEdit() As Boolean
+    Friend Overridable Function EndEdit() As Boolean
         If Not _IsEditing Then Return False
         Try
             Dim DR As DataRow
@@ -555,7 +554,7 @@ Partial Public Class cCuocOto_KhanhHoa
 
         End Try
     End Function
-    Private Function GetAlignment(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As HorizontalAlignment
+    Friend Function GetAlignment(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As HorizontalAlignment
         ' Alignment follows the same row layout as IsReadOnlyCell: titles centered, rows 3-5
         ' right, rows 6-7 centered, and data rows centered except the text columns.
         If RowIndex <= 2 Then
@@ -644,12 +643,12 @@ Partial Public Class cCuocOto_KhanhHoa
 
     End Sub
 
-    Friend Overrides Sub ClearCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer)
+    Friend Overridable Overloads Sub ClearCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer)
         Dim DR As DataRow = DataRow(RowIndex)
         Me.ClearCell(DR, ColumnIndex)
     End Sub
 
-    Private Overloads Sub ClearCell(ByRef DR As DataRow, ByVal ColumnIndex As Integer)
+    Friend Overloads Sub ClearCell(ByRef DR As DataRow, ByVal ColumnIndex As Integer)
         If DR Is Nothing Then Exit Sub
         If ColumnIndex < 0 Then Exit Sub
         Dim CellValue As String
