@@ -22,9 +22,6 @@ Namespace CuocOto
         Implements iSoltaVex
 
 #Region "Nhung Column Quan trong, can map"
-        Friend ColIndex_MSVT As Integer = 2
-        Friend ColIndex_TenVT As Integer = 3
-        Friend ColIndex_DVTinh As Integer = 4
 
 
         Private Sub mnu_ChenDong_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)

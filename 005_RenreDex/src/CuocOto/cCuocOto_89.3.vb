@@ -22,17 +22,6 @@ Namespace CuocOto
         ''' The header loops run from ColIndex_State to ColIndex_TongCuoc. Every header column must
         ''' lie in that range, with State first.
         ''' </summary>
-        Friend ColIndex_State As Integer = 0
-        Friend ColIndex_BacHang As Integer = 6
-        Friend ColIndex_HSBacHang As Integer = 7
-        Friend ColIndex_PhuongTien As Integer = 9
-        Friend ColIndex_HSPhuongTien As Integer = 10
-        Friend ColIndex_LoaiDuong As Integer = 11
-        Friend ColIndex_DMNCBocDo As Integer = 17
-        Friend ColIndex_CuocNangHa As Integer = 18
-        Friend ColIndex_ThanhTienBocDo As Integer = 19
-        Friend ColIndex_TongCuoc As Integer = 24
-        Friend ColIndex_MoreInfo As Integer = 30
 
         ''' <summary>
         ''' Maps a vehicle name to a number, to "number*Lk" text, or to list text.

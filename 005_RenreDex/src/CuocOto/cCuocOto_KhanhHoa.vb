@@ -132,51 +132,13 @@ Partial Public Class cCuocOto_KhanhHoa
     End Sub
 
 #Region "FormulaBar"
-    Private Sub uFormulaBar1_FormulaTextBox_GotFocus() Handles uFormulaBar1.FormulaTextBox_GotFocus
 
-    End Sub
 
-    ''' <summary>
-    ''' Each keystroke in the formula bar is copied into the cell editor, so the two stay in step
-    ''' while typing.
-    ''' </summary>
-    Private Sub uFormulaBar1_FormulaTextBox_Typing(ByVal txt As String) Handles uFormulaBar1.FormulaTextBox_Typing
-        Me.txt_Focus.Text = txt
-    End Sub
 
-    Private Sub uFormulaBar1_FormulaTextBox_Apply() Handles uFormulaBar1.FormulaTextBox_Apply
-        Me.txt_Focus.Focus()
-    End Sub
 
-    Private Sub uFormulaBar1_FormulaTextBox_Cancel() Handles uFormulaBar1.FormulaTextBox_Cancel
-        ' This always writes an empty string, so Cancel clears the formula bar rather than
-        ' restoring the cell's earlier text. Focus then returns to the cell editor.
-        Me.ShowValueInuFormulaBar()
-        Me.txt_Focus.Focus()
-    End Sub
 
-    Private Sub uFormulaBar1_SearchBox_Typing(ByVal txt As String) Handles uFormulaBar1.SearchBox_Typing
 
-    End Sub
 
-    Private Sub uFormulaBar1_FindNext(ByVal keyword As String) Handles uFormulaBar1.FindNext
-
-    End Sub
-
-    Private Sub uFormulaBar1_FindPrev(ByVal keyword As String) Handles uFormulaBar1.FindPrev
-
-    End Sub
-
-    Private Sub ShowValueInuFormulaBar()
-        Try
-            Dim s As String = ""
-            Me.uFormulaBar1.Formular = s
-        Catch ex As Exception
-            ' Errors are reported and swallowed, so a failure here never reaches the Cancel
-            ' handler.
-            BrameNix.mEEr.Report(ex, "ShowValueInuFormulaBar", "", Nothing)
-        End Try
-    End Sub
 
 #End Region
 
