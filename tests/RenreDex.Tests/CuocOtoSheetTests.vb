@@ -47,4 +47,20 @@ Public Class CuocOtoSheetTests
         Assert.Equal(-1, CInt(t.Select("RowIndex=10")(0)("Height")))
     End Sub
 
+    ' QĐ 89: one leg of 3 km on a class 1 road; the rate of 3 km (between 2 and 4 km) times the load, the goods class
+    ' and the vehicle factors, with no provincial adjustment.
+    <Fact>
+    Public Sub QD89_LegPricedByLoadClassAndVehicleFactors()
+        Dim s As New cCuocOto_89
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        t.Rows.Add(s.NewRowArr("", "1", "C1", "Cát vàng", "m3", "1.5", "Bậc 2", "1.1", "", "", "1.2", "Loại 1", "3", "", _
+                               "", "", "", "", "", "", "", "", "", "", "", "VT", "", "8", "20", "", ""))
+        s.Data = t
+        s.BangCuoc = Bang()
+        GetType(cCuocOto_89).GetMethod("CalcAll", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(s, Nothing)
+        Assert.Equal(5000.0, Converts.ToDbl(t.Rows(0)("CuocCoBan"), 0), 6)
+        Assert.Equal(29700.0, Value(t.Rows(0)("CuocSauThue")), 6)
+    End Sub
+
 End Class
