@@ -12,7 +12,7 @@ Namespace CuocOto
 
 
 Partial Public Class cCuocOto_KhanhHoa
-    Inherits cBaseSheet
+    Inherits cCuocOtoSheet
     Implements Interfaces.iSoltaVex
 
     Private objHost As Interfaces.IHost
@@ -51,7 +51,7 @@ Partial Public Class cCuocOto_KhanhHoa
         End Set
     End Property
 
-    Public Shadows Property DataRow(ByVal RowIndex As Integer) As DataRow Implements Interfaces.iSoltaVex.DataRow
+    Public Overrides Property DataRow(ByVal RowIndex As Integer) As DataRow Implements Interfaces.iSoltaVex.DataRow
         Get
             Return Me._DataRow(RowIndex)
         End Get
@@ -59,19 +59,19 @@ Partial Public Class cCuocOto_KhanhHoa
             Me._DataRow(RowIndex) = value
         End Set
     End Property
-    Public Shadows ReadOnly Property RowCount() As Integer Implements Interfaces.iSoltaVex.RowCount
+    Public Overrides ReadOnly Property RowCount() As Integer Implements Interfaces.iSoltaVex.RowCount
         Get
             Return Me._RowCount
         End Get
     End Property
 
-    Public Shadows ReadOnly Property LastRowIndex() As Integer Implements Interfaces.iSoltaVex.LastRowIndex
+    Public Overrides ReadOnly Property LastRowIndex() As Integer Implements Interfaces.iSoltaVex.LastRowIndex
         Get
             Return Me._LastRowIndex
         End Get
     End Property
 
-    Public Function FillData() As Boolean Implements Interfaces.iSoltaVex.FillData
+    Public Overrides Function FillData() As Boolean Implements Interfaces.iSoltaVex.FillData
         Return Me._FillData()
     End Function
 
@@ -86,7 +86,7 @@ Partial Public Class cCuocOto_KhanhHoa
     Public Event ToolBar_Item_CheckedChanged As Interfaces.iSoltaVex.ToolBar_Item_CheckedChangedEventHandler Implements Interfaces.iSoltaVex.ToolBar_Item_CheckedChanged
     Public Event ToolBar_Item_Click As Interfaces.iSoltaVex.ToolBar_Item_ClickEventHandler Implements Interfaces.iSoltaVex.ToolBar_Item_Click
 
-    Public Shadows Property RangeSelected As MiraLio.WelroVan.Range Implements Interfaces.iSoltaVex.RangeSelected
+    Public Overrides Property RangeSelected As MiraLio.WelroVan.Range Implements Interfaces.iSoltaVex.RangeSelected
 
     Public Shadows Event BeforeRangeSelectionChanged As Interfaces.iSoltaVex.BeforeRangeSelectionChangedEventHandler Implements Interfaces.iSoltaVex.BeforeRangeSelectionChanged
     Public Shadows Event RangeSelectionChanged As Interfaces.iSoltaVex.RangeSelectionChangedEventHandler Implements Interfaces.iSoltaVex.RangeSelectionChanged
@@ -97,7 +97,7 @@ Partial Public Class cCuocOto_KhanhHoa
 
 #Region "ROW HEIGHT"
 
-    Public Function Draw(Optional ByRef gr As System.Drawing.Graphics = Nothing) As Boolean Implements Interfaces.iSoltaVex.Draw
+    Public Overrides Function Draw(Optional ByRef gr As System.Drawing.Graphics = Nothing) As Boolean Implements Interfaces.iSoltaVex.Draw
         Return Me._Draw(gr, False)
     End Function
 
@@ -132,51 +132,13 @@ Partial Public Class cCuocOto_KhanhHoa
     End Sub
 
 #Region "FormulaBar"
-    Private Sub uFormulaBar1_FormulaTextBox_GotFocus() Handles uFormulaBar1.FormulaTextBox_GotFocus
 
-    End Sub
 
-    ''' <summary>
-    ''' Each keystroke in the formula bar is copied into the cell editor, so the two stay in step
-    ''' while typing.
-    ''' </summary>
-    Private Sub uFormulaBar1_FormulaTextBox_Typing(ByVal txt As String) Handles uFormulaBar1.FormulaTextBox_Typing
-        Me.txt_Focus.Text = txt
-    End Sub
 
-    Private Sub uFormulaBar1_FormulaTextBox_Apply() Handles uFormulaBar1.FormulaTextBox_Apply
-        Me.txt_Focus.Focus()
-    End Sub
 
-    Private Sub uFormulaBar1_FormulaTextBox_Cancel() Handles uFormulaBar1.FormulaTextBox_Cancel
-        ' This always writes an empty string, so Cancel clears the formula bar rather than
-        ' restoring the cell's earlier text. Focus then returns to the cell editor.
-        Me.ShowValueInuFormulaBar()
-        Me.txt_Focus.Focus()
-    End Sub
 
-    Private Sub uFormulaBar1_SearchBox_Typing(ByVal txt As String) Handles uFormulaBar1.SearchBox_Typing
 
-    End Sub
 
-    Private Sub uFormulaBar1_FindNext(ByVal keyword As String) Handles uFormulaBar1.FindNext
-
-    End Sub
-
-    Private Sub uFormulaBar1_FindPrev(ByVal keyword As String) Handles uFormulaBar1.FindPrev
-
-    End Sub
-
-    Private Sub ShowValueInuFormulaBar()
-        Try
-            Dim s As String = ""
-            Me.uFormulaBar1.Formular = s
-        Catch ex As Exception
-            ' Errors are reported and swallowed, so a failure here never reaches the Cancel
-            ' handler.
-            BrameNix.mEEr.Report(ex, "ShowValueInuFormulaBar", "", Nothing)
-        End Try
-    End Sub
 
 #End Region
 
@@ -210,10 +172,10 @@ Partial Public Class cCuocOto_KhanhHoa
             Return Me._UnRedo.CanRedo
         End Get
     End Property
-    Public Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements Interfaces.iSoltaVex.Undo
+    Public Overrides Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements Interfaces.iSoltaVex.Undo
         Return _Undo(DrawWhenOK)
     End Function
-    Public Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements Interfaces.iSoltaVex.Redo
+    Public Overrides Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements Interfaces.iSoltaVex.Redo
         Return _Redo(DrawWhenOK)
     End Function
 
@@ -251,129 +213,33 @@ Partial Public Class cCuocOto_KhanhHoa
 #End Region
 
 #Region "Khai bao trong bao gia"
-    Private MeLoadOK As Boolean = False
-
-    Private _UnRedo As New MiraLio.EtaUnReDo.cEtaUnReDo
-
     Private CachTinhCuocOto As String = "Khánh Hòa"
-
-    ' Khai bao cot
-    Friend ColIndex_State As Integer = 0
-    ''' <summary>
-    ''' Column indexes run 0 to 30 in order, with no gaps or repeats. Inserting a column means
-    ''' shifting every index after it.
-    ''' </summary>
-    Friend ColIndex_STT As Integer = 1
-    Friend ColIndex_MSVT As Integer = 2
-    Friend ColIndex_TenVT As Integer = 3
-    Friend ColIndex_DVTinh As Integer = 4
-    Friend ColIndex_KLDonVi As Integer = 5
-
-    Friend ColIndex_BacHang As Integer = 6
-    Friend ColIndex_HSBacHang As Integer = 7
-    Friend ColIndex_NguonMua As Integer = 8
-    Friend ColIndex_PhuongTien As Integer = 9
-    Friend ColIndex_HSPhuongTien As Integer = 10
-    Friend ColIndex_LoaiDuong As Integer = 11
-    Friend ColIndex_CuLy As Integer = 12
-    Friend ColIndex_TongCuLy As Integer = 13
-    Friend ColIndex_CuocCoBan As Integer = 14
-    Friend ColIndex_CuocSauThue As Integer = 15
-    Friend ColIndex_CuocTruocThue As Integer = 16
-    Friend ColIndex_DMNCBocDo As Integer = 17
-    Friend ColIndex_CuocNangHa As Integer = 18
-    Friend ColIndex_ThanhTienBocDo As Integer = 19
-    Friend ColIndex_GiaTB As Integer = 20
-    Friend ColIndex_DMHaoHut As Integer = 21
-    Friend ColIndex_TTHaoHut As Integer = 22
-    Friend ColIndex_ChiPhiKhac As Integer = 23
-
-    ''' <summary>
-    ''' TongCuoc is the last cost column. Everything from Nhom on holds row bookkeeping, not freight
-    ''' figures.
-    ''' </summary>
-    Friend ColIndex_TongCuoc As Integer = 24
-    Friend ColIndex_Nhom As Integer = 25
-    Friend ColIndex_RowStyle As Integer = 26
-    Friend ColIndex_RowIndex As Integer = 27
-    Friend ColIndex_Height As Integer = 28
-    Friend ColIndex_LastTime As Integer = 29
-    Friend ColIndex_MoreInfo As Integer = 30
 
 #End Region
 
 #Region "Khai bao trong bang tinh chuoc oto"
 
-    Private Lock_cb_DSBangCuoc_SelectedIndexChanged As Boolean = False
 
-    Friend RowMaps As Collections.Hashtable
-    Private VTDaTinhCuoc As New Collections.Hashtable
 
-    Private OldHMIndex As Integer = 0
 
-    Dim _VLCount As Integer = 0
-    Dim _DSVLs As New Collections.Hashtable
-    Dim _BangCuoc As New RenreDex.Zendaria.EtaData.cNoiSuyCuoc89
-    Dim BacHangs As New Collections.Hashtable
-    Dim BacHangsArr() As String
-    Dim PhuongTiens As New Collections.Hashtable
-    Dim PhuongTiensArr() As String
-    Dim LoaiDuongs As New Collections.Hashtable
-    Dim LoaiDuongsArr() As String
 
-    Public txt_TieuDeBang As String = "BẢNG TÍNH CƯỚC VẬN CHUYỂN VẬT LIỆU BẰNG Ô TÔ"
-    Public txt_LuongNCBocXep As String = "Lương nhân công bốc xếp: "
-    Public txt_ThueVAT As String = "Thuế VAT:"
-    Public txt_HSDieuChinhGiaCuoc As String = "Hệ số điều chỉnh giá cước:"
-    Public txt_TieuDeCot() As String
 #End Region
 
 #Region "Khai bao trong bang tinh"
-    Public Lock_cb_Focus_SelectedIndexChanged As Boolean = False
 
-    Private FrontX As Integer = -1
-    Private MouseDownColumn As Integer = -1
-    Private MouseDownColumnLeft As Integer
-    Private GridRec As Drawing.Rectangle
 
-    Private _ViewDataRowCount As Integer
-    Friend LastViewColumn As Integer = -1
-    Friend LastVisibleColumn As Integer = -1
 
-    Friend ViewDataRowCountMax As Integer = 10
 
 
     'Các Brush thường dùng
-    Friend ColumnTitleBGBrush As New System.Drawing.SolidBrush(AppMain.ColumnTitleBackColor)
-    Friend EnableCellBrush As New System.Drawing.SolidBrush(AppMain.EnableCellColor)
-    Friend ErrorCellBrush As New System.Drawing.SolidBrush(AppMain.ErrorCellColor)
-    ''' <summary>
-    ''' Unlike the other brushes, this grey is fixed and does not follow the AppMain colour
-    ''' settings.
-    ''' </summary>
-    Friend DisableCellBrush As New System.Drawing.SolidBrush(System.Drawing.Color.FromArgb(214, 214, 214))
-    Dim _IsEditing As Boolean = False
-    Dim BeginEditValue As String
-    Dim Lock_VScrollBar1_ValueChanged As Boolean = False
-    Dim Lock_HScrollBar1_ValueChanged As Boolean = False
 
 
 
-    Friend StartSelectedCell As New MiraLio.WelroVan.Range(-1, -1, 1, 1)
-    Dim MouseDownPoint As New System.Drawing.Point
-    Dim MouseMode As String = ""
 
 #End Region
 
 #End Region
 
-    ''' <summary>
-    ''' All three charge groups default to included, so loading and unloading, losses and other
-    ''' charges are counted unless switched off.
-    ''' </summary>
-    Friend CoTinhChiPhiBocDo As Boolean = True
-    Friend CoTinhHaoHut As Boolean = True
-    Friend CoTinhChiPhiKhac As Boolean = True
 
 End Class
 
