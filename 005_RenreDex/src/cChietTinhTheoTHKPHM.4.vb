@@ -211,4 +211,11 @@ Partial Public Class cChietTinhTheoTHKPHM
             waitingCalcRowIndexs.Remove(r)
         Next
     End Sub
+
+    ''' <summary>
+    ''' Called once while the table is filled, before the works are read; nothing reads a result from it,
+    ''' and no file says what it checks, so it changes nothing.
+    ''' </summary>
+    Private Sub Check_IsCV554_QuangNinh()
+    End Sub
 End Class

@@ -38,8 +38,8 @@ Public Class frmTraVT
 
     Private Sub LocVT()
         lst.Items.Clear()
-        If Global.Zendaria.AppMain.TDVT Is Nothing Then Exit Sub
-        Dim rows() As String = Global.Zendaria.AppMain.TDVT.FilterVT(txt_Tim.Text, LoaiHP)
+        If AppMain.TDVT Is Nothing Then Exit Sub
+        Dim rows() As String = AppMain.TDVT.FilterVT(txt_Tim.Text, LoaiHP)
         If rows Is Nothing Then Exit Sub
         For Each r As String In rows
             lst.Items.Add(r.Replace(BrameNix.ConstDefinition.sp_iDataRow, " | "))
@@ -54,7 +54,7 @@ Public Class frmTraVT
     Friend Sub cmd_Chon_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmd_Chon.Click
         If lst.SelectedItem Is Nothing Then Exit Sub
         Dim msvt As String = Split(CStr(lst.SelectedItem), " | ")(0).Trim
-        ChuoiVTChon = Global.Zendaria.AppMain.TDVT.VatTu(msvt)
+        ChuoiVTChon = AppMain.TDVT.VatTu(msvt)
         DialogResult = DialogResult.OK
         Close()
     End Sub

@@ -62,8 +62,6 @@ Friend Module AppMain
     ''' <summary>Keys of other programs' project files: none is known here.</summary>
     Friend DAPs() As String = {}
 
-    Friend DonGia As New Global.Zendaria.Zendaria.EtaData.cDonGiaCollection
-    Friend TDVT As New Global.Zendaria.Zendaria.EtaData.cTDVT
 
     Friend ReadOnly Property MyCultureInfo As Globalization.CultureInfo
         Get

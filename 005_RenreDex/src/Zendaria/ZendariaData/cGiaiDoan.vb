@@ -877,7 +877,7 @@ Namespace Zendaria.ZendariaData
                     ' With no table built, the snapshot stays empty after the reset above.
                     If g.BangChietTinh IsNot Nothing Then
                         _GridData_ChietTinh.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.BangChietTinh.Data), "")
-                        _GridData_ChietTinh.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.BangChietTinh.ColWidths(), ",")
+                        _GridData_ChietTinh.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.BangChietTinh.ColWidths, ",")
                         ' The runtime type name of the table is saved alongside its settings.
                         _GridData_ChietTinh.Item("BangChietTinh", "", True) = g.BangChietTinh.GetType.ToString
                         _GridData_ChietTinh.Item("CoPhanTichBuGia", "", True) = g.BangChietTinh.CoPhanTichBuGia.ToString
