@@ -25,6 +25,9 @@ Friend Module AppMain
     ''' <summary>Keys of other programs' project files: none is known here.</summary>
     Friend DAPs() As String = {}
 
+    ''' <summary>Codes of the fuels whose site prices a stage keeps (cGiaiDoan.GiaNLHT): electricity, petrol, diesel, fuel oil.
+    ''' Set before DA, whose new project reads it (the module's fields are set in this order).</summary>
+    Private ReadOnly MaNhienLieus() As String = {"Đ", "X", "D", "M"}
     ''' <summary>The open project.</summary>
     Friend DA As New cDuAn
     ''' <summary>Index of the item of work on screen in MyCT.HangMucs.</summary>
@@ -188,9 +191,6 @@ Friend Module AppMain
             mEEr.Report(ex, "SaveDefaultValues", "", Nothing)
         End Try
     End Sub
-
-    ''' <summary>Codes of the fuels whose site prices a stage keeps (cGiaiDoan.GiaNLHT): electricity, petrol, diesel, fuel oil.</summary>
-    Private ReadOnly MaNhienLieus() As String = {"Đ", "X", "D", "M"}
 
     ''' <summary>Remembers a fuel's site price as the default of new items (saved to the default values when Save).</summary>
     Friend Sub SetDefaultValue_GiaHTNhienLieu(ByVal MSVT As String, ByVal Gia As Double, Optional ByVal Save As Boolean = False)

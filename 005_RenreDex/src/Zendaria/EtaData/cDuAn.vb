@@ -23,8 +23,9 @@ Namespace Zendaria.EtaData
         Friend IsEmptyDA As Boolean = True
         Friend TempPathForAutoSave As String = ""
 
-        ''' <summary>No works yet: the main window's start calls CreateDefault, or Open loads a file.</summary>
+        ''' <summary>A new project at once (the main window's sheets read its item while they are built); Open loads a file.</summary>
         Friend Sub New()
+            CreateDefault()
         End Sub
 
         ''' <summary>A new project: works with one item of work.</summary>
