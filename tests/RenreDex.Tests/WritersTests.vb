@@ -2,7 +2,7 @@ Imports Xunit
 Imports BrameNix
 Imports SpreadsheetGear
 
-' The estimate export's short unit price summary (005 ExportExcel_QT mExport_DGTH.Write_DGTH_RutGon).
+' The estimate export's writers of the WeltaFen export (005 Write_DGTH_RutGon, Write_THKPHM, Write_GGTXD).
 Public Class WritersTests
 
     ' Each row of "ĐGTH" comes over as links; a plain-layout row takes its price/amount from G/H, a row of the
@@ -26,5 +26,30 @@ Public Class WritersTests
         Assert.Equal(300.0, Converts.ToDbl(ws.Cells("F7").Value, 0))
         Assert.Equal(900.0, Converts.ToDbl(ws.Cells("G7").Value, 0))
         Assert.True(ws.Cells("C5").Value Is Nothing OrElse CStr(ws.Cells("C5").Value) = "")
+    End Sub
+    ' The item's cost summary template lines become the "THKPHM" rows; a line's formula over the symbols of the
+    ' lines (G = VL + NC, Gxdlt = G x 2%) links their amounts, and THKPHM_Map keeps the G / Gxdlt rows.
+    <Fact>
+    Public Sub THKPHM_LineFormulasLinkSymbolRows()
+        If RenreDex.AppMain.MyCT Is Nothing Then RenreDex.AppMain.DA.CreateDefault()
+        Dim mau As New RenreDex.Zendaria.cMauTHKPHM
+        mau.Lines = New RenreDex.Zendaria.cMauTHKPHMLine() {
+            New RenreDex.Zendaria.cMauTHKPHMLine("", "1", "Chi phí vật liệu", "VL", "", "1000", "1000"),
+            New RenreDex.Zendaria.cMauTHKPHMLine("", "2", "Chi phí nhân công", "NC", "", "500", "500"),
+            New RenreDex.Zendaria.cMauTHKPHMLine("", "", "Giá trị trước thuế", "G", "VL + NC", "1500", "VL + NC"),
+            New RenreDex.Zendaria.cMauTHKPHMLine("", "", "Nhà tạm", "Gxdlt", "G x 2%", "30", "G x 2%")}
+        RenreDex.AppMain.MyCT.HangMucs(0).MauTHKPHM = mau
+        Dim v As New SpreadsheetGear.Windows.Forms.WorkbookView
+        v.ActiveWorkbook = Factory.GetWorkbookSet(ZentaLio.GetCultureInfos).Workbooks.Add()
+        Assert.True(RenreDex.ExportExcel_QT.mExport_THKPHM.Write_THKPHM(New RenreDex.Zendaria.EtaData.cHMData() {New RenreDex.Zendaria.EtaData.cHMData("Móng")}, v))
+        Dim ws As IWorksheet = v.ActiveWorkbook.Worksheets("THKPHM")
+        Assert.Equal("G", CStr(ws.Cells("D9").Value))
+        Assert.Equal(1500.0, Converts.ToDbl(ws.Cells("F9").Value, 0))
+        Assert.Equal(30.0, Converts.ToDbl(ws.Cells("F10").Value, 0))
+        Assert.Equal(8, CInt(RenreDex.ExportExcel_QT.mExport_THKPHM.THKPHM_Map("G0")))
+        Assert.Equal(9, CInt(RenreDex.ExportExcel_QT.mExport_THKPHM.THKPHM_Map("Gxdlt0")))
+        ' The construction value sheet takes the item's G and Gxdlt rows: 1500 + 10% VAT + 30.
+        Assert.True(RenreDex.WeltaFen.mExport_GGTXD.Write_GGTXD("", "", v))
+        Assert.Equal(1680.0, Converts.ToDbl(v.ActiveWorkbook.Worksheets("GGTXD").Cells("H11").Value, 0))
     End Sub
 End Class
