@@ -1,0 +1,55 @@
+Imports Xunit
+Imports BrameNix
+Imports SpreadsheetGear
+
+' The estimate export's writers of the WeltaFen export (005 Write_DGTH_RutGon, Write_THKPHM, Write_GGTXD).
+Public Class WritersTests
+
+    ' Each row of "ĐGTH" comes over as links; a plain-layout row takes its price/amount from G/H, a row of the
+    ' wide layout (materials, labour, machines apart) from K/P.
+    <Fact>
+    Public Sub DGTHRutGon_LinksPriceAndAmountByLayout()
+        Dim f As String = IO.Path.Combine(IO.Path.GetTempPath(), "Writers_DGTHRutGon.xlsx")
+        Dim v As New SpreadsheetGear.Windows.Forms.WorkbookView
+        v.ActiveWorkbook = Factory.GetWorkbookSet(ZentaLio.GetCultureInfos).Workbooks.Add()
+        Dim src As IWorksheet = v.ActiveWorkbook.Worksheets.Add()
+        src.Name = "ĐGTH"
+        src.Cells("B6").Value = "1" : src.Cells("C6").Value = "AB.111" : src.Cells("D6").Value = "Đào đất" : src.Cells("E6").Value = "m3"
+        src.Cells("F6").Value = 2 : src.Cells("G6").Value = 100 : src.Cells("H6").Formula = "=F6*G6"
+        src.Cells("B7").Value = "2" : src.Cells("C7").Value = "AF.222" : src.Cells("D7").Value = "Bê tông" : src.Cells("E7").Value = "m3"
+        src.Cells("F7").Value = 3 : src.Cells("G7").Value = 100 : src.Cells("H7").Value = 200 : src.Cells("K7").Formula = "=G7+H7" : src.Cells("P7").Formula = "=F7*K7"
+        Assert.True(RenreDex.ExportExcel_QT.mExport_DGTH.Write_DGTH_RutGon(v))
+        v.ActiveWorkbook.SaveAs(f, FileFormat.OpenXMLWorkbook)
+        Dim ws As IWorksheet = Factory.GetWorkbook(f, ZentaLio.GetCultureInfos).Worksheets("ĐGTH rút gọn")
+        Assert.Equal("AB.111", CStr(ws.Cells("B6").Value))
+        Assert.Equal(200.0, Converts.ToDbl(ws.Cells("G6").Value, 0))
+        Assert.Equal(300.0, Converts.ToDbl(ws.Cells("F7").Value, 0))
+        Assert.Equal(900.0, Converts.ToDbl(ws.Cells("G7").Value, 0))
+        Assert.True(ws.Cells("C5").Value Is Nothing OrElse CStr(ws.Cells("C5").Value) = "")
+    End Sub
+    ' The item's cost summary template lines become the "THKPHM" rows; a line's formula over the symbols of the
+    ' lines (G = VL + NC, Gxdlt = G x 2%) links their amounts, and THKPHM_Map keeps the G / Gxdlt rows.
+    <Fact>
+    Public Sub THKPHM_LineFormulasLinkSymbolRows()
+        If RenreDex.AppMain.MyCT Is Nothing Then RenreDex.AppMain.DA.CreateDefault()
+        Dim mau As New RenreDex.Zendaria.cMauTHKPHM
+        mau.Lines = New RenreDex.Zendaria.cMauTHKPHMLine() {
+            New RenreDex.Zendaria.cMauTHKPHMLine("", "1", "Chi phí vật liệu", "VL", "", "1000", "1000"),
+            New RenreDex.Zendaria.cMauTHKPHMLine("", "2", "Chi phí nhân công", "NC", "", "500", "500"),
+            New RenreDex.Zendaria.cMauTHKPHMLine("", "", "Giá trị trước thuế", "G", "VL + NC", "1500", "VL + NC"),
+            New RenreDex.Zendaria.cMauTHKPHMLine("", "", "Nhà tạm", "Gxdlt", "G x 2%", "30", "G x 2%")}
+        RenreDex.AppMain.MyCT.HangMucs(0).MauTHKPHM = mau
+        Dim v As New SpreadsheetGear.Windows.Forms.WorkbookView
+        v.ActiveWorkbook = Factory.GetWorkbookSet(ZentaLio.GetCultureInfos).Workbooks.Add()
+        Assert.True(RenreDex.ExportExcel_QT.mExport_THKPHM.Write_THKPHM(New RenreDex.Zendaria.EtaData.cHMData() {New RenreDex.Zendaria.EtaData.cHMData("Móng")}, v))
+        Dim ws As IWorksheet = v.ActiveWorkbook.Worksheets("THKPHM")
+        Assert.Equal("G", CStr(ws.Cells("D9").Value))
+        Assert.Equal(1500.0, Converts.ToDbl(ws.Cells("F9").Value, 0))
+        Assert.Equal(30.0, Converts.ToDbl(ws.Cells("F10").Value, 0))
+        Assert.Equal(8, CInt(RenreDex.ExportExcel_QT.mExport_THKPHM.THKPHM_Map("G0")))
+        Assert.Equal(9, CInt(RenreDex.ExportExcel_QT.mExport_THKPHM.THKPHM_Map("Gxdlt0")))
+        ' The construction value sheet takes the item's G and Gxdlt rows: 1500 + 10% VAT + 30.
+        Assert.True(RenreDex.WeltaFen.mExport_GGTXD.Write_GGTXD("", "", v))
+        Assert.Equal(1680.0, Converts.ToDbl(v.ActiveWorkbook.Worksheets("GGTXD").Cells("H11").Value, 0))
+    End Sub
+End Class
