@@ -49,8 +49,22 @@ Public Class cPrintBase
         End Set
     End Property
 
-    Public ColWidths() As Double   ' so điểm của mỗi cột
+    Public ColWidths() As Integer   ' so điểm của mỗi cột
     Public RowHeights() As Double   ' so điểm của mỗi dòng
+    ''' <summary>
+    ''' The table a report lays out (one row per printed line, ordered by its RowIndex column), for the
+    ''' reports that print a sheet's table rather than a worksheet.
+    ''' </summary>
+    Public Data As DataTable
+    ''' <summary>
+    ''' The largest RowIndex in Data, -1 when Data is Nothing or empty.
+    ''' </summary>
+    Friend ReadOnly Property LastRowIndex() As Integer
+        Get
+            If Data Is Nothing OrElse Data.Rows.Count = 0 Then Return -1
+            Return CInt(Data.Compute("MAX(RowIndex)", ""))
+        End Get
+    End Property
     Friend DefaultRowHeight As Integer = 20
 
     ''' <summary>
@@ -340,10 +354,9 @@ Public Class cPrintBase
         Get
             Dim V As Integer = mZendariaPrint.PrintSettings.LeftMargin
             For i As Integer = 0 To col - 1
-                ' V is an Integer, so the total is rounded after every column and the rounding
-                ' errors add up. For example, LeftMargin 78.72 becomes 79, then 79 + 50.4 gives
-                ' 129, then + 60.6 gives 190. ColWidths must hold at least col entries, or the
-                ' loop throws.
+                ' V is an Integer: LeftMargin is rounded once (78.72 becomes 79), then the whole
+                ' column widths add up, e.g. 79 + 50 gives 129, then + 61 gives 190. ColWidths must
+                ' hold at least col entries, or the loop throws.
                 V = V + ColWidths(i)
             Next
             Return V
@@ -353,7 +366,7 @@ Public Class cPrintBase
     Public ReadOnly Property RowTop(ByVal Row As Integer) As Double
         Get
             Dim V As Integer = mZendariaPrint.PrintSettings.TopMargin
-            ' Rounds after every row in the same way as ColLeft. RowHeights must hold at least Row
+            ' V is an Integer, so it is rounded after every row. RowHeights must hold at least Row
             ' entries.
             For i As Integer = 0 To Row - 1
                 V = V + RowHeights(i)
@@ -398,6 +411,21 @@ Public Class cPrintBase
             mEEr.Report(ex, "cPrintBase.ColumnAutoWith", "", Nothing)
             Return MinWidth
         End Try
+    End Function
+
+    ''' <summary>
+    ''' Each report pages, draws and prints its own content: PagesBreak returns the page count
+    ''' (0 when nothing could be laid out), PreView the image of a page (the current one for -1),
+    ''' Print whether the print job started. The base lays out nothing.
+    ''' </summary>
+    Public Overridable Function PagesBreak(Optional ByVal ReAutoCelWidth As Boolean = True) As Integer
+        Return 0
+    End Function
+    Public Overridable Function PreView(Optional ByVal iPageIndex As Integer = -1) As Bitmap
+        Return Nothing
+    End Function
+    Public Overridable Function Print() As Boolean
+        Return False
     End Function
 
 #Region "Margin and Printable grids"

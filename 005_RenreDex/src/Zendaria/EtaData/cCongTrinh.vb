@@ -29,6 +29,20 @@ Namespace Zendaria.EtaData
             End Set
         End Property
 
+        ''' <summary>
+        ''' The settlement's stages (DA.QuyetToans.GiaiDoans): the items (a new list of the same items on each read),
+        ''' unless a list of stages was set.
+        ''' </summary>
+        Friend Overrides Property GiaiDoans() As List(Of cGiaiDoan)
+            Get
+                If MyBase.GiaiDoans IsNot Nothing Then Return MyBase.GiaiDoans
+                Return _HangMucs.ConvertAll(Function(hm) CType(hm, cGiaiDoan))
+            End Get
+            Set(ByVal value As List(Of cGiaiDoan))
+                MyBase.GiaiDoans = value
+            End Set
+        End Property
+
         Friend Property LoaiCongTrinh() As String
             Get
                 Return Infos("LoaiCongTrinh")

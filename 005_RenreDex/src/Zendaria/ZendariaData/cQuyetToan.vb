@@ -1,5 +1,5 @@
 Imports MiraLio.ZendariaData
-Imports MiraLio.ZendariaDataTable.mDataTable
+Imports MiraLio.EtaDataTable.mDataTable
 Imports BrameNix.ConstDefinition
 Imports FenveVia.Compression
 Imports RenreDex.Zendaria.WelroVan
@@ -271,7 +271,7 @@ Namespace Zendaria.ZendariaData
         End Property
 
         'Su dung mang Array
-        Friend Property GiaiDoans() As List(Of cGiaiDoan)
+        Friend Overridable Property GiaiDoans() As List(Of cGiaiDoan)
             Get
                 Return _GiaiDoans
             End Get
@@ -371,7 +371,7 @@ Namespace Zendaria.ZendariaData
         Private Sub Clear()
             Infos.Clear()
             _GiaiDoans = Nothing
-            Infos.Add("LoaiThietKe", BrameNix.mEnums.LoaiThietKeEnum.LoaiThietKe_MauSo1)
+            Infos.Add("LoaiThietKe", BrameNix.mEnums.LoaiThietKeEnum.TK_1Buoc)
         End Sub
 
         Friend Sub New()
