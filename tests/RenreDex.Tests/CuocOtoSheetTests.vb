@@ -63,4 +63,41 @@ Public Class CuocOtoSheetTests
         Assert.Equal(29700.0, Value(t.Rows(0)("CuocSauThue")), 6)
     End Sub
 
+    Private Shared Function QBRow(ByVal t As DataTable, ByVal RowIndex As Integer, ByVal ParamArray kv() As String) As DataRow
+        Dim r As DataRow = t.NewRow()
+        r("RowIndex") = RowIndex
+        r("Height") = 20
+        For k As Integer = 0 To kv.Length - 1 Step 2
+            r(kv(k)) = kv(k + 1)
+        Next
+        t.Rows.Add(r)
+        Return r
+    End Function
+
+    ' Quảng Bình: a material bought from two sources (60% and 40%), carried 3 km on a class 1 road and 2 km on a class
+    ' 2 road, the first handled on the way (0.1 workday/t, 1% loss), then carried 25 m on the site. Rates at the
+    ' lower bound of the table, wage 100,000.
+    <Fact>
+    Public Sub QuangBinh_SitePriceFromAveragedSourcesAndSiteCosts()
+        Dim s As New cCuocOto_QuangBinh
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        Dim vt As DataRow = QBRow(t, 9, "Nhom", "VT", "MSVT", "C1", "KLDonVi", "1", "BacHang", "Bậc 1", "HSBacHang", "1", _
+            "NguonMua", "Mỏ A", "GiaMua", "100000", "TyLeKL", "60%", "HSPhuongTien", "1", "LoaiDuong", "Loại 1", "CuLy", "3", _
+            "TC_DMBocXep", "0.1", "TC_DMHaoHut", "0.01", "HT_DMBocXep", "0.05", "HT_DMHaoHut", "0.005", "HT_CuLy", "25", _
+            "HT_DM10mDau", "0.1", "HT_DM10mTiep", "0.05")
+        Dim b As DataRow = QBRow(t, 10, "Nhom", "", "NguonMua", "Mỏ B", "GiaMua", "90000", "TyLeKL", "40%", "HSPhuongTien", "1", _
+            "LoaiDuong", "Loại 2", "CuLy", "2")
+        s.Data = t
+        s.BangCuoc = Bang()
+        s.PPNoiSuy = mEnums.PPNoiSuyEnum.Can_Duoi
+        s.LuongNCBocXep = 100000
+        GetType(cCuocOto_QuangBinh).GetMethod("CalcAll", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(s, Nothing)
+        Assert.Equal(18000.0, Value(vt("ThanhTienVC")), 6)
+        Assert.Equal(129180.0, Value(vt("GiaVLDenChanCT")), 6)
+        Assert.Equal(104000.0, Value(b("GiaVLDenChanCT")), 6)
+        Assert.Equal(144703.54, Value(vt("GiaVLDenHT")), 6)
+        Assert.Equal("Block", CStr(b("GiaVLBQDenChanCT")))
+    End Sub
+
 End Class

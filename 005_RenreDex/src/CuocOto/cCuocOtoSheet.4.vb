@@ -9,7 +9,7 @@ Namespace CuocOto
 Partial Public MustInherit Class cCuocOtoSheet
     Inherits MiraLio.cBaseSheet
 
-    Friend Function nsCuoc(ByVal LoaiDuong As String, ByVal TongCuLy As Double) As Double
+    Friend Overridable Function nsCuoc(ByVal LoaiDuong As String, ByVal TongCuLy As Double) As Double
         ' A blank road class costs 0 and skips the table lookup.
         If Trim(LoaiDuong) = "" Then
             Return 0
@@ -33,7 +33,7 @@ Partial Public MustInherit Class cCuocOtoSheet
             Return _BangCuoc.NoiSuy(TongCuLy, LoaiDuong, Me.PPNoiSuy)
         End If
     End Function
-    Friend Sub RefreshDanhMucBangCuoc()
+    Friend Overridable Sub RefreshDanhMucBangCuoc()
         Try
             Lock_cb_DSBangCuoc_SelectedIndexChanged = True
             Me.cb_DSBangCuoc.Items.Clear()
@@ -67,7 +67,7 @@ Partial Public MustInherit Class cCuocOtoSheet
             mEEr.Report(ex, "RefreshDanhMucBangCuocOto", "", Nothing)
         End Try
     End Sub
-    Friend Sub InitBacHang()
+    Friend Overridable Sub InitBacHang()
         Dim bh As Hashtable = BacHangs
         bh.Clear()
         Dim sa() As String
@@ -99,7 +99,7 @@ Partial Public MustInherit Class cCuocOtoSheet
         BacHangsArr = sa
         bh = Nothing
     End Sub
-    Friend Sub InitHinhThucVC()
+    Friend Overridable Sub InitHinhThucVC()
         Dim itVC As Hashtable = PhuongTiens
         itVC.Clear()
 
@@ -137,7 +137,7 @@ Partial Public MustInherit Class cCuocOtoSheet
     ''' <summary>
     ''' Each name holds " 1" to " 6", which nsCuoc uses to pick the rate column.
     ''' </summary>
-    Friend Sub InitLoaiDuong()
+    Friend Overridable Sub InitLoaiDuong()
         LoaiDuongs.Clear()
         LoaiDuongs.Add("Loại 1", "")
         LoaiDuongs.Add("Loại 2", "")
@@ -150,7 +150,7 @@ Partial Public MustInherit Class cCuocOtoSheet
         System.Array.Sort(sa)
         LoaiDuongsArr = sa
     End Sub
-    Friend Sub InitTieuDeCot()
+    Friend Overridable Sub InitTieuDeCot()
         ' The array is sized to ColIndex_Nhom, so that must stay the highest column index or the
         ' assignments below throw.
         ReDim txt_TieuDeCot(ColIndex_Nhom)
@@ -191,7 +191,7 @@ Partial Public MustInherit Class cCuocOtoSheet
         'Nhóm
         txt_TieuDeCot(ColIndex_Nhom) = ""
     End Sub
-    Friend Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDoubleClick
+    Friend Overridable Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDoubleClick
         Me.BeginEdit(False)
         txt_Focus.TextAlign = GetAlignment(RangeSelected.RowIndex, RangeSelected.ColumnIndex)
     End Sub
@@ -519,7 +519,7 @@ Partial Public MustInherit Class cCuocOtoSheet
         ''' <summary>
         ''' Appends one blank row after the last row, with Height 0, and returns its index.
         ''' </summary>
-        Public Overloads Function RowAdd() As Integer
+        Public Overridable Overloads Function RowAdd() As Integer
             Dim iRowIndex As Integer = Me.LastRowIndex + 1
             Me._Data.Rows.Add(Me.NewRowArr("", "", "", "", "", _
                                             "", "", "", _
@@ -535,7 +535,7 @@ Partial Public MustInherit Class cCuocOtoSheet
         ''' Opens a gap of rCount indexes at RowIndex and fills it with blank rows of Height 0,
         ''' returned in index order.
         ''' </summary>
-        Public Overloads Function RowAdd(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
+        Public Overridable Overloads Function RowAdd(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
             Dim DataRows() As DataRow = Nothing
             If Me._Data.Rows.Count > 0 Then
                 Dim tmpDRs() As DataRow = Me._Data.Select("RowIndex>=" & RowIndex)
@@ -603,6 +603,147 @@ Partial Public MustInherit Class cCuocOtoSheet
                                             , iNhom, iRowStyle, iRowIndex, iHeight _
                                             , iLastTime, iMoreInfo}
         End Function
+
+    Friend Overridable Function MouseInColumnRight(ByVal p As System.Drawing.Point) As Integer
+        'trả lại chỉ số cột có chứa p
+        If p.Y > Me.ColumnHeaderHeight Then Return -1
+        If p.X < Me.RowHeaderWidth Then Return -1
+
+        Dim T As Integer = Me.RowHeaderWidth
+        For c As Integer = StartColumn To Me.ColIndex_MoreInfo
+            T += Me.ColWidths(c)
+            ' Returns the column whose right edge is within 2 pixels of p.X, inside the header
+            ' band only. For example, with a row header of 40 and widths 75 and 60, the edges are
+            ' at 115 and 175, and an X from 113 to 117 returns the first column. A zero-width
+            ' column shares the edge before it, so the lower index wins.
+            If Math.Abs(T - p.X) < 3 Then Return c
+        Next
+        Return -1
+    End Function
+    Friend Overridable Sub Draw_TieuDeBang(ByRef gr As Graphics, ByRef T As Integer)
+        '=========================================================================================
+        If StartRow > 2 Then Exit Sub
+        '=========================================================================================
+        Dim RH As Integer
+        Dim CRng As MiraLio.WelroVan.Range
+        Dim txt As String
+        Dim h As Integer
+        Dim RIX As Integer
+        Dim HD As DataRow
+
+        Dim R As Rectangle
+        Dim AllColW As Integer
+        For C As Integer = 0 To Me.ColWidths.Length - 1
+            AllColW += Me.ColWidths(C)
+        Next
+        RH = Me.RowHeaderWidth
+        For C As Integer = 0 To StartColumn
+            RH -= Me.ColWidths(C)
+        Next
+        For Each HD In _Data.Select("(RowIndex>=" & StartRow & ")AND(Nhom='TH')", "RowIndex")
+            RIX = Converts.ToInt(HD("RowIndex"))
+            h = Converts.ToInt(HD("Height"))
+            If h >= 0 Then
+                txt = Converts.ToStr(HD("STT"))
+                CRng = New MiraLio.WelroVan.Range(-1, -1, 0, 0)
+                CRng.FromStr(1, 1, txt)
+                txt = CRng.Value
+                ' When the title is empty, the row keeps the Height stored in the data.
+                If txt <> "" Then
+                    h = gr.MeasureString(txt, CRng.Font, New SizeF(AllColW - 3, 100), CRng.StringFormat).Height
+                    ' Each title row has a minimum height: 26, 20 and 24 pixels for rows 0, 1 and
+                    ' 2.
+                    If RIX = 0 Then
+                        If h < 26 Then h = 26
+                    ElseIf RIX = 1 Then
+                        If h < 20 Then h = 20
+                    ElseIf RIX = 2 Then
+                        If h < 24 Then h = 24
+                    End If
+                    R = New Rectangle(RH + 3, T + 1, AllColW - 3, h - 2)
+                    gr.DrawString(txt, CRng.Font, New SolidBrush(Color.Black), R, CRng.StringFormat)
+                End If
+
+                R = New Rectangle(RH, T, AllColW, h)
+                R = New Rectangle(-2, T, RowHeaderWidth + 4, h)
+                ' Row headers show RowIndex + 1, so numbering starts at 1.
+                gr.DrawString(RIX + 1, MiraLio.mFonts.HeaderFont, Brushes.Black, R, mStringFormats.StrFormatBottomCenter)
+                SheetView.RowAdd(RIX, New Rectangle(0, T, RowHeaderWidth, h))
+                SheetView.ReDrawRowHeaderCell(gr, RIX, T, RowHeaderWidth, h)
+
+                ' T is passed ByRef and moves down by each drawn row's height, so the next band
+                ' starts below this one.
+                If h > 0 Then
+                    T += h
+                End If
+                gr.DrawLine(HeaderGridPen, 1, T, RowHeaderWidth - 1, T)
+            End If
+        Next
+    End Sub
+
+    Friend Overridable Sub cb_Focus_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cb_Focus.SelectedIndexChanged
+        If Lock_cb_Focus_SelectedIndexChanged Then Exit Sub
+
+        Try
+            If Not cb_Focus.Visible Then Exit Sub
+            ' chạy từ dòng 6 trong cuocvc
+            If RangeSelected Is Nothing Then Exit Sub
+            ' Rows with index 5 and below are not data rows for this handler.
+            If RangeSelected.RowIndex <= 5 Then Exit Sub
+            If RangeSelected.ColumnIndex <> ColIndex_BacHang And RangeSelected.ColumnIndex <> ColIndex_PhuongTien And RangeSelected.ColumnIndex <> ColIndex_LoaiDuong Then Exit Sub
+            Dim R As System.Data.DataRow = Me.DataRow(RangeSelected.RowIndex)
+            If R Is Nothing Then Exit Sub
+            Dim str As String
+            str = cb_Focus.Text
+            R(RangeSelected.ColumnIndex) = str
+            Dim sHSPT As String
+            Select Case RangeSelected.ColumnIndex
+                Case ColIndex_BacHang
+                    ' The level coefficient is copied into the row, so it follows the level the
+                    ' user picks.
+                    R(ColIndex_HSBacHang) = Converts.ToDbl(BacHangs(str), 0)
+                Case ColIndex_PhuongTien
+                    sHSPT = CStr(PhuongTiens(str))
+                    ' A plain number is normalised through ToDbl before it is stored.
+                    If Checks.IsNumber(sHSPT) Then sHSPT = CStr(Converts.ToDbl(sHSPT, 0))
+                    ' A vehicle value may carry a road class after an asterisk, e.g. "1.3*L2": the
+                    ' part before it becomes the coefficient 1.3 and the row's road class is set
+                    ' to LoaiDuongsArr(1), "Loại 2". Any other suffix after "*L" falls back to
+                    ' index 4, "Loại 5".
+                    If sHSPT.Contains("*L") Then
+                        Dim arr() As String = Split(sHSPT, "*")
+                        sHSPT = CStr(Converts.ToDbl(arr(0), 0))
+                        Select Case arr(1).Trim()
+                            Case "L1"
+                                ' These indexes rely on InitLoaiDuong having filled LoaiDuongsArr
+                                ' with six sorted names, so index 0 is "Loại 1" and index 5 is
+                                ' "Loại 6".
+                                R(ColIndex_LoaiDuong) = LoaiDuongsArr(0)
+                            Case "L2"
+                                R(ColIndex_LoaiDuong) = LoaiDuongsArr(1)
+                            Case "L3"
+                                R(ColIndex_LoaiDuong) = LoaiDuongsArr(2)
+                            Case "L4"
+                                R(ColIndex_LoaiDuong) = LoaiDuongsArr(3)
+                            Case "L5"
+                                R(ColIndex_LoaiDuong) = LoaiDuongsArr(4)
+                            Case "L6"
+                                R(ColIndex_LoaiDuong) = LoaiDuongsArr(5)
+                            Case Else
+                                R(ColIndex_LoaiDuong) = LoaiDuongsArr(4)
+                        End Select
+                    End If
+                    R(ColIndex_HSPhuongTien) = sHSPT
+                Case ColIndex_LoaiDuong
+            End Select
+
+            ' Every row is recalculated after any of the three choices, the road class included.
+            CalcAll()
+            Me.Draw(Nothing)
+        Catch ex As Exception
+            mEEr.Report(ex, "GridCuocOtoQN.cb_Focus_SelectedIndexChanged", "", Nothing)
+        End Try
+    End Sub
 
 End Class
 End Namespace

@@ -242,7 +242,7 @@ Partial Public MustInherit Class cCuocOtoSheet
             Return True
         End Try
     End Function
-    Friend Function BeginEdit(Optional ByVal EmptyCellValue As Boolean = False) As Boolean
+    Friend Overridable Function BeginEdit(Optional ByVal EmptyCellValue As Boolean = False) As Boolean
 
         Try
             Dim CellValue As String
@@ -386,7 +386,7 @@ Partial Public MustInherit Class cCuocOtoSheet
         txt_Focus.Text = ""
     End Function
 
-    Friend Function GetCellValueFromText(ByVal txt As String, ByVal Range As WelroVan.Range) As Object
+    Friend Overridable Function GetCellValueFromText(ByVal txt As String, ByVal Range As WelroVan.Range) As Object
         If Range Is Nothing Then Return Nothing
         If Range.RowIndex < 0 Then Return Nothing
         If Range.RowIndex <= 2 Then Return txt
@@ -554,7 +554,7 @@ Partial Public MustInherit Class cCuocOtoSheet
 
         End Try
     End Function
-    Friend Function GetAlignment(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As HorizontalAlignment
+    Friend Overridable Function GetAlignment(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As HorizontalAlignment
         ' Alignment follows the same row layout as IsReadOnlyCell: titles centered, rows 3-5
         ' right, rows 6-7 centered, and data rows centered except the text columns.
         If RowIndex <= 2 Then
@@ -685,35 +685,35 @@ Partial Public MustInherit Class cCuocOtoSheet
     End Sub
 #End Region
 
-    Friend Sub uFormulaBar1_FormulaTextBox_GotFocus() Handles uFormulaBar1.FormulaTextBox_GotFocus
+    Friend Overridable Sub uFormulaBar1_FormulaTextBox_GotFocus() Handles uFormulaBar1.FormulaTextBox_GotFocus
 
     End Sub
     ''' <summary>
     ''' Each keystroke in the formula bar is copied into the cell editor, so the two stay in step
     ''' while typing.
     ''' </summary>
-    Friend Sub uFormulaBar1_FormulaTextBox_Typing(ByVal txt As String) Handles uFormulaBar1.FormulaTextBox_Typing
+    Friend Overridable Sub uFormulaBar1_FormulaTextBox_Typing(ByVal txt As String) Handles uFormulaBar1.FormulaTextBox_Typing
         Me.txt_Focus.Text = txt
     End Sub
-    Friend Sub uFormulaBar1_FormulaTextBox_Apply() Handles uFormulaBar1.FormulaTextBox_Apply
+    Friend Overridable Sub uFormulaBar1_FormulaTextBox_Apply() Handles uFormulaBar1.FormulaTextBox_Apply
         Me.txt_Focus.Focus()
     End Sub
-    Friend Sub uFormulaBar1_FormulaTextBox_Cancel() Handles uFormulaBar1.FormulaTextBox_Cancel
+    Friend Overridable Sub uFormulaBar1_FormulaTextBox_Cancel() Handles uFormulaBar1.FormulaTextBox_Cancel
         ' This always writes an empty string, so Cancel clears the formula bar rather than
         ' restoring the cell's earlier text. Focus then returns to the cell editor.
         Me.ShowValueInuFormulaBar()
         Me.txt_Focus.Focus()
     End Sub
-    Friend Sub uFormulaBar1_SearchBox_Typing(ByVal txt As String) Handles uFormulaBar1.SearchBox_Typing
+    Friend Overridable Sub uFormulaBar1_SearchBox_Typing(ByVal txt As String) Handles uFormulaBar1.SearchBox_Typing
 
     End Sub
-    Friend Sub uFormulaBar1_FindNext(ByVal keyword As String) Handles uFormulaBar1.FindNext
+    Friend Overridable Sub uFormulaBar1_FindNext(ByVal keyword As String) Handles uFormulaBar1.FindNext
 
     End Sub
-    Friend Sub uFormulaBar1_FindPrev(ByVal keyword As String) Handles uFormulaBar1.FindPrev
+    Friend Overridable Sub uFormulaBar1_FindPrev(ByVal keyword As String) Handles uFormulaBar1.FindPrev
 
     End Sub
-    Friend Sub ShowValueInuFormulaBar()
+    Friend Overridable Sub ShowValueInuFormulaBar()
         Try
             Dim s As String = ""
             Me.uFormulaBar1.Formular = s

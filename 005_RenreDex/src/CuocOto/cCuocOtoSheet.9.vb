@@ -12,7 +12,7 @@ Namespace CuocOto
 Partial Public MustInherit Class cCuocOtoSheet
     Inherits MiraLio.cBaseSheet
 
-        Friend Sub DoRangeSelectionChanged()
+        Friend Overridable Sub DoRangeSelectionChanged()
             RaiseRangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", _
                                      Me.DataRow(RangeSelected.RowIndex), RangeSelected)
             Dim vIsShowCombo As Boolean = False
@@ -112,10 +112,10 @@ Partial Public MustInherit Class cCuocOtoSheet
         ''' The RowIndex argument is ignored. Group totals span several rows, so the whole sheet is
         ''' recalculated.
         ''' </summary>
-        Friend Function CalcRow(ByVal RowIndex As Integer) As Boolean
+        Friend Overridable Function CalcRow(ByVal RowIndex As Integer) As Boolean
             Call CalcAll()
         End Function
-        Friend Function CalcAll() As Boolean
+        Friend Overridable Function CalcAll() As Boolean
             Try
                 If _Data Is Nothing Then Return False
                 ' First pass: each "VT" row starts a route group, and each following row whose

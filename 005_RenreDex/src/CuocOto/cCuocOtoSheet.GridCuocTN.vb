@@ -38,7 +38,7 @@ Partial Public MustInherit Class cCuocOtoSheet
    ''' RowIndex stays gap-free. For example, RowIndex=5 and rCount=2 delete rows 5 and 6, and old
    ''' row 7 becomes row 5.
    ''' </summary>
-   Public Sub RowRemove(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1)
+   Public Overridable Sub RowRemove(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1)
 
       Dim DRs() As DataRow
       DRs = _Data.Select("(RowIndex>=" & RowIndex & ") AND (RowIndex<=" & (RowIndex + rCount - 1) & ")")
@@ -69,7 +69,7 @@ Partial Public MustInherit Class cCuocOtoSheet
    ''' Returns the nearest material ('VT') row at or above RowIndex, or Nothing if there is none.
    ''' The descending sort puts the closest row first.
    ''' </summary>
-   Friend Function PrevVLRow(ByVal RowIndex As Integer) As DataRow
+   Friend Overridable Function PrevVLRow(ByVal RowIndex As Integer) As DataRow
       If _Data Is Nothing Then Return Nothing
 
       Dim DRs() As DataRow
@@ -95,7 +95,7 @@ Partial Public MustInherit Class cCuocOtoSheet
    ''' added. If lines were saved for the same material, they are reused instead of rebuilding a
    ''' default row.
    ''' </summary>
-   Friend Function FillDataRow(ByVal DR As DataRow, ByVal STT As Integer, ByRef RowIndex As Integer) As Boolean
+   Friend Overridable Function FillDataRow(ByVal DR As DataRow, ByVal STT As Integer, ByRef RowIndex As Integer) As Boolean
       Try
          Dim MSVT As String
          Dim TenVT As String
@@ -227,7 +227,7 @@ Partial Public MustInherit Class cCuocOtoSheet
    ''' first row gets the STT number. Every row gets the current GiaTB and the next RowIndex. An
    ''' empty string adds nothing and returns False.
    ''' </summary>
-   Friend Function FillDataRow_CuocLines(ByVal CuocLines As String, ByVal STT As Integer, ByRef RowIndex As Integer, ByVal GiaTB As Double) As Boolean
+   Friend Overridable Function FillDataRow_CuocLines(ByVal CuocLines As String, ByVal STT As Integer, ByRef RowIndex As Integer, ByVal GiaTB As Double) As Boolean
       Try
          If CuocLines = "" Then Return False
          Dim oDataRows() As String
@@ -252,7 +252,7 @@ Partial Public MustInherit Class cCuocOtoSheet
    ''' Snapshots the current freight lines for each material before the grid is cleared, so
    ''' _FillData can restore them. The key is MSVT (upper-cased), TenVT and DVTinh.
    ''' </summary>
-   Friend Sub LuuLaiVTDaTinhCuoc()
+   Friend Overridable Sub LuuLaiVTDaTinhCuoc()
 
       Try
 
@@ -333,7 +333,7 @@ Partial Public MustInherit Class cCuocOtoSheet
    ''' labour wage, 1 for the adjustment factor and 0 for VAT. Setting any of them creates _Infos if
    ''' needed.
    ''' </summary>
-   Friend Property LuongNCBocXep As Double
+   Friend Overridable Property LuongNCBocXep As Double
       Get
          If _Infos Is Nothing Then Return 0
          Return ToDbl(_Infos.Item("LuongNCBocXep", CStr(0), False), 0)
@@ -344,7 +344,7 @@ Partial Public MustInherit Class cCuocOtoSheet
       End Set
    End Property
 
-   Friend Property HSDieuChinhGiaCuoc As Double
+   Friend Overridable Property HSDieuChinhGiaCuoc As Double
       Get
          If _Infos Is Nothing Then Return 1
          Return ToDbl(_Infos.Item("HSDieuChinhGiaCuoc", CStr(1)), 1)
@@ -355,7 +355,7 @@ Partial Public MustInherit Class cCuocOtoSheet
       End Set
    End Property
 
-   Friend Property ThueVAT As Double
+   Friend Overridable Property ThueVAT As Double
       Get
          If _Infos Is Nothing Then Return 0
          Return ToDbl(_Infos.Item("ThueVAT", CStr(0)), 0)
@@ -374,7 +374,7 @@ Partial Public MustInherit Class cCuocOtoSheet
    ''' order: three title rows (TH), three info rows (LU), two column-header rows (CH), then the
    ''' materials. ErrStep records how far the build got, for the error report.
    ''' </summary>
-   Public Function _FillData() As Boolean
+   Public Overridable Function _FillData() As Boolean
       If Not AppMain.StartUpOK Then Return False
       Dim ErrStep As String = "AAAAAAA"
       Try
@@ -747,7 +747,7 @@ Partial Public MustInherit Class cCuocOtoSheet
    ''' Makes the rate-table combo show the item's saved table name. If the item has none, the first
    ''' entry is selected.
    ''' </summary>
-   Friend Sub InitTenBangCuoc()
+   Friend Overridable Sub InitTenBangCuoc()
       Dim VL_TenBangCuocOto As String = ""
       If AppMain.CurentHM IsNot Nothing Then
          VL_TenBangCuocOto = AppMain.CurentHM.VL_TenBangCuocOto
@@ -776,7 +776,7 @@ Partial Public MustInherit Class cCuocOtoSheet
 #End Region
 
 #Region "Thêm/ Xoá dòng"
-   Friend Function VLCount() As Integer
+   Friend Overridable Function VLCount() As Integer
       If Me._Data Is Nothing Then Return 0
 
       Dim DRs() As DataRow
@@ -793,7 +793,7 @@ Partial Public MustInherit Class cCuocOtoSheet
    ''' first row. The result is cached in _DSVLs. With no material rows it returns Nothing, not an
    ''' empty table, and leaves the cache unchanged.
    ''' </summary>
-   Friend Function DSVLs() As Hashtable
+   Friend Overridable Function DSVLs() As Hashtable
 
       If Me._Data Is Nothing Then Return Nothing
 
@@ -823,7 +823,7 @@ Partial Public MustInherit Class cCuocOtoSheet
    ''' nearest material row at or above RowIndex. If there is no such row, nothing changes and the
    ''' result is False.
    ''' </summary>
-   Friend Function ThemDongCuoc(ByVal RowIndex As Integer, Optional ByVal UnReDo As Boolean = True) As Boolean
+   Friend Overridable Function ThemDongCuoc(ByVal RowIndex As Integer, Optional ByVal UnReDo As Boolean = True) As Boolean
       Try
          Dim DR As DataRow
          Dim DRs() As DataRow
@@ -897,7 +897,7 @@ Partial Public MustInherit Class cCuocOtoSheet
 
 #Region "Public Properties"
 
-   Public ReadOnly Property ColumnCount() As Integer
+   Public Overridable ReadOnly Property ColumnCount() As Integer
       Get
          If Me._Data Is Nothing Then Return 0
          Return Me._Data.Columns.Count
@@ -912,7 +912,7 @@ Partial Public MustInherit Class cCuocOtoSheet
    ''' Any stored text ending in "can_duoi" or "can_tren" (any case) selects that method. Anything
    ''' else, or no stored value, gives TuyeNTinh.
    ''' </summary>
-   Friend Property PPNoiSuy() As mEnums.PPNoiSuyEnum
+   Friend Overridable Property PPNoiSuy() As mEnums.PPNoiSuyEnum
       Get
          If _Infos Is Nothing Then Return mEnums.PPNoiSuyEnum.TuyeNTinh
          If _Infos.Count = 0 Then Return mEnums.PPNoiSuyEnum.TuyeNTinh
@@ -937,7 +937,7 @@ Partial Public MustInherit Class cCuocOtoSheet
       End Set
    End Property
 
-   Friend Property BangCuoc() As cNoiSuyCuoc89
+   Friend Overridable Property BangCuoc() As cNoiSuyCuoc89
       Get
          Return _BangCuoc
       End Get

@@ -7,8 +7,6 @@ Namespace CuocOto
 Partial Public MustInherit Class cCuocOtoSheet
     Inherits MiraLio.cBaseSheet
 
-    Friend MustOverride Function MouseInColumnRight(ByVal p As System.Drawing.Point) As Integer
-    Friend MustOverride Sub Draw_TieuDeBang(ByRef gr As Graphics, ByRef T As Integer)
     Friend MustOverride Sub Draw_LU(ByRef gr As Graphics, ByRef T As Integer)
     Friend MustOverride Sub Draw_TieuDeCot(ByRef gr As Graphics, ByRef T As Integer)
     Friend MustOverride Sub DrawDataRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)

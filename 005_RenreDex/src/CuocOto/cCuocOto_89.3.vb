@@ -34,7 +34,7 @@ Namespace CuocOto
         ''' Loại duong và Phượng Tiện có thể là "List"
         ''' </summary>
         ''' <remarks></remarks>
-        Private Sub cb_Focus_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cb_Focus.SelectedIndexChanged
+        Friend Overrides Sub cb_Focus_SelectedIndexChanged(sender As Object, e As EventArgs)
             ' While this flag is set, combo changes do not touch the data row and do not
             ' recalculate.
             If Lock_cb_Focus_SelectedIndexChanged Then Exit Sub

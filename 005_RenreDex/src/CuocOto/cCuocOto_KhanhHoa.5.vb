@@ -42,85 +42,9 @@ Partial Public Class cCuocOto_KhanhHoa
         End If
     End Sub
 
-    Friend Overrides Function MouseInColumnRight(ByVal p As System.Drawing.Point) As Integer
-        'trả lại chỉ số cột có chứa p
-        If p.Y > Me.ColumnHeaderHeight Then Return -1
-        If p.X < Me.RowHeaderWidth Then Return -1
-
-        Dim T As Integer = Me.RowHeaderWidth
-        For c As Integer = StartColumn To Me.ColIndex_MoreInfo
-            T += Me.ColWidths(c)
-            ' Returns the column whose right edge is within 2 pixels of p.X, inside the header
-            ' band only. For example, with a row header of 40 and widths 75 and 60, the edges are
-            ' at 115 and 175, and an X from 113 to 117 returns the first column. A zero-width
-            ' column shares the edge before it, so the lower index wins.
-            If Math.Abs(T - p.X) < 3 Then Return c
-        Next
-        Return -1
-    End Function
 
 
 
-    Friend Overrides Sub Draw_TieuDeBang(ByRef gr As Graphics, ByRef T As Integer)
-        '=========================================================================================
-        If StartRow > 2 Then Exit Sub
-        '=========================================================================================
-        Dim RH As Integer
-        Dim CRng As MiraLio.WelroVan.Range
-        Dim txt As String
-        Dim h As Integer
-        Dim RIX As Integer
-        Dim HD As DataRow
-
-        Dim R As Rectangle
-        Dim AllColW As Integer
-        For C As Integer = 0 To Me.ColWidths.Length - 1
-            AllColW += Me.ColWidths(C)
-        Next
-        RH = Me.RowHeaderWidth
-        For C As Integer = 0 To StartColumn
-            RH -= Me.ColWidths(C)
-        Next
-        For Each HD In _Data.Select("(RowIndex>=" & StartRow & ")AND(Nhom='TH')", "RowIndex")
-            RIX = Converts.ToInt(HD("RowIndex"))
-            h = Converts.ToInt(HD("Height"))
-            If h >= 0 Then
-                txt = Converts.ToStr(HD("STT"))
-                CRng = New MiraLio.WelroVan.Range(-1, -1, 0, 0)
-                CRng.FromStr(1, 1, txt)
-                txt = CRng.Value
-                ' When the title is empty, the row keeps the Height stored in the data.
-                If txt <> "" Then
-                    h = gr.MeasureString(txt, CRng.Font, New SizeF(AllColW - 3, 100), CRng.StringFormat).Height
-                    ' Each title row has a minimum height: 26, 20 and 24 pixels for rows 0, 1 and
-                    ' 2.
-                    If RIX = 0 Then
-                        If h < 26 Then h = 26
-                    ElseIf RIX = 1 Then
-                        If h < 20 Then h = 20
-                    ElseIf RIX = 2 Then
-                        If h < 24 Then h = 24
-                    End If
-                    R = New Rectangle(RH + 3, T + 1, AllColW - 3, h - 2)
-                    gr.DrawString(txt, CRng.Font, New SolidBrush(Color.Black), R, CRng.StringFormat)
-                End If
-
-                R = New Rectangle(RH, T, AllColW, h)
-                R = New Rectangle(-2, T, RowHeaderWidth + 4, h)
-                ' Row headers show RowIndex + 1, so numbering starts at 1.
-                gr.DrawString(RIX + 1, MiraLio.mFonts.HeaderFont, Brushes.Black, R, mStringFormats.StrFormatBottomCenter)
-                SheetView.RowAdd(RIX, New Rectangle(0, T, RowHeaderWidth, h))
-                SheetView.ReDrawRowHeaderCell(gr, RIX, T, RowHeaderWidth, h)
-
-                ' T is passed ByRef and moves down by each drawn row's height, so the next band
-                ' starts below this one.
-                If h > 0 Then
-                    T += h
-                End If
-                gr.DrawLine(HeaderGridPen, 1, T, RowHeaderWidth - 1, T)
-            End If
-        Next
-    End Sub
     Friend Overrides Sub Draw_LU(ByRef gr As Graphics, ByRef T As Integer)
         '=========================================================================================
         If StartRow > 5 Then Exit Sub

@@ -1,6 +1,6 @@
 Namespace CuocOto
 Partial Public Class cCuocOto_QuangBinh
-    Inherits MiraLio.cBaseSheet
+    Inherits cCuocOtoSheet
     Implements MiraLio.Interfaces.iSoltaVex
 
 
@@ -203,7 +203,6 @@ Partial Public Class cCuocOto_QuangBinh
 #Region "Khai bao control"
 
     Private WithEvents cb_CachTinhCuocOto As System.Windows.Forms.ComboBox
-    Private WithEvents cb_DSBangCuoc As System.Windows.Forms.ComboBox
     Private WithEvents cmd_SuaBangCuoc As System.Windows.Forms.Button
     Private WithEvents cmd_TaiBangCuoc As System.Windows.Forms.Button
     Private WithEvents chk_AnVTKoTinhCuoc As System.Windows.Forms.CheckBox
@@ -249,7 +248,6 @@ Partial Public Class cCuocOto_QuangBinh
     Private Sub cmd_SuaBangCuoc_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmd_SuaBangCuoc.Click
     End Sub
 
-    Private WithEvents mnu_CopyCuoctuHM As System.Windows.Forms.ToolStripMenuItem
     Private WithEvents mnu_CopyCungDuong As System.Windows.Forms.ToolStripMenuItem
     Private WithEvents mnu_NoiSuyGiaCuoc As System.Windows.Forms.ToolStripMenuItem
     ''' <summary>

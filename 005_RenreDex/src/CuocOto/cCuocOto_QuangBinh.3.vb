@@ -10,7 +10,7 @@ Imports BrameNix.EnumDefinition
 
 Namespace CuocOto
     Partial Public Class cCuocOto_QuangBinh
-        Inherits cBaseSheet
+        Inherits cCuocOtoSheet
         Implements iSoltaVex
 #Region "Declare"
 
@@ -142,7 +142,7 @@ Namespace CuocOto
             End Try
         End Sub
 
-        Private Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Integer) As Boolean
+        Friend Overrides Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Integer) As Boolean
             Try
                 If iHMIndex < 0 Then Return False
                 ' Copying from the current work item is refused, as is any index outside the work
@@ -420,7 +420,7 @@ Namespace CuocOto
         ''' Replaces the table with a new, empty one. Every column is String except RowIndex and
         ''' Height, which are Int32, so Select filters compare those two as numbers.
         ''' </summary>
-        Private Sub DataClear()
+        Friend Overrides Sub DataClear()
             Me._Data = New DataTable
             With Me._Data.Columns
                 .Add("State", Type.GetType("System.String"))

@@ -5,7 +5,7 @@ Imports BrameNix
 
 Namespace CuocOto
     Partial Public Class cCuocOto_QuangBinh
-        Inherits MiraLio.cBaseSheet
+        Inherits cCuocOtoSheet
         Implements iSoltaVex
 
 
@@ -15,7 +15,7 @@ Namespace CuocOto
         ''' Replaces the caller's table with a new empty one. NewRowArr and cached row text must
         ''' follow this column order; only RowIndex and Height are integers.
         ''' </summary>
-        Friend Sub DataClear(ByRef iData As DataTable)
+        Friend Overloads Sub DataClear(ByRef iData As DataTable)
             iData = New DataTable
             With iData.Columns
                 .Add("State", Type.GetType("System.String"))
@@ -184,7 +184,7 @@ Namespace CuocOto
         ''' <summary>
         ''' Appends one blank row after LastRowIndex and returns its RowIndex.
         ''' </summary>
-        Public Function RowAdd() As Integer
+        Public Overrides Function RowAdd() As Integer
             Dim rIndex = LastRowIndex + 1
             _Data.Rows.Add( _
                     NewRowArr( _
@@ -240,7 +240,7 @@ Namespace CuocOto
         ''' Inserts rCount blank rows from RowIndex, moving rows at or after it down by rCount, and
         ''' returns the new rows in order.
         ''' </summary>
-        Public Function RowAdd(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
+        Public Overrides Function RowAdd(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
             Dim res() As DataRow = Nothing
             If _Data.Rows.Count > 0 Then
                 Dim Rs() As DataRow = _Data.Select("RowIndex>=" & RowIndex)
@@ -319,7 +319,7 @@ Namespace CuocOto
         ''' <summary>
         ''' Deletes rCount rows from RowIndex and moves later rows up to close the gap.
         ''' </summary>
-        Public Sub RowRemove(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1)
+        Public Overrides Sub RowRemove(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1)
             ' The range is inclusive. E.g. RowIndex 5 with rCount 2 deletes rows 5 and 6, then row
             ' 7 becomes 5.
             Dim Rs() As DataRow = _Data.Select("(RowIndex>=" & RowIndex & ") AND (RowIndex<=" & RowIndex + rCount - 1 & ")")
@@ -345,7 +345,7 @@ Namespace CuocOto
 #End Region
 
 #Region "Functions"
-        Private Function PrevVLRow(ByVal RowIndex As Integer) As DataRow
+        Friend Overrides Function PrevVLRow(ByVal RowIndex As Integer) As DataRow
             If _Data Is Nothing Then Return Nothing
             ' Finds the nearest row at or above RowIndex with Nhom "VT", the value FillDataRow
             ' gives each new material row. The DESC sort makes Rs(0) the closest; returns Nothing
@@ -356,7 +356,7 @@ Namespace CuocOto
             Return Rs(0)
         End Function
 #End Region
-        Private Function FillDataRow(ByVal DR As DataRow, ByVal STT As Integer, ByRef RowIndex As Integer) As Boolean
+        Friend Overrides Function FillDataRow(ByVal DR As DataRow, ByVal STT As Integer, ByRef RowIndex As Integer) As Boolean
             Try
                 Dim strMSVT As String
                 Dim strTenVT As String
@@ -494,7 +494,7 @@ Namespace CuocOto
         ''' Rebuilds a material's rows from cached text: rows are split by sp_oDataRow and fields by
         ''' sp_iDataRow, in DataClear column order. Empty text adds nothing and returns False.
         ''' </summary>
-        Private Function FillDataRow_CuocLines(ByVal CuocLines As String, ByVal STT As Integer, ByRef RowIndex As Integer, ByVal GiaMua As Double) As Boolean
+        Friend Overrides Function FillDataRow_CuocLines(ByVal CuocLines As String, ByVal STT As Integer, ByRef RowIndex As Integer, ByVal GiaMua As Double) As Boolean
             Try
                 If CuocLines = "" Then Return False
                 Dim ls() As String = Split(CuocLines, ConstDefinition.sp_oDataRow)
@@ -524,7 +524,7 @@ Namespace CuocOto
         ''' Rows are read in RowIndex order, and each run of rows with the same code, name and unit
         ''' becomes one entry, with the rows joined by sp_oDataRow.
         ''' </summary>
-        Private Sub LuuLaiVTDaTinhCuoc()
+        Friend Overrides Sub LuuLaiVTDaTinhCuoc()
             Try
                 ' The cache is reset before the null check, so with no table it is empty rather
                 ' than stale.
@@ -575,7 +575,7 @@ Namespace CuocOto
         ''' <summary>
         ''' Stored in _Infos; reads 0 when unset, and setting it creates _Infos if needed.
         ''' </summary>
-        Private Property LuongNCBocXep() As Double
+        Friend Overrides Property LuongNCBocXep() As Double
             Get
                 If _Infos Is Nothing Then Return 0
                 Return BrameNix.Converts.ToDbl(_Infos.Item("LuongNCBocXep", 0, False), 0)
@@ -589,7 +589,7 @@ Namespace CuocOto
         ''' <summary>
         ''' Reads 1 when _Infos or the entry is missing.
         ''' </summary>
-        Private Property HSDieuChinhGiaCuoc() As Double
+        Friend Overrides Property HSDieuChinhGiaCuoc() As Double
             Get
                 If _Infos Is Nothing Then Return 1
                 Return BrameNix.Converts.ToDbl(_Infos.Item("HSDieuChinhGiaCuoc", 1, True), 1)
@@ -603,7 +603,7 @@ Namespace CuocOto
         ''' <summary>
         ''' Reads 0 when _Infos or the entry is missing.
         ''' </summary>
-        Private Property ThueVAT() As Double
+        Friend Overrides Property ThueVAT() As Double
             Get
                 If _Infos Is Nothing Then Return 0
                 Return BrameNix.Converts.ToDbl(_Infos.Item("ThueVAT", 0, True), 0)

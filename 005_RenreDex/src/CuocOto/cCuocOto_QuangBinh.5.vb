@@ -4,7 +4,7 @@ Imports BrameNix
 
 Namespace CuocOto
     Partial Public Class cCuocOto_QuangBinh
-        Inherits cBaseSheet
+        Inherits cCuocOtoSheet
         Implements MiraLio.Interfaces.iSoltaVex
 #Region "Khai bao"
 #Region "Col index"
@@ -12,7 +12,7 @@ Namespace CuocOto
 #End Region
 
 #Region "FillData"
-        Public Function _FillData() As Boolean
+        Public Overrides Function _FillData() As Boolean
             If StartUpOK = False Then Return False
             ' zStep records the last stage reached and goes into the error report.
             Dim zStep As String = "AAAAAAA"
@@ -36,7 +36,7 @@ Namespace CuocOto
                                          "", "", "", "", "", _
                                          "", "", "", "", "", _
                                          "", "", "", "", "", _
-                                         "", "", "", "", "", _
+                                         "", "", "", _
                                          "TH", "", Row, 26, "", ""))
                 Row = Row + 1
                 _range = New WelroVan.Range(-1, -1, 0, 0)
@@ -50,7 +50,7 @@ Namespace CuocOto
                                          "", "", "", "", "", _
                                          "", "", "", "", "", _
                                          "", "", "", "", "", _
-                                         "", "", "", "", "", _
+                                         "", "", "", _
                                          "TH", "", Row, 20, "", ""))
                 Row = Row + 1
                 _range = New WelroVan.Range(-1, -1, 0, 0)
@@ -64,7 +64,7 @@ Namespace CuocOto
                                          "", "", "", "", "", _
                                          "", "", "", "", "", _
                                          "", "", "", "", "", _
-                                         "", "", "", "", "", _
+                                         "", "", "", _
                                          "TH", "", Row, 20, "", ""))
                 Row = Row + 1
 
@@ -78,7 +78,7 @@ Namespace CuocOto
                                          "", "", "", "", "", _
                                          "", "", "", "", "", _
                                          "", "", "", "", "", _
-                                         "", "", "", "", "", _
+                                         "", "", "", _
                                          "LU", "", Row, 20, "", ""))
                 Row = Row + 1
 
@@ -89,7 +89,7 @@ Namespace CuocOto
                                          "", "", "", "", "", _
                                          "", "", "", "", "", _
                                          "", "", "", "", "", _
-                                         "", "", "", "", "", _
+                                         "", "", "", _
                                          "LU", "", Row, 20, "", ""))
                 Row = Row + 1
 
@@ -100,7 +100,7 @@ Namespace CuocOto
                                          "", "", "", "", "", _
                                          "", "", "", "", "", _
                                          "", "", "", "", "", _
-                                         "", "", "", "", "", _
+                                         "", "", "", _
                                          "LU", "", Row, 20, "", ""))
                 Row = Row + 1
                 zStep = "22222222"
@@ -273,7 +273,7 @@ Namespace CuocOto
                 RefreshScrollMap()
             End Try
         End Function
-        Private Sub InitTenBangCuoc()
+        Friend Overrides Sub InitTenBangCuoc()
             Dim zSelect As String = ""
             If CurentHM IsNot Nothing Then zSelect = CurentHM.VL_TenBangCuocOto
             ' With nothing selected and no saved name, item 0 is chosen, which needs at least one
@@ -299,7 +299,7 @@ Namespace CuocOto
 #End Region
 
 #Region "TinhLai"
-        Friend Function VLCount() As Integer
+        Friend Overrides Function VLCount() As Integer
             If _Data Is Nothing Then Return 0
             Dim DRows() As DataRow = _Data.Select("Nhom='VT'")
             If DRows Is Nothing Then Return 0
@@ -307,7 +307,7 @@ Namespace CuocOto
             DRows = Nothing
             Return zCount
         End Function
-        Friend Function DSVLs() As Hashtable
+        Friend Overrides Function DSVLs() As Hashtable
             If _Data Is Nothing Then Return Nothing
             Dim DRows() As DataRow = _Data.Select("Nhom='VT'")
             If DRows Is Nothing Then Return Nothing
@@ -335,7 +335,7 @@ Namespace CuocOto
             Return zHash
         End Function
 
-        Private Function ThemDongCuoc(ByVal RowIndex As Integer, Optional ByVal UnReDo As Boolean = True) As Boolean
+        Friend Overrides Function ThemDongCuoc(ByVal RowIndex As Integer, Optional ByVal UnReDo As Boolean = True) As Boolean
             Try
                 Dim DRows() As DataRow
                 ' The source is the last material row at or above RowIndex. If there is none, for
@@ -380,14 +380,14 @@ Namespace CuocOto
 #End Region
 
 #Region "Others"
-        Public ReadOnly Property ColumnCount() As Integer
+        Public Overrides ReadOnly Property ColumnCount() As Integer
             Get
                 If _Data Is Nothing Then Return 0
                 Return _Data.Columns.Count
             End Get
         End Property
 
-        Friend Property PPNoiSuy() As BrameNix.mEnums.PPNoiSuyEnum
+        Friend Overrides Property PPNoiSuy() As BrameNix.mEnums.PPNoiSuyEnum
             Get
                 If _Infos Is Nothing Then Return BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
                 If _Infos.Count = 0 Then Return BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
@@ -408,7 +408,7 @@ Namespace CuocOto
                 End If
             End Set
         End Property
-        Friend Property BangCuoc() As Zendaria.EtaData.cNoiSuyCuoc89
+        Friend Overrides Property BangCuoc() As Zendaria.EtaData.cNoiSuyCuoc89
             Get
                 Return _BangCuoc
             End Get
@@ -416,7 +416,7 @@ Namespace CuocOto
                 _BangCuoc = value
             End Set
         End Property
-        Private Function nsCuoc(ByVal LoaiDuong As String, ByVal TongCuLy As Double) As Double
+        Friend Overrides Function nsCuoc(ByVal LoaiDuong As String, ByVal TongCuLy As Double) As Double
             ' A blank road type gives 0 without a table lookup. Otherwise the first of " 1" to "
             ' 6" found picks the key: "Loại 3" at 25 km looks up DuongLoai3 at 25. Text containing
             ' none of them is passed on unchanged. _BangCuoc must be set before this is called.
@@ -436,7 +436,7 @@ Namespace CuocOto
             End If
             Return _BangCuoc.NoiSuy(TongCuLy, LoaiDuong, PPNoiSuy)
         End Function
-        Friend Sub RefreshDanhMucBangCuoc()
+        Friend Overrides Sub RefreshDanhMucBangCuoc()
             Try
                 ' The flag is set while the items are cleared and refilled. It is cleared again
                 ' before the saved table name is applied below.
@@ -467,7 +467,7 @@ Namespace CuocOto
 #End Region
 
 #Region "Bac hang"
-        Friend Sub InitBacHang()
+        Friend Overrides Sub InitBacHang()
             ' BacHangs must already exist; it is cleared and refilled in place.
             Dim zHash As Hashtable = BacHangs
             zHash.Clear()
@@ -499,7 +499,7 @@ Namespace CuocOto
 #End Region
 
 #Region "Phuong tien"
-        Friend Sub InitHinhThucVC()
+        Friend Overrides Sub InitHinhThucVC()
             Dim zHash As Hashtable = PhuongTiens
             zHash.Clear()
 
@@ -536,7 +536,7 @@ Namespace CuocOto
 #End Region
 
 #Region "Loai duong"
-        Friend Sub InitLoaiDuong()
+        Friend Overrides Sub InitLoaiDuong()
             LoaiDuongs.Clear()
             ' The " 1" to " 6" in these names are what nsCuoc maps to DuongLoai1 to DuongLoai6.
             LoaiDuongs.Add("Loại 1", "")
@@ -553,7 +553,7 @@ Namespace CuocOto
 #End Region
 
 #Region "TieuDe"
-        Friend Sub InitTieuDeCot()
+        Friend Overrides Sub InitTieuDeCot()
             ' Captions run only up to ColIndex_Nhom; the columns after it get none.
             ReDim txt_TieuDeCot(ColIndex_Nhom)
             txt_TieuDeCot(ColIndex_State) = ""
@@ -603,7 +603,7 @@ Namespace CuocOto
         End Sub
 #End Region
 
-        Private Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDoubleClick
+        Friend Overrides Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
             ' The edit box takes the alignment of the selected cell.
             BeginEdit(False)
             txt_Focus.TextAlign = GetAlignment(RangeSelected.RowIndex, RangeSelected.ColumnIndex)

@@ -10,7 +10,7 @@ Imports RenreDex.CuocOto.Tabs
 
 Namespace CuocOto
 Partial Public Class cCuocOto_QuangBinh
-    Inherits cBaseSheet
+    Inherits cCuocOtoSheet
     Implements iSoltaVex
 
     Private Sub mnu_CopyCuoctuHM_DropDownOpening(sender As Object, e As EventArgs) Handles mnu_CopyCuoctuHM.DropDownOpening

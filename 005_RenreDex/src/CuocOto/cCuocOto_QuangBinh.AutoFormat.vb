@@ -4,14 +4,14 @@ Imports BrameNix
 
 Namespace CuocOto
 Partial Public Class cCuocOto_QuangBinh
-    Inherits MiraLio.cBaseSheet
+    Inherits cCuocOtoSheet
     Implements MiraLio.Interfaces.iSoltaVex
 
     ''' <summary>
     ''' Draws one sheet row with its top at T. When the row is shown, T is advanced by the row
     ''' height so the caller can draw the next row below it.
     ''' </summary>
-    Private Sub DrawDataRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
+    Friend Overrides Sub DrawDataRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
         Dim StrVal As String
         Dim rc As Rectangle
         Dim RowH As Integer, ColX As Integer, StrAlign As Integer

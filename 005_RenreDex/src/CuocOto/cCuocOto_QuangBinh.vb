@@ -24,7 +24,7 @@ Imports System.ComponentModel.Design
 
 Namespace CuocOto
 Partial Public Class cCuocOto_QuangBinh
-    Inherits MiraLio.cBaseSheet
+    Inherits cCuocOtoSheet
     Implements iSoltaVex
     Private objHost As IHost
     Public Shadows Sub Initialize(Host As IHost) Implements iSoltaVex.Initialize
@@ -35,34 +35,17 @@ Partial Public Class cCuocOto_QuangBinh
     Public Shadows Event ToolBar_Item_CheckedChanged As iSoltaVex.ToolBar_Item_CheckedChangedEventHandler Implements iSoltaVex.ToolBar_Item_CheckedChanged
     Public Shadows Event ToolBar_Item_Click As iSoltaVex.ToolBar_Item_ClickEventHandler Implements iSoltaVex.ToolBar_Item_Click
 
-    Public Property RangeSelected As Range Implements iSoltaVex.RangeSelected
+    Public Overrides Property RangeSelected As Range Implements iSoltaVex.RangeSelected
     Public Shadows Event BeforeRangeSelectionChanged As iSoltaVex.BeforeRangeSelectionChangedEventHandler Implements iSoltaVex.BeforeRangeSelectionChanged
     Public Shadows Event RangeSelectionChanged As iSoltaVex.RangeSelectionChangedEventHandler Implements iSoltaVex.RangeSelectionChanged
 
-    Private _UnRedo As cEtaUnReDo = New cEtaUnReDo
     ''' <summary>
     ''' This sheet always uses this province's freight rules.
     ''' </summary>
     Private CachTinhCuocOto As String = "Quảng Bình"
-    Private MeLoadOK As Boolean = False
     'Dinh nghia cac cot
-    Friend ColIndex_State As Integer = 0
-    Friend ColIndex_STT As Integer = 1
-    Friend ColIndex_MSVT As Integer = 2
-    Friend ColIndex_TenVT As Integer = 3
-    Friend ColIndex_DVTinh As Integer = 4
-    Friend ColIndex_KLDonVi As Integer = 5
-    Friend ColIndex_BacHang As Integer = 6
-    Friend ColIndex_HSBacHang As Integer = 7
-    Friend ColIndex_NguonMua As Integer = 8
     Friend ColIndex_GiaMua As Integer = 9
     Friend ColIndex_TyLeKL As Integer = 10
-    Friend ColIndex_PhuongTien As Integer = 11
-    Friend ColIndex_HSPhuongTien As Integer = 12
-    Friend ColIndex_LoaiDuong As Integer = 13
-    Friend ColIndex_CuLy As Integer = 14
-    Friend ColIndex_TongCuLy As Integer = 15
-    Friend ColIndex_CuocCoBan As Integer = 16
     Friend ColIndex_CPKhac As Integer = 17
     Friend ColIndex_ThanhTienVC As Integer = 18
     Friend ColIndex_TongChiPhiVC As Integer = 19
@@ -95,59 +78,25 @@ Partial Public Class cCuocOto_QuangBinh
     ''' Columns from here to 43 hold grouping, row style, row key, height, timestamp and extra info.
     ''' They have zero width in OrgColWidths, so they are stored but never shown.
     ''' </summary>
-    Friend ColIndex_Nhom As Integer = 38
-    Friend ColIndex_RowStyle As Integer = 39
-    Friend ColIndex_RowIndex As Integer = 40
-    Friend ColIndex_Height As Integer = 41
-    Friend ColIndex_LastTime As Integer = 42
-    Friend ColIndex_MoreInfo As Integer = 43
 
 #Region "Cac Object tren Form"
     'ComboBoxs
 
-    Private Lock_cb_DSBangCuoc_SelectedIndexChanged As Boolean = False
     'Menu chuot phai
 
-    Friend RowMaps As Hashtable
-    Private VTDaTinhCuoc As Hashtable = New Hashtable
-    Private OldHMIndex As Integer = 0
 
     'Cac danh muc
-    Private _VLCount As Integer = 0
-    Private _DSVLs As Hashtable = New Hashtable
-    Private _BangCuoc As cNoiSuyCuoc89 = New cNoiSuyCuoc89
 
-    Private BacHangs As Hashtable = New Hashtable
-    Private BacHangsArr() As String
-    Private PhuongTiens As Hashtable = New Hashtable
-    Private PhuongTiensArr() As String
-    Private LoaiDuongs As Hashtable = New Hashtable
-    Private LoaiDuongsArr() As String
     ''' <summary>
     ''' This is the fixed list of on-site carrying modes, offered for the HT_HinhThuc column.
     ''' </summary>
     Private HT_HinhThucsArr() As String = New String() {"Gánh vác bộ", "PT thô sơ"}
 
-    Public txt_TieuDeBang As String = "BẢNG TÍNH GIÁ VẬT LIỆU ĐẾN HIỆN TRƯỜNG XÂY DỰNG CÔNG TRÌNH"
-    Public txt_LuongNCBocXep As String = "Lương nhân công bốc xếp: "
-    Public txt_ThueVAT As String = "Thuế VAT:"
-    Public txt_HSDieuChinhGiaCuoc As String = "Hệ số điều chỉnh giá cước:"
-    Public txt_TieuDeCot() As String
-    Public Lock_cb_Focus_SelectedIndexChanged As Boolean = False
 
     ''' <summary>
     ''' A value of -1 means no column-border drag is in progress.
     ''' </summary>
-    Private FrontX As Integer = -1
-    Private MouseDownColumn As Integer = -1, MouseDownColumnLeft As Integer
-    Private GridRec As Rectangle
 
-    Private _ViewDataRowCount As Integer
-    Friend LastViewColumn As Integer = -1, LastVisibleColumn As Integer = -1, ViewDataRowCountMax As Integer = 10
-    Friend ColumnTitleBGBrush As SolidBrush = New SolidBrush(AppMain.ColumnTitleBackColor)
-    Friend EnableCellBrush As SolidBrush = New SolidBrush(AppMain.EnableCellColor)
-    Friend ErrorCellBrush As SolidBrush = New SolidBrush(AppMain.ErrorCellColor)
-    Friend DisableCellBrush As SolidBrush = New SolidBrush(Color.FromArgb(214, 214, 214))
 
     ''' <summary>
     ''' There is one width per column index, 0 through 43, so this array must grow or shrink with
@@ -156,20 +105,47 @@ Partial Public Class cCuocOto_QuangBinh
     ''' </summary>
     Private OrgColWidths() As Integer = New Integer() {0, 35, 60, 133, 57, 48, 43, 45, 61, 77, 41, 90, 44, 48, 36, 42, 47, 54, 51, 55, 38, 50, 47, 50, 53, 71, 72, 41, 50, 45, 48, 89, 32, 39, 42, 49, 50, 61, 0, 0, 0, 0, 0, 0}
 
-    Private _IsEditing As Boolean = False
-    Private BeginEditValue As String
-    Private Lock_VScrollBar1_ValueChanged As Boolean = False
-    Private Lock_HScrollBar1_ValueChanged As Boolean = False
     ''' <summary>
     ''' A row and column of -1 mean no anchor cell has been chosen yet for a range selection.
     ''' </summary>
-    Friend StartSelectedCell As New Range(-1, -1, 1, 1)
 
-    Private MouseDownPoint As New Point
-    Private MouseMode As String = ""
 #End Region
 #Region "Constructor"
     Public Sub New()
+        ' The shared grid's column indexes and title for this sheet's layout.
+        ColIndex_State = 0
+        ColIndex_STT = 1
+        ColIndex_MSVT = 2
+        ColIndex_TenVT = 3
+        ColIndex_DVTinh = 4
+        ColIndex_KLDonVi = 5
+        ColIndex_BacHang = 6
+        ColIndex_HSBacHang = 7
+        ColIndex_NguonMua = 8
+        ColIndex_PhuongTien = 11
+        ColIndex_HSPhuongTien = 12
+        ColIndex_LoaiDuong = 13
+        ColIndex_CuLy = 14
+        ColIndex_TongCuLy = 15
+        ColIndex_CuocCoBan = 16
+        ColIndex_Nhom = 38
+        ColIndex_RowStyle = 39
+        ColIndex_RowIndex = 40
+        ColIndex_Height = 41
+        ColIndex_LastTime = 42
+        ColIndex_MoreInfo = 43
+        txt_TieuDeBang = "BẢNG TÍNH GIÁ VẬT LIỆU ĐẾN HIỆN TRƯỜNG XÂY DỰNG CÔNG TRÌNH"
+        ' The last column and the total (CotTongCuoc AL) is the price at the site; the 89 layout's own columns are absent.
+        ColIndex_TongCuoc = ColIndex_GiaVLDenHT
+        ColIndex_CuocSauThue = -1
+        ColIndex_CuocTruocThue = -1
+        ColIndex_DMNCBocDo = -1
+        ColIndex_CuocNangHa = -1
+        ColIndex_ThanhTienBocDo = -1
+        ColIndex_GiaTB = -1
+        ColIndex_DMHaoHut = -1
+        ColIndex_TTHaoHut = -1
+        ColIndex_ChiPhiKhac = -1
         MakeNew()
 
     End Sub
@@ -206,7 +182,7 @@ Partial Public Class cCuocOto_QuangBinh
         End Set
     End Property
 
-    Public Shadows Property DataRow(ByVal RowIndex As Integer) As DataRow Implements iSoltaVex.DataRow
+    Public Overrides Property DataRow(ByVal RowIndex As Integer) As DataRow Implements iSoltaVex.DataRow
         'Tra ve Dong thu i cua Data
         Get
             Return _DataRow(RowIndex)
@@ -216,20 +192,20 @@ Partial Public Class cCuocOto_QuangBinh
         End Set
     End Property
 
-    Public Shadows ReadOnly Property RowCount() As Integer Implements iSoltaVex.RowCount
+    Public Overrides ReadOnly Property RowCount() As Integer Implements iSoltaVex.RowCount
         Get
             Return _RowCount
         End Get
     End Property
 
-    Public Shadows ReadOnly Property LastRowIndex() As Integer Implements iSoltaVex.LastRowIndex
+    Public Overrides ReadOnly Property LastRowIndex() As Integer Implements iSoltaVex.LastRowIndex
         'Cung cap gia tri RowIndex cuoi cung
         Get
             Return _LastRowIndex
         End Get
     End Property
 
-    Public Function FillData() As Boolean Implements iSoltaVex.FillData
+    Public Overrides Function FillData() As Boolean Implements iSoltaVex.FillData
         Return _FillData()
     End Function
 
@@ -238,7 +214,7 @@ Partial Public Class cCuocOto_QuangBinh
     End Function
 #End Region
 
-    Public Shadows Function Draw(Optional ByRef gr As Graphics = Nothing) As Boolean Implements iSoltaVex.Draw
+    Public Overrides Function Draw(Optional ByRef gr As Graphics = Nothing) As Boolean Implements iSoltaVex.Draw
         ' When gr is left as Nothing, the Nothing is passed on to _Draw unchanged.
         Return _Draw(gr, False)
     End Function
@@ -283,39 +259,39 @@ Partial Public Class cCuocOto_QuangBinh
 
     End Sub
 
-    Private Sub uFormulaBar1_FormulaTextBox_GotFocus() Handles uFormulaBar1.FormulaTextBox_GotFocus
+    Friend Overrides Sub uFormulaBar1_FormulaTextBox_GotFocus()
     End Sub
 
-    Private Sub uFormulaBar1_FormulaTextBox_Typing(ByVal txt As String) Handles uFormulaBar1.FormulaTextBox_Typing
+    Friend Overrides Sub uFormulaBar1_FormulaTextBox_Typing(ByVal txt As String)
         ' Text typed in the formula bar is mirrored into the hidden editor box, so the edit goes
         ' through the same path as typing in the cell.
         txt_Focus.Text = txt
     End Sub
 
-    Private Sub uFormulaBar1_FormulaTextBox_Apply() Handles uFormulaBar1.FormulaTextBox_Apply
+    Friend Overrides Sub uFormulaBar1_FormulaTextBox_Apply()
         ' Returning focus to the editor box applies the typed value the same way a normal cell
         ' edit would.
         txt_Focus.Focus()
     End Sub
 
-    Private Sub uFormulaBar1_FormulaTextBox_Cancel() Handles uFormulaBar1.FormulaTextBox_Cancel
+    Friend Overrides Sub uFormulaBar1_FormulaTextBox_Cancel()
         ' The bar is refilled before focus returns, so the cancelled text is thrown away.
         Call ShowValueInuFormulaBar()
         txt_Focus.Focus()
     End Sub
 
-    Private Sub uFormulaBar1_SearchBox_Typing(ByVal txt As String) Handles uFormulaBar1.SearchBox_Typing
+    Friend Overrides Sub uFormulaBar1_SearchBox_Typing(ByVal txt As String)
 
     End Sub
 
-    Private Sub uFormulaBar1_FindNext(ByVal keyword As String) Handles uFormulaBar1.FindNext
+    Friend Overrides Sub uFormulaBar1_FindNext(ByVal keyword As String)
 
     End Sub
 
-    Private Sub uFormulaBar1_FindPrev(ByVal keyword As String) Handles uFormulaBar1.FindPrev
+    Friend Overrides Sub uFormulaBar1_FindPrev(ByVal keyword As String)
     End Sub
 
-    Private Sub ShowValueInuFormulaBar()
+    Friend Overrides Sub ShowValueInuFormulaBar()
         Try
             Dim txt As String = ""
 
@@ -355,11 +331,11 @@ Partial Public Class cCuocOto_QuangBinh
     End Property
 
 
-    Public Shadows Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements iSoltaVex.Undo
+    Public Overrides Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements iSoltaVex.Undo
         Return _Undo(DrawWhenOK)
     End Function
 
-    Public Shadows Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements iSoltaVex.Redo
+    Public Overrides Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements iSoltaVex.Redo
         Return _Redo(DrawWhenOK)
     End Function
 
