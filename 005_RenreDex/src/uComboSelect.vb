@@ -47,7 +47,7 @@ Public Class uComboSelect
     <System.ComponentModel.Browsable(True)>
     Public Overrides Property Text As String
         Get
-            Return Convert.ToString(ComboBox1.SelectedItem)
+            Return Convert.ToString(ComboBox1?.SelectedItem)
         End Get
         Set(ByVal value As String)
             If String.IsNullOrEmpty(value) Then

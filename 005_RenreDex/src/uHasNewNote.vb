@@ -12,13 +12,13 @@ Friend Class uHasNewNote
         End Get
     End Property
 
-    Friend Sub HasUpdate(ByVal f As Form1)
+    Public Sub HasUpdate(ByVal f As Form1)
         _Note = f.UHasNewVersionNote1
         _Has = IO.File.Exists(ZentaLio.PathApp & "Update\notifyUpdate.txt")
         _Note.Visible = _Has
     End Sub
 
-    Friend Sub Flash()
+    Public Sub Flash()
         If Not _Has OrElse _Note Is Nothing Then Exit Sub
         If _Note.BackColor = Drawing.SystemColors.Control Then
             _Note.BackColor = Drawing.Color.Gold

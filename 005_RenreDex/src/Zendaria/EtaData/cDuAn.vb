@@ -34,6 +34,7 @@ Namespace Zendaria.EtaData
             CongTrinh.TenCT = "Công trình"
             Dim hm As New cHangMuc("")
             hm.TenHM = "Hạng mục 1"
+            hm.TLData = New RenreDex.Zendaria.WelroVan.cTLData(10)
             CongTrinh.HangMucs.Add(hm)
             QuyetToans = CongTrinh
             FullName = ""
