@@ -150,7 +150,8 @@ Namespace Zendaria.WelroVan
 
     ''' <summary>
     ''' Adds rCount blank rows at RowIndex (at the end when RowIndex is -1 or past the end), shifting the rows at
-    ''' and after it down; a blank row has the coefficients HSVL, HSNC, HSM at 1. Returns the new rows.
+    ''' and after it down; a blank row has the coefficients HSVL, HSNC, HSM at 1 and the amounts GTVL, GTVLp, GTNC, GTM at 0
+    ''' (the sheet draws them as numbers). Returns the new rows.
     ''' </summary>
     Friend Function RowAdd(Optional ByVal RowIndex As Integer = -1, Optional ByVal rCount As Integer = 1) As DataRow()
         Dim last As Integer = LastRowIndex
@@ -165,6 +166,7 @@ Namespace Zendaria.WelroVan
                 If c.DataType Is GetType(String) Then dr(c) = ""
             Next
             dr("HSVL") = "1" : dr("HSNC") = "1" : dr("HSM") = "1"
+            dr("GTVL") = "0" : dr("GTVLp") = "0" : dr("GTNC") = "0" : dr("GTM") = "0"
             dr("RowIndex") = RowIndex + i
             dr("Height") = 0
             dr("RowID") = RowIndex + i
@@ -243,7 +245,7 @@ Namespace Zendaria.WelroVan
         _Data.AcceptChanges()
     End Sub
 
-    ''' <summary>Empties the row at RowIndex: a blank row as RowAdd makes it (coefficients 1), its RowIndex and RowID kept.</summary>
+    ''' <summary>Empties the row at RowIndex: a blank row as RowAdd makes it (coefficients 1, amounts 0), its RowIndex and RowID kept.</summary>
     Friend Sub RowClear(ByVal RowIndex As Integer)
         Dim dr As DataRow = DataRow(RowIndex)
         If dr Is Nothing Then Exit Sub
@@ -251,6 +253,7 @@ Namespace Zendaria.WelroVan
             If c.DataType Is GetType(String) Then dr(c) = ""
         Next
         dr("HSVL") = "1" : dr("HSNC") = "1" : dr("HSM") = "1"
+        dr("GTVL") = "0" : dr("GTVLp") = "0" : dr("GTNC") = "0" : dr("GTM") = "0"
         dr("Height") = 0
     End Sub
 

@@ -543,8 +543,9 @@ NotDienGiai:
     Friend ScrollMap() As Integer
     Friend ScrollMapInv As Hashtable
     Friend Sub MakeScrollMap()
-        ' Lists visible rows plus "Ñ" rows in RowIndex order. ScrollMapInv must already exist, and
+        ' Lists visible rows plus "Ñ" rows in RowIndex order. ScrollMapInv is made anew here, and
         ' it keeps only the first position for each RowIndex.
+        ScrollMapInv = New Hashtable
         Dim rows As DataRow() = Me._Data.Select("(Height>-1) OR (MSCV='Ñ')", "RowIndex")
         If rows Is Nothing Then Return
         If rows.Length = 0 Then Return
