@@ -6,8 +6,8 @@ Public Class RenreDexCoreTests
   <Fact>
   Public Sub ContainsNCFindsALabourEntryOnlyInItsGroupAndWithinThePriceTolerance()
     Dim ncs As New cNhanCongs
-    ncs.NCs.Add(New cNhanCong("N1337", "Nhân công 3,5/7", "công", 1000, 1200, 1, 1200, "Nhóm 1"))
-    ncs.NCs.Add(New cNhanCong("N1407", "Nhân công 4,0/7", "công", 2000, 2400, 1, 2400, "Nhóm 2"))
+    ncs.NCs.Add(New RenreDex.Zendaria.NhanCongs.cNhanCong("N1337", "Nhân công 3,5/7", "công", 1000, 1200, 1, 1200, "Nhóm 1"))
+    ncs.NCs.Add(New RenreDex.Zendaria.NhanCongs.cNhanCong("N1407", "Nhân công 4,0/7", "công", 2000, 2400, 1, 2400, "Nhóm 2"))
     Assert.True(ncs.ContainsNC(" n1337 ", "", "", GiaGoc:=1000.05, Nhom:="nhóm 1"))
     Assert.False(ncs.ContainsNC("N1337", "", "", Nhom:="Nhóm 2"))
     Assert.False(ncs.ContainsNC("N1407", "", "", GiaGoc:=2000.2))

@@ -27,7 +27,7 @@ Public Class SettlementExportTests
 
     <Fact>
     Public Sub TwoPhases_ExportedWithTheirTotalsAndTheProjectDetails()
-        AppMain.DA = New cDuAn
+        AppMain.DA = New Zendaria.EtaData.cDuAn
         AppMain.DA.CreateDefault()
         AppMain.DA.CongTrinh.TenCT = "Trường tiểu học"
         AppMain.DA.CongTrinh.ChuDauTu = "UBND xã"

@@ -7,7 +7,7 @@ Public Class TinhGiaNCTests
     Dim ci As New Globalization.CultureInfo("en-US")
     ci.TextInfo.ListSeparator = ";" ' as the program opens its workbooks: the formulas are written with ";"
     Dim ws As SpreadsheetGear.IWorksheet = SpreadsheetGear.Factory.GetWorkbookSet(ci).Workbooks.Add().Worksheets(0)
-    Dim xl As New List(Of cNhanCong) From {New cNhanCong("N1307", "Nhân công 3,5/7", "công", 2.16, "XL")}
+    Dim xl As New List(Of Telraren.TinhGiaNC.cNhanCong) From {New Telraren.TinhGiaNC.cNhanCong("N1307", "Nhân công 3,5/7", "công", 2.16, "XL")}
     Dim infos As New MiraLio.EtaData.StringHash("")
     Dim prices As New Hashtable
     AddHandler AppDomain.CurrentDomain.FirstChanceException, Sub(o, e) IO.File.AppendAllText("/tmp/fce.txt", e.Exception.ToString() & vbLf)

@@ -62,7 +62,7 @@ Public Class ZendariaDataTests
     IO.Directory.CreateDirectory(dir)
     WriteDge(dir & "\HaNoi_XD_DG12.dge", "V01")
     WriteDge(dir & "\HaNoi_LD_DG12.dge", "V02")
-    Dim c As New Global.Zendaria.Zendaria.EtaData.cDonGiaCollection
+    Dim c As New RenreDex.Zendaria.EtaData.cDonGiaCollection
     ' Load reports a failure in a message box: run it where a hang fails the test instead of the run.
     Dim ok As Boolean
     Dim t As New Threading.Thread(Sub() ok = c.Load(dir & "\HaNoi_XD_DG12.dge")) With {.IsBackground = True}
