@@ -195,7 +195,7 @@ Partial Public MustInherit Class cCuocOtoSheet
         Me.BeginEdit(False)
         txt_Focus.TextAlign = GetAlignment(RangeSelected.RowIndex, RangeSelected.ColumnIndex)
     End Sub
-    Friend Sub Pic_Main_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDown
+    Friend Overridable Sub Pic_Main_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDown
         Try
             If e.Button = Windows.Forms.MouseButtons.Right Then
                 Dim r As Range = GetRange(e.Location, False)
@@ -237,7 +237,7 @@ Partial Public MustInherit Class cCuocOtoSheet
             mEEr.Report(ex, "GridCuocOto.Pic_Main_MouseDown", "", Nothing)
         End Try
     End Sub
-    Friend Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseMove
+    Friend Overridable Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseMove
         Try
             If MouseMode = "Resize Column" AndAlso e.Button = Windows.Forms.MouseButtons.Left Then
                 Dim gr As Graphics = Pic_Main.CreateGraphics()
@@ -294,7 +294,7 @@ Partial Public MustInherit Class cCuocOtoSheet
             mEEr.Report(ex, "GridCuocOto.Pic_Main_MouseMove", "", Nothing)
         End Try
     End Sub
-    Friend Sub Pic_Main_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseUp
+    Friend Overridable Sub Pic_Main_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseUp
         Try
             If e.Button = Windows.Forms.MouseButtons.Left Then
                 If MouseMode = "Resize Column" Then
@@ -325,7 +325,7 @@ Partial Public MustInherit Class cCuocOtoSheet
     Friend Sub Pic_Main_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Pic_Main.SizeChanged
         _Draw(CType(Nothing, Graphics), False)
     End Sub
-    Friend Sub txt_Focus_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txt_Focus.KeyDown
+    Friend Overridable Sub txt_Focus_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txt_Focus.KeyDown
         Try
             Select Case e.KeyCode
                 Case Windows.Forms.Keys.Down

@@ -9,12 +9,12 @@ Imports MiraLio.WelroVan
 
 Namespace CuocOto
 Partial Public Class cCuocOto_QuangNinh
-    Inherits cBaseSheet
+    Inherits cCuocOtoSheet
     Implements iSoltaVex
 
     '------------------------------------------------------------------------------------------------------
 
-    Public Event RangeSelectionChanged As MiraLio.Interfaces.iSoltaVex.RangeSelectionChangedEventHandler Implements iSoltaVex.RangeSelectionChanged
+    Public Shadows Event RangeSelectionChanged As MiraLio.Interfaces.iSoltaVex.RangeSelectionChangedEventHandler Implements iSoltaVex.RangeSelectionChanged
     ''' <summary>
     ''' Keys are read as text that starts with a goods group, then sp_iDataRow, then that group's
     ''' unit. cb_Focus_SelectedIndexChanged relies on this layout.
@@ -23,18 +23,12 @@ Partial Public Class cCuocOto_QuangNinh
     Friend txt_ColHeaders() As String
 
     'Xác định các cột 
-    Friend ColIndex_DVTinh As Integer
     Friend ColIndex_NhomHang As Integer
     Friend ColIndex_DVTinhNhomHang As Integer
     Friend ColIndex_HSQuyDoiDonVi As Integer
-    Friend ColIndex_PhuongTien As Integer
     Friend ColIndex_BocLen As Integer
     Friend ColIndex_DoXuong As Integer
     Friend ColIndex_ThanhTienBX As Integer
-    Friend ColIndex_TongCuoc As Integer
-    Friend ColIndex_RowIndex As Integer
-    Public Lock_cb_Focus_SelectedIndexChanged As Boolean
-    Private _IsEditing As Boolean
     Private EditOnF2 As Boolean
     Private WithEvents chk_AnVTKoTinhCuoc As System.Windows.Forms.CheckBox
     Private WithEvents chk_TinhCPBocDo As System.Windows.Forms.CheckBox
@@ -45,7 +39,7 @@ Partial Public Class cCuocOto_QuangNinh
     ''' rows starting at RowIndex 10 are stored as 10, 11 and 12, and RowIndex returns as 13. Empty
     ''' input or an exception returns False, and rows added before the exception stay in _Data.
     ''' </summary>
-    Private Function FillDataRow_CuocLines(ByVal CuocLines As String, ByVal STT As Integer, ByRef RowIndex As Integer, ByVal GiaTB As Double) As Boolean
+    Friend Overrides Function FillDataRow_CuocLines(ByVal CuocLines As String, ByVal STT As Integer, ByRef RowIndex As Integer, ByVal GiaTB As Double) As Boolean
         Try
 
             If CuocLines = "" Then Return False
@@ -77,17 +71,11 @@ Partial Public Class cCuocOto_QuangNinh
     End Sub
 
 #Region " Pic_Main_MouseDoubleClick,KeyDown,Sizechange,MouseMove "
-    Private Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDoubleClick
+    Friend Overrides Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Me.BeginEdit(False, False)
         Me.txt_Focus.TextAlign = GetAlignment(Me.RangeSelected.RowIndex, Me.RangeSelected.ColumnIndex)
     End Sub
-    Public FrontX As Integer
-    Private StartSelectedCell As MiraLio.WelroVan.Range
-    Public MouseDownColumn As Integer
-    Public MouseDownColumnLeft As Integer
-    Private MouseDownPoint As Point
-    Private MouseMode As String
-    Private Sub Pic_Main_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDown
+    Friend Overrides Sub Pic_Main_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Try
             'Xác định chế độ "Resize Columns Width"
             If e.Button = System.Windows.Forms.MouseButtons.Right Then
@@ -136,7 +124,7 @@ Partial Public Class cCuocOto_QuangNinh
             Me.cb_Focus.Hide()
         End Try
     End Sub
-    Private Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseMove
+    Friend Overrides Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Try
             '----------------------------------------------------------------------------------------
             'Chế độ thay đổi độ rộng của cột.
@@ -198,7 +186,7 @@ Partial Public Class cCuocOto_QuangNinh
             mEEr.Report(ex, "GridCuocOtoQN.Pic_Main_MouseMove", "", Nothing)
         End Try
     End Sub
-    Private Sub Pic_Main_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseUp
+    Friend Overrides Sub Pic_Main_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
 
         Dim NewColWidth As Integer
         Try
@@ -237,11 +225,11 @@ Partial Public Class cCuocOto_QuangNinh
         End Try
 
     End Sub
-    Private Sub Pic_Main_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Shadows Sub Pic_Main_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Me._Draw(Nothing, False)
     End Sub
 
-    Private Sub txt_Focus_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txt_Focus.KeyDown
+    Friend Overrides Sub txt_Focus_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
         Try
             Select Case e.KeyCode
                 Case System.Windows.Forms.Keys.Enter
@@ -438,7 +426,7 @@ Partial Public Class cCuocOto_QuangNinh
 
 #Region " cb_Focus_SelectedIndexChanged,chk_AnVTKoTinhCuoc_CheckedChanged,ResetSTT,ShowHideVatTuKhongTinhCuoc "
 
-    Private Sub cb_Focus_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cb_Focus.SelectedIndexChanged
+    Friend Overrides Sub cb_Focus_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         ' While this public flag is True, combo changes are not written to the data.
         If Me.Lock_cb_Focus_SelectedIndexChanged Then Exit Sub
 
@@ -546,7 +534,7 @@ Partial Public Class cCuocOto_QuangNinh
 
     End Sub
 
-    Private Sub ResetSTT()
+    Private Shadows Sub ResetSTT()
         If Me._Data Is Nothing Then Return
         ' Only visible rows (Height >= 0) outside the TH, LU and CH groups are taken, in RowIndex
         ' order. Only VT rows are numbered, so hidden materials leave no gaps. For example, with
@@ -568,7 +556,7 @@ Partial Public Class cCuocOto_QuangNinh
         Me._Data.AcceptChanges()
     End Sub
 
-    Private Function ShowHideVatTuKhongTinhCuoc(ByVal IsHide As Boolean) As Boolean
+    Private Shadows Function ShowHideVatTuKhongTinhCuoc(ByVal IsHide As Boolean) As Boolean
         Try
             If Me._Data Is Nothing Then Return False
             Dim DataRows() As System.Data.DataRow
@@ -625,7 +613,7 @@ Partial Public Class cCuocOto_QuangNinh
     ''' or -1 otherwise. Widths are summed from StartColumn, so the result follows horizontal
     ''' scrolling.
     ''' </summary>
-    Public Function MouseInColumnRight(ByVal p As Point) As Integer
+    Friend Overrides Function MouseInColumnRight(ByVal p As Point) As Integer
         If p.Y > Me.ColumnHeaderHeight Then Return -1
         If p.X < Me.RowHeaderWidth Then Return -1
         If Me.ColWidths Is Nothing Then Return -1
@@ -639,7 +627,7 @@ Partial Public Class cCuocOto_QuangNinh
         Return -1
     End Function
 
-    Public Sub DoRangeSelectionChanged(Optional ByVal Description As String = "")
+    Public Overloads Sub DoRangeSelectionChanged(Optional ByVal Description As String = "")
         If Me.RangeSelected Is Nothing Then Exit Sub
         ' With no description, the event carries the address of the selection.
         If Description = "" Then Description = Me.RangeSelected.Address(True)
