@@ -18,7 +18,6 @@ Namespace CuocOto
         Friend ColIndex_GiaCuoc As Integer = 11
         Friend ColIndex_ThanhTien As Integer = 12
         Friend ColIndex_TrongLuongTan As Integer = 13
-        Friend ColIndex_TTHaoHutQN As Integer = 18
         Friend ColIndex_CuocKhac As Integer = 19
 
         ''' <summary>The first data row: three title rows, the wage row, two column-title rows.</summary>
@@ -169,6 +168,96 @@ Namespace CuocOto
             Return Arr
         End Function
 
+        ''' <summary>
+        ''' Its rows: the titles (0-2), the handling wage (3), the column titles (4-5), then per material of the work item
+        ''' its "VT" row and three legs (the export sums the three rows under each material); a material priced before
+        ''' keeps its saved rows (LuuLaiVTDaTinhCuoc / FillDataRow_CuocLines).
+        ''' </summary>
+        Public Overrides Function _FillData() As Boolean
+            If Not AppMain.StartUpOK Then Return False
+            Try
+                LuuLaiVTDaTinhCuoc()
+                StartRow = 0
+                StartColumn = 0
+                DataClear()
+                Dim RowIndex As Integer = 0
+                Dim Titles() As String = {Me.txt_TieuDeBang, AppMain.BeginCTHeader & AppMain.MyCT.TenCT, AppMain.BeginHMHeader & AppMain.CurentHM.TenHM}
+                Dim Fonts() As Font = {MiraLio.mFonts.TieuDeBangFont, MiraLio.mFonts.TenCongTrinhFont, MiraLio.mFonts.TenHMFont}
+                For i As Integer = 0 To 2
+                    Dim Rng As New WelroVan.Range(-1, -1, 0, 0)
+                    Rng.Value = Titles(i)
+                    Rng.Font = Fonts(i)
+                    Rng.Alignment = StringAlignment.Center
+                    _Data.Rows.Add(NewRowArr(New String() {"", Rng.ToStrX}, "TH", "", RowIndex, 0))
+                    RowIndex += 1
+                Next
+
+                Dim Values(ColIndex_TongCuoc) As String
+                Values(ColIndex_CuocKhac) = "Lương nhân công bốc dỡ:"
+                Values(ColIndex_TongCuoc) = CStr(LuongNCBocXep)
+                _Data.Rows.Add(NewRowArr(Values, "LU", "", RowIndex, 0))
+                RowIndex += 1
+
+                Dim sp As String = BrameNix.ConstDefinition.sp_iCell
+                Dim Top(ColIndex_TongCuoc) As String, Bottom(ColIndex_TongCuoc) As String
+                For C As Integer = 0 To ColIndex_TongCuoc
+                    Top(C) = txt_ColHeaders(C)
+                    Bottom(C) = "Hide"
+                    If C >= ColIndex_NguonHang AndAlso C <= ColIndex_TTHaoHut Then
+                        Top(C) = "Hide"
+                        Bottom(C) = txt_ColHeaders(C)
+                    End If
+                Next
+                Top(ColIndex_NguonHang) = "Chi phí vận chuyển" & sp & "5"
+                Top(ColIndex_TrongLuongTan) = "Chi phí bốc dỡ" & sp & "4"
+                Top(ColIndex_DMHaoHut) = "Hao hụt" & sp & "2"
+                _Data.Rows.Add(NewRowArr(Top, "CH", "", RowIndex, 0))
+                RowIndex += 1
+                _Data.Rows.Add(NewRowArr(Bottom, "CH", "", RowIndex, 0))
+                RowIndex += 1
+
+                If AppMain.CurentHM.isLock Then Return False
+                If AppMain.CurentHM.CTVT Is Nothing OrElse AppMain.CurentHM.CTVT.Data Is Nothing OrElse AppMain.CurentHM.CTVT.Data.Rows.Count = 0 Then AppMain.TaoCTVT()
+                Dim PreVTKey As String = ""
+                Dim STT As Integer = 1
+                For Each VL As DataRow In AppMain.CurentHM.CTVT.Data.Select("(LoaiHP='VL')AND(MSVT<>'ZV999')AND(VTGroup<>'TT')", "MSVT")
+                    Dim MSVT As String = BrameNix.Converts.ToStr(VL("MSVT"), ""), TenVT As String = BrameNix.Converts.ToStr(VL("TenVT"), ""), DVT As String = BrameNix.Converts.ToStr(VL("DVTinh"), "")
+                    Dim Key As String = MSVT.ToUpper & BrameNix.ConstDefinition.sp_iDataRow & TenVT & BrameNix.ConstDefinition.sp_iDataRow & DVT
+                    If Key = PreVTKey Then Continue For
+                    PreVTKey = Key
+                    If VTDaTinhCuoc.ContainsKey(Key) AndAlso FillDataRow_CuocLines(CStr(VTDaTinhCuoc(Key)), STT, RowIndex, 0) Then
+                        STT += 1
+                        Continue For
+                    End If
+                    Dim VT(ColIndex_TongCuoc) As String
+                    VT(ColIndex_STT) = CStr(STT)
+                    VT(ColIndex_MSVT) = MSVT
+                    VT(ColIndex_TenVT) = TenVT
+                    VT(ColIndex_DVTinh) = DVT
+                    VT(ColIndex_HSQuyDoiDonVi) = "1"
+                    _Data.Rows.Add(NewRowArr(VT, "VT", "", RowIndex, 0))
+                    RowIndex += 1
+                    For Leg As Integer = 1 To 3
+                        Dim L(ColIndex_TongCuoc) As String
+                        L(ColIndex_MSVT) = MSVT
+                        L(ColIndex_TenVT) = TenVT
+                        L(ColIndex_DVTinh) = DVT
+                        _Data.Rows.Add(NewRowArr(L, "", "", RowIndex, 0))
+                        RowIndex += 1
+                    Next
+                    STT += 1
+                Next
+                CalcAll()
+                Return True
+            Catch ex As Exception
+                BrameNix.mEEr.Report(ex, "cCuocOto_QuangNinh._FillData", "", Nothing)
+                Return False
+            Finally
+                If _Data IsNot Nothing Then _Data.AcceptChanges()
+                RefreshScrollMap()
+            End Try
+        End Function
+
         ''' <summary>Its routes are not copied from another work item (no menu offers it).</summary>
         Friend Overrides Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Integer) As Boolean
             Return False
@@ -224,7 +313,7 @@ Namespace CuocOto
             Next
             VT(ColIndex_ThanhTien) = ThanhTien
             VT(ColIndex_ThanhTienBX) = Wage * Num(VT, ColIndex_TrongLuongTan) * (Num(VT, ColIndex_BocLen) + Num(VT, ColIndex_DoXuong))
-            VT(ColIndex_TongCuoc) = ThanhTien + Num(VT, ColIndex_TTHaoHutQN) + Num(VT, ColIndex_CuocKhac)
+            VT(ColIndex_TongCuoc) = ThanhTien + Num(VT, ColIndex_TTHaoHut) + Num(VT, ColIndex_CuocKhac)
         End Sub
 #End Region
 
@@ -234,9 +323,17 @@ Namespace CuocOto
             Dim rg As New MiraLio.WelroVan.Range(-1, -1, 0, 0)
             For C As Integer = ColIndex_State + 1 To ColIndex_TongCuoc
                 If ColWidths(C) <= 0 Then Continue For
+                If BrameNix.Converts.ToStr(DR(C), "") = "Hide" Then Continue For
                 Dim R As New Rectangle(SheetView.ColLeft(C), T, ColWidths(C), h)
                 Dim txt As String = BrameNix.Converts.ToStr(DR(C), "")
-                If txt.Contains(BrameNix.ConstDefinition.sp_iCell) Then
+                If RIX >= FirstDataRow AndAlso C <= ColIndex_DVTinh AndAlso BrameNix.Converts.ToStr(DR("Nhom"), "") <> "VT" Then txt = ""
+                If BrameNix.Converts.ToStr(DR("Nhom"), "") = "CH" AndAlso txt.Contains(BrameNix.ConstDefinition.sp_iCell) Then
+                    Dim Span() As String = Split(txt, BrameNix.ConstDefinition.sp_iCell)
+                    txt = Span(0)
+                    For I As Integer = 1 To BrameNix.Converts.ToInt(Span(1)) - 1
+                        If C + I <= ColIndex_TongCuoc Then R.Width += ColWidths(C + I)
+                    Next
+                ElseIf txt.Contains(BrameNix.ConstDefinition.sp_iCell) Then
                     rg.FromStr(1, 1, txt)
                     txt = CStr(rg.Value)
                 End If
@@ -287,7 +384,7 @@ Namespace CuocOto
             If DR Is Nothing Then Return True
             If BrameNix.Converts.ToStr(DR("Nhom"), "") = "VT" Then
                 Select Case ColumnIndex
-                    Case ColIndex_NhomHang, ColIndex_HSQuyDoiDonVi, ColIndex_TrongLuongTan, ColIndex_BocLen, ColIndex_DoXuong, ColIndex_DMHaoHut, ColIndex_TTHaoHutQN, ColIndex_CuocKhac
+                    Case ColIndex_NhomHang, ColIndex_HSQuyDoiDonVi, ColIndex_TrongLuongTan, ColIndex_BocLen, ColIndex_DoXuong, ColIndex_DMHaoHut, ColIndex_TTHaoHut, ColIndex_CuocKhac
                         Return False
                 End Select
                 Return True
