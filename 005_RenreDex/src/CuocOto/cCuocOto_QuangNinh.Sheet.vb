@@ -110,6 +110,7 @@ Namespace CuocOto
             Next
             mCuocOto.Initialize_Controls_Base(pn_ToolBar, cb_CachTinhCuocOto, cb_DSBangCuoc, cmd_SuaBangCuoc, cmd_TaiBangCuoc, CachTinhCuocOto)
             If pn_Bottom Is Nothing Then Exit Sub
+            CoTinhChiPhiBocDo = BrameNix.Converts.ToBool(_Infos.Item("CoTinhChiPhiBocDo", True, True), True)
             chk_AnVTKoTinhCuoc = New System.Windows.Forms.CheckBox With {.Name = "chk_AnVTKoTinhCuoc", .Text = "Ẩn vật tư không tính cước", .AutoSize = True, _
                 .Location = New Point(6, 1), .Checked = BrameNix.Converts.ToBool(_Infos.Item("AnVTKoTinhCuoc", False, True), False)}
             pn_Bottom.Controls.Add(chk_AnVTKoTinhCuoc)

@@ -509,6 +509,8 @@ Partial Public Class cCuocOto_QuangNinh
         Try
 
             Me.CoTinhChiPhiBocDo = Me.chk_TinhCPBocDo.Checked
+            ' Kept in the sheet's Infos: the export (exCuocOto_QuangNinh) shows the loading columns by it.
+            Me._Infos.Item("CoTinhChiPhiBocDo", "", True) = Me.CoTinhChiPhiBocDo.ToString
 
             ' Widths of 75, 75 and 55 show the loading, unloading and amount columns, and width 0
             ' hides them. Header row 3 follows the same rule through Height, where 0 shows it and
