@@ -32,8 +32,10 @@ Public Class SettlementExportTests
         AppMain.DA.CongTrinh.TenCT = "Trường tiểu học"
         AppMain.DA.CongTrinh.ChuDauTu = "UBND xã"
         AppMain.DA.QuyetToans.GiaiDoans = New List(Of cGiaiDoan) From {Phase("Giai đoạn 1", "AF.11111", "10", "1000"), Phase("Giai đoạn 2", "AF.22222", "2.5", "400000")}
-        AppMain.GDIndex = -1
+        ' Phase 1 is on screen (GDIndex is the works' item index, never -1 in the program); its sheets, never filled here, are not saved over its table.
+        AppMain.GDIndex = 0 : AppMain.Lock_GridData_SaveAll = True
         Dim HMs As String = ExportExcel_QT.mHangMuc2Str.AllHM2Str()
+        AppMain.Lock_GridData_SaveAll = False
         Assert.Equal(2, Split(HMs, ConstDefinition.sp_oDataRow).Length)
         ' The export data as Export2ExcelMotFile packs it: the project's details, then the phases.
         Dim s As String = AppMain.DA.CongTrinh.TenCT & ConstDefinition.sp_iDataRow & AppMain.DA.CongTrinh.ChuDauTu & ConstDefinition.sp_oDataRow & HMs
