@@ -267,6 +267,7 @@ Partial Public Class GridPTVTQT
         ' restores the earlier column choice.
         pn_KL_Chks.Enabled = chk_HienKL.Checked
         chk_HienCotHeSo.Enabled = chk_HienKL.Checked
+        If Not MeLoadOK Then Return
         GetColWidthsFromChks()
         ' Every change to ColWidths is followed by SetColumns and InitHeaderRanges before Draw, so
         ' the sheet and headers match the new widths.
