@@ -136,9 +136,9 @@ Namespace Zendaria
                 Words(0) = ss
                 ' Entries with three or more fields hold a formula in field 1. If that formula
                 ' contains an operator, field 0 is recomputed from it and the assigned value is
-                ' ignored. A leading minus also counts as an operator.
+                ' ignored. A leading minus and " x " also count as operators.
                 If (Words.Length > 2) Then
-                    If (Words(1).Contains("*") OrElse Words(1).Contains("/") OrElse Words(1).Contains("+") OrElse Words(1).Contains("-")) Then
+                    If (Words(1).Contains("*") OrElse Words(1).Contains("/") OrElse Words(1).Contains("+") OrElse Words(1).Contains("-") OrElse Words(1).Contains(" x ")) Then
                         Words(0) = CalcHeSo(Words(1))
                     Else
                         Dim ss2 As String = value
