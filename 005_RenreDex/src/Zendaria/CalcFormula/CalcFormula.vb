@@ -79,9 +79,10 @@ Namespace Zendaria.CalcFormula
                     Dim ab() As String = a.Split(":"c)
                     Dim p1 As Point = Zendaria.WelroVan.GridFunctions.GetCellRowCol(ab(0))
                     Dim p2 As Point = If(ab.Length > 1, Zendaria.WelroVan.GridFunctions.GetCellRowCol(ab(1)), p1)
+                    ' GetCellRowCol gives the row as X and the column as Y.
                     If ab.Length > 1 AndAlso p1.X >= 0 AndAlso p2.X >= 0 Then
-                        For c As Integer = Math.Min(p1.X, p2.X) To Math.Max(p1.X, p2.X)
-                            For r As Integer = Math.Min(p1.Y, p2.Y) To Math.Max(p1.Y, p2.Y)
+                        For c As Integer = Math.Min(p1.Y, p2.Y) To Math.Max(p1.Y, p2.Y)
+                            For r As Integer = Math.Min(p1.X, p2.X) To Math.Max(p1.X, p2.X)
                                 parts.Add(mMath.ABCHex(c) & (r + 1))
                             Next
                         Next
