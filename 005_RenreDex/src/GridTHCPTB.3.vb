@@ -79,8 +79,8 @@ Partial Public Class GridTHCPTB
         End Get
     End Property
 
-    ''' <summary>The value of a cell (column, row) that the tax formulas name, e.g. F12 gives (5, 11).</summary>
-    Private Function CellValue(ByVal ColumnIndex As Integer, ByVal RowIndex As Integer) As Object
+    ''' <summary>The value of a cell (row, column, as GetCellRowCol gives them) that the tax formulas name, e.g. F12 gives (11, 5).</summary>
+    Private Function CellValue(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Object
         Dim DR As DataRow = DataRow(RowIndex)
         If DR Is Nothing OrElse ColumnIndex >= _Data.Columns.Count Then Return ""
         Return New MiraLio.WelroVan.Range(RowIndex, ColumnIndex, BrameNix.Converts.ToStr(DR(ColumnIndex), "")).Value
