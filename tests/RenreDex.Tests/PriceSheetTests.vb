@@ -26,4 +26,22 @@ Public Class PriceSheetTests
     IO.File.Delete(file)
   End Sub
 
+  <Fact>
+  Public Sub AnAllowanceBoxShowsOrHidesItsColumnAndTheItemKeepsItForTheNextSheet()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim g As New RenreDex.GridTinhGiaNCQT
+    g.chk_PC_DocHai.Checked = False : g.chk_PC_DocHai.Checked = True
+    g.chk_PC_LuuDong.Checked = True : g.chk_PC_LuuDong.Checked = False
+    Assert.Equal(70, g.ColWidths(g.ColIndex_DocHai))
+    Assert.Equal(0, g.ColWidths(g.ColIndex_PCLuuDong))
+    ' A new sheet of the same item reads the widths back (LuuDong would be 70 when nothing were kept).
+    Dim g2 As New RenreDex.GridTinhGiaNCQT
+    GetType(RenreDex.GridTinhGiaNCQT).GetMethod("_ShowHideColumns", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g2, Nothing)
+    Assert.Equal(70, g2.ColWidths(g2.ColIndex_DocHai))
+    Assert.Equal(0, g2.ColWidths(g2.ColIndex_PCLuuDong))
+    Assert.Equal(70, g2.ColWidths(g2.ColIndex_LuongPhu))
+  End Sub
+
 End Class
