@@ -44,4 +44,30 @@ Public Class PriceSheetTests
     Assert.Equal(70, g2.ColWidths(g2.ColIndex_LuongPhu))
   End Sub
 
+  <Fact>
+  Public Sub AMachinesShiftPriceAddsItsDepreciationAndItsFuelAtTheFuelPriceTimesTheExtraCoefficient()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim g As New RenreDex.GridTinhGiaMQT
+    ' State, STT, MSVT, TenVT, DVTinh, DinhMuc, Gia, SoCaTrenNam, HSPhu, ThanhTien, Nhom, RowIndex, Height, LastTime, MoreInfo
+    With g.Data.Rows
+      .Add("", "1", "M101", "Máy trộn", "ca", "", "300000000", "250", "", "", "M", 0, 20, "", "")
+      .Add("", "", "", "Chi phí", "", "", "", "", "", "", "CT0", 1, 20, "", "")
+      .Add("", "", "CPKhauHao", "Khấu hao", "", "12", "", "", "", "", "CT", 2, 20, "", "")
+      .Add("", "", "", "Nhiên liệu", "", "", "", "", "", "", "NL0", 3, 20, "", "")
+      .Add("", "", "X", "Xăng", "lít", "10", "20000", "", "1.05", "", "NL", 4, 20, "", "")
+      .Add("", "", "D", "Dầu", "lít", "2", "20000", "", "", "", "NL", 5, 20, "", "")
+    End With
+    Dim ok As Object = GetType(RenreDex.GridTinhGiaMQT).GetMethod("TinhLaiGiaMay", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {4, False})
+    ' 12/100*300000000/250 = 144000 (recovery 1 when empty); fuel 10*20000*1.05 = 210000, a fuel row without coefficient 0.
+    Assert.Equal("144000", g.Data.Rows(2)("ThanhTien"))
+    Assert.Equal("210000", g.Data.Rows(4)("ThanhTien"))
+    Assert.Equal("0", g.Data.Rows(5)("ThanhTien"))
+    Assert.Equal("210000", g.Data.Rows(3)("ThanhTien"))
+    Assert.Equal("354000", g.Data.Rows(0)("ThanhTien"))
+    Assert.True(CBool(ok))
+    Assert.StartsWith("354000;", CStr(AppMain.MyGD.May_GiaTrucTieps("M101" & BrameNix.ConstDefinition.sp_iDataRow & "Máy trộn" & BrameNix.ConstDefinition.sp_iDataRow & "ca")))
+  End Sub
+
 End Class
