@@ -64,24 +64,37 @@ Public Class Form1Tests
   End Sub
 
   <Fact>
-  Public Sub InsertAndDeleteRowGoThroughTheQuantitiesSheet()
+  Public Sub InsertAndDeleteRowThenUndoAndRedoGoThroughTheQuantitiesSheet()
     Dim f = Started()
     Dim n As Integer = Rows().Rows.Count
     f.Mnu_ChenDong.PerformClick()
     Assert.Equal(n + 1, Rows().Rows.Count)
     f.mnu_XoaDong.PerformClick()
     Assert.Equal(n, Rows().Rows.Count)
+    ' The row menus leave Undo/Redo as they were; the program's own refresh (as the sheet's edits call it) sets them.
+    ToolBar.mToolBar.ResetUndoRedoEnable()
+    f.mnu_Undo.PerformClick()
+    Assert.Equal(n + 1, Rows().Rows.Count)
+    ToolBar.mToolBar.ResetUndoRedoEnable()
+    f.mnu_Redo.PerformClick()
+    Assert.Equal(n, Rows().Rows.Count)
   End Sub
 
   <Fact>
-  Public Sub DeleteEmptyRowsKeepsOnlyTheRowWithANameOrQuantity()
+  Public Sub DeleteEmptyRowsKeepsOnlyTheRowWithANameOrQuantityAndUndoesInOneStep()
     Dim f = Started()
-    Dim dr = Rows().NewRow : dr("TenCV") = "Đào đất" : dr("KL") = "12" : Rows().Rows.Add(dr)
-    Rows().Rows.Add(Rows().NewRow)
-    Rows().Rows.Add(Rows().NewRow)
+    Dim n As Integer = Rows().Rows.Count
+    ' Rows as the sheet keeps them: each with its RowIndex (the position the sheet reads them by).
+    For Each tc As String In {"", "", "Đào đất"}
+      Dim dr = Rows().NewRow : dr("RowIndex") = Rows().Rows.Count : dr("TenCV") = tc : dr("KL") = If(tc = "", "", "12")
+      Rows().Rows.Add(dr)
+    Next
     f.mnu_XoaCacDongTLTrong.PerformClick()
     Assert.Equal(1, Rows().Rows.Count)
     Assert.Equal(1, Rows().Select("TenCV='Đào đất'").Length)
+    ToolBar.mToolBar.ResetUndoRedoEnable()
+    f.mnu_Undo.PerformClick()
+    Assert.Equal(n + 3, Rows().Rows.Count)
   End Sub
 
 End Class
