@@ -4,6 +4,7 @@ Imports Xunit
 
 ' The main window's menus, run through Form1's own handlers on the project the program starts with.
 Public Class Form1Tests
+  Implements IDisposable
 
   Private Shared Main As Form1, StartedOn As String
   Private Shared WithEvents CloseBoxes As New Timer With {.Interval = 200}
@@ -13,7 +14,7 @@ Public Class Form1Tests
   ' With no key the free edition locks the item and shows its notice in a modal box: the tests start behind it,
   ' and CloseBoxes answers any modal box (as a user's OK) so that none can hang the run.
   Private Shared Function Started() As Form1
-    If Main IsNot Nothing Then Return Main
+    If Main IsNot Nothing Then AppMain.StartUpOK = True : Return Main
     CloseBoxes.Start()
     AppMain.StartUpOK = False
     Main = RenreDex.My.MyProject.Forms.Form1
@@ -31,6 +32,11 @@ Public Class Form1Tests
     For Each b As Form In Application.OpenForms.Cast(Of Form).ToList()
       If b.Modal Then b.Close()
     Next
+  End Sub
+
+  ' The other classes build their sheets as the program does before its start (StartUpOK False).
+  Public Sub Dispose() Implements IDisposable.Dispose
+    AppMain.StartUpOK = False
   End Sub
 
   Private Shared Function Rows() As DataTable
