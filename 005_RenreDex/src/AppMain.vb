@@ -22,8 +22,8 @@ Friend Module AppMain
         Auto
     End Enum
 
-    ''' <summary>Keys of other programs' project files: none is known here.</summary>
-    Friend DAPs() As String = {}
+    ''' <summary>Keys the project files that DCR.GetStandard_ETA opens may be packed under: the program's own (cDuAn.DAPass).</summary>
+    Friend DAPs() As String = {cDuAn.DAPass}
 
     ''' <summary>Codes of the fuels whose site prices a stage keeps (cGiaiDoan.GiaNLHT): electricity, petrol, diesel, fuel oil.
     ''' Set before DA, whose new project reads it (the module's fields are set in this order).</summary>

@@ -10,7 +10,7 @@ Namespace Zendaria.EtaData
     ''' </summary>
     Friend Class cDuAn
         ''' <summary>Key the project files are written under (the maker's key is not known here).</summary>
-        Private Const DAPass As String = "COMPRESSION_KEY_PLACEHOLDER"
+        Friend Const DAPass As String = "COMPRESSION_KEY_PLACEHOLDER"
         Private Const Header As String = "RenreDex.DA.1"
 
         Friend CongTrinh As cCongTrinh
