@@ -107,4 +107,20 @@ Public Class ImportsTests
     Assert.Null(RenreDex.EtaMDB.MDBFunctions.Str2DataTable("MSCV;System.String"))
   End Sub
 
+  <Fact>
+  Public Sub EtaxFileThatGivesNoRowsOpensNothing()
+    ' A .etax: fields split by sp_iCab under the reader's own key, the fifth holding the sheets; a sheet of a name
+    ' alone gives no row, a file of four fields has no sheets.
+    Dim f As String = TempFile(".etax", {})
+    Try
+      For Each n As Integer In {5, 4}
+        Dim cab As String = String.Join(Global.Zendaria.DCR.mGetStandard_ETAX.sp_iCab, Enumerable.Repeat("Dự toán", n))
+        IO.File.WriteAllBytes(f, Global.Zendaria.Zendaria.Compression.CompressFuns.CompressByte(System.Text.Encoding.UTF8.GetBytes(cab), "ZendariaCab891i724617823"))
+        Assert.Null(Global.Zendaria.DCR.GetStandard_ETAX(f))
+      Next
+    Finally
+      IO.File.Delete(f)
+    End Try
+  End Sub
+
 End Class

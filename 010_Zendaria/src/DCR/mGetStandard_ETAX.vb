@@ -49,7 +49,7 @@ Friend Module mGetStandard_ETAX
     If FileString = "" Then Return Nothing
 
     str_Cab = GetFromStr_Cab(FileString)
-    If FileString = "" Then Return Nothing
+    If str_Cab = "" Then Return Nothing
 
     Dim bt() As Byte = System.Text.Encoding.UTF8.GetBytes(str_Cab)
     Dim cbt() As Byte = CompressFuns.CompressByte(bt, "ajs85asd09asadjasd")
