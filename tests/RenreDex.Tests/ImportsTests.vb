@@ -123,4 +123,26 @@ Public Class ImportsTests
     End Try
   End Sub
 
+  ' A DBF record: 286 characters, the last two fields (factors) "1.000" "1.000" mark where the records run.
+  Private Shared Function DbfRecord(ByVal stt As String, ByVal ten As String, ByVal dvt As String, ByVal kl As String, ByVal dgvl As String, ByVal dgnc As String) As String
+    Return stt.PadRight(10) & ten.PadRight(200) & dvt.PadRight(10) & kl.PadLeft(11) & dgvl.PadLeft(15) & dgnc.PadLeft(15) & "0".PadLeft(15) & "1.0001.000"
+  End Function
+
+  <Fact>
+  Public Sub DbfFileGivesItsWorksAndQuantities()
+    Dim txt As String = "HSMAY".PadRight(32) & DbfRecord("1", "Dao dat", "m3", "12.5", "1000", "250") & DbfRecord("2", "Be tong", "m3", "3", "900000", "80000") & Chr(26)
+    Dim f As String = TempFile(".dbf", System.Text.Encoding.ASCII.GetBytes(txt))
+    Try
+      Dim r = Rows(RenreDex.DCR.GetStandard_DBF(f))
+      Assert.Equal(2, r.Length)
+      Assert.Equal({"1", "Dao dat", "m3", "", "", "", "", "", "12.5", "1000", "0", "250", "0", "1", "1", "1", ""}, r(0))
+      Assert.Equal({"2", "Be tong", "3", "900000", "80000"}, {r(1)(0), r(1)(1), r(1)(8), r(1)(9), r(1)(11)})
+      ' No record of those factors: nothing is read.
+      IO.File.WriteAllText(f, "HSMAY".PadRight(400))
+      Assert.Null(RenreDex.DCR.GetStandard_DBF(f))
+    Finally
+      IO.File.Delete(f)
+    End Try
+  End Sub
+
 End Class
