@@ -10,6 +10,7 @@ Public Class EtaReaderTests
     ' A project as the program writes it (cDuAn.SaveAs), under the name the open-another-file menu reads it by.
     Dim f As String = IO.Path.Combine(IO.Path.GetTempPath(), "eta" & Guid.NewGuid().ToString("N") & ".telraren")
     Dim da As New cDuAn
+    da.CongTrinh.HangMucs(0).TenHM = "Nhà A"
     da.CongTrinh.HangMucs(0).TLData = New cTLData(0)
     Dim rows() As DataRow = da.CongTrinh.HangMucs(0).TLData.RowAdd(-1, 1)
     rows(0)("MSCV") = "AB.11111" : rows(0)("TenCV") = "Đào đất" : rows(0)("DVTinh") = "m3" : rows(0)("KL") = "12.5" : rows(0)("DGVL") = "1000"
@@ -20,7 +21,7 @@ Public Class EtaReaderTests
       Dim r = Split(System.Text.Encoding.UTF8.GetString(b), sp_oDataRow).Select(Function(x) Split(x, sp_iDataRow)).ToArray()
       ' An empty first piece, the item's heading, its works, the item's total.
       Assert.Equal(4, r.Length)
-      Assert.Equal("HM", r(1)(0))
+      Assert.Equal({"HM", "Nhà A"}, r(1).Take(2).ToArray())
       Assert.Equal({"AB.11111", "Đào đất", "m3", "", "", "", "", "", "12.5", "1000", "0", "0", "0", "1", "1", "1"}, r(2))
       Assert.Equal("THM", r(3)(0))
       ' No key of the file's program known: nothing is read.
