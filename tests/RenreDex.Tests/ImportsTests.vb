@@ -148,8 +148,7 @@ Public Class ImportsTests
   <Fact>
   Public Sub UpdateFetchesTheDataFilesTheServerHas()
     ' The update stand-in (stubs/UpdateServer) on a free port of this machine serves one data file and no newer
-    ' program; the program asks it at the address of its setting DataETAvn (a domain of its own: own settings, and
-    ' mUpdate's progress window is closed for good after one check).
+    ' program; the program asks it at the address of its setting DataETAvn (set here to that port).
     Dim bin As String = IO.Path.GetDirectoryName(GetType(ImportsTests).Assembly.Location)
     Dim root As String = IO.Path.Combine(IO.Path.GetTempPath(), "upd" & Guid.NewGuid().ToString("N"))
     Dim name As String = "upd" & Guid.NewGuid().ToString("N")
@@ -157,16 +156,16 @@ Public Class ImportsTests
     IO.File.WriteAllText(IO.Path.Combine(root, "data", name & ".txt"), "v2")
     Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
     l.Start() : Dim port As Integer = CType(l.LocalEndpoint, Net.IPEndPoint).Port : l.Stop()
-    Dim cfg As String = IO.Path.Combine(root, "test.config")
-    IO.File.WriteAllText(cfg, IO.File.ReadAllText(IO.Path.Combine(bin, "RenreDex.Tests.dll.config")).Replace("<configuration>",
-      "<configuration><appSettings><add key=""DataETAvn"" value=""http://127.0.0.1:" & port & "/"" /></appSettings>"))
     Dim py As Process = Process.Start(New ProcessStartInfo("python3", String.Format("""{0}"" --port {1} --root ""{2}""",
       IO.Path.Combine(bin, "..", "..", "..", "..", "stubs", "UpdateServer", "update_server.py"), port, root)) With {.UseShellExecute = False, .RedirectStandardError = True})
     py.BeginErrorReadLine()
-    Dim hadUpdate As Boolean = IO.Directory.Exists(IO.Path.Combine(bin, "Update"))
-    Dim got As String = ""
-    Dim ad As AppDomain = AppDomain.CreateDomain("update", Nothing, New AppDomainSetup With {.ApplicationBase = bin & IO.Path.DirectorySeparatorChar, .ConfigurationFile = cfg})
+    Dim url As Reflection.FieldInfo = GetType(BrameNix.ConstDefinition).GetField("DataETAvn")
+    Dim keepUrl As Object = url.GetValue(Nothing)
+    Dim upd As String = BrameNix.ZentaLio.PathApp() & "Update"
+    Dim hadUpdate As Boolean = IO.Directory.Exists(upd)
+    Dim got As String = BrameNix.ZentaLio.PathData() & name & ".txt"
     Try
+      url.SetValue(Nothing, "http://127.0.0.1:" & port & "/")
       For i As Integer = 1 To 50
         Try
           Using c As New Net.Sockets.TcpClient("127.0.0.1", port) : End Using
@@ -175,22 +174,15 @@ Public Class ImportsTests
           Threading.Thread.Sleep(100)
         End Try
       Next
-      ad.DoCallBack(AddressOf CheckUpdate)
-      Assert.Equal("Bạn đang sử dụng phiên bản dự toán ETA mới nhất", ad.GetData("result"))
-      got = CStr(ad.GetData("data")) & name & ".txt"
+      Assert.Equal("Bạn đang sử dụng phiên bản dự toán ETA mới nhất", RenreDex.quadeVia.mUpdate.checkUpdate())
       Assert.Equal("v2", IO.File.ReadAllText(got))
     Finally
-      AppDomain.Unload(ad)
+      url.SetValue(Nothing, keepUrl)
       py.Kill() : py.WaitForExit()
-      If got <> "" Then IO.File.Delete(got)
+      IO.File.Delete(got)
       IO.Directory.Delete(root, True)
-      If Not hadUpdate AndAlso IO.Directory.Exists(IO.Path.Combine(bin, "Update")) Then IO.Directory.Delete(IO.Path.Combine(bin, "Update"), True)
+      If Not hadUpdate AndAlso IO.Directory.Exists(upd) Then IO.Directory.Delete(upd, True)
     End Try
-  End Sub
-
-  Private Shared Sub CheckUpdate()
-    AppDomain.CurrentDomain.SetData("result", RenreDex.quadeVia.mUpdate.checkUpdate())
-    AppDomain.CurrentDomain.SetData("data", BrameNix.ZentaLio.PathData())
   End Sub
 
 End Class
