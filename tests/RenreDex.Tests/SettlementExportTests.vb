@@ -3,6 +3,7 @@ Imports BrameNix
 Imports SpreadsheetGear
 Imports RenreDex
 Imports RenreDex.Zendaria.ZendariaData
+Imports BrameNix.mEnums
 
 ' Form1's export to Excel of a settlement (issues 15/16): the phases' saved sheet tables become the export data
 ' (AllHM2Str), the export's progress form fills a copy of the shipped template (Data\Export.xls) with it, and the workbook,
@@ -42,8 +43,8 @@ Public Class SettlementExportTests
         Dim b() As Byte = FenveVia.Compression.CompressFuns.CompressByte(System.Text.Encoding.UTF8.GetBytes(s), "alkjsgdauhsdvfuga")
         Dim f As String = IO.Path.Combine(IO.Path.GetTempPath(), "SettlementExport.xls")
         IO.File.Copy(Template("Export.xls"), f, True)
-        ' The progress form cEta3ExcelIO.WriteExport shows (its owner, Form1, left out): it writes the workbook when shown.
-        Dim frm As New frmExportExcelProgress With {.Data = b, .Filename = f}
+        ' The progress form cEta3ExcelIO.WriteExport shows for the settlement template (its owner, Form1, left out): it writes the workbook when shown.
+        Dim frm As New frmExportExcelProgress With {.MauExcel = MauExcelExportEnum.QuyetToan, .Data = b, .Filename = f}
         Assert.Equal(System.Windows.Forms.DialogResult.OK, frm.ShowDialog())
 
         Dim wb As IWorkbook = Factory.GetWorkbook(f, ZentaLio.GetCultureInfos)

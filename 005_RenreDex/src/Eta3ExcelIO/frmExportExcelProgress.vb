@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Writes the export workbook (Filename, a copy of the template) from the compressed project Data while showing
-''' the progress; closes with OK when the workbook was written. Sheets of the export left out of VisibleSheets
-''' are hidden.
+''' the progress, by the export of the template kind MauExcel; closes with OK when the workbook was written. Sheets
+''' of the export left out of VisibleSheets are hidden.
 ''' </summary>
 Friend Class frmExportExcelProgress
     Inherits System.Windows.Forms.Form
@@ -33,7 +33,9 @@ Friend Class frmExportExcelProgress
                 If Not VisibleSheets.Contains(s) Then HidenSheets.Add(s)
             Next
         End If
-        Dim ok As Boolean = ExportExcel_QT.mExportExcFile.Export1File_Eta(Data, Filename, Prog, lb_Status, HidenSheets)
+        ' The settlement template (QuyetToan) is the settlement export's; the program's own (Eta) is the estimate export's.
+        Dim ok As Boolean = If(MauExcel = BrameNix.mEnums.MauExcelExportEnum.QuyetToan, ExportExcel_QT.mExportExcFile.Export1File_Eta(Data, Filename, Prog, lb_Status, HidenSheets),
+                               mExport1File_Eta.Export1File_Zendaria(Data, Filename, Prog, lb_Status, VisibleSheets))
         DialogResult = If(ok, DialogResult.OK, DialogResult.Abort)
     End Sub
 End Class
