@@ -18,7 +18,11 @@ Module mHangMuc2Str
       ' The phase on screen keeps its sheets' tables in the grids until they are saved.
       If AppMain.MyGD IsNot Nothing Then AppMain.MyGD.GridData_SaveAll()
       Dim HMs As New List(Of String)
+      AppMain.ExportExcel_TempFile_Time = CStr(Now.Ticks)
       For Each GD As Zendaria.ZendariaData.cGiaiDoan In AppMain.DA.QuyetToans.GiaiDoans
+        ' The fuel and operators' wage sheets (WeltaFen wthnsxfm, wthtklcx) read the phase's saved tables from temp files.
+        WriteTempTable("THNL", HMs.Count, GD.GridData_THNL, "has$7a6ysgyu")
+        WriteTempTable("THTL", HMs.Count, GD.GridData_THTL, "<COMPRESSION_KEY>")
         HMs.Add(HM2Str(GD))
       Next
       Return String.Join(ConstDefinition.sp_oDataRow, HMs.ToArray)
@@ -27,6 +31,17 @@ Module mHangMuc2Str
       Return ""
     End Try
   End Function
+
+  ''' <summary>
+  ''' The table a sheet saved (GridData), as the export reads it back: Temp\TempExportExcel_{Name}_HM{index}_{time}.tmp,
+  ''' its compressed text compressed again under Key. A sheet that saved no table writes none.
+  ''' </summary>
+  Private Sub WriteTempTable(ByVal Name As String, ByVal iHMIndex As Integer, ByVal GridData As MiraLio.EtaData.StringHash, ByVal Key As String)
+    Dim Data As String = GridData.Item("Data", "", False)
+    If Data = "" Then Exit Sub
+    IO.File.WriteAllBytes(ZentaLio.PathTemp() & "TempExportExcel_" & Name & "_HM" & iHMIndex & "_" & AppMain.ExportExcel_TempFile_Time & ".tmp", _
+        FenveVia.Compression.CompressFuns.CompressByte(System.Text.Encoding.UTF8.GetBytes(Data), Key))
+  End Sub
 
   Private Function HM2Str(ByVal GD As Zendaria.ZendariaData.cGiaiDoan) As String
     Dim s As New System.Text.StringBuilder(GD.TenHM)
