@@ -12,10 +12,10 @@ Imports SpreadsheetGear.Windows.Forms
 
 Namespace WeltaFen
     Partial Module mExport_ChietTinh
-        Private ctmpfdst As Hashtable
+        Private ctmpfdst As New Hashtable
 
 
-        Public adressMaps As Hashtable
+        Public adressMaps As New Hashtable
 
         Friend CoBuGiaCM As Boolean
         Friend ctcpvtzasd As Boolean
@@ -34,7 +34,7 @@ Namespace WeltaFen
         Private amcalrdg_May As Boolean
         Private CoTuDongTinhLaiDonGia As Boolean
         Private wsTL As IWorksheet
-        Private LogVTRows As Hashtable
+        Private LogVTRows As New Hashtable
 #Region "Chiết tính - Thành tiền - Có Gỗ ván khuôn"
 
         ''' <summary>
