@@ -26,6 +26,11 @@ Namespace Zendaria.EtaData
                 If s(2) <> "" Then tb = MiraLio.EtaDataTable.mDataTable.DataTableFromStr(FenveVia.Compression.CompressFuns.DeCompressString(s(2)))
                 Datas.Add(s(0), tb)
             Next
+            ' The estimate export's unit price analysis (WeltaFen mExport_ChietTinh) reads the analysis table and its
+            ' settings as Data14 and the machine price compensation settings as Data10.
+            For Each n() As String In New String()() {New String() {"Data14", "GridChietTinh"}, New String() {"Data10", "GridBGCM"}}
+                If Datas.ContainsKey(n(1)) AndAlso Not Datas.ContainsKey(n(0)) Then Datas.Add(n(0), Datas(n(1))) : DatasInfos.Add(n(0), DatasInfos(n(1)))
+            Next
         End Sub
     End Class
 
