@@ -69,7 +69,7 @@ Partial Module mExport_ChietTinh
                     sNhomcp = aNC(RowIndexInTableData)("Nhom")
                     Dim iDataRowIndex As Int32 = aNC(RowIndexInTableData)("RowIndex")
                     R = New MiraLio.WelroVan.Range(1, 1, BrameNix.Converts.ToStr(aNC(RowIndexInTableData)("STT"), ""))
-                    Dim iSttRow As Int32 = Converts.ToInt(R.Value, 0)
+                    Dim iSttRow As Int32 = Converts.ToInt(Val(R.Value), 0)
 
                     sMSCV = aNC(RowIndexInTableData)("MSVT")
 
