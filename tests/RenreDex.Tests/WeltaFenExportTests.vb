@@ -125,4 +125,132 @@ Public Class WeltaFenExportTests
         Assert.Contains("I12:I13", ws.Cells("I14").Formula)
         Assert.Equal("Năm triệu năm trăm nghìn đồng", CStr(ws.Cells("B15").Value))
     End Sub
+
+    ' A table as a sheet of the project keeps it (GridData "Data": the MDB text, compressed).
+    Private Shared Function Saved(ByVal tb As DataTable) As String
+        Return FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(tb), "")
+    End Function
+
+    Private Shared Function Table(ByVal Columns As String, ByVal ParamArray Rows()() As String) As DataTable
+        Dim tb As New DataTable
+        For Each c As String In Split(Columns, ",")
+            tb.Columns.Add(c, GetType(String))
+        Next
+        For Each r As String() In Rows
+            tb.Rows.Add(r)
+        Next
+        Return tb
+    End Function
+
+    ' A cost summary cell as GridTHKP keeps it (a Range with its formula).
+    Private Shared Function Cell(ByVal Formula As String) As String
+        Dim r As New MiraLio.WelroVan.Range(0, 0, "")
+        r.Formula = Formula
+        Return r.ToStrX
+    End Function
+
+    ' An item whose sheets saved one work (quantities, unit price summary) and the fuel its machines use (THNL).
+    Private Shared Function EstimateItem(ByVal Name As String, ByVal MSCV As String, ByVal KL As String) As RenreDex.Zendaria.EtaData.cHangMuc
+        Dim hm As New RenreDex.Zendaria.EtaData.cHangMuc("")
+        hm.TenHM = Name
+        hm.May_CachTinhGiaMay = BrameNix.mEnums.CachTinhGiaMayEnum.NhanHeSo
+        ' The work stands below an empty first row, as the analysis links works from the item's second row on.
+        Dim tl As New RenreDex.Zendaria.WelroVan.cTLData(2)
+        Dim r As DataRow = tl.Data.Rows(1)
+        r("STT") = "1" : r("MSCV") = MSCV : r("TenCV") = "Bê tông " & MSCV : r("DVTinh") = "m3" : r("KL") = KL : r("DGVL") = "1000"
+        hm.GridData_TienLuong.Item("Data", "", True) = Saved(tl.Data)
+        hm.TLData = tl
+        hm.GridData_DGTH.Item("Data", "", True) = Saved(Table("State,STT,MSCV,TenCV,DVTinh,KL,DonGia,ThanhTien,Nhom,RowIndex",
+            New String() {"", "", "", "ĐƠN GIÁ TỔNG HỢP", "", "", "", "", "TH", "0"},
+            New String() {"", "1", MSCV, "Bê tông " & MSCV, "m3", KL, "1000", "", "CV", "1"},
+            New String() {"", "", "", "Tổng cộng", "", "", "", "", "SUM", "2"}))
+        hm.GridData_THNL.Item("Data", "", True) = Saved(Table("Nhom,STT,MSVT,TenVT,DVTinh,F,G,H,I,J,K,L,M,N,O,RowIndex",
+            New String() {"TH", "", "", "BẢNG TỔNG HỢP NHIÊN LIỆU", "", "", "", "", "", "", "", "", "", "", "", "0"},
+            New String() {"", "1", "D", "Dầu diesel " & Name, "lít", "", "", "", "", "", "", "", "", "", "", "1"}))
+        Return hm
+    End Function
+
+    ' The estimate export of a project of two items, run by the progress form cEta3ExcelIO.WriteExport shows for the
+    ' program's own template kind (Eta): the export data (the works, the items' saved sheets as AllHM2Str packs them,
+    ' the project summaries) fills a copy of the shipped template, and the workbook, opened again, holds the
+    ' information sheet, both items on the quantities, summary and unit price sheets, the fuel summary the items
+    ' saved (read back from the temp files AllHM2Str writes), and the project cost summary linked to the equipment
+    ' summary.
+    <Fact>
+    Public Sub EstimateExport_TwoItemsToOneWorkbook()
+        Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
+        Dim Boxes As New System.Windows.Forms.Timer With {.Interval = 200}
+        ' Messages the export shows (a template missing here, sheets not yet worked out) are answered as a user's OK.
+        AddHandler Boxes.Tick, Sub()
+                                   For Each b As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+                                       If b.Modal AndAlso b.GetType.Name = "MessageBoxForm" Then b.Close()
+                                   Next
+                               End Sub
+        Try
+            RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+            With RenreDex.AppMain.MyCT
+                .TenCT = "Trường tiểu học"
+                .MauTHKP = New RenreDex.Zendaria.cMauTHKP With {.Path = ""}
+                .HangMucs = New List(Of RenreDex.Zendaria.EtaData.cHangMuc) From {EstimateItem("Móng", "AF.11111", "10"), EstimateItem("Thân", "AF.22222", "2.5")}
+            End With
+            ' Each item's unit price analysis, as its sheet (cChietTinhDoc) works it out and saves it.
+            For i As Integer = 0 To 1
+                RenreDex.AppMain.HMIndex = i
+                Dim ct As New RenreDex.cChietTinhDoc() With {.MeLoadOK = True, .HeSoCP = New Hashtable From {{"hsVAT", "10%ÆVAT"}}}
+                Assert.True(ct.FillData())
+                RenreDex.AppMain.CurentHM.GridData_ChietTinh.Item("Data", "", True) = Saved(ct.Data)
+                RenreDex.AppMain.CurentHM.GridData_ChietTinh.Item("BangChietTinh", "", True) = "RenreDex.cChietTinhDoc"
+            Next
+            RenreDex.AppMain.HMIndex = 0
+            RenreDex.AppMain.Lock_GridData_SaveAll = True
+            Dim HMs As String = RenreDex.ExportExcel_QT.mHangMuc2Str.AllHM2Str()
+            RenreDex.AppMain.Lock_GridData_SaveAll = False
+            Dim TB As DataTable = Table("C0,C1,C2,C3,C4,C5,C6,C7,C8,C9,C10,Nhom,RowIndex",
+                New String() {"", "1", "TB01", "cái", "2", "1000000", "", "", "2000000", "200000", "2200000", "TB", "0"},
+                New String() {"", "Hai triệu hai trăm nghìn đồng", "", "", "", "", "", "", "", "", "", "@TT", "1"})
+            Dim KP As DataTable = Table("State,STT,KMCP,KyHieu,DienGiaiCongThuc,TyLe,ThanhTien,ThueVAT,ThanhTienSauThue,Nhom,Height,RowIndex,MoreInfo",
+                New String() {"", "BẢNG TỔNG HỢP KINH PHÍ", "", "", "", "", "", "", "", "", "", "0", ""},
+                New String() {"", "", "", "", "", "", "", "", "", "", "", "1", ""},
+                New String() {"", "", "", "", "", "", "", "", "", "", "", "2", ""},
+                New String() {"", "", "", "", "", "", "", "", "", "", "", "3", ""},
+                New String() {"", "1", "Chi phí thiết bị", "Gtb", "", "", Cell("=#CPTBTruocThue"), "", "", "", "", "4", ""})
+            ' The project summaries follow the works (sp_iCongTrinh): tender price, construction costs, equipment
+            ' costs, cost summary, each its settings text and its table.
+            Dim Sums As String = String.Join(ConstDefinition.sp_oDataRow, New String() {
+                ConstDefinition.sp_iCongViec, ConstDefinition.sp_iCongViec,
+                ConstDefinition.sp_iCongViec & FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(TB), "mHangMuc2Str"),
+                ConstDefinition.sp_iCongViec & FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(KP), "mHangMuc2Str")})
+            Dim s As String = "Trường tiểu học" & ConstDefinition.sp_iDataRow & "UBND xã" & ConstDefinition.sp_oDataRow & HMs & ConstDefinition.sp_iCongTrinh & Sums
+            Dim f As String = IO.Path.Combine(IO.Path.GetTempPath(), "EstimateExport.xlsx")
+            IO.File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(WeltaFenExportTests).Assembly.Location), "..", "Data", "Export.xls"), f, True)
+            Dim frm As New RenreDex.frmExportExcelProgress With {.MauExcel = BrameNix.mEnums.MauExcelExportEnum.Eta, .Filename = f,
+                .Data = FenveVia.Compression.CompressFuns.CompressByte(System.Text.Encoding.UTF8.GetBytes(s), "alkjsgdauhsdvfuga")}
+            Boxes.Start()
+            Assert.Equal(System.Windows.Forms.DialogResult.OK, frm.ShowDialog())
+            Boxes.Stop()
+
+            Dim wb As IWorkbook = Factory.GetWorkbook(f, ZentaLio.GetCultureInfos)
+            Assert.Equal("Trường tiểu học", CStr(wb.Worksheets("Thông tin").Cells("E5").Value))
+            Assert.Equal("UBND xã", CStr(wb.Worksheets("Thông tin").Cells("E7").Value))
+            Assert.Equal("HẠNG MỤC: Thân", CStr(wb.Worksheets("Tiên lượng").Cells("D11").Value))
+            Assert.Equal("AF.22222", CStr(wb.Worksheets("Tiên lượng").Cells("C13").Value))
+            For Each Sheet As String In New String() {"THVL", "THM", "THKPHM"}
+                Assert.Equal("HẠNG MỤC: Thân", CStr(wb.Worksheets(Sheet).Cells("B8").Value))
+            Next
+            Assert.Equal("HẠNG MỤC: Thân", CStr(wb.Worksheets("THNC").Cells("A10").Value))
+            Assert.Equal("Dầu diesel Thân", CStr(wb.Worksheets("THNL").Cells("D5").Value))
+            Assert.Equal("TB01", CStr(wb.Worksheets("THCPTB").Cells("C12").Value))
+            Assert.Equal("=THCPTB!I13", wb.Worksheets("THKP").Cells("G5").Formula)
+            Assert.Equal("=F6*G6", wb.Worksheets("ĐGTH").Cells("H6").Formula)
+            ' The second item's analysis: its work and the material at the item's unit price, linked to its quantities row.
+            Assert.Equal("='Tiên lượng'!C13", wb.Worksheets("Chiết tính").Cells("C15").Formula)
+            Assert.Equal("='Tiên lượng'!N13", wb.Worksheets("Chiết tính").Cells("H17").Formula)
+        Finally
+            Boxes.Dispose()
+            RenreDex.AppMain.Lock_GridData_SaveAll = False
+            RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
+            ' The writers reach the main window's pages (RenreDex.Form1): its instance made here goes with the test.
+            RenreDex.My.MyProject.Forms.Form1 = Nothing
+        End Try
+    End Sub
 End Class
