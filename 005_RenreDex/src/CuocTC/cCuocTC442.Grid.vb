@@ -1854,21 +1854,21 @@ Partial Public Class cCuocTC442
                     ' Here RowIndex is the last data row, so a difference of 0 means the final
                     ' group is just its "VT" row. Otherwise the range must end at RowIndex + 1.
                     If RowIndex - RowIndexOld = 0 Then
-                        TongCuocVC = "=Q" & (RowIndexOld + 1) & "+T" & (RowIndexOld + 1) & "+U" & (RowIndexOld + 1)
+                        TongCuocVC = "=Q" & (RowIndexOld + 1) & "+T" & (RowIndexOld + 1) & "+X" & (RowIndexOld + 1)
                         If Not CoTinhChiPhiBocDo Then
-                            TongCuocVC = "=Q" & (RowIndexOld + 1) & "+U" & (RowIndexOld + 1)
+                            TongCuocVC = "=Q" & (RowIndexOld + 1) & "+X" & (RowIndexOld + 1)
                         End If
                     ElseIf RowIndex - RowIndexOld > 0 Then
-                        TongCuocVC = "=SUM(Q" & (RowIndexOld + 1) & ":Q" & (RowIndex + 1) & ")+SUM(T" & (RowIndexOld + 1) & ":T" & (RowIndex + 1) & ")+SUM(U" & (RowIndexOld + 1) & ":U" & (RowIndex + 1) & ")"
+                        TongCuocVC = "=SUM(Q" & (RowIndexOld + 1) & ":Q" & (RowIndex + 1) & ")+SUM(T" & (RowIndexOld + 1) & ":T" & (RowIndex + 1) & ")+SUM(X" & (RowIndexOld + 1) & ":X" & (RowIndex + 1) & ")"
                         If Not CoTinhChiPhiBocDo Then
-                            TongCuocVC = "=SUM(Q" & (RowIndexOld + 1) & ":Q" & (RowIndex + 1) & ")+SUM(U" & (RowIndexOld + 1) & ":U" & (RowIndex + 1) & ")"
+                            TongCuocVC = "=SUM(Q" & (RowIndexOld + 1) & ":Q" & (RowIndex + 1) & ")+SUM(X" & (RowIndexOld + 1) & ":X" & (RowIndex + 1) & ")"
                         End If
                     End If
 
                     vRowsVC(vTongCuocVCRowIndex)(ColIndex_TongCuoc) = TongCuocRow & sp_iCell & TongCuocVC
                 End If
 
-                Dim vGridData As StringHash = AppMain.CurentHM.GridData_CuocOto(True)
+                Dim vGridData As StringHash = AppMain.CurentHM.GridData_CuocTC(True)
             Catch ex As Exception
                 mEEr.Report(ex, "GridCuocOto.CalcAll")
                 Return False
@@ -1877,7 +1877,7 @@ Partial Public Class cCuocTC442
                 ' collection is always refreshed from the current data.
                 If Not AppMain.CurentHM Is Nothing Then
                     With AppMain.CurentHM
-                        .SetGiaCollections(.VL_CuocOto, Me._Data, "Nhom='VT'", "MSVT", "TenVT", "DVTinh", "TongCuoc")
+                        .SetGiaCollections(.VL_CuocTC, Me._Data, "Nhom='VT'", "MSVT", "TenVT", "DVTinh", "TongCuoc")
                     End With
                 End If
             End Try

@@ -1,0 +1,155 @@
+Imports Xunit
+Imports BrameNix
+Imports RenreDex.CuocTC
+Imports RenreDex.Zendaria.EtaData
+
+' The transport rules, each through its own calculation on a material line made here.
+Public Class CuocTCRuleTests
+
+    ' data\cuoctc-bang.txt, a rate table of the manual-transport sheets (cBieuCuocTC): sand (m3) and cement (t);
+    ' carrying on foot (1) or by barrow (0.8); flat (1) or slope (1.5); sand's prices at 10 m and 30 m.
+    Private Shared Function BangTC(Of T As cBieuCuocTCBase)(ByVal b As T) As T
+        b.Load(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(CuocTCRuleTests).Assembly.Location), "data", "cuoctc-bang.txt"))
+        Return b
+    End Function
+
+    Private Shared Function Dong(ByVal t As DataTable, ByVal RowIndex As Integer, ByVal ParamArray kv() As String) As DataRow
+        Dim r As DataRow = t.NewRow()
+        r("RowIndex") = RowIndex
+        r("Height") = 20
+        For k As Integer = 0 To kv.Length - 1 Step 2
+            r(kv(k)) = kv(k + 1)
+        Next
+        t.Rows.Add(r)
+        Return r
+    End Function
+
+    Private Shared Function Infos(ByVal ParamArray kv() As String) As MiraLio.EtaData.StringHash
+        Dim h As New MiraLio.EtaData.StringHash("")
+        For k As Integer = 0 To kv.Length - 1 Step 2
+            h.Item(kv(k), "", True) = kv(k + 1)
+        Next
+        Return h
+    End Function
+
+    Private Shared Function CalcAll(ByVal Sheet As Object) As Boolean
+        Return CBool(Sheet.GetType().GetMethod("CalcAll", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Sheet, Nothing))
+    End Function
+
+    Private Shared Function So(ByVal Cell As Object) As Double
+        Return Converts.ToDbl(Split(Converts.ToStr(Cell, ""), ConstDefinition.sp_iCell)(0), 0)
+    End Function
+
+    ' 442: 2 m3 of sand goes 2 km on a class 1 road, then 1 km on a class 2 road; each leg takes the rate of the
+    ' whole route (3 km, between the 2 and 4 km rows) of its road class. Loading 0.01 workday at 100,000 and 500
+    ' of other costs; the total of the material sums its legs, loading and other costs.
+    <Fact>
+    Public Sub CuocTC442_LegsPricedByRouteDistanceAndSummedOnTheMaterial()
+        Dim s As New cCuocTC442
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        Dim vt As DataRow = Dong(t, 0, "STT", "1", "MSVT", "C1", "TenVT", "Cát vàng", "DVTinh", "m3", "KLDonVi", "2", "BacHang", "Bậc 1", _
+            "HSBacHang", "1", "HSPhuongTien", "1", "LoaiDuong", "Loại 1", "CuLy", "2", "DMNCBocDo", "0.01", "ChiPhiKhac", "500", "Nhom", "VT")
+        Dim leg As DataRow = Dong(t, 1, "HSPhuongTien", "1", "LoaiDuong", "Loại 2", "CuLy", "1", "Nhom", "")
+        s.Data = t
+        s.Infos = Infos("LuongNCBocXep", "100000")
+        Dim b As New cNoiSuyCuoc89
+        b.RowAdd("", 1, 10000, 12000, 0, 0, 0, 0, "", 0)
+        b.RowAdd("", 2, 6000, 7000, 0, 0, 0, 0, "", 1)
+        b.RowAdd("", 4, 4000, 5000, 0, 0, 0, 0, "", 2)
+        s.BangCuoc = b
+        Dim HMIndex As Integer = AppMain.HMIndex
+        Try
+            ' No item on screen: the sheet's figures alone (the item's transport data is left alone).
+            AppMain.HMIndex = -1
+            CalcAll(s)
+        Finally
+            AppMain.HMIndex = HMIndex
+        End Try
+        Assert.Equal(3.0, So(vt("TongCuLy")))
+        Assert.Equal(20000.0, So(vt("CuocSauThue")), 6)
+        Assert.Equal(2000.0, So(vt("ThanhTienBocDo")), 6)
+        Assert.Equal(12000.0, So(leg("CuocSauThue")), 6)
+        Assert.Equal(34500.0, So(vt("TongCuoc")), 6)
+        ' The sheet's formula of that total sums the same columns (Q, T and X, other costs).
+        Assert.EndsWith("=SUM(Q1:Q2)+SUM(T1:T2)+SUM(X1:X2)", CStr(vt("TongCuoc")))
+    End Sub
+
+    ' 1778: sand by barrow (0.8) 25 m on a slope (1.5): 37.5 m, the first 10 m step and 2.75 further steps (the
+    ' distance interpolated), loading included; norms times the mode's coefficient, times the wage 200,000.
+    <Fact>
+    Public Sub CuocTC1778_NormsByGroupModeAndTerrain()
+        Dim s As New cCuocTC_1778
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        Dim r As DataRow = Dong(t, 0, "MSVT", "C1", "TenVT", "Cát vàng", "DVTinh", "m3", "NhomHang", "Cát", "HSQuyDoiDonVi", "1", _
+            "DiaHinh", "Dốc", "HinhThucVC", "Xe cút kít", "CuLy", "25", "Nhom", "VT")
+        s.Data = t
+        s.Infos = Infos("LuongNCBocXep", "200000")
+        GetType(cCuocTC_1778).GetField("_BangCuoc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(s, BangTC(New cBieuCuocTC_1778))
+        Assert.True(CalcAll(s))
+        Assert.Equal(1.5, So(r("HSDiaHinh")), 9)
+        Assert.Equal(0.4, So(r("DMBocXep")), 9)
+        Assert.Equal(0.16, So(r("DM10mDau")), 9)
+        Assert.Equal(0.78, So(r("TongDM")), 9)
+        Assert.Equal(156000.0, So(r("TongCuoc")), 6)
+    End Sub
+
+    ' Dien Bien: cement carried on foot 25 m on flat ground, priced per kg (0.001 t); every started step counts
+    ' (upper bound): loading 1 + first step 0.4 + 2 x 0.2, at 200,000, plus 10 of other costs.
+    <Fact>
+    Public Sub CuocTCDienBien_LoadingAndCarryingByStartedSteps()
+        Dim s As New cCuocTC_DienBien
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        Dim r As DataRow = Dong(t, 0, "MSVT", "X1", "TenVT", "Xi măng", "DVTinh", "kg", "NhomHang", "Xi măng", "HSQuyDoiDV", "0.001", _
+            "HinhThucVC", "Gánh bộ", "DiaHinh", "Bằng", "CuLy", "25", "ChiPhiKhac", "10", "Nhom", "VT")
+        s.Data = t
+        s.Infos = Infos("LuongNCBocXep", "200000", "PPNoiSuy", "Can_Tren")
+        s.BangCuoc = BangTC(New cBieuCuocTC_DienBien)
+        Assert.True(CalcAll(s))
+        Assert.Equal(1.0, So(r("HSHinhThucVC")), 9)
+        Assert.Equal(25.0, So(r("CuLyQuyDoi")), 9)
+        Assert.Equal(1.0, So(r("DMBocDo")), 9)
+        Assert.Equal(0.8, So(r("DMVanChuyen")), 9)
+        Assert.Equal(370.0, So(r("TongCuoc")), 6)
+    End Sub
+
+    ' Dong Thap: sand by barrow 20 m, the price between the table's 10 m and 30 m prices (interpolated), times the
+    ' mode's coefficient and the adjustment factor 1.1.
+    <Fact>
+    Public Sub CuocTCDongThap_PriceByDistanceFromTheTable()
+        Dim s As New cCuocTC_DongThap
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        Dim r As DataRow = Dong(t, 0, "MSVT", "C1", "TenVT", "Cát vàng", "DVTinh", "m3", "NhomHang", "Cát", "HSQuyDoiDonVi", "1", _
+            "HinhThucVC", "Xe cút kít", "CuLy", "20", "Nhom", "VT")
+        s.Data = t
+        s.Infos = Infos("HSDieuChinhGiaCuoc", "1.1")
+        s.BangCuoc = BangTC(New cBieuCuocTC_DongThap)
+        Assert.True(CalcAll(s))
+        Assert.Equal(0.8, So(r("HSHinhThucVC")), 9)
+        Assert.Equal(1760.0, So(r("GiaCuoc")), 6)
+        Assert.Equal(1760.0, So(r("TongCuoc")), 6)
+    End Sub
+
+    ' Lao Cai: cement by barrow 25 m with loading, slope factor 1.2, steps rounded up (the default): (1 + 0.4 +
+    ' 2 x 0.2) x 0.8 x 1.2 x 100,000 per tonne; the material weighs 0.5 t a unit, VAT 10%.
+    <Fact>
+    Public Sub CuocTCLaoCai_RatesByGroupModeSlopeAndWeight()
+        Dim s As New cCuocTC_LaoCai
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        Dim r As DataRow = Dong(t, 0, "MSVT", "X1", "TenVT", "Xi măng", "DVTinh", "bao", "KLDonVi", "0.5", "NhomHang", "Xi măng", _
+            "HinhThucVC", "Xe cút kít", "CuLy", "25", "CuocBocXep", "1", "HSDoDoc", "1.2", "HSKhuVuc", "1", "Nhom", "VT")
+        s.Data = t
+        s.Infos = Infos("LuongNCBocXep", "100000", "ThueVAT", "0.1")
+        s.BangCuoc = BangTC(New cBieuCuocTC_LaoCai)
+        Assert.True(CalcAll(s))
+        Assert.Equal(0.32, So(r("Cuoc10mDau")), 9)
+        Assert.Equal(0.16, So(r("Cuoc10mTiepTheo")), 9)
+        Assert.Equal(172800.0, So(r("ThanhTien")), 6)
+        Assert.Equal(95040.0, So(r("TongCuoc")), 6)
+    End Sub
+
+End Class
