@@ -152,4 +152,35 @@ Public Class CuocTCRuleTests
         Assert.Equal(95040.0, So(r("TongCuoc")), 6)
     End Sub
 
+    ' River (cCuocSong): 1.5 m3 of sand of class 1 by two legs, 25 km on a river of factor 1.2, then 10 km. The
+    ' common method prices the whole converted route (40 km) by the table (data\cuocsong.cse, 5,000 at 10 km to
+    ' 3,000 at 50 km); the Ca Mau method prices each leg by its own distance, times its factor, and sums them.
+    <Fact>
+    Public Sub CuocSong_RouteByCommonAndCaMauMethods()
+        Dim s As New RenreDex.CuocSong.cCuocSong
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        Dim r As DataRow = Dong(t, 0, "MSVT", "C1", "TenVT", "Cát vàng", "DVTinh", "m3", "KLDonVi", "1.5", "BacHang", "Bậc 1", _
+            "HSLoaiSong", "1.2", "CuLy", "25", "ChiPhiKhac", "100", "Nhom", "VT")
+        Dong(t, 1, "MSVT", "C1", "TenVT", "Cát vàng", "DVTinh", "m3", "HSLoaiSong", "1", "CuLy", "10", "Nhom", "VT")
+        s.Data = t
+        Dim b As New RenreDex.CuocSong.cBieuCuocSong
+        b.Load(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(CuocTCRuleTests).Assembly.Location), "data", "cuocsong.cse"))
+        GetType(RenreDex.CuocSong.cCuocSong).GetField("_BangCuoc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(s, b)
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Try
+            AppMain.DA = New cDuAn : AppMain.HMIndex = 0
+            Assert.True(CalcAll(s))
+            Assert.Equal(40.0, So(r("TongCuLy")), 9)
+            Assert.Equal(3500.0, So(r("GiaCuoc")), 6)
+            Assert.Equal(5350.0, So(r("TongCuoc")), 6)
+            AppMain.CurentHM.VL_CachTinhCuocSong = RenreDex.CuocSong.mCuocSong.DSCachTinhCuocSong(1)
+            Assert.True(CalcAll(s))
+            Assert.Equal(4250 * 1.2 + 5000, So(r("GiaCuoc")), 6)
+            Assert.Equal(1.5 * (4250 * 1.2 + 5000) + 100, So(r("TongCuoc")), 6)
+        Finally
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
 End Class
