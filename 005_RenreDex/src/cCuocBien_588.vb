@@ -237,8 +237,8 @@ Public Class cCuocBien_588
             .Cells(RowIndex, Col_PhiVCDuongBo).Formula = "=N6*" & .Cells(RowIndex, Col_TrongLuong).Address
             .Cells(RowIndex, Col_PhiBocXuong).Formula = "=O6*" & .Cells(RowIndex, Col_TrongLuong).Address
             .Cells(RowIndex, Col_PhiBocCatDa).Formula = "=P6*" & .Cells(RowIndex, Col_TrongLuong).Address
-            ' The row total is the sum of this row from column F through column P.
-            .Cells(RowIndex, Col_TongCuoc).Formula = "=SUM(" & .Cells(RowIndex, Col_TrongLuong).Address & ":" & .Cells(RowIndex, Col_PhiBocCatDa).Address & ")"
+            ' The row total is the sum of this row's costs, column G through column P.
+            .Cells(RowIndex, Col_TongCuoc).Formula = "=SUM(" & .Cells(RowIndex, Col_PhiInOut1).Address & ":" & .Cells(RowIndex, Col_PhiBocCatDa).Address & ")"
 
             ' The key must be built exactly as in GetCurData (code, name and unit joined by
             ' sp_iDataRow), or saved values will not be found.

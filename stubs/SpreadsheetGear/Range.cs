@@ -246,7 +246,8 @@ namespace SpreadsheetGear
                     int n0 = arr.GetLength(0), n1 = arr.GetLength(1);
                     for (int r = 0; r < Math.Min(n0, RowCount); r++) for (int c = 0; c < Math.Min(n1, ColumnCount); c++) SetCellValue(GetCell(R1 + r, C1 + c, true), arr[r + arr.GetLowerBound(0), c + arr.GetLowerBound(1)]);
                 }
-                else foreach (var c in All()) SetCellValue(c, value);
+                // A leading apostrophe is Excel's quote prefix: the text after it is the value (the parts write "'" & code).
+                else foreach (var c in All()) SetCellValue(c, value is string s && s.StartsWith("'") ? s.Substring(1) : value);
                 B.Changed();
             }
         }

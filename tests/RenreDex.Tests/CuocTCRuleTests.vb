@@ -183,4 +183,139 @@ Public Class CuocTCRuleTests
         End Try
     End Sub
 
+    ' The item on screen as the workbook rules read it: a new project whose one item uses MSVT (TenVT, DVTinh) in a work
+    ' (its materials list built again from the works).
+    Private Shared Sub HangMucVoiVatLieu(ByVal MSVT As String, ByVal TenVT As String, ByVal DVTinh As String)
+        AppMain.DA = New cDuAn : AppMain.HMIndex = 0
+        Dim hpcv As New cHPCV("")
+        hpcv.VatLieuCs = {New ElriNia.cHP("", MSVT, "", TenVT, DVTinh, 1, 100, 100, 100, "VL", "", "", "")}
+        AppMain.CurentHM.TLData = New RenreDex.Zendaria.WelroVan.cTLData(1)
+        AppMain.CurentHM.TLData(0)("MSCV") = "AF.1" : AppMain.CurentHM.TLData(0)("KL") = "1" : AppMain.CurentHM.TLData(0)("VTs") = hpcv.ToStrX
+        AppMain.CurentHM.CTVT = Nothing
+    End Sub
+
+    Private Shared Function SheetView() As SpreadsheetGear.Windows.Forms.WorkbookView
+        Dim v As New SpreadsheetGear.Windows.Forms.WorkbookView
+        v.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbookSet(AppMain.OpenExcelCultureInfo).Workbooks.Add()
+        Return v
+    End Function
+
+    ' Sea (cCuocBien_588): the rates per tonne of row 6 (G6..P6: 1,000 to 10,000) times the weight of a unit of the
+    ' material (0.001 t a kg); the total of the line sums its ten costs. The weight the user keeps (GetCurData)
+    ' comes back on the next fill.
+    <Fact>
+    Public Sub CuocBien588_CostsPerTonneTimesWeight()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+        Try
+            HangMucVoiVatLieu("XM", "Xi măng", "kg")
+            Dim ws As SpreadsheetGear.IWorksheet = v.ActiveWorksheet
+            For c As Integer = 6 To 15
+                ws.Cells(5, c).Value = (c - 5) * 1000.0
+            Next
+            Dim s As New cCuocBien_588
+            s.FillData(v)
+            Assert.Equal("XM", Converts.ToStr(ws.Cells(6, s.Col_MSVT).Value, ""))
+            Assert.Equal(0.001, Converts.ToDbl(ws.Cells(6, s.Col_TrongLuong).Value, 0), 9)
+            Assert.Equal(1.0, Converts.ToDbl(ws.Cells(6, s.Col_PhiInOut1).Value, 0), 9)
+            Assert.Equal(55.0, Converts.ToDbl(ws.Cells(6, s.Col_TongCuoc).Value, 0), 9)
+            ws.Cells(6, s.Col_NguonMua).Value = "Mỏ A"
+            ws.Cells(6, s.Col_TrongLuong).Value = 0.002
+            s.GetCurData(v)
+            s.FillData(v)
+            Assert.Equal("Mỏ A", Converts.ToStr(ws.Cells(6, s.Col_NguonMua).Value, ""))
+            Assert.Equal(110.0, Converts.ToDbl(ws.Cells(6, s.Col_TongCuoc).Value, 0), 9)
+        Finally
+            v.Dispose()
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
+    ' The workbook the manual-transport rules TT10 and TT12 fill, as their template holds it: a first sheet for the
+    ' materials (wage in H9) and "CauHinh" with the goods types (B3:G7: name, unit, loading up, down, first 10 m,
+    ' next 10 m) and the slope (DoDocs) and terrain (DiaHinhs) factors.
+    Private Shared Function MauCuocTC(ByVal v As SpreadsheetGear.Windows.Forms.WorkbookView) As SpreadsheetGear.IWorksheet
+        Dim wb As SpreadsheetGear.IWorkbook = v.ActiveWorkbook
+        Dim ch As SpreadsheetGear.IWorksheet = wb.Worksheets.Add()
+        ch.Name = "CauHinh"
+        Dim Loai(,) As Object = {{"Cát", "m3", 2, 1, 0.5, 0.4}, {"Đất", "m3", 1, 1, 1, 1}, {"Sỏi", "m3", 1, 1, 1, 1},
+                                 {"Đá", "m3", 1, 1, 1, 1}, {"Xi măng", "tấn", 1.5, 1, 0.6, 0.3}}
+        For r As Integer = 0 To 4
+            For c As Integer = 0 To 5
+                ch.Cells(r + 2, c + 1).Value = Loai(r, c)
+            Next
+        Next
+        ch.Cells("B20").Value = "<=7°" : ch.Cells("C20").Value = 1 : ch.Cells("B21").Value = ">7°" : ch.Cells("C21").Value = 1.2
+        ch.Cells("D20").Value = "không" : ch.Cells("E20").Value = 1 : ch.Cells("D21").Value = "lầy" : ch.Cells("E21").Value = 1.5
+        wb.Names.Add("DoDocs", "=CauHinh!$B$20:$C$21")
+        wb.Names.Add("DiaHinhs", "=CauHinh!$D$20:$E$21")
+        wb.Names.Add("DoDoc", "=CauHinh!$B$20:$B$21")
+        wb.Names.Add("DiaHinh", "=CauHinh!$D$20:$D$21")
+        wb.Names.Add("CuocTC588s", "=CauHinh!$B$3:$B$7")
+        wb.Worksheets(0).Select()
+        Return wb.Worksheets(0)
+    End Function
+
+    ' The user's entry in a cell of the sheet, as the workbook view reports it to the rule.
+    Private Shared Sub Nhap(ByVal s As cCuocTC, ByVal v As SpreadsheetGear.Windows.Forms.WorkbookView, ByVal Row As Integer, ByVal Col As Integer, ByVal Value As Object)
+        v.ActiveWorksheet.Cells(Row, Col).Value = Value
+        s.RangeChanged(v, New SpreadsheetGear.Windows.Forms.RangeChangedEventArgs(v.ActiveWorksheet.Cells(Row, Col)))
+    End Sub
+
+    ' TT10: sand carried 30 m on a slope over 7° (1.2), flat terrain: wage x (loading 2 + 1 + first 10 m 0.5 with the
+    ' slope's excess 0.1 + two further 10 m at 0.4 with the same excess) = 4.56 x 100,000 per m3; the line is kept.
+    <Fact>
+    Public Sub CuocTCTT10_NormsOfTheGoodsTypeTimesSlopeAndTerrain()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+        Try
+            HangMucVoiVatLieu("C1", "Cát vàng", "m3")
+            Dim ws As SpreadsheetGear.IWorksheet = MauCuocTC(v)
+            ws.Cells("H9").Value = 100000.0
+            Dim s As New cCuocTC_TT10
+            s.InitLoaiHinhVanChuyen(v)
+            s.FillData(v)
+            Assert.Equal("Cát", Converts.ToStr(ws.Cells(11, s.Col_NhomHang).Value, ""))
+            Assert.Equal(0.5, Converts.ToDbl(ws.Cells(11, s.Col_Dm_10m_dau).Value, 0), 9)
+            Nhap(s, v, 11, s.Col_DoDoc, ">7°")
+            Nhap(s, v, 11, s.Col_DiaHinh, "không")
+            Nhap(s, v, 11, s.Col_CuLy, 30.0)
+            Assert.Equal(456000.0, Converts.ToDbl(ws.Cells(11, s.Col_TongCuoc).Value, 0), 6)
+            s.GetCurData(v)
+            Dim Kept As CuocTC588 = AppMain.CurentHM.VL_CuocTCTT10("C1" & ConstDefinition.sp_iDataRow & "Cát vàng" & ConstDefinition.sp_iDataRow & "m3")
+            Assert.Equal(30.0, Kept.CuLy)
+            Assert.Equal(">7°", Kept.DoDoc)
+        Finally
+            v.Dispose()
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
+    ' TT12: cement in kg (the per-tonne norms over 1,000), its line kept from before (8 m, marsh 1.5, wage 100,000)
+    ' filled back; within the first 10 m: wage x (1.5 + 1 + 0.6 + 0.6 x 0.5) / 1,000.
+    <Fact>
+    Public Sub CuocTCTT12_KeptLineFilledBackAndPricedPerKg()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+        Try
+            HangMucVoiVatLieu("X1", "Xi măng PC30", "kg")
+            Dim Kept As New CuocTC588 With {.NhomHang = "Xi măng", .CuLy = 8, .DoDoc = "<=7°", .DiaHinh = "lầy"}
+            AppMain.CurentHM.VL_CuocTCTT10 = New Hashtable From {{"H9LuongNC", 100000.0},
+                {"X1" & ConstDefinition.sp_iDataRow & "Xi măng PC30" & ConstDefinition.sp_iDataRow & "kg", Kept}}
+            Dim ws As SpreadsheetGear.IWorksheet = MauCuocTC(v)
+            Dim s As New cCuocTC_TT12
+            s.InitLoaiHinhVanChuyen(v)
+            s.FillData(v)
+            Assert.Equal(1000.0, Converts.ToDbl(ws.Cells(11, s.Col_HeSoQuyDoiDV).Value, 0), 9)
+            Assert.Equal(8.0, Converts.ToDbl(ws.Cells(11, s.Col_CuLy).Value, 0), 9)
+            Nhap(s, v, 11, s.Col_DoDoc, Converts.ToStr(ws.Cells(11, s.Col_DoDoc).Value, ""))
+            Nhap(s, v, 11, s.Col_DiaHinh, Converts.ToStr(ws.Cells(11, s.Col_DiaHinh).Value, ""))
+            Nhap(s, v, 11, s.Col_CuLy, ws.Cells(11, s.Col_CuLy).Value)
+            Assert.Equal(340.0, Converts.ToDbl(ws.Cells(11, s.Col_TongCuoc).Value, 0), 6)
+        Finally
+            v.Dispose()
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
 End Class
