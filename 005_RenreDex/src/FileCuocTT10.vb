@@ -663,7 +663,7 @@ Public Class FileCuocTT10
                     End If
                 End If
                 If (DonGiaVanChuyen.ContainsKey(PTVC) And
-                    (e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value <> DonGiaVanChuyen.Item(newVal)) And
+                    (e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value <> DonGiaVanChuyen.Item(PTVC)) And
                     (e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value Is Nothing OrElse 0 < e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value)) Then
 
                     e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value = DonGiaVanChuyen.Item(PTVC)
@@ -744,7 +744,7 @@ Public Class FileCuocTT10
                             End If
                         End If
                         If (DonGiaVanChuyen.ContainsKey(PTVC) And
-                            (e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value <> DonGiaVanChuyen.Item(newVal)) And
+                            (e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value <> DonGiaVanChuyen.Item(PTVC)) And
                     (e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value Is Nothing OrElse 0 < e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value)) Then
                             e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value = DonGiaVanChuyen.Item(PTVC)
                         End If

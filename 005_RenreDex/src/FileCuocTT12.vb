@@ -744,7 +744,7 @@ Public Class FileCuocTT12
                     ' there and the row's price is empty or positive. A zero or negative price
                     ' stays.
                     If DonGiaVanChuyen.ContainsKey(cus_maytv) _
-                        And e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value <> DonGiaVanChuyen(txtEditingValue) _
+                        And e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value <> DonGiaVanChuyen(cus_maytv) _
                         And (e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value Is Nothing _
                         OrElse CBool(0 < e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value)) Then
 
@@ -849,7 +849,7 @@ Public Class FileCuocTT12
 
 
                         If DonGiaVanChuyen.ContainsKey(cus_maytv) _
-                                And e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value <> DonGiaVanChuyen(txtEditingValue) _
+                                And e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value <> DonGiaVanChuyen(cus_maytv) _
                                 And (e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value Is Nothing _
                                 OrElse CBool(0 < e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value)) Then
 

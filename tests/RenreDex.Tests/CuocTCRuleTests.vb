@@ -318,4 +318,83 @@ Public Class CuocTCRuleTests
         End Try
     End Sub
 
+    ' The workbook the road rules by TT10 and TT12 (FileCuocTT10, FileCuocTT12) fill, as their template holds it: a
+    ' first sheet for the materials and "CauHinh" with the road types and factors (B1:C2), the vehicles' machine
+    ' shift prices (C7:D7), the machine shift norms of a vehicle by distance band and the goods groups it carries
+    ' (LoaiHinhVC, row 23, from column B) and the goods groups (nhomHang).
+    Private Shared Function MauCuocOto(ByVal v As SpreadsheetGear.Windows.Forms.WorkbookView, ByVal ParamArray LoaiHinhVC() As Object) As SpreadsheetGear.IWorksheet
+        Dim wb As SpreadsheetGear.IWorkbook = v.ActiveWorkbook
+        Dim ch As SpreadsheetGear.IWorksheet = wb.Worksheets.Add()
+        ch.Name = "CauHinh"
+        ch.Cells("B1").Value = "Loại 1" : ch.Cells("C1").Value = "Loại 2" : ch.Cells("B2").Value = 1 : ch.Cells("C2").Value = 1.2
+        ch.Cells("C7").Value = "Ô tô tự đổ 7T" : ch.Cells("D7").Value = 1000000
+        For c As Integer = 0 To LoaiHinhVC.Length - 1
+            ch.Cells(22, c + 1).Value = LoaiHinhVC(c)
+        Next
+        ch.Cells("G26").Value = "Bậc 1" : ch.Cells("G27").Value = "Bậc 2"
+        wb.Names.Add("LoaiHinhVC", "=CauHinh!$B$23:$G$23")
+        wb.Names.Add("nhomHang", "=CauHinh!$G$26:$G$27")
+        wb.Names.Add("PhuongTiens", "=CauHinh!$C$7:$C$7")
+        wb.Names.Add("LoaiDuongs", "=CauHinh!$B$1:$C$1")
+        wb.Names.Add("BocLen", "=CauHinh!$B$2:$C$2")
+        wb.Names.Add("BocXuong", "=CauHinh!$B$2:$C$2")
+        wb.Worksheets(0).Select()
+        Return wb.Worksheets(0)
+    End Function
+
+    ' The road rule filled for the item's material, its lists read from CauHinh, as the sheet is opened.
+    Private Shared Sub MoCuocOto(ByVal s As FileCuocOto, ByVal v As SpreadsheetGear.Windows.Forms.WorkbookView)
+        AppMain.CurentHM.DataCuocTT10 = New List(Of CuocUser)
+        s.InitNhomHang(v) : s.InitLoaiDuong(v) : s.InitLoaiHinhVanChuyen(v) : s.InitDonGiaVanChuyen(v)
+        s.FillData(v)
+    End Sub
+
+    Private Shared Sub NhapOto(ByVal s As FileCuocOto, ByVal v As SpreadsheetGear.Windows.Forms.WorkbookView, ByVal Row As Integer, ByVal Col As Integer, ByVal Value As Object)
+        v.ActiveWorksheet.Cells(Row, Col).Value = Value
+        s.RangeChanged(v, New SpreadsheetGear.Windows.Forms.RangeChangedEventArgs(v.ActiveWorksheet.Cells(Row, Col)))
+    End Sub
+
+    ' Road by TT10: cement (t) 25 km by the 7 t tipper on a class 1 road, priced per 10 t: the bands 1, 9 and 15 km
+    ' times the vehicle's norms (0.02, 0.01, 0.005 shift) times its shift price 1,000,000: 185,000 / 10.
+    <Fact>
+    Public Sub CuocOtoTT10_DistanceBandsTimesMachineShiftNormsAndPrice()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+        Try
+            HangMucVoiVatLieu("X1", "Xi măng PC30", "tấn")
+            Dim ws As SpreadsheetGear.IWorksheet = MauCuocOto(v, "Ô tô tự đổ 7T", 0.02, 0.01, 0.005, "Bậc 1, Bậc 2")
+            Dim s As New FileCuocTT10
+            MoCuocOto(s, v)
+            NhapOto(s, v, 5, s.Col_CuLyTraCuoc, 25.0)
+            Assert.Equal(0.005, Converts.ToDbl(ws.Cells(5, s.Col_DinhMucCaMay2).Value, 0), 9)
+            Assert.Equal(1000000.0, Converts.ToDbl(ws.Cells(5, s.Col_DonGiaCaMay).Value, 0), 6)
+            Assert.Equal(18500.0, Converts.ToDbl(ws.Cells(5, s.Col_ThanhTienSauThue).Value, 0), 6)
+        Finally
+            v.Dispose()
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
+    ' Road by TT12: the same cement 75 km on a class 2 road (factor 1.2): four bands, 1, 9, 50 and 15 km, times the
+    ' norms 0.02, 0.01, 0.005 and 0.004 shift at 1,000,000: 420,000 x 1.2 / 10.
+    <Fact>
+    Public Sub CuocOtoTT12_FourDistanceBandsAndRoadFactor()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+        Try
+            HangMucVoiVatLieu("X1", "Xi măng PC30", "tấn")
+            Dim ws As SpreadsheetGear.IWorksheet = MauCuocOto(v, "Ô tô tự đổ 7T", 0.02, 0.01, 0.005, 0.004, "Bậc 1, Bậc 2")
+            Dim s As New FileCuocTT12
+            MoCuocOto(s, v)
+            NhapOto(s, v, 5, s.Col_VC1_LoaiDuong, "Loại 2")
+            NhapOto(s, v, 5, s.Col_CuLyTraCuoc, 75.0)
+            Assert.Equal(1.2, Converts.ToDbl(ws.Cells(5, s.Col_HSPhuongTien).Value, 0), 9)
+            Assert.Equal(15.0, Converts.ToDbl(ws.Cells(5, s.Col_VC1_CuLy3).Value, 0), 9)
+            Assert.Equal(50400.0, Converts.ToDbl(ws.Cells(5, s.Col_ThanhTienSauThue).Value, 0), 6)
+        Finally
+            v.Dispose()
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
 End Class
