@@ -397,4 +397,34 @@ Public Class CuocTCRuleTests
         End Try
     End Sub
 
+    ' Road by Quang Nam 38/2021 (FileCuocQNam38_2021): its CauHinh lists rates by vehicle, goods group and road class
+    ' up to a distance (A..E: 10 km 5,000, 20 km 4,500, 30 km 4,000 a tonne-km); cement (t) 15 km takes the 20 km rate.
+    <Fact>
+    Public Sub CuocOtoQNam38_RateOfTheDistanceBandTimesDistance()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+        Try
+            HangMucVoiVatLieu("X1", "Xi măng PC30", "tấn")
+            Dim wb As SpreadsheetGear.IWorkbook = v.ActiveWorkbook
+            Dim ch As SpreadsheetGear.IWorksheet = wb.Worksheets.Add()
+            ch.Name = "CauHinh"
+            For r As Integer = 1 To 3
+                ch.Cells(r, 0).Value = "Ô tô tự đổ 7 tấn" : ch.Cells(r, 1).Value = "Bậc 1" : ch.Cells(r, 2).Value = "1"
+                ch.Cells(r, 3).Value = r * 10 : ch.Cells(r, 4).Value = 5500 - r * 500
+            Next
+            ch.Cells("J7").Value = "Bậc 1"
+            wb.Names.Add("NhomHang", "=CauHinh!$J$7:$J$7")
+            wb.Worksheets(0).Select()
+            Dim ws As SpreadsheetGear.IWorksheet = wb.Worksheets(0)
+            Dim s As New FileCuocQNam38_2021
+            MoCuocOto(s, v)
+            NhapOto(s, v, 5, s.Col_CuLyTraCuoc, 15.0)
+            Assert.Equal(4500.0, Converts.ToDbl(ws.Cells(5, s.Col_VC1_DonGiaCuoc).Value, 0), 6)
+            Assert.Equal(67500.0, Converts.ToDbl(ws.Cells(5, s.Col_ThanhTienSauThue).Value, 0), 6)
+        Finally
+            v.Dispose()
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
 End Class
