@@ -516,7 +516,7 @@ Public Class FileCuoc588
                 End If
                 'DonGiaVanChuyen
                 If DonGiaVanChuyen.ContainsKey(PT) And
-                     e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value <> DonGiaVanChuyen(txt) And
+                     e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value <> DonGiaVanChuyen(PT) And
                     (e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value Is Nothing OrElse
                                                  0 < e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value) Then
                     ' Only an empty or positive price cell is replaced; a zero or negative price
@@ -584,7 +584,7 @@ Public Class FileCuoc588
                     End If
                     'DonGiaVanChuyen
                     If DonGiaVanChuyen.ContainsKey(PT) And
-                         e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value <> DonGiaVanChuyen(txt) And
+                         e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value <> DonGiaVanChuyen(PT) And
                         (e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value Is Nothing OrElse
                                                  0 < e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value) Then
                         e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value = DonGiaVanChuyen(PT)

@@ -344,7 +344,7 @@ Public Class CuocTCRuleTests
 
     ' The road rule filled for the item's material, its lists read from CauHinh, as the sheet is opened.
     Private Shared Sub MoCuocOto(ByVal s As FileCuocOto, ByVal v As SpreadsheetGear.Windows.Forms.WorkbookView)
-        AppMain.CurentHM.DataCuocTT10 = New List(Of CuocUser)
+        AppMain.CurentHM.DataCuocTT10 = New List(Of CuocUser) : AppMain.CurentHM.DataCuoc588 = New List(Of CuocUser)
         s.InitNhomHang(v) : s.InitLoaiDuong(v) : s.InitLoaiHinhVanChuyen(v) : s.InitDonGiaVanChuyen(v)
         s.FillData(v)
     End Sub
@@ -421,6 +421,28 @@ Public Class CuocTCRuleTests
             NhapOto(s, v, 5, s.Col_CuLyTraCuoc, 15.0)
             Assert.Equal(4500.0, Converts.ToDbl(ws.Cells(5, s.Col_VC1_DonGiaCuoc).Value, 0), 6)
             Assert.Equal(67500.0, Converts.ToDbl(ws.Cells(5, s.Col_ThanhTienSauThue).Value, 0), 6)
+        Finally
+            v.Dispose()
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
+    ' Road by 588 (FileCuoc588): cement (t) 12 km by the 5 t tipper: the vehicle's machine shift norm of the 10 to
+    ' 15 km band (LoaiHinhVC, B23:I23) times its shift price 1,000,000 times the distance, per 10 t.
+    <Fact>
+    Public Sub CuocOto588_NormOfTheDistanceBandTimesPriceAndDistance()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+        Try
+            HangMucVoiVatLieu("X1", "Xi măng PC30", "tấn")
+            Dim ws As SpreadsheetGear.IWorksheet = MauCuocOto(v, "Ô tô tự đổ 5T", 0.1, 0.08, 0.06, 0.05, 0.04, 0.03, "Bậc 1, Bậc 2")
+            Dim ch As SpreadsheetGear.IWorksheet = v.ActiveWorkbook.Worksheets("CauHinh")
+            ch.Cells("C7").Value = "Ô tô tự đổ 5T" : ch.Cells("J22").Value = "Bậc 1"
+            Dim s As New FileCuoc588
+            MoCuocOto(s, v)
+            NhapOto(s, v, 5, s.Col_VC1_CuLy, 12.0)
+            Assert.Equal(0.05, Converts.ToDbl(ws.Cells(5, s.Col_DinhMucCaMay).Value, 0), 9)
+            Assert.Equal(60000.0, Converts.ToDbl(ws.Cells(5, s.Col_ThanhTienSauThue).Value, 0), 6)
         Finally
             v.Dispose()
             AppMain.DA = DA : AppMain.HMIndex = HMIndex
