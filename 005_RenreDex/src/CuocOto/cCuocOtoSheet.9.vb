@@ -314,14 +314,14 @@ Partial Public MustInherit Class cCuocOtoSheet
                     ' Here RowIndex is the last data row, so a difference of 0 means the final
                     ' group is just its "VT" row. Otherwise the range must end at RowIndex + 1.
                     If RowIndex - RowIndexOld = 0 Then
-                        TongCuocVC = "=Q" & (RowIndexOld + 1) & "+T" & (RowIndexOld + 1) & "+U" & (RowIndexOld + 1)
+                        TongCuocVC = "=Q" & (RowIndexOld + 1) & "+T" & (RowIndexOld + 1) & "+X" & (RowIndexOld + 1)
                         If Not CoTinhChiPhiBocDo Then
-                            TongCuocVC = "=Q" & (RowIndexOld + 1) & "+U" & (RowIndexOld + 1)
+                            TongCuocVC = "=Q" & (RowIndexOld + 1) & "+X" & (RowIndexOld + 1)
                         End If
                     ElseIf RowIndex - RowIndexOld > 0 Then
-                        TongCuocVC = "=SUM(Q" & (RowIndexOld + 1) & ":Q" & (RowIndex + 1) & ")+SUM(T" & (RowIndexOld + 1) & ":T" & (RowIndex + 1) & ")+SUM(U" & (RowIndexOld + 1) & ":U" & (RowIndex + 1) & ")"
+                        TongCuocVC = "=SUM(Q" & (RowIndexOld + 1) & ":Q" & (RowIndex + 1) & ")+SUM(T" & (RowIndexOld + 1) & ":T" & (RowIndex + 1) & ")+SUM(X" & (RowIndexOld + 1) & ":X" & (RowIndex + 1) & ")"
                         If Not CoTinhChiPhiBocDo Then
-                            TongCuocVC = "=SUM(Q" & (RowIndexOld + 1) & ":Q" & (RowIndex + 1) & ")+SUM(U" & (RowIndexOld + 1) & ":U" & (RowIndex + 1) & ")"
+                            TongCuocVC = "=SUM(Q" & (RowIndexOld + 1) & ":Q" & (RowIndex + 1) & ")+SUM(X" & (RowIndexOld + 1) & ":X" & (RowIndex + 1) & ")"
                         End If
                     End If
 
