@@ -231,7 +231,7 @@ Public Class CuocTCRuleTests
         End Try
     End Sub
 
-    ' The workbook the manual-transport rules TT10 and TT12 fill, as their template holds it: a first sheet for the
+    ' The workbook the manual-transport rules 588, TT10 and TT12 fill, as their template holds it: a first sheet for the
     ' materials (wage in H9) and "CauHinh" with the goods types (B3:G7: name, unit, loading up, down, first 10 m,
     ' next 10 m) and the slope (DoDocs) and terrain (DiaHinhs) factors.
     Private Shared Function MauCuocTC(ByVal v As SpreadsheetGear.Windows.Forms.WorkbookView) As SpreadsheetGear.IWorksheet
@@ -312,6 +312,27 @@ Public Class CuocTCRuleTests
             Nhap(s, v, 11, s.Col_DiaHinh, Converts.ToStr(ws.Cells(11, s.Col_DiaHinh).Value, ""))
             Nhap(s, v, 11, s.Col_CuLy, ws.Cells(11, s.Col_CuLy).Value)
             Assert.Equal(340.0, Converts.ToDbl(ws.Cells(11, s.Col_TongCuoc).Value, 0), 6)
+        Finally
+            v.Dispose()
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
+    ' Manual transport by 588 (cCuocTC_588): sand carried 30 m, the item's wage 100,000 kept from before (H9): wage x
+    ' (loading 2 + 1 + first 10 m 0.5 + two further 10 m at 0.4), no slope or terrain.
+    <Fact>
+    Public Sub CuocTC588_NormsOfTheGoodsTypeTimesKeptWage()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+        Try
+            HangMucVoiVatLieu("C1", "Cát vàng", "m3")
+            AppMain.CurentHM.VL_CuocTC588 = New Hashtable From {{"H9LuongNC", 100000.0}}
+            Dim ws As SpreadsheetGear.IWorksheet = MauCuocTC(v)
+            Dim s As New cCuocTC_588
+            s.InitLoaiHinhVanChuyen(v)
+            s.FillData(v)
+            Nhap(s, v, 11, s.Col_CuLy, 30.0)
+            Assert.Equal(430000.0, Converts.ToDbl(ws.Cells(11, s.Col_TongCuoc).Value, 0), 6)
         Finally
             v.Dispose()
             AppMain.DA = DA : AppMain.HMIndex = HMIndex
