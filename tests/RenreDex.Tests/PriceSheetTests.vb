@@ -6,24 +6,32 @@ Imports Xunit
 Public Class PriceSheetTests
 
   <Fact>
-  Public Sub AnAverageLabourPriceFileReplacesTheItemsLabourPricesAndKeepsTheOthers()
+  Public Sub AverageLabourPricesSavedFromOneItemAreLoadedIntoAnotherWhoseOtherLabourPricesGoAndTheRestStay()
     AppMain.DA = New cDuAn
     AppMain.DA.CreateDefault()
-    AppMain.HMIndex = 0
-    Dim gd As RenreDex.Zendaria.ZendariaData.cGiaiDoan = AppMain.MyGD
-    gd.GiaTBs.Clear()
-    gd.GiaTBs.Add("N1306", 1.0) : gd.GiaTBs.Add("V001", 5.0)
-    ' A file as mGiaTBIO.SaveGiaTB writes it: ticks, then "code, name, unit" and the price per entry.
+    AppMain.DA.CongTrinh.HangMucs.Add(New cHangMuc(""))
     Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "gnc" & Guid.NewGuid().ToString("N") & ".gnc")
-    Assert.True(MiraLio.mSystem.WriteStrFile(file, Now.Ticks & sp_oDataRow & "N1307" & sp_iDataRow & "NHÂN CÔNG 3,5/7" &
-                                             sp_iDataRow & "CÔNG" & sp_iDataRow & "250000", True, "<FILE_KEY_1>"))
-    Dim g As New RenreDex.GridGiaNCQT
-    GetType(RenreDex.GridGiaNCQT).GetMethod("ApDungGiaTB", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {file})
-    Assert.False(gd.GiaTBs.ContainsKey("N1306"))
-    Assert.Equal(5.0, gd.GiaTBs("V001"))
-    Assert.Equal(250000.0, gd.GiaTBs("N1307"))
-    Assert.Equal("TheoGiaTBNC: " & IO.Path.GetFileNameWithoutExtension(file), gd.CachTinhGiaHTNCLaiMay)
-    IO.File.Delete(file)
+    Try
+      ' Item 2's labour sheet saves its average prices to the file (mGiaTBIO.SaveGiaTB, the file named).
+      AppMain.HMIndex = 1
+      Dim src As New RenreDex.GridGiaNCQT
+      src.Data.Rows.Add("", "1", "N1307", "Nhân công 3,5/7", "công", "200000", "250000", "", "", "", "NC", 4, 0, "", "", "")
+      RenreDex.GiaTBIO.mGiaTBIO.SaveGiaTB(src.Data, "MSVT", "TenVT", "DVTinh", "GiaTB", "NC", file)
+      ' Item 1 loads it: its labour prices are replaced, its material prices stay.
+      AppMain.HMIndex = 0
+      Dim gd As RenreDex.Zendaria.ZendariaData.cGiaiDoan = AppMain.MyGD
+      gd.GiaTBs.Clear()
+      gd.GiaTBs.Add("N1306", 1.0) : gd.GiaTBs.Add("V001", 5.0)
+      Dim g As New RenreDex.GridGiaNCQT
+      GetType(RenreDex.GridGiaNCQT).GetMethod("ApDungGiaTB", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {file})
+      Assert.False(gd.GiaTBs.ContainsKey("N1306"))
+      Assert.Equal(5.0, gd.GiaTBs("V001"))
+      Assert.Equal(250000.0, gd.GiaTBs("N1307"))
+      Assert.Equal("TheoGiaTBNC: " & IO.Path.GetFileNameWithoutExtension(file), gd.CachTinhGiaHTNCLaiMay)
+    Finally
+      AppMain.HMIndex = 0
+      IO.File.Delete(file)
+    End Try
   End Sub
 
   <Fact>

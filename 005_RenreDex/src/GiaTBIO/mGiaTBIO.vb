@@ -380,10 +380,13 @@ Namespace GiaTBIO
                 ByVal col_TenVT As String, _
                 ByVal col_DVTinh As String, _
                 ByVal col_GiaTB As String, _
-                ByVal LoaiHP As String _
+                ByVal LoaiHP As String, _
+                Optional ByVal file As String = "" _
                 ) As Boolean
             Try
                 Dim sf As New SaveFileDialog
+                ' A file name given by the caller is written without asking or telling.
+                Dim Ask As Boolean = (file = "")
                 Dim dir_gtb As String = AppMain.TinhTP_Path & "GiaTB"
                 If Not IO.Directory.Exists(dir_gtb) Then IO.Directory.CreateDirectory(dir_gtb)
                 Dim file_ext As String = ".gtb"
@@ -399,8 +402,8 @@ Namespace GiaTBIO
                 With sf
                     .InitialDirectory = dir_gtb
                     .Filter = "File giá vật liệu(*" & file_ext & ")|*" & file_ext
-                    If .ShowDialog() <> Windows.Forms.DialogResult.OK Then Return False
-                    Dim file As String = .FileName
+                    If Ask AndAlso .ShowDialog() <> Windows.Forms.DialogResult.OK Then Return False
+                    If Ask Then file = .FileName
                     ' The extension is compared in lower case and added when missing, so the file
                     ' type always matches LoaiHP.
                     If Not file.ToLower.EndsWith(file_ext) Then file = file & file_ext
@@ -446,7 +449,7 @@ Namespace GiaTBIO
                         ' by sp_oDataRow.
                         s = s & ConstDefinition.sp_oDataRow & key & ConstDefinition.sp_iDataRow & GTB.Item(key)
                     Next
-                    If MiraLio.mSystem.WriteStrFile(file, s, True, "<FILE_KEY_1>") Then
+                    If MiraLio.mSystem.WriteStrFile(file, s, True, "<FILE_KEY_1>") AndAlso Ask Then
                         MsgBox("Đã lưu xong bảng giá thông báo " & txt & ".   ", MsgBoxStyle.Information, AppMain.AppName)
                     End If
                 End With
