@@ -21,6 +21,8 @@ Partial Public Class GridGiaVLQT
     Private StartDataRow As Integer = 4
     Private GridDotPen As Pen
     Private IsEditingCell As Boolean
+    ''' <summary>The cell the left button was pressed on, while it is held (a drag selects from there).</summary>
+    Private MouseDownRange As Range
 
     Public Sub New()
         InitializeComponent()
@@ -203,7 +205,7 @@ Partial Public Class GridGiaVLQT
                     Dim w As Integer = Me(c)
                     If w <= 0 Then Continue For
                     Dim r As New Rectangle(x, T, w, h)
-                    If RangeSelected IsNot Nothing AndAlso RangeSelected.RowIndex = ri AndAlso RangeSelected.ColumnIndex = c Then
+                    If RangeSelected IsNot Nothing AndAlso ri >= RangeSelected.RowIndex AndAlso ri <= RangeSelected.BottomRowIndex AndAlso c >= RangeSelected.ColumnIndex AndAlso c <= RangeSelected.RightColumnIndex Then
                         gr.FillRectangle(Brushes.LightSteelBlue, r)
                     End If
                     gr.DrawRectangle(GridDotPen, r)
@@ -267,12 +269,52 @@ Partial Public Class GridGiaVLQT
         Dim R As Range = GetRange(e.Location, False)
         If R Is Nothing OrElse R.RowIndex < StartDataRow Then Exit Sub
         RangeSelected = R
+        MouseDownRange = R
         txt_Focus.Focus()
         Draw()
     End Sub
 
     Private Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseDoubleClick
         BeginEdit(True)
+    End Sub
+
+    ''' <summary>
+    ''' With the left button held the selection runs from the cell pressed to the cell under the mouse; with no button
+    ''' the note kept for the cell under the mouse (mnu_Comment) shows beside it.
+    ''' </summary>
+    Private Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseMove
+        If e.Button = MouseButtons.Left AndAlso MouseDownRange IsNot Nothing Then
+            Dim R As Range = GetRange(e.Location, True)
+            If R Is Nothing OrElse R.RowIndex < StartDataRow Then Exit Sub
+            RangeSelected = GetRange(MouseDownRange, R)
+            Draw()
+        ElseIf e.Button = MouseButtons.None Then
+            Dim R As Range = GetRange(e.Location, False)
+            Dim DR As DataRow = If(R.RowIndex < StartDataRow, Nothing, DataRow(R.RowIndex))
+            Dim Comment As String = ""
+            If DR IsNot Nothing AndAlso AppMain.MyGD IsNot Nothing Then Comment = AppMain.MyGD.VTComment(DR("MSVT") & AppMain.sp_iDataRow & DR("TenVT") & AppMain.sp_iDataRow & DR("DVTinh"), R.ColumnIndex)
+            pn_Comment.Visible = (Comment <> "")
+            If Comment = "" Then Exit Sub
+            txt_Comment.Text = Comment
+            pn_Comment.Location = New Point(R.Rectangle.Right + 8, R.Rectangle.Top - 8)
+        End If
+    End Sub
+
+    Private Sub Pic_Main_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseUp
+        MouseDownRange = Nothing
+    End Sub
+
+    Private Sub pn_Bottom_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles pn_Bottom.Paint
+        If Not MeLoadOK Then Exit Sub
+        e.Graphics.DrawLine(HeaderGridPen, 0, 0, HScrollBar1.Left, 0)
+        e.Graphics.DrawLine(HeaderGridPen, 0, 0, 0, pn_Bottom.Height - 1)
+    End Sub
+
+    ''' <summary>The note's frame, with a shadow in the panel's right and bottom padding.</summary>
+    Private Sub pn_Comment_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles pn_Comment.Paint
+        e.Graphics.DrawRectangle(Pens.Black, 0, 0, pn_Comment.Width - 4, pn_Comment.Height - 4)
+        e.Graphics.FillRectangle(Brushes.DimGray, pn_Comment.Width - 3, 3, 3, pn_Comment.Height - 3)
+        e.Graphics.FillRectangle(Brushes.DimGray, 3, pn_Comment.Height - 3, pn_Comment.Width - 3, 3)
     End Sub
 #End Region
 

@@ -455,5 +455,34 @@ Partial Public Class GridTHKPHM
     Private Sub pn_Bottom_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles pn_Bottom.Paint
         e.Graphics.DrawLine(Pens.Gray, 0, 0, pn_Bottom.Width, 0)
     End Sub
+
+    ''' <summary>
+    ''' Edits the item's two signature blocks of the cost summary (THKPHM1 and THKPHM2 of its signatures), each as its
+    ''' date line, title, name and note.
+    ''' </summary>
+    Private Sub mnu_SignatureAreaEdit_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_SignatureAreaEdit.Click
+        If AppMain.MyGD Is Nothing Then Exit Sub
+        Dim Signs As Zendaria.ZendariaData.cSignatureCollection = AppMain.MyGD.SignCollection
+        Dim Names() As String = {"THKPHM1", "THKPHM2"}
+        Dim Ctrls As New List(Of Control), Boxes As New List(Of TextBox)
+        For Each Name As String In Names
+            Dim S As Zendaria.ZendariaData.cSignature = Signs(Name)
+            Dim Texts() As String = {S.txtNgayThang, S.txtChucDanh, S.txtHoTen, S.txtGhiChu}
+            Dim Titles() As String = {"Ngày tháng", "Chức danh", "Họ tên", "Ghi chú"}
+            For i As Integer = 0 To 3
+                Boxes.Add(New TextBox With {.Text = Texts(i), .Width = 360})
+                Ctrls.Add(New Label With {.Text = Name & " - " & Titles(i) & ":", .AutoSize = True})
+                Ctrls.Add(Boxes(Boxes.Count - 1))
+            Next
+        Next
+        Using frm As New Form With {.Text = mnu_SignatureAreaEdit.Text}
+            mDialogLayout.Build(frm, Ctrls.ToArray)
+            If frm.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+            For n As Integer = 0 To Names.Length - 1
+                Signs(Names(n)) = New Zendaria.ZendariaData.cSignature(Names(n), Boxes(n * 4).Text, Boxes(n * 4 + 1).Text, Boxes(n * 4 + 2).Text, Boxes(n * 4 + 3).Text)
+            Next
+        End Using
+        AppMain.DA.Changed = True
+    End Sub
 #End Region
 End Class

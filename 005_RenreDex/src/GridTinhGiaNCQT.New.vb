@@ -33,6 +33,9 @@ Partial Public Class GridTinhGiaNCQT
     Private _PCKhuVuc_TT012015 As Double
     Private _PCKhuVuc_TT012015_ColText As String = ""
     Private Lock_ucs_LuongNCs_SelectedIndexChanged As Boolean
+    Private Lock_ChonVung As Boolean
+    ''' <summary>The cell the left button was pressed on, while it is held (a drag selects from there).</summary>
+    Private MouseDownRange As Range
     Private MeLoadOK As Boolean
     Private ReadOnly ColTitles() As String = {"", "STT", "Mã hiệu", "Tên nhân công", "Đơn vị", "Hệ số lương", "Lương cơ bản", _
         "PC khu vực", "PC lưu động", "PC trách nhiệm", "PC độc hại", "Lương phụ", "Khoán trực tiếp", "PC không ổn định SX", _
@@ -126,7 +129,7 @@ Partial Public Class GridTinhGiaNCQT
                         Dim w As Integer = Me(c)
                         If w <= 0 Then Continue For
                         Dim r As New Rectangle(x, y, w, h)
-                        If RangeSelected IsNot Nothing AndAlso RangeSelected.RowIndex = ri AndAlso RangeSelected.ColumnIndex = c Then
+                        If RangeSelected IsNot Nothing AndAlso ri >= RangeSelected.RowIndex AndAlso ri <= RangeSelected.BottomRowIndex AndAlso c >= RangeSelected.ColumnIndex AndAlso c <= RangeSelected.RightColumnIndex Then
                             gr.FillRectangle(Brushes.LightSteelBlue, r)
                         End If
                         gr.DrawRectangle(GridDotPen, r)
@@ -181,9 +184,62 @@ Partial Public Class GridTinhGiaNCQT
         Dim R As Range = GetRange(e.Location, False)
         If R IsNot Nothing AndAlso R.RowIndex >= 0 Then
             RangeSelected = R
+            MouseDownRange = R
             txt_Focus.Focus()
             Draw()
         End If
+    End Sub
+
+    ''' <summary>With the left button held the selection runs from the cell pressed to the cell under the mouse.</summary>
+    Private Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseMove
+        If e.Button <> MouseButtons.Left OrElse MouseDownRange Is Nothing Then Exit Sub
+        Dim R As Range = GetRange(e.Location, True)
+        If R.RowIndex < 0 OrElse R.ColumnIndex < 0 Then Exit Sub
+        RangeSelected = GetRange(MouseDownRange, R)
+        Draw()
+    End Sub
+
+    Private Sub Pic_Main_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseUp
+        MouseDownRange = Nothing
+    End Sub
+
+    ''' <summary>The entry wage cell (TT01/2015, TT05/2016) opens the region choice beside it; any other cell closes it.</summary>
+    Private Sub Pic_Main_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Pic_Main.Click
+        Dim Show As Boolean = isTT012015orTT052016 AndAlso RangeSelected IsNot Nothing AndAlso RangeSelected.RowIndex = 4 _
+                              AndAlso RangeSelected.ColumnIndex = ColIndex_LuongNgayCong
+        If Show Then
+            Dim rec As Rectangle = GetRectangle(RangeSelected)
+            pn_ChonVungDDEELL.Location = New Point(Math.Max(0, rec.Right - pn_ChonVungDDEELL.Width), rec.Bottom + 2)
+            pn_ChonVungDDEELL.BringToFront()
+        End If
+        pn_ChonVungDDEELL.Visible = Show
+    End Sub
+
+    ''' <summary>
+    ''' A double click on an allowance rate (the row under the allowance titles) asks for the item's new rate; the
+    ''' sheet is worked out again with it.
+    ''' </summary>
+    Private Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseDoubleClick
+        If CurentHM Is Nothing OrElse RangeSelected Is Nothing OrElse RangeSelected.RowIndex <> 7 Then Exit Sub
+        Dim c As Integer = RangeSelected.ColumnIndex
+        If c < ColIndex_PCKhuVuc OrElse c > ColIndex_PCThuHut OrElse BrameNix.Converts.ToStr(DataRow(7)("Nhom"), "") <> "CH" Then Exit Sub
+        Dim s As String = InputBox(ColTitles(c) & ":", txt_TieuDeBang, BrameNix.Converts.ToStr(DataRow(7)(c), ""))
+        If s.Trim = "" Then Exit Sub
+        Dim v As Double = BrameNix.Converts.ToDbl(s, 0)
+        With CurentHM
+            Select Case c
+                Case ColIndex_PCKhuVuc : If isTT012015orTT052016 Then .PCKhuVuc_TT012015 = v Else .PCKhuVuc = v
+                Case ColIndex_PCLuuDong : .PCLuuDong = v
+                Case ColIndex_TrachNhiem : .TrachNhiem = v
+                Case ColIndex_DocHai : .PCDocHai = v
+                Case ColIndex_LuongPhu : .LuongPhu = v
+                Case ColIndex_KhoanTrucTiep : .KhoanTrucTiep = v
+                Case ColIndex_KhongOnDinhSX : .KhongOnDinhSX = v
+                Case Else : .PCThuHut = v
+            End Select
+        End With
+        DA.Changed = True
+        FillAndDraw()
     End Sub
 #End Region
 
@@ -286,6 +342,44 @@ Partial Public Class GridTinhGiaNCQT
         mnu_HienPCKoOnDinhSX.Checked = chk_PC_KhongOnDinhSX.Checked : mnu_HienPCThuHut.Checked = chk_PC_ThuHut.Checked
         If AppMain.MyGD IsNot Nothing Then mnu_PCLuuDongTheoLuongTTVung.Checked = AppMain.MyGD.PCLuuDongTheoLuongTTVung
         mnu_TachNCXLvaLM.Checked = TachNhomNC_XayLap_LaiMay
+    End Sub
+
+    ''' <summary>When the region choice opens: the provinces (those of the tools panel's province box), the item's one chosen.</summary>
+    Private Sub pn_ChonVungDDEELL_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs) Handles pn_ChonVungDDEELL.VisibleChanged
+        If Not pn_ChonVungDDEELL.Visible OrElse CurentHM Is Nothing Then Exit Sub
+        Lock_ChonVung = True
+        cb_ChonVung_TinhTP.Items.Clear()
+        For i As Integer = 1 To cb_TinhTP.Items.Count - 1
+            cb_ChonVung_TinhTP.Items.Add(cb_TinhTP.Items(i))
+        Next
+        cb_ChonVung_TinhTP.SelectedIndex = cb_ChonVung_TinhTP.Items.IndexOf(CurentHM.MucLuongDauVao_TinhTP)
+        Lock_ChonVung = False
+    End Sub
+
+    ''' <summary>
+    ''' The region choice, province then district then commune, is kept with the item. The region of the province and
+    ''' district (mDiaDiem.GetVung, by ND 103/2014: I to IV) gives the entry wage, and the sheet is worked out again by
+    ''' it; a new province drops the district and commune chosen before.
+    ''' </summary>
+    Private Sub cb_ChonVung_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cb_ChonVung_TinhTP.SelectedIndexChanged,
+                cb_ChonVung_QuanHuyen.SelectedIndexChanged, cb_ChonVung_XaPhuong.SelectedIndexChanged
+        If Lock_ChonVung OrElse CurentHM Is Nothing Then Exit Sub
+        If sender Is cb_ChonVung_TinhTP Then
+            Lock_ChonVung = True
+            cb_ChonVung_QuanHuyen.SelectedIndex = -1
+            cb_ChonVung_XaPhuong.SelectedIndex = -1
+            Lock_ChonVung = False
+        End If
+        CurentHM.MucLuongDauVao_TinhTP = cb_ChonVung_TinhTP.Text
+        CurentHM.MucLuongDauVao_QuanHuyen = cb_ChonVung_QuanHuyen.Text
+        CurentHM.MucLuongDauVao_XaPhuong = cb_ChonVung_XaPhuong.Text
+        DA.Changed = True
+        If sender Is cb_ChonVung_XaPhuong Then Exit Sub
+        Dim Vung As Integer = DiaDiem.GetVung(cb_ChonVung_TinhTP.Text, cb_ChonVung_QuanHuyen.Text)
+        If Vung < 1 OrElse Vung > 4 Then Exit Sub
+        CurentHM.MucLuongDauVao = New Double() {2350000, 2150000, 2000000, 1900000}(Vung - 1)
+        CurentHM.getProperties.Item("GridTinhGiaNC.Vung") = New String() {"I", "II", "III", "IV"}(Vung - 1)
+        FillAndDraw()
     End Sub
 
     ''' <summary>The base wage of the region chosen in the selector becomes the item's regional minimum wage.</summary>

@@ -136,6 +136,11 @@ Namespace Zendaria.ZendariaData
         ''' </summary>
         ''' <remarks></remarks>
         Dim _SignCollection As New cSignatureCollection
+        Friend ReadOnly Property SignCollection As cSignatureCollection
+            Get
+                Return _SignCollection
+            End Get
+        End Property
         Friend IdChanged As Boolean = False
         ''' <summary>
         ''' Có thể phân tích lại dc?
