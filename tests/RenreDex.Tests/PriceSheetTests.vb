@@ -52,6 +52,67 @@ Public Class PriceSheetTests
     Assert.Equal(70, g2.ColWidths(g2.ColIndex_LuongPhu))
   End Sub
 
+  ' An item whose one work needs labour N1307, with the allowance rates all 0 but the one given.
+  Private Shared Function LabourItem(ByVal VanBan As String) As cHangMuc
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim hm As cHangMuc = AppMain.CurentHM
+    Dim hpcv As New cHPCV("")
+    hpcv.NhanCongs = {New ElriNia.cHP("", "N1307", "", "Nhân công 3,5/7", "công", 1, 0, 0, 0, "NC", "", "", "")}
+    hm.TLData(0)("MSCV") = "AF.1" : hm.TLData(0)("KL") = "1" : hm.TLData(0)("VTs") = hpcv.ToStrX
+    hm.CTVT = Nothing
+    hm.VanBanTinhGiaNC = VanBan
+    hm.LuongTTChung = 1000000 : hm.LuongTTVung = 2000000 : hm.PCKhuVuc_TT012015 = 0
+    hm.PCKhuVuc = 0 : hm.PCLuuDong = 0 : hm.TrachNhiem = 0 : hm.PCDocHai = 0
+    hm.LuongPhu = 0 : hm.KhoanTrucTiep = 0 : hm.KhongOnDinhSX = 0 : hm.PCThuHut = 0
+    Return hm
+  End Function
+
+  Private Shared Function LabourRow(ByVal g As RenreDex.GridTinhGiaNCQT) As DataRow
+    Return g.Data.Select("MSVT='N1307'")(0)
+  End Function
+
+  <Fact>
+  Public Sub ATickedAllowanceWithItsRateAddsToTheLabourPriceOnTheGeneralMinimumWage()
+    Dim hm As cHangMuc = LabourItem("TT062010")
+    Dim g As New RenreDex.GridTinhGiaNCQT
+    g.chk_PC_DocHai.Checked = True
+    g.FillAndDraw()
+    Dim without As Double = CDbl(LabourRow(g)("TongLuong"))
+    hm.PCDocHai = 0.2
+    g.FillAndDraw()
+    ' 20% of the general minimum wage 1000000 in its column and in the month's total; the day's price is a 26th.
+    Assert.Equal(200000.0, CDbl(LabourRow(g)("DocHai")))
+    Dim total As Double = CDbl(LabourRow(g)("TongLuong"))
+    Assert.Equal(without + 200000.0, total)
+    Assert.Equal(Math.Round(total / 26), CDbl(LabourRow(g)("LuongNgayCong")))
+    Assert.StartsWith(CStr(LabourRow(g)("LuongNgayCong")) & ";Q", CStr(hm.NC_GiaTrucTieps("N1307" & sp_iDataRow & "Nhân công 3,5/7" & sp_iDataRow & "công")))
+  End Sub
+
+  <Fact>
+  Public Sub TheChosenProvinceAndDistrictGiveTheRegionsEntryWageAndTheLabourPriceFollows()
+    Dim hm As cHangMuc = LabourItem("TT052016")
+    hm.PCKhuVuc_TT012015 = 0.5
+    Dim g As New RenreDex.GridTinhGiaNCQT
+    g.FillAndDraw()
+    ' Hà Nội, Quận Hoàn Kiếm is region I (2350000): (0 + 0.5) x 2350000 a month, a 26th of it a day.
+    g.cb_ChonVung_TinhTP.Items.Add("Hà Nội") : g.cb_ChonVung_QuanHuyen.Items.Add("Quận Hoàn Kiếm")
+    g.cb_ChonVung_TinhTP.SelectedIndex = 0
+    g.cb_ChonVung_QuanHuyen.SelectedIndex = 0
+    Assert.Equal(2350000.0, hm.MucLuongDauVao)
+    Assert.Equal("I", hm.getProperties.Item("GridTinhGiaNC.Vung"))
+    Assert.Equal("Quận Hoàn Kiếm", hm.MucLuongDauVao_QuanHuyen)
+    Assert.Equal(1175000.0, CDbl(LabourRow(g)("TongLuong")))
+    Assert.Equal(Math.Round(1175000.0 / 26), CDbl(LabourRow(g)("LuongNgayCong")))
+    ' A new province drops the district: its own region (Hà Giang, IV) sets the wage.
+    g.cb_ChonVung_TinhTP.Items.Add("Hà Giang")
+    g.cb_ChonVung_TinhTP.SelectedIndex = 1
+    Assert.Equal("", hm.MucLuongDauVao_QuanHuyen)
+    Assert.Equal(1900000.0, hm.MucLuongDauVao)
+    Assert.Equal(950000.0, CDbl(LabourRow(g)("TongLuong")))
+  End Sub
+
   <Fact>
   Public Sub AMachinesShiftPriceAddsItsDepreciationAndItsFuelAtTheFuelPriceTimesTheExtraCoefficient()
     AppMain.DA = New cDuAn
