@@ -37,6 +37,31 @@ Public Class SummarySheetTests
         Assert.Equal(60.0, Value(rows(1)("TTGiaGoc")), 6)
     End Sub
 
+    ' The item's cost summary (GridTHKPHM): a line from the item's materials total (TienLuong.GTVL: 10 m3 x 0.5 x 100),
+    ' a line from that line's symbol and the template's rate (VL x hsCPC, 6.5%), and a line summing both cells.
+    <Fact>
+    Public Sub THKPHM_LinesAreWorkedOutFromTheItemsTotalsTheTemplatesRatesAndEachOther()
+        RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+        RenreDex.AppMain.HMIndex = 0
+        Dim hm As RenreDex.Zendaria.EtaData.cHangMuc = RenreDex.AppMain.CurentHM
+        Dim r As DataRow = hm.TLData(0)
+        r("MSCV") = "AF.11111" : r("KL") = "10"
+        r("VTs") = New cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿§¿"
+        hm.CTVT = Nothing
+        hm.MauTHKPHM = New cMauTHKPHM With {.HeSo = New Hashtable From {{"hsCPC", "6.5%Æ6,5%ÆChi phí chung"}}}
+        Dim g As New GridTHKPHM
+        For Each l As Object() In {New Object() {"Chi phí vật liệu", "VL", "=TienLuong.GTVL"}, New Object() {"Chi phí chung", "C", "=VL x hsCPC"},
+                                   New Object() {"Cộng", "G", "=SUM(F6:F7)"}}
+            Dim c As New MiraLio.WelroVan.Range(0, 0, "") With {.Formula = CStr(l(2))}
+            g.Data.Rows.Add("", "", l(0), l(1), "", c.ToStrX, "", 0, 5 + g.Data.Rows.Count, "")
+        Next
+        g.RefreshMe()
+        Dim Amount = Function(Row As Integer) Converts.ToDbl(New MiraLio.WelroVan.Range(0, 0, CStr(g.Data.Rows.Find(Row)("ThanhTien"))).Value, 0)
+        Assert.Equal(500.0, Amount(5), 6)
+        Assert.Equal(32.5, Amount(6), 6)
+        Assert.Equal(532.5, Amount(7), 6)
+    End Sub
+
     ' Cost summary template: a rate kept with a formula of operators is worked out from its formula whatever value
     ' is given ("6,5% x 1,1" gives 7.15%), and read back as a fraction.
     <Fact>
