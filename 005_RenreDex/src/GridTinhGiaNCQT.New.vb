@@ -34,6 +34,8 @@ Partial Public Class GridTinhGiaNCQT
     Private _PCKhuVuc_TT012015_ColText As String = ""
     Private Lock_ucs_LuongNCs_SelectedIndexChanged As Boolean
     Private Lock_ChonVung As Boolean
+    ''' <summary>Where the tools panel's header was pressed, while the left button is held.</summary>
+    Private ToolsHeaderDown As Point?
     ''' <summary>The cell the left button was pressed on, while it is held (a drag selects from there).</summary>
     Private MouseDownRange As Range
     Private MeLoadOK As Boolean
@@ -380,6 +382,60 @@ Partial Public Class GridTinhGiaNCQT
         CurentHM.MucLuongDauVao = New Double() {2350000, 2150000, 2000000, 1900000}(Vung - 1)
         CurentHM.getProperties.Item("GridTinhGiaNC.Vung") = New String() {"I", "II", "III", "IV"}(Vung - 1)
         FillAndDraw()
+    End Sub
+
+    ''' <summary>The arrows move the selection a cell (over hidden rows and columns); Enter or F2 on an allowance rate asks for it.</summary>
+    Private Sub txt_Focus_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles txt_Focus.KeyDown
+        If RangeSelected Is Nothing OrElse RangeSelected.RowIndex < 0 Then Exit Sub
+        Select Case e.KeyCode
+            Case Keys.Up, Keys.Down
+                Dim r As Integer = RangeSelected.RowIndex
+                Do
+                    r += If(e.KeyCode = Keys.Up, -1, 1)
+                Loop While DataRow(r) IsNot Nothing AndAlso BrameNix.Converts.ToInt(DataRow(r)("Height"), 0) < 0
+                If DataRow(r) IsNot Nothing Then GotoCell(r, RangeSelected.ColumnIndex)
+            Case Keys.Left, Keys.Right
+                Dim c As Integer = RangeSelected.ColumnIndex
+                Do
+                    c += If(e.KeyCode = Keys.Left, -1, 1)
+                Loop While c > ColIndex_STT AndAlso c < ColIndex_LuongNgayCong AndAlso ColWidths(c) <= 0
+                If c >= ColIndex_STT AndAlso c <= ColIndex_LuongNgayCong Then GotoCell(RangeSelected.RowIndex, c)
+            Case Keys.Enter, Keys.F2
+                Pic_Main_MouseDoubleClick(Pic_Main, Nothing)
+            Case Else
+                Exit Sub
+        End Select
+        e.Handled = True
+    End Sub
+
+    Private Sub pn_Bottom_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles pn_Bottom.Paint
+        If Not MeLoadOK Then Exit Sub
+        e.Graphics.DrawLine(HeaderGridPen, 0, 0, HScrollBar1.Left, 0)
+        e.Graphics.DrawLine(HeaderGridPen, 0, 0, 0, pn_Bottom.Height - 1)
+    End Sub
+
+    ''' <summary>The horizontal bar fills the bottom panel to the right of the allowance boxes.</summary>
+    Private Sub pn_Bottom_SizeChanged(ByVal sender As Object, ByVal e As EventArgs) Handles pn_Bottom.SizeChanged
+        HScrollBar1.Width = Math.Max(0, pn_Bottom.Width - chk_PC_ThuHut.Right - pn_Bottom.Padding.Right - 4)
+    End Sub
+
+    ''' <summary>The frame of the panels that float over the sheet (the region choice, the tools).</summary>
+    Private Sub pn_Floating_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles pn_ChonVungDDEELL.Paint, pn_Tools.Paint
+        Dim pn As Control = CType(sender, Control)
+        e.Graphics.DrawRectangle(HeaderGridPen, 0, 0, pn.Width - 1, pn.Height - 1)
+    End Sub
+
+    ''' <summary>The tools panel is dragged by its header.</summary>
+    Private Sub pn_ToolsHeader_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles pn_ToolsHeader.MouseDown
+        If e.Button = MouseButtons.Left Then ToolsHeaderDown = e.Location
+    End Sub
+
+    Private Sub pn_ToolsHeader_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles pn_ToolsHeader.MouseMove
+        If ToolsHeaderDown.HasValue Then pn_Tools.Location = New Point(pn_Tools.Left + e.X - ToolsHeaderDown.Value.X, pn_Tools.Top + e.Y - ToolsHeaderDown.Value.Y)
+    End Sub
+
+    Private Sub pn_ToolsHeader_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles pn_ToolsHeader.MouseUp
+        ToolsHeaderDown = Nothing
     End Sub
 
     ''' <summary>The base wage of the region chosen in the selector becomes the item's regional minimum wage.</summary>
