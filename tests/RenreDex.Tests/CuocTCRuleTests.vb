@@ -1,0 +1,473 @@
+Imports Xunit
+Imports BrameNix
+Imports RenreDex.CuocTC
+Imports RenreDex.Zendaria.EtaData
+
+' The transport rules, each through its own calculation on a material line made here.
+Public Class CuocTCRuleTests
+
+    ' data\cuoctc-bang.txt, a rate table of the manual-transport sheets (cBieuCuocTC): sand (m3) and cement (t);
+    ' carrying on foot (1) or by barrow (0.8); flat (1) or slope (1.5); sand's prices at 10 m and 30 m.
+    Private Shared Function BangTC(Of T As cBieuCuocTCBase)(ByVal b As T) As T
+        b.Load(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(CuocTCRuleTests).Assembly.Location), "data", "cuoctc-bang.txt"))
+        Return b
+    End Function
+
+    Private Shared Function Dong(ByVal t As DataTable, ByVal RowIndex As Integer, ByVal ParamArray kv() As String) As DataRow
+        Dim r As DataRow = t.NewRow()
+        r("RowIndex") = RowIndex
+        r("Height") = 20
+        For k As Integer = 0 To kv.Length - 1 Step 2
+            r(kv(k)) = kv(k + 1)
+        Next
+        t.Rows.Add(r)
+        Return r
+    End Function
+
+    Private Shared Function Infos(ByVal ParamArray kv() As String) As MiraLio.EtaData.StringHash
+        Dim h As New MiraLio.EtaData.StringHash("")
+        For k As Integer = 0 To kv.Length - 1 Step 2
+            h.Item(kv(k), "", True) = kv(k + 1)
+        Next
+        Return h
+    End Function
+
+    Private Shared Function CalcAll(ByVal Sheet As Object) As Boolean
+        Return CBool(Sheet.GetType().GetMethod("CalcAll", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Sheet, Nothing))
+    End Function
+
+    Private Shared Function So(ByVal Cell As Object) As Double
+        Return Converts.ToDbl(Split(Converts.ToStr(Cell, ""), ConstDefinition.sp_iCell)(0), 0)
+    End Function
+
+    ' 442: 2 m3 of sand goes 2 km on a class 1 road, then 1 km on a class 2 road; each leg takes the rate of the
+    ' whole route (3 km, between the 2 and 4 km rows) of its road class. Loading 0.01 workday at 100,000 and 500
+    ' of other costs; the total of the material sums its legs, loading and other costs.
+    <Fact>
+    Public Sub CuocTC442_LegsPricedByRouteDistanceAndSummedOnTheMaterial()
+        Dim s As New cCuocTC442
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        Dim vt As DataRow = Dong(t, 0, "STT", "1", "MSVT", "C1", "TenVT", "Cát vàng", "DVTinh", "m3", "KLDonVi", "2", "BacHang", "Bậc 1", _
+            "HSBacHang", "1", "HSPhuongTien", "1", "LoaiDuong", "Loại 1", "CuLy", "2", "DMNCBocDo", "0.01", "ChiPhiKhac", "500", "Nhom", "VT")
+        Dim leg As DataRow = Dong(t, 1, "HSPhuongTien", "1", "LoaiDuong", "Loại 2", "CuLy", "1", "Nhom", "")
+        s.Data = t
+        s.Infos = Infos("LuongNCBocXep", "100000")
+        Dim b As New cNoiSuyCuoc89
+        b.RowAdd("", 1, 10000, 12000, 0, 0, 0, 0, "", 0)
+        b.RowAdd("", 2, 6000, 7000, 0, 0, 0, 0, "", 1)
+        b.RowAdd("", 4, 4000, 5000, 0, 0, 0, 0, "", 2)
+        s.BangCuoc = b
+        Dim HMIndex As Integer = AppMain.HMIndex
+        Try
+            ' No item on screen: the sheet's figures alone (the item's transport data is left alone).
+            AppMain.HMIndex = -1
+            CalcAll(s)
+        Finally
+            AppMain.HMIndex = HMIndex
+        End Try
+        Assert.Equal(3.0, So(vt("TongCuLy")))
+        Assert.Equal(20000.0, So(vt("CuocSauThue")), 6)
+        Assert.Equal(2000.0, So(vt("ThanhTienBocDo")), 6)
+        Assert.Equal(12000.0, So(leg("CuocSauThue")), 6)
+        Assert.Equal(34500.0, So(vt("TongCuoc")), 6)
+        ' The sheet's formula of that total sums the same columns (Q, T and X, other costs).
+        Assert.EndsWith("=SUM(Q1:Q2)+SUM(T1:T2)+SUM(X1:X2)", CStr(vt("TongCuoc")))
+    End Sub
+
+    ' 1778: sand by barrow (0.8) 25 m on a slope (1.5): 37.5 m, the first 10 m step and 2.75 further steps (the
+    ' distance interpolated), loading included; norms times the mode's coefficient, times the wage 200,000.
+    <Fact>
+    Public Sub CuocTC1778_NormsByGroupModeAndTerrain()
+        Dim s As New cCuocTC_1778
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        Dim r As DataRow = Dong(t, 0, "MSVT", "C1", "TenVT", "Cát vàng", "DVTinh", "m3", "NhomHang", "Cát", "HSQuyDoiDonVi", "1", _
+            "DiaHinh", "Dốc", "HinhThucVC", "Xe cút kít", "CuLy", "25", "Nhom", "VT")
+        s.Data = t
+        s.Infos = Infos("LuongNCBocXep", "200000")
+        GetType(cCuocTC_1778).GetField("_BangCuoc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(s, BangTC(New cBieuCuocTC_1778))
+        Assert.True(CalcAll(s))
+        Assert.Equal(1.5, So(r("HSDiaHinh")), 9)
+        Assert.Equal(0.4, So(r("DMBocXep")), 9)
+        Assert.Equal(0.16, So(r("DM10mDau")), 9)
+        Assert.Equal(0.78, So(r("TongDM")), 9)
+        Assert.Equal(156000.0, So(r("TongCuoc")), 6)
+    End Sub
+
+    ' Dien Bien: cement carried on foot 25 m on flat ground, priced per kg (0.001 t); every started step counts
+    ' (upper bound): loading 1 + first step 0.4 + 2 x 0.2, at 200,000, plus 10 of other costs.
+    <Fact>
+    Public Sub CuocTCDienBien_LoadingAndCarryingByStartedSteps()
+        Dim s As New cCuocTC_DienBien
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        Dim r As DataRow = Dong(t, 0, "MSVT", "X1", "TenVT", "Xi măng", "DVTinh", "kg", "NhomHang", "Xi măng", "HSQuyDoiDV", "0.001", _
+            "HinhThucVC", "Gánh bộ", "DiaHinh", "Bằng", "CuLy", "25", "ChiPhiKhac", "10", "Nhom", "VT")
+        s.Data = t
+        s.Infos = Infos("LuongNCBocXep", "200000", "PPNoiSuy", "Can_Tren")
+        s.BangCuoc = BangTC(New cBieuCuocTC_DienBien)
+        Assert.True(CalcAll(s))
+        Assert.Equal(1.0, So(r("HSHinhThucVC")), 9)
+        Assert.Equal(25.0, So(r("CuLyQuyDoi")), 9)
+        Assert.Equal(1.0, So(r("DMBocDo")), 9)
+        Assert.Equal(0.8, So(r("DMVanChuyen")), 9)
+        Assert.Equal(370.0, So(r("TongCuoc")), 6)
+    End Sub
+
+    ' Dong Thap: sand by barrow 20 m, the price between the table's 10 m and 30 m prices (interpolated), times the
+    ' mode's coefficient and the adjustment factor 1.1.
+    <Fact>
+    Public Sub CuocTCDongThap_PriceByDistanceFromTheTable()
+        Dim s As New cCuocTC_DongThap
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        Dim r As DataRow = Dong(t, 0, "MSVT", "C1", "TenVT", "Cát vàng", "DVTinh", "m3", "NhomHang", "Cát", "HSQuyDoiDonVi", "1", _
+            "HinhThucVC", "Xe cút kít", "CuLy", "20", "Nhom", "VT")
+        s.Data = t
+        s.Infos = Infos("HSDieuChinhGiaCuoc", "1.1")
+        s.BangCuoc = BangTC(New cBieuCuocTC_DongThap)
+        Assert.True(CalcAll(s))
+        Assert.Equal(0.8, So(r("HSHinhThucVC")), 9)
+        Assert.Equal(1760.0, So(r("GiaCuoc")), 6)
+        Assert.Equal(1760.0, So(r("TongCuoc")), 6)
+    End Sub
+
+    ' Lao Cai: cement by barrow 25 m with loading, slope factor 1.2, steps rounded up (the default): (1 + 0.4 +
+    ' 2 x 0.2) x 0.8 x 1.2 x 100,000 per tonne; the material weighs 0.5 t a unit, VAT 10%.
+    <Fact>
+    Public Sub CuocTCLaoCai_RatesByGroupModeSlopeAndWeight()
+        Dim s As New cCuocTC_LaoCai
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        Dim r As DataRow = Dong(t, 0, "MSVT", "X1", "TenVT", "Xi măng", "DVTinh", "bao", "KLDonVi", "0.5", "NhomHang", "Xi măng", _
+            "HinhThucVC", "Xe cút kít", "CuLy", "25", "CuocBocXep", "1", "HSDoDoc", "1.2", "HSKhuVuc", "1", "Nhom", "VT")
+        s.Data = t
+        s.Infos = Infos("LuongNCBocXep", "100000", "ThueVAT", "0.1")
+        s.BangCuoc = BangTC(New cBieuCuocTC_LaoCai)
+        Assert.True(CalcAll(s))
+        Assert.Equal(0.32, So(r("Cuoc10mDau")), 9)
+        Assert.Equal(0.16, So(r("Cuoc10mTiepTheo")), 9)
+        Assert.Equal(172800.0, So(r("ThanhTien")), 6)
+        Assert.Equal(95040.0, So(r("TongCuoc")), 6)
+    End Sub
+
+    ' River (cCuocSong): 1.5 m3 of sand of class 1 by two legs, 25 km on a river of factor 1.2, then 10 km. The
+    ' common method prices the whole converted route (40 km) by the table (data\cuocsong.cse, 5,000 at 10 km to
+    ' 3,000 at 50 km); the Ca Mau method prices each leg by its own distance, times its factor, and sums them.
+    <Fact>
+    Public Sub CuocSong_RouteByCommonAndCaMauMethods()
+        Dim s As New RenreDex.CuocSong.cCuocSong
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        Dim r As DataRow = Dong(t, 0, "MSVT", "C1", "TenVT", "Cát vàng", "DVTinh", "m3", "KLDonVi", "1.5", "BacHang", "Bậc 1", _
+            "HSLoaiSong", "1.2", "CuLy", "25", "ChiPhiKhac", "100", "Nhom", "VT")
+        Dong(t, 1, "MSVT", "C1", "TenVT", "Cát vàng", "DVTinh", "m3", "HSLoaiSong", "1", "CuLy", "10", "Nhom", "VT")
+        s.Data = t
+        Dim b As New RenreDex.CuocSong.cBieuCuocSong
+        b.Load(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(CuocTCRuleTests).Assembly.Location), "data", "cuocsong.cse"))
+        GetType(RenreDex.CuocSong.cCuocSong).GetField("_BangCuoc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(s, b)
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Try
+            AppMain.DA = New cDuAn : AppMain.HMIndex = 0
+            Assert.True(CalcAll(s))
+            Assert.Equal(40.0, So(r("TongCuLy")), 9)
+            Assert.Equal(3500.0, So(r("GiaCuoc")), 6)
+            Assert.Equal(5350.0, So(r("TongCuoc")), 6)
+            AppMain.CurentHM.VL_CachTinhCuocSong = RenreDex.CuocSong.mCuocSong.DSCachTinhCuocSong(1)
+            Assert.True(CalcAll(s))
+            Assert.Equal(4250 * 1.2 + 5000, So(r("GiaCuoc")), 6)
+            Assert.Equal(1.5 * (4250 * 1.2 + 5000) + 100, So(r("TongCuoc")), 6)
+        Finally
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
+    ' The item on screen as the workbook rules read it: a new project whose one item uses MSVT (TenVT, DVTinh) in a work
+    ' (its materials list built again from the works).
+    Private Shared Sub HangMucVoiVatLieu(ByVal MSVT As String, ByVal TenVT As String, ByVal DVTinh As String)
+        AppMain.DA = New cDuAn : AppMain.HMIndex = 0
+        Dim hpcv As New cHPCV("")
+        hpcv.VatLieuCs = {New ElriNia.cHP("", MSVT, "", TenVT, DVTinh, 1, 100, 100, 100, "VL", "", "", "")}
+        AppMain.CurentHM.TLData = New RenreDex.Zendaria.WelroVan.cTLData(1)
+        AppMain.CurentHM.TLData(0)("MSCV") = "AF.1" : AppMain.CurentHM.TLData(0)("KL") = "1" : AppMain.CurentHM.TLData(0)("VTs") = hpcv.ToStrX
+        AppMain.CurentHM.CTVT = Nothing
+    End Sub
+
+    Private Shared Function SheetView() As SpreadsheetGear.Windows.Forms.WorkbookView
+        Dim v As New SpreadsheetGear.Windows.Forms.WorkbookView
+        v.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbookSet(AppMain.OpenExcelCultureInfo).Workbooks.Add()
+        Return v
+    End Function
+
+    ' Sea (cCuocBien_588): the rates per tonne of row 6 (G6..P6: 1,000 to 10,000) times the weight of a unit of the
+    ' material (0.001 t a kg); the total of the line sums its ten costs. The weight the user keeps (GetCurData)
+    ' comes back on the next fill.
+    <Fact>
+    Public Sub CuocBien588_CostsPerTonneTimesWeight()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+        Try
+            HangMucVoiVatLieu("XM", "Xi măng", "kg")
+            Dim ws As SpreadsheetGear.IWorksheet = v.ActiveWorksheet
+            For c As Integer = 6 To 15
+                ws.Cells(5, c).Value = (c - 5) * 1000.0
+            Next
+            Dim s As New cCuocBien_588
+            s.FillData(v)
+            Assert.Equal("XM", Converts.ToStr(ws.Cells(6, s.Col_MSVT).Value, ""))
+            Assert.Equal(0.001, Converts.ToDbl(ws.Cells(6, s.Col_TrongLuong).Value, 0), 9)
+            Assert.Equal(1.0, Converts.ToDbl(ws.Cells(6, s.Col_PhiInOut1).Value, 0), 9)
+            Assert.Equal(55.0, Converts.ToDbl(ws.Cells(6, s.Col_TongCuoc).Value, 0), 9)
+            ws.Cells(6, s.Col_NguonMua).Value = "Mỏ A"
+            ws.Cells(6, s.Col_TrongLuong).Value = 0.002
+            s.GetCurData(v)
+            s.FillData(v)
+            Assert.Equal("Mỏ A", Converts.ToStr(ws.Cells(6, s.Col_NguonMua).Value, ""))
+            Assert.Equal(110.0, Converts.ToDbl(ws.Cells(6, s.Col_TongCuoc).Value, 0), 9)
+        Finally
+            v.Dispose()
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
+    ' The workbook the manual-transport rules 588, TT10 and TT12 fill, as their template holds it: a first sheet for the
+    ' materials (wage in H9) and "CauHinh" with the goods types (B3:G7: name, unit, loading up, down, first 10 m,
+    ' next 10 m) and the slope (DoDocs) and terrain (DiaHinhs) factors.
+    Private Shared Function MauCuocTC(ByVal v As SpreadsheetGear.Windows.Forms.WorkbookView) As SpreadsheetGear.IWorksheet
+        Dim wb As SpreadsheetGear.IWorkbook = v.ActiveWorkbook
+        Dim ch As SpreadsheetGear.IWorksheet = wb.Worksheets.Add()
+        ch.Name = "CauHinh"
+        Dim Loai(,) As Object = {{"Cát", "m3", 2, 1, 0.5, 0.4}, {"Đất", "m3", 1, 1, 1, 1}, {"Sỏi", "m3", 1, 1, 1, 1},
+                                 {"Đá", "m3", 1, 1, 1, 1}, {"Xi măng", "tấn", 1.5, 1, 0.6, 0.3}}
+        For r As Integer = 0 To 4
+            For c As Integer = 0 To 5
+                ch.Cells(r + 2, c + 1).Value = Loai(r, c)
+            Next
+        Next
+        ch.Cells("B20").Value = "<=7°" : ch.Cells("C20").Value = 1 : ch.Cells("B21").Value = ">7°" : ch.Cells("C21").Value = 1.2
+        ch.Cells("D20").Value = "không" : ch.Cells("E20").Value = 1 : ch.Cells("D21").Value = "lầy" : ch.Cells("E21").Value = 1.5
+        wb.Names.Add("DoDocs", "=CauHinh!$B$20:$C$21")
+        wb.Names.Add("DiaHinhs", "=CauHinh!$D$20:$E$21")
+        wb.Names.Add("DoDoc", "=CauHinh!$B$20:$B$21")
+        wb.Names.Add("DiaHinh", "=CauHinh!$D$20:$D$21")
+        wb.Names.Add("CuocTC588s", "=CauHinh!$B$3:$B$7")
+        wb.Worksheets(0).Select()
+        Return wb.Worksheets(0)
+    End Function
+
+    ' The user's entry in a cell of the sheet, as the workbook view reports it to the rule.
+    Private Shared Sub Nhap(ByVal s As cCuocTC, ByVal v As SpreadsheetGear.Windows.Forms.WorkbookView, ByVal Row As Integer, ByVal Col As Integer, ByVal Value As Object)
+        v.ActiveWorksheet.Cells(Row, Col).Value = Value
+        s.RangeChanged(v, New SpreadsheetGear.Windows.Forms.RangeChangedEventArgs(v.ActiveWorksheet.Cells(Row, Col)))
+    End Sub
+
+    ' TT10: sand carried 30 m on a slope over 7° (1.2), flat terrain: wage x (loading 2 + 1 + first 10 m 0.5 with the
+    ' slope's excess 0.1 + two further 10 m at 0.4 with the same excess) = 4.56 x 100,000 per m3; the line is kept.
+    <Fact>
+    Public Sub CuocTCTT10_NormsOfTheGoodsTypeTimesSlopeAndTerrain()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+        Try
+            HangMucVoiVatLieu("C1", "Cát vàng", "m3")
+            Dim ws As SpreadsheetGear.IWorksheet = MauCuocTC(v)
+            ws.Cells("H9").Value = 100000.0
+            Dim s As New cCuocTC_TT10
+            s.InitLoaiHinhVanChuyen(v)
+            s.FillData(v)
+            Assert.Equal("Cát", Converts.ToStr(ws.Cells(11, s.Col_NhomHang).Value, ""))
+            Assert.Equal(0.5, Converts.ToDbl(ws.Cells(11, s.Col_Dm_10m_dau).Value, 0), 9)
+            Nhap(s, v, 11, s.Col_DoDoc, ">7°")
+            Nhap(s, v, 11, s.Col_DiaHinh, "không")
+            Nhap(s, v, 11, s.Col_CuLy, 30.0)
+            Assert.Equal(456000.0, Converts.ToDbl(ws.Cells(11, s.Col_TongCuoc).Value, 0), 6)
+            s.GetCurData(v)
+            Dim Kept As CuocTC588 = AppMain.CurentHM.VL_CuocTCTT10("C1" & ConstDefinition.sp_iDataRow & "Cát vàng" & ConstDefinition.sp_iDataRow & "m3")
+            Assert.Equal(30.0, Kept.CuLy)
+            Assert.Equal(">7°", Kept.DoDoc)
+        Finally
+            v.Dispose()
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
+    ' TT12: cement in kg (the per-tonne norms over 1,000), its line kept from before (8 m, marsh 1.5, wage 100,000)
+    ' filled back; within the first 10 m: wage x (1.5 + 1 + 0.6 + 0.6 x 0.5) / 1,000.
+    <Fact>
+    Public Sub CuocTCTT12_KeptLineFilledBackAndPricedPerKg()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+        Try
+            HangMucVoiVatLieu("X1", "Xi măng PC30", "kg")
+            Dim Kept As New CuocTC588 With {.NhomHang = "Xi măng", .CuLy = 8, .DoDoc = "<=7°", .DiaHinh = "lầy"}
+            AppMain.CurentHM.VL_CuocTCTT10 = New Hashtable From {{"H9LuongNC", 100000.0},
+                {"X1" & ConstDefinition.sp_iDataRow & "Xi măng PC30" & ConstDefinition.sp_iDataRow & "kg", Kept}}
+            Dim ws As SpreadsheetGear.IWorksheet = MauCuocTC(v)
+            Dim s As New cCuocTC_TT12
+            s.InitLoaiHinhVanChuyen(v)
+            s.FillData(v)
+            Assert.Equal(1000.0, Converts.ToDbl(ws.Cells(11, s.Col_HeSoQuyDoiDV).Value, 0), 9)
+            Assert.Equal(8.0, Converts.ToDbl(ws.Cells(11, s.Col_CuLy).Value, 0), 9)
+            Nhap(s, v, 11, s.Col_DoDoc, Converts.ToStr(ws.Cells(11, s.Col_DoDoc).Value, ""))
+            Nhap(s, v, 11, s.Col_DiaHinh, Converts.ToStr(ws.Cells(11, s.Col_DiaHinh).Value, ""))
+            Nhap(s, v, 11, s.Col_CuLy, ws.Cells(11, s.Col_CuLy).Value)
+            Assert.Equal(340.0, Converts.ToDbl(ws.Cells(11, s.Col_TongCuoc).Value, 0), 6)
+        Finally
+            v.Dispose()
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
+    ' Manual transport by 588 (cCuocTC_588): sand carried 30 m, the item's wage 100,000 kept from before (H9): wage x
+    ' (loading 2 + 1 + first 10 m 0.5 + two further 10 m at 0.4), no slope or terrain.
+    <Fact>
+    Public Sub CuocTC588_NormsOfTheGoodsTypeTimesKeptWage()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+        Try
+            HangMucVoiVatLieu("C1", "Cát vàng", "m3")
+            AppMain.CurentHM.VL_CuocTC588 = New Hashtable From {{"H9LuongNC", 100000.0}}
+            Dim ws As SpreadsheetGear.IWorksheet = MauCuocTC(v)
+            Dim s As New cCuocTC_588
+            s.InitLoaiHinhVanChuyen(v)
+            s.FillData(v)
+            Nhap(s, v, 11, s.Col_CuLy, 30.0)
+            Assert.Equal(430000.0, Converts.ToDbl(ws.Cells(11, s.Col_TongCuoc).Value, 0), 6)
+        Finally
+            v.Dispose()
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
+    ' The workbook the road rules by TT10 and TT12 (FileCuocTT10, FileCuocTT12) fill, as their template holds it: a
+    ' first sheet for the materials and "CauHinh" with the road types and factors (B1:C2), the vehicles' machine
+    ' shift prices (C7:D7), the machine shift norms of a vehicle by distance band and the goods groups it carries
+    ' (LoaiHinhVC, row 23, from column B) and the goods groups (nhomHang).
+    Private Shared Function MauCuocOto(ByVal v As SpreadsheetGear.Windows.Forms.WorkbookView, ByVal ParamArray LoaiHinhVC() As Object) As SpreadsheetGear.IWorksheet
+        Dim wb As SpreadsheetGear.IWorkbook = v.ActiveWorkbook
+        Dim ch As SpreadsheetGear.IWorksheet = wb.Worksheets.Add()
+        ch.Name = "CauHinh"
+        ch.Cells("B1").Value = "Loại 1" : ch.Cells("C1").Value = "Loại 2" : ch.Cells("B2").Value = 1 : ch.Cells("C2").Value = 1.2
+        ch.Cells("C7").Value = "Ô tô tự đổ 7T" : ch.Cells("D7").Value = 1000000
+        For c As Integer = 0 To LoaiHinhVC.Length - 1
+            ch.Cells(22, c + 1).Value = LoaiHinhVC(c)
+        Next
+        ch.Cells("G26").Value = "Bậc 1" : ch.Cells("G27").Value = "Bậc 2"
+        wb.Names.Add("LoaiHinhVC", "=CauHinh!$B$23:$G$23")
+        wb.Names.Add("nhomHang", "=CauHinh!$G$26:$G$27")
+        wb.Names.Add("PhuongTiens", "=CauHinh!$C$7:$C$7")
+        wb.Names.Add("LoaiDuongs", "=CauHinh!$B$1:$C$1")
+        wb.Names.Add("BocLen", "=CauHinh!$B$2:$C$2")
+        wb.Names.Add("BocXuong", "=CauHinh!$B$2:$C$2")
+        wb.Worksheets(0).Select()
+        Return wb.Worksheets(0)
+    End Function
+
+    ' The road rule filled for the item's material, its lists read from CauHinh, as the sheet is opened.
+    Private Shared Sub MoCuocOto(ByVal s As FileCuocOto, ByVal v As SpreadsheetGear.Windows.Forms.WorkbookView)
+        AppMain.CurentHM.DataCuocTT10 = New List(Of CuocUser) : AppMain.CurentHM.DataCuoc588 = New List(Of CuocUser)
+        s.InitNhomHang(v) : s.InitLoaiDuong(v) : s.InitLoaiHinhVanChuyen(v) : s.InitDonGiaVanChuyen(v)
+        s.FillData(v)
+    End Sub
+
+    Private Shared Sub NhapOto(ByVal s As FileCuocOto, ByVal v As SpreadsheetGear.Windows.Forms.WorkbookView, ByVal Row As Integer, ByVal Col As Integer, ByVal Value As Object)
+        v.ActiveWorksheet.Cells(Row, Col).Value = Value
+        s.RangeChanged(v, New SpreadsheetGear.Windows.Forms.RangeChangedEventArgs(v.ActiveWorksheet.Cells(Row, Col)))
+    End Sub
+
+    ' Road by TT10: cement (t) 25 km by the 7 t tipper on a class 1 road, priced per 10 t: the bands 1, 9 and 15 km
+    ' times the vehicle's norms (0.02, 0.01, 0.005 shift) times its shift price 1,000,000: 185,000 / 10.
+    <Fact>
+    Public Sub CuocOtoTT10_DistanceBandsTimesMachineShiftNormsAndPrice()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+        Try
+            HangMucVoiVatLieu("X1", "Xi măng PC30", "tấn")
+            Dim ws As SpreadsheetGear.IWorksheet = MauCuocOto(v, "Ô tô tự đổ 7T", 0.02, 0.01, 0.005, "Bậc 1, Bậc 2")
+            Dim s As New FileCuocTT10
+            MoCuocOto(s, v)
+            NhapOto(s, v, 5, s.Col_CuLyTraCuoc, 25.0)
+            Assert.Equal(0.005, Converts.ToDbl(ws.Cells(5, s.Col_DinhMucCaMay2).Value, 0), 9)
+            Assert.Equal(1000000.0, Converts.ToDbl(ws.Cells(5, s.Col_DonGiaCaMay).Value, 0), 6)
+            Assert.Equal(18500.0, Converts.ToDbl(ws.Cells(5, s.Col_ThanhTienSauThue).Value, 0), 6)
+        Finally
+            v.Dispose()
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
+    ' Road by TT12: the same cement 75 km on a class 2 road (factor 1.2): four bands, 1, 9, 50 and 15 km, times the
+    ' norms 0.02, 0.01, 0.005 and 0.004 shift at 1,000,000: 420,000 x 1.2 / 10.
+    <Fact>
+    Public Sub CuocOtoTT12_FourDistanceBandsAndRoadFactor()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+        Try
+            HangMucVoiVatLieu("X1", "Xi măng PC30", "tấn")
+            Dim ws As SpreadsheetGear.IWorksheet = MauCuocOto(v, "Ô tô tự đổ 7T", 0.02, 0.01, 0.005, 0.004, "Bậc 1, Bậc 2")
+            Dim s As New FileCuocTT12
+            MoCuocOto(s, v)
+            NhapOto(s, v, 5, s.Col_VC1_LoaiDuong, "Loại 2")
+            NhapOto(s, v, 5, s.Col_CuLyTraCuoc, 75.0)
+            Assert.Equal(1.2, Converts.ToDbl(ws.Cells(5, s.Col_HSPhuongTien).Value, 0), 9)
+            Assert.Equal(15.0, Converts.ToDbl(ws.Cells(5, s.Col_VC1_CuLy3).Value, 0), 9)
+            Assert.Equal(50400.0, Converts.ToDbl(ws.Cells(5, s.Col_ThanhTienSauThue).Value, 0), 6)
+        Finally
+            v.Dispose()
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
+    ' Road by Quang Nam 38/2021 (FileCuocQNam38_2021): its CauHinh lists rates by vehicle, goods group and road class
+    ' up to a distance (A..E: 10 km 5,000, 20 km 4,500, 30 km 4,000 a tonne-km); cement (t) 15 km takes the 20 km rate.
+    <Fact>
+    Public Sub CuocOtoQNam38_RateOfTheDistanceBandTimesDistance()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+        Try
+            HangMucVoiVatLieu("X1", "Xi măng PC30", "tấn")
+            Dim wb As SpreadsheetGear.IWorkbook = v.ActiveWorkbook
+            Dim ch As SpreadsheetGear.IWorksheet = wb.Worksheets.Add()
+            ch.Name = "CauHinh"
+            For r As Integer = 1 To 3
+                ch.Cells(r, 0).Value = "Ô tô tự đổ 7 tấn" : ch.Cells(r, 1).Value = "Bậc 1" : ch.Cells(r, 2).Value = "1"
+                ch.Cells(r, 3).Value = r * 10 : ch.Cells(r, 4).Value = 5500 - r * 500
+            Next
+            ch.Cells("J7").Value = "Bậc 1"
+            wb.Names.Add("NhomHang", "=CauHinh!$J$7:$J$7")
+            wb.Worksheets(0).Select()
+            Dim ws As SpreadsheetGear.IWorksheet = wb.Worksheets(0)
+            Dim s As New FileCuocQNam38_2021
+            MoCuocOto(s, v)
+            NhapOto(s, v, 5, s.Col_CuLyTraCuoc, 15.0)
+            Assert.Equal(4500.0, Converts.ToDbl(ws.Cells(5, s.Col_VC1_DonGiaCuoc).Value, 0), 6)
+            Assert.Equal(67500.0, Converts.ToDbl(ws.Cells(5, s.Col_ThanhTienSauThue).Value, 0), 6)
+        Finally
+            v.Dispose()
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
+    ' Road by 588 (FileCuoc588): cement (t) 12 km by the 5 t tipper: the vehicle's machine shift norm of the 10 to
+    ' 15 km band (LoaiHinhVC, B23:I23) times its shift price 1,000,000 times the distance, per 10 t.
+    <Fact>
+    Public Sub CuocOto588_NormOfTheDistanceBandTimesPriceAndDistance()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+        Try
+            HangMucVoiVatLieu("X1", "Xi măng PC30", "tấn")
+            Dim ws As SpreadsheetGear.IWorksheet = MauCuocOto(v, "Ô tô tự đổ 5T", 0.1, 0.08, 0.06, 0.05, 0.04, 0.03, "Bậc 1, Bậc 2")
+            Dim ch As SpreadsheetGear.IWorksheet = v.ActiveWorkbook.Worksheets("CauHinh")
+            ch.Cells("C7").Value = "Ô tô tự đổ 5T" : ch.Cells("J22").Value = "Bậc 1"
+            Dim s As New FileCuoc588
+            MoCuocOto(s, v)
+            NhapOto(s, v, 5, s.Col_VC1_CuLy, 12.0)
+            Assert.Equal(0.05, Converts.ToDbl(ws.Cells(5, s.Col_DinhMucCaMay).Value, 0), 9)
+            Assert.Equal(60000.0, Converts.ToDbl(ws.Cells(5, s.Col_ThanhTienSauThue).Value, 0), 6)
+        Finally
+            v.Dispose()
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
+End Class
