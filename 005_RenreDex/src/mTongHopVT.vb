@@ -2,7 +2,8 @@
 ' of the item's summary sheets of materials (GridTHVLQT), machines (GridTHMQT) and labour (GridTHNC) from the item's
 ' CTVT (one row for each norm item of each work: LoaiHP, MSVT, name, unit, KL, prices): one row per item kind (MSVT,
 ' name, unit) with its quantity (KLVT = sum of KL), its prices (GiaGoc base, GiaTB announced, HSGiaTB, GiaHT site),
-' each amount = quantity x price and each difference = price - base price, then a total row (MSVT "SUMVT").
+' each amount = quantity x price and each difference = price - base price, then a total row (MSVT "SUMVT"). A kind's
+' row has TLRowIndex -1, as the sheets and the summary tab (uTongHopVT) find kinds.
 ' Works priced directly (VTGroup "TT") are left out, as the price sheets leave them out.
 Imports System.Globalization
 
@@ -72,7 +73,7 @@ Friend Module mTongHopVT
                 SetCell(r, "GiaTBxHS", tb * hs) : SetCell(r, "TTGiaTBxHS", kl * tb * hs)
                 SetCell(r, "CLGiaTBxHS", tb * hs - goc) : SetCell(r, "TTCLGiaTBxHS", kl * (tb * hs - goc))
                 SetCell(r, "TTGiaHT", kl * ht) : SetCell(r, "CLGiaHT", ht - goc) : SetCell(r, "TTCLGiaHT", kl * (ht - goc))
-                SetCell(r, "RowIndex", RowIndex) : SetCell(r, "TLRowIndex", 0)
+                SetCell(r, "RowIndex", RowIndex) : SetCell(r, "TLRowIndex", -1)
                 SetCell(r, "Height", If(ChiHienVTCoCL AndAlso ht = goc, -1, 0))
                 Data.Rows.Add(r) : RowIndex += 1
                 For Each c As String In New List(Of String)(Tong.Keys)

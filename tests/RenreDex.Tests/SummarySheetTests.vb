@@ -72,4 +72,50 @@ Public Class SummarySheetTests
         Assert.Equal(0.0715, m("hsTLTT"), 6)
         Assert.Equal(0.0, m("hsKhongCo", 0), 6)
     End Sub
+
+    ' The item editor's materials summary tab (uTongHopVT, as the main window hosts it) fills the shipped template
+    ' (Data\TongHopVT.xls): the project and item in A2/A3, then each kind of the item's work under its heading: the
+    ' sand from row 7 (10 m3 of concrete x 0.5 = 5 m3 at the site price 130), the worker below the labour heading, the
+    ' mixer below the machines heading.
+    <Fact>
+    Public Sub TongHopVT_TabFillsTheTemplateWithTheItemsMaterialsLabourAndMachines()
+        Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
+        Dim Boxes As New System.Windows.Forms.Timer With {.Interval = 200}
+        Dim Shown As String = ""
+        AddHandler Boxes.Tick, Sub()
+                                   For Each b As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+                                       If b.Modal Then Shown &= Convert.ToString(b.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(b)) : b.Close()
+                                   Next
+                               End Sub
+        ' The template as the program's set-up puts it in its Data folder.
+        Dim Mau As String = ZentaLio.PathData() & "TongHopVT.xls"
+        System.IO.File.Copy(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(GetType(SummarySheetTests).Assembly.Location), "..", "Data", "TongHopVT.xls"), Mau, True)
+        Try
+            RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+            RenreDex.AppMain.HMIndex = 0
+            Dim r As DataRow = RenreDex.AppMain.CurentHM.TLData(0)
+            r("MSCV") = "AF.11111" : r("TenCV") = "Bê tông" : r("DVTinh") = "m3" : r("KL") = "10"
+            r("VTs") = New cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿" &
+                New cHP("", "N01", "", "Nhân công 3/7", "công", 2, 200, 200, 200, "NC", "", "", "").ToStrX & "§¿" &
+                New cHP("", "M01", "", "Máy trộn", "ca", 0.1, 500, 500, 500, "M", "", "", "").ToStrX
+            RenreDex.AppMain.CurentHM.CTVT = Nothing
+            Dim u As RenreDex.uTongHopVT = RenreDex.My.MyProject.Forms.Form1.UMainContents1.UHMEditor1.UTongHopVT1
+            Boxes.Start()
+            Dim ws As SpreadsheetGear.IWorksheet = u.GetWB(0).Worksheets("Tổng hợp VT")
+            Boxes.Stop()
+            Assert.Equal("", Shown)
+            Assert.EndsWith("Hạng mục 1", CStr(ws.Cells("A3").Value))
+            Assert.Equal("A01", CStr(ws.Cells("B7").Value).TrimStart("'"c))
+            Assert.Equal(650.0, Converts.ToDbl(ws.Cells("H7").Value, 0), 6)
+            Assert.Equal("NHÂN CÔNG", CStr(ws.Cells("C9").Value))
+            Assert.Equal("N01", CStr(ws.Cells("B10").Value).TrimStart("'"c))
+            Assert.Equal("MÁY THI CÔNG", CStr(ws.Cells("C12").Value))
+            Assert.Equal("M01", CStr(ws.Cells("B13").Value).TrimStart("'"c))
+        Finally
+            Boxes.Dispose()
+            System.IO.File.Delete(Mau)
+            RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
+            RenreDex.My.MyProject.Forms.Form1 = Nothing
+        End Try
+    End Sub
 End Class
