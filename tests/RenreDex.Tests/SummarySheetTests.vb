@@ -118,4 +118,47 @@ Public Class SummarySheetTests
             RenreDex.My.MyProject.Forms.Form1 = Nothing
         End Try
     End Sub
+
+    ' A new project's cost summaries. The item's (its editor tab, as it loads) takes the shipped default template
+    ' (Data\MauTHKPHM, "Mặc định") and works its lines out from the item's materials: 10 m3 x 0.5 x 100 = 500, with
+    ' 6.5% overheads, 5.5% pre-tax income and 10% VAT, 617.97 after tax. The works' summary exports (WeltaFen
+    ' Write_THKP: its line of 1000 in G5) with the template the new works have.
+    <Fact>
+    Public Sub NewProject_ItemSummaryTakesTheDefaultTemplateAndTheWorksSummaryExports()
+        Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
+        Dim Mau As String = ZentaLio.PathData() & "MauTHKPHM"
+        System.IO.Directory.CreateDirectory(Mau)
+        Mau &= "\Mac dinh.kphm"
+        System.IO.File.Copy(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(GetType(SummarySheetTests).Assembly.Location), "..", "Data", "MauTHKPHM", "Mac dinh.kphm"), Mau, True)
+        Try
+            RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+            RenreDex.AppMain.HMIndex = 0
+            Dim r As DataRow = RenreDex.AppMain.CurentHM.TLData(0)
+            r("MSCV") = "AF.11111" : r("KL") = "10"
+            r("VTs") = New cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿§¿"
+            RenreDex.AppMain.CurentHM.CTVT = Nothing
+            Dim u As RenreDex.uTHKPHM = RenreDex.My.MyProject.Forms.Form1.UMainContents1.UHMEditor1.UTHKPHM1
+            u.uTHKPHM_Load(u, EventArgs.Empty)
+            u.GridTHKPHM1.RefreshMe()
+            Dim g As DataRow = u.GridTHKPHM1.Data.Select("KyHieu='Gxd'")(0)
+            Assert.Equal(617.97, Converts.ToDbl(New MiraLio.WelroVan.Range(0, 0, CStr(g("ThanhTien"))).Value, 0), 2)
+
+            Dim kp As New DataTable
+            For Each c As String In "State,STT,KMCP,KyHieu,DienGiaiCongThuc,TyLe,ThanhTien,ThueVAT,ThanhTienSauThue,Nhom,Height,RowIndex,MoreInfo".Split(","c)
+                kp.Columns.Add(c, GetType(String))
+            Next
+            For i As Integer = 0 To 4
+                kp.Rows.Add("", "", "", "", "", "", If(i = 4, "1000", ""), "", "", "", "", CStr(i), "")
+            Next
+            Dim v As New SpreadsheetGear.Windows.Forms.WorkbookView
+            v.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbookSet(ZentaLio.GetCultureInfos).Workbooks.Add()
+            v.ActiveWorkbook.Worksheets.Add().Name = "THKP"
+            RenreDex.WeltaFen.mExport_THKP.Write_THKP(FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(kp), "mHangMuc2Str"), "", v)
+            Assert.Equal(1000.0, Converts.ToDbl(v.ActiveWorkbook.Worksheets("THKP").Cells("G5").Value, 0), 6)
+        Finally
+            System.IO.File.Delete(Mau)
+            RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
+            RenreDex.My.MyProject.Forms.Form1 = Nothing
+        End Try
+    End Sub
 End Class

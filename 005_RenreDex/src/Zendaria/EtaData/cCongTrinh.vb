@@ -92,12 +92,14 @@ Namespace Zendaria.EtaData
             End Get
         End Property
 
+        ''' <summary>The works with their cost summary template (MauTHKP, of no file: Path ""), which the estimate export reads.</summary>
         Friend Sub New()
             MyBase.New()
+            MauTHKP = New cMauTHKP With {.Path = ""}
         End Sub
 
         Friend Sub New(ByVal Str As String)
-            MyBase.New()
+            Me.New()
             FromStr(Str)
         End Sub
 
