@@ -14,8 +14,8 @@ Public Class Form1Tests
   ' With no key the free edition locks the item and shows its notice in a modal box: the tests start behind it,
   ' and CloseBoxes answers any modal box (as a user's OK) so that none can hang the run.
   Private Shared Function Started() As Form1
-    If Main IsNot Nothing Then AppMain.StartUpOK = True : Return Main
     CloseBoxes.Start()
+    If Main IsNot Nothing Then AppMain.StartUpOK = True : Return Main
     AppMain.StartUpOK = False
     Main = RenreDex.My.MyProject.Forms.Form1
     Main.Show()
@@ -34,8 +34,15 @@ Public Class Form1Tests
     Next
   End Sub
 
-  ' The other classes build their sheets as the program does before its start (StartUpOK False).
+  ' A test first lets the window show the boxes it still has to (the free edition's notice comes 500 ms after the
+  ' item is selected), then stops answering, so the other classes' boxes stay theirs; they build their sheets as the
+  ' program does before its start (StartUpOK False).
   Public Sub Dispose() Implements IDisposable.Dispose
+    Dim t As Date = Now.AddSeconds(10)
+    Do While (Main.Timer_MsgBox.Enabled OrElse Application.OpenForms.Cast(Of Form).Any(Function(b) b.Modal)) AndAlso Now < t
+      Application.DoEvents()
+    Loop
+    CloseBoxes.Stop()
     AppMain.StartUpOK = False
   End Sub
 
