@@ -73,6 +73,7 @@ Partial Public Class GridGiaMQT
         ' The visibility checkboxes do nothing until start-up has finished, so their Checked
         ' values can be set first without redrawing.
         If StartUpOK = False Then Exit Sub
+        If Not MeLoadOK Then Exit Sub
         Try
             ' A width of 0 hides the column. Every visibility change has to be passed to
             ' SetColumns before Draw, or the new widths are not shown.
@@ -86,6 +87,7 @@ Partial Public Class GridGiaMQT
 
     Private Sub chk_HienGiaGoc_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chk_HienGiaGoc.CheckedChanged
         If StartUpOK = False Then Exit Sub
+        If Not MeLoadOK Then Exit Sub
         Try
             ColWidths(ColIndex_GiaGoc) = IIf(chk_HienGiaGoc.Checked, 90, 0)
             SheetView.SetColumns(ColWidths, RowHeaderWidth, Me.StartColumn)
@@ -97,6 +99,7 @@ Partial Public Class GridGiaMQT
 
     Private Sub chk_HienGiaTB_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chk_HienGiaTB.CheckedChanged
         If StartUpOK = False Then Exit Sub
+        If Not MeLoadOK Then Exit Sub
         Try
             ColWidths(ColIndex_GiaTB) = IIf(chk_HienGiaTB.Checked, 90, 0)
             SheetView.SetColumns(ColWidths, RowHeaderWidth, Me.StartColumn)
@@ -128,6 +131,7 @@ Partial Public Class GridGiaMQT
 
     Private Sub chk_HienGiaHT_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chk_HienGiaHT.CheckedChanged
         If StartUpOK = False Then Exit Sub
+        If Not MeLoadOK Then Exit Sub
         Try
             ColWidths(ColIndex_GiaHT) = IIf(chk_HienGiaHT.Checked, 90, 0)
             SheetView.SetColumns(ColWidths, RowHeaderWidth, Me.StartColumn)

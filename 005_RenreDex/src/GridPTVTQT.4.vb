@@ -278,6 +278,7 @@ Partial Public Class GridPTVTQT
     Private Sub chkKLs_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chk_HienKLDM.CheckedChanged _
            , chk_HienKLTC.CheckedChanged, chk_HienKLHS.CheckedChanged, chk_HienKLVT.CheckedChanged
         If Not StartUpOK Then Return
+        If Not MeLoadOK Then Return
         GetColWidthsFromChks()
         SheetView.SetColumns(ColWidths, RowHeaderWidth, StartColumn)
         InitHeaderRanges()
@@ -310,6 +311,7 @@ Partial Public Class GridPTVTQT
         , chk_HienGTB_TT.CheckedChanged, chk_HienGTB_GiaTB.CheckedChanged, chk_HienGG_TT.CheckedChanged _
         , chk_HienGG_GiaGoc.CheckedChanged
         If Not StartUpOK Then Return
+        If Not MeLoadOK Then Return
         GetColWidthsFromChks()
         SheetView.SetColumns(ColWidths, RowHeaderWidth, StartColumn)
         InitHeaderRanges()
@@ -494,6 +496,7 @@ Partial Public Class GridPTVTQT
 
     Private Sub chk_HienVL_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chk_HienVL.CheckedChanged
         If StartUpOK = False Then Exit Sub
+        If Not MeLoadOK Then Exit Sub
         Try
             ' These flags change no column widths, so a redraw is enough.
             HienVL = chk_HienVL.Checked
@@ -505,6 +508,7 @@ Partial Public Class GridPTVTQT
 
     Private Sub chk_HienNC_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chk_HienNC.CheckedChanged
         If StartUpOK = False Then Exit Sub
+        If Not MeLoadOK Then Exit Sub
         Try
             HienNC = chk_HienNC.Checked
             Draw()
@@ -515,6 +519,7 @@ Partial Public Class GridPTVTQT
 
     Private Sub chk_HienMay_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chk_HienMay.CheckedChanged
         If StartUpOK = False Then Exit Sub
+        If Not MeLoadOK Then Exit Sub
         Try
             HienMay = chk_HienMay.Checked
             Draw()
@@ -530,6 +535,7 @@ Partial Public Class GridPTVTQT
 
     Private Sub chk_HienTenNhomVT_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chk_HienTenNhomVT.CheckedChanged
         If StartUpOK = False Then Exit Sub
+        If Not MeLoadOK Then Exit Sub
         Try
             HienTenNhomVatTu = chk_HienTenNhomVT.Checked
             Draw()

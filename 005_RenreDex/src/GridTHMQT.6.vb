@@ -129,6 +129,7 @@ Partial Public Class GridTHMQT
         ' The sub-panel follows the group checkbox even during start-up or preset loading, so its
         ' enabled state always matches the checkbox.
         pn_KL_Chks.Enabled = chk_HienKL.Checked
+        If Not MeLoadOK Then Exit Sub
         If AppMain.StartUpOK = True Then
             ' A manual column change means no preset is in use any more.
             TenMnuBangDangXem = ""
@@ -142,6 +143,7 @@ Partial Public Class GridTHMQT
     ''' These four checkboxes are also listed in the Handles clause of chks_CheckedChanged.
     ''' </summary>
     Private Sub chkKLs_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chk_HienKLTC.CheckedChanged, chk_HienKLDM.CheckedChanged, chk_HienKLHS.CheckedChanged, chk_HienKLVT.CheckedChanged
+        If Not MeLoadOK Then Exit Sub
         If AppMain.StartUpOK = True Then
             TenMnuBangDangXem = ""
             GetColWidthsFromChks()
@@ -152,6 +154,7 @@ Partial Public Class GridTHMQT
     End Sub
     Private Sub chk_HienGG_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chk_HienGG.CheckedChanged
         pn_GG_Chks.Enabled = chk_HienGG.Checked
+        If Not MeLoadOK Then Exit Sub
         If AppMain.StartUpOK = True Then
             TenMnuBangDangXem = ""
             GetColWidthsFromChks()
@@ -192,6 +195,7 @@ Partial Public Class GridTHMQT
     End Sub
     Private Sub chk_HienGHT_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chk_HienGHT.CheckedChanged
         pn_GHT_Chks.Enabled = chk_HienGHT.Checked
+        If Not MeLoadOK Then Exit Sub
         If AppMain.StartUpOK = True Then
             TenMnuBangDangXem = ""
             GetColWidthsFromChks()
@@ -202,6 +206,7 @@ Partial Public Class GridTHMQT
     End Sub
     Private Sub chk_HienCLGHT_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chk_HienCLGHT.CheckedChanged
         pn_CLGHT_Chks.Enabled = chk_HienCLGHT.Checked
+        If Not MeLoadOK Then Exit Sub
         If AppMain.StartUpOK = True Then
             TenMnuBangDangXem = ""
             GetColWidthsFromChks()
@@ -211,6 +216,7 @@ Partial Public Class GridTHMQT
         End If
     End Sub
     Private Sub chks_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chk_HienCLGHT_TT.CheckedChanged, chk_HienGHT_GiaHT.CheckedChanged, chk_HienCLGTB_CL.CheckedChanged, chk_HienCLGTB_TT.CheckedChanged, chk_HienCLGHT_CL.CheckedChanged, chk_HienGHT_TT.CheckedChanged, chk_HienGTB_GiaTB.CheckedChanged, chk_HienGG_GiaGoc.CheckedChanged, chk_HienGG_TT.CheckedChanged, chk_HienGTB_TT.CheckedChanged, chk_HienKLTC.CheckedChanged, chk_HienKLDM.CheckedChanged, chk_HienKLHS.CheckedChanged, chk_HienKLVT.CheckedChanged, chk_HienBuGia_BG.CheckedChanged, chk_HienBuGia_TT.CheckedChanged
+        If Not MeLoadOK Then Exit Sub
         If AppMain.StartUpOK = True Then
             TenMnuBangDangXem = ""
             GetColWidthsFromChks()
@@ -253,6 +259,7 @@ Partial Public Class GridTHMQT
         Try
             HienMSCV = chk_HienMSCV.Checked
             TenMnuBangDangXem = ""
+            If Not MeLoadOK Then Exit Sub
             Draw()
         Catch ex As Exception
             BrameNix.mEEr.Report(ex, "GridTHM.chk_HienMSCV_CheckedChanged", "", Nothing)
@@ -271,6 +278,7 @@ Partial Public Class GridTHMQT
         Try
             HienDVCV = chk_HienDVCV.Checked
             TenMnuBangDangXem = ""
+            If Not MeLoadOK Then Exit Sub
             Draw()
         Catch ex As Exception
             BrameNix.mEEr.Report(ex, "GridTHM.chk_HienDVCV_CheckedChanged", "", Nothing)
