@@ -7,6 +7,8 @@ Public Class uDuThau
     Inherits UserControl
 
     Friend WithEvents GridChietTinh1 As GridChietTinh
+    ''' <summary>Its sheet is built with it (Form1's export reads this late-bound, as it does the other pages').</summary>
+    Public MeLoadOK As Boolean = True
 
     Public Sub New()
         GridChietTinh1 = New GridChietTinh With {.Dock = DockStyle.Fill}

@@ -1,7 +1,8 @@
 ' Written for the build (the first commit has no uHMEditor): the editor of one item of the project (AppMain.MyHMEditor),
 ' in its plainest working form, from what Form1 and the sheets call on it. TabControl_Content holds the item's
 ' screens: 0 quantities (UTienLuong1), 1 materials (UVatLieu1 As uVatLieuQT), 2 labour (UNhanCong1 As uNhanCongQT), 3 machines (UMay1 As uMayQT),
-' 4 bid unit prices (UDuThau1), 5 item cost summary (UTHKPHM1), 6 materials summary (UTongHopVT1).
+' 4 bid unit prices (UDuThau1), 5 item cost summary (UTHKPHM1), 6 materials summary (UTongHopVT1). Callers reach the
+' screens late-bound (MyHMEditor is an Object), which finds public members only: those screens are Public.
 Imports System.Windows.Forms
 
 Public Class uHMEditor
@@ -9,11 +10,11 @@ Public Class uHMEditor
 
     Friend WithEvents TabControl_Content As TabControl
     Friend WithEvents UTienLuong1 As uTienLuong
-    Friend WithEvents UVatLieu1 As uVatLieuQT
-    Friend WithEvents UNhanCong1 As uNhanCongQT
-    Friend WithEvents UMay1 As uMayQT
-    Friend WithEvents UDuThau1 As uDuThau
-    Friend WithEvents UTHKPHM1 As uTHKPHM
+    Public WithEvents UVatLieu1 As uVatLieuQT
+    Public WithEvents UNhanCong1 As uNhanCongQT
+    Public WithEvents UMay1 As uMayQT
+    Public WithEvents UDuThau1 As uDuThau
+    Public WithEvents UTHKPHM1 As uTHKPHM
     Friend WithEvents UTongHopVT1 As uTongHopVT
 
     Private _HM As Zendaria.EtaData.cHangMuc

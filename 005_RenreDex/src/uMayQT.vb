@@ -19,7 +19,7 @@ Public Class uMayQT
 
     ''' <summary>True when the machine price sheet must be filled again from the item before it is shown.</summary>
     Friend CanTaoLai_GridGiaM As Boolean = True
-    Friend MeLoadOK As Boolean
+    Public MeLoadOK As Boolean
 
     Public Sub New()
         GridGiaM1 = New GridGiaMQT With {.Dock = DockStyle.Fill, .MyParent = Me}

@@ -9,7 +9,7 @@ Public Class uNhanCongQT
 
     Friend WithEvents Tab_Main As New TabControl With {.Dock = DockStyle.Fill, .Alignment = TabAlignment.Bottom}
     Friend WithEvents GridGiaNC1 As GridGiaNCQT
-    Friend WithEvents GridTHNC1 As GridTHNC
+    Public WithEvents GridTHNC1 As GridTHNC
     Friend WithEvents GridTinhGiaNC1 As GridTinhGiaNCQT
     Friend WithEvents GridTinhGiaNC2 As Telraren.TinhGiaNC.GridTinhGiaNC
     Friend Tab_GiaNC As New TabPage("Giá nhân công") With {.Name = "Tab_GiaNC"}
@@ -18,7 +18,7 @@ Public Class uNhanCongQT
 
     ''' <summary>True when the labour price sheet must be filled again from the item before it is shown.</summary>
     Friend CanTaoLai_GridGiaNC As Boolean = True
-    Friend MeLoadOK As Boolean
+    Public MeLoadOK As Boolean
 
     Public Sub New()
         GridGiaNC1 = New GridGiaNCQT With {.Dock = DockStyle.Fill, .MyParent = Me}

@@ -10,7 +10,7 @@ Public Class uTHKPHM
     Friend WithEvents TS_DSMau As New ToolStrip
     Friend WithEvents cb_DSBangCuoc As New ToolStripComboBox
     Friend UFormatting1 As New ToolStrip
-    Friend MeLoadOK As Boolean = False
+    Public MeLoadOK As Boolean = False
     ''' <summary>Set while the grid selects the current template's name again, so that no file is reopened.</summary>
     Friend Lock_cb_DSMau_SelectedIndexChanged As Boolean = False
 

@@ -15,7 +15,7 @@ Public Class uVatLieuQT
     Friend es_CuocTC As New SoltaVex With {.Dock = DockStyle.Fill}
     ''' <summary>The item's road freight sheet by decision 588 (read by the exports only, not shown).</summary>
     Friend UcCuocOtoNew_5881 As New ucCuocOtoNew
-    Friend MeLoadOK As Boolean
+    Public MeLoadOK As Boolean
 
     ''' <summary>Freight totals by material code, and the column letter of each freight sheet's total: empty until a
     ''' freight sheet hands them on.</summary>
