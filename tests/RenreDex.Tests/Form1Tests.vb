@@ -12,7 +12,7 @@ Public Class Form1Tests
   ' Shows the main window once (the program's own instance, which the menus' code reaches as Form1; the program
   ' runs one per process) and lets its start-up timer open the new project, as the program's start does.
   ' With no key the free edition locks the item and shows its notice in a modal box: the tests start behind it,
-  ' and CloseBoxes answers any modal box (as a user's OK) so that none can hang the run.
+  ' and CloseBoxes answers any message box (as a user's OK) so that none can hang the run.
   Private Shared Function Started() As Form1
     CloseBoxes.Start()
     If Main IsNot Nothing Then AppMain.StartUpOK = True : Return Main
@@ -30,7 +30,7 @@ Public Class Form1Tests
 
   Private Shared Sub CloseBoxes_Tick(sender As Object, e As EventArgs) Handles CloseBoxes.Tick
     For Each b As Form In Application.OpenForms.Cast(Of Form).ToList()
-      If b.Modal Then b.Close()
+      If b.GetType.Name = "MessageBoxForm" Then b.Close()
     Next
   End Sub
 
@@ -108,6 +108,35 @@ Public Class Form1Tests
     ToolBar.mToolBar.ResetUndoRedoEnable()
     f.mnu_Undo.PerformClick()
     Assert.Equal(n + 3, Rows().Rows.Count)
+  End Sub
+
+  <Fact>
+  Public Sub ExportToExcelWritesTheProjectAndItsItemIntoTheWorkbookNamed()
+    Dim f = Started()
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "form1_" & Now.Ticks & ".xls")
+    ' The shipped template, where the program's install puts it (its Data folder).
+    Dim tpl As String = BrameNix.ZentaLio.PathData() & "Export.xls"
+    IO.File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Form1Tests).Assembly.Location), "..", "Data", "Export.xls"), tpl, True)
+    AppMain.MyCT.TenCT = "Nhà B" : AppMain.CurentHM.TenHM = "Móng"
+    ' The user names the file in the save box and keeps every sheet the settings box offers.
+    Dim answer As New Timer With {.Interval = 100}
+    AddHandler answer.Tick,
+      Sub()
+        For Each b As Form In Application.OpenForms.Cast(Of Form).ToList()
+          If b.GetType.Name = "DialogForm" Then b.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+          If b.GetType.Name = "DialogForm" OrElse TypeOf b Is ExportExcel_QT.frmExportSettings Then b.AcceptButton.PerformClick()
+        Next
+      End Sub
+    answer.Start()
+    Try
+      f.mnu_Export2Excel.PerformClick()
+    Finally
+      answer.Stop()
+      IO.File.Delete(tpl)
+    End Try
+    Dim wb = SpreadsheetGear.Factory.GetWorkbook(file)
+    Assert.Equal("Nhà B", CStr(wb.Worksheets("Thông tin").Cells("E5").Value))
+    Assert.Equal("HẠNG MỤC: Móng", CStr(wb.Worksheets("Tiên lượng").Cells("D6").Value))
   End Sub
 
 End Class
