@@ -253,7 +253,7 @@ Partial Public Class Form1
     ''' Imports an Excel file into the current item's quantity sheet. Nothing is recalculated or
     ''' redrawn unless the import reports success.
     ''' </summary>
-    Private Sub mnu_OpenExcelToCurTienLuong_Click(sender As Object, e As EventArgs) Handles mnu_OpenExcelToCurTienLuong.Click
+    Private Sub mnu_OpenExcelToCurTienLuong_Click(sender As Object, e As EventArgs) Handles mnu_OpenExcelToCurTienLuong.Click, mnu_LienKet.Click
         Try
             With UMainContents1.UHMEditor1.UTienLuong1.GridTL1
                 If ImportData.ImportExcelToHM("", .TLData.Data) Then
