@@ -131,7 +131,7 @@ Public Class Form1Tests
     Try
       f.mnu_Export2Excel.PerformClick()
     Finally
-      answer.Stop()
+      answer.Dispose()
       IO.File.Delete(tpl)
     End Try
     Dim wb = SpreadsheetGear.Factory.GetWorkbook(file)
