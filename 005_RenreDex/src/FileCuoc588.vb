@@ -402,7 +402,6 @@ Public Class FileCuoc588
         WSheet.Cells(RowIndex, Col_ThanhTienSauThue).Formula = "=" & mMath.ABCHex(Col_ThanhTienDieuChinhCoThue) & RowIndex + 1 & "/" _
             & mMath.ABCHex(Col_QuyDoi) & (RowIndex + 1)
         cSearch = CurVT & ConstDefinition.sp_iDataRow & CurVTName & ConstDefinition.sp_iDataRow & CurDVTinh
-        ' DataCuoc588 must not be Nothing here, because Find is called on it directly.
         Dim CurCuoc As CuocUser = AppMain.CurentHM.DataCuoc588.Find(Function(x) x.CurrentKey.Contains(cSearch))
         If CurCuoc Is Nothing Then
         Else

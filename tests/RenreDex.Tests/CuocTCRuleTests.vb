@@ -363,9 +363,8 @@ Public Class CuocTCRuleTests
         Return wb.Worksheets(0)
     End Function
 
-    ' The road rule filled for the item's material, its lists read from CauHinh, as the sheet is opened.
+    ' The road rule filled for a new item's material, its lists read from CauHinh, as the sheet is opened.
     Private Shared Sub MoCuocOto(ByVal s As FileCuocOto, ByVal v As SpreadsheetGear.Windows.Forms.WorkbookView)
-        AppMain.CurentHM.DataCuocTT10 = New List(Of CuocUser) : AppMain.CurentHM.DataCuoc588 = New List(Of CuocUser)
         s.InitNhomHang(v) : s.InitLoaiDuong(v) : s.InitLoaiHinhVanChuyen(v) : s.InitDonGiaVanChuyen(v)
         s.FillData(v)
     End Sub

@@ -15,14 +15,14 @@ Namespace Zendaria.EtaData
         Inherits cGiaiDoan
 
         ' Transport costs by TT10 (road lists, cell values of the sheet, hidden columns, prices of the sheet cells).
-        Friend DataCuocTT10 As List(Of CuocUser)
+        Friend DataCuocTT10 As New List(Of CuocUser)
         Friend VL_CuocTCTT10 As New Hashtable
         Friend HiddenColTT10 As New List(Of String)
         Friend GiaNhienLieuLaiXeTT10 As New Hashtable
         Friend GiaNhanCongLaiXeTT10 As New Hashtable
         Friend DonGiaVanChuyenTT10 As New Hashtable
         ' Transport costs by 588 (road lists, sea and manual transport cells, prices of the sheet cells).
-        Friend DataCuoc588 As List(Of CuocUser)
+        Friend DataCuoc588 As New List(Of CuocUser)
         Friend VL_CuocTC588 As New Hashtable
         Friend VL_CuocBien588 As New Hashtable
         Friend DonGiaVanChuyen588 As New Hashtable
