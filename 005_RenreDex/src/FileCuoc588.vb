@@ -899,12 +899,11 @@ Public Class FileCuoc588
         If LoaiHinhVanChuyens Is Nothing Or LoaiHinhVanChuyens.Count = 0 Then ' khoi dong chuong trinh chi doc 1 lan nay
             Dim WSheet As SpreadsheetGear.IWorksheet = WBV.ActiveWorkbook.Worksheets("CauHinh")
             Dim RX As SpreadsheetGear.IRange = WBV.ActiveWorkbook.Names("LoaiHinhVC").RefersToRange
-            ' RX.Row is zero-based but is used here as an A1 row number, so the scan runs from the
-            ' row just above LoaiHinhVC to its last row.
+            ' RX.Row is zero-based, so A1 rows RX.Row + 1 to RX.Row + RowCount are the rows of LoaiHinhVC.
             Dim Begin_Row As Integer = RX.Row
             Dim Sheet_RowCount As Integer = RX.RowCount
             Dim End_Row As Integer = Begin_Row + Sheet_RowCount
-            For i As Integer = Begin_Row To End_Row
+            For i As Integer = Begin_Row + 1 To End_Row
                 If WSheet.Cells(CStr("B" & i)).Value IsNot Nothing Then
                     Dim cur As New LoaiHinhVanChuyen
                     cur.TenLoaiHinh = WSheet.Cells(CStr("B" & i)).Value 'loại hình vận chuyển

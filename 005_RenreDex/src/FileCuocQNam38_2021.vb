@@ -685,7 +685,7 @@ Partial Public Class FileCuocQNam38_2021
             IWS = WBV.ActiveWorkbook.Worksheets("CauHinh")
             Dim r = WBV.ActiveWorkbook.Names("NhomHang").RefersToRange
 
-            For i As Integer = r.Row To (r.Row + r.RowCount)
+            For i As Integer = r.Row + 1 To (r.Row + r.RowCount)
                 If IWS.Cells(String.Format("{0}{1}", "J", i)).Value IsNot Nothing Then
                     NhomHang.Add(CStr(IWS.Cells(String.Format("{0}{1}", "J", i)).Value))
                 End If

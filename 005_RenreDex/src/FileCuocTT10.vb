@@ -947,7 +947,7 @@ Public Class FileCuocTT10
                 Dim topIndex As Integer = nhomHangsRange.Row
                 Dim RowCount As Integer = nhomHangsRange.RowCount
                 Dim bottomIndex As Integer = topIndex + RowCount
-                For RowIndex As Integer = topIndex To bottomIndex
+                For RowIndex As Integer = topIndex + 1 To bottomIndex
                     If (wsheet.Cells(String.Format("{0}{1}", "G", RowIndex)).Value IsNot Nothing) Then
                         NhomHang.Add(wsheet.Cells(String.Format("{0}{1}", "G", RowIndex)).Value)
                     End If
@@ -1187,7 +1187,7 @@ Public Class FileCuocTT10
                 Dim topIndex = nhomHangsRange.Row
                 Dim RowCount As Integer = nhomHangsRange.RowCount
                 Dim bottomIndex As Integer = topIndex + RowCount
-                For RowIndex As Integer = topIndex To bottomIndex
+                For RowIndex As Integer = topIndex + 1 To bottomIndex
                     If (wsheet.Cells(String.Format("{0}{1}", "B", RowIndex)).Value IsNot Nothing) Then
                         Dim lh As New LoaiHinhVanChuyen
                         lh.TenLoaiHinh = wsheet.Cells(String.Format("{0}{1}", "B", RowIndex)).Value

@@ -1073,9 +1073,8 @@ Public Class FileCuocTT12
             Dim RowStart As Integer = range.Row
             Dim RowCount As Integer = range.RowCount
             Dim RowEnd As Integer = RowStart + RowCount
-            ' RowEnd is RowStart + RowCount and the loop is inclusive, so the row just below the
-            ' named range is read as well.
-            For RowIndex As Integer = RowStart To RowEnd
+            ' RowStart is zero-based, so A1 rows RowStart + 1 to RowEnd are the rows of the named range.
+            For RowIndex As Integer = RowStart + 1 To RowEnd
                 If CauHinhWS.Cells(String.Format("{0}{1}", "G", RowIndex)).Value Is Nothing = False Then
                     NhomHang.Add(CauHinhWS.Cells(String.Format("{0}{1}", "G", RowIndex)).Value)
                 End If
@@ -1335,7 +1334,7 @@ Public Class FileCuocTT12
             Dim RowStart As Integer = range.Row
             Dim RowCount As Integer = range.RowCount
             Dim RowEnd As Integer = RowStart + RowCount
-            For RowIndex As Integer = RowStart To RowEnd
+            For RowIndex As Integer = RowStart + 1 To RowEnd
                 If CauHinhWS.Cells(String.Format("B{0}", RowIndex)).Value Is Nothing = False Then
                     Dim LoaiHinhDauThu As New LoaiHinhVanChuyen
                     LoaiHinhDauThu.TenLoaiHinh = CauHinhWS.Cells(String.Format("B{0}", RowIndex)).Value

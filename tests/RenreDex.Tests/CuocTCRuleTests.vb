@@ -342,13 +342,14 @@ Public Class CuocTCRuleTests
     ' The workbook the road rules by TT10 and TT12 (FileCuocTT10, FileCuocTT12) fill, as their template holds it: a
     ' first sheet for the materials and "CauHinh" with the road types and factors (B1:C2), the vehicles' machine
     ' shift prices (C7:D7), the machine shift norms of a vehicle by distance band and the goods groups it carries
-    ' (LoaiHinhVC, row 23, from column B) and the goods groups (nhomHang).
+    ' (LoaiHinhVC, row 23 under its titles, from column B) and the goods groups (nhomHang).
     Private Shared Function MauCuocOto(ByVal v As SpreadsheetGear.Windows.Forms.WorkbookView, ByVal ParamArray LoaiHinhVC() As Object) As SpreadsheetGear.IWorksheet
         Dim wb As SpreadsheetGear.IWorkbook = v.ActiveWorkbook
         Dim ch As SpreadsheetGear.IWorksheet = wb.Worksheets.Add()
         ch.Name = "CauHinh"
         ch.Cells("B1").Value = "Loại 1" : ch.Cells("C1").Value = "Loại 2" : ch.Cells("B2").Value = 1 : ch.Cells("C2").Value = 1.2
         ch.Cells("C7").Value = "Ô tô tự đổ 7T" : ch.Cells("D7").Value = 1000000
+        ch.Cells("B22").Value = "Phương tiện" : ch.Cells("C22").Value = "<= 1 km"
         For c As Integer = 0 To LoaiHinhVC.Length - 1
             ch.Cells(22, c + 1).Value = LoaiHinhVC(c)
         Next
