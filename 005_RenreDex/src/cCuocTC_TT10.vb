@@ -381,6 +381,9 @@ Public Class cCuocTC_TT10
                 Next
             End If
         End If
+        ' The slope and terrain factors (J, L) of the row's slope and terrain, as RangeChanged sets them.
+        Worksheet.Cells(RowIndex, Col_DoDocHeSo).Value = DoDoc(Converts.ToStr(Worksheet.Cells(RowIndex, Col_DoDoc).Value, "").Trim)
+        Worksheet.Cells(RowIndex, Col_DiaHinhHeSo).Value = DiaHinh(Converts.ToStr(Worksheet.Cells(RowIndex, Col_DiaHinh).Value, "").Trim)
 
         RowIndex += 1
         Worksheet = Nothing

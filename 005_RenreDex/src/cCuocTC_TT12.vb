@@ -87,7 +87,7 @@ Public Class cCuocTC_TT12
             ' kiểm tra nếu đang lặp
             If CType(e, CellEndEditEventArgs).RangeSelection.Worksheet.Cells(CType(e, CellEndEditEventArgs).RangeSelection.Row, Col_MSVT).Value Is Nothing Then
 
-                Dim ColY As Object
+                Dim ColY As Object = Col_CuLy
                 Dim DongDau As Integer = 10
 
                 Dim StartFormullaMul1 = String.Format("{0}{1}", mMath.ABCHex(ColY), (CType(e, CellEndEditEventArgs).RangeSelection.Row + 1))
@@ -414,6 +414,9 @@ Public Class cCuocTC_TT12
                 Next
             End If
         End If
+        ' The slope and terrain factors (J, L) of the row's slope and terrain, as RangeChanged sets them.
+        WS.Cells(RowIndex, Col_DoDocHeSo).Value = DoDoc(Converts.ToStr(WS.Cells(RowIndex, Col_DoDoc).Value, "").Trim)
+        WS.Cells(RowIndex, Col_DiaHinhHeSo).Value = DiaHinh(Converts.ToStr(WS.Cells(RowIndex, Col_DiaHinh).Value, "").Trim)
         RowIndex += 1
         WS = Nothing
     End Sub

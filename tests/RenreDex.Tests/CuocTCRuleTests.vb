@@ -262,7 +262,7 @@ Public Class CuocTCRuleTests
         s.RangeChanged(v, New SpreadsheetGear.Windows.Forms.RangeChangedEventArgs(v.ActiveWorksheet.Cells(Row, Col)))
     End Sub
 
-    ' TT10: sand carried 30 m on a slope over 7° (1.2), flat terrain: wage x (loading 2 + 1 + first 10 m 0.5 with the
+    ' TT10: sand carried 30 m on a slope over 7° (1.2), flat terrain (as filled): wage x (loading 2 + 1 + first 10 m 0.5 with the
     ' slope's excess 0.1 + two further 10 m at 0.4 with the same excess) = 4.56 x 100,000 per m3; the line is kept.
     <Fact>
     Public Sub CuocTCTT10_NormsOfTheGoodsTypeTimesSlopeAndTerrain()
@@ -278,7 +278,6 @@ Public Class CuocTCRuleTests
             Assert.Equal("Cát", Converts.ToStr(ws.Cells(11, s.Col_NhomHang).Value, ""))
             Assert.Equal(0.5, Converts.ToDbl(ws.Cells(11, s.Col_Dm_10m_dau).Value, 0), 9)
             Nhap(s, v, 11, s.Col_DoDoc, ">7°")
-            Nhap(s, v, 11, s.Col_DiaHinh, "không")
             Nhap(s, v, 11, s.Col_CuLy, 30.0)
             Assert.Equal(456000.0, Converts.ToDbl(ws.Cells(11, s.Col_TongCuoc).Value, 0), 6)
             s.GetCurData(v)
@@ -292,7 +291,8 @@ Public Class CuocTCRuleTests
     End Sub
 
     ' TT12: cement in kg (the per-tonne norms over 1,000), its line kept from before (8 m, marsh 1.5, wage 100,000)
-    ' filled back; within the first 10 m: wage x (1.5 + 1 + 0.6 + 0.6 x 0.5) / 1,000.
+    ' filled back with its factors; within the first 10 m: wage x (1.5 + 1 + 0.6 + 0.6 x 0.5) / 1,000. A leg of 4 m typed
+    ' in the row below adds to the line's distance.
     <Fact>
     Public Sub CuocTCTT12_KeptLineFilledBackAndPricedPerKg()
         Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
@@ -308,10 +308,12 @@ Public Class CuocTCRuleTests
             s.FillData(v)
             Assert.Equal(1000.0, Converts.ToDbl(ws.Cells(11, s.Col_HeSoQuyDoiDV).Value, 0), 9)
             Assert.Equal(8.0, Converts.ToDbl(ws.Cells(11, s.Col_CuLy).Value, 0), 9)
-            Nhap(s, v, 11, s.Col_DoDoc, Converts.ToStr(ws.Cells(11, s.Col_DoDoc).Value, ""))
-            Nhap(s, v, 11, s.Col_DiaHinh, Converts.ToStr(ws.Cells(11, s.Col_DiaHinh).Value, ""))
             Nhap(s, v, 11, s.Col_CuLy, ws.Cells(11, s.Col_CuLy).Value)
             Assert.Equal(340.0, Converts.ToDbl(ws.Cells(11, s.Col_TongCuoc).Value, 0), 6)
+            ws.Cells(11, s.Col_CuLy).Formula = "=8"
+            s.CellEndEdit(v, New SpreadsheetGear.Windows.Forms.CellEndEditEventArgs(ws.Cells(12, s.Col_CuLy), "4"))
+            ws.Cells(12, s.Col_CuLy).Value = 4.0
+            Assert.Equal(12.0, Converts.ToDbl(ws.Cells(11, s.Col_CuLy).Value, 0), 9)
         Finally
             v.Dispose()
             AppMain.DA = DA : AppMain.HMIndex = HMIndex
