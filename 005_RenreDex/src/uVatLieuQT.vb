@@ -10,7 +10,7 @@ Public Class uVatLieuQT
     Friend WithEvents Tab_Main As New TabControl With {.Dock = DockStyle.Fill, .Alignment = TabAlignment.Bottom}
     Friend WithEvents GridGiaVL1 As GridGiaVLQT
     Friend WithEvents GridTHVL1 As GridTHVLQT
-    Friend es_CuocOto As New SoltaVex With {.Dock = DockStyle.Fill}
+    Friend WithEvents es_CuocOto As New SoltaVex With {.Dock = DockStyle.Fill}
     Friend es_CuocSong As New SoltaVex With {.Dock = DockStyle.Fill}
     Friend es_CuocTC As New SoltaVex With {.Dock = DockStyle.Fill}
     ''' <summary>The item's road freight sheet by decision 588 (read by the exports only, not shown).</summary>
@@ -43,6 +43,20 @@ Public Class uVatLieuQT
     ''' <summary>Brings the tab named tab (GiaVL, THVL, CuocOto, CuocSong, CuocBo) to the front.</summary>
     Friend Sub SelectedTabChanged(ByVal tab As String)
         If Tab_Main.TabPages.ContainsKey(tab) Then Tab_Main.SelectedTab = Tab_Main.TabPages(tab)
+    End Sub
+
+    ''' <summary>The road freight tab opens the item's sheet by the method it was kept with (its Infos' SheetType).</summary>
+    Private Sub Tab_Main_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Tab_Main.SelectedIndexChanged
+        If Tab_Main.SelectedTab Is Nothing OrElse Tab_Main.SelectedTab.Name <> "CuocOto" OrElse es_CuocOto.Sheet IsNot Nothing Then Exit Sub
+        Dim Infos As String = AppMain.CurentHM.GridData_CuocOto(False).Item("Infos", "", True)
+        If Infos <> "" Then Infos = FenveVia.Compression.CompressFuns.DeCompressString(Infos, "")
+        es_CuocOto.Sheet = CuocOto.mCuocOto.NewSheet(New MiraLio.EtaData.StringHash(Infos).Item("SheetType", "", True))
+    End Sub
+
+    ''' <summary>A method chosen on the road freight sheet's toolbar (cb_CachTinhCuocOto) opens that method's sheet.</summary>
+    Private Sub es_CuocOto_ToolBar_Item_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles es_CuocOto.ToolBar_Item_SelectedIndexChanged
+        Dim cb As ComboBox = TryCast(sender, ComboBox)
+        If cb IsNot Nothing AndAlso cb.Name = "cb_CachTinhCuocOto" Then es_CuocOto.Sheet = CuocOto.mCuocOto.NewSheet(cb.Text)
     End Sub
 
     ''' <summary>Called by the material price sheet when the price method changes: the sheets are shown again.</summary>

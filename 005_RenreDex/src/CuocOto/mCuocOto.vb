@@ -12,6 +12,22 @@ Namespace CuocOto
         ''' Khánh Hòa, Quảng Bình, Quảng Ninh.
         ''' </summary>
         Friend DSCachTinhCuocOto() As String = New String() {"Theo QĐ 89", "Cao Bằng", "Cao Bằng Thêm", "Khánh Hòa", "Quảng Bình", "Quảng Ninh"}
+        Private DSSheetCuocOto() As String = New String() {"cCuocOto_89", "cCuocOto_CaoBang", "cCuocOto_CaoBangThem", "cCuocOto_KhanhHoa", "cCuocOto_QuangBinh", "cCuocOto_QuangNinh"}
+
+        ''' <summary>
+        ''' The sheet of a method: by its name in DSCachTinhCuocOto, or by the sheet's type as its Infos keep it
+        ''' (SheetType); the QĐ 89 sheet for any other.
+        ''' </summary>
+        Friend Function NewSheet(ByVal CachTinhCuocOto As String) As MiraLio.Interfaces.iSoltaVex
+            Dim i As Integer = Array.IndexOf(DSCachTinhCuocOto, CachTinhCuocOto)
+            If i < 0 Then i = Array.IndexOf(DSSheetCuocOto, CachTinhCuocOto.Substring(CachTinhCuocOto.LastIndexOf(".") + 1))
+            Select Case i
+                Case 3 : Return New cCuocOto_KhanhHoa
+                Case 4 : Return New cCuocOto_QuangBinh
+                Case 5 : Return New cCuocOto_QuangNinh
+            End Select
+            Return New cCuocOto_89
+        End Function
 
         ''' <summary>
         ''' Fills the sheet's toolbar: the method combo (showing CachTinhCuocOto), the combo of rate
