@@ -6,7 +6,7 @@ Imports MiraLio.Events
 Imports His_OTo = GalvoZa.userHistory
 Namespace CuocOto
 Partial Public Class cCuocOto_CaoBangThem
-    Inherits cBaseSheet
+    Inherits cCuocOtoSheet
     Implements iSoltaVex
 
 End Class

@@ -9,7 +9,7 @@ Imports BrameNix
 
 Namespace CuocOto
 Partial Public Class cCuocOto_CaoBangThem
-    Inherits MiraLio.cBaseSheet
+    Inherits cCuocOtoSheet
     Implements MiraLio.Interfaces.iSoltaVex
 
 #Region "AAAAAAAAAAAAAAAAAAAAAAAA == HOMEMADE FUNCTION ==" '=============================================================================
@@ -75,7 +75,6 @@ Partial Public Class cCuocOto_CaoBangThem
 #Region "CCCCCCCCCCCCCCCCCCCCCCCCCCCCC == ToolBar ==" '=========================================================================================================
 
     Private WithEvents cb_CachTinhCuocOto As ComboBox
-    Private WithEvents cb_DSBangCuoc As ComboBox
     Private WithEvents cmd_SuaBangCuoc As Button
     Private WithEvents cmd_TaiBangCuoc As Button
 
@@ -326,7 +325,6 @@ Partial Public Class cCuocOto_CaoBangThem
         End Try
     End Sub
 
-    Private WithEvents mnu_CopyCuoctuHM As ToolStripMenuItem
     Private WithEvents mnu_CopyCungDuong As ToolStripMenuItem
 
     Private Sub CMS_Main_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles CMS_Main.ItemClicked

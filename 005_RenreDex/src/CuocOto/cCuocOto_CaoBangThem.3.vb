@@ -11,7 +11,7 @@ Imports RenreDex.EtaMDB
 Imports FenveVia.Compression
 Namespace CuocOto
 Partial Public Class cCuocOto_CaoBangThem
-    Inherits cBaseSheet
+    Inherits cCuocOtoSheet
     Implements Interfaces.iSoltaVex
 
     Private Sub mnu_AnDong_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -177,7 +177,7 @@ Partial Public Class cCuocOto_CaoBangThem
             mEEr.Report(ex, "cCuocOto_CaoBang.mnu_CopyCungDuong_DropDownItemClicked", "", Nothing)
         End Try
     End Sub
-    Private Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Integer) As Boolean
+    Friend Overrides Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Integer) As Boolean
         Try
             ' The index must point at an existing work item other than the current one.
             If iHMIndex < 0 Then Return False
@@ -308,7 +308,7 @@ Partial Public Class cCuocOto_CaoBangThem
         End Try
     End Sub
 
-    Private Sub DataClear()
+    Friend Overrides Sub DataClear()
         _Data = New DataTable
         With _Data.Columns
             .Add("State", Type.GetType("System.String"))
@@ -351,7 +351,7 @@ Partial Public Class cCuocOto_CaoBangThem
         ' even for a moment.
         _Data.PrimaryKey = New DataColumn() {_Data.Columns("RowIndex")}
     End Sub
-    Private Function NewRowArr(ByVal iState As String, ByVal iSTT As String, ByVal iMSVT As String, ByVal iTenVT As String, ByVal iDVTinh As String, ByVal iKLDonVi As String, ByVal iNguonMua As String, ByVal iGiaTB As String, ByVal iBacHang As String, _
+    Friend Overloads Function NewRowArr(ByVal iState As String, ByVal iSTT As String, ByVal iMSVT As String, ByVal iTenVT As String, ByVal iDVTinh As String, ByVal iKLDonVi As String, ByVal iNguonMua As String, ByVal iGiaTB As String, ByVal iBacHang As String, _
                                ByVal iHSBacHang As String, ByVal iPhuongTien As String, ByVal iHSPhuongTien As String, ByVal iLoaiDuong As String, _
                                ByVal iCuLy As String, ByVal iTongCuLy As String, ByVal iCuocCoBan As String, ByVal iCuocThem As String, ByVal iThanhTienVC As String, _
                                ByVal iDMBocDo As String, ByVal iThanhTienBocDo As String, ByVal iDMHaoHut As String, ByVal iThanhTienHaoHut As String, _
@@ -365,7 +365,7 @@ Partial Public Class cCuocOto_CaoBangThem
                              iDMBocDo, iThanhTienBocDo, iDMHaoHut, iThanhTienHaoHut, _
                              iCuocKhac, iTongCuoc, iNhom, iRowStyle, iRowIndex, iHeight, iLastTime, iMoreInfo}
     End Function
-    Public Function RowAdd() As Integer
+    Public Overrides Function RowAdd() As Integer
         ' Appends after the last row with Height 0. AcceptChanges leaves the new row Unchanged,
         ' like the rest of the table.
         Dim rIndex As Integer = LastRowIndex + 1
@@ -376,7 +376,7 @@ Partial Public Class cCuocOto_CaoBangThem
         _Data.AcceptChanges()
         Return rIndex
     End Function
-    Public Function RowAdd(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
+    Public Overrides Function RowAdd(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
         Dim nDRs(), drC() As DataRow
 
         nDRs = Nothing
@@ -419,7 +419,7 @@ Partial Public Class cCuocOto_CaoBangThem
         Return nDRs
     End Function
 
-    Public Sub RowRemove(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1)
+    Public Overrides Sub RowRemove(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1)
         Dim drD() As DataRow, drR As DataRow
 
         drD = _Data.Select("(RowIndex>=" & RowIndex & ") AND (RowIndex<=" & RowIndex + rCount - 1 & ")")
@@ -445,7 +445,7 @@ Partial Public Class cCuocOto_CaoBangThem
         _Data.AcceptChanges()
     End Sub
 
-    Private Function PrevVLRow(ByVal RowIndex As Integer) As DataRow
+    Friend Overrides Function PrevVLRow(ByVal RowIndex As Integer) As DataRow
         If _Data Is Nothing Then Return Nothing
 
         ' Sorted descending so the first match is the nearest VT row at or above RowIndex. Returns

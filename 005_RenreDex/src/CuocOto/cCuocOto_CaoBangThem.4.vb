@@ -26,7 +26,7 @@ Imports SpreadsheetGear
 
 Namespace CuocOto
 Partial Public Class cCuocOto_CaoBangThem
-	Inherits cBaseSheet
+	Inherits cCuocOtoSheet
 	Implements Interfaces.iSoltaVex
 
 #Region "Fill VT"
@@ -36,7 +36,7 @@ Partial Public Class cCuocOto_CaoBangThem
 	''' Adds one material's freight rows at RowIndex and advances RowIndex by each row added. Cached
 	''' lines for a material that was already calculated take priority over fresh defaults.
 	''' </summary>
-	Private Function FillDataRow(ByVal DR As DataRow, ByVal STT As Integer, ByRef RowIndex As Integer) As Boolean
+	Friend Overrides Function FillDataRow(ByVal DR As DataRow, ByVal STT As Integer, ByRef RowIndex As Integer) As Boolean
 		Try
 			With DR
 				Dim MSVT As String = BrameNix.Converts.ToStr(.Item("MSVT"), "").Trim.ToUpper
@@ -131,7 +131,7 @@ Partial Public Class cCuocOto_CaoBangThem
 	''' Re-adds the cached rows of one material. The first line takes the new STT (item 1) and the
 	''' current average price. Every line gets a fresh RowIndex.
 	''' </summary>
-	Private Function FillDataRow_CuocLines(ByVal CuocLines As String, ByVal STT As Integer, ByRef RowIndex As Integer, ByVal GiaTB As Double) As Boolean
+	Friend Overrides Function FillDataRow_CuocLines(ByVal CuocLines As String, ByVal STT As Integer, ByRef RowIndex As Integer, ByVal GiaTB As Double) As Boolean
 		Try
 			' An empty string means nothing was cached, so the caller gets False.
 			If CuocLines = "" Then Return False
@@ -168,7 +168,7 @@ Partial Public Class cCuocOto_CaoBangThem
 	''' Snapshots the current material rows, grouped by material key, so _FillData can restore them
 	''' after DataClear. It must run before DataClear.
 	''' </summary>
-	Private Sub LuuLaiVTDaTinhCuoc()
+	Friend Overrides Sub LuuLaiVTDaTinhCuoc()
 		Try
 			VTDaTinhCuoc = New Hashtable
 			If _Data Is Nothing Then Exit Sub
@@ -226,7 +226,7 @@ Partial Public Class cCuocOto_CaoBangThem
 	''' <summary>
 	''' Kept in _Infos so it is saved with the sheet. It reads 0 when unset.
 	''' </summary>
-	Private Property LuongNCBocXep() As Double
+	Friend Overrides Property LuongNCBocXep() As Double
 		Get
 			If _Infos Is Nothing Then
 				Return 0
@@ -245,7 +245,7 @@ Partial Public Class cCuocOto_CaoBangThem
 	''' <summary>
 	''' This one defaults to 1, not 0, so an unset adjustment leaves freight unchanged.
 	''' </summary>
-	Private Property HSDieuChinhGiaCuoc() As Double
+	Friend Overrides Property HSDieuChinhGiaCuoc() As Double
 		Get
 			If _Infos Is Nothing Then
 				Return 1
@@ -299,7 +299,7 @@ Partial Public Class cCuocOto_CaoBangThem
 
 #Region "Fill VT"
 
-	Public Function _FillData() As Boolean
+	Public Overrides Function _FillData() As Boolean
 		If Not StartUpOK Then
 			Return False
 		End If
@@ -468,7 +468,7 @@ MyExit:
 #End Region
 
 
-	Private Sub InitTenBangCuoc()
+	Friend Overrides Sub InitTenBangCuoc()
 		Dim TenBangCuoc As String = ""
 		If CurentHM IsNot Nothing Then TenBangCuoc = CurentHM.VL_TenBangCuocOto
 
@@ -494,7 +494,7 @@ MyExit:
 	End Sub
 
 
-	Friend Function VLCount() As Integer
+	Friend Overrides Function VLCount() As Integer
 		If _Data Is Nothing Then Return 0
 
 		Dim _DRs() As DataRow = _Data.Select("Nhom='VT'")
@@ -510,7 +510,7 @@ MyExit:
 	''' Maps each material key to the RowIndex of its first row and caches the map in _DSVLs.
 	''' Returns Nothing, not an empty table, when there are no material rows.
 	''' </summary>
-	Friend Function DSVLs() As Hashtable
+	Friend Overrides Function DSVLs() As Hashtable
 		If _Data Is Nothing Then Return Nothing
 
 		Dim _DRs() As DataRow = _Data.Select("Nhom='VT'")
@@ -539,7 +539,7 @@ MyExit:
 	''' Inserts a freight line below RowIndex for the material at or above it. Returns False when no
 	''' material row exists at or above RowIndex.
 	''' </summary>
-	Private Function ThemDongCuoc(ByVal RowIndex As Integer, Optional ByVal UnReDo As Boolean = True) As Boolean
+	Friend Overrides Function ThemDongCuoc(ByVal RowIndex As Integer, Optional ByVal UnReDo As Boolean = True) As Boolean
 		Try
 
 			Dim _DRs() As DataRow = _Data.Select("(Nhom='VT')AND(RowIndex<=" & RowIndex & ")", "RowIndex")
@@ -621,7 +621,7 @@ MyExit:
 	End Function
 
 
-	Friend Property BangCuoc() As cNoiSuyCuoc89
+	Friend Overrides Property BangCuoc() As cNoiSuyCuoc89
 		Get
 			Return _BangCuoc
 		End Get
@@ -634,7 +634,7 @@ MyExit:
 	''' Road text is matched by " 1" to " 6" in that order, so "Loại 3" becomes "DuongLoai3".
 	''' Unmatched text is passed on unchanged. Blank text gives 0.
 	''' </summary>
-	Private Function nsCuoc(ByVal LoaiDuong As String, ByVal TongCuLy As Double) As Double
+	Friend Overrides Function nsCuoc(ByVal LoaiDuong As String, ByVal TongCuLy As Double) As Double
 		If Trim(LoaiDuong) = "" Then Return 0
 		If LoaiDuong.Contains(" 1") Then
 			LoaiDuong = "DuongLoai1"

@@ -10,10 +10,10 @@ Imports RenreDex.Zendaria.EtaData
 Namespace CuocOto
 
 Partial Public Class cCuocOto_CaoBangThem
-    Inherits cBaseSheet
+    Inherits cCuocOtoSheet
     Implements iSoltaVex
 
-    Friend Sub RefreshDanhMucBangCuoc()
+    Friend Overrides Sub RefreshDanhMucBangCuoc()
         Try
             Lock_cb_DSBangCuoc_SelectedIndexChanged = True
             cb_DSBangCuoc.Items.Clear()
@@ -55,7 +55,7 @@ Partial Public Class cCuocOto_CaoBangThem
     ''' Builds the cargo class coefficient table from the loaded tariff. It falls back to four
     ''' default classes when the tariff defines none.
     ''' </summary>
-    Friend Sub InitBacHang()
+    Friend Overrides Sub InitBacHang()
         Dim MaxIndex As Integer
         With BacHangs
             .Clear()
@@ -102,7 +102,7 @@ Partial Public Class cCuocOto_CaoBangThem
     ''' Builds the vehicle coefficient table from the tariff, with five built-in vehicles when the
     ''' tariff lists none.
     ''' </summary>
-    Friend Sub InitHinhThucVC()
+    Friend Overrides Sub InitHinhThucVC()
         With PhuongTiens
             .Clear()
 
@@ -141,7 +141,7 @@ Partial Public Class cCuocOto_CaoBangThem
     ''' <summary>
     ''' Road types are fixed at six. Only their keys are used, for the sorted choice list.
     ''' </summary>
-    Friend Sub InitLoaiDuong()
+    Friend Overrides Sub InitLoaiDuong()
         With LoaiDuongs
             .Clear()
             .Add("Loại 1", "")
@@ -162,7 +162,7 @@ Partial Public Class cCuocOto_CaoBangThem
     ''' The array is sized by ColIndex_Nhom, so that index must be the highest column index.
     ''' Otherwise the assignments below throw IndexOutOfRangeException.
     ''' </summary>
-    Friend Sub InitTieuDeCot()
+    Friend Overrides Sub InitTieuDeCot()
         ReDim txt_TieuDeCot(ColIndex_Nhom)
         txt_TieuDeCot(ColIndex_State) = ""
         txt_TieuDeCot(ColIndex_STT) = "STT"
@@ -191,11 +191,11 @@ Partial Public Class cCuocOto_CaoBangThem
         txt_TieuDeCot(ColIndex_Nhom) = ""
     End Sub
 
-    Private Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDoubleClick
+    Friend Overrides Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         BeginEdit(False)
         txt_Focus.TextAlign = GetAlignment(RangeSelected.RowIndex, RangeSelected.ColumnIndex)
     End Sub
-    Private Sub Pic_Main_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDown
+    Friend Overrides Sub Pic_Main_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Try
             If e.Button = Windows.Forms.MouseButtons.Right Then
                 Dim newRangeSelected As Range
@@ -243,7 +243,7 @@ Partial Public Class cCuocOto_CaoBangThem
             mEEr.Report(ex, "GridCuocOto.Pic_Main_MouseDown")
         End Try
     End Sub
-    Private Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseMove
+    Friend Overrides Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Try
 
             If MouseMode = "Resize Column" AndAlso e.Button = Windows.Forms.MouseButtons.Left Then
@@ -321,7 +321,7 @@ Partial Public Class cCuocOto_CaoBangThem
             mEEr.Report(ex, "GridCuocOto.Pic_Main_MouseMove")
         End Try
     End Sub
-    Private Sub Pic_Main_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseUp
+    Friend Overrides Sub Pic_Main_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Try
             If e.Button = Windows.Forms.MouseButtons.Left Then
                 If MouseMode = "Resize Column" Then
@@ -353,11 +353,11 @@ Partial Public Class cCuocOto_CaoBangThem
         End Try
     End Sub
 
-    Private Sub Pic_Main_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Pic_Main.SizeChanged
+    Private Shadows Sub Pic_Main_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         _Draw(Nothing, False)
     End Sub
 
-    Private Sub txt_Focus_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txt_Focus.KeyDown
+    Friend Overrides Sub txt_Focus_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
         Try
 
             Select Case e.KeyCode
@@ -544,7 +544,7 @@ Partial Public Class cCuocOto_CaoBangThem
         End Try
     End Sub
 
-    Private Sub txt_Focus_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txt_Focus.KeyPress
+    Private Shadows Sub txt_Focus_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
         If txt_Focus.Tag = "Number" Then
             ' Control characters such as Backspace are below space and pass through untouched.
             If e.KeyChar >= " "c Then
@@ -568,7 +568,7 @@ Partial Public Class cCuocOto_CaoBangThem
         End If
     End Sub
 
-    Private Sub txt_Focus_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles txt_Focus.MouseWheel, Pic_Main.MouseWheel
+    Private Shadows Sub txt_Focus_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Dim newVal As Integer = VScrollBar1.Value
         ' A standard wheel notch has a delta of 120, which moves 3 rows (120 \ 40). A negative
         ' delta scrolls down.

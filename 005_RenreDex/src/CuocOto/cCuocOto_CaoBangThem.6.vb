@@ -7,12 +7,12 @@ Imports BrameNix.Converts
 Imports RenreDex.AppMain
 Namespace CuocOto
 Partial Public Class cCuocOto_CaoBangThem
-    Inherits MiraLio.cBaseSheet
+    Inherits cCuocOtoSheet
 #Region "Form load"
 #End Region
 
 #Region "ComboBox Event"
-    Private Sub cb_Focus_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cb_Focus.SelectedIndexChanged
+    Friend Overrides Sub cb_Focus_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         ' While this flag is True the handler returns before touching the row, so code can change
         ' the cb_Focus selection without writing the text back or triggering a recalculation.
         If Me.Lock_cb_Focus_SelectedIndexChanged Then Exit Sub
@@ -58,7 +58,7 @@ Partial Public Class cCuocOto_CaoBangThem
 #End Region
 
 #Region "Mouse"
-    Private Function MouseInColumnRight(p As Point) As Integer
+    Friend Overrides Function MouseInColumnRight(p As Point) As Integer
         ' Only the column-header band counts. The result is the column whose right border lies
         ' within 2 pixels of p.X, or -1. With RowHeaderWidth 40 and widths 50 and 60 from
         ' StartColumn, the borders are at 90 and 150, and X = 151 returns the second column.
@@ -81,7 +81,7 @@ Partial Public Class cCuocOto_CaoBangThem
 #Region "Draw Control"
 
 #Region "Data View"
-    Public Property ViewDataRowCount() As Integer
+    Public Shadows Property ViewDataRowCount() As Integer
         Get
             Return _ViewDataRowCount
         End Get
@@ -95,7 +95,7 @@ Partial Public Class cCuocOto_CaoBangThem
     ''' Draws the TH rows that are scrolled into view or frozen. T is passed ByRef and ends below
     ''' the last row drawn, so the next section starts there.
     ''' </summary>
-    Private Sub Draw_TieuDeBang(ByRef gr As Graphics, ByRef T As Integer)
+    Friend Overrides Sub Draw_TieuDeBang(ByRef gr As Graphics, ByRef T As Integer)
         If Me.StartRow <= 2 Or FreezeRowCount > 2 Then
             Dim drs() As DataRow = _Data.Select("((RowIndex>=" & Me.StartRow & ")OR(RowIndex<" & Me.FreezeRowCount & "))AND(Nhom='TH')", "RowIndex")
             'Tính chiều rộng ô
@@ -171,7 +171,7 @@ Partial Public Class cCuocOto_CaoBangThem
     ''' Draws the LU summary rows: the MSVT and CuocKhac labels, and the TenVT and TongCuoc value
     ''' boxes. T advances the same way as in Draw_TieuDeBang.
     ''' </summary>
-    Private Sub Draw_LU(ByRef gr As Graphics, ByRef T As Integer)
+    Friend Overrides Sub Draw_LU(ByRef gr As Graphics, ByRef T As Integer)
         If Me.StartRow <= 5 Or FreezeRowCount > 5 Then
             Dim drs() As DataRow = _Data.Select("((RowIndex>=" & Me.StartRow & ")OR(RowIndex<" & Me.FreezeRowCount & "))AND(Nhom='LU')", "RowIndex")
             Dim r As Integer
@@ -315,7 +315,7 @@ TiepTuc:
     ''' Draws the two-line CH column header across columns ColIndex_State to ColIndex_TongCuoc and
     ''' advances T by h1 + h2.
     ''' </summary>
-    Private Sub Draw_TieuDeCot(ByRef gr As Graphics, ByRef T As Integer)
+    Friend Overrides Sub Draw_TieuDeCot(ByRef gr As Graphics, ByRef T As Integer)
         If Me.StartRow <= 7 Or FreezeRowCount > 7 Then
             Dim drs() As DataRow = _Data.Select("((RowIndex>=" & Me.StartRow & ")OR(RowIndex<" & Me.FreezeRowCount & "))AND(Nhom='CH')", "RowIndex")
             Dim s As String

@@ -4,7 +4,7 @@ Imports BrameNix
 
 Namespace CuocOto
 Partial Public Class cCuocOto_CaoBangThem
-    Inherits MiraLio.cBaseSheet
+    Inherits cCuocOtoSheet
     Implements MiraLio.Interfaces.iSoltaVex
     ''' <summary>
     ''' This stays Nothing until Initialize is called. The constructor runs MakeNew before any host
@@ -16,6 +16,32 @@ Partial Public Class cCuocOto_CaoBangThem
     End Sub
 
     Public Sub New()
+        ' The shared grid's column indexes of this sheet's layout; the 89 layout's columns it lacks are -1.
+        ColIndex_NguonMua = 6
+        ColIndex_GiaTB = 7
+        ColIndex_BacHang = 8
+        ColIndex_HSBacHang = 9
+        ColIndex_PhuongTien = 10
+        ColIndex_HSPhuongTien = 11
+        ColIndex_LoaiDuong = 12
+        ColIndex_CuLy = 13
+        ColIndex_TongCuLy = 14
+        ColIndex_CuocCoBan = 15
+        ColIndex_DMHaoHut = 20
+        ColIndex_TongCuoc = 23
+        ColIndex_Nhom = 24
+        ColIndex_RowStyle = 25
+        ColIndex_RowIndex = 26
+        ColIndex_Height = 27
+        ColIndex_LastTime = 28
+        ColIndex_MoreInfo = 29
+        ColIndex_ThanhTienBocDo = 19
+        ColIndex_CuocSauThue = -1
+        ColIndex_CuocTruocThue = -1
+        ColIndex_DMNCBocDo = -1
+        ColIndex_CuocNangHa = -1
+        ColIndex_TTHaoHut = -1
+        ColIndex_ChiPhiKhac = -1
         Call MakeNew()
     End Sub
     ''' <summary>
@@ -51,7 +77,7 @@ Partial Public Class cCuocOto_CaoBangThem
             End If
         End Set
     End Property
-    Public Shadows Property DataRow(ByVal RowIndex As Integer) As System.Data.DataRow Implements MiraLio.Interfaces.iSoltaVex.DataRow
+    Public Overrides Property DataRow(ByVal RowIndex As Integer) As System.Data.DataRow Implements MiraLio.Interfaces.iSoltaVex.DataRow
         Get
             Return _DataRow(RowIndex)
         End Get
@@ -64,17 +90,17 @@ Partial Public Class cCuocOto_CaoBangThem
     ''' Read-only through the interface. The row count and last row index change only inside the
     ''' sheet.
     ''' </summary>
-    Public Shadows ReadOnly Property RowCount() As Integer Implements MiraLio.Interfaces.iSoltaVex.RowCount
+    Public Overrides ReadOnly Property RowCount() As Integer Implements MiraLio.Interfaces.iSoltaVex.RowCount
         Get
             Return _RowCount
         End Get
     End Property
-    Public Shadows ReadOnly Property LastRowIndex() As Integer Implements MiraLio.Interfaces.iSoltaVex.LastRowIndex
+    Public Overrides ReadOnly Property LastRowIndex() As Integer Implements MiraLio.Interfaces.iSoltaVex.LastRowIndex
         Get
             Return _LastRowIndex
         End Get
     End Property
-    Public Function FillData() As Boolean Implements MiraLio.Interfaces.iSoltaVex.FillData
+    Public Overrides Function FillData() As Boolean Implements MiraLio.Interfaces.iSoltaVex.FillData
         Return _FillData()
     End Function
 
@@ -85,11 +111,11 @@ Partial Public Class cCuocOto_CaoBangThem
     Public Event ToolBar_Item_SelectedIndexChanged As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChanged
     Public Event ToolBar_Item_CheckedChanged As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_CheckedChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_CheckedChanged
     Public Event ToolBar_Item_Click As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_ClickEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_Click
-    Public Property RangeSelected() As MiraLio.WelroVan.Range Implements MiraLio.Interfaces.iSoltaVex.RangeSelected
+    Public Overrides Property RangeSelected() As MiraLio.WelroVan.Range Implements MiraLio.Interfaces.iSoltaVex.RangeSelected
     Public Event BeforeRangeSelectionChanged As MiraLio.Interfaces.iSoltaVex.BeforeRangeSelectionChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.BeforeRangeSelectionChanged
     Public Event RangeSelectionChanged As MiraLio.Interfaces.iSoltaVex.RangeSelectionChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.RangeSelectionChanged
 
-    Public Function Draw(Optional ByRef gr As System.Drawing.Graphics = Nothing) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Draw
+    Public Overrides Function Draw(Optional ByRef gr As System.Drawing.Graphics = Nothing) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Draw
         Return _Draw(gr)
     End Function
 
@@ -99,10 +125,10 @@ Partial Public Class cCuocOto_CaoBangThem
     ''' </summary>
     Public Function Preview() As System.Drawing.Bitmap Implements MiraLio.Interfaces.iSoltaVex.Preview
         Dim bm As System.Drawing.Bitmap
-        If Infos.Item("Landscape", , True).ToBool = True Then
-            bm = New System.Drawing.Bitmap(PageWidth_A4_Landscape, PageHeight_A4_Landscape)
+        If BrameNix.Converts.ToBool(Infos.Item("Landscape", False, True)) = True Then
+            bm = New System.Drawing.Bitmap(A4Height, A4Width)
         Else
-            bm = New System.Drawing.Bitmap(PageWidth_A4, PageHeight_A4)
+            bm = New System.Drawing.Bitmap(A4Width, A4Height)
         End If
         Dim gr As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bm)
         ' Draws onto the bitmap's Graphics rather than onto the sheet control.
@@ -134,23 +160,20 @@ Partial Public Class cCuocOto_CaoBangThem
 #Region "Xử lý UnRedo"
 #Region "uFormulaBar"
 
-    Private Sub uFormulaBar1_FormulaTextBox_GotFocus() Handles _
-        uFormulaBar1.FormulaTextBox_GotFocus
+    Friend Overrides Sub uFormulaBar1_FormulaTextBox_GotFocus()
     End Sub
     ''' <summary>
     ''' Text typed in the formula bar is copied into the hidden focus textbox. Cell editing then
     ''' reads the same control whichever box the user types in.
     ''' </summary>
-    Private Sub uFormulaBar1_FormulaTextBox_Typing(ByVal txt As String) Handles _
-        uFormulaBar1.FormulaTextBox_Typing
+    Friend Overrides Sub uFormulaBar1_FormulaTextBox_Typing(ByVal txt As String)
         txt_Focus.Text = txt
     End Sub
     ''' <summary>
     ''' Returning focus to the focus textbox after Apply lets the normal cell-editing path take the
     ''' value.
     ''' </summary>
-    Private Sub uFormulaBar1_FormulaTextBox_Apply() Handles _
-        uFormulaBar1.FormulaTextBox_Apply
+    Friend Overrides Sub uFormulaBar1_FormulaTextBox_Apply()
         txt_Focus.Focus()
     End Sub
 
@@ -158,21 +181,17 @@ Partial Public Class cCuocOto_CaoBangThem
     ''' The formula bar is reset before focus moves back, so the cancelled text is not left on
     ''' screen.
     ''' </summary>
-    Private Sub uFormulaBar1_FormulaTextBox_Cancel() Handles _
-        uFormulaBar1.FormulaTextBox_Cancel
+    Friend Overrides Sub uFormulaBar1_FormulaTextBox_Cancel()
         ShowValueInuFormulaBar()
         txt_Focus.Focus()
     End Sub
 
-    Private Sub uFormulaBar1_SearchBox_Typing(ByVal txt As String) Handles _
-        uFormulaBar1.SearchBox_Typing
+    Friend Overrides Sub uFormulaBar1_SearchBox_Typing(ByVal txt As String)
     End Sub
 
-    Private Sub uFormulaBar1_FindNext(ByVal keyword As String) Handles _
-        uFormulaBar1.FindNext
+    Friend Overrides Sub uFormulaBar1_FindNext(ByVal keyword As String)
     End Sub
-    Private Sub uFormulaBar1_FindPrev(ByVal keyword As String) Handles _
-        uFormulaBar1.FindPrev
+    Friend Overrides Sub uFormulaBar1_FindPrev(ByVal keyword As String)
     End Sub
 
 
@@ -180,7 +199,7 @@ Partial Public Class cCuocOto_CaoBangThem
     ''' Any error here is reported through mEEr.Report and swallowed. A failure to refresh the
     ''' formula bar therefore never stops the cancel handler from returning focus to the cell.
     ''' </summary>
-    Private Sub ShowValueInuFormulaBar()
+    Friend Overrides Sub ShowValueInuFormulaBar()
         Try
             Dim sFormula As String = ""
             uFormulaBar1.Formular = sFormula
@@ -196,7 +215,6 @@ Partial Public Class cCuocOto_CaoBangThem
     ''' A new sheet starts with its own empty undo history, so CanUndo and CanRedo are False until
     ''' changes are recorded.
     ''' </summary>
-    Dim _UnRedo As New MiraLio.EtaUnReDo.cEtaUnReDo
     Private Property UnRedo() As MiraLio.EtaUnReDo.cEtaUnReDo
         Get
             Return _UnRedo
@@ -230,10 +248,10 @@ Partial Public Class cCuocOto_CaoBangThem
     ''' DrawWhenOK = False skips the redraw. A caller can then apply several steps and call Draw
     ''' once at the end.
     ''' </summary>
-    Public Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Undo
+    Public Overrides Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Undo
         Return _Undo(DrawWhenOK)
     End Function
-    Public Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Redo
+    Public Overrides Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Redo
         Return _Redo(DrawWhenOK)
     End Function
     ''' <summary>
@@ -271,156 +289,18 @@ Partial Public Class cCuocOto_CaoBangThem
 #End Region
 
     Dim CachTinhCuocOto As String = "Cao Bằng Thêm"
-    Dim MeLoadOK As Boolean = False
 #Region "Khai báo cột"
-    'Các cột số này sẽ không lưu chung với dữ liệu
-    Friend ColIndex_State As Integer = 0
-    'Các cột Dữ liệu gồm
-    'STT (Nhập, 8d) và RowIndex (Number, 3d)
-    Friend ColIndex_STT As Integer = 1
-    'Mã vật tư (Nhập, 8d)
-    Friend ColIndex_MSVT As Integer = 2
-    'Tên vật tư (Nhập, 40d)
-    Friend ColIndex_TenVT As Integer = 3
-    'ĐVT (Nhập, 6d)
-    Friend ColIndex_DVTinh As Integer = 4
-    'Khối lượng Đơn vị (Nhập, 8d)
-    Friend ColIndex_KLDonVi As Integer = 5
-    'Nguồn mua (Nhập, 8d)
-    Friend ColIndex_NguonMua As Integer = 6
-    'Giá thanh thanh (Nhập, 10d)
-    Friend ColIndex_GiaTB As Integer = 7
-    'Bậc hàng (ComboBox, 20d)
-    Friend ColIndex_BacHang As Integer = 8
-    'Hệ số Bậc hàng (Nhập, % 10d)
-    Friend ColIndex_HSBacHang As Integer = 9
-    'Phương tiện (Nhập, 20d)
-    Friend ColIndex_PhuongTien As Integer = 10
-    'Hệ số Phương tiện (Nhập, 10d)
-    Friend ColIndex_HSPhuongTien As Integer = 11
-    'Loại đường (Nhập+LostFocus, 10d)
-    Friend ColIndex_LoaiDuong As Integer = 12
-    'Cự ly (Nhập, 8d)
-    Friend ColIndex_CuLy As Integer = 13
-    'Tổng cước ly (Công thức, 10d)
-    Friend ColIndex_TongCuLy As Integer = 14
-    'Cước cơ bản (Số nguyên, Nhập, 10d)
-    Friend ColIndex_CuocCoBan As Integer = 15
+    ' The columns of this layout that the shared grid (cCuocOtoSheet) lacks; the others are its ColIndex_*, set in New.
     'Cước thêm (Số nguyên, Nhập, 10d) 
     Friend ColIndex_CuocThem As Integer = 16
     'Thành tiền VỐN (Số nguyên, = +15 + 16, 10d)
     Friend ColIndex_ThanhTienVC As Integer = 17
     'Định mức bốc dỡ (Nhập, 10d)
     Friend ColIndex_DMBocDo As Integer = 18
-    'Thành tiền bốc dỡ (Số nguyên, = +7*18, 10d) 
-    Friend ColIndex_ThanhTienBocDo As Integer = 19
-    'Định mức hao hụt (Nhập, 10d) 
-    Friend ColIndex_DMHaoHut As Integer = 20
     'Thành tiền hao hụt (Số nguyên, = +7*20, 10d) 
     Friend ColIndex_ThanhTienHaoHut As Integer = 21
     'Cước hệ số K (Số nguyên, Nhập =ThanhTien*%, 10d) 
     Friend ColIndex_CuocKhac As Integer = 22
-    'Tổng cước (Số nguyên, = +17+19+21+22, 10d) 
-    Friend ColIndex_TongCuoc As Integer = 23
-    'Nhóm (Int, 3d)
-    Friend ColIndex_Nhom As Integer = 24
-    'RowStyle (Int, 1d)
-    Friend ColIndex_RowStyle As Integer = 25
-    'RowIndex (Int, 3d)
-    Friend ColIndex_RowIndex As Integer = 26
-    'Height (Int)
-    Friend ColIndex_Height As Integer = 27
-    ''' <summary>
-    ''' Column indexes run from 0 to 29 without gaps. Renumbering one column shifts every index
-    ''' after it.
-    ''' </summary>
-    Friend ColIndex_LastTime As Integer = 28
-    Friend ColIndex_MoreInfo As Integer = 29
-
-#End Region
-
-#Region "Xử lý ComboBoxes ở Tiêu đề"
-    Private Lock_cb_DSBangCuoc_SelectedIndexChanged As Boolean = False
-#End Region
-
-    ''' <summary>
-    ''' This starts empty for every new sheet.
-    ''' </summary>
-    Dim VTDaTinhCuoc As New Hashtable
-    Dim OldHMIndex As Integer = 0
-    Private _VLCount As Integer = 0
-    Private _DSVLs As New Hashtable
-    Friend PPNoiSuy As BrameNix.mEnums.PPNoiSuyEnum = BrameNix.mEnums.PPNoiSuyEnum.TuyenTinh
-    Private _BangCuoc As New Zendaria.EtaData.cNoiSuyCuoc89
-    Dim BacHangs As New Hashtable
-    Dim BacHangsArr() As String
-    Dim PhuongTiens As New Hashtable
-    Dim PhuongTiensArr() As String
-    Dim LoaiDuongs As New Hashtable
-    Dim LoaiDuongsArr() As String
-
-#Region "txt"
-    Public txt_TieuDeBang As String = "BẢNG TÍNH CƯỚC VẬN CHUYỂN VẬT LIỆU BẰNG Ô TÔ"
-    Public txt_LuongNCBocXep As String = "Lương nhân công bốc xếp: "
-    Public txt_ThueVAT As String = "Thuế VAT:"
-    Public txt_HSDieuChinhGiaCuoc As String = "Hệ số điều chỉnh giá cước:"
-    Public txt_TieuDeCot() As String
-#End Region
-
-#Region "Xử lý Header"
-    Public Lock_cb_Focus_SelectedIndexChanged As Boolean = False
-
-#End Region
-
-#Region "Xử lý DataGridView"
-    Dim FrontX As Integer = -1
-    Dim MouseDownColumn As Integer = -1
-    Dim MouseDownColumnLeft As Integer
-    Dim GridRec As System.Drawing.Rectangle
-    Dim _ViewDataRowCount As Integer
-
-    Friend LastViewColumn As Integer = -1
-    Friend LastVisibleColumn As Integer = -1
-    Friend ViewDataRowCountMax As Integer = 10
-    ''' <summary>
-    ''' These brushes are created once per sheet and kept for its whole lifetime. Only the
-    ''' disabled-cell colour is fixed here; the others come from AppMain.
-    ''' </summary>
-    Friend ColumnTitleBGBrush As New System.Drawing.SolidBrush(AppMain.ColumnTitleBackColor)
-    Friend EnableCellBrush As New System.Drawing.SolidBrush(AppMain.EnableCellColor)
-    Friend ErrorCellBrush As New System.Drawing.SolidBrush(AppMain.ErrorCellColor)
-    Friend DisableCellBrush As New System.Drawing.SolidBrush(Color.FromArgb(214, 214, 214))
-#End Region
-
-#Region "mnu_CopyCuoctuHM"
-
-
-#End Region
-
-#Region "Xử lý nhập liệu"
-    Dim _IsEditing As Boolean = False
-    Dim BeginEditValue As String
-#End Region
-
-#Region "Xử lý VScrollBar"
-    Dim Lock_VScrollBar1_ValueChanged As Boolean = False
-
-#End Region
-
-#Region "Xử lý HScrollBar"
-    Dim Lock_HScrollBar1_ValueChanged As Boolean = False
-#End Region
-
-#Region "Xử lý Select Cell"
-    ''' <summary>
-    ''' The selection start begins at row and column -1 with a 1 by 1 size.
-    ''' </summary>
-    Friend StartSelectedCell As New MiraLio.WelroVan.Range(-1, -1, 1, 1)
-#End Region
-
-#Region "Xử lý DataRowHeight"
-    Dim MouseDownPoint As System.Drawing.Point = Nothing
-    Dim MouseMode As String = ""
 #End Region
 
 End Class
