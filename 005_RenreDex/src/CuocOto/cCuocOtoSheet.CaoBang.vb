@@ -98,30 +98,42 @@ Partial Public MustInherit Class cCuocOtoSheet
     End Function
 
     ''' <summary>
-    ''' A material or leg row of the Cao Bằng sheets, cell by cell from STT to TongCuoc: the value (a cell's Range text
-    ''' gives its value), input cells shaded; a leg shows no material columns. Hidden rows (Height -1) are not drawn.
+    ''' A row of the Cao Bằng sheets below the titles, cell by cell from STT to TongCuoc: the value (a cell's Range text
+    ''' gives its value), input cells shaded; a leg shows no material columns; a column-title row ("CH") is shaded, its
+    ''' "Hide" cells are covered by the caption before them, which spans the count after sp_iCell. Hidden rows (Height
+    ''' -1) are not drawn.
     ''' </summary>
     Friend Sub DrawCellsRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
         Dim h As Integer = ToInt(DR("Height"), 0)
         If h < 0 Then Exit Sub
         If h = 0 Then h = DefaultRowHeight
         Dim RIX As Integer = ToInt(DR("RowIndex"), 0)
-        Dim IsVT As Boolean = ToStr(DR("Nhom"), "") = "VT"
+        Dim Nhom As String = ToStr(DR("Nhom"), "")
         Dim rg As New MiraLio.WelroVan.Range(-1, -1, 0, 0)
         Dim Fmt() As StringFormat = {mStringFormats.StrFormatMiddleLeft, mStringFormats.StrFormatMiddleRight, mStringFormats.StrFormatMiddleCenter}
         For C As Integer = ColIndex_STT To ColIndex_TongCuoc
             If C < StartColumn OrElse ColWidths(C) <= 1 Then Continue For
             Dim R As New Rectangle(SheetView.ColLeft(C, -1), T, ColWidths(C), h)
             Dim txt As String = ToStr(DR(C), "")
-            If txt.Contains(BrameNix.ConstDefinition.sp_iCell) Then
-                rg.FromStr(1, 1, txt)
-                txt = ToStr(rg.Value, "")
+            If txt = "Hide" Then Continue For
+            If Nhom = "CH" Then
+                Dim Span() As String = Split(txt, BrameNix.ConstDefinition.sp_iCell)
+                txt = Span(0)
+                For i As Integer = 1 To If(Span.Length > 1, ToInt(Span(1), 1), 1) - 1
+                    If C + i <= ColIndex_TongCuoc Then R.Width += ColWidths(C + i)
+                Next
+                gr.FillRectangle(ColumnTitleBGBrush, R.X + 1, R.Y + 1, R.Width - 1, R.Height - 1)
+            Else
+                If txt.Contains(BrameNix.ConstDefinition.sp_iCell) Then
+                    rg.FromStr(1, 1, txt)
+                    txt = ToStr(rg.Value, "")
+                End If
+                If Nhom = "" AndAlso C <= ColIndex_DVTinh Then txt = ""
+                Dim v As Double
+                If C > ColIndex_DVTinh AndAlso Double.TryParse(txt, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, v) Then txt = FormatDouble(v, 2, False, False)
+                If Not IsReadOnlyCell(RIX, C) Then gr.FillRectangle(EnableCellBrush, R.X + 1, R.Y + 1, R.Width - 1, R.Height - 1)
             End If
-            If Not IsVT AndAlso C <= ColIndex_DVTinh Then txt = ""
-            Dim v As Double
-            If C > ColIndex_DVTinh AndAlso Double.TryParse(txt, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, v) Then txt = FormatDouble(v, 2, False, False)
-            If Not IsReadOnlyCell(RIX, C) Then gr.FillRectangle(EnableCellBrush, R.X + 1, R.Y + 1, R.Width - 1, R.Height - 1)
-            If txt <> "" Then gr.DrawString(txt, mFonts.CellFont, Brushes.Black, R, Fmt(GetAlignment(RIX, C)))
+            If txt <> "" Then gr.DrawString(txt, If(Nhom = "CH", mFonts.TieuDeCotFont, mFonts.CellFont), Brushes.Black, R, Fmt(If(Nhom = "CH", 2, GetAlignment(RIX, C))))
             gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
         Next
         SheetView.RowAdd(RIX, New Rectangle(0, T, RowHeaderWidth, h))

@@ -1,7 +1,7 @@
 Imports MiraLio
 Namespace CuocOto
 Partial Public Class cCuocOto_CaoBang
-    Inherits cBaseSheet
+    Inherits cCuocOtoSheet
     Implements Interfaces.iSoltaVex
 
 #Region " -----------------  Phục hồi: Undo - Redo - Save "
@@ -79,7 +79,6 @@ Partial Public Class cCuocOto_CaoBang
 
 #Region ": Tạo ToolBar "
     Private WithEvents cb_CachTinhCuocOto As System.Windows.Forms.ComboBox
-    Private WithEvents cb_DSBangCuoc As System.Windows.Forms.ComboBox
     Private WithEvents cmd_SuaBangCuoc As System.Windows.Forms.Button
     Private WithEvents cmd_TaiBangCuoc As System.Windows.Forms.Button
     Private WithEvents chk_AnVTKoTinhCuoc As System.Windows.Forms.CheckBox
@@ -282,7 +281,6 @@ Partial Public Class cCuocOto_CaoBang
 
 #Region ": Xử lý CMS: chuột phải "
 
-    Private WithEvents mnu_CopyCuoctuHM As System.Windows.Forms.ToolStripMenuItem
 
     Private WithEvents mnu_CopyCungDuong As System.Windows.Forms.ToolStripMenuItem
 
@@ -331,7 +329,7 @@ Partial Public Class cCuocOto_CaoBang
     End Sub
 
     'XỬ LÝ KHI CONTEXTMENUSTRIP Bị CLICK 
-    Private Sub CMS_Main_ItemClicked(sender As Object, e As System.Windows.Forms.ToolStripItemClickedEventArgs)
+    Private Sub CMS_Main_ItemClicked(sender As Object, e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles CMS_Main.ItemClicked
         ' Separators cannot be cast to ToolStripMenuItem. Items with sub-items only open their
         ' drop-down, so neither runs an action.
         If e.ClickedItem.GetType.ToString.Contains("ToolStripSeparator") Then Return

@@ -19,62 +19,21 @@ Imports System.Drawing.Drawing2D
 
 Namespace CuocOto
 Partial Public Class cCuocOto_CaoBang
-    Inherits cBaseSheet
+    Inherits cCuocOtoSheet
     Implements Interfaces.iSoltaVex
 
 
-    Dim _UnRedo As cEtaUnReDo
-
 #Region "Định nghĩa các cột trong bảng thống kê phương tiện vận chuyển. Theo thứ tự"
-
-    Friend ColIndex_MSVT As Integer
-    Friend ColIndex_TenVT As Integer
-    Friend ColIndex_DVTinh As Integer
-    Friend ColIndex_GiaTB As Integer
-    Friend ColIndex_PhuongTien As Integer
-    Friend ColIndex_HSPhuongTien As Integer
-    Friend ColIndex_LoaiDuong As Integer
-    Friend ColIndex_CuLy As Integer
-    Friend ColIndex_TongCuLy As Integer
-    Friend ColIndex_CuocCoBan As Integer
-    Friend ColIndex_ThanhTienVC As Integer
-    Friend ColIndex_DMBocDo As Integer
-    Friend ColIndex_ThanhTienBocDo As Integer
-    Friend ColIndex_DMHaoHut As Integer
-    Friend ColIndex_ThanhTienHaoHut As Integer
-    Friend ColIndex_Nhom As Integer
-    Friend ColIndex_RowIndex As Integer
-    Friend ColIndex_Height As Integer
-    Friend ColIndex_LastTime As Integer
-    Friend ColIndex_MoreInfo As Integer
+    ' The columns of this layout that the shared grid (cCuocOtoSheet) lacks; the others are its ColIndex_*, set in New.
+    Friend ColIndex_ThanhTienVC As Integer = 16
+    Friend ColIndex_DMBocDo As Integer = 17
+    Friend ColIndex_ThanhTienHaoHut As Integer = 20
+    Friend ColIndex_CuocKhac As Integer = 21
 #End Region
-
-#Region "Internal components"
-
-    Dim Lock_cb_DSBangCuoc_SelectedIndexChanged As Boolean
-    Private VTDaTinhCuoc As Hashtable
-
-    Private _DSVLs As Hashtable
-
-    Private BacHangs As Hashtable
-    Private BacHangsArr() As String
-
-    Public txt_TieuDeBang As String
-    Public txt_TieuDeCot() As String
-
-#End Region
-
-#Region "Alow user to change these values"
-
-    Friend PPNoiSuy As PPNoiSuyEnum
-
-#End Region
-
-    Private _BangCuoc As Zendaria.EtaData.cNoiSuyCuoc89
 
 #Region "Xử lý dòng dữ liệu cho VTs"
 
-    Private Function FillDataRow(ByVal DR As DataRow, ByVal STT As Integer, ByRef RowIndex As Integer) As Boolean
+    Friend Overrides Function FillDataRow(ByVal DR As DataRow, ByVal STT As Integer, ByRef RowIndex As Integer) As Boolean
         Try
             Dim MSVT, TenVT, DVTinh As String
             Dim GiaTB, TyTrong As Double
@@ -152,7 +111,7 @@ Partial Public Class cCuocOto_CaoBang
         End Try
     End Function
 
-    Private Function FillDataRow_CuocLines(ByVal CuocLines As String, ByVal STT As Integer, ByRef RowIndex As Integer, ByVal GiaTB As Double) As Boolean
+    Friend Overrides Function FillDataRow_CuocLines(ByVal CuocLines As String, ByVal STT As Integer, ByRef RowIndex As Integer, ByVal GiaTB As Double) As Boolean
         Try
             If CuocLines = "" Then Return False
 
@@ -184,7 +143,7 @@ Partial Public Class cCuocOto_CaoBang
     ''' same key become one string joined by sp_oDataRow. Only the first run of a key is kept. Rows
     ''' with an empty code are skipped without ending the current run.
     ''' </summary>
-    Private Sub LuuLaiVTDaTinhCuoc()
+    Friend Overrides Sub LuuLaiVTDaTinhCuoc()
         Try
             VTDaTinhCuoc = New Hashtable
             If _Data Is Nothing Then Exit Sub
@@ -237,7 +196,7 @@ Partial Public Class cCuocOto_CaoBang
     ''' <summary>
     ''' Returns 0 without _Infos; 0 makes _FillData recompute the wage.
     ''' </summary>
-    Private Property LuongNCBocXep() As Double
+    Friend Overrides Property LuongNCBocXep() As Double
         Get
             If _Infos Is Nothing Then Return 0
             Return BrameNix.Converts.ToDbl(_Infos.Item("LuongNCBocXep", 0, False), 0)
@@ -251,7 +210,7 @@ Partial Public Class cCuocOto_CaoBang
     ''' <summary>
     ''' Defaults to 1, which leaves freight prices unadjusted.
     ''' </summary>
-    Private Property HSDieuChinhGiaCuoc() As Double
+    Friend Overrides Property HSDieuChinhGiaCuoc() As Double
         Get
             If _Infos Is Nothing Then Return 1
             Return BrameNix.Converts.ToDbl(_Infos.Item("HSDieuChinhGiaCuoc", 1, False), 1)
@@ -264,7 +223,7 @@ Partial Public Class cCuocOto_CaoBang
 
 #Region "Define ReFill Data"
 
-    Public Function _FillData() As Boolean
+    Public Overrides Function _FillData() As Boolean
         If StartUpOK = False Then Return False
         Try
             ToolBar.mToolBar.EnableSaveButton(True)
@@ -420,7 +379,7 @@ Partial Public Class cCuocOto_CaoBang
 
 #End Region
 
-    Private Sub InitTenBangCuoc()
+    Friend Overrides Sub InitTenBangCuoc()
         Dim SelectedItem As String = ""
         If Not AppMain.CurentHM Is Nothing Then SelectedItem = AppMain.CurentHM.VL_TenBangCuocOto
 
@@ -442,7 +401,7 @@ Partial Public Class cCuocOto_CaoBang
         End If
     End Sub
 
-    Friend Function VLCount() As Integer
+    Friend Overrides Function VLCount() As Integer
         Dim R() As DataRow
         If _Data Is Nothing Then
             Return 0
@@ -458,7 +417,7 @@ Partial Public Class cCuocOto_CaoBang
     End Function
 
 #Region "Lay DSVT"
-    Friend Function DSVLs() As Hashtable
+    Friend Overrides Function DSVLs() As Hashtable
         If _Data Is Nothing Then Return Nothing
         Dim DRs() As DataRow = _Data.Select("Nhom='VT'")
         If DRs Is Nothing Then
@@ -485,7 +444,7 @@ Partial Public Class cCuocOto_CaoBang
     End Function
 #End Region
 
-    Private Function ThemDongCuoc(ByVal RowIndex As Integer, Optional ByVal UnReDo As Boolean = True) As Boolean
+    Friend Overrides Function ThemDongCuoc(ByVal RowIndex As Integer, Optional ByVal UnReDo As Boolean = True) As Boolean
         Try
             ' Finds the material row at or above RowIndex. Returns False when none exists, e.g.
             ' inside the header.
@@ -558,7 +517,7 @@ Partial Public Class cCuocOto_CaoBang
 #End Region
 #Region "Noi suy"
 
-    Friend Property BangCuoc() As Zendaria.EtaData.cNoiSuyCuoc89
+    Friend Overrides Property BangCuoc() As Zendaria.EtaData.cNoiSuyCuoc89
         Get
             Return _BangCuoc
         End Get
@@ -567,7 +526,7 @@ Partial Public Class cCuocOto_CaoBang
         End Set
     End Property
 
-    Private Function nsCuoc(ByVal LoaiDuong As String, ByVal TongCuLy As Double) As Double
+    Friend Overrides Function nsCuoc(ByVal LoaiDuong As String, ByVal TongCuLy As Double) As Double
         ' A blank road class gives a freight price of 0.
         If Trim(LoaiDuong) = "" Then Return 0
         ' The first " 1" … " 6" found picks the key DuongLoaiN. Text without any of them is passed
@@ -590,7 +549,7 @@ Partial Public Class cCuocOto_CaoBang
         Return _BangCuoc.NoiSuy(TongCuLy, LoaiDuong, PPNoiSuy)
     End Function
 
-    Friend Sub RefreshDanhMucBangCuoc()
+    Friend Overrides Sub RefreshDanhMucBangCuoc()
         Try
             ' Stops the SelectedIndexChanged handler from reacting while the list is rebuilt.
             Lock_cb_DSBangCuoc_SelectedIndexChanged = True
@@ -621,7 +580,7 @@ Partial Public Class cCuocOto_CaoBang
             BrameNix.mEEr.Report(ex, "RefreshDanhMucBangCuocOto", "", Nothing)
         End Try
     End Sub
-    Friend Sub InitBacHang()
+    Friend Overrides Sub InitBacHang()
         Dim BacHangTable As Hashtable = BacHangs
         ' BacHangs must already exist; it is cleared and refilled in place.
         BacHangTable.Clear()

@@ -2,7 +2,7 @@ Imports MiraLio
 
 Namespace CuocOto
 Partial Public Class cCuocOto_CaoBang
-    Inherits MiraLio.cBaseSheet
+    Inherits cCuocOtoSheet
     Implements MiraLio.Interfaces.iSoltaVex
 
 End Class

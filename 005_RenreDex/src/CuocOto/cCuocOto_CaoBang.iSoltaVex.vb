@@ -8,6 +8,33 @@ Partial Public Class cCuocOto_CaoBang
 
     Public Sub New()
         _UnRedo = New MiraLio.EtaUnReDo.cEtaUnReDo
+        ' The shared grid's column indexes of this sheet's layout (as its rows are filled); the 89 layout's columns
+        ' it lacks are -1.
+        ColIndex_NguonMua = 6
+        ColIndex_GiaTB = 7
+        ColIndex_BacHang = 8
+        ColIndex_HSBacHang = 9
+        ColIndex_PhuongTien = 10
+        ColIndex_HSPhuongTien = 11
+        ColIndex_LoaiDuong = 12
+        ColIndex_CuLy = 13
+        ColIndex_TongCuLy = 14
+        ColIndex_CuocCoBan = 15
+        ColIndex_ThanhTienBocDo = 18
+        ColIndex_DMHaoHut = 19
+        ColIndex_TongCuoc = 22
+        ColIndex_Nhom = 23
+        ColIndex_RowStyle = 24
+        ColIndex_RowIndex = 25
+        ColIndex_Height = 26
+        ColIndex_LastTime = 27
+        ColIndex_MoreInfo = 28
+        ColIndex_CuocSauThue = -1
+        ColIndex_CuocTruocThue = -1
+        ColIndex_DMNCBocDo = -1
+        ColIndex_CuocNangHa = -1
+        ColIndex_TTHaoHut = -1
+        ColIndex_ChiPhiKhac = -1
         Call MakeNew()
     End Sub
 
@@ -36,7 +63,7 @@ Partial Public Class cCuocOto_CaoBang
         End Set
     End Property
 
-    Public Property DataRow(ByVal RowIndex As Integer) As System.Data.DataRow Implements MiraLio.Interfaces.iSoltaVex.DataRow
+    Public Overrides Property DataRow(ByVal RowIndex As Integer) As System.Data.DataRow Implements MiraLio.Interfaces.iSoltaVex.DataRow
         Get
             Return _DataRow(RowIndex)
         End Get
@@ -45,19 +72,19 @@ Partial Public Class cCuocOto_CaoBang
         End Set
     End Property
 
-    Public ReadOnly Property RowCount() As Integer Implements MiraLio.Interfaces.iSoltaVex.RowCount
+    Public Overrides ReadOnly Property RowCount() As Integer Implements MiraLio.Interfaces.iSoltaVex.RowCount
         Get
             Return _RowCount
         End Get
     End Property
 
-    Public ReadOnly Property LastRowIndex() As Integer Implements MiraLio.Interfaces.iSoltaVex.LastRowIndex
+    Public Overrides ReadOnly Property LastRowIndex() As Integer Implements MiraLio.Interfaces.iSoltaVex.LastRowIndex
         Get
             Return _LastRowIndex
         End Get
     End Property
 
-    Public Function FillData() As Boolean Implements MiraLio.Interfaces.iSoltaVex.FillData
+    Public Overrides Function FillData() As Boolean Implements MiraLio.Interfaces.iSoltaVex.FillData
         Return _FillData()
     End Function
 
@@ -69,10 +96,10 @@ Partial Public Class cCuocOto_CaoBang
     Public Event ToolBar_Item_SelectedIndexChanged As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChanged
     Public Event ToolBar_Item_CheckedChanged As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_CheckedChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_CheckedChanged
     Public Event ToolBar_Item_Click As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_ClickEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_Click
-    Public Property RangeSelected() As MiraLio.WelroVan.Range Implements MiraLio.Interfaces.iSoltaVex.RangeSelected
+    Public Overrides Property RangeSelected() As MiraLio.WelroVan.Range Implements MiraLio.Interfaces.iSoltaVex.RangeSelected
     Public Event BeforeRangeSelectionChanged As MiraLio.Interfaces.iSoltaVex.BeforeRangeSelectionChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.BeforeRangeSelectionChanged
     Public Event RangeSelectionChanged As MiraLio.Interfaces.iSoltaVex.RangeSelectionChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.RangeSelectionChanged
-    Public Function Draw(Optional ByRef gr As System.Drawing.Graphics = Nothing) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Draw
+    Public Overrides Function Draw(Optional ByRef gr As System.Drawing.Graphics = Nothing) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Draw
         Return _Draw(gr)
     End Function
 
@@ -124,14 +151,14 @@ Partial Public Class cCuocOto_CaoBang
     ''' Replays the last stored step backwards (Undo) or forwards (Redo); False when there is none
     ''' or it could not be applied.
     ''' </summary>
-    Public Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Undo
+    Public Overrides Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Undo
         Dim Item As MiraLio.EtaUnReDo.cEtaUnReDoItem = _UnRedo.Undo()
         If Item Is Nothing OrElse Not FillEtaUnReDoItem(Item, True) Then Return False
         If DrawWhenOK Then Draw()
         Return True
     End Function
 
-    Public Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Redo
+    Public Overrides Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Redo
         Dim Item As MiraLio.EtaUnReDo.cEtaUnReDoItem = _UnRedo.Redo()
         If Item Is Nothing OrElse Not FillEtaUnReDoItem(Item, False) Then Return False
         If DrawWhenOK Then Draw()

@@ -22,6 +22,8 @@ Namespace CuocOto
             Dim i As Integer = Array.IndexOf(DSCachTinhCuocOto, CachTinhCuocOto)
             If i < 0 Then i = Array.IndexOf(DSSheetCuocOto, CachTinhCuocOto.Substring(CachTinhCuocOto.LastIndexOf(".") + 1))
             Select Case i
+                Case 1 : Return New cCuocOto_CaoBang
+                Case 2 : Return New cCuocOto_CaoBangThem
                 Case 3 : Return New cCuocOto_KhanhHoa
                 Case 4 : Return New cCuocOto_QuangBinh
                 Case 5 : Return New cCuocOto_QuangNinh
