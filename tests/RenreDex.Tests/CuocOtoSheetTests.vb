@@ -146,4 +146,37 @@ Public Class CuocOtoSheetTests
         Assert.Equal(129920.64, Value(t.Rows(1)("TongCuoc")), 6)
     End Sub
 
+    ' Quảng Ninh: the goods groups of its rate table are offered on a material's group cell; choosing one gives the
+    ' material the group's unit and the factor to it, and the material's legs are priced: factor x distance x rate,
+    ' plus its other costs.
+    <Fact>
+    Public Sub QuangNinh_GroupFromRateTableAndLegsPriced()
+        Dim s As New cCuocOto_QuangNinh
+        s.DataClear()
+        Dim t As DataTable = s.Data
+        Dim VT(20) As String
+        VT(1) = "1" : VT(2) = "X1" : VT(3) = "Xi măng" : VT(4) = "tấn" : VT(19) = "1000"
+        t.Rows.Add(s.NewRowArr(VT, "VT", "", 6, 0))
+        t.Rows.Add(s.NewRowArr(New String() {"", "", "", "", "", "", "", "", "Mỏ A", "Ô tô", "10", "2000"}, "", "", 7, 0))
+        t.Rows.Add(s.NewRowArr(New String() {"", "", "", "", "", "", "", "", "", "Ô tô", "5", "3000"}, "", "", 8, 0))
+        s.Data = t
+        Dim b As New cNoiSuyCuoc89
+        b.BacHangAdd("Hàng bậc 1", 1, "", "", "")
+        s.BangCuoc = b
+        s.InitNhomHang()
+        s.cb_Focus = New Windows.Forms.ComboBox
+        Try
+            s.RangeSelected = New MiraLio.WelroVan.Range(6, s.ColIndex_NhomHang, 1, 1)
+            s.InitShowComboBox()
+            Assert.Equal(New Object() {"Hàng bậc 1"}, s.cb_Focus.Items.Cast(Of Object).ToArray())
+            s.cb_Focus.SelectedIndex = 0
+            Assert.Equal("tấn", CStr(t.Rows(0)("DVTinhNhomHang")))
+            Assert.Equal(1.0, Value(t.Rows(0)("HSQuyDoiDonVi")), 6)
+            Assert.Equal(35000.0, Value(t.Rows(0)("ThanhTien")), 6)
+            Assert.Equal(36000.0, Value(t.Rows(0)("TongCuoc")), 6)
+        Finally
+            s.cb_Focus.Dispose()
+        End Try
+    End Sub
+
 End Class

@@ -109,6 +109,7 @@ Namespace CuocOto
                 End If
             Next
             mCuocOto.Initialize_Controls_Base(pn_ToolBar, cb_CachTinhCuocOto, cb_DSBangCuoc, cmd_SuaBangCuoc, cmd_TaiBangCuoc, CachTinhCuocOto)
+            RefreshDanhMucBangCuoc()
             If pn_Bottom Is Nothing Then Exit Sub
             CoTinhChiPhiBocDo = BrameNix.Converts.ToBool(_Infos.Item("CoTinhChiPhiBocDo", True, True), True)
             chk_AnVTKoTinhCuoc = New System.Windows.Forms.CheckBox With {.Name = "chk_AnVTKoTinhCuoc", .Text = "Ẩn vật tư không tính cước", .AutoSize = True, _
@@ -121,6 +122,36 @@ Namespace CuocOto
 
         Private Sub cb_CachTinhCuocOto_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cb_CachTinhCuocOto.SelectedIndexChanged
             RaiseEvent ToolBar_Item_SelectedIndexChanged(sender, e)
+        End Sub
+
+        ''' <summary>
+        ''' The rate table chosen on the toolbar (kept in the sheet's Infos as TenBangCuocOto): its vehicles for the legs'
+        ''' vehicle cell (InitHinhThucVC) and its goods groups for the materials' group cell (InitNhomHang).
+        ''' </summary>
+        Private Sub cb_DSBangCuoc_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cb_DSBangCuoc.SelectedIndexChanged
+            Try
+                If Lock_cb_DSBangCuoc_SelectedIndexChanged OrElse cb_DSBangCuoc.SelectedIndex < 0 Then Exit Sub
+                Dim TenBangCuoc As String = CStr(cb_DSBangCuoc.SelectedItem)
+                _Infos.Item("TenBangCuocOto", "", True) = TenBangCuoc
+                If Not _BangCuoc.Load(BrameNix.ZentaLio.PathData & "CuocVC\" & TenBangCuoc & ".CVC") Then Exit Sub
+                InitHinhThucVC()
+                InitNhomHang()
+                Draw()
+            Catch ex As Exception
+                BrameNix.mEEr.Report(ex, "cCuocOto_QuangNinh.cb_DSBangCuoc_SelectedIndexChanged", "", Nothing)
+            End Try
+        End Sub
+
+        ''' <summary>
+        ''' SLCuocQN: the goods groups of the rate table (its goods classes, BacHang), each keyed with the unit its rates
+        ''' are per ("tấn": the table's rates are per tonne-km) as cb_Focus_SelectedIndexChanged reads it (group, then
+        ''' sp_iDataRow, then unit); the value is the class's factor.
+        ''' </summary>
+        Friend Sub InitNhomHang()
+            SLCuocQN = New Hashtable
+            For Each Nhom As String In If(_BangCuoc.BacHang.Keys, New String() {})
+                SLCuocQN(Nhom & BrameNix.ConstDefinition.sp_iDataRow & "tấn") = BrameNix.Converts.ToDbl(Split(_BangCuoc.BacHang.Item(Nhom, "", True), BrameNix.ConstDefinition.sp_iCell)(0).Replace(",", "."), 0)
+            Next
         End Sub
 
         Private Sub _Initialize_CMS()
