@@ -46,7 +46,7 @@ Partial Public Class cCuocOto_CaoBangThem
 #Region "BBBBBBBBBBBBBBBBBBBBBBBBBBBBB MakeNew Load..."
     Private Sub MakeNew()
         Try
-            RowHeights = {26, 20, 28, 20, 20} 'Nhieu khi dong đầu tiên là tiêu đề lớn.
+            RowHeights = {26, 20, 28, 20, 20, 20, 20, 20} 'Nhieu khi dong đầu tiên là tiêu đề lớn. (Draw_LU and Draw_TieuDeCot keep the heights of rows 3 to 7.)
             ColWidths = {0, 35, 70, 100, 37, 48, 60, 65, 50, 45, 80, 45, 60, 45, 45, 50, 50, 50, 45, 50, 45, 50, 60, 65, 0, 0, 0, 0, 0, 0}
             GridDotPen.DashStyle = Drawing2D.DashStyle.Dot
 
