@@ -367,7 +367,7 @@ Namespace CuocOto
                 For C = 0 To Last
                     Dim s() As String = Split(BrameNix.Converts.ToStr(Rs(k)(C), ""), BrameNix.ConstDefinition.sp_iCell)
                     Cap(k, C) = s(0)
-                    Span(k, C) = IIf(s.Length > 1, Math.Max(1, BrameNix.Converts.ToInt(s(s.Length - 1))), 1)
+                    Span(k, C) = If(s.Length > 1, Math.Max(1, BrameNix.Converts.ToInt(s(s.Length - 1))), 1)
                 Next
                 For C = 0 To Last
                     If Cap(k, C) <> "Hide" Then
