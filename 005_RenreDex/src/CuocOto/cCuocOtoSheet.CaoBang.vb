@@ -1,5 +1,5 @@
 ' Written for the build: what the two Cao Bằng sheets (cCuocOto_CaoBang, cCuocOto_CaoBangThem) call and no part of them
-' holds. Their rule, from their own columns and defaults (FillDataRow) and their rate table (a cNoiSuyCuoc89 read by
+' holds, and the row drawing they share with the Quảng Ninh sheet (DrawCells, moved here from it). Their rule, from their own columns and defaults (FillDataRow) and their rate table (a cNoiSuyCuoc89 read by
 ' nsCuoc, always linear):
 '   A material is its "VT" row and the rows under it (the legs of its route); TongCuLy = the route's whole length.
 '   Each leg: CuocCoBan = the table's rate of its road class at TongCuLy (the leg's own CuLy for a vehicle whose
@@ -98,42 +98,32 @@ Partial Public MustInherit Class cCuocOtoSheet
     End Function
 
     ''' <summary>
-    ''' A row of the Cao Bằng sheets below the titles, cell by cell from STT to TongCuoc: the value (a cell's Range text
-    ''' gives its value), input cells shaded; a leg shows no material columns; a column-title row ("CH") is shaded, its
-    ''' "Hide" cells are covered by the caption before them, which spans the count after sp_iCell. Hidden rows (Height
-    ''' -1) are not drawn.
+    ''' A row of a sheet of its own layout (Quảng Ninh's, the Cao Bằng sheets'), cell by cell from STT to TongCuoc, h high:
+    ''' a column-title row ("CH") spans a caption over the count after sp_iCell, its "Hide" cells are covered; a cell's
+    ''' Range text gives its value; from FirstDataRow on, a leg shows no material columns and input cells are shaded.
     ''' </summary>
-    Friend Sub DrawCellsRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
-        Dim h As Integer = ToInt(DR("Height"), 0)
-        If h < 0 Then Exit Sub
-        If h = 0 Then h = DefaultRowHeight
-        Dim RIX As Integer = ToInt(DR("RowIndex"), 0)
-        Dim Nhom As String = ToStr(DR("Nhom"), "")
+    Friend Sub DrawCells(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer, ByVal Fnt As Font, ByVal h As Integer, ByVal FirstDataRow As Integer)
+        Dim RIX As Integer = BrameNix.Converts.ToInt(DR("RowIndex"))
         Dim rg As New MiraLio.WelroVan.Range(-1, -1, 0, 0)
-        Dim Fmt() As StringFormat = {mStringFormats.StrFormatMiddleLeft, mStringFormats.StrFormatMiddleRight, mStringFormats.StrFormatMiddleCenter}
-        For C As Integer = ColIndex_STT To ColIndex_TongCuoc
-            If C < StartColumn OrElse ColWidths(C) <= 1 Then Continue For
-            Dim R As New Rectangle(SheetView.ColLeft(C, -1), T, ColWidths(C), h)
-            Dim txt As String = ToStr(DR(C), "")
-            If txt = "Hide" Then Continue For
-            If Nhom = "CH" Then
+        For C As Integer = ColIndex_State + 1 To ColIndex_TongCuoc
+            If ColWidths(C) <= 0 Then Continue For
+            If BrameNix.Converts.ToStr(DR(C), "") = "Hide" Then Continue For
+            Dim R As New Rectangle(SheetView.ColLeft(C), T, ColWidths(C), h)
+            Dim txt As String = BrameNix.Converts.ToStr(DR(C), "")
+            If RIX >= FirstDataRow AndAlso C <= ColIndex_DVTinh AndAlso BrameNix.Converts.ToStr(DR("Nhom"), "") <> "VT" Then txt = ""
+            If BrameNix.Converts.ToStr(DR("Nhom"), "") = "CH" AndAlso txt.Contains(BrameNix.ConstDefinition.sp_iCell) Then
                 Dim Span() As String = Split(txt, BrameNix.ConstDefinition.sp_iCell)
                 txt = Span(0)
-                For i As Integer = 1 To If(Span.Length > 1, ToInt(Span(1), 1), 1) - 1
-                    If C + i <= ColIndex_TongCuoc Then R.Width += ColWidths(C + i)
+                For I As Integer = 1 To BrameNix.Converts.ToInt(Span(1)) - 1
+                    If C + I <= ColIndex_TongCuoc Then R.Width += ColWidths(C + I)
                 Next
-                gr.FillRectangle(ColumnTitleBGBrush, R.X + 1, R.Y + 1, R.Width - 1, R.Height - 1)
-            Else
-                If txt.Contains(BrameNix.ConstDefinition.sp_iCell) Then
-                    rg.FromStr(1, 1, txt)
-                    txt = ToStr(rg.Value, "")
-                End If
-                If Nhom = "" AndAlso C <= ColIndex_DVTinh Then txt = ""
-                Dim v As Double
-                If C > ColIndex_DVTinh AndAlso Double.TryParse(txt, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, v) Then txt = FormatDouble(v, 2, False, False)
-                If Not IsReadOnlyCell(RIX, C) Then gr.FillRectangle(EnableCellBrush, R.X + 1, R.Y + 1, R.Width - 1, R.Height - 1)
+            ElseIf txt.Contains(BrameNix.ConstDefinition.sp_iCell) Then
+                rg.FromStr(1, 1, txt)
+                txt = CStr(rg.Value)
             End If
-            If txt <> "" Then gr.DrawString(txt, If(Nhom = "CH", mFonts.TieuDeCotFont, mFonts.CellFont), Brushes.Black, R, Fmt(If(Nhom = "CH", 2, GetAlignment(RIX, C))))
+            If txt = "Hide" Then txt = ""
+            If RIX >= FirstDataRow AndAlso Not IsReadOnlyCell(RIX, C) Then gr.FillRectangle(EnableCellBrush, R.X + 1, R.Y + 1, R.Width - 1, R.Height - 1)
+            If txt <> "" Then gr.DrawString(txt, Fnt, Brushes.Black, R, mStringFormats.StrFormatMiddleCenter)
             gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
         Next
         SheetView.RowAdd(RIX, New Rectangle(0, T, RowHeaderWidth, h))
@@ -141,6 +131,14 @@ Partial Public MustInherit Class cCuocOtoSheet
         T += h
         gr.DrawLine(HeaderGridPen, 1, T, RowHeaderWidth - 1, T)
         gr.DrawLine(GridDotPen, RowHeaderWidth + 2, T, Pic_Main.Width, T)
+    End Sub
+
+    ''' <summary>A row of the Cao Bằng sheets below their titles (DrawCells; data from row 8), as high as its Height (0: the
+    ''' default height; -1: hidden, not drawn).</summary>
+    Friend Sub DrawCellsRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
+        Dim h As Integer = ToInt(DR("Height"), 0)
+        If h < 0 Then Exit Sub
+        DrawCells(gr, DR, T, mFonts.CellFont, If(h = 0, DefaultRowHeight, h), 8)
     End Sub
 
 End Class

@@ -92,7 +92,8 @@ Namespace CuocOto
 
         Friend Overrides Sub Draw_TieuDeCot(ByRef gr As Graphics, ByRef T As Integer)
             For Each DR As DataRow In _Data.Select("((RowIndex>=" & StartRow & ")OR(RowIndex<" & FreezeRowCount & "))AND(Nhom='CH')", "RowIndex")
-                DrawCellsRow(gr, DR, T)
+                gr.FillRectangle(ColumnTitleBGBrush, RowHeaderWidth, T, Pic_Main.Width, 2 * DefaultRowHeight)
+                DrawCells(gr, DR, T, mFonts.TieuDeCotFont, 2 * DefaultRowHeight, 8)
             Next
         End Sub
 

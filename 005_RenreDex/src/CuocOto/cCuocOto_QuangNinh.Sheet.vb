@@ -350,44 +350,13 @@ Namespace CuocOto
 #End Region
 
 #Region "Draw"
-        Private Sub DrawCells(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer, ByVal Fnt As Font, ByVal h As Integer)
-            Dim RIX As Integer = BrameNix.Converts.ToInt(DR("RowIndex"))
-            Dim rg As New MiraLio.WelroVan.Range(-1, -1, 0, 0)
-            For C As Integer = ColIndex_State + 1 To ColIndex_TongCuoc
-                If ColWidths(C) <= 0 Then Continue For
-                If BrameNix.Converts.ToStr(DR(C), "") = "Hide" Then Continue For
-                Dim R As New Rectangle(SheetView.ColLeft(C), T, ColWidths(C), h)
-                Dim txt As String = BrameNix.Converts.ToStr(DR(C), "")
-                If RIX >= FirstDataRow AndAlso C <= ColIndex_DVTinh AndAlso BrameNix.Converts.ToStr(DR("Nhom"), "") <> "VT" Then txt = ""
-                If BrameNix.Converts.ToStr(DR("Nhom"), "") = "CH" AndAlso txt.Contains(BrameNix.ConstDefinition.sp_iCell) Then
-                    Dim Span() As String = Split(txt, BrameNix.ConstDefinition.sp_iCell)
-                    txt = Span(0)
-                    For I As Integer = 1 To BrameNix.Converts.ToInt(Span(1)) - 1
-                        If C + I <= ColIndex_TongCuoc Then R.Width += ColWidths(C + I)
-                    Next
-                ElseIf txt.Contains(BrameNix.ConstDefinition.sp_iCell) Then
-                    rg.FromStr(1, 1, txt)
-                    txt = CStr(rg.Value)
-                End If
-                If txt = "Hide" Then txt = ""
-                If RIX >= FirstDataRow AndAlso Not IsReadOnlyCell(RIX, C) Then gr.FillRectangle(EnableCellBrush, R.X + 1, R.Y + 1, R.Width - 1, R.Height - 1)
-                If txt <> "" Then gr.DrawString(txt, Fnt, Brushes.Black, R, mStringFormats.StrFormatMiddleCenter)
-                gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
-            Next
-            SheetView.RowAdd(RIX, New Rectangle(0, T, RowHeaderWidth, h))
-            SheetView.ReDrawRowHeaderCell(gr, RIX, T, RowHeaderWidth, h)
-            T += h
-            gr.DrawLine(HeaderGridPen, 1, T, RowHeaderWidth - 1, T)
-            gr.DrawLine(GridDotPen, RowHeaderWidth + 2, T, Pic_Main.Width, T)
-        End Sub
-
         ''' <summary>The handling-wage row (3): its label in Cước khác, its value in Tổng cước; hidden without handling.</summary>
         Friend Overrides Sub Draw_LU(ByRef gr As Graphics, ByRef T As Integer)
             If StartRow > 3 Then Exit Sub
             For Each HD As DataRow In _Data.Select("(RowIndex>=" & StartRow & ")AND(Nhom='LU')", "RowIndex")
                 If BrameNix.Converts.ToInt(HD("Height")) < 0 Then Continue For
                 If BrameNix.Converts.ToInt(HD("RowIndex")) = 3 AndAlso Not CoTinhChiPhiBocDo Then Continue For
-                DrawCells(gr, HD, T, mFonts.CellFont, DefaultRowHeight)
+                DrawCells(gr, HD, T, mFonts.CellFont, DefaultRowHeight, FirstDataRow)
             Next
         End Sub
 
@@ -395,7 +364,7 @@ Namespace CuocOto
             If StartRow >= FirstDataRow Then Exit Sub
             For Each HD As DataRow In _Data.Select("(RowIndex>=" & StartRow & ")AND(Nhom='CH')", "RowIndex")
                 gr.FillRectangle(ColumnTitleBGBrush, RowHeaderWidth, T, Pic_Main.Width, 2 * DefaultRowHeight)
-                DrawCells(gr, HD, T, mFonts.TieuDeCotFont, 2 * DefaultRowHeight)
+                DrawCells(gr, HD, T, mFonts.TieuDeCotFont, 2 * DefaultRowHeight, FirstDataRow)
             Next
         End Sub
 
@@ -403,7 +372,7 @@ Namespace CuocOto
             If BrameNix.Converts.ToInt(DR("Height")) < 0 Then Exit Sub
             Dim Fnt As Font = mFonts.CellFont
             If BrameNix.Converts.ToStr(DR("Nhom"), "") = "VT" Then Fnt = New Font(Fnt, FontStyle.Bold)
-            DrawCells(gr, DR, T, Fnt, DefaultRowHeight)
+            DrawCells(gr, DR, T, Fnt, DefaultRowHeight, FirstDataRow)
         End Sub
 #End Region
 
