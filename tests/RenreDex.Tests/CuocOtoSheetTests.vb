@@ -122,28 +122,26 @@ Public Class CuocOtoSheetTests
         Assert.Equal(128400.0, Value(t.Rows(1)("TongCuoc")), 6)
     End Sub
 
-    ' Cao Bằng thêm: the same route with the fuel price 2,500 above the table's (a band of 5.76%): each rate is raised by
-    ' that much before it is multiplied out.
+    ' Cao Bằng thêm: the same route with the fuel price (rows 3 and 5) 2,500 above the table's (a band of 5.76%): each
+    ' rate is raised by that much before it is multiplied out.
     <Fact>
     Public Sub CaoBangThem_FuelPriceChangeRaisesTheRates()
         Dim s As New cCuocOto_CaoBangThem
         s.DataClear()
         Dim t As DataTable = s.Data
-        t.Rows.Add(s.NewRowArr("", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "200000", "LU", "", 3, 20, "", ""))
+        t.Rows.Add(s.NewRowArr("", "", "Giá NL gốc", "20000", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "200000", "LU", "", 3, 20, "", ""))
+        t.Rows.Add(s.NewRowArr("", "", "Giá NL hiện tại", "22500", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "1", "LU", "", 5, 20, "", ""))
         t.Rows.Add(s.NewRowArr("", "1", "C1", "Cát vàng", "m3", "1.5", "", "100000", "Bậc 2", "1.1", "Ô tô", "1", "Loại 1", "2", "", "", "", "", _
                                "0.5", "", "2%", "", "0", "", "VT", "", 8, 20, "", ""))
         t.Rows.Add(s.NewRowArr("", "", "C1", "Cát vàng", "m3", "", "", "", "", "", "Ô tô", "1", "Loại 2", "1", "", "", "", "", _
                                "", "", "", "", "", "", "", "", 9, 20, "", ""))
         s.Data = t
         s.BangCuoc = Bang()
-        s.Infos = New MiraLio.EtaData.StringHash("")
-        s.Infos.Item("GiaNLGoc", "", True) = "20000"
-        s.Infos.Item("GiaNLHienTai", "", True) = "22500"
         s.CalcAll()
-        Assert.Equal(288.0, Value(t.Rows(1)("CuocThem")), 6)
-        Assert.Equal(17450.4, Value(t.Rows(1)("ThanhTienVC")), 6)
-        Assert.Equal(10470.24, Value(t.Rows(2)("ThanhTienVC")), 6)
-        Assert.Equal(129920.64, Value(t.Rows(1)("TongCuoc")), 6)
+        Assert.Equal(288.0, Value(t.Rows(2)("CuocThem")), 6)
+        Assert.Equal(17450.4, Value(t.Rows(2)("ThanhTienVC")), 6)
+        Assert.Equal(10470.24, Value(t.Rows(3)("ThanhTienVC")), 6)
+        Assert.Equal(129920.64, Value(t.Rows(2)("TongCuoc")), 6)
     End Sub
 
     ' Quảng Ninh: the goods groups of its rate table are offered on a material's group cell; choosing one gives the

@@ -11,7 +11,10 @@ Namespace CuocOto
             DrawCellsRow(gr, DR, T)
         End Sub
 
+        ''' <summary>The fuel prices its rates follow are those shown in rows 3 and 5 (Giá NL gốc, Giá NL hiện tại: column TenVT, where they are entered), kept in the Infos.</summary>
         Friend Overrides Function CalcAll() As Boolean
+            If _Data IsNot Nothing AndAlso DataRow(3) IsNot Nothing Then GiaNLGoc = BrameNix.Converts.ToDbl(DataRow(3)("TenVT"), 0)
+            If _Data IsNot Nothing AndAlso DataRow(5) IsNot Nothing Then GiaNLHienTai = BrameNix.Converts.ToDbl(DataRow(5)("TenVT"), 0)
             Return CalcAll_CaoBang()
         End Function
 
@@ -19,8 +22,9 @@ Namespace CuocOto
             Return nsCuocThem(CuocCoBan)
         End Function
 
-        ''' <summary>Besides the grid's input cells, a material's goods class, loading norm and other costs, and a leg's road class.</summary>
+        ''' <summary>Besides the grid's input cells, the fuel prices (rows 3 and 5), a material's goods class, loading norm and other costs, and a leg's road class.</summary>
         Friend Overrides Function IsReadOnlyCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Boolean
+            If (RowIndex = 3 OrElse RowIndex = 5) AndAlso ColumnIndex = ColIndex_TenVT AndAlso RangeSelected IsNot Nothing Then Return False
             If RowIndex > 7 AndAlso RangeSelected IsNot Nothing Then
                 Select Case ColumnIndex
                     Case ColIndex_BacHang, ColIndex_DMBocDo, ColIndex_CuocKhac
