@@ -6,24 +6,32 @@ Imports Xunit
 Public Class PriceSheetTests
 
   <Fact>
-  Public Sub AnAverageLabourPriceFileReplacesTheItemsLabourPricesAndKeepsTheOthers()
+  Public Sub AverageLabourPricesSavedFromOneItemAreLoadedIntoAnotherWhoseOtherLabourPricesGoAndTheRestStay()
     AppMain.DA = New cDuAn
     AppMain.DA.CreateDefault()
-    AppMain.HMIndex = 0
-    Dim gd As RenreDex.Zendaria.ZendariaData.cGiaiDoan = AppMain.MyGD
-    gd.GiaTBs.Clear()
-    gd.GiaTBs.Add("N1306", 1.0) : gd.GiaTBs.Add("V001", 5.0)
-    ' A file as mGiaTBIO.SaveGiaTB writes it: ticks, then "code, name, unit" and the price per entry.
+    AppMain.DA.CongTrinh.HangMucs.Add(New cHangMuc(""))
     Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "gnc" & Guid.NewGuid().ToString("N") & ".gnc")
-    Assert.True(MiraLio.mSystem.WriteStrFile(file, Now.Ticks & sp_oDataRow & "N1307" & sp_iDataRow & "NHÂN CÔNG 3,5/7" &
-                                             sp_iDataRow & "CÔNG" & sp_iDataRow & "250000", True, "<FILE_KEY_1>"))
-    Dim g As New RenreDex.GridGiaNCQT
-    GetType(RenreDex.GridGiaNCQT).GetMethod("ApDungGiaTB", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {file})
-    Assert.False(gd.GiaTBs.ContainsKey("N1306"))
-    Assert.Equal(5.0, gd.GiaTBs("V001"))
-    Assert.Equal(250000.0, gd.GiaTBs("N1307"))
-    Assert.Equal("TheoGiaTBNC: " & IO.Path.GetFileNameWithoutExtension(file), gd.CachTinhGiaHTNCLaiMay)
-    IO.File.Delete(file)
+    Try
+      ' Item 2's labour sheet saves its average prices to the file (mGiaTBIO.SaveGiaTB, the file named).
+      AppMain.HMIndex = 1
+      Dim src As New RenreDex.GridGiaNCQT
+      src.Data.Rows.Add("", "1", "N1307", "Nhân công 3,5/7", "công", "200000", "250000", "", "", "", "NC", 4, 0, "", "", "")
+      RenreDex.GiaTBIO.mGiaTBIO.SaveGiaTB(src.Data, "MSVT", "TenVT", "DVTinh", "GiaTB", "NC", file)
+      ' Item 1 loads it: its labour prices are replaced, its material prices stay.
+      AppMain.HMIndex = 0
+      Dim gd As RenreDex.Zendaria.ZendariaData.cGiaiDoan = AppMain.MyGD
+      gd.GiaTBs.Clear()
+      gd.GiaTBs.Add("N1306", 1.0) : gd.GiaTBs.Add("V001", 5.0)
+      Dim g As New RenreDex.GridGiaNCQT
+      GetType(RenreDex.GridGiaNCQT).GetMethod("ApDungGiaTB", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {file})
+      Assert.False(gd.GiaTBs.ContainsKey("N1306"))
+      Assert.Equal(5.0, gd.GiaTBs("V001"))
+      Assert.Equal(250000.0, gd.GiaTBs("N1307"))
+      Assert.Equal("TheoGiaTBNC: " & IO.Path.GetFileNameWithoutExtension(file), gd.CachTinhGiaHTNCLaiMay)
+    Finally
+      AppMain.HMIndex = 0
+      IO.File.Delete(file)
+    End Try
   End Sub
 
   <Fact>
@@ -42,6 +50,67 @@ Public Class PriceSheetTests
     Assert.Equal(70, g2.ColWidths(g2.ColIndex_DocHai))
     Assert.Equal(0, g2.ColWidths(g2.ColIndex_PCLuuDong))
     Assert.Equal(70, g2.ColWidths(g2.ColIndex_LuongPhu))
+  End Sub
+
+  ' An item whose one work needs labour N1307, with the allowance rates all 0 but the one given.
+  Private Shared Function LabourItem(ByVal VanBan As String) As cHangMuc
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim hm As cHangMuc = AppMain.CurentHM
+    Dim hpcv As New cHPCV("")
+    hpcv.NhanCongs = {New ElriNia.cHP("", "N1307", "", "Nhân công 3,5/7", "công", 1, 0, 0, 0, "NC", "", "", "")}
+    hm.TLData(0)("MSCV") = "AF.1" : hm.TLData(0)("KL") = "1" : hm.TLData(0)("VTs") = hpcv.ToStrX
+    hm.CTVT = Nothing
+    hm.VanBanTinhGiaNC = VanBan
+    hm.LuongTTChung = 1000000 : hm.LuongTTVung = 2000000 : hm.PCKhuVuc_TT012015 = 0
+    hm.PCKhuVuc = 0 : hm.PCLuuDong = 0 : hm.TrachNhiem = 0 : hm.PCDocHai = 0
+    hm.LuongPhu = 0 : hm.KhoanTrucTiep = 0 : hm.KhongOnDinhSX = 0 : hm.PCThuHut = 0
+    Return hm
+  End Function
+
+  Private Shared Function LabourRow(ByVal g As RenreDex.GridTinhGiaNCQT) As DataRow
+    Return g.Data.Select("MSVT='N1307'")(0)
+  End Function
+
+  <Fact>
+  Public Sub ATickedAllowanceWithItsRateAddsToTheLabourPriceOnTheGeneralMinimumWage()
+    Dim hm As cHangMuc = LabourItem("TT062010")
+    Dim g As New RenreDex.GridTinhGiaNCQT
+    g.chk_PC_DocHai.Checked = True
+    g.FillAndDraw()
+    Dim without As Double = CDbl(LabourRow(g)("TongLuong"))
+    hm.PCDocHai = 0.2
+    g.FillAndDraw()
+    ' 20% of the general minimum wage 1000000 in its column and in the month's total; the day's price is a 26th.
+    Assert.Equal(200000.0, CDbl(LabourRow(g)("DocHai")))
+    Dim total As Double = CDbl(LabourRow(g)("TongLuong"))
+    Assert.Equal(without + 200000.0, total)
+    Assert.Equal(Math.Round(total / 26), CDbl(LabourRow(g)("LuongNgayCong")))
+    Assert.StartsWith(CStr(LabourRow(g)("LuongNgayCong")) & ";Q", CStr(hm.NC_GiaTrucTieps("N1307" & sp_iDataRow & "Nhân công 3,5/7" & sp_iDataRow & "công")))
+  End Sub
+
+  <Fact>
+  Public Sub TheChosenProvinceAndDistrictGiveTheRegionsEntryWageAndTheLabourPriceFollows()
+    Dim hm As cHangMuc = LabourItem("TT052016")
+    hm.PCKhuVuc_TT012015 = 0.5
+    Dim g As New RenreDex.GridTinhGiaNCQT
+    g.FillAndDraw()
+    ' Hà Nội, Quận Hoàn Kiếm is region I (2350000): (0 + 0.5) x 2350000 a month, a 26th of it a day.
+    g.cb_ChonVung_TinhTP.Items.Add("Hà Nội") : g.cb_ChonVung_QuanHuyen.Items.Add("Quận Hoàn Kiếm")
+    g.cb_ChonVung_TinhTP.SelectedIndex = 0
+    g.cb_ChonVung_QuanHuyen.SelectedIndex = 0
+    Assert.Equal(2350000.0, hm.MucLuongDauVao)
+    Assert.Equal("I", hm.getProperties.Item("GridTinhGiaNC.Vung"))
+    Assert.Equal("Quận Hoàn Kiếm", hm.MucLuongDauVao_QuanHuyen)
+    Assert.Equal(1175000.0, CDbl(LabourRow(g)("TongLuong")))
+    Assert.Equal(Math.Round(1175000.0 / 26), CDbl(LabourRow(g)("LuongNgayCong")))
+    ' A new province drops the district: its own region (Hà Giang, IV) sets the wage.
+    g.cb_ChonVung_TinhTP.Items.Add("Hà Giang")
+    g.cb_ChonVung_TinhTP.SelectedIndex = 1
+    Assert.Equal("", hm.MucLuongDauVao_QuanHuyen)
+    Assert.Equal(1900000.0, hm.MucLuongDauVao)
+    Assert.Equal(950000.0, CDbl(LabourRow(g)("TongLuong")))
   End Sub
 
   <Fact>
