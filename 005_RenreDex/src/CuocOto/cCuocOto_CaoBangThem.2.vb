@@ -9,7 +9,7 @@ Imports BrameNix
 
 Namespace CuocOto
 Partial Public Class cCuocOto_CaoBangThem
-    Inherits MiraLio.cBaseSheet
+    Inherits cCuocOtoSheet
     Implements MiraLio.Interfaces.iSoltaVex
 
 #Region "AAAAAAAAAAAAAAAAAAAAAAAA == HOMEMADE FUNCTION ==" '=============================================================================
@@ -46,7 +46,7 @@ Partial Public Class cCuocOto_CaoBangThem
 #Region "BBBBBBBBBBBBBBBBBBBBBBBBBBBBB MakeNew Load..."
     Private Sub MakeNew()
         Try
-            RowHeights = {26, 20, 28, 20, 20} 'Nhieu khi dong đầu tiên là tiêu đề lớn.
+            RowHeights = {26, 20, 28, 20, 20, 20, 20, 20} 'Nhieu khi dong đầu tiên là tiêu đề lớn. (Draw_LU and Draw_TieuDeCot keep the heights of rows 3 to 7.)
             ColWidths = {0, 35, 70, 100, 37, 48, 60, 65, 50, 45, 80, 45, 60, 45, 45, 50, 50, 50, 45, 50, 45, 50, 60, 65, 0, 0, 0, 0, 0, 0}
             GridDotPen.DashStyle = Drawing2D.DashStyle.Dot
 
@@ -75,7 +75,6 @@ Partial Public Class cCuocOto_CaoBangThem
 #Region "CCCCCCCCCCCCCCCCCCCCCCCCCCCCC == ToolBar ==" '=========================================================================================================
 
     Private WithEvents cb_CachTinhCuocOto As ComboBox
-    Private WithEvents cb_DSBangCuoc As ComboBox
     Private WithEvents cmd_SuaBangCuoc As Button
     Private WithEvents cmd_TaiBangCuoc As Button
 
@@ -326,7 +325,6 @@ Partial Public Class cCuocOto_CaoBangThem
         End Try
     End Sub
 
-    Private WithEvents mnu_CopyCuoctuHM As ToolStripMenuItem
     Private WithEvents mnu_CopyCungDuong As ToolStripMenuItem
 
     Private Sub CMS_Main_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles CMS_Main.ItemClicked
