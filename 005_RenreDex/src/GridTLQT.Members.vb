@@ -71,6 +71,8 @@ Partial Public Class GridTLQT
                 Return False
             End If
             If RangeSelected.ColumnIndex >= 6 AndAlso RangeSelected.ColumnIndex <= 10 Then EndEdit_DaiRongCao(RangeSelected.RowIndex)
+            ' A quantity description typed into a row's name (column 3) sets its KLPhu and the SUM of the work above.
+            If RangeSelected.ColumnIndex = 3 Then TLData.RefreshRow(RangeSelected.RowIndex)
             TLData.CalcSheet(-1)
         Catch ex As Exception
             mEEr.Report(ex, "GridTLQT.EndEdit", txt_Focus.Text)

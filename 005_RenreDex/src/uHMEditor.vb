@@ -4,17 +4,17 @@
 ' 4 bid unit prices (UDuThau1), 5 item cost summary (UTHKPHM1), 6 materials summary (UTongHopVT1).
 Imports System.Windows.Forms
 
-Public Class uHMEditor
+Friend Class uHMEditor
     Inherits System.Windows.Forms.UserControl
 
-    Friend WithEvents TabControl_Content As TabControl
-    Friend WithEvents UTienLuong1 As uTienLuong
-    Friend WithEvents UVatLieu1 As uVatLieuQT
-    Friend WithEvents UNhanCong1 As uNhanCongQT
-    Friend WithEvents UMay1 As uMayQT
-    Friend WithEvents UDuThau1 As uDuThau
-    Friend WithEvents UTHKPHM1 As uTHKPHM
-    Friend WithEvents UTongHopVT1 As uTongHopVT
+    Public WithEvents TabControl_Content As TabControl
+    Public WithEvents UTienLuong1 As uTienLuong
+    Public WithEvents UVatLieu1 As uVatLieuQT
+    Public WithEvents UNhanCong1 As uNhanCongQT
+    Public WithEvents UMay1 As uMayQT
+    Public WithEvents UDuThau1 As uDuThau
+    Public WithEvents UTHKPHM1 As uTHKPHM
+    Public WithEvents UTongHopVT1 As uTongHopVT
 
     Private _HM As Zendaria.EtaData.cHangMuc
 

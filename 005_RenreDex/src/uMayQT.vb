@@ -18,7 +18,7 @@ Public Class uMayQT
     Friend Tab_BangTinhGiaM As New TabPage("Bảng tính giá ca máy") With {.Name = "Tab_BangTinhGiaM"}
 
     ''' <summary>True when the machine price sheet must be filled again from the item before it is shown.</summary>
-    Friend CanTaoLai_GridGiaM As Boolean = True
+    Public CanTaoLai_GridGiaM As Boolean = True
     Friend MeLoadOK As Boolean
 
     Public Sub New()

@@ -59,6 +59,6 @@ Partial Class uTienLuong
 
     End Sub
     Friend WithEvents UFormulaBar1 As uFormulaBar
-    Friend WithEvents GridTL1 As GridTLQT = New GridTLQT
+    Public WithEvents GridTL1 As GridTLQT = New GridTLQT
 
 End Class
