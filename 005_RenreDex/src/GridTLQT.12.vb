@@ -239,7 +239,7 @@ Partial Public Class GridTLQT
                     End If
                 End If
             Else
-                Value = ToStr(TLData.Data.Rows(RangeSelected.RowIndex).Item(RangeSelected.ColumnIndex), "")
+                Value = ToStr(TLData(RangeSelected.RowIndex).Item(RangeSelected.ColumnIndex), "")
                 IsWholeFound = -1
             End If
             CMS_Ctrl_Grid.Items("rmnu_FilterClear").Text = "Xóa điều kiện lọc của cột " & mMath.ABCHex(RangeSelected.ColumnIndex)
@@ -316,7 +316,7 @@ Partial Public Class GridTLQT
                 For iRow As Integer = RangeSelected.RowIndex To RangeSelected.RowIndex + RangeSelected.RowCount - 1
                     strTemp = ""
                     For iCol As Integer = RangeSelected.ColumnIndex To RangeSelected.ColumnIndex + RangeSelected.ColumnCount - 1
-                        strTemp = strTemp & Chr(9) & ToStr(TLData.Data.Rows(iRow).Item(iCol))
+                        strTemp = strTemp & Chr(9) & ToStr(TLData(iRow).Item(iCol))
                     Next
                     ' Each cell is prefixed with a tab and each row with CRLF. The leading
                     ' separator is then cut off, giving tab-separated, line-separated text.

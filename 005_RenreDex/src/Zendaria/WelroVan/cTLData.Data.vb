@@ -52,6 +52,8 @@ Namespace Zendaria.WelroVan
                 _Data.Columns.Add(c, GetType(String))
             End If
         Next
+        ' RowIndex is the key the formula helpers look rows up by (mIDFormula.GetRowID: Rows.Find).
+        _Data.PrimaryKey = New DataColumn() {_Data.Columns("RowIndex")}
     End Sub
 
     Public Property Data() As DataTable
@@ -118,8 +120,9 @@ Namespace Zendaria.WelroVan
         Set(ByVal value As DataRow)
             Dim r As DataRow = DataRow(RowIndex)
             If r Is Nothing OrElse value Is Nothing Then Exit Property
-            r.ItemArray = value.ItemArray
-            r("RowIndex") = RowIndex
+            Dim a() As Object = value.ItemArray
+            a(_Data.Columns("RowIndex").Ordinal) = RowIndex
+            r.ItemArray = a
         End Set
     End Property
 
@@ -156,7 +159,8 @@ Namespace Zendaria.WelroVan
     Friend Function RowAdd(Optional ByVal RowIndex As Integer = -1, Optional ByVal rCount As Integer = 1) As DataRow()
         Dim last As Integer = LastRowIndex
         If RowIndex < 0 OrElse RowIndex > last Then RowIndex = last + 1
-        For Each r As DataRow In _Data.Select("RowIndex>=" & RowIndex)
+        ' From the last row up, so no shifted RowIndex meets a key still in use.
+        For Each r As DataRow In _Data.Select("RowIndex>=" & RowIndex, "RowIndex DESC")
             r("RowIndex") = CInt(r("RowIndex")) + rCount
         Next
         Dim added As New List(Of DataRow)
@@ -239,7 +243,7 @@ Namespace Zendaria.WelroVan
         For Each r As DataRow In _Data.Select("(RowIndex>=" & RowIndex & ")AND(RowIndex<" & (RowIndex + rCount) & ")")
             _Data.Rows.Remove(r)
         Next
-        For Each r As DataRow In _Data.Select("RowIndex>=" & (RowIndex + rCount))
+        For Each r As DataRow In _Data.Select("RowIndex>=" & (RowIndex + rCount), "RowIndex")
             r("RowIndex") = CInt(r("RowIndex")) - rCount
         Next
         _Data.AcceptChanges()
