@@ -87,11 +87,7 @@ Partial Public Class GridTLQT
                     '=====================================================================
                     If Row > reRows.Length - 1 Then Exit For
                     '-----------------
-                    Dim mCV As String = BrameNix.Converts.ToStr(aRows(Row)(2), "").Trim.ToUpper
                     RowIndex = CInt(aRows(Row)("RowIndex"))
-                    ' Rows whose column 2 holds anything but "", "Ñ", "@" or "#" join the group
-                    ' refresh list once each.
-                    If mCV <> "" AndAlso mCV <> "Ñ" AndAlso mCV <> "@" AndAlso mCV <> "#" AndAlso (Not _RefreshNNCGroups.Contains(RowIndex)) Then _RefreshNNCGroups.Add(RowIndex)
                     '-----
                     reCells = Split(reRows(Row), ControlChars.Tab)
                     Dim soCot As Integer = -1
@@ -170,6 +166,10 @@ Partial Public Class GridTLQT
                             aRows(Row)(DCot) = BrameNix.Converts.ToInt(reCells(i), 0)
                         End If
                     Next
+                    ' Rows whose column 2 holds anything but "", "Ñ", "@" or "#" once pasted join the group
+                    ' refresh list once each (their quantity SUM is set over their own detail rows).
+                    Dim mCV As String = BrameNix.Converts.ToStr(aRows(Row)(2), "").Trim.ToUpper
+                    If mCV <> "" AndAlso mCV <> "Ñ" AndAlso mCV <> "@" AndAlso mCV <> "#" AndAlso (Not _RefreshNNCGroups.Contains(RowIndex)) Then _RefreshNNCGroups.Add(RowIndex)
                 Next Row
             End If
             aRows = Nothing

@@ -1,7 +1,8 @@
 Imports Xunit
+Imports BrameNix.ConstDefinition
+Imports System.Windows.Forms
 
-' The quantities sheets of 005 (GridTLQT, the review sheet GridTLThamTra): out of the test build until the
-' program's files compile (the sheets wait on AppMain and the data model, see NAMES-gridtl.md).
+' The quantities sheets of 005 (GridTLQT, the review sheet GridTLThamTra) through their own methods.
 Public Class QuantitiesSheetTests
 
   <Fact>
@@ -21,6 +22,116 @@ Public Class QuantitiesSheetTests
     Assert.Equal(8, g.RowCount)
     Assert.Equal("AF.11111", g(6)("MSCV"))
     Assert.Equal(7, g.LastRowIndex)
+  End Sub
+
+  ''' <summary>
+  ''' The item's quantities sheet as Form1 shows it (uMainContents, item editor, quantities tab) on a form on screen,
+  ''' after the program's start, with a one-work unit-price book loaded as the program loads one (DGCollect.Load of a
+  ''' .dge file) and the work limit of an edition that has works (the free edition has none). Dispose puts all back.
+  ''' </summary>
+  Private NotInheritable Class SheetOnScreen
+    Implements IDisposable
+    Friend ReadOnly Sheet As RenreDex.GridTLQT
+    Private ReadOnly Frm As New Form With {.Width = 1200, .Height = 800}
+    Private ReadOnly Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "tl" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly OldBooks As RenreDex.Zendaria.EtaData.cDonGiaCollection = RenreDex.DGCollection.DGCollect
+    Private ReadOnly OldEditor As Object = AppMain.MyHMEditor
+    Private ReadOnly OldSoCVMax As Integer = FenveVia.mThongTinPB.SoCVMax
+
+    Friend Sub New()
+      AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+      AppMain.DA.CreateDefault()
+      AppMain.HMIndex = 0
+      ' The book's tables (header, unit prices, materials, norms) as cDonGia.Load reads them.
+      IO.Directory.CreateDirectory(Dir)
+      Dim cv As String = String.Join(sp_iDataRow, {"", "AB.11111", "Đào móng", "m3", "1000", "0", "20000", "5000", "", ""})
+      Dim vt As String = String.Join(sp_iDataRow, {"", "V001", "", "Cát", "m3", "VL", "100000", "", "", "", ""})
+      Dim book As String = sp_oDataTable & cv & sp_oDataTable & vt & sp_oDataTable & "AB.11111:;V001;0.01;C;VL"
+      Dim file As String = IO.Path.Combine(Dir, "HaNoi_DG2024.dge")
+      IO.File.WriteAllBytes(file, Global.Zendaria.Zendaria.Compression.CompressFuns.CompressByte(Text.Encoding.UTF8.GetBytes(book), "COMPRESSION_KEY_PLACEHOLDER"))
+      RenreDex.DGCollection.DGCollect = New RenreDex.Zendaria.EtaData.cDonGiaCollection
+      Assert.True(RenreDex.DGCollection.DGCollect.Load(file))
+      FenveVia.mThongTinPB.SoCVMax = 200
+      Dim host As New RenreDex.uMainContents With {.Dock = DockStyle.Fill}
+      host.TabControl1.SelectedIndex = 1
+      Frm.Controls.Add(host)
+      AppMain.StartUpOK = True
+      Frm.Show()
+      Application.DoEvents()
+      Sheet = host.UHMEditor1.UTienLuong1.GridTL1
+    End Sub
+
+    ''' <summary>Types Text into the cell as a user does (a key starts the edit) and presses Enter.</summary>
+    Friend Sub Type(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer, ByVal Text As String)
+      Sheet.GotoCell(RowIndex, ColumnIndex)
+      Press(Keys.A)
+      Sheet.txt_Focus.Text = Text
+      Press(Keys.Enter)
+    End Sub
+
+    Friend Sub Press(ByVal k As Keys)
+      GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Sheet.txt_Focus, {New KeyEventArgs(k)})
+    End Sub
+
+    Friend Function Value(ByVal RowIndex As Integer, ByVal Column As String) As Double
+      Return MiraLio.GetCellDouble(CStr(AppMain.MyGD.TLData(RowIndex)(Column)), 0)
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+      Frm.Close()
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+      AppMain.MyHMEditor = OldEditor
+      FenveVia.mThongTinPB.SoCVMax = OldSoCVMax
+      RenreDex.DGCollection.DGCollect = OldBooks
+      IO.Directory.Delete(Dir, True)
+    End Sub
+  End Class
+
+  <Fact>
+  Public Sub ATypedWorkCodeLaysInTheBooksWorkAndItsDescribedQuantityGivesTheAmounts()
+    Using s As New SheetOnScreen
+      s.Type(5, 2, "AB.11111")
+      Dim dr As DataRow = AppMain.MyGD.TLData(5)
+      Assert.Equal("Đào móng", dr("TenCV"))
+      Assert.Equal(20000.0, s.Value(5, "DGNC"))
+      Assert.Contains("V001", CStr(dr("VTs")))
+      ' The quantity cell is left as it is (Enter), the row below describes the quantity.
+      s.Press(Keys.Enter)
+      s.Type(6, 3, "2*3+1")
+      Assert.Equal("2*3+1 = 7", AppMain.MyGD.TLData(6)("TenCV"))
+      Assert.Equal(7.0, s.Value(5, "KL"))
+      Assert.Equal(7000.0, s.Value(5, "GTVL"))
+      Assert.Equal(140000.0, s.Value(5, "GTNC"))
+      ' A new labour price recomputes the labour amount.
+      s.Type(5, 15, "30000")
+      Assert.Equal(210000.0, s.Value(5, "GTNC"))
+    End Using
+  End Sub
+
+  <Fact>
+  Public Sub CutRowsPasteElsewhereWithTheirFormulasMovedAndUndoPutsThemBack()
+    Using s As New SheetOnScreen
+      s.Type(5, 2, "AB.11111")
+      s.Type(6, 3, "2*3+1")
+      ' Rows 5-6 as a click on the row header selects them.
+      s.Sheet.RangeSelected = New MiraLio.WelroVan.Range(5, 0, 2, 37)
+      s.Sheet.Cut()
+      Assert.Equal("", AppMain.MyGD.TLData(5)("MSCV"))
+      s.Sheet.GotoCell(8, 0)
+      s.Sheet.Paste()
+      Dim dr As DataRow = AppMain.MyGD.TLData(8)
+      Assert.Equal("AB.11111", dr("MSCV"))
+      Assert.Equal("=20000*W9", New MiraLio.WelroVan.Range(CStr(dr("DGNC"))).Formula)
+      ' Its quantity sums its own description row (L10), not the rows it was cut from.
+      Assert.Contains("SUM(L10:", CStr(dr("KL")))
+      Assert.Equal("2*3+1 = 7", AppMain.MyGD.TLData(9)("TenCV"))
+      Assert.True(s.Sheet.Undo())
+      Assert.Equal("", AppMain.MyGD.TLData(8)("MSCV"))
+      Assert.True(s.Sheet.Undo())
+      Assert.Equal("AB.11111", AppMain.MyGD.TLData(5)("MSCV"))
+      Assert.Equal(7.0, s.Value(5, "KL"))
+    End Using
   End Sub
 
 End Class
