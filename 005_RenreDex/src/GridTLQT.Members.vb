@@ -225,4 +225,36 @@ Partial Public Class GridTLQT
         Dim c As Control = CType(sender, Control)
         e.Graphics.DrawRectangle(Pens.DimGray, New Rectangle(0, 0, c.Width - 1, c.Height - 1))
     End Sub
+
+    ''' <summary>
+    ''' "Lấy công việc từ Dự toán": the works of the item's estimate (AppMain.CurentHM, the works' item whose
+    ''' settlement stage the sheet shows), with the estimate's unit prices, in the work search; the picked ones are
+    ''' laid in from the selected row as the sheet's own search box lays them (UTraCV1_CVSelected).
+    ''' </summary>
+    Private Sub mnu_SelectCVDuToan_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_SelectCVDuToan.Click
+        Try
+            If RangeSelected Is Nothing OrElse RangeSelected.RowIndex < 5 Then Exit Sub
+            Dim HM As Zendaria.EtaData.cHangMuc = AppMain.CurentHM
+            If HM Is Nothing OrElse HM.TLData Is Nothing Then Exit Sub
+            Dim Works As New List(Of ElriNia.CongViec)
+            For Each dr As DataRow In HM.TLData.Data.Select("(MSCV<>'')AND(MSCV<>'Ñ')AND(MSCV NOT LIKE '#*')AND(MSCV<>'@')", "RowIndex")
+                Dim cv As New ElriNia.CongViec With {.State = "", .LastTime = "", .MoreInfo = ""}
+                cv.MSCV = BrameNix.Converts.ToStr(dr("MSCV"), "")
+                cv.TenCV = BrameNix.Converts.ToStr(dr("TenCV"), "")
+                cv.DVTinh = BrameNix.Converts.ToStr(dr("DVTinh"), "")
+                cv.DGVL = CStr(MiraLio.GetCellDouble(BrameNix.Converts.ToStr(dr("DGVL"), ""), 0))
+                cv.DGVLp = CStr(MiraLio.GetCellDouble(BrameNix.Converts.ToStr(dr("DGVLp"), ""), 0))
+                cv.DGNC = CStr(MiraLio.GetCellDouble(BrameNix.Converts.ToStr(dr("DGNC"), ""), 0))
+                cv.DGM = CStr(MiraLio.GetCellDouble(BrameNix.Converts.ToStr(dr("DGM"), ""), 0))
+                cv.TenDG = BrameNix.Converts.ToStr(dr("TenDG"), "")
+                Works.Add(cv)
+            Next
+            Using frm As New frmTraCV
+                frm.UTraCV1.ShowWorks(Works)
+                If frm.ShowDialog() = DialogResult.OK AndAlso frm.CheckedData IsNot Nothing AndAlso frm.CheckedData.Count > 0 Then UTraCV1_CVSelected(frm.CheckedData)
+            End Using
+        Catch ex As Exception
+            mEEr.Report(ex, "GridTLQT.mnu_SelectCVDuToan_Click", "", Nothing)
+        End Try
+    End Sub
 End Class

@@ -47,23 +47,31 @@ Public Class uTraCV
     Public WriteOnly Property Filter As String
         Set(value As String)
             Dim MSCV As String = Converts.ToStr(value, "").Trim.ToUpper
-            _Works.Clear()
-            CheckedRowIndex.Clear()
-            lv.BeginUpdate()
-            lv.Items.Clear()
+            Dim Works As New List(Of ElriNia.CongViec)
             If MSCV <> "" Then
                 Dim cv As ElriNia.CongViec = DGCollection.DGCollect.getDonGias(MSCV)
-                If cv IsNot Nothing Then
-                    _Works.Add(cv)
-                    lv.Items.Add(New ListViewItem(New String() {cv.MSCV, cv.TenCV, cv.DVTinh, cv.TenDG}))
-                End If
+                If cv IsNot Nothing Then Works.Add(cv)
             End If
-            If lv.Items.Count > 0 Then lv.Items(0).Selected = True
-            lv.EndUpdate()
+            ShowWorks(Works)
             lk_Suggest.Visible = (lv.Items.Count = 0 AndAlso MSCV <> "")
             lk_Suggest.Text = "Không tìm thấy mã hiệu " & MSCV & " trong các bộ đơn giá đang dùng."
         End Set
     End Property
+
+    ''' <summary>Lists the given works, the first one selected (Filter: a book's work; GridTLQT.mnu_SelectCVDuToan: the estimate's).</summary>
+    Friend Sub ShowWorks(ByVal Works As List(Of ElriNia.CongViec))
+        _Works.Clear()
+        CheckedRowIndex.Clear()
+        lv.BeginUpdate()
+        lv.Items.Clear()
+        For Each cv As ElriNia.CongViec In Works
+            _Works.Add(cv)
+            lv.Items.Add(New ListViewItem(New String() {cv.MSCV, cv.TenCV, cv.DVTinh, cv.TenDG}))
+        Next
+        If lv.Items.Count > 0 Then lv.Items(0).Selected = True
+        lv.EndUpdate()
+        lk_Suggest.Visible = False
+    End Sub
 
     Private Sub Choose()
         Dim arr As New List(Of ElriNia.CongViec)
