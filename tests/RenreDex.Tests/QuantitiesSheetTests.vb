@@ -114,23 +114,26 @@ Public Class QuantitiesSheetTests
     Using s As New SheetOnScreen
       s.Type(5, 2, "AB.11111")
       s.Type(6, 3, "2*3+1")
-      ' Rows 5-6 as a click on the row header selects them.
-      s.Sheet.RangeSelected = New MiraLio.WelroVan.Range(5, 0, 2, 37)
+      ' A row inserted above moves the work to row 6 (its table position stays 5).
+      s.Sheet.GotoCell(5, 0)
+      s.Sheet.RowInsert()
+      ' Rows 6-7 as a click on the row header selects them.
+      s.Sheet.RangeSelected = New MiraLio.WelroVan.Range(6, 0, 2, 37)
       s.Sheet.Cut()
-      Assert.Equal("", AppMain.MyGD.TLData(5)("MSCV"))
-      s.Sheet.GotoCell(8, 0)
+      Assert.Equal("", AppMain.MyGD.TLData(6)("MSCV"))
+      s.Sheet.GotoCell(9, 0)
       s.Sheet.Paste()
-      Dim dr As DataRow = AppMain.MyGD.TLData(8)
+      Dim dr As DataRow = AppMain.MyGD.TLData(9)
       Assert.Equal("AB.11111", dr("MSCV"))
-      Assert.Equal("=20000*W9", New MiraLio.WelroVan.Range(CStr(dr("DGNC"))).Formula)
-      ' Its quantity sums its own description row (L10), not the rows it was cut from.
-      Assert.Contains("SUM(L10:", CStr(dr("KL")))
-      Assert.Equal("2*3+1 = 7", AppMain.MyGD.TLData(9)("TenCV"))
+      Assert.Equal("=20000*W10", New MiraLio.WelroVan.Range(CStr(dr("DGNC"))).Formula)
+      ' Its quantity sums its own description row (L11), not the rows it was cut from.
+      Assert.Contains("SUM(L11:", CStr(dr("KL")))
+      Assert.Equal("2*3+1 = 7", AppMain.MyGD.TLData(10)("TenCV"))
       Assert.True(s.Sheet.Undo())
-      Assert.Equal("", AppMain.MyGD.TLData(8)("MSCV"))
+      Assert.Equal("", AppMain.MyGD.TLData(9)("MSCV"))
       Assert.True(s.Sheet.Undo())
-      Assert.Equal("AB.11111", AppMain.MyGD.TLData(5)("MSCV"))
-      Assert.Equal(7.0, s.Value(5, "KL"))
+      Assert.Equal("AB.11111", AppMain.MyGD.TLData(6)("MSCV"))
+      Assert.Equal(7.0, s.Value(6, "KL"))
     End Using
   End Sub
 
