@@ -268,19 +268,20 @@ Namespace IDFormula
         End Function
 
         Friend Function GetRowID(ByRef Data As DataTable, ByVal RowIndex As Integer) As Integer
-            ' Rows.Find searches the primary key, so this relies on RowIndex being the table's
-            ' key. A missing row returns -1.
-            Dim dRow As DataRow = Data.Rows.Find(RowIndex)
-            If dRow Is Nothing Then Return -1
+            ' The row whose RowIndex is RowIndex (the quantities table has no primary key to Find
+            ' it by). A missing row returns -1.
+            Dim dRows() As DataRow = Data.Select("RowIndex=" & RowIndex)
+            If dRows.Length = 0 Then Return -1
+            Dim dRow As DataRow = dRows(0)
 
             Return CInt(dRow("RowID"))
         End Function
 
         Friend Function GetRowIndex(ByRef Data As DataTable, ByVal RowID As Integer) As Integer
-            ' With more than 100 rows, RowIndex values within 100 of RowID are probed first by
-            ' key. This finds the row quickly only when its position is that close to its ID;
+            ' With more than 100 rows in a table keyed on RowIndex, RowIndex values within 100 of
+            ' RowID are probed first by key. This finds the row quickly only when its position is that close to its ID;
             ' otherwise the Select scan below does the work.
-            If Data.Rows.Count > 100 Then
+            If Data.Rows.Count > 100 AndAlso Data.PrimaryKey.Length > 0 Then
                 Dim r As DataRow
                 Dim i_rowindex As Integer
                 For n As Integer = 0 To 100

@@ -52,8 +52,6 @@ Namespace Zendaria.WelroVan
                 _Data.Columns.Add(c, GetType(String))
             End If
         Next
-        ' RowIndex is the key the formula helpers look rows up by (mIDFormula.GetRowID: Rows.Find).
-        _Data.PrimaryKey = New DataColumn() {_Data.Columns("RowIndex")}
     End Sub
 
     Public Property Data() As DataTable
@@ -120,9 +118,8 @@ Namespace Zendaria.WelroVan
         Set(ByVal value As DataRow)
             Dim r As DataRow = DataRow(RowIndex)
             If r Is Nothing OrElse value Is Nothing Then Exit Property
-            Dim a() As Object = value.ItemArray
-            a(_Data.Columns("RowIndex").Ordinal) = RowIndex
-            r.ItemArray = a
+            r.ItemArray = value.ItemArray
+            r("RowIndex") = RowIndex
         End Set
     End Property
 
@@ -159,8 +156,7 @@ Namespace Zendaria.WelroVan
     Friend Function RowAdd(Optional ByVal RowIndex As Integer = -1, Optional ByVal rCount As Integer = 1) As DataRow()
         Dim last As Integer = LastRowIndex
         If RowIndex < 0 OrElse RowIndex > last Then RowIndex = last + 1
-        ' From the last row up, so no shifted RowIndex meets a key still in use.
-        For Each r As DataRow In _Data.Select("RowIndex>=" & RowIndex, "RowIndex DESC")
+        For Each r As DataRow In _Data.Select("RowIndex>=" & RowIndex)
             r("RowIndex") = CInt(r("RowIndex")) + rCount
         Next
         Dim added As New List(Of DataRow)
@@ -243,7 +239,7 @@ Namespace Zendaria.WelroVan
         For Each r As DataRow In _Data.Select("(RowIndex>=" & RowIndex & ")AND(RowIndex<" & (RowIndex + rCount) & ")")
             _Data.Rows.Remove(r)
         Next
-        For Each r As DataRow In _Data.Select("RowIndex>=" & (RowIndex + rCount), "RowIndex")
+        For Each r As DataRow In _Data.Select("RowIndex>=" & (RowIndex + rCount))
             r("RowIndex") = CInt(r("RowIndex")) - rCount
         Next
         _Data.AcceptChanges()
