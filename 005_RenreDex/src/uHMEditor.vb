@@ -2,20 +2,20 @@
 ' in its plainest working form, from what Form1 and the sheets call on it. TabControl_Content holds the item's
 ' screens: 0 quantities (UTienLuong1), 1 materials (UVatLieu1 As uVatLieuQT), 2 labour (UNhanCong1 As uNhanCongQT), 3 machines (UMay1 As uMayQT),
 ' 4 bid unit prices (UDuThau1), 5 item cost summary (UTHKPHM1), 6 materials summary (UTongHopVT1). Callers reach the
-' screens late-bound (MyHMEditor is an Object), which finds public members only: those screens are Public.
+' screens late-bound (MyHMEditor is an Object), which finds public members only: those screens are Public (the editor a Friend class, as uTienLuong is).
 Imports System.Windows.Forms
 
-Public Class uHMEditor
+Friend Class uHMEditor
     Inherits System.Windows.Forms.UserControl
 
-    Friend WithEvents TabControl_Content As TabControl
-    Friend WithEvents UTienLuong1 As uTienLuong
+    Public WithEvents TabControl_Content As TabControl
+    Public WithEvents UTienLuong1 As uTienLuong
     Public WithEvents UVatLieu1 As uVatLieuQT
     Public WithEvents UNhanCong1 As uNhanCongQT
     Public WithEvents UMay1 As uMayQT
     Public WithEvents UDuThau1 As uDuThau
     Public WithEvents UTHKPHM1 As uTHKPHM
-    Friend WithEvents UTongHopVT1 As uTongHopVT
+    Public WithEvents UTongHopVT1 As uTongHopVT
 
     Private _HM As Zendaria.EtaData.cHangMuc
 
