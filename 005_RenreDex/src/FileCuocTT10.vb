@@ -663,7 +663,7 @@ Public Class FileCuocTT10
                     End If
                 End If
                 If (DonGiaVanChuyen.ContainsKey(PTVC) And
-                    (e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value <> DonGiaVanChuyen.Item(newVal)) And
+                    (e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value <> DonGiaVanChuyen.Item(PTVC)) And
                     (e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value Is Nothing OrElse 0 < e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value)) Then
 
                     e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value = DonGiaVanChuyen.Item(PTVC)
@@ -744,7 +744,7 @@ Public Class FileCuocTT10
                             End If
                         End If
                         If (DonGiaVanChuyen.ContainsKey(PTVC) And
-                            (e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value <> DonGiaVanChuyen.Item(newVal)) And
+                            (e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value <> DonGiaVanChuyen.Item(PTVC)) And
                     (e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value Is Nothing OrElse 0 < e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value)) Then
                             e.Range.Worksheet.Cells(e.Range.Row, Col_DonGiaCaMay).Value = DonGiaVanChuyen.Item(PTVC)
                         End If
@@ -947,7 +947,7 @@ Public Class FileCuocTT10
                 Dim topIndex As Integer = nhomHangsRange.Row
                 Dim RowCount As Integer = nhomHangsRange.RowCount
                 Dim bottomIndex As Integer = topIndex + RowCount
-                For RowIndex As Integer = topIndex To bottomIndex
+                For RowIndex As Integer = topIndex + 1 To bottomIndex
                     If (wsheet.Cells(String.Format("{0}{1}", "G", RowIndex)).Value IsNot Nothing) Then
                         NhomHang.Add(wsheet.Cells(String.Format("{0}{1}", "G", RowIndex)).Value)
                     End If
@@ -1187,7 +1187,7 @@ Public Class FileCuocTT10
                 Dim topIndex = nhomHangsRange.Row
                 Dim RowCount As Integer = nhomHangsRange.RowCount
                 Dim bottomIndex As Integer = topIndex + RowCount
-                For RowIndex As Integer = topIndex To bottomIndex
+                For RowIndex As Integer = topIndex + 1 To bottomIndex
                     If (wsheet.Cells(String.Format("{0}{1}", "B", RowIndex)).Value IsNot Nothing) Then
                         Dim lh As New LoaiHinhVanChuyen
                         lh.TenLoaiHinh = wsheet.Cells(String.Format("{0}{1}", "B", RowIndex)).Value
