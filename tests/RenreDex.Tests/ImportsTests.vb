@@ -148,7 +148,8 @@ Public Class ImportsTests
   <Fact>
   Public Sub UpdateFetchesTheDataFilesTheServerHas()
     ' The update stand-in (stubs/UpdateServer) on a free port of this machine serves one data file and no newer
-    ' program; the program asks it at the address of its setting DataETAvn (set here to that port).
+    ' program; the program asks it at the address of its setting DataETAvn (set here to that port), with the network
+    ' taken as there (as before the main window's first ping of the maker's host, which fails here).
     Dim bin As String = IO.Path.GetDirectoryName(GetType(ImportsTests).Assembly.Location)
     Dim root As String = IO.Path.Combine(IO.Path.GetTempPath(), "upd" & Guid.NewGuid().ToString("N"))
     Dim name As String = "upd" & Guid.NewGuid().ToString("N")
@@ -160,12 +161,12 @@ Public Class ImportsTests
       IO.Path.Combine(bin, "..", "..", "..", "..", "stubs", "UpdateServer", "update_server.py"), port, root)) With {.UseShellExecute = False, .RedirectStandardError = True})
     py.BeginErrorReadLine()
     Dim url As Reflection.FieldInfo = GetType(BrameNix.ConstDefinition).GetField("DataETAvn")
-    Dim keepUrl As Object = url.GetValue(Nothing)
+    Dim keepUrl As Object = url.GetValue(Nothing), keepNet As Boolean = BrameNix.ZentaLio.IsNetworkAvailable
     Dim upd As String = BrameNix.ZentaLio.PathApp() & "Update"
     Dim hadUpdate As Boolean = IO.Directory.Exists(upd)
     Dim got As String = BrameNix.ZentaLio.PathData() & name & ".txt"
     Try
-      url.SetValue(Nothing, "http://127.0.0.1:" & port & "/")
+      url.SetValue(Nothing, "http://127.0.0.1:" & port & "/") : BrameNix.ZentaLio.IsNetworkAvailable = True
       For i As Integer = 1 To 50
         Try
           Using c As New Net.Sockets.TcpClient("127.0.0.1", port) : End Using
@@ -177,7 +178,7 @@ Public Class ImportsTests
       Assert.Equal("Bạn đang sử dụng phiên bản dự toán ETA mới nhất", RenreDex.quadeVia.mUpdate.checkUpdate())
       Assert.Equal("v2", IO.File.ReadAllText(got))
     Finally
-      url.SetValue(Nothing, keepUrl)
+      url.SetValue(Nothing, keepUrl) : BrameNix.ZentaLio.IsNetworkAvailable = keepNet
       py.Kill() : py.WaitForExit()
       IO.File.Delete(got)
       IO.Directory.Delete(root, True)
