@@ -322,7 +322,7 @@ Partial Public MustInherit Class cCuocOtoSheet
             MouseMode = ""
         End Try
     End Sub
-    Friend Sub Pic_Main_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Pic_Main.SizeChanged
+    Friend Overridable Sub Pic_Main_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Pic_Main.SizeChanged
         _Draw(CType(Nothing, Graphics), False)
     End Sub
     Friend Overridable Sub txt_Focus_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txt_Focus.KeyDown
@@ -487,7 +487,7 @@ Partial Public MustInherit Class cCuocOtoSheet
             mEEr.Report(ex, "GridCuocOto.KeyDown", "", Nothing)
         End Try
     End Sub
-    Friend Sub txt_Focus_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txt_Focus.KeyPress
+    Friend Overridable Sub txt_Focus_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txt_Focus.KeyPress
         If txt_Focus.Tag = "Number" Then
             ' Control characters such as backspace are let through; any other character but digits
             ' and separators is dropped.
@@ -503,7 +503,7 @@ Partial Public MustInherit Class cCuocOtoSheet
             End If
         End If
     End Sub
-    Friend Sub txt_Focus_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles txt_Focus.MouseWheel, Pic_Main.MouseWheel
+    Friend Overridable Sub txt_Focus_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles txt_Focus.MouseWheel, Pic_Main.MouseWheel
         Dim idx As Integer = VScrollBar1.Value
         ' One standard wheel notch, delta 120, moves three positions; integer division means
         ' deltas below 40 do not scroll.
@@ -575,7 +575,7 @@ Partial Public MustInherit Class cCuocOtoSheet
             Return DataRows
         End Function
 
-    Property ViewDataRowCount() As Integer
+    Public Overridable Property ViewDataRowCount() As Integer
         Get
             Return _ViewDataRowCount
         End Get

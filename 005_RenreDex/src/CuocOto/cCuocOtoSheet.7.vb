@@ -89,7 +89,7 @@ Partial Public MustInherit Class cCuocOtoSheet
                 gr.TextContrast = 10
 
                 'Ve cac tieu de cot
-                GridRec.Width = ColumnRight(ColIndex_MoreInfo, ColWidths, RowHeaderWidth, StartColumn) - RowHeaderWidth
+                GridRec = New Rectangle(GridRec.X, GridRec.Y, ColumnRight(ColIndex_MoreInfo, ColWidths, RowHeaderWidth, StartColumn) - RowHeaderWidth, GridRec.Height)
 
                 LeftLinePos = RowHeaderWidth
                 GridRec = New Rectangle(RowHeaderWidth, TopLinePos, GridRec.Width, 333)

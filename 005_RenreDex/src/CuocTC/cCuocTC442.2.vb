@@ -1,6 +1,6 @@
 Namespace CuocTC
     Partial Public Class cCuocTC442
-        Inherits MiraLio.cBaseSheet
+        Inherits CuocOto.cCuocOtoSheet
         Implements MiraLio.Interfaces.iSoltaVex
 
 #Region " Properties... "

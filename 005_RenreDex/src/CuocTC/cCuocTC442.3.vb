@@ -2,7 +2,7 @@ Imports MiraLio
 Imports BrameNix
 Namespace CuocTC
 Partial Public Class cCuocTC442
-    Inherits cBaseSheet
+    Inherits CuocOto.cCuocOtoSheet
 
 #Region "Grid Events & Menus"
     Private Sub mnu_HienDong_Click(sender As Object, e As EventArgs)
@@ -78,7 +78,7 @@ Partial Public Class cCuocTC442
             mEEr.Report(EX, "GridCuocTC.GanCungDuong")
         End Try
     End Sub
-    Private Function CopyCungDuongTuHMKhac(iHMIndex As Integer) As Boolean
+    Friend Overrides Function CopyCungDuongTuHMKhac(iHMIndex As Integer) As Boolean
         Try
             If iHMIndex < 0 Then Return False
             ' The current work item cannot be its own source, and the index must lie within
@@ -316,7 +316,7 @@ Partial Public Class cCuocTC442
     ''' Phục hồi tức thời toàn bộ Data về trạng thái ban đầu
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub DataClear()
+    Friend Overloads Overrides Sub DataClear()
         _Data = New DataTable
         ' This schema must stay identical to DataClear(ByRef iData). RowIndex is the only Int32
         ' key column. Height is Int32 too, and every other column holds text.
@@ -363,7 +363,7 @@ Partial Public Class cCuocTC442
         _Data.Columns.Add("MoreInfo", Type.GetType("System.String"))
         _Data.PrimaryKey = New DataColumn() {_Data.Columns("RowIndex")}
     End Sub
-    Friend Sub DataClear(ByRef iData As DataTable)
+    Friend Overloads Sub DataClear(ByRef iData As DataTable)
         iData = New DataTable
         iData.Columns.Add("State", Type.GetType("System.String"))
         iData.Columns.Add("STT", Type.GetType("System.String"))
@@ -408,7 +408,7 @@ Partial Public Class cCuocTC442
         iData.PrimaryKey = New DataColumn() {iData.Columns("RowIndex")}
     End Sub
 
-    Friend Function NewRowArr(ByVal iState As String, ByVal iSTT As String, ByVal iMSVT As String, iTenVT As String, _
+    Friend Shadows Function NewRowArr(ByVal iState As String, ByVal iSTT As String, ByVal iMSVT As String, iTenVT As String, _
                     ByVal iDVTinh As String, ByVal iKLDonVi As String, ByVal iBacHang As String, ByVal iHSBacHang As String, ByVal iNguonMua As String, _
                     ByVal iPhuongTien As String, ByVal iHSPhuongTien As String, ByVal iLoaiDuong As String, _
                     ByVal iCuLy As String, iTongCuLy As String, ByVal iCuocCoBan As String, ByVal iCuocSauThue As String, ByVal iCuocTruocThue As String, _
@@ -429,7 +429,7 @@ Partial Public Class cCuocTC442
     ''' Thêm dòng trong [_Data] va trả về RowIndex của dòng được thêm
     ''' </summary>
     ''' <remarks></remarks>
-    Public Function RowAdd() As Integer
+    Public Overrides Function RowAdd() As Integer
         ' The new row is appended after the last row with Height 0, and it is accepted at once so
         ' it is not marked as added.
         Dim RowIndex As Integer = LastRowIndex + 1
@@ -441,7 +441,7 @@ Partial Public Class cCuocTC442
     ''' Thêm dòng vào [_Data] xung quanh dòng [RowIndex] được chỉ định
     ''' </summary>
     ''' <remarks></remarks>
-    Public Function RowAdd(RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
+    Public Overrides Function RowAdd(RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
         Dim DRs() As DataRow = Nothing
         If _Data.Rows.Count > 0 Then
             DRs = _Data.Select("RowIndex>=" & RowIndex)
@@ -473,7 +473,7 @@ Partial Public Class cCuocTC442
         _Data.AcceptChanges()
         Return DRs
     End Function
-    Public Sub RowRemove(RowIndex As Integer, Optional ByVal rCount As Integer = 1)
+    Public Overrides Sub RowRemove(RowIndex As Integer, Optional ByVal rCount As Integer = 1)
         ' The range covers RowIndex to RowIndex + rCount - 1, both ends included.
         Dim DRs() As DataRow = _Data.Select("(RowIndex>=" & RowIndex & ") AND (RowIndex<=" & RowIndex + rCount - 1 & ")")
         Dim i As Integer
@@ -503,7 +503,7 @@ Partial Public Class cCuocTC442
     ''' <param name="RowIndex"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Function PrevVLRow(RowIndex As Integer) As DataRow
+    Friend Overrides Function PrevVLRow(RowIndex As Integer) As DataRow
         If _Data Is Nothing Then Return Nothing
         ' The search includes the row at RowIndex itself and returns the nearest row at or above
         ' it with Nhom = 'VT'. It returns Nothing when there is none.

@@ -11,7 +11,7 @@ Imports System.IO
 
 Namespace CuocTC
 Partial Public Class cCuocTC442
-	Inherits MiraLio.cBaseSheet
+	Inherits CuocOto.cCuocOtoSheet
 	Implements MiraLio.Interfaces.iSoltaVex
 #Region " 0. Class định nghĩa cột vĩnh viễn (có thể sử dụng cả trong Code vb lẫn trong Sheet,giống với 1 Constant) (0-9)"
 #End Region
@@ -32,7 +32,7 @@ Partial Public Class cCuocTC442
 #End Region
 
 #Region " 90 Sub Tạo nên đặc tính riêng cho từng đối tượng (90-99)  "
-	Private Function FillDataRow(ByVal DR As DataRow, ByVal STT As Integer, ByRef RowIndex As Integer) As Boolean
+	Friend Overrides Function FillDataRow(ByVal DR As DataRow, ByVal STT As Integer, ByRef RowIndex As Integer) As Boolean
 		Try
 			With DR
 				Dim MSVT, TenVT, DVTinh As String
@@ -92,7 +92,7 @@ Partial Public Class cCuocTC442
 		End Try
 	End Function
 
-	Private Function FillDataRow_CuocLines(ByVal CuocLines As String, ByVal STT As Integer, ByRef RowIndex As Integer, ByVal GiaTB As Double) As Boolean
+	Friend Overrides Function FillDataRow_CuocLines(ByVal CuocLines As String, ByVal STT As Integer, ByRef RowIndex As Integer, ByVal GiaTB As Double) As Boolean
 		Try
 			If (CuocLines = "") Then Return False
 			' Rows are joined by sp_oDataRow and cells by sp_iDataRow, as written by
@@ -121,7 +121,7 @@ Partial Public Class cCuocTC442
 
 	End Function
 
-	Private Sub LuuLaiVTDaTinhCuoc()
+	Friend Overrides Sub LuuLaiVTDaTinhCuoc()
 		Try
 			Me.VTDaTinhCuoc = New Hashtable()
 			If (_Data Is Nothing) Then Exit Sub
@@ -167,7 +167,7 @@ Partial Public Class cCuocTC442
 		End Try
 	End Sub
 
-	Private Property LuongNCBocXep() As Double
+	Friend Overrides Property LuongNCBocXep() As Double
 		Get
 			If (_Infos Is Nothing = True) Then Return 0.0#
 			Return Converts.ToDbl(_Infos.Item("LuongNCBocXep", "0", False))
@@ -178,7 +178,7 @@ Partial Public Class cCuocTC442
 		End Set
 	End Property
 
-	Private Property HSDieuChinhGiaCuoc() As Double
+	Friend Overrides Property HSDieuChinhGiaCuoc() As Double
 		Get
 			' A missing adjustment factor reads as 1. Missing wage and VAT read as 0.
 			If (_Infos Is Nothing = True) Then Return 1.0#
@@ -191,7 +191,7 @@ Partial Public Class cCuocTC442
 		End Set
 	End Property
 
-	Private Property ThueVAT() As Double
+	Friend Overrides Property ThueVAT() As Double
 		Get
 			If (_Infos Is Nothing = True) Then Return 0.0#
 			Return Converts.ToDbl(_Infos.Item("ThueVAT", "0"))
@@ -202,7 +202,7 @@ Partial Public Class cCuocTC442
 			_Infos.Item("ThueVAT") = value
 		End Set
 	End Property
-	Public Function _FillData() As Boolean
+	Public Overrides Function _FillData() As Boolean
 		Try
 			'--------------------------------------------------------------
 			'Cần kiểm tra xem có dữ liệu trong CT vật tư hay không?
@@ -326,7 +326,7 @@ Partial Public Class cCuocTC442
 		End Try
 	End Function
 
-	Private Sub InitTenBangCuoc()
+	Friend Overrides Sub InitTenBangCuoc()
 		Dim TenBangCuoc As String = ""
 		If (AppMain.CurentHM Is Nothing = False) Then TenBangCuoc = AppMain.CurentHM.VL_TenBangCuocTC
 		' With nothing selected, the saved table name is used, or else the first entry.
@@ -349,7 +349,7 @@ Partial Public Class cCuocTC442
 		End If
 	End Sub
 
-	Friend Function VLCount() As Integer
+	Friend Overrides Function VLCount() As Integer
 		If (_Data Is Nothing) Then Return 0
 		Dim ARows() As DataRow = _Data.Select("Nhom='VT'")
 		If (ARows Is Nothing = True) Then Return 0
@@ -364,7 +364,7 @@ Partial Public Class cCuocTC442
 	''' Only the first RowIndex per key is kept. The result returns Nothing when there are no
 	''' material rows, not an empty table.
 	''' </summary>
-	Friend Function DSVLs() As Hashtable
+	Friend Overrides Function DSVLs() As Hashtable
 		'Tạo Danh sách các vật tư hiện có trong bảng tính cước
 		'VTKey: MSVT<>TenVT<>DVTinh
 		If (_Data Is Nothing) Then Return Nothing
@@ -388,7 +388,7 @@ Partial Public Class cCuocTC442
 		Return AHash
 	End Function
 
-	Private Function ThemDongCuoc(ByVal RowIndex As Integer, Optional ByVal UnReDo As Boolean = True) As Boolean
+	Friend Overrides Function ThemDongCuoc(ByVal RowIndex As Integer, Optional ByVal UnReDo As Boolean = True) As Boolean
 		Try
 			' The new line copies code, name and unit from the nearest material row at or above
 			' RowIndex, so it joins that material's block.
@@ -431,7 +431,7 @@ Partial Public Class cCuocTC442
 
 #Region " 91 Các hàm tiện dụng (Mượn của các giáo viên dạy nghề) - Tính toán (0-49)  "
 
-	Public ReadOnly Property ColumnCount() As Integer
+	Public Overrides ReadOnly Property ColumnCount() As Integer
 		Get
 			If (_Data Is Nothing = True) Then Return 0
 			Return _Data.Columns.Count
@@ -451,7 +451,7 @@ Partial Public Class cCuocTC442
 #End Region
 
 #Region "1 Biến Hệ thống - ngoài vùng Hệ thống "
-	Friend Property PPNoiSuy() As mEnums.PPNoiSuyEnum
+	Friend Overrides Property PPNoiSuy() As mEnums.PPNoiSuyEnum
 		Get
 			' TuyenTinh (interpolation) is the default when nothing is stored. The setter writes the enum name, so the
 			' stored value is matched by its ending, ignoring case.
@@ -478,7 +478,7 @@ Partial Public Class cCuocTC442
 		End Set
 	End Property
 
-	Friend Property BangCuoc() As Zendaria.EtaData.cNoiSuyCuoc89
+	Friend Overrides Property BangCuoc() As Zendaria.EtaData.cNoiSuyCuoc89
 		Get
 			Return _BangCuoc
 		End Get
@@ -489,7 +489,7 @@ Partial Public Class cCuocTC442
 #End Region
 
 #Region " 2 Các Hàm đặc biệt "
-	Private Function nsCuoc(ByVal LoaiDuong As String, ByVal TongCuLy As Double) As Double
+	Friend Overrides Function nsCuoc(ByVal LoaiDuong As String, ByVal TongCuLy As Double) As Double
 		Dim XX As Double
 		' An empty road class returns 0 without looking up the tariff table.
 		If (Trim(LoaiDuong) = "") Then XX = 0 : Return XX
@@ -511,7 +511,7 @@ Partial Public Class cCuocTC442
 		Return _BangCuoc.NoiSuy(TongCuLy, LoaiDuong, Me.PPNoiSuy)
 	End Function
 
-	Friend Sub RefreshDanhMucBangCuoc()
+	Friend Overrides Sub RefreshDanhMucBangCuoc()
 		Try
 			' The lock keeps the selection change handler from reacting while the list is rebuilt.
 			Lock_cb_DSBangCuoc_SelectedIndexChanged = True
@@ -535,7 +535,7 @@ Partial Public Class cCuocTC442
 		End Try
 	End Sub
 
-	Friend Sub InitBacHang()
+	Friend Overrides Sub InitBacHang()
 		With BacHangs
 			.Clear()
 			Dim Cells() As String

@@ -13,10 +13,10 @@ Namespace CuocTC
 #Region " Class cCuocTC442 "
 
     Partial Public Class cCuocTC442
-        Inherits MiraLio.cBaseSheet
+        Inherits CuocOto.cCuocOtoSheet
         Implements MiraLio.Interfaces.iSoltaVex
 
-        Friend Sub InitHinhThucVC()
+        Friend Overrides Sub InitHinhThucVC()
             With PhuongTiens
                 .Clear()
 
@@ -61,7 +61,7 @@ Namespace CuocTC
             End With
         End Sub
 
-        Friend Sub InitLoaiDuong()
+        Friend Overrides Sub InitLoaiDuong()
             LoaiDuongs.Clear()
             LoaiDuongs.Add("Loại 1", "")
             LoaiDuongs.Add("Loại 2", "")
@@ -75,7 +75,7 @@ Namespace CuocTC
             LoaiDuongsArr = arr
         End Sub
 
-        Friend Sub InitTieuDeCot()
+        Friend Overrides Sub InitTieuDeCot()
             ' The array is sized by ColIndex_Nhom, so that index must stay the highest column
             ' index. Otherwise the assignments below throw.
             ReDim Me.txt_TieuDeCot(ColIndex_Nhom)
@@ -112,12 +112,12 @@ Namespace CuocTC
 
 #Region " Mouse Events "
 
-        Private Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDoubleClick
+        Friend Overrides Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
             BeginEdit(False)
             txt_Focus.TextAlign = GetAlignment(RangeSelected.RowIndex, RangeSelected.ColumnIndex)
         End Sub
 
-        Private Sub Pic_Main_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDown
+        Friend Overrides Sub Pic_Main_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
             Try
                 If e.Button = System.Windows.Forms.MouseButtons.Right Then
                     Dim tmpRange As WelroVan.Range = GetRange(e.Location, False)
@@ -161,7 +161,7 @@ Namespace CuocTC
             End Try
         End Sub
 
-        Private Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseMove
+        Friend Overrides Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
             Try
                 If Me.MouseMode = "Resize Column" AndAlso e.Button = Windows.Forms.MouseButtons.Left Then
                     Dim gr As Graphics = Me.Pic_Main.CreateGraphics
@@ -226,7 +226,7 @@ Namespace CuocTC
             End Try
         End Sub
 
-        Private Sub Pic_Main_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseUp
+        Friend Overrides Sub Pic_Main_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
             Try
                 If e.Button = Windows.Forms.MouseButtons.Left Then
                     If Me.MouseMode = "Resize Column" Then
@@ -256,7 +256,7 @@ Namespace CuocTC
             End Try
         End Sub
 
-        Private Sub Pic_Main_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Pic_Main.SizeChanged
+        Friend Overrides Sub Pic_Main_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
             _Draw(Nothing, False)
         End Sub
 
@@ -264,7 +264,7 @@ Namespace CuocTC
 
 #Region " txt_Focus "
 
-        Private Sub txt_Focus_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txt_Focus.KeyDown
+        Friend Overrides Sub txt_Focus_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
             Try
                 Dim ii As Integer
                 Select Case e.KeyCode
@@ -395,7 +395,7 @@ Namespace CuocTC
             End Try
         End Sub
 
-        Private Sub txt_Focus_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txt_Focus.KeyPress
+        Friend Overrides Sub txt_Focus_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
             ' Only printable characters are filtered. Control characters such as Backspace pass
             ' through unchanged.
             If Me.txt_Focus.Tag = "Number" AndAlso e.KeyChar >= Chr(32) Then
@@ -412,7 +412,7 @@ Namespace CuocTC
             End If
         End Sub
 
-        Private Sub txt_Focus_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles txt_Focus.MouseWheel
+        Friend Overrides Sub txt_Focus_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
             Dim newValue As Integer = Me.VScrollBar1.Value
             ' One wheel notch (Delta 120) scrolls 3 rows. A negative delta, i.e. wheel toward the
             ' user, increases the value. The result is clamped to 0..Maximum because the scrollbar
@@ -446,7 +446,7 @@ Namespace CuocTC
             End Try
         End Sub
 
-        Private Sub cb_Focus_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cb_Focus.SelectedIndexChanged
+        Friend Overrides Sub cb_Focus_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
             ' Skipped while Lock_cb_Focus_SelectedIndexChanged is set.
             If Not Me.Lock_cb_Focus_SelectedIndexChanged Then
                 Try
@@ -536,7 +536,7 @@ Namespace CuocTC
 
 #Region " Function Ho Tro "
 
-        Private Function MouseInColumnRight(ByVal p As Point) As Integer
+        Friend Overrides Function MouseInColumnRight(ByVal p As Point) As Integer
             If p.Y > Me.ColumnHeaderHeight Then Return -1
             If p.X < Me.RowHeaderWidth Then Return -1
             Dim ColSum As Integer = Me.RowHeaderWidth
@@ -556,7 +556,7 @@ Namespace CuocTC
             Return -1
         End Function
 
-        Public Property ViewDataRowCount() As Integer
+        Public Overrides Property ViewDataRowCount() As Integer
             Get
                 Return _ViewDataRowCount
             End Get
@@ -565,7 +565,7 @@ Namespace CuocTC
             End Set
         End Property
 
-        Private Sub Draw_TieuDeBang(ByRef gr As Graphics, ByRef T As Integer)
+        Friend Overrides Sub Draw_TieuDeBang(ByRef gr As Graphics, ByRef T As Integer)
             ' The title rows are drawn only when StartRow is 2 or less.
             If Me.StartRow <= 2 Then
 

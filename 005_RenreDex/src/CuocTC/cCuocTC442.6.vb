@@ -7,10 +7,10 @@ Imports SpreadsheetGear
 Namespace CuocTC
 
     Partial Public Class cCuocTC442
-        Inherits MiraLio.cBaseSheet
+        Inherits CuocOto.cCuocOtoSheet
         Implements MiraLio.Interfaces.iSoltaVex
 
-        Private Sub Draw_LU(ByRef gr As System.Drawing.Graphics, ByRef T As Integer)
+        Friend Overrides Sub Draw_LU(ByRef gr As System.Drawing.Graphics, ByRef T As Integer)
             If StartRow <= 5 Then
 
                 Dim mColHeigh As Integer, mText As String
@@ -110,7 +110,7 @@ Namespace CuocTC
             End If
         End Sub
 
-        Private Sub Draw_TieuDeCot(ByRef gr As System.Drawing.Graphics, ByRef T As Integer)
+        Friend Overrides Sub Draw_TieuDeCot(ByRef gr As System.Drawing.Graphics, ByRef T As Integer)
             If StartRow <= 7 Then 'Draw Column title'
                 Dim mText As String
                 Dim mRowIdx As Integer

@@ -13,5 +13,10 @@ Namespace CuocTC
                 mEEr.Report(ex, "cCuocTC442.cmd_TaiBangCuoc_Click")
             End Try
         End Sub
+
+        ''' <summary>Raises the sheet's RangeSelectionChanged for the shared grid cCuocOtoSheet.</summary>
+        Friend Overrides Sub RaiseRangeSelectionChanged(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal Range As MiraLio.WelroVan.Range)
+            RaiseEvent RangeSelectionChanged(RangeDescription, DR, Range)
+        End Sub
     End Class
 End Namespace

@@ -4,7 +4,7 @@ Imports MiraLio
 
 Namespace CuocTC
     Partial Public Class cCuocTC442
-        Inherits cBaseSheet
+        Inherits CuocOto.cCuocOtoSheet
         Implements Interfaces.iSoltaVex
 
         Public Sub Initialize(Host As Interfaces.IHost) Implements Interfaces.iSoltaVex.Initialize
@@ -22,59 +22,59 @@ Namespace CuocTC
         Public Event ToolBar_Item_SelectedIndexChanged As Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChangedEventHandler Implements Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChanged
         Public Event ToolBar_Item_CheckedChanged As Interfaces.iSoltaVex.ToolBar_Item_CheckedChangedEventHandler Implements Interfaces.iSoltaVex.ToolBar_Item_CheckedChanged
         Public Event ToolBar_Item_Click As Interfaces.iSoltaVex.ToolBar_Item_ClickEventHandler Implements Interfaces.iSoltaVex.ToolBar_Item_Click
-        Public Property RangeSelected As Range Implements Interfaces.iSoltaVex.RangeSelected
+        Public Overrides Property RangeSelected As Range Implements Interfaces.iSoltaVex.RangeSelected
         Public Event BeforeRangeSelectionChanged As Interfaces.iSoltaVex.BeforeRangeSelectionChangedEventHandler Implements Interfaces.iSoltaVex.BeforeRangeSelectionChanged
         Public Event RangeSelectionChanged As Interfaces.iSoltaVex.RangeSelectionChangedEventHandler Implements Interfaces.iSoltaVex.RangeSelectionChanged
 
-        Private MeLoadOK As Boolean = False
+        Friend Overrides Property MeLoadOK As Boolean = False
         ''' <summary>
         ''' Column positions run from 0 to 30 with no gaps. Each field holds the fixed position of
         ''' one column, so changing a value moves that column everywhere the field is used.
         ''' </summary>
-        Friend ColIndex_State As Integer = 0
-        Friend ColIndex_STT As Integer = 1
-        Friend ColIndex_MSVT As Integer = 2
-        Friend ColIndex_TenVT As Integer = 3
-        Friend ColIndex_DVTinh As Integer = 4
-        Friend ColIndex_KLDonVi As Integer = 5
-        Friend ColIndex_BacHang As Integer = 6
-        Friend ColIndex_HSBacHang As Integer = 7
-        Friend ColIndex_NguonMua As Integer = 8
-        Friend ColIndex_PhuongTien As Integer = 9
-        Friend ColIndex_HSPhuongTien As Integer = 10
-        Friend ColIndex_LoaiDuong As Integer = 11
-        Friend ColIndex_CuLy As Integer = 12
-        Friend ColIndex_TongCuLy As Integer = 13
-        Friend ColIndex_CuocCoBan As Integer = 14
-        Friend ColIndex_CuocSauThue As Integer = 15
-        Friend ColIndex_CuocTruocThue As Integer = 16
-        Friend ColIndex_DMNCBocDo As Integer = 17
-        Friend ColIndex_CuocNangHa As Integer = 18
-        Friend ColIndex_ThanhTienBocDo As Integer = 19
-        Friend ColIndex_GiaTB As Integer = 20
-        Friend ColIndex_DMHaoHut As Integer = 21
-        Friend ColIndex_TTHaoHut As Integer = 22
-        Friend ColIndex_ChiPhiKhac As Integer = 23
-        Friend ColIndex_TongCuoc As Integer = 24
-        Friend ColIndex_Nhom As Integer = 25
-        Friend ColIndex_RowStyle As Integer = 26
-        Friend ColIndex_RowIndex As Integer = 27
-        Friend ColIndex_Height As Integer = 28
-        Friend ColIndex_LastTime As Integer = 29
-        Friend ColIndex_MoreInfo As Integer = 30
+        Friend Overrides Property ColIndex_State As Integer = 0
+        Friend Overrides Property ColIndex_STT As Integer = 1
+        Friend Overrides Property ColIndex_MSVT As Integer = 2
+        Friend Overrides Property ColIndex_TenVT As Integer = 3
+        Friend Overrides Property ColIndex_DVTinh As Integer = 4
+        Friend Overrides Property ColIndex_KLDonVi As Integer = 5
+        Friend Overrides Property ColIndex_BacHang As Integer = 6
+        Friend Overrides Property ColIndex_HSBacHang As Integer = 7
+        Friend Overrides Property ColIndex_NguonMua As Integer = 8
+        Friend Overrides Property ColIndex_PhuongTien As Integer = 9
+        Friend Overrides Property ColIndex_HSPhuongTien As Integer = 10
+        Friend Overrides Property ColIndex_LoaiDuong As Integer = 11
+        Friend Overrides Property ColIndex_CuLy As Integer = 12
+        Friend Overrides Property ColIndex_TongCuLy As Integer = 13
+        Friend Overrides Property ColIndex_CuocCoBan As Integer = 14
+        Friend Overrides Property ColIndex_CuocSauThue As Integer = 15
+        Friend Overrides Property ColIndex_CuocTruocThue As Integer = 16
+        Friend Overrides Property ColIndex_DMNCBocDo As Integer = 17
+        Friend Overrides Property ColIndex_CuocNangHa As Integer = 18
+        Friend Overrides Property ColIndex_ThanhTienBocDo As Integer = 19
+        Friend Overrides Property ColIndex_GiaTB As Integer = 20
+        Friend Overrides Property ColIndex_DMHaoHut As Integer = 21
+        Friend Overrides Property ColIndex_TTHaoHut As Integer = 22
+        Friend Overrides Property ColIndex_ChiPhiKhac As Integer = 23
+        Friend Overrides Property ColIndex_TongCuoc As Integer = 24
+        Friend Overrides Property ColIndex_Nhom As Integer = 25
+        Friend Overrides Property ColIndex_RowStyle As Integer = 26
+        Friend Overrides Property ColIndex_RowIndex As Integer = 27
+        Friend Overrides Property ColIndex_Height As Integer = 28
+        Friend Overrides Property ColIndex_LastTime As Integer = 29
+        Friend Overrides Property ColIndex_MoreInfo As Integer = 30
 
-        Private Lock_cb_DSBangCuoc_SelectedIndexChanged As Boolean = False
-        Private VTDaTinhCuoc As New Hashtable
-        Private OldHMIndex As Integer = 0
-        Private _VLCount As Integer = 0
-        Private _DSVLs As New Hashtable
-        Private _BangCuoc As New RenreDex.Zendaria.EtaData.cNoiSuyCuoc89
-        Private BacHangs As New Hashtable
-        Private BacHangsArr() As String
-        Private PhuongTiens As New Hashtable
-        Private PhuongTiensArr() As String
-        Private LoaiDuongs As New Hashtable
-        Private LoaiDuongsArr() As String
+        Friend Overrides Property Lock_cb_DSBangCuoc_SelectedIndexChanged As Boolean = False
+        Friend Overrides Property VTDaTinhCuoc As New Hashtable
+        Friend Overrides Property OldHMIndex As Integer = 0
+        Friend Overrides Property _VLCount As Integer = 0
+        Friend Overrides Property _DSVLs As New Hashtable
+        Friend Overrides Property _BangCuoc As New RenreDex.Zendaria.EtaData.cNoiSuyCuoc89
+        Friend Overrides Property BacHangs As New Hashtable
+        Friend Overrides Property BacHangsArr() As String()
+        Friend Overrides Property PhuongTiens As New Hashtable
+        Friend Overrides Property PhuongTiensArr() As String()
+        Friend Overrides Property LoaiDuongs As New Hashtable
+        Friend Overrides Property LoaiDuongsArr() As String()
 
 #Region "Properties"
         Public Overloads Property Infos As EtaData.StringHash Implements Interfaces.iSoltaVex.Infos
@@ -104,7 +104,7 @@ Namespace CuocTC
             End Set
         End Property
 
-        Public Overloads Property DataRow(RowIndex As Integer) As DataRow Implements Interfaces.iSoltaVex.DataRow
+        Public Overloads Overrides Property DataRow(RowIndex As Integer) As DataRow Implements Interfaces.iSoltaVex.DataRow
             Get
                 Return _DataRow(RowIndex)
             End Get
@@ -113,13 +113,13 @@ Namespace CuocTC
             End Set
         End Property
 
-        Public Overloads ReadOnly Property RowCount As Integer Implements Interfaces.iSoltaVex.RowCount
+        Public Overloads Overrides ReadOnly Property RowCount As Integer Implements Interfaces.iSoltaVex.RowCount
             Get
                 Return _RowCount
             End Get
         End Property
 
-        Public Overloads ReadOnly Property LastRowIndex As Integer Implements Interfaces.iSoltaVex.LastRowIndex
+        Public Overloads Overrides ReadOnly Property LastRowIndex As Integer Implements Interfaces.iSoltaVex.LastRowIndex
             Get
                 Return _LastRowIndex
             End Get
@@ -129,7 +129,7 @@ Namespace CuocTC
         Private objHost As Interfaces.IHost
 
 #Region "Code Vẽ Minh họa Giao Diện của từng Sheet File"
-        Public Overloads Function FillData() As Boolean Implements Interfaces.iSoltaVex.FillData
+        Public Overloads Overrides Function FillData() As Boolean Implements Interfaces.iSoltaVex.FillData
             Return _FillData()
         End Function
         Public Function GetColWidths() As Integer() Implements Interfaces.iSoltaVex.GetColWidths
@@ -138,50 +138,50 @@ Namespace CuocTC
 #End Region
 
 #Region "Bien Thanh vien Rieng"
-        Public txt_TieuDeBang As String = "BẢNG TÍNH CƯỚC VẬN CHUYỂN VẬT LIỆU BẰNG Ô TÔ"
-        Public txt_LuongNCBocXep As String = "Lương nhân công bốc xếp: "
-        Public txt_ThueVAT As String = "Thuế VAT:"
-        Public txt_HSDieuChinhGiaCuoc As String = "Hệ số điều chỉnh giá cước:"
-        Public txt_TieuDeCot() As String
+        Public Overrides Property txt_TieuDeBang As String = "BẢNG TÍNH CƯỚC VẬN CHUYỂN VẬT LIỆU BẰNG Ô TÔ"
+        Public Overrides Property txt_LuongNCBocXep As String = "Lương nhân công bốc xếp: "
+        Public Overrides Property txt_ThueVAT As String = "Thuế VAT:"
+        Public Overrides Property txt_HSDieuChinhGiaCuoc As String = "Hệ số điều chỉnh giá cước:"
+        Public Overrides Property txt_TieuDeCot() As String()
 #End Region
 
 #Region "Code Lien Ket Vẽ lại Đoạn code Minh Họa Giao Diện của File"
 #Region "Code Xử lý trên Form"
 
-        Public Lock_cb_Focus_SelectedIndexChanged As Boolean = False
+        Public Overrides Property Lock_cb_Focus_SelectedIndexChanged As Boolean = False
 
 #End Region
 #End Region
 
-        Private FrontX As Integer = -1
-        Private MouseDownColumn As Integer = -1
-        Private MouseDownColumnLeft As Integer
-        Private GridRec As Rectangle
-        Private _ViewDataRowCount As Integer
-        Friend LastViewColumn As Integer = -1
-        Friend LastVisibleColumn As Integer = -1
-        Friend ViewDataRowCountMax As Integer = 10
-        Friend ColumnTitleBGBrush As New SolidBrush(AppMain.ColumnTitleBackColor)
-        Friend EnableCellBrush As New SolidBrush(AppMain.EnableCellColor)
-        Friend ErrorCellBrush As New SolidBrush(AppMain.ErrorCellColor)
-        Friend DisableCellBrush As New SolidBrush(Color.FromArgb(214, 214, 214))
-        Private _IsEditing As Boolean = False
-        Private BeginEditValue As String
-        Private Lock_VScrollBar1_ValueChanged As Boolean = False
-        Private Lock_HScrollBar1_ValueChanged As Boolean = False
-        Friend StartSelectedCell As New Range(-1, -1, 1, 1)
-        Private MouseDownPoint As Point = Nothing
-        Private MouseMode As String = ""
+        Friend Overrides Property FrontX As Integer = -1
+        Friend Overrides Property MouseDownColumn As Integer = -1
+        Friend Overrides Property MouseDownColumnLeft As Integer
+        Friend Overrides Property GridRec As Rectangle
+        Friend Overrides Property _ViewDataRowCount As Integer
+        Friend Overrides Property LastViewColumn As Integer = -1
+        Friend Overrides Property LastVisibleColumn As Integer = -1
+        Friend Overrides Property ViewDataRowCountMax As Integer = 10
+        Friend Overrides Property ColumnTitleBGBrush As New SolidBrush(AppMain.ColumnTitleBackColor)
+        Friend Overrides Property EnableCellBrush As New SolidBrush(AppMain.EnableCellColor)
+        Friend Overrides Property ErrorCellBrush As New SolidBrush(AppMain.ErrorCellColor)
+        Friend Overrides Property DisableCellBrush As New SolidBrush(Color.FromArgb(214, 214, 214))
+        Friend Overrides Property _IsEditing As Boolean = False
+        Friend Overrides Property BeginEditValue As String
+        Friend Overrides Property Lock_VScrollBar1_ValueChanged As Boolean = False
+        Friend Overrides Property Lock_HScrollBar1_ValueChanged As Boolean = False
+        Friend Overrides Property StartSelectedCell As New Range(-1, -1, 1, 1)
+        Friend Overrides Property MouseDownPoint As Point = Nothing
+        Friend Overrides Property MouseMode As String = ""
         ''' <summary>
         ''' Loading and unloading, losses and other costs all start switched on. A new sheet
         ''' includes all three in the total until one is turned off.
         ''' </summary>
-        Friend CoTinhChiPhiBocDo As Boolean = True
-        Friend CoTinhHaoHut As Boolean = True
-        Friend CoTinhChiPhiKhac As Boolean = True
+        Friend Overrides Property CoTinhChiPhiBocDo As Boolean = True
+        Friend Overrides Property CoTinhHaoHut As Boolean = True
+        Friend Overrides Property CoTinhChiPhiKhac As Boolean = True
 
 #Region "Code Mới bắt đầu"
-        Public Function Draw(Optional ByRef gr As Graphics = Nothing) As Boolean Implements Interfaces.iSoltaVex.Draw
+        Public Overrides Function Draw(Optional ByRef gr As Graphics = Nothing) As Boolean Implements Interfaces.iSoltaVex.Draw
             Return _Draw(gr, False)
         End Function
         Public Function Preview() As Drawing.Bitmap Implements Interfaces.iSoltaVex.Preview
@@ -211,31 +211,31 @@ Namespace CuocTC
             _SetControls(zpic_Main, ztxt_Focus, zcb_Focus, zVScrollBar1, zHScrollBar1, zCMS_Main, zpn_ToolBar, zpn_Bottom, zuFormulaBar1)
         End Sub
 
-        Private Sub uFormulaBar1_FormulaTextBox_GotFocus() Handles uFormulaBar1.FormulaTextBox_GotFocus
+        Friend Overrides Sub uFormulaBar1_FormulaTextBox_GotFocus()
         End Sub
-        Private Sub uFormulaBar1_FormulaTextBox_Typing(txt As String) Handles uFormulaBar1.FormulaTextBox_Typing
+        Friend Overrides Sub uFormulaBar1_FormulaTextBox_Typing(txt As String)
             ' Whatever is typed in the formula bar is copied into txt_Focus on each keystroke, so
             ' the cell editor always holds the same text as the bar.
             txt_Focus.Text = txt
         End Sub
-        Private Sub uFormulaBar1_FormulaTextBox_Apply() Handles uFormulaBar1.FormulaTextBox_Apply
+        Friend Overrides Sub uFormulaBar1_FormulaTextBox_Apply()
             ' Apply only moves focus back to the cell editor. It writes no value itself; the text
             ' is already in txt_Focus.
             txt_Focus.Focus()
         End Sub
-        Private Sub uFormulaBar1_FormulaTextBox_Cancel() Handles uFormulaBar1.FormulaTextBox_Cancel
+        Friend Overrides Sub uFormulaBar1_FormulaTextBox_Cancel()
             ' Cancel refreshes the formula bar before returning focus, so the typed text is
             ' replaced there.
             ShowValueInuFormulaBar()
             txt_Focus.Focus()
         End Sub
-        Private Sub uFormulaBar1_SearchBox_Typing(txt As String) Handles uFormulaBar1.SearchBox_Typing
+        Friend Overrides Sub uFormulaBar1_SearchBox_Typing(txt As String)
         End Sub
-        Private Sub uFormulaBar1_FindNext(keyword As String) Handles uFormulaBar1.FindNext
+        Friend Overrides Sub uFormulaBar1_FindNext(keyword As String)
         End Sub
-        Private Sub uFormulaBar1_FindPrev(keyword As String) Handles uFormulaBar1.FindPrev
+        Friend Overrides Sub uFormulaBar1_FindPrev(keyword As String)
         End Sub
-        Private Sub ShowValueInuFormulaBar()
+        Friend Overrides Sub ShowValueInuFormulaBar()
             ' Any exception here is passed to mEEr.Report and not rethrown, so callers such as the
             ' Cancel handler carry on.
             Try
@@ -248,7 +248,7 @@ Namespace CuocTC
 #End Region
 
 #Region "Undo & Redo"
-        Private _UnRedo As New MiraLio.EtaUnReDo.cEtaUnReDo
+        Friend Overrides Property _UnRedo As New MiraLio.EtaUnReDo.cEtaUnReDo
 
         Private Property UnRedo As MiraLio.EtaUnReDo.cEtaUnReDo
             Get
@@ -273,10 +273,10 @@ Namespace CuocTC
             End Get
         End Property
 
-        Public Function Undo(Optional DrawWhenOK As Boolean = True) As Boolean Implements Interfaces.iSoltaVex.Undo
+        Public Overrides Function Undo(Optional DrawWhenOK As Boolean = True) As Boolean Implements Interfaces.iSoltaVex.Undo
             Return _Undo(DrawWhenOK)
         End Function
-        Public Function Redo(Optional DrawWhenOK As Boolean = True) As Boolean Implements Interfaces.iSoltaVex.Redo
+        Public Overrides Function Redo(Optional DrawWhenOK As Boolean = True) As Boolean Implements Interfaces.iSoltaVex.Redo
             Return _Redo(DrawWhenOK)
         End Function
 

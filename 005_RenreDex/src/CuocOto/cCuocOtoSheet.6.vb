@@ -12,11 +12,10 @@ Imports ETA.TK
 Imports System.Drawing.Drawing2D
 
 Namespace CuocOto
-    Partial Public Class cCuocOto_KhanhHoa
-        Inherits cCuocOtoSheet
-        Implements MiraLio.Interfaces.iSoltaVex
+    Partial Public MustInherit Class cCuocOtoSheet
+        Inherits MiraLio.cBaseSheet
         'Ham Ve 1 hang
-        Friend Overrides Sub DrawDataRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
+        Friend Overridable Sub DrawDataRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
             Dim s As String, R1 As Rectangle, c As Integer, RowIndex As Integer
             Dim DisableBrush As New SolidBrush(Color.FromArgb(238, 238, 238))
             Dim strFormat As New StringFormat
