@@ -74,7 +74,7 @@ Namespace CuocTC
 #Region " Xu ly toolbar "
 
         Dim WithEvents cb_CachTinhCuocTC As ComboBox
-        Dim WithEvents cb_DSBangCuoc As ComboBox
+        Private Shadows WithEvents cb_DSBangCuoc As ComboBox
         Dim WithEvents cmd_ThemBangCuoc As Button
         Dim WithEvents cmd_SuaBangCuoc As Button
         Dim WithEvents cmd_TaiBangCuoc As Button

@@ -12,7 +12,7 @@ Imports MiraLio.BaseLib
 Imports MiraLio.Interfaces
 
 Namespace CuocTC
-    Partial Public Class cCuocTC_DongThap : Inherits MiraLio.cBaseSheet : Implements MiraLio.Interfaces.iSoltaVex
+    Partial Public Class cCuocTC_DongThap : Inherits cCuocTCSheet : Implements MiraLio.Interfaces.iSoltaVex
 
 #Region "Data Members"
 

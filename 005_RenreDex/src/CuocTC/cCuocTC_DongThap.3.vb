@@ -7,7 +7,7 @@ Imports MiraLio.EtaUnReDo
 
 Namespace CuocTC
 Partial Public Class cCuocTC_DongThap
-    Inherits MiraLio.cBaseSheet
+    Inherits cCuocTCSheet
     Implements MiraLio.Interfaces.iSoltaVex
 
 

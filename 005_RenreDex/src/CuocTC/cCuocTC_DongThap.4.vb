@@ -9,7 +9,7 @@ Imports BrameNix.ZentaLio
 
 Namespace CuocTC
 Partial Public Class cCuocTC_DongThap
-    Inherits cBaseSheet
+    Inherits cCuocTCSheet
     Implements iSoltaVex
 
 
@@ -174,7 +174,7 @@ NextRow:
 #End Region
 
 #Region "Các hàm riêng cho Công Trình"
-    Private Property LuongNCBocXep As Double
+    Friend Overrides Property LuongNCBocXep As Double
         Get
             ' With no info store, the defaults are 0 for loading wage, 1 for the freight
             ' adjustment factor and 0 for VAT. A setter creates the store on first write.
@@ -187,7 +187,7 @@ NextRow:
 
         End Set
     End Property
-    Private Property HSDieuChinhGiaCuoc As Double
+    Friend Overrides Property HSDieuChinhGiaCuoc As Double
         Get
             If _Infos Is Nothing Then Return 1
             Return BrameNix.Converts.ToDbl(_Infos("HSDieuChinhGiaCuoc", 1), 1)
@@ -198,7 +198,7 @@ NextRow:
 
         End Set
     End Property
-    Private Property ThueVAT As Double
+    Friend Overrides Property ThueVAT As Double
         Get
             If _Infos Is Nothing Then Return 0
             Return BrameNix.Converts.ToDbl(_Infos("ThueVAT", 0), 0)

@@ -6,7 +6,7 @@ Imports MiraLio
 
 Namespace CuocTC
 Partial Public Class cCuocTC_DongThap
-    Inherits MiraLio.cBaseSheet
+    Inherits cCuocTCSheet
 
 
     Private Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseMove
@@ -434,7 +434,7 @@ Partial Public Class cCuocTC_DongThap
     End Function
 
 
-    Public Property ViewDataRowCount() As Integer
+    Public Overrides Property ViewDataRowCount() As Integer
         Get
             Return _ViewDataRowCount
         End Get
@@ -443,7 +443,7 @@ Partial Public Class cCuocTC_DongThap
         End Set
     End Property
 
-    Private Sub Draw_TieuDeBang(ByRef gr As Graphics, ByRef T As Integer)
+    Friend Overrides Sub Draw_TieuDeBang(ByRef gr As Graphics, ByRef T As Integer)
         Dim cr As Range
         Dim s As String
         Dim Height As Integer
@@ -506,10 +506,10 @@ Partial Public Class cCuocTC_DongThap
             Next
         End If
     End Sub
-    Private Sub Draw_LU(ByRef gr As Graphics, ByRef T As Integer)
+    Friend Overrides Sub Draw_LU(ByRef gr As Graphics, ByRef T As Integer)
     End Sub
 
-    Private Sub Draw_TieuDeCot(ByRef gr As Graphics, ByRef T As Integer)
+    Friend Overrides Sub Draw_TieuDeCot(ByRef gr As Graphics, ByRef T As Integer)
         Dim S As String
         Dim W As Integer
         Dim H As Integer

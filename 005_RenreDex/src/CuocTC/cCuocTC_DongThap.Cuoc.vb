@@ -15,7 +15,7 @@ Namespace CuocTC
         ''' price for CuLy x HSHinhThucVC x adjustment factor; TongCuoc = GiaCuoc x HSQuyDoiDonVi + ChiPhiKhac
         ''' (per unit of the material).
         ''' </summary>
-        Private Function CalcAll() As Boolean
+        Friend Overrides Function CalcAll() As Boolean
             Try
                 If _Data Is Nothing Then Return False
                 Dim drs() As DataRow = _Data.Select("(Nhom<>'TH')AND(Nhom<>'LU')AND(Nhom<>'CH')", "RowIndex")
@@ -40,13 +40,18 @@ Namespace CuocTC
             End Try
         End Function
 
-        Private Sub DrawDataRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
+        Friend Overrides Sub DrawDataRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
             mCuocTC.DrawDataRow(Me, gr, DR, T, ColIndex_TongCuoc, New Integer() {ColIndex_HSQuyDoiDonVi, ColIndex_HSHinhThucVC, ColIndex_CuLy, ColIndex_GiaCuoc, ColIndex_ChiPhiKhac, ColIndex_TongCuoc})
         End Sub
 
         ''' <summary>Brings rate tables (.txt) into PathData\CuocVCThuCong\Mau_Chung and refreshes the list.</summary>
         Private Sub cmd_TaiBangCuoc_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmd_TaiBangCuoc.Click
             If mCuocTC.TaiBangCuoc("Mau_Chung") Then RefreshDanhMucBangCuoc()
+        End Sub
+
+        ''' <summary>Raises the sheet's RangeSelectionChanged for the shared grid cCuocTCSheet.</summary>
+        Friend Overrides Sub RaiseRangeSelectionChanged(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal Range As MiraLio.WelroVan.Range)
+            RaiseEvent RangeSelectionChanged(RangeDescription, DR, Range)
         End Sub
     End Class
 End Namespace

@@ -8,7 +8,7 @@ Imports MiraLio.EtaData
 
 Namespace CuocTC
     Partial Public Class cCuocTC_DongThap
-        Inherits cBaseSheet
+        Inherits cCuocTCSheet
         Implements Interfaces.iSoltaVex
         Dim objHost As Interfaces.IHost
         Public Sub Initialize(ByVal Host As Interfaces.IHost) Implements Interfaces.iSoltaVex.Initialize
@@ -24,38 +24,38 @@ Namespace CuocTC
         Public Event ToolBar_Item_Click As Interfaces.iSoltaVex.ToolBar_Item_ClickEventHandler Implements Interfaces.iSoltaVex.ToolBar_Item_Click
 
 
-        Public Shadows Property RangeSelected() As WelroVan.Range Implements Interfaces.iSoltaVex.RangeSelected
+        Public Overrides Property RangeSelected() As WelroVan.Range Implements Interfaces.iSoltaVex.RangeSelected
         Public Event BeforeRangeSelectionChanged As Interfaces.iSoltaVex.BeforeRangeSelectionChangedEventHandler Implements Interfaces.iSoltaVex.BeforeRangeSelectionChanged
         Public Shadows Event RangeSelectionChanged As Interfaces.iSoltaVex.RangeSelectionChangedEventHandler Implements Interfaces.iSoltaVex.RangeSelectionChanged
 
 
-        Private WithEvents UnRedo As New EtaUnReDo.cEtaUnReDo
-        Private MeLoadOK As Boolean = False
-        Friend ColIndex_State As Integer = 0
+        Private UnRedo As EtaUnReDo.cEtaUnReDo = _UnRedo
+        Friend Overrides Property MeLoadOK As Boolean = False
+        Friend Overrides Property ColIndex_State As Integer = 0
         ''' <summary>
         ''' Fixed column positions, 0 to 20 in grid order. Each index must stay unique because code
         ''' elsewhere in the class addresses cells by these numbers.
         ''' </summary>
-        Friend ColIndex_STT As Integer = 1
-        Friend ColIndex_MSVT As Integer = 2
-        Friend ColIndex_TenVT As Integer = 3
-        Friend ColIndex_DVTinh As Integer = 4
-        Friend ColIndex_NhomHang As Integer = 5
+        Friend Overrides Property ColIndex_STT As Integer = 1
+        Friend Overrides Property ColIndex_MSVT As Integer = 2
+        Friend Overrides Property ColIndex_TenVT As Integer = 3
+        Friend Overrides Property ColIndex_DVTinh As Integer = 4
+        Friend Overrides Property ColIndex_NhomHang As Integer = 5
         Friend ColIndex_DVNhomHang As Integer = 6
-        Friend ColIndex_HSQuyDoiDonVi As Integer = 7
-        Friend ColIndex_NguonMua As Integer = 8
-        Friend ColIndex_HinhThucVC As Integer = 9
-        Friend ColIndex_HSHinhThucVC As Integer = 10
-        Friend ColIndex_CuLy As Integer = 11
-        Friend ColIndex_GiaCuoc As Integer = 12
-        Friend ColIndex_ChiPhiKhac As Integer = 13
-        Friend ColIndex_TongCuoc As Integer = 14
+        Friend Overrides Property ColIndex_HSQuyDoiDonVi As Integer = 7
+        Friend Overrides Property ColIndex_NguonMua As Integer = 8
+        Friend Overrides Property ColIndex_HinhThucVC As Integer = 9
+        Friend Overrides Property ColIndex_HSHinhThucVC As Integer = 10
+        Friend Overrides Property ColIndex_CuLy As Integer = 11
+        Friend Overrides Property ColIndex_GiaCuoc As Integer = 12
+        Friend Overrides Property ColIndex_ChiPhiKhac As Integer = 13
+        Friend Overrides Property ColIndex_TongCuoc As Integer = 14
         Friend ColIndex_Nhom As Integer = 15
         Friend ColIndex_RowStyle As Integer = 16
         Friend ColIndex_RowIndex As Integer = 17
         Friend ColIndex_Height As Integer = 18
         Friend ColIndex_LastTime As Integer = 19
-        Friend ColIndex_MoreInfo As Integer = 20
+        Friend Overrides Property ColIndex_MoreInfo As Integer = 20
         Private Lock_cb_DSBangCuoc_SelectedIndexChanged As Boolean = False
         Private VTDaTinhCuoc As New Hashtable
         Private OldHMIndex As Integer = 0
@@ -63,9 +63,9 @@ Namespace CuocTC
         Private _DSVLs As New Hashtable
         Private _BangCuoc As New cBieuCuocTC_DongThap
         Private NhomHangs As Hashtable
-        Private NhomHangsArr() As String
+        Friend Overrides Property NhomHangsArr() As String()
         Private HinhThucVCs As New Hashtable
-        Private HinhThucVCsArr() As String
+        Friend Overrides Property HinhThucVCsArr() As String()
         ''' <summary>
         ''' Public so the report title and labels can be changed before drawing. Each text ends in
         ''' the separator it is printed with.
@@ -75,15 +75,15 @@ Namespace CuocTC
         Public txt_ThueVAT As String = "Thuế VAT:"
         Public txt_HSDieuChinhGiaCuoc As String = "Hệ số điều chỉnh giá cước:"
         Public txt_TieuDeCot() As String
-        Public Lock_cb_Focus_SelectedIndexChanged As Boolean = False
+        Public Overrides Property Lock_cb_Focus_SelectedIndexChanged As Boolean = False
         Private FrontX As Integer = -1
         Private MouseDownColumn As Integer = -1
         Private MouseDownColumnLeft As Integer
-        Private GridRec As Rectangle
+        Friend Overrides Property GridRec As Rectangle
 
-        Private _ViewDataRowCount As Integer
-        Friend LastViewColumn As Integer = -1
-        Friend LastVisibleColumn As Integer = -1
+        Friend Overrides Property _ViewDataRowCount As Integer
+        Friend Overrides Property LastViewColumn As Integer = -1
+        Friend Overrides Property LastVisibleColumn As Integer = -1
         Friend ViewDataRowCountMax As Integer = 10
         Friend ColumnTitleBGBrush As New SolidBrush(AppMain.ColumnTitleBackColor)
         Friend EnableCellBrush As New SolidBrush(AppMain.EnableCellColor)
@@ -94,13 +94,13 @@ Namespace CuocTC
         Friend DisableCellBrush As New SolidBrush(Color.FromArgb(214, 214, 214))
 
 
-        Private _IsEditing As Boolean = False
+        Friend Overrides Property _IsEditing As Boolean = False
 
 
-        Private BeginEditValue As String
+        Friend Overrides Property BeginEditValue As String
 
-        Private Lock_VScrollBar1_ValueChanged As Boolean = False
-        Private Lock_HScrollBar1_ValueChanged As Boolean = False
+        Friend Overrides Property Lock_VScrollBar1_ValueChanged As Boolean = False
+        Friend Overrides Property Lock_HScrollBar1_ValueChanged As Boolean = False
         Friend StartSelectedCell As New WelroVan.Range(-1, -1, 1, 1)
 
         Private MouseDownPoint As New Point
@@ -156,7 +156,7 @@ Namespace CuocTC
         ''' Shadows the base member so this sheet exposes the row accessor under its own name. Reads
         ''' and writes go straight to the base storage.
         ''' </summary>
-        Public Shadows Property DataRow(ByVal RowIndex As Integer) As DataRow Implements Interfaces.iSoltaVex.DataRow
+        Public Overrides Property DataRow(ByVal RowIndex As Integer) As DataRow Implements Interfaces.iSoltaVex.DataRow
             Get
                 Return MyBase._DataRow(RowIndex)
             End Get
@@ -169,19 +169,19 @@ Namespace CuocTC
         ''' RowCount and LastRowIndex are read-only views of the base counters. They change only
         ''' through the base class.
         ''' </summary>
-        Public Shadows ReadOnly Property RowCount() As Integer Implements Interfaces.iSoltaVex.RowCount
+        Public Overrides ReadOnly Property RowCount() As Integer Implements Interfaces.iSoltaVex.RowCount
             Get
                 Return MyBase._RowCount
             End Get
         End Property
 
-        Public Shadows ReadOnly Property LastRowIndex() As Integer Implements Interfaces.iSoltaVex.LastRowIndex
+        Public Overrides ReadOnly Property LastRowIndex() As Integer Implements Interfaces.iSoltaVex.LastRowIndex
             Get
                 Return MyBase._LastRowIndex
             End Get
         End Property
 
-        Public Function FillData() As Boolean Implements Interfaces.iSoltaVex.FillData
+        Public Overrides Function FillData() As Boolean Implements Interfaces.iSoltaVex.FillData
             Return _FillData()
         End Function
 
@@ -190,7 +190,7 @@ Namespace CuocTC
         End Function
 
 
-        Public Function Draw(Optional ByRef gr As Drawing.Graphics = Nothing) As Boolean Implements Interfaces.iSoltaVex.Draw
+        Public Overrides Function Draw(Optional ByRef gr As Drawing.Graphics = Nothing) As Boolean Implements Interfaces.iSoltaVex.Draw
             Return _Draw(gr, False)
         End Function
 

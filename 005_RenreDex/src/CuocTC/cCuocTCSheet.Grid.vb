@@ -1,12 +1,14 @@
 Imports MiraLio.WelroVan
 Imports RenreDex.Zendaria.WelroVan.GridFunctions
 
-' The grid of the Dong Thap sheet (drawing, editing, clipboard, moving, scroll maps, hiding, selection), written
-' for it from the Dien Bien and Lao Cai sheets (the same kind of sheet) where the Dong Thap files call them.
+' The shared grid of the manual-transport and river sheets (drawing, editing, clipboard, moving, scroll maps,
+' hiding, selection), as the Dien Bien and Lao Cai sheets have it. A sheet inherits it and overrides what its own
+' columns do differently.
 Namespace CuocTC
-Partial Public Class cCuocTC_DongThap
+Partial Public MustInherit Class cCuocTCSheet
+    Inherits MiraLio.cBaseSheet
 
-        Private Function BeginEdit(Optional ByVal EmptyCellValue As Boolean = False) As Boolean
+        Friend Overridable Function BeginEdit(Optional ByVal EmptyCellValue As Boolean = False) As Boolean
             Dim CellValue, Typ As String
             Dim R1 As Range
             Dim DR As DataRow
@@ -130,7 +132,7 @@ Partial Public Class cCuocTC_DongThap
             End Try
         End Function
 
-        Private Function EndEdit() As Boolean
+        Friend Overridable Function EndEdit() As Boolean
             Dim DR As DataRow
             Dim Value As Object
             Dim R1 As Range
@@ -205,7 +207,7 @@ Partial Public Class cCuocTC_DongThap
             End Try
         End Function
 
-        Private Function CancelEdit() As Boolean
+        Friend Overridable Function CancelEdit() As Boolean
             ' The textbox is moved just left of the grid rather than hidden. The function always
             ' returns False.
             txt_Focus.Left = 0 - txt_Focus.Width - 3
@@ -213,13 +215,13 @@ Partial Public Class cCuocTC_DongThap
             txt_Focus.Text = ""
         End Function
 
-        Public ReadOnly Property IsEditing As Boolean
+        Public Overridable ReadOnly Property IsEditing As Boolean
             Get
                 Return _IsEditing
             End Get
         End Property
 
-        Private Function GetAlignment(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As HorizontalAlignment
+        Friend Overridable Function GetAlignment(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As HorizontalAlignment
             ' The fixed rows at the top use row-based alignment, and only data rows below row 4
             ' align by column.
             If RowIndex <= 2 Then Return HorizontalAlignment.Center
@@ -236,7 +238,7 @@ Partial Public Class cCuocTC_DongThap
             End Select
         End Function
 
-        Public Sub Copy()
+        Public Overridable Sub Copy()
             Dim DR As DataRow
             Dim Value As String
             Try
@@ -263,7 +265,7 @@ Partial Public Class cCuocTC_DongThap
             End Try
         End Sub
 
-        Public Sub Cut()
+        Public Overridable Sub Cut()
             Try
                 Dim UnReDoItem As MiraLio.EtaUnReDo.cEtaUnReDoItem = Nothing
                 'Lưu dữ liệu chưa đổi để khi undo:
@@ -279,7 +281,7 @@ Partial Public Class cCuocTC_DongThap
             End Try
         End Sub
 
-        Public Sub Paste()
+        Public Overridable Sub Paste()
             Dim DR As DataRow
             Dim Value As String
             Try
@@ -310,7 +312,7 @@ Partial Public Class cCuocTC_DongThap
             End Try
         End Sub
 
-        Public Sub ClearSelection()
+        Public Overridable Sub ClearSelection()
             Dim ir, ic As Integer
             Try
                 If Me.RangeSelected Is Nothing Then Exit Sub
@@ -335,7 +337,7 @@ Partial Public Class cCuocTC_DongThap
             End Try
         End Sub
 
-        Private Function _Draw(Optional ByRef igr As Graphics = Nothing, Optional isPrintPreview As Boolean = False) As Boolean
+        Friend Overridable Function _Draw(Optional ByRef igr As Graphics = Nothing, Optional isPrintPreview As Boolean = False) As Boolean
             Dim i As Integer
             Dim Y As Integer
             Dim T As Integer
@@ -363,7 +365,7 @@ ChuanBi:
                 Me.SheetView.RowClear()
 
                 gr.TextContrast = 10
-                GridRec.Width = Zendaria.WelroVan.GridFunctions.ColumnRight(ColIndex_MoreInfo, Me.ColWidths, Me.RowHeaderWidth, Me.StartColumn) - Me.RowHeaderWidth
+                GridRec = New Rectangle(GridRec.X, GridRec.Y, Zendaria.WelroVan.GridFunctions.ColumnRight(ColIndex_MoreInfo, Me.ColWidths, Me.RowHeaderWidth, Me.StartColumn) - Me.RowHeaderWidth, GridRec.Height)
                 ' L is reset on every pass so the column lines start after the header width in use
                 ' on that pass.
                 L = Me.RowHeaderWidth
@@ -448,7 +450,7 @@ ve_luoi:
             End Try
         End Function
 
-        Private Sub DrawData(ByRef gr As Graphics, ByRef T As Integer)
+        Friend Overridable Sub DrawData(ByRef gr As Graphics, ByRef T As Integer)
             Dim i As Integer
             Dim RowCount As Integer
             Dim DrArr() As DataRow
@@ -480,7 +482,7 @@ ve_luoi:
             gr.DrawLine(Pens.Black, Me.RowHeaderWidth, T, Me.GridRec.Right, T)
         End Sub
 
-        Private Sub DrawHeaders()
+        Friend Overridable Sub DrawHeaders()
             Dim rec As Rectangle
 
             rec = New Rectangle(0, 0, Me.PicSize.Width, Me.ColumnHeaderHeight)
@@ -494,7 +496,7 @@ ve_luoi:
             gr.DrawLine(Me.HeaderGridPen, 1, Me.ColumnHeaderHeight, Me.RowHeaderWidth - 1, Me.ColumnHeaderHeight)
         End Sub
 
-        Friend Sub ShowHideRows(ByVal RowIndex1 As Integer, ByVal RowIndex2 As Integer, ByVal IsHide As Boolean)
+        Friend Overridable Sub ShowHideRows(ByVal RowIndex1 As Integer, ByVal RowIndex2 As Integer, ByVal IsHide As Boolean)
 
             Dim whereClause As String
             Dim DrArr() As DataRow
@@ -534,7 +536,7 @@ ve_luoi:
         End Sub
 
 
-    Private Sub GotoCell_Home()
+    Friend Overridable Sub GotoCell_Home()
         Try
             If Me._IsEditing Then Me.EndEdit()
             Me.RangeSelected.RowIndex = 0 : Me.RangeSelected.ColumnIndex = Me.ColIndex_State : Me.RangeSelected.RowCount = 1 : Me.RangeSelected.ColumnCount = 1
@@ -548,7 +550,7 @@ ve_luoi:
         End Try
     End Sub
 
-    Private Sub GotoCell_End()
+    Friend Overridable Sub GotoCell_End()
         Try
             If Me._IsEditing Then Me.EndEdit()
             Me.RangeSelected.RowIndex = Me.SheetView.VScrollMap(Me.SheetView.VScrollMapLength - 1)
@@ -567,7 +569,7 @@ ve_luoi:
         End Try
     End Sub
 
-    Private Sub GotoCell_FirstRow()
+    Friend Overridable Sub GotoCell_FirstRow()
         Try
             If Me._IsEditing Then Me.EndEdit()
             Me.RangeSelected.RowIndex = 0 : Me.StartRow = 0
@@ -580,7 +582,7 @@ ve_luoi:
         End Try
     End Sub
 
-    Private Sub GotoCell_LastRow()
+    Friend Overridable Sub GotoCell_LastRow()
         Try
             If Me._IsEditing Then Me.EndEdit()
             Me.RangeSelected.RowIndex = Me.SheetView.VScrollMap(Me.SheetView.VScrollMapLength - 1)
@@ -594,7 +596,7 @@ ve_luoi:
         End Try
     End Sub
 
-    Private Sub GotoCell_Left()
+    Friend Overridable Sub GotoCell_Left()
         Try
             If Me._IsEditing Then Me.EndEdit()
             If Me.RangeSelected.ColumnIndex = Me.SheetView.HScrollMap(0) Then Exit Sub
@@ -613,7 +615,7 @@ ve_luoi:
         End Try
     End Sub
 
-    Private Sub GotoCell_Right()
+    Friend Overridable Sub GotoCell_Right()
         Try
             If Me._IsEditing Then Me.EndEdit()
             If Me.RangeSelected.ColumnIndex = Me.SheetView.HScrollMap(Me.SheetView.HScrollMapLength - 1) Then
@@ -637,7 +639,7 @@ ve_luoi:
         End Try
     End Sub
 
-    Private Sub GotoCell_Up()
+    Friend Overridable Sub GotoCell_Up()
         Try
             If Me._IsEditing Then Me.EndEdit()
             If Me.RangeSelected.RowIndex = 0 Then Exit Sub
@@ -671,7 +673,7 @@ ve_luoi:
         End Try
     End Sub
 
-    Private Sub GotoCell_Down()
+    Friend Overridable Sub GotoCell_Down()
         Try
             If Me._IsEditing Then Me.EndEdit()
             If Me.RangeSelected.RowIndex = Me.SheetView.VScrollMap(Me.SheetView.VScrollMapLength - 1) Then
@@ -708,7 +710,7 @@ ve_luoi:
         End Try
     End Sub
 
-    Private Sub GotoCell_FirstColumn()
+    Friend Overridable Sub GotoCell_FirstColumn()
         Try
             If Me._IsEditing Then Me.EndEdit()
             Me.StartColumn = Me.SheetView.HScrollMap(0)
@@ -724,7 +726,7 @@ ve_luoi:
         End Try
     End Sub
 
-    Private Sub GotoCell_LastColumn()
+    Friend Overridable Sub GotoCell_LastColumn()
         Try
             If Me._IsEditing Then Me.EndEdit()
             Me.StartColumn = Me.SheetView.HScrollMap(Me.SheetView.HScrollMapLength - 3)
@@ -740,7 +742,7 @@ ve_luoi:
         End Try
     End Sub
 
-    Private Function GetRange(ByVal p As Point, Optional ByVal Moving As Boolean = False) As Range
+    Friend Overridable Function GetRange(ByVal p As Point, Optional ByVal Moving As Boolean = False) As Range
         Dim rg As New Range(-1, -1, 1, 1)
         rg.RowIndex = Me.SheetView.GetRowIndexFromY(p.Y, Moving)
         Dim Nhom As String = ""
@@ -763,7 +765,7 @@ ve_luoi:
     ''' Returns the bounding box of both ranges, or the other range when one is not valid. For
     ''' example, rows 3–4 with column 2, plus row 6 with column 5, gives Range(3, 2, 4, 4).
     ''' </summary>
-    Private Function GetRange(ByVal R1 As Range, ByVal R2 As Range) As Range
+    Friend Overridable Function GetRange(ByVal R1 As Range, ByVal R2 As Range) As Range
         If Not R1.RangeOK Then
             Return R2
         ElseIf Not R2.RangeOK Then
@@ -779,7 +781,7 @@ ve_luoi:
         End If
     End Function
 
-    Private Function GetRectangle(ByVal Range As Range) As Rectangle
+    Friend Overridable Function GetRectangle(ByVal Range As Range) As Rectangle
         ' Rectangle is a structure, so Nothing here yields an empty Rectangle at 0,0.
         If Range Is Nothing Then Return Nothing
         If Not Range.RangeOK Then Return Nothing
@@ -790,7 +792,7 @@ ve_luoi:
         Return New Rectangle(l, t, r - l, b - t)
     End Function
 
-    Private Sub RefreshScrollMap()
+    Friend Overridable Sub RefreshScrollMap()
         Try
             If Me.VScrollBar1 Is Nothing Then Exit Sub
             If Me.HScrollBar1 Is Nothing Then Exit Sub
@@ -825,7 +827,7 @@ ve_luoi:
         End Try
     End Sub
 
-    Private Sub RefreshMe()
+    Friend Overridable Sub RefreshMe()
         Me.FillData()
         ' Recalculation and drawing come before the event, so the combo is placed using the new
         ' layout.
@@ -838,7 +840,7 @@ ve_luoi:
     ''' visibility. Before any VT row the value is 0, which hides them. Show mode only resets rows
     ''' at Height -1. Returns False when no row matched, and then STT is not renumbered.
     ''' </summary>
-    Private Function ShowHideVatTuKhongTinhCuoc(ByVal IsHide As Boolean) As Boolean
+    Friend Overridable Function ShowHideVatTuKhongTinhCuoc(ByVal IsHide As Boolean) As Boolean
         Try
             If Me._Data Is Nothing Then Return False
             Dim rows As DataRow()
@@ -884,15 +886,17 @@ ve_luoi:
         End Try
     End Function
 
-    Private Sub DoRangeSelectionChanged()
+    Friend Overridable Sub DoRangeSelectionChanged()
         ' The first argument is the selection size as text. For example, a 3-row by 2-column
         ' selection gives "3R x 2C".
-        RaiseEvent RangeSelectionChanged(Me.RangeSelected.RowCount & "R x " & Me.RangeSelected.ColumnCount & "C", Me.DataRow(Me.RangeSelected.RowIndex), Me.RangeSelected)
+        RaiseRangeSelectionChanged(Me.RangeSelected.RowCount & "R x " & Me.RangeSelected.ColumnCount & "C", Me.DataRow(Me.RangeSelected.RowIndex), Me.RangeSelected)
         'Combobox
         Dim vi As Boolean = False
         Try
-            ' The combo is offered only on the goods group and transport mode columns. It is hidden everywhere else.
-            If Not (Me.RangeSelected.ColumnIndex = Me.ColIndex_NhomHang) And Not (Me.RangeSelected.ColumnIndex = Me.ColIndex_HinhThucVC) Then
+            ' The combo is offered only on the goods group, transport mode and terrain
+            ' columns (a sheet without a terrain column leaves ColIndex_DiaHinh at -1). It is
+            ' hidden everywhere else.
+            If Not (Me.RangeSelected.ColumnIndex = Me.ColIndex_NhomHang) And Not (Me.RangeSelected.ColumnIndex = Me.ColIndex_HinhThucVC) And Not (Me.RangeSelected.ColumnIndex = Me.ColIndex_DiaHinh) Then
                 If Me.cb_Focus.Visible Then Me.cb_Focus.Visible = False
                 Exit Sub
             End If
@@ -921,6 +925,7 @@ ve_luoi:
                 Select Case Me.RangeSelected.ColumnIndex
                     Case Me.ColIndex_NhomHang : .Items.AddRange(Me.NhomHangsArr)
                     Case Me.ColIndex_HinhThucVC : .Items.AddRange(Me.HinhThucVCsArr)
+                    Case Me.ColIndex_DiaHinh : .Items.AddRange(Me.DiaHinhsArr)
                 End Select
                 .Text = MiraLio.Converts.GetCellValue(r, Me.RangeSelected.ColumnIndex, "", False)
                 .Location = Me.RangeSelected.Location
@@ -932,7 +937,7 @@ ve_luoi:
             End With
             Me.Lock_cb_Focus_SelectedIndexChanged = False
         Catch ex As System.Exception
-            BrameNix.mEEr.Report(ex, "cCuocTC_DongThap.DoRangeSelectionChanged", "", Nothing)
+            BrameNix.mEEr.Report(ex, "cCuocTCSheet.DoRangeSelectionChanged", "", Nothing)
         Finally
             If Me.cb_Focus IsNot Nothing Then Me.cb_Focus.Visible = vi
         End Try
@@ -943,7 +948,7 @@ ve_luoi:
     ''' second of three VT rows is hidden, the visible ones get 1 and 2. Rows of other groups keep
     ''' their STT.
     ''' </summary>
-    Private Sub ResetSTT()
+    Friend Overridable Sub ResetSTT()
         If Me._Data Is Nothing Then Exit Sub
         Dim rows() As DataRow = Me._Data.Select("(Nhom<>'TH')AND(Nhom<>'LU')AND(Nhom<>'CH')AND(Height>=0)", "RowIndex")
         If rows Is Nothing Then Exit Sub
@@ -966,7 +971,7 @@ ve_luoi:
         ''' and row 4 are editable in every column. Row 3 is editable only in ChiPhiKhac and
         ''' TongCuoc.
         ''' </summary>
-        Friend Function IsReadOnlyCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Boolean
+        Friend Overridable Function IsReadOnlyCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Boolean
             Try
                 If Me.RangeSelected Is Nothing Then Return True
                 If RowIndex < 0 Then Return True
@@ -1005,7 +1010,7 @@ ve_luoi:
         ''' <param name="Range">Vùng dẽ (Ô hiện hành)</param>
         ''' <returns>Giá trị chuyển đổi</returns>
         ''' <remarks></remarks>
-        Private Function GetCellValueFromText(ByVal txt As String, ByVal Range As Range) As Object
+        Friend Overridable Function GetCellValueFromText(ByVal txt As String, ByVal Range As Range) As Object
             If (Range Is Nothing) Then Return Nothing
             If (Range.RowIndex < 0) Then Return Nothing
 
@@ -1037,12 +1042,12 @@ ve_luoi:
         End Function
 
 
-    Private Sub ClearCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer)
+    Friend Overridable Sub ClearCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer)
         Dim DR As DataRow = DataRow(RowIndex)
         ClearCell(DR, ColumnIndex)
     End Sub
 
-    Private Sub ClearCell(ByRef DR As DataRow, ByVal ColumnIndex As Integer)
+    Friend Overridable Sub ClearCell(ByRef DR As DataRow, ByVal ColumnIndex As Integer)
         If DR Is Nothing Then Exit Sub
         If ColumnIndex < 0 Then Exit Sub
         Dim cValue As String
@@ -1080,7 +1085,7 @@ ve_luoi:
     End Sub
 
 
-    Private Shadows Sub VScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles VScrollBar1.ValueChanged
+    Friend Overridable Sub VScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles VScrollBar1.ValueChanged
         ' The lock flags are set when code assigns Value directly. That assignment has already
         ' positioned the view, so the handler must not remap StartRow.
         If Me.Lock_VScrollBar1_ValueChanged Then Exit Sub
@@ -1093,7 +1098,7 @@ ve_luoi:
         End Try
     End Sub
 
-    Private Shadows Sub HScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles HScrollBar1.ValueChanged
+    Friend Overridable Sub HScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles HScrollBar1.ValueChanged
         If Not Me.MeLoadOK Then Exit Sub
         If Me.Lock_HScrollBar1_ValueChanged Then Exit Sub
         Try

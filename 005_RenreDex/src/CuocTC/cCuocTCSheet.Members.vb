@@ -1,0 +1,60 @@
+' The manual-transport and river sheets' shared grid (cCuocTCSheet.Grid.vb): the members a sheet supplies and the
+' state the grid uses. The state is Overridable: a sheet declares its own (its columns, its lists) as Overrides, so
+' the grid and the sheet share one value; a column a sheet lacks stays at -1.
+Imports MiraLio.WelroVan
+
+Namespace CuocTC
+Partial Public MustInherit Class cCuocTCSheet
+    Inherits MiraLio.cBaseSheet
+
+    ''' <summary>Raises the sheet's RangeSelectionChanged (an event can only be raised by the class that declares it).</summary>
+    Friend MustOverride Sub RaiseRangeSelectionChanged(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal Range As MiraLio.WelroVan.Range)
+    Public MustOverride Function FillData() As Boolean
+    Public MustOverride Property DataRow(ByVal RowIndex As Integer) As DataRow
+    Public MustOverride ReadOnly Property RowCount() As Integer
+    Public MustOverride ReadOnly Property LastRowIndex() As Integer
+    Public MustOverride Property RangeSelected As MiraLio.WelroVan.Range
+    Public MustOverride Function Draw(Optional ByRef gr As System.Drawing.Graphics = Nothing) As Boolean
+    Friend MustOverride Sub DrawDataRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
+    Friend MustOverride Sub Draw_TieuDeBang(ByRef gr As Graphics, ByRef T As Integer)
+    Friend MustOverride Sub Draw_LU(ByRef gr As Graphics, ByRef T As Integer)
+    Friend MustOverride Sub Draw_TieuDeCot(ByRef gr As Graphics, ByRef T As Integer)
+    Friend MustOverride Function CalcAll() As Boolean
+
+    Friend Overridable Property MeLoadOK As Boolean = False
+    Friend Overridable Property _UnRedo As New MiraLio.EtaUnReDo.cEtaUnReDo
+
+    ' The columns: a sheet overrides those it has.
+    Friend Overridable Property ColIndex_State As Integer = 0
+    Friend Overridable Property ColIndex_STT As Integer = 1
+    Friend Overridable Property ColIndex_MSVT As Integer = 2
+    Friend Overridable Property ColIndex_TenVT As Integer = 3
+    Friend Overridable Property ColIndex_DVTinh As Integer = 4
+    Friend Overridable Property ColIndex_NhomHang As Integer = -1
+    Friend Overridable Property ColIndex_HSQuyDoiDonVi As Integer = -1
+    Friend Overridable Property ColIndex_NguonMua As Integer = -1
+    Friend Overridable Property ColIndex_HinhThucVC As Integer = -1
+    Friend Overridable Property ColIndex_HSHinhThucVC As Integer = -1
+    Friend Overridable Property ColIndex_DiaHinh As Integer = -1
+    Friend Overridable Property ColIndex_CuLy As Integer = -1
+    Friend Overridable Property ColIndex_GiaCuoc As Integer = -1
+    Friend Overridable Property ColIndex_ChiPhiKhac As Integer = -1
+    Friend Overridable Property ColIndex_TongCuoc As Integer = -1
+    Friend Overridable Property ColIndex_MoreInfo As Integer = -1
+
+    ' The choices of the drop-down columns.
+    Friend Overridable Property NhomHangsArr() As String()
+    Friend Overridable Property HinhThucVCsArr() As String()
+    Friend Overridable Property DiaHinhsArr() As String()
+
+    Public Overridable Property Lock_cb_Focus_SelectedIndexChanged As Boolean = False
+    Friend Overridable Property GridRec As Rectangle
+    Friend Overridable Property LastViewColumn As Integer = -1
+    Friend Overridable Property LastVisibleColumn As Integer = -1
+    Friend Overridable Property _IsEditing As Boolean = False
+    Friend Overridable Property BeginEditValue As String
+    Friend Overridable Property Lock_VScrollBar1_ValueChanged As Boolean = False
+    Friend Overridable Property Lock_HScrollBar1_ValueChanged As Boolean = False
+
+End Class
+End Namespace
