@@ -4,7 +4,7 @@ Imports BrameNix
 
 Namespace CuocTC
     Partial Public Class cCuocTC_DienBien
-        Inherits MiraLio.cBaseSheet
+        Inherits cCuocTCSheet
         Implements MiraLio.Interfaces.iSoltaVex
 
         ''' <summary>

@@ -9,7 +9,7 @@ Imports MiraLio.Converts
 
 Namespace CuocTC
 Partial Public Class cCuocTC_DienBien
-    Inherits cBaseSheet
+    Inherits cCuocTCSheet
     Implements iSoltaVex
 
 #Region "Bật tắt dòng"

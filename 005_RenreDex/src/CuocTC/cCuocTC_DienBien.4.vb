@@ -12,7 +12,7 @@ Imports BrameNix.mEnums
 
 Namespace CuocTC
     Partial Public Class cCuocTC_DienBien
-        Inherits MiraLio.cBaseSheet
+        Inherits cCuocTCSheet
         Implements MiraLio.Interfaces.iSoltaVex
 
 #Region "Column Index Variables"
@@ -207,7 +207,7 @@ Namespace CuocTC
         End Sub
 
 
-        Private Property LuongNCBocXep As Double
+        Friend Overrides Property LuongNCBocXep As Double
             Get
                 ' With no _Infos the wage reads 0. Setting it creates _Infos.
                 If _Infos Is Nothing Then Return 0
@@ -218,7 +218,7 @@ Namespace CuocTC
                 _Infos.Item("LuongNCBocXep", "", True) = value
             End Set
         End Property
-        Private Property HSDieuChinhGiaCuoc As Double
+        Friend Overrides Property HSDieuChinhGiaCuoc As Double
             Get
                 'Dựa vào _Infos hơn là gọi từ methods để tăng tứoc độ
                 If _Infos Is Nothing Then Return 1
@@ -229,7 +229,7 @@ Namespace CuocTC
                 _Infos.Item("HSDieuChinhGiaCuoc", "", True) = value
             End Set
         End Property
-        Private Property ThueVAT As Double
+        Friend Overrides Property ThueVAT As Double
             Get
                 'Dựa vào _Infos hơn là gọi từ methods để tăng tứoc độ
                 If _Infos Is Nothing Then Return 0

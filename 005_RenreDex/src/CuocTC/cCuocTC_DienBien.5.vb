@@ -4,7 +4,7 @@ Imports MiraLio
 Imports MiraLio.WelroVan
 Namespace CuocTC
 Partial Public Class cCuocTC_DienBien
-    Inherits MiraLio.cBaseSheet
+    Inherits cCuocTCSheet
     Implements MiraLio.Interfaces.iSoltaVex
     '------------------------------
     '===MEMBERS===================
@@ -426,7 +426,7 @@ Partial Public Class cCuocTC_DienBien
         Return -1
     End Function
 
-    Public Property ViewDataRowCount As Integer
+    Public Overrides Property ViewDataRowCount As Integer
         Get
             Return _ViewDataRowCount
         End Get
@@ -435,7 +435,7 @@ Partial Public Class cCuocTC_DienBien
         End Set
     End Property
 
-    Private Sub Draw_TieuDeBang(ByRef gr As System.Drawing.Graphics, ByRef T As Integer)
+    Friend Overrides Sub Draw_TieuDeBang(ByRef gr As System.Drawing.Graphics, ByRef T As Integer)
         If StartRow <= 2 Then
             Dim Hi As Integer
             Dim rw As System.Data.DataRow()

@@ -9,12 +9,12 @@ Imports MiraLio.utils
 
 Namespace CuocTC
     Partial Public Class cCuocTC_DienBien
-        Inherits cBaseSheet
+        Inherits cCuocTCSheet
         Implements iSoltaVex
 
 #Region "Draw: LU, ChiPhiKhac, ChiPhiDuPhong"
         'Draw_LU :{LU,TongSBT+DTPS}, {Chi Phí Khác} riêng lẻ
-        Private Sub Draw_LU(ByRef gr As Graphics, ByRef T As Integer)
+        Friend Overrides Sub Draw_LU(ByRef gr As Graphics, ByRef T As Integer)
             ' This row is near the top, so it is drawn only when the view starts at row 3 or
             ' earlier.
             If StartRow > 3 Then Return
@@ -100,7 +100,7 @@ Namespace CuocTC
             gr.DrawLine(HeaderGridPen, 1, T, RowHeaderWidth - 1, T)
 
         End Sub
-        Private Sub Draw_TieuDeCot(ByRef gr As Graphics, ByRef T As Integer)
+        Friend Overrides Sub Draw_TieuDeCot(ByRef gr As Graphics, ByRef T As Integer)
             If StartRow > 4 Then Return
             Dim s As String
             Dim W As Integer, R As Rectangle

@@ -9,10 +9,10 @@ Imports EtaControlHelper
 
 Namespace CuocTC
     Partial Public Class cCuocTC_DienBien
-        Inherits cBaseSheet
+        Inherits cCuocTCSheet
         Implements MiraLio.Interfaces.iSoltaVex
 
-        Private Sub DrawData(ByRef gr As Graphics, ByRef T As Integer)
+        Friend Overrides Sub DrawData(ByRef gr As Graphics, ByRef T As Integer)
             Dim i As Integer
             Dim RowCount As Integer
             Dim DrArr() As DataRow
@@ -44,7 +44,7 @@ Namespace CuocTC
             gr.DrawLine(Pens.Black, Me.RowHeaderWidth, T, Me.GridRec.Right, T)
         End Sub
 
-        Private Sub DrawHeaders()
+        Friend Overrides Sub DrawHeaders()
             Dim rec As Rectangle
 
             rec = New Rectangle(0, 0, Me.PicSize.Width, Me.ColumnHeaderHeight)
@@ -58,7 +58,7 @@ Namespace CuocTC
             gr.DrawLine(Me.HeaderGridPen, 1, Me.ColumnHeaderHeight, Me.RowHeaderWidth - 1, Me.ColumnHeaderHeight)
         End Sub
 
-        Private Function _Draw(Optional ByRef igr As Graphics = Nothing, Optional isPrintPreview As Boolean = False) As Boolean
+        Friend Overrides Function _Draw(Optional ByRef igr As Graphics = Nothing, Optional isPrintPreview As Boolean = False) As Boolean
             Dim i As Integer
             Dim Y As Integer
             Dim T As Integer
@@ -86,7 +86,7 @@ ChuanBi:
                 Me.SheetView.RowClear()
 
                 gr.TextContrast = 10
-                GridRec.Width = Zendaria.WelroVan.GridFunctions.ColumnRight(ColIndex_MoreInfo, Me.ColWidths, Me.RowHeaderWidth, Me.StartColumn) - Me.RowHeaderWidth
+                GridRec = New Rectangle(GridRec.X, GridRec.Y, Zendaria.WelroVan.GridFunctions.ColumnRight(ColIndex_MoreInfo, Me.ColWidths, Me.RowHeaderWidth, Me.StartColumn) - Me.RowHeaderWidth, GridRec.Height)
                 ' L is reset on every pass so the column lines start after the header width in use
                 ' on that pass.
                 L = Me.RowHeaderWidth
@@ -171,7 +171,7 @@ ve_luoi:
             End Try
         End Function
 
-        Public ReadOnly Property IsEditing As Boolean
+        Public Overrides ReadOnly Property IsEditing As Boolean
             Get
                 Return _IsEditing
             End Get
@@ -181,7 +181,7 @@ ve_luoi:
         ''' and row 4 are editable in every column. Row 3 is editable only in ChiPhiKhac and
         ''' TongCuoc.
         ''' </summary>
-        Friend Function IsReadOnlyCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Boolean
+        Friend Overrides Function IsReadOnlyCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Boolean
             Try
                 If Me.RangeSelected Is Nothing Then Return True
                 If RowIndex < 0 Then Return True
@@ -212,7 +212,7 @@ ve_luoi:
                 Return True
             End Try
         End Function
-        Private Function BeginEdit(Optional ByVal EmptyCellValue As Boolean = False) As Boolean
+        Friend Overrides Function BeginEdit(Optional ByVal EmptyCellValue As Boolean = False) As Boolean
             Dim CellValue, Typ As String
             Dim R1 As Range
             Dim DR As DataRow
@@ -336,7 +336,7 @@ ve_luoi:
             End Try
         End Function
 
-        Private Function CancelEdit() As Boolean
+        Friend Overrides Function CancelEdit() As Boolean
             ' The textbox is moved just left of the grid rather than hidden. The function always
             ' returns False.
             txt_Focus.Left = 0 - txt_Focus.Width - 3
@@ -351,7 +351,7 @@ ve_luoi:
         ''' <param name="Range">Vùng dẽ (Ô hiện hành)</param>
         ''' <returns>Giá trị chuyển đổi</returns>
         ''' <remarks></remarks>
-        Private Function GetCellValueFromText(ByVal txt As String, ByVal Range As Range) As Object
+        Friend Overrides Function GetCellValueFromText(ByVal txt As String, ByVal Range As Range) As Object
             If (Range Is Nothing) Then Return Nothing
             If (Range.RowIndex < 0) Then Return Nothing
 
@@ -382,7 +382,7 @@ ve_luoi:
             End If
         End Function
 
-        Private Function EndEdit() As Boolean
+        Friend Overrides Function EndEdit() As Boolean
             Dim DR As DataRow
             Dim Value As Object
             Dim R1 As Range
@@ -457,7 +457,7 @@ ve_luoi:
             End Try
         End Function
 
-        Private Function GetAlignment(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As HorizontalAlignment
+        Friend Overrides Function GetAlignment(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As HorizontalAlignment
             ' The fixed rows at the top use row-based alignment, and only data rows below row 4
             ' align by column.
             If RowIndex <= 2 Then Return HorizontalAlignment.Center
@@ -474,7 +474,7 @@ ve_luoi:
             End Select
         End Function
 
-        Public Sub Cut()
+        Public Overrides Sub Cut()
             Try
                 Dim UnReDoItem As MiraLio.EtaUnReDo.cEtaUnReDoItem = Nothing
                 'Lưu dữ liệu chưa đổi để khi undo:
@@ -490,7 +490,7 @@ ve_luoi:
             End Try
         End Sub
 
-        Public Sub Copy()
+        Public Overrides Sub Copy()
             Dim DR As DataRow
             Dim Value As String
             Try
@@ -517,7 +517,7 @@ ve_luoi:
             End Try
         End Sub
 
-        Public Sub Paste()
+        Public Overrides Sub Paste()
             Dim DR As DataRow
             Dim Value As String
             Try
@@ -548,13 +548,13 @@ ve_luoi:
             End Try
         End Sub
 
-        Private Sub ClearCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer)
+        Friend Overrides Sub ClearCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer)
             Dim DR As DataRow
             DR = Me.DataRow(RowIndex)
             ClearCell(DR, ColumnIndex)
         End Sub
 
-        Private Sub ClearCell(ByRef DR As DataRow, ByVal ColumnIndex As Integer)
+        Friend Overrides Sub ClearCell(ByRef DR As DataRow, ByVal ColumnIndex As Integer)
             Dim cV As String
             Dim R1 As Range
             Dim Typ As String
@@ -596,7 +596,7 @@ ve_luoi:
             End Select
         End Sub
 
-        Public Sub ClearSelection()
+        Public Overrides Sub ClearSelection()
             Dim ir, ic As Integer
             Try
                 If Me.RangeSelected Is Nothing Then Exit Sub
@@ -621,7 +621,7 @@ ve_luoi:
             End Try
         End Sub
 
-        Friend Sub ShowHideRows(ByVal RowIndex1 As Integer, ByVal RowIndex2 As Integer, ByVal IsHide As Boolean)
+        Friend Overrides Sub ShowHideRows(ByVal RowIndex1 As Integer, ByVal RowIndex2 As Integer, ByVal IsHide As Boolean)
 
             Dim whereClause As String
             Dim DrArr() As DataRow

@@ -20,7 +20,7 @@ Namespace CuocTC
         ''' other than TuyenTinh); TongCuoc = (DMBocDo + DMVanChuyen) x HSHinhThucVC x HSQuyDoiDV x loading labour
         ''' price x adjustment factor + ChiPhiKhac (per unit of the material).
         ''' </summary>
-        Private Function CalcAll() As Boolean
+        Friend Overrides Function CalcAll() As Boolean
             Try
                 If _Data Is Nothing Then Return False
                 Dim drs() As DataRow = _Data.Select("(Nhom<>'TH')AND(Nhom<>'LU')AND(Nhom<>'CH')", "RowIndex")
@@ -53,13 +53,18 @@ Namespace CuocTC
             End Try
         End Function
 
-        Private Sub DrawDataRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
+        Friend Overrides Sub DrawDataRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
             mCuocTC.DrawDataRow(Me, gr, DR, T, ColIndex_TongCuoc, New Integer() {ColIndex_HSQuyDoiDV, ColIndex_HSHinhThucVC, ColIndex_HSDiaHinh, ColIndex_CuLy, ColIndex_CuLyQuyDoi, ColIndex_DMBocDo, ColIndex_DMVanChuyen, ColIndex_ChiPhiKhac, ColIndex_TongCuoc})
         End Sub
 
         ''' <summary>Brings rate tables (.txt) into PathData\CuocVCThuCong\Mau_DienBien and refreshes the list.</summary>
         Private Sub cmd_TaiBangCuoc_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmd_TaiBangCuoc.Click
             If mCuocTC.TaiBangCuoc("Mau_DienBien") Then RefreshDanhMucBangCuoc()
+        End Sub
+
+        ''' <summary>Raises the sheet's RangeSelectionChanged for the shared grid cCuocTCSheet.</summary>
+        Friend Overrides Sub RaiseRangeSelectionChanged(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal Range As MiraLio.WelroVan.Range)
+            RaiseEvent RangeSelectionChanged(RangeDescription, DR, Range)
         End Sub
     End Class
 End Namespace

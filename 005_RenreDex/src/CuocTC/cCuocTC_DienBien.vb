@@ -7,7 +7,7 @@ Imports RenreDex.EtaCommand
 
 Namespace CuocTC
 Partial Public Class cCuocTC_DienBien
-    Inherits MiraLio.cBaseSheet
+    Inherits cCuocTCSheet
     Implements MiraLio.Interfaces.iSoltaVex
 
 #Region "Host and Events Handler"
@@ -65,7 +65,7 @@ Partial Public Class cCuocTC_DienBien
     ''' <summary>
     ''' Lấy dòng Dữ liệu muon sửa
     ''' </summary>
-    Public Property DataRow(ByVal RowIndex As Integer) As System.Data.DataRow Implements MiraLio.Interfaces.iSoltaVex.DataRow
+    Public Overrides Property DataRow(ByVal RowIndex As Integer) As System.Data.DataRow Implements MiraLio.Interfaces.iSoltaVex.DataRow
         Get
             Return _DataRow(RowIndex)
         End Get
@@ -77,7 +77,7 @@ Partial Public Class cCuocTC_DienBien
     ''' <summary>
     ''' Số dòng chứa dữ liệu của sheet
     ''' </summary>
-    Public ReadOnly Property RowCount() As Integer Implements MiraLio.Interfaces.iSoltaVex.RowCount
+    Public Overrides ReadOnly Property RowCount() As Integer Implements MiraLio.Interfaces.iSoltaVex.RowCount
         Get
             Return _RowCount
         End Get
@@ -85,7 +85,7 @@ Partial Public Class cCuocTC_DienBien
     ''' <summary>
     ''' Chỉ số phần tử cuối cùng được chứa trong dataTable
     ''' </summary>
-    Public ReadOnly Property LastRowIndex() As Integer Implements MiraLio.Interfaces.iSoltaVex.LastRowIndex
+    Public Overrides ReadOnly Property LastRowIndex() As Integer Implements MiraLio.Interfaces.iSoltaVex.LastRowIndex
         Get
             Return _LastRowIndex
         End Get
@@ -94,7 +94,7 @@ Partial Public Class cCuocTC_DienBien
     ''' <summary>
     ''' Hàm nạp dữ liệu vào sheet này
     ''' </summary>
-    Public Function FillData() As Boolean Implements MiraLio.Interfaces.iSoltaVex.FillData
+    Public Overrides Function FillData() As Boolean Implements MiraLio.Interfaces.iSoltaVex.FillData
         Return _FillData()
     End Function
     Public Function GetColWidths() As Integer() Implements MiraLio.Interfaces.iSoltaVex.GetColWidths
@@ -103,7 +103,7 @@ Partial Public Class cCuocTC_DienBien
         Return ColWidths
     End Function
 
-    Public Property RangeSelected() As MiraLio.WelroVan.Range Implements MiraLio.Interfaces.iSoltaVex.RangeSelected
+    Public Overrides Property RangeSelected() As MiraLio.WelroVan.Range Implements MiraLio.Interfaces.iSoltaVex.RangeSelected
 
     Public Event BeforeRangeSelectionChanged As MiraLio.Interfaces.iSoltaVex.BeforeRangeSelectionChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.BeforeRangeSelectionChanged
     Public Event RangeSelectionChanged As MiraLio.Interfaces.iSoltaVex.RangeSelectionChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.RangeSelectionChanged
@@ -111,7 +111,7 @@ Partial Public Class cCuocTC_DienBien
     ''' <summary>
     ''' With gr left as Nothing, the Graphics is chosen by _Draw.
     ''' </summary>
-    Public Function Draw(Optional ByRef gr As Graphics = Nothing) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Draw
+    Public Overrides Function Draw(Optional ByRef gr As Graphics = Nothing) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Draw
         Return _Draw(gr, False)
     End Function
 
@@ -139,7 +139,7 @@ Partial Public Class cCuocTC_DienBien
     ''' <summary>
     ''' Chứa giá trị giúp Undo giá trị như vật liệu, giá
     ''' </summary>
-    Dim _UnRedo As New MiraLio.EtaUnReDo.cEtaUnReDo
+    Friend Overrides Property _UnRedo As New MiraLio.EtaUnReDo.cEtaUnReDo
 
     Private Property UnRedo() As MiraLio.EtaUnReDo.cEtaUnReDo
         Get
@@ -200,7 +200,7 @@ Partial Public Class cCuocTC_DienBien
 
 
 #Region "check chieu rong man hinh"
-    Dim MeLoadOK As Boolean = False
+    Friend Overrides Property MeLoadOK As Boolean = False
 #End Region
 
 #Region "Properties"
@@ -209,29 +209,29 @@ Partial Public Class cCuocTC_DienBien
     ''' <summary>
     ''' Bảng cuoc
     ''' </summary>
-    Friend ColIndex_State As Integer = 0
+    Friend Overrides Property ColIndex_State As Integer = 0
     ''' <summary>
     ''' These column numbers run from 0 to 24 with no gaps. Each later column must shift if one is
     ''' inserted.
     ''' </summary>
-    Friend ColIndex_STT As Integer = 1
-    Friend ColIndex_MSVT As Integer = 2
-    Friend ColIndex_TenVT As Integer = 3
-    Friend ColIndex_DVTinh As Integer = 4
-    Friend ColIndex_NhomHang As Integer = 5
+    Friend Overrides Property ColIndex_STT As Integer = 1
+    Friend Overrides Property ColIndex_MSVT As Integer = 2
+    Friend Overrides Property ColIndex_TenVT As Integer = 3
+    Friend Overrides Property ColIndex_DVTinh As Integer = 4
+    Friend Overrides Property ColIndex_NhomHang As Integer = 5
     Friend ColIndex_DVNhomHang As Integer = 6
     Friend ColIndex_HSQuyDoiDV As Integer = 7
-    Friend ColIndex_NguonMua As Integer = 8
-    Friend ColIndex_HinhThucVC As Integer = 9
-    Friend ColIndex_HSHinhThucVC As Integer = 10
-    Friend ColIndex_DiaHinh As Integer = 11
+    Friend Overrides Property ColIndex_NguonMua As Integer = 8
+    Friend Overrides Property ColIndex_HinhThucVC As Integer = 9
+    Friend Overrides Property ColIndex_HSHinhThucVC As Integer = 10
+    Friend Overrides Property ColIndex_DiaHinh As Integer = 11
     Friend ColIndex_HSDiaHinh As Integer = 12
-    Friend ColIndex_CuLy As Integer = 13
+    Friend Overrides Property ColIndex_CuLy As Integer = 13
     Friend ColIndex_CuLyQuyDoi As Integer = 14
     Friend ColIndex_DMBocDo As Integer = 15
     Friend ColIndex_DMVanChuyen As Integer = 16
-    Friend ColIndex_ChiPhiKhac As Integer = 17
-    Friend ColIndex_TongCuoc As Integer = 18
+    Friend Overrides Property ColIndex_ChiPhiKhac As Integer = 17
+    Friend Overrides Property ColIndex_TongCuoc As Integer = 18
 
     Friend ColIndex_Nhom As Integer = 19
 
@@ -243,7 +243,7 @@ Partial Public Class cCuocTC_DienBien
     Friend ColIndex_RowIndex As Integer = 21
     Friend ColIndex_Height As Integer = 22
     Friend ColIndex_LastTime As Integer = 23
-    Friend ColIndex_MoreInfo As Integer = 24
+    Friend Overrides Property ColIndex_MoreInfo As Integer = 24
 
     Dim Lock_cb_DSBangCuoc_SelectedIndexChanged As Boolean = False
 
@@ -262,11 +262,11 @@ Partial Public Class cCuocTC_DienBien
     Dim _BangCuoc As New cBieuCuocTC_DienBien
 
     Dim NhomHangs As New Hashtable
-    Dim NhomHangsArr() As String
+    Friend Overrides Property NhomHangsArr() As String()
     Dim HinhThucVCs As New Hashtable
-    Dim HinhThucVCsArr() As String
+    Friend Overrides Property HinhThucVCsArr() As String()
     Dim DiaHinhs As New Hashtable
-    Dim DiaHinhsArr() As String
+    Friend Overrides Property DiaHinhsArr() As String()
 
     Public txt_TieuDeBang As String = "BẢNG TÍNH CƯỚC BỐC DỠ VÀ VẬN CHUYỂN BỘ"
     Public txt_LuongNCBocXep As String = "Lương nhân công bốc xếp: "
@@ -286,18 +286,18 @@ Partial Public Class cCuocTC_DienBien
 
 #Region "Thuoc tinh"
 
-    Public Lock_cb_Focus_SelectedIndexChanged As Boolean = False
+    Public Overrides Property Lock_cb_Focus_SelectedIndexChanged As Boolean = False
 #End Region
 
 #Region "Selected range"
     Dim FrontX As Integer = -1
     Dim MouseDownColumn As Integer = (-1)
     Dim MouseDownColumnLeft As Integer
-    Dim GridRec As Rectangle
+    Friend Overrides Property GridRec As Rectangle
 
-    Dim _ViewDataRowCount As Integer
-    Friend LastViewColumn As Integer = (-1)
-    Friend LastVisibleColumn As Integer = (-1) 'Cot nhin thay sau cung phia ben phai Len Man hinh
+    Friend Overrides Property _ViewDataRowCount As Integer
+    Friend Overrides Property LastViewColumn As Integer = (-1)
+    Friend Overrides Property LastVisibleColumn As Integer = (-1) 'Cot nhin thay sau cung phia ben phai Len Man hinh
     Friend ViewDataRowCountMax As Integer = 10
 
     Friend ColumnTitleBGBrush As New SolidBrush(AppMain.ColumnTitleBackColor)
@@ -312,10 +312,10 @@ Partial Public Class cCuocTC_DienBien
 #Region "Edit Mode"
 
 
-    Dim _IsEditing As Boolean = False
+    Friend Overrides Property _IsEditing As Boolean = False
 
 
-    Private BeginEditValue As String
+    Friend Overrides Property BeginEditValue As String
 
 #End Region
 
@@ -323,9 +323,9 @@ Partial Public Class cCuocTC_DienBien
 #Region "Vertical Scroll Bar"
 
 
-    Dim Lock_VScrollBar1_ValueChanged As Boolean = False
+    Friend Overrides Property Lock_VScrollBar1_ValueChanged As Boolean = False
 
-    Dim Lock_HScrollBar1_ValueChanged As Boolean = False
+    Friend Overrides Property Lock_HScrollBar1_ValueChanged As Boolean = False
 
 #End Region
 
