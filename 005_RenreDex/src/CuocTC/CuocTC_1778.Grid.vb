@@ -8,7 +8,7 @@ Imports BrameNix.Converts
 
 Namespace CuocTC
 Partial Public Class cCuocTC_1778
-    Inherits MiraLio.cBaseSheet
+    Inherits cCuocTCSheet
     Implements MiraLio.Interfaces.iSoltaVex
 
     '================================================
@@ -22,7 +22,7 @@ Partial Public Class cCuocTC_1778
     '----------------------------------------------------------------
     '----------------------------------------------------------------
 
-    Private Sub DrawData(ByRef gr As Graphics, ByRef T As Integer)
+    Friend Overrides Sub DrawData(ByRef gr As Graphics, ByRef T As Integer)
         If RowCount <= 0 Then Exit Sub
         '-------------------------------------------------------------------------
         Dim drs() As DataRow = _Data.Select("(RowIndex>=" & StartRow & ")AND(Nhom<>'TH')AND(Nhom<>'LU')AND(Nhom<>'CH')", "RowIndex")
@@ -49,7 +49,7 @@ Partial Public Class cCuocTC_1778
         gr.DrawLine(Pens.Black, RowHeaderWidth, T, GridRec.Right, T)
     End Sub
 
-    Private Sub DrawHeaders()
+    Friend Overrides Sub DrawHeaders()
         '-----------------------------------------------------------------------
         ' VẼ CÁC KHUNG TIÊU ĐỀ CỘT VÀ TIÊU ĐỀ HÀNG
         '-----------------------------------------------------------------------
@@ -72,7 +72,7 @@ Partial Public Class cCuocTC_1778
         '-----------------------------------------------------------------------
     End Sub
 
-    Private Function _Draw(Optional ByRef igr As Graphics = Nothing, Optional ByVal isPrintPreview As Boolean = False) As Boolean
+    Friend Overrides Function _Draw(Optional ByRef igr As Graphics = Nothing, Optional ByVal isPrintPreview As Boolean = False) As Boolean
         ' Nothing is drawn until startup has finished.
         If Not AppMain.StartUpOK Then Return False
 
@@ -107,7 +107,7 @@ Partial Public Class cCuocTC_1778
                 gr.TextContrast = 10
 
                 ' The grid ends at the right edge of ColIndex_MoreInfo, measured from StartColumn.
-                GridRec.Width = Zendaria.WelroVan.GridFunctions.ColumnRight(ColIndex_MoreInfo, ColWidths, RowHeaderWidth, StartColumn) - RowHeaderWidth
+                GridRec = New Rectangle(GridRec.X, GridRec.Y, Zendaria.WelroVan.GridFunctions.ColumnRight(ColIndex_MoreInfo, ColWidths, RowHeaderWidth, StartColumn) - RowHeaderWidth, GridRec.Height)
 
                 Left = RowHeaderWidth
                 GridRec = New Rectangle(RowHeaderWidth, T, GridRec.Width, 333)
@@ -227,13 +227,13 @@ Partial Public Class cCuocTC_1778
 
 #Region " ***** Inplace edition ***** "
 
-    Public ReadOnly Property IsEditing() As Boolean
+    Public Overrides ReadOnly Property IsEditing() As Boolean
         Get
             Return _IsEditing
         End Get
     End Property
 
-    Friend Function IsReadOnlyCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Boolean
+    Friend Overrides Function IsReadOnlyCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Boolean
         Try
             If RangeSelected Is Nothing Then Return True
             If RowIndex < 0 Then Return True
@@ -277,7 +277,7 @@ Partial Public Class cCuocTC_1778
         End Try
     End Function
 
-    Private Function BeginEdit(Optional ByVal EmptyCellValue As Boolean = False) As Boolean
+    Friend Overrides Function BeginEdit(Optional ByVal EmptyCellValue As Boolean = False) As Boolean
         Try
             If RangeSelected Is Nothing Then Return False
             If RangeSelected.RowIndex < 0 Then Return False
@@ -397,14 +397,14 @@ Partial Public Class cCuocTC_1778
         End Try
     End Function
 
-    Private Function CancelEdit() As Boolean
+    Friend Overrides Function CancelEdit() As Boolean
         txt_Focus.Left = -txt_Focus.Width - 3
         _IsEditing = False
         txt_Focus.Text = ""
 
     End Function
 
-    Private Function GetCellValueFromText(ByVal txt As String, ByVal Range As Range) As Object
+    Friend Overrides Function GetCellValueFromText(ByVal txt As String, ByVal Range As Range) As Object
         If Range Is Nothing Then Return Nothing
         If Range.RowIndex < 0 Then Return Nothing
 
@@ -431,7 +431,7 @@ Partial Public Class cCuocTC_1778
         End Select
     End Function
 
-    Private Function EndEdit() As Boolean
+    Friend Overrides Function EndEdit() As Boolean
         If Not _IsEditing Then Return False
         Try
             ' Moving the editor left by its own width plus 3 pixels puts it out of view.
@@ -526,7 +526,7 @@ Partial Public Class cCuocTC_1778
     ''' Rows 0 to 2 and row 5 are centred, and rows 3 and 4 are right-aligned. From row 6 the column
     ''' decides.
     ''' </summary>
-    Private Function GetAlignment(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As HorizontalAlignment
+    Friend Overrides Function GetAlignment(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As HorizontalAlignment
         If RowIndex <= 2 Then Return HorizontalAlignment.Center
         If RowIndex <= 4 Then Return HorizontalAlignment.Right
         If RowIndex = 5 Then Return HorizontalAlignment.Center
@@ -543,7 +543,7 @@ Partial Public Class cCuocTC_1778
 
 #Region " ***** ClipBoard Methods ***** "
 
-    Public Sub Cut()
+    Public Overrides Sub Cut()
         Try
             Dim UnReItem As cEtaUnReDoItem = Nothing
             UnReItem = New cEtaUnReDoItem("", "DataTable", "", "", mDataTable.Clone(_Data), Nothing, Nothing)
@@ -559,7 +559,7 @@ Partial Public Class cCuocTC_1778
         End Try
     End Sub
 
-    Public Sub Copy()
+    Public Overrides Sub Copy()
         Try
             If RangeSelected Is Nothing Then Exit Sub
             ' Copy acts only on a selection that starts at row 1 and is one column wide.
@@ -581,7 +581,7 @@ Partial Public Class cCuocTC_1778
         End Try
     End Sub
 
-    Public Sub Paste()
+    Public Overrides Sub Paste()
         Try
             '-------------------------------------------------------
             If RangeSelected Is Nothing Then Exit Sub
@@ -613,11 +613,11 @@ Partial Public Class cCuocTC_1778
 
 #Region " ***** Clear Data in Range ***** "
 
-    Private Sub ClearCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer)
+    Friend Overrides Sub ClearCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer)
         Dim DR As DataRow = DataRow(RowIndex)
         ClearCell(DR, ColumnIndex)
     End Sub
-    Private Sub ClearCell(ByRef DR As DataRow, ByVal ColumnIndex As Integer)
+    Friend Overrides Sub ClearCell(ByRef DR As DataRow, ByVal ColumnIndex As Integer)
         If DR Is Nothing Then Exit Sub
         If ColumnIndex < 0 Then Exit Sub
         Dim cValue As String
@@ -654,7 +654,7 @@ Partial Public Class cCuocTC_1778
         End Select
     End Sub
 
-    Public Sub ClearSelection()
+    Public Overrides Sub ClearSelection()
         Try
             If RangeSelected Is Nothing Then Exit Sub
 
@@ -681,7 +681,7 @@ Partial Public Class cCuocTC_1778
 #End Region '/ Clear Data in Range
 
 #Region " ***** RowHeight. ***** "
-    Friend Sub ShowHideRows(ByVal RowIndex1 As Integer, ByVal RowIndex2 As Integer, ByVal IsHide As Boolean)
+    Friend Overrides Sub ShowHideRows(ByVal RowIndex1 As Integer, ByVal RowIndex2 As Integer, ByVal IsHide As Boolean)
         Try
             If RowIndex1 < 0 Then RowIndex1 = 0
             If RowIndex2 < 0 Then Exit Sub

@@ -16,10 +16,19 @@ Partial Public MustInherit Class cCuocTCSheet
     Public MustOverride Property RangeSelected As MiraLio.WelroVan.Range
     Public MustOverride Function Draw(Optional ByRef gr As System.Drawing.Graphics = Nothing) As Boolean
     Friend MustOverride Sub DrawDataRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
-    Friend MustOverride Sub Draw_TieuDeBang(ByRef gr As Graphics, ByRef T As Integer)
-    Friend MustOverride Sub Draw_LU(ByRef gr As Graphics, ByRef T As Integer)
-    Friend MustOverride Sub Draw_TieuDeCot(ByRef gr As Graphics, ByRef T As Integer)
     Friend MustOverride Function CalcAll() As Boolean
+    Friend MustOverride Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Integer) As Boolean
+    Public MustOverride Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean
+    Public MustOverride Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean
+    Public MustOverride Overloads Function RowAdd() As Integer
+    Public MustOverride Overloads Function RowAdd(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
+
+    Friend Overridable Function CalcRow(ByVal RowIndex As Integer) As Boolean
+        Return CalcAll()
+    End Function
+
+    ''' <summary>Brush of the row header band.</summary>
+    Friend HeaderGridBrush As New SolidBrush(HeaderBackColor)
 
     Friend Overridable Property MeLoadOK As Boolean = False
     Friend Overridable Property _UnRedo As New MiraLio.EtaUnReDo.cEtaUnReDo
@@ -55,6 +64,16 @@ Partial Public MustInherit Class cCuocTCSheet
     Friend Overridable Property BeginEditValue As String
     Friend Overridable Property Lock_VScrollBar1_ValueChanged As Boolean = False
     Friend Overridable Property Lock_HScrollBar1_ValueChanged As Boolean = False
+    Friend Overridable Property FrontX As Integer = -1
+    Friend Overridable Property MouseDownColumn As Integer = -1
+    Friend Overridable Property MouseDownColumnLeft As Integer
+    Friend Overridable Property MouseDownPoint As New Point
+    Friend Overridable Property MouseMode As String = ""
+    Friend Overridable Property StartSelectedCell As New Range(-1, -1, 1, 1)
+    Friend Overridable Property EnableCellBrush As New SolidBrush(AppMain.EnableCellColor)
+    Friend Overridable Property ErrorCellBrush As New SolidBrush(AppMain.ErrorCellColor)
+    Friend Overridable Property VTDaTinhCuoc As New Hashtable
+    Friend Overridable Property _DSVLs As New Hashtable
 
 End Class
 End Namespace

@@ -4,7 +4,7 @@ Imports MiraLio.EtaUnReDo
 Imports BrameNix
 Imports System.IO
 Namespace CuocTC
-Partial Public Class cCuocTC_1778 : Inherits cBaseSheet : Implements iSoltaVex
+Partial Public Class cCuocTC_1778 : Inherits cCuocTCSheet : Implements iSoltaVex
 
     Private Sub MakeNew()
         Try

@@ -4,14 +4,14 @@ Imports RenreDex.CuocTC
 
 Namespace CuocTC
 Partial Public Class cCuocTC_1778
-    Inherits MiraLio.cBaseSheet
+    Inherits cCuocTCSheet
 
 #Region "Draw"
     ''' <summary>
     ''' Draws one data row starting at top edge T and advances T by the row's height, so the
     ''' caller's next row begins directly below this one.
     ''' </summary>
-    Private Sub DrawDataRow(ByRef gr As Drawing.Graphics, ByVal DR As DataRow, ByRef T As Integer)
+    Friend Overrides Sub DrawDataRow(ByRef gr As Drawing.Graphics, ByVal DR As DataRow, ByRef T As Integer)
         Dim D As New Drawing.SolidBrush(Drawing.Color.FromArgb(238, 238, 238)), SF As New Drawing.StringFormat
         Dim C As New MiraLio.WelroVan.Range(-1, -1, 0, 0), RC As New Drawing.Rectangle
         Dim vH, vW, vRowIndex As Integer

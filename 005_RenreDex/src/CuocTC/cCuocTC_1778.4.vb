@@ -6,7 +6,7 @@ Imports RenreDex.SuaChuaThuongXuyen.ThuVien_NhanCong
 Imports System.Windows.Forms
 Namespace CuocTC
 Partial Public Class cCuocTC_1778
-    Inherits MiraLio.cBaseSheet
+    Inherits cCuocTCSheet
     Implements iSoltaVex
 End Class
 End Namespace

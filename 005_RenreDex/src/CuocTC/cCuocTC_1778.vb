@@ -17,7 +17,7 @@ Imports SpreadsheetGear
 
 Namespace CuocTC
 Partial Public Class cCuocTC_1778
-    Inherits cBaseSheet
+    Inherits cCuocTCSheet
     Implements iSoltaVex
 
     Private objHost As IHost
@@ -39,59 +39,59 @@ Partial Public Class cCuocTC_1778
     Public Shadows Event ToolBar_Item_SelectedIndexChanged As iSoltaVex.ToolBar_Item_SelectedIndexChangedEventHandler Implements iSoltaVex.ToolBar_Item_SelectedIndexChanged
     Public Shadows Event ToolBar_Item_CheckedChanged As iSoltaVex.ToolBar_Item_CheckedChangedEventHandler Implements iSoltaVex.ToolBar_Item_CheckedChanged
     Public Shadows Event ToolBar_Item_Click As iSoltaVex.ToolBar_Item_ClickEventHandler Implements iSoltaVex.ToolBar_Item_Click
-    Public Shadows Property RangeSelected As MiraLio.WelroVan.Range Implements iSoltaVex.RangeSelected
+    Public Overrides Property RangeSelected As MiraLio.WelroVan.Range Implements iSoltaVex.RangeSelected
     Public Shadows Event BeforeRangeSelectionChanged As iSoltaVex.BeforeRangeSelectionChangedEventHandler Implements iSoltaVex.BeforeRangeSelectionChanged
     Public Shadows Event RangeSelectionChanged As iSoltaVex.RangeSelectionChangedEventHandler Implements iSoltaVex.RangeSelectionChanged
-    Private _UnRedo As MiraLio.EtaUnReDo.cEtaUnReDo = New MiraLio.EtaUnReDo.cEtaUnReDo
+    Friend Overrides Property _UnRedo As MiraLio.EtaUnReDo.cEtaUnReDo = New MiraLio.EtaUnReDo.cEtaUnReDo
 
-    Private MeLoadOK As Boolean = False
+    Friend Overrides Property MeLoadOK As Boolean = False
     ''' <summary>
     ''' These zero-based, contiguous indices shadow the base class fields. Code in cBaseSheet that
     ''' reads its own ColIndex fields does not see these values, and renumbering one shifts every
     ''' column after it.
     ''' </summary>
-    Friend Shadows ColIndex_State As Integer = 0
-    Friend Shadows ColIndex_STT As Integer = 1
-    Friend Shadows ColIndex_MSVT As Integer = 2
-    Friend Shadows ColIndex_TenVT As Integer = 3
-    Friend Shadows ColIndex_DVTinh As Integer = 4
-    Friend Shadows ColIndex_NhomHang As Integer = 5
+    Friend Overrides Property ColIndex_State As Integer = 0
+    Friend Overrides Property ColIndex_STT As Integer = 1
+    Friend Overrides Property ColIndex_MSVT As Integer = 2
+    Friend Overrides Property ColIndex_TenVT As Integer = 3
+    Friend Overrides Property ColIndex_DVTinh As Integer = 4
+    Friend Overrides Property ColIndex_NhomHang As Integer = 5
     Friend Shadows ColIndex_DVNhomHang As Integer = 6
-    Friend Shadows ColIndex_HSQuyDoiDonVi As Integer = 7
-    Friend Shadows ColIndex_DiaHinh As Integer = 8
+    Friend Overrides Property ColIndex_HSQuyDoiDonVi As Integer = 7
+    Friend Overrides Property ColIndex_DiaHinh As Integer = 8
     Friend Shadows ColIndex_HSDiaHinh As Integer = 9
-    Friend Shadows ColIndex_HinhThucVC As Integer = 10
+    Friend Overrides Property ColIndex_HinhThucVC As Integer = 10
     Friend Shadows ColIndex_DMBocXep As Integer = 11
     Friend Shadows ColIndex_DM10mDau As Integer = 12
     Friend Shadows ColIndex_DM10mTiep As Integer = 13
-    Friend Shadows ColIndex_CuLy As Integer = 14
+    Friend Overrides Property ColIndex_CuLy As Integer = 14
     Friend Shadows ColIndex_TongDM As Integer = 15
-    Friend Shadows ColIndex_ChiPhiKhac As Integer = 16
-    Friend Shadows ColIndex_TongCuoc As Integer = 17
+    Friend Overrides Property ColIndex_ChiPhiKhac As Integer = 16
+    Friend Overrides Property ColIndex_TongCuoc As Integer = 17
     Friend Shadows ColIndex_Nhom As Integer = 18
     Friend Shadows ColIndex_RowStyle As Integer = 19
     Friend Shadows ColIndex_RowIndex As Integer = 20
     Friend Shadows ColIndex_Height As Integer = 21
     Friend Shadows ColIndex_LastTime As Integer = 22
-    Friend Shadows ColIndex_MoreInfo As Integer = 23
+    Friend Overrides Property ColIndex_MoreInfo As Integer = 23
 
     Private Lock_cb_DSBangCuoc_SelectedIndexChanged As Boolean = False
 
     'Context Menu
 
-    Private VTDaTinhCuoc As Hashtable = New Hashtable
+    Friend Overrides Property VTDaTinhCuoc As Hashtable = New Hashtable
     Private OldHMIndex As Integer = 0
 
     Private _VLCount As Integer = 0
-    Private _DSVLs As Hashtable = New Hashtable
+    Friend Overrides Property _DSVLs As Hashtable = New Hashtable
     Private _BangCuoc As cBieuCuocTC_1778 = New cBieuCuocTC_1778
 
     Dim NhomHangs As Hashtable
-    Dim NhomHangsArr() As String
+    Friend Overrides Property NhomHangsArr() As String()
     Dim DiaHinhs As Hashtable = New Hashtable
-    Dim DiaHinhsArr() As String
+    Friend Overrides Property DiaHinhsArr() As String()
     Dim HinhThucVCs As Hashtable = New Hashtable
-    Dim HinhThucVCsArr() As String
+    Friend Overrides Property HinhThucVCsArr() As String()
 
     Public txt_TieuDeBang As String = "BẢNG TÍNH CƯỚC BỐC DỠ THỦ CÔNG VÀ TRUNG CHUYỂN BẰNG PHƯƠNG TIỆN THÔ SƠ"
     Public txt_LuongNCBocXep As String = "Lương nhân công bốc xếp: "
@@ -99,48 +99,48 @@ Partial Public Class cCuocTC_1778
     Public txt_TieuDeCot() As String
 
 #Region "Revision Ratio"
-    Public Lock_cb_Focus_SelectedIndexChanged As Boolean = False
+    Public Overrides Property Lock_cb_Focus_SelectedIndexChanged As Boolean = False
 
 #End Region
 
     'Col widths on view--------------------------------||||||||||||||||||||||||||||||||||||||||||||||||||||||||
-    Private FrontX As Integer = -1
-    Private MouseDownColumn As Integer = -1
-    Private MouseDownColumnLeft As Integer
-    Private GridRec As System.Drawing.Rectangle
-    Private _ViewDataRowCount As Integer
-    Friend LastViewColumn As Integer = -1
-    Friend LastVisibleColumn As Integer = -1
+    Friend Overrides Property FrontX As Integer = -1
+    Friend Overrides Property MouseDownColumn As Integer = -1
+    Friend Overrides Property MouseDownColumnLeft As Integer
+    Friend Overrides Property GridRec As System.Drawing.Rectangle
+    Friend Overrides Property _ViewDataRowCount As Integer
+    Friend Overrides Property LastViewColumn As Integer = -1
+    Friend Overrides Property LastVisibleColumn As Integer = -1
     ''' <summary>
     ''' The view starts with a limit of 10 data rows.
     ''' </summary>
     Friend ViewDataRowCountMax As Integer = 10
     Friend ColumnTitleBGBrush As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(AppMain.ColumnTitleBackColor)
-    Friend EnableCellBrush As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(AppMain.EnableCellColor)
-    Friend ErrorCellBrush As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(AppMain.ErrorCellColor)
+    Friend Overrides Property EnableCellBrush As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(AppMain.EnableCellColor)
+    Friend Overrides Property ErrorCellBrush As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(AppMain.ErrorCellColor)
     ''' <summary>
     ''' Disabled cells are always painted in a fixed gray, not a color taken from AppMain.
     ''' </summary>
     Friend DisableCellBrush As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(System.Drawing.Color.FromArgb(214, 214, 214))
 
-    Private _IsEditing As Boolean = False
-    Private BeginEditValue As String
+    Friend Overrides Property _IsEditing As Boolean = False
+    Friend Overrides Property BeginEditValue As String
 
-    Private Lock_VScrollBar1_ValueChanged As Boolean = False
-    Private Lock_HScrollBar1_ValueChanged As Boolean = False
+    Friend Overrides Property Lock_VScrollBar1_ValueChanged As Boolean = False
+    Friend Overrides Property Lock_HScrollBar1_ValueChanged As Boolean = False
 
     'Selection-------------------------------------------------------------------------
-    Friend StartSelectedCell As Range = New Range(-1, -1, 1, 1)
+    Friend Overrides Property StartSelectedCell As Range = New Range(-1, -1, 1, 1)
 
     '-----------
-    Private MouseDownPoint As New Point()
-    Private MouseMode As String = ""
+    Friend Overrides Property MouseDownPoint As New Point()
+    Friend Overrides Property MouseMode As String = ""
 
     Friend CoTinhChiPhiBocDo As Boolean = True
     Friend CoTinhHaoHut As Boolean = True
     Friend CoTinhChiPhiKhac As Boolean = True
 
-    Public Shadows Function Draw(Optional ByRef gr As System.Drawing.Graphics = Nothing) As Boolean Implements iSoltaVex.Draw
+    Public Overrides Function Draw(Optional ByRef gr As System.Drawing.Graphics = Nothing) As Boolean Implements iSoltaVex.Draw
         Return _Draw(gr, False)
     End Function
     'Properties Redefines-------------------------
@@ -172,7 +172,7 @@ Partial Public Class cCuocTC_1778
             End If
         End Set
     End Property
-    Public Shadows Property DataRow(ByVal RowIndex As Integer) As DataRow Implements MiraLio.Interfaces.iSoltaVex.DataRow
+    Public Overrides Property DataRow(ByVal RowIndex As Integer) As DataRow Implements MiraLio.Interfaces.iSoltaVex.DataRow
         Get
             Return MyBase._DataRow(RowIndex)
         End Get
@@ -180,18 +180,18 @@ Partial Public Class cCuocTC_1778
             MyBase._DataRow(RowIndex) = value
         End Set
     End Property
-    Public Shadows ReadOnly Property RowCount As Integer Implements MiraLio.Interfaces.iSoltaVex.RowCount
+    Public Overrides ReadOnly Property RowCount As Integer Implements MiraLio.Interfaces.iSoltaVex.RowCount
         Get
             Return MyBase._RowCount
         End Get
     End Property
-    Public Shadows ReadOnly Property LastRowIndex As Integer Implements MiraLio.Interfaces.iSoltaVex.LastRowIndex
+    Public Overrides ReadOnly Property LastRowIndex As Integer Implements MiraLio.Interfaces.iSoltaVex.LastRowIndex
         Get
             Return MyBase._LastRowIndex
         End Get
     End Property
     'fill data from STable
-    Public Function FillData() As Boolean Implements iSoltaVex.FillData
+    Public Overrides Function FillData() As Boolean Implements iSoltaVex.FillData
         Return _FillData()
     End Function
 
@@ -286,10 +286,10 @@ Partial Public Class cCuocTC_1778
         End Get
     End Property
 
-    Public Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements iSoltaVex.Undo
+    Public Overrides Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements iSoltaVex.Undo
         Return _Undo(DrawWhenOK)
     End Function
-    Public Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements iSoltaVex.Redo
+    Public Overrides Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements iSoltaVex.Redo
         Return _Redo(DrawWhenOK)
     End Function
 

@@ -14,10 +14,10 @@ Imports BrameNix.Converts
 
 Namespace CuocTC
     Partial Public Class cCuocTC_1778
-        Inherits cBaseSheet
+        Inherits cCuocTCSheet
         Implements iSoltaVex
 
-        Private Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Integer) As Boolean
+        Friend Overrides Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Integer) As Boolean
             Try
                 ' The index must name an existing work item other than the current one.
                 If iHMIndex < 0 Then Return False
@@ -342,14 +342,14 @@ Namespace CuocTC
             Return New Object() {iState, iSTT, iMSVT, iTenVT, iDVTinh, iNhomHang, iDVNhomHang, iHSQuyDoiDonVi, iDiaHinh, iHSDiaHinh, iHinhThucVC, iDMBocXep, iDM10mDau, iDM10mTiep, iCuLy, iTongDM, iChiPhiKhac, iTongCuoc, iNhom, iRowStyle, iRowIndex, iHeight, iLastTime, iMoreInfo}
         End Function
 
-        Public Function RowAdd() As Integer
+        Public Overrides Function RowAdd() As Integer
             Dim tRowIdx As Integer = LastRowIndex + 1
             _Data.Rows.Add(NewRowArr("", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", tRowIdx, 0, "", ""))
             _Data.AcceptChanges()
             Return tRowIdx
         End Function
 
-        Public Function RowAdd(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
+        Public Overrides Function RowAdd(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
             Dim tRows As DataRow() = Nothing
 
             If _Data.Rows.Count > 0 Then

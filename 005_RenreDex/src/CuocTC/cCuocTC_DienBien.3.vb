@@ -93,7 +93,7 @@ Partial Public Class cCuocTC_DienBien
     ''' Returns False, with nothing changed, for a negative index, the current work item, an index
     ''' past the last work item, or when the other item has no matching freight rows.
     ''' </summary>
-    Private Function CopyCungDuongTuHMKhac(iHMIndex As Integer) As Boolean
+    Friend Overrides Function CopyCungDuongTuHMKhac(iHMIndex As Integer) As Boolean
         Try
             If iHMIndex < 0 Then Return False
             If iHMIndex = RenreDex.AppMain.HMIndex Then Return False
@@ -406,14 +406,14 @@ Partial Public Class cCuocTC_DienBien
     ''' <summary>
     ''' Appends one empty row after LastRowIndex, with Height 0, and returns its index.
     ''' </summary>
-    Public Function RowAdd() As Integer
+    Public Overrides Function RowAdd() As Integer
         Dim RowIndex As Integer = LastRowIndex + 1
         _Data.Rows.Add(NewRowArr("", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", RowIndex, 0, "", ""))
         _Data.AcceptChanges()
         Return RowIndex
     End Function
 
-    Public Function RowAdd(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
+    Public Overrides Function RowAdd(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
         Dim nRows() As DataRow = Nothing
         If _Data.Rows.Count > 0 Then
             nRows = _Data.Select("RowIndex>=" & RowIndex)

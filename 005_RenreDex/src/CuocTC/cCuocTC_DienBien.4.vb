@@ -143,7 +143,7 @@ Namespace CuocTC
         ''' Lưu lại những VT đã được tính cước => tiết kiệm thời gian FillData
         ''' </summary>
         ''' <remarks></remarks>
-        Private Sub LuuLaiVTDaTinhCuoc()
+        Friend Overrides Sub LuuLaiVTDaTinhCuoc()
             Try
                 ' The cache is rebuilt from scratch each time so lines from an earlier fill do not
                 ' survive.
@@ -425,7 +425,7 @@ Namespace CuocTC
             End If
         End Function
 
-        Friend Function DSVLs() As Hashtable
+        Friend Overrides Function DSVLs() As Hashtable
             If _Data Is Nothing Then
                 Return Nothing
             End If
@@ -461,7 +461,7 @@ Namespace CuocTC
 #End Region 'Programing Methods
 
 #Region "RowAdd"
-        Private Function ThemDongCuoc(ByVal RowIndex As Integer, Optional ByVal UnReDo As Boolean = True) As Boolean
+        Friend Overrides Function ThemDongCuoc(ByVal RowIndex As Integer, Optional ByVal UnReDo As Boolean = True) As Boolean
             Try
                 ' The row to copy is the last material row at or above the clicked row. A click
                 ' above all materials adds nothing and returns False.
@@ -523,7 +523,7 @@ Namespace CuocTC
             End Get
         End Property
 
-        Friend Property PPNoiSuy() As PPNoiSuyEnum
+        Friend Overrides Property PPNoiSuy() As PPNoiSuyEnum
             Get
                 ' A stored value ending in "can_duoi" or "can_tren" selects that method. Anything
                 ' else, or no value, gives linear interpolation.
@@ -649,7 +649,7 @@ Namespace CuocTC
 #Region "Controls"
 
 #Region "Control Enventhandle"
-        Private Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDoubleClick
+        Friend Overrides Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
             BeginEdit(False)
             ' The editor box takes the alignment of the cell being edited.
             txt_Focus.TextAlign = GetAlignment(RangeSelected.RowIndex, RangeSelected.ColumnIndex)

@@ -10,7 +10,7 @@ Partial Public Class cCuocTC_DienBien
     '===MEMBERS===================
     '============================
     'CODE AREA****************************************************************************************
-    Private Sub Pic_Main_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDown
+    Friend Overrides Sub Pic_Main_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs)
         Try
             Dim selCell As MiraLio.WelroVan.Range
             If e.Button = Windows.Forms.MouseButtons.Right Then
@@ -60,7 +60,7 @@ Partial Public Class cCuocTC_DienBien
             BrameNix.mEEr.Report(ex, "GridCuocTC.Pic_Main_MouseDown", "", Nothing)
         End Try
     End Sub
-    Private Sub Pic_Main_MouseMove(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseMove
+    Friend Overrides Sub Pic_Main_MouseMove(sender As Object, e As System.Windows.Forms.MouseEventArgs)
         Try
             If MouseMode = "Resize Column" AndAlso e.Button = System.Windows.Forms.MouseButtons.Left Then
                 Dim g As Graphics = Pic_Main.CreateGraphics
@@ -116,7 +116,7 @@ Partial Public Class cCuocTC_DienBien
             BrameNix.mEEr.Report(ex, "GridCuocTC.Pic_Main_MouseMove", "", Nothing)
         End Try
     End Sub
-    Private Sub Pic_Main_MouseUp(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseUp
+    Friend Overrides Sub Pic_Main_MouseUp(sender As Object, e As System.Windows.Forms.MouseEventArgs)
         Try
             If e.Button = Windows.Forms.MouseButtons.Left Then
                 If MouseMode = "Resize Column" Then
@@ -146,10 +146,10 @@ Partial Public Class cCuocTC_DienBien
             MouseMode = ""
         End Try
     End Sub
-    Private Sub Pic_Main_SizeChanged(sender As Object, e As System.EventArgs) Handles Pic_Main.SizeChanged
+    Friend Overrides Sub Pic_Main_SizeChanged(sender As Object, e As System.EventArgs)
         _Draw(Nothing, False)
     End Sub
-    Private Sub txt_Focus_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles txt_Focus.KeyDown
+    Friend Overrides Sub txt_Focus_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs)
         Try
 
             Select Case e.KeyCode
@@ -285,7 +285,7 @@ Partial Public Class cCuocTC_DienBien
             BrameNix.mEEr.Report(ex, "GridCuocTC.KeyDown", "", Nothing)
         End Try
     End Sub
-    Private Sub txt_Focus_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles txt_Focus.KeyPress
+    Friend Overrides Sub txt_Focus_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs)
         If txt_Focus.Tag = "Number" Then
             ' Control characters such as Backspace pass through unchanged.
             If e.KeyChar < Chr(32) Then Exit Sub
@@ -300,7 +300,7 @@ Partial Public Class cCuocTC_DienBien
             End If
         End If
     End Sub
-    Private Sub txt_Focus_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles txt_Focus.MouseWheel
+    Friend Overrides Sub txt_Focus_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs)
         Dim v As Integer = VScrollBar1.Value
         ' One wheel notch (Delta 120) moves 120 \ 40 = 3 positions, upward for a positive delta.
         ' The result is clamped to 0..Maximum.
@@ -312,7 +312,7 @@ Partial Public Class cCuocTC_DienBien
         End If
         VScrollBar1.Value = v
     End Sub
-    Private Sub txt_Focus_TextChanged(sender As Object, e As System.EventArgs) Handles txt_Focus.TextChanged
+    Friend Overrides Sub txt_Focus_TextChanged(sender As Object, e As System.EventArgs)
         Try
             If _IsEditing = False OrElse RangeSelected Is Nothing OrElse RangeSelected.ColumnIndex < 0 Then Exit Sub
             With txt_Focus
@@ -410,7 +410,7 @@ Partial Public Class cCuocTC_DienBien
     End Sub
 
     'Tim dong va cot tuong ung voi toa do Point. 
-    Private Function MouseInColumnRight(ByVal p As System.Drawing.Point) As Integer
+    Friend Overrides Function MouseInColumnRight(ByVal p As System.Drawing.Point) As Integer
         ' Edges are only detected in the column header band and right of the row header.
         If p.Y > ColumnHeaderHeight Then Return -1 'Excell hidden
         If p.X < RowHeaderWidth Then Return -1 'Excell hidden

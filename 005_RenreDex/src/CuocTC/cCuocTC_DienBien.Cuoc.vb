@@ -6,13 +6,6 @@ Namespace CuocTC
     ''' </summary>
     Partial Public Class cCuocTC_DienBien
 
-        ''' <summary>Brush of the row header band.</summary>
-        Private HeaderGridBrush As New SolidBrush(HeaderBackColor)
-
-        Private Function CalcRow(ByVal RowIndex As Integer) As Boolean
-            Return CalcAll()
-        End Function
-
         ''' <summary>
         ''' For each material line: HSHinhThucVC and HSDiaHinh come from the table when the line has none;
         ''' CuLyQuyDoi = CuLy x HSDiaHinh; DMBocDo = the group's loading norm; DMVanChuyen = the first step plus the

@@ -163,10 +163,10 @@ Partial Public Class cCuocTC_DienBien
             Return _UnRedo.CanRedo
         End Get
     End Property
-    Public Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Undo
+    Public Overrides Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Undo
         Return _Undo(DrawWhenOK)
     End Function
-    Public Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Redo
+    Public Overrides Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Redo
         Return _Redo(DrawWhenOK)
     End Function
 
@@ -250,14 +250,14 @@ Partial Public Class cCuocTC_DienBien
     ''' <summary>
     ''' Các vật liệu đã tính cước thì đánh dấu vào đây, tránh lặp
     ''' </summary>
-    Dim VTDaTinhCuoc As New System.Collections.Hashtable
+    Friend Overrides Property VTDaTinhCuoc As New System.Collections.Hashtable
 
     ''' <summary>
     ''' Hình mẫu đang hiển thị
     ''' </summary>
     Dim OldHMIndex As Integer = 0
     Dim _VLCount As Integer = 0
-    Dim _DSVLs As New System.Collections.Hashtable
+    Friend Overrides Property _DSVLs As New System.Collections.Hashtable
 
     Dim _BangCuoc As New cBieuCuocTC_DienBien
 
@@ -290,9 +290,9 @@ Partial Public Class cCuocTC_DienBien
 #End Region
 
 #Region "Selected range"
-    Dim FrontX As Integer = -1
-    Dim MouseDownColumn As Integer = (-1)
-    Dim MouseDownColumnLeft As Integer
+    Friend Overrides Property FrontX As Integer = -1
+    Friend Overrides Property MouseDownColumn As Integer = (-1)
+    Friend Overrides Property MouseDownColumnLeft As Integer
     Friend Overrides Property GridRec As Rectangle
 
     Friend Overrides Property _ViewDataRowCount As Integer
@@ -302,8 +302,8 @@ Partial Public Class cCuocTC_DienBien
 
     Friend ColumnTitleBGBrush As New SolidBrush(AppMain.ColumnTitleBackColor)
 
-    Friend EnableCellBrush As New SolidBrush(AppMain.EnableCellColor)
-    Friend ErrorCellBrush As New SolidBrush(AppMain.ErrorCellColor)
+    Friend Overrides Property EnableCellBrush As New SolidBrush(AppMain.EnableCellColor)
+    Friend Overrides Property ErrorCellBrush As New SolidBrush(AppMain.ErrorCellColor)
     Friend DisableCellBrush As New SolidBrush(Color.FromArgb(214, 214, 214))
 
 #End Region
@@ -351,9 +351,9 @@ Partial Public Class cCuocTC_DienBien
 
     End Sub
 
-    Friend StartSelectedCell As New MiraLio.WelroVan.Range(-1, -1, 1, 1)
-    Dim MouseDownPoint As New Point
-    Dim MouseMode As String = "" ' "Rowheader" "ColumnHeader" ""
+    Friend Overrides Property StartSelectedCell As New MiraLio.WelroVan.Range(-1, -1, 1, 1)
+    Friend Overrides Property MouseDownPoint As New Point
+    Friend Overrides Property MouseMode As String = "" ' "Rowheader" "ColumnHeader" ""
     Friend CoTinhChiPhiBocDo As Boolean = True
     Friend CoTinhHaoHut As Boolean = True
     Friend CoTinhChiPhiKhac As Boolean = True

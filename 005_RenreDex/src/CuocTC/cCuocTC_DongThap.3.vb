@@ -62,7 +62,7 @@ Partial Public Class cCuocTC_DongThap
     ''' Copies the selected material's legs from another work item onto every material in the
     ''' selection. Returns True only after the copy is recalculated, drawn and stored for undo.
     ''' </summary>
-    Private Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Integer) As Boolean
+    Friend Overrides Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Integer) As Boolean
 
         Try
             ' The source must be an existing work item other than the current one. An index
@@ -410,7 +410,7 @@ Partial Public Class cCuocTC_DongThap
                              iLastTime, iMoreInfo}
     End Function
 
-    Function RowAdd() As Integer
+    Public Overrides Function RowAdd() As Integer
         Dim iRowIndex As Integer = Me.LastRowIndex + 1
         Me._Data.Rows.Add(Me.NewRowArr("", "", _
                                        "", "", "", _
@@ -426,7 +426,7 @@ Partial Public Class cCuocTC_DongThap
         Return iRowIndex
     End Function
 
-    Function RowAdd(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
+    Public Overrides Function RowAdd(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
         Dim iAddRows() As DataRow = Nothing
         If Me._Data.Rows.Count > 0 Then
             Dim drs() As DataRow = Me._Data.Select("RowIndex>=" & RowIndex)

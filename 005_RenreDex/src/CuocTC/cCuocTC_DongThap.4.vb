@@ -114,7 +114,7 @@ NextLine:
 #End Region
 
 #Region "Function Tách riêng phần xử lý lưu lại VTDaTinhCuoc"
-    Private Sub LuuLaiVTDaTinhCuoc()
+    Friend Overrides Sub LuuLaiVTDaTinhCuoc()
         'VTDaTinhCuoc: Lưu trữ danh sách các vật tư đã được tính cước'
         'VTDaTinhCuoc("MSVT<>TenVT<>DVTinh(Viết là MSVT<=>TenVT<=>DVTinh)")="RowData1<=>RowData2<=>...."'
         Try
@@ -377,7 +377,7 @@ End Function
         aRows = Nothing
         Return i
     End Function
-    Friend Function DSVLs() As Collections.Hashtable
+    Friend Overrides Function DSVLs() As Collections.Hashtable
         If _Data Is Nothing Then Return Nothing
         Dim aRows() As DataRow = _Data.Select("Nhom='VT'")
         If aRows Is Nothing Then Return Nothing
@@ -402,7 +402,7 @@ End Function
         Return aDSVLs
 
     End Function
-    Private Function ThemDongCuoc(ByVal RowIndex As Integer, Optional ByVal UnReDo As Boolean = True) As Boolean
+    Friend Overrides Function ThemDongCuoc(ByVal RowIndex As Integer, Optional ByVal UnReDo As Boolean = True) As Boolean
         Try
 
 
@@ -460,7 +460,7 @@ End Function
 #Region "Thay đổi tên bảng cước"
 
 
-    Friend Property PPNoiSuy As mEnums.PPNoiSuyEnum
+    Friend Overrides Property PPNoiSuy As mEnums.PPNoiSuyEnum
         Get
             If _Infos Is Nothing Then Return mEnums.PPNoiSuyEnum.TuyenTinh
             If _Infos.Count = 0 Then Return mEnums.PPNoiSuyEnum.TuyenTinh
@@ -588,12 +588,12 @@ End Function
 #End Region
 
 
-    Private Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDoubleClick
+    Friend Overrides Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         BeginEdit()
         ' The edit box takes the selected cell's alignment.
         txt_Focus.TextAlign = GetAlignment(Me.RangeSelected.RowIndex, Me.RangeSelected.ColumnIndex)
     End Sub
-    Private Sub Pic_Main_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDown
+    Friend Overrides Sub Pic_Main_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Try
             If e.Button = Windows.Forms.MouseButtons.Right Then
                 Dim r_temp As Range = GetRange(e.Location)

@@ -9,7 +9,7 @@ Partial Public Class cCuocTC_DongThap
     Inherits cCuocTCSheet
 
 
-    Private Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseMove
+    Friend Overrides Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Try
             'drag to resize column
             If MouseMode = "Resize Column" AndAlso e.Button = Windows.Forms.MouseButtons.Left Then
@@ -73,7 +73,7 @@ Partial Public Class cCuocTC_DongThap
         End Try
     End Sub
 
-    Private Sub Pic_Main_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseUp
+    Friend Overrides Sub Pic_Main_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Try
             If e.Button = Windows.Forms.MouseButtons.Left Then
                 If MouseMode = "Resize Column" Then
@@ -103,11 +103,11 @@ Partial Public Class cCuocTC_DongThap
         End Try
     End Sub
 
-    Private Sub Pic_Main_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Pic_Main.SizeChanged
+    Friend Overrides Sub Pic_Main_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         _Draw(Nothing, False)
     End Sub
 
-    Private Sub txt_Focus_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles txt_Focus.KeyDown
+    Friend Overrides Sub txt_Focus_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
         Try
             Select Case e.KeyCode
                 Case Keys.Enter
@@ -273,7 +273,7 @@ Partial Public Class cCuocTC_DongThap
         End Try
     End Sub
 
-    Private Sub txt_Focus_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txt_Focus.KeyPress
+    Friend Overrides Sub txt_Focus_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
         If txt_Focus.Tag = "Number" Then
             ' Control characters such as Backspace pass through unchanged. Other printable
             ' characters except digits, "." and "," are discarded.
@@ -291,7 +291,7 @@ Partial Public Class cCuocTC_DongThap
         End If
     End Sub
 
-    Private Sub txt_Focus_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles txt_Focus.MouseWheel
+    Friend Overrides Sub txt_Focus_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Dim V As Integer = VScrollBar1.Value
         ' A standard wheel notch has a delta of 120, which scrolls 3 rows. The result is kept
         ' within 0 and Maximum.
@@ -304,7 +304,7 @@ Partial Public Class cCuocTC_DongThap
         VScrollBar1.Value = V
     End Sub
 
-    Private Sub txt_Focus_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txt_Focus.TextChanged
+    Friend Overrides Sub txt_Focus_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             If _IsEditing AndAlso RangeSelected IsNot Nothing AndAlso RangeSelected.ColumnIndex >= 0 Then
                 With txt_Focus
@@ -422,7 +422,7 @@ Partial Public Class cCuocTC_DongThap
     ''' Returns the header column whose right border lies within 2 pixels of the point, or -1.
     ''' Widths are summed from RowHeaderWidth starting at StartColumn, the first visible column.
     ''' </summary>
-    Private Function MouseInColumnRight(ByVal p As Point) As Integer
+    Friend Overrides Function MouseInColumnRight(ByVal p As Point) As Integer
         If p.Y > Me.ColumnHeaderHeight Then Return -1
         If p.X < RowHeaderWidth Then Return -1
         Dim S As Integer = RowHeaderWidth

@@ -6,10 +6,6 @@ Namespace CuocTC
     ''' </summary>
     Partial Public Class cCuocTC_DongThap
 
-        Private Function CalcRow(ByVal RowIndex As Integer) As Boolean
-            Return CalcAll()
-        End Function
-
         ''' <summary>
         ''' For each material line: HSHinhThucVC from the table when the line has none; GiaCuoc = the group's
         ''' price for CuLy x HSHinhThucVC x adjustment factor; TongCuoc = GiaCuoc x HSQuyDoiDonVi + ChiPhiKhac

@@ -57,10 +57,10 @@ Namespace CuocTC
         Friend ColIndex_LastTime As Integer = 19
         Friend Overrides Property ColIndex_MoreInfo As Integer = 20
         Private Lock_cb_DSBangCuoc_SelectedIndexChanged As Boolean = False
-        Private VTDaTinhCuoc As New Hashtable
+        Friend Overrides Property VTDaTinhCuoc As New Hashtable
         Private OldHMIndex As Integer = 0
         Private _VLCount As Integer = 0
-        Private _DSVLs As New Hashtable
+        Friend Overrides Property _DSVLs As New Hashtable
         Private _BangCuoc As New cBieuCuocTC_DongThap
         Private NhomHangs As Hashtable
         Friend Overrides Property NhomHangsArr() As String()
@@ -76,9 +76,9 @@ Namespace CuocTC
         Public txt_HSDieuChinhGiaCuoc As String = "Hệ số điều chỉnh giá cước:"
         Public txt_TieuDeCot() As String
         Public Overrides Property Lock_cb_Focus_SelectedIndexChanged As Boolean = False
-        Private FrontX As Integer = -1
-        Private MouseDownColumn As Integer = -1
-        Private MouseDownColumnLeft As Integer
+        Friend Overrides Property FrontX As Integer = -1
+        Friend Overrides Property MouseDownColumn As Integer = -1
+        Friend Overrides Property MouseDownColumnLeft As Integer
         Friend Overrides Property GridRec As Rectangle
 
         Friend Overrides Property _ViewDataRowCount As Integer
@@ -86,8 +86,8 @@ Namespace CuocTC
         Friend Overrides Property LastVisibleColumn As Integer = -1
         Friend ViewDataRowCountMax As Integer = 10
         Friend ColumnTitleBGBrush As New SolidBrush(AppMain.ColumnTitleBackColor)
-        Friend EnableCellBrush As New SolidBrush(AppMain.EnableCellColor)
-        Friend ErrorCellBrush As New SolidBrush(AppMain.ErrorCellColor)
+        Friend Overrides Property EnableCellBrush As New SolidBrush(AppMain.EnableCellColor)
+        Friend Overrides Property ErrorCellBrush As New SolidBrush(AppMain.ErrorCellColor)
         ''' <summary>
         ''' Disabled cells use a fixed light grey rather than an application setting.
         ''' </summary>
@@ -101,10 +101,10 @@ Namespace CuocTC
 
         Friend Overrides Property Lock_VScrollBar1_ValueChanged As Boolean = False
         Friend Overrides Property Lock_HScrollBar1_ValueChanged As Boolean = False
-        Friend StartSelectedCell As New WelroVan.Range(-1, -1, 1, 1)
+        Friend Overrides Property StartSelectedCell As New WelroVan.Range(-1, -1, 1, 1)
 
-        Private MouseDownPoint As New Point
-        Private MouseMode As String = ""
+        Friend Overrides Property MouseDownPoint As New Point
+        Friend Overrides Property MouseMode As String = ""
 
         ''' <summary>
         ''' Switches that decide whether loading and unloading, losses and other costs are included
@@ -292,10 +292,10 @@ Namespace CuocTC
                 Return UnRedo.CanRedo
             End Get
         End Property
-        Public Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements Interfaces.iSoltaVex.Undo
+        Public Overrides Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements Interfaces.iSoltaVex.Undo
             Return _Undo(DrawWhenOK)
         End Function
-        Public Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements Interfaces.iSoltaVex.Redo
+        Public Overrides Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements Interfaces.iSoltaVex.Redo
             Return _Redo(DrawWhenOK)
         End Function
         Private Function _Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean

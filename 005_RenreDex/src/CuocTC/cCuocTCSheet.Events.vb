@@ -2,18 +2,18 @@ Imports MiraLio.WelroVan
 Imports BrameNix.ConstDefinition
 Imports RenreDex.Zendaria.WelroVan.GridFunctions
 
-' The 1778 sheet's mouse, keyboard, drop-down and scroll handlers, written for it from the Dien Bien and Lao Cai
-' sheets (the same kind of sheet).
+' The shared grid's mouse and keyboard handlers (cCuocTCSheet), as the Dien Bien and Lao Cai sheets have them. The
+' drop-down's handler is each sheet's own (it writes the sheet's columns from its rate table).
 Namespace CuocTC
-Partial Public Class cCuocTC_1778
+Partial Public MustInherit Class cCuocTCSheet
 
-        Private Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDoubleClick
+        Friend Overridable Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDoubleClick
             BeginEdit(False)
             ' The editor box takes the alignment of the cell being edited.
             txt_Focus.TextAlign = GetAlignment(RangeSelected.RowIndex, RangeSelected.ColumnIndex)
         End Sub
 
-    Private Sub Pic_Main_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDown
+    Friend Overridable Sub Pic_Main_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDown
         Try
             Dim selCell As MiraLio.WelroVan.Range
             If e.Button = Windows.Forms.MouseButtons.Right Then
@@ -64,7 +64,7 @@ Partial Public Class cCuocTC_1778
         End Try
     End Sub
 
-    Private Sub Pic_Main_MouseMove(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseMove
+    Friend Overridable Sub Pic_Main_MouseMove(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseMove
         Try
             If MouseMode = "Resize Column" AndAlso e.Button = System.Windows.Forms.MouseButtons.Left Then
                 Dim g As Graphics = Pic_Main.CreateGraphics
@@ -93,11 +93,11 @@ Partial Public Class cCuocTC_1778
                             If RSTMP.ColumnCount + RSTMP.RowCount = 2 Then
                                 ' Rows 0 to 4 are never reported as a selection.
                                 If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then
-                                    RaiseEvent RangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & RangeSelected.RowIndex + 1, DataRow(RangeSelected.RowIndex), RangeSelected)
+                                    RaiseRangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & RangeSelected.RowIndex + 1, DataRow(RangeSelected.RowIndex), RangeSelected)
                                 End If
                             Else
                                 If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then
-                                    RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", DataRow(RangeSelected.RowIndex), RangeSelected)
+                                    RaiseRangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", DataRow(RangeSelected.RowIndex), RangeSelected)
                                 End If
                             End If
                         End If
@@ -121,7 +121,7 @@ Partial Public Class cCuocTC_1778
         End Try
     End Sub
 
-    Private Sub Pic_Main_MouseUp(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseUp
+    Friend Overridable Sub Pic_Main_MouseUp(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseUp
         Try
             If e.Button = Windows.Forms.MouseButtons.Left Then
                 If MouseMode = "Resize Column" Then
@@ -138,7 +138,7 @@ Partial Public Class cCuocTC_1778
                     ' A Shift-click selection is not reported here; MouseDown already reported it.
                     If My.Computer.Keyboard.ShiftKeyDown = False Then
                         If Not (RangeSelected Is Nothing) Then
-                            RaiseEvent RangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & RangeSelected.RowIndex + 1, DataRow(RangeSelected.RowIndex), RangeSelected)
+                            RaiseRangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & RangeSelected.RowIndex + 1, DataRow(RangeSelected.RowIndex), RangeSelected)
                         End If
                     End If
                 End If
@@ -152,11 +152,11 @@ Partial Public Class cCuocTC_1778
         End Try
     End Sub
 
-    Private Sub Pic_Main_SizeChanged(sender As Object, e As System.EventArgs) Handles Pic_Main.SizeChanged
+    Friend Overridable Sub Pic_Main_SizeChanged(sender As Object, e As System.EventArgs) Handles Pic_Main.SizeChanged
         _Draw(Nothing, False)
     End Sub
 
-    Private Sub txt_Focus_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles txt_Focus.KeyDown
+    Friend Overridable Sub txt_Focus_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles txt_Focus.KeyDown
         Try
 
             Select Case e.KeyCode
@@ -293,7 +293,7 @@ Partial Public Class cCuocTC_1778
         End Try
     End Sub
 
-    Private Sub txt_Focus_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles txt_Focus.KeyPress
+    Friend Overridable Sub txt_Focus_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles txt_Focus.KeyPress
         If txt_Focus.Tag = "Number" Then
             ' Control characters such as Backspace pass through unchanged.
             If e.KeyChar < Chr(32) Then Exit Sub
@@ -309,7 +309,7 @@ Partial Public Class cCuocTC_1778
         End If
     End Sub
 
-    Private Sub txt_Focus_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles txt_Focus.MouseWheel
+    Friend Overridable Sub txt_Focus_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles txt_Focus.MouseWheel
         Dim v As Integer = VScrollBar1.Value
         ' One wheel notch (Delta 120) moves 120 \ 40 = 3 positions, upward for a positive delta.
         ' The result is clamped to 0..Maximum.
@@ -322,7 +322,7 @@ Partial Public Class cCuocTC_1778
         VScrollBar1.Value = v
     End Sub
 
-    Private Sub txt_Focus_TextChanged(sender As Object, e As System.EventArgs) Handles txt_Focus.TextChanged
+    Friend Overridable Sub txt_Focus_TextChanged(sender As Object, e As System.EventArgs) Handles txt_Focus.TextChanged
         Try
             If _IsEditing = False OrElse RangeSelected Is Nothing OrElse RangeSelected.ColumnIndex < 0 Then Exit Sub
             With txt_Focus
@@ -339,60 +339,7 @@ Partial Public Class cCuocTC_1778
         End Try
     End Sub
 
-    Private Sub cb_Focus_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cb_Focus.SelectedIndexChanged
-        ' While this flag is set, selection changes in cb_Focus write nothing to the row.
-        If Lock_cb_Focus_SelectedIndexChanged Then Exit Sub
-        Try
-            If cb_Focus.Visible = False Then Exit Sub
-            If RangeSelected Is Nothing Then Exit Sub
-            ' Rows 0 to 4 are never edited through the combo.
-            If RangeSelected.RowIndex < 5 Then Exit Sub
-            If RangeSelected.ColumnIndex <> ColIndex_NhomHang AndAlso RangeSelected.ColumnIndex <> ColIndex_HinhThucVC _
-                AndAlso RangeSelected.ColumnIndex <> ColIndex_DiaHinh Then Exit Sub
-            Dim r As System.Data.DataRow = DataRow(RangeSelected.RowIndex)
-            If r Is Nothing Then Exit Sub
-            Dim s As String = cb_Focus.Text
-            ' The chosen text is stored first, so the reads below see the new value.
-            r(RangeSelected.ColumnIndex) = s
-            Dim mavt As String = MiraLio.Converts.GetCellValue(r, ColIndex_MSVT, "", False)
-            Dim tenvt As String = MiraLio.Converts.GetCellValue(r, ColIndex_TenVT, "", False)
-            Dim dvT As String = MiraLio.Converts.GetCellValue(r, ColIndex_DVTinh, "", False)
-            Select Case RangeSelected.ColumnIndex
-                Case ColIndex_NhomHang
-                    'tinh lai HSQuyDoiDonVi
-                    Dim nhom As String = MiraLio.Converts.GetCellValue(r, ColIndex_NhomHang, "", False)
-                    ' The cargo group's unit comes from the rate table and is copied into the row.
-                    Dim dvNhom As String = _BangCuoc(nhom)
-                    r(ColIndex_DVNhomHang) = dvNhom
-                    Dim quyDoi As Double = MiraLio.Converts.HSQuyDoiDonVi(dvT, dvNhom, 0, tenvt)
-                    ' When the item's unit has no conversion to a group unit of "tấn", the factor
-                    ' falls back to the item's "TyTrong" value from VTInfos. If that key is absent
-                    ' the factor stays 0.
-                    If quyDoi <= 0 AndAlso dvNhom.Trim.ToLower = "tấn" Then
-                        'xu ly truong hop dac biet ton kem, ton xam: tinh quy doi
-                        Dim vti As EtaData.StringHash = DGCollection.DGCollect.VTInfos(mavt)
-                        If vti IsNot Nothing AndAlso vti.ContainsKey("TyTrong") Then
-                            quyDoi = BrameNix.Converts.ToDbl(vti("TyTrong", 0, False), 0)
-                        End If
-                    End If
-                    r(ColIndex_HSQuyDoiDonVi) = quyDoi
-                Case ColIndex_HinhThucVC
-                    ' The sheet has no coefficient column: CalcAll reads the mode's coefficient from the table.
-                Case ColIndex_DiaHinh
-                    If DiaHinhs IsNot Nothing AndAlso DiaHinhs.ContainsKey(s) Then
-                        Dim sp() As String = Split(DiaHinhs(s), vbTab)
-                        If sp.Length > 1 Then r(ColIndex_HSDiaHinh) = BrameNix.Converts.ToDbl(sp(1).Trim.Replace(",", "."), 0)
-                    End If
-            End Select
-            ' Recalculation runs after every accepted change, even if no coefficient was updated.
-            CalcAll()
-            Draw(Nothing)
-        Catch ex As Exception
-            BrameNix.mEEr.Report(ex, "GridCuocTCQN.cb_Focus_SelectedIndexChanged", "", Nothing)
-        End Try
-    End Sub
-
-    Private Function MouseInColumnRight(ByVal p As System.Drawing.Point) As Integer
+    Friend Overridable Function MouseInColumnRight(ByVal p As System.Drawing.Point) As Integer
         ' Edges are only detected in the column header band and right of the row header.
         If p.Y > ColumnHeaderHeight Then Return -1 'Excell hidden
         If p.X < RowHeaderWidth Then Return -1 'Excell hidden
@@ -408,30 +355,6 @@ Partial Public Class cCuocTC_1778
         Return -1
     End Function
 
-
-    Private Shadows Sub VScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles VScrollBar1.ValueChanged
-        ' The lock flags are set when code assigns Value directly. That assignment has already
-        ' positioned the view, so the handler must not remap StartRow.
-        If Me.Lock_VScrollBar1_ValueChanged Then Exit Sub
-        Try
-            If Not Me.MeLoadOK Then Exit Sub
-            Me.StartRow = Me.SheetView.VScrollMap(Me.VScrollBar1.Value)
-            Me.Draw()
-        Catch ex As System.Exception
-            BrameNix.mEEr.Report(ex, "GridCuocTC.VScrollBar1_ValueChanged", "", Nothing)
-        End Try
-    End Sub
-
-    Private Shadows Sub HScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles HScrollBar1.ValueChanged
-        If Not Me.MeLoadOK Then Exit Sub
-        If Me.Lock_HScrollBar1_ValueChanged Then Exit Sub
-        Try
-            Me.StartColumn = Me.SheetView.HScrollMap(Me.HScrollBar1.Value)
-            Me.Draw()
-        Catch ex As System.Exception
-            BrameNix.mEEr.Report(ex, "GridTHNC.HScrollBar1_ValueChanged", "", Nothing)
-        End Try
-    End Sub
 
 End Class
 End Namespace
