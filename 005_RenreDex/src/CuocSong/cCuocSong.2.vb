@@ -4,7 +4,7 @@ Imports BrameNix
 
 Namespace CuocSong
 Partial Public Class cCuocSong
-    Inherits cBaseSheet
+    Inherits CuocTC.cCuocTCSheet
     Implements MiraLio.Interfaces.iSoltaVex
    
     Private Sub MakeNew()

@@ -6,7 +6,7 @@ Imports System.Windows.Forms
 
 Namespace CuocSong
     Partial Public Class cCuocSong
-        Inherits MiraLio.cBaseSheet
+        Inherits CuocTC.cCuocTCSheet
         Implements MiraLio.Interfaces.iSoltaVex
 
         ''' <summary>
@@ -15,7 +15,7 @@ Namespace CuocSong
         ''' range or is the current item, if nothing is selected, or if the other item has no rows
         ''' for that material.
         ''' </summary>
-        Private Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Int32) As Boolean
+        Friend Overrides Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Int32) As Boolean
             Try
                 If iHMIndex < 0 Then Return False
                 If iHMIndex = AppMain.HMIndex Then Return False
@@ -305,7 +305,7 @@ Namespace CuocSong
         ''' <summary>
         ''' Appends one empty row after the current last RowIndex and returns its index.
         ''' </summary>
-        Public Function RowAdd() As Int32
+        Public Overrides Function RowAdd() As Int32
             Dim iRowIndex As Int32 = LastRowIndex + 1
             Me._Data.Rows.Add(Me.NewRowArr("", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", iRowIndex, 0, "", ""))
             Me._Data.AcceptChanges()
@@ -316,7 +316,7 @@ Namespace CuocSong
         ''' Shifts every row at or after RowIndex up by rCount, then fills the freed slots with
         ''' empty rows. Returns the rows added.
         ''' </summary>
-        Public Function RowAdd(ByVal RowIndex As Int32, Optional ByVal rCount As Int32 = 1) As DataRow()
+        Public Overrides Function RowAdd(ByVal RowIndex As Int32, Optional ByVal rCount As Int32 = 1) As DataRow()
             Dim rowsADD() As DataRow = Nothing
 
             If Me._Data.Rows.Count > 0 Then
@@ -485,7 +485,7 @@ Namespace CuocSong
         ''' order) with the same material key form one group. Only the first group of a key is kept.
         ''' For rows A, A, B, A, material A keeps its first two rows and the last A is dropped.
         ''' </summary>
-        Private Sub LuuLaiVTDaTinhCuoc()
+        Friend Overrides Sub LuuLaiVTDaTinhCuoc()
             Dim sArr() As DataRow
             Dim MSVT As String, TenVT As String, DVTinh As String
             Dim VLKey As String, VLKey_Pre As String = ""

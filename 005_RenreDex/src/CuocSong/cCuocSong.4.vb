@@ -3,7 +3,7 @@ Imports BrameNix
 
 Namespace CuocSong
     Partial Public Class cCuocSong
-        Inherits cBaseSheet
+        Inherits CuocTC.cCuocTCSheet
         Implements MiraLio.Interfaces.iSoltaVex
         ''' <summary>
         ''' Groups rows by code, name and unit, comparing each row only with the one before, so rows

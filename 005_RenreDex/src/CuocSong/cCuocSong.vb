@@ -8,7 +8,7 @@ Imports MiraLio.EtaTools
 
 Namespace CuocSong
     Partial Public Class cCuocSong
-        Inherits cBaseSheet
+        Inherits CuocTC.cCuocTCSheet
         Implements MiraLio.Interfaces.iSoltaVex
 
         Dim objHost As MiraLio.Interfaces.IHost
@@ -53,7 +53,7 @@ Namespace CuocSong
                 End If
             End Set
         End Property
-        Public Shadows Property DataRow(ByVal RowIndex As Integer) As DataRow Implements MiraLio.Interfaces.iSoltaVex.DataRow
+        Public Overrides Property DataRow(ByVal RowIndex As Integer) As DataRow Implements MiraLio.Interfaces.iSoltaVex.DataRow
             Get
                 Return Me._DataRow(RowIndex)
             End Get
@@ -61,17 +61,17 @@ Namespace CuocSong
                 Me._DataRow(RowIndex) = value
             End Set
         End Property
-        Public Shadows ReadOnly Property RowCount() As Integer Implements MiraLio.Interfaces.iSoltaVex.RowCount
+        Public Overrides ReadOnly Property RowCount() As Integer Implements MiraLio.Interfaces.iSoltaVex.RowCount
             Get
                 Return Me._RowCount
             End Get
         End Property
-        Public Shadows ReadOnly Property LastRowIndex() As Integer Implements MiraLio.Interfaces.iSoltaVex.LastRowIndex
+        Public Overrides ReadOnly Property LastRowIndex() As Integer Implements MiraLio.Interfaces.iSoltaVex.LastRowIndex
             Get
                 Return Me._LastRowIndex
             End Get
         End Property
-        Public Function FillData() As Boolean Implements MiraLio.Interfaces.iSoltaVex.FillData
+        Public Overrides Function FillData() As Boolean Implements MiraLio.Interfaces.iSoltaVex.FillData
             Return _FillData()
         End Function
         Public Function GetColWidths() As Integer() Implements MiraLio.Interfaces.iSoltaVex.GetColWidths
@@ -81,11 +81,11 @@ Namespace CuocSong
         Public Event ToolBar_Item_SelectedIndexChanged As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_SelectedIndexChanged
         Public Event ToolBar_Item_CheckedChanged As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_CheckedChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_CheckedChanged
         Public Event ToolBar_Item_Click As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_ClickEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_Click
-        Public Property RangeSelected As MiraLio.WelroVan.Range Implements MiraLio.Interfaces.iSoltaVex.RangeSelected
+        Public Overrides Property RangeSelected As MiraLio.WelroVan.Range Implements MiraLio.Interfaces.iSoltaVex.RangeSelected
         Public Event BeforeRangeSelectionChanged As MiraLio.Interfaces.iSoltaVex.BeforeRangeSelectionChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.BeforeRangeSelectionChanged
         Public Event RangeSelectionChanged As MiraLio.Interfaces.iSoltaVex.RangeSelectionChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.RangeSelectionChanged
 
-        Public Function Draw(Optional ByRef gr As Graphics = Nothing) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Draw
+        Public Overrides Function Draw(Optional ByRef gr As Graphics = Nothing) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Draw
             Return _Draw(gr)
         End Function
         Public Function Preview() As System.Drawing.Bitmap Implements MiraLio.Interfaces.iSoltaVex.Preview
@@ -163,7 +163,7 @@ Namespace CuocSong
         End Sub
 
 #Region "UnRedo"
-        Private _UnRedo As New MiraLio.EtaUnReDo.cEtaUnReDo
+        Friend Overrides Property _UnRedo As New MiraLio.EtaUnReDo.cEtaUnReDo
         Private Property UnRedo() As MiraLio.EtaUnReDo.cEtaUnReDo
             Get
                 Return _UnRedo
@@ -194,11 +194,11 @@ Namespace CuocSong
             End Get
         End Property
 
-        Public Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Undo
+        Public Overrides Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Undo
             Return _Undo(DrawWhenOK)
         End Function
 
-        Public Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Redo
+        Public Overrides Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Redo
             Return _Redo(DrawWhenOK)
         End Function
         Private Function _Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean
@@ -273,29 +273,29 @@ Namespace CuocSong
         End Function
 #End Region
 
-        Private MeLoadOK As Boolean = False
+        Friend Overrides Property MeLoadOK As Boolean = False
 
         ''' <summary>
         ''' Column positions run 0 to 21 without gaps. 0 to 15 are the worksheet's data columns and
         ''' 16 to 21 are row bookkeeping. Changing one index means checking every place that indexes
         ''' rows by these fields.
         ''' </summary>
-        Friend ColIndex_State As Integer = 0
-        Friend ColIndex_STT As Integer = 1
-        Friend ColIndex_MSVT As Integer = 2
-        Friend ColIndex_TenVT As Integer = 3
-        Friend ColIndex_DVTinh As Integer = 4
-        Friend ColIndex_KLDonVi As Integer = 5
-        Friend ColIndex_BacHang As Integer = 6
-        Friend ColIndex_NguonMua As Integer = 7
-        Friend ColIndex_LoaiSong As Integer = 8
-        Friend ColIndex_HSLoaiSong As Integer = 9
-        Friend ColIndex_CuLy As Integer = 10
-        Friend ColIndex_CuLyQuyDoi As Integer = 11
-        Friend ColIndex_TongCuLy As Integer = 12
-        Friend ColIndex_GiaCuoc As Integer = 13
-        Friend ColIndex_ChiPhiKhac As Integer = 14
-        Friend ColIndex_TongCuoc As Integer = 15
+        Friend Overrides Property ColIndex_State As Integer = 0
+        Friend Overrides Property ColIndex_STT As Integer = 1
+        Friend Overrides Property ColIndex_MSVT As Integer = 2
+        Friend Overrides Property ColIndex_TenVT As Integer = 3
+        Friend Overrides Property ColIndex_DVTinh As Integer = 4
+        Friend Overrides Property ColIndex_KLDonVi As Integer = 5
+        Friend Overrides Property ColIndex_BacHang As Integer = 6
+        Friend Overrides Property ColIndex_NguonMua As Integer = 7
+        Friend Overrides Property ColIndex_LoaiSong As Integer = 8
+        Friend Overrides Property ColIndex_HSLoaiSong As Integer = 9
+        Friend Overrides Property ColIndex_CuLy As Integer = 10
+        Friend Overrides Property ColIndex_CuLyQuyDoi As Integer = 11
+        Friend Overrides Property ColIndex_TongCuLy As Integer = 12
+        Friend Overrides Property ColIndex_GiaCuoc As Integer = 13
+        Friend Overrides Property ColIndex_ChiPhiKhac As Integer = 14
+        Friend Overrides Property ColIndex_TongCuoc As Integer = 15
 
         Friend ColIndex_Nhom As Integer = 16
         Friend ColIndex_RowStyle As Integer = 17
@@ -306,22 +306,22 @@ Namespace CuocSong
         Friend ColIndex_RowIndex As Integer = 18
         Friend ColIndex_Height As Integer = 19
         Friend ColIndex_LastTime As Integer = 20
-        Friend ColIndex_MoreInfo As Integer = 21
+        Friend Overrides Property ColIndex_MoreInfo As Integer = 21
 
         Private Lock_cb_DSBangCuoc_SelectedIndexChanged As Boolean = False
 
-        Private VTDaTinhCuoc As New Hashtable
+        Friend Overrides Property VTDaTinhCuoc As New Hashtable
 
         Private OldHMIndex As Integer = 0
 
         Private _VLCount As Integer = 0
 
-        Private _DSVLs As New Hashtable
+        Friend Overrides Property _DSVLs As New Hashtable
         Private _BangCuoc As New cBieuCuocSong
 
-        Private BacHangsArr() As String
+        Friend Overrides Property BacHangsArr() As String()
         Private LoaiSongs As New Hashtable
-        Private LoaiSongsArr() As String
+        Friend Overrides Property LoaiSongsArr() As String()
 
         Public txt_TieuDeBang As String = "BẢNG TÍNH CƯỚC VẬN CHUYỂN VẬT LIỆU BẰNG ĐƯỜNG SÔNG"
         Public txt_LuongNCBocXep As String = "Lương nhân công bốc xếp: "
@@ -329,38 +329,38 @@ Namespace CuocSong
         Public txt_HSDieuChinhGiaCuoc As String = "Hệ số điều chỉnh giá cước:"
         Public txt_TieuDeCot() As String
 
-        Public Lock_cb_Focus_SelectedIndexChanged As Boolean = False
+        Public Overrides Property Lock_cb_Focus_SelectedIndexChanged As Boolean = False
 
-        Private FrontX As Integer = -1
-        Private MouseDownColumn As Integer = -1
-        Private MouseDownColumnLeft As Integer
+        Friend Overrides Property FrontX As Integer = -1
+        Friend Overrides Property MouseDownColumn As Integer = -1
+        Friend Overrides Property MouseDownColumnLeft As Integer
 
-        Private GridRec As System.Drawing.Rectangle
+        Friend Overrides Property GridRec As System.Drawing.Rectangle
 
-        Private _ViewDataRowCount As Integer
-        Friend LastViewColumn As Integer = -1
-        Friend LastVisibleColumn As Integer = -1
+        Friend Overrides Property _ViewDataRowCount As Integer
+        Friend Overrides Property LastViewColumn As Integer = -1
+        Friend Overrides Property LastVisibleColumn As Integer = -1
         Friend ViewDataRowCountMax As Integer = 10
 
         'cac bien dung de ve
         Friend ColumnTitleBGBrush As New SolidBrush(AppMain.ColumnTitleBackColor)
-        Friend EnableCellBrush As New SolidBrush(AppMain.EnableCellColor)
-        Friend ErrorCellBrush As New SolidBrush(AppMain.ErrorCellColor)
+        Friend Overrides Property EnableCellBrush As New SolidBrush(AppMain.EnableCellColor)
+        Friend Overrides Property ErrorCellBrush As New SolidBrush(AppMain.ErrorCellColor)
         ''' <summary>
         ''' Unlike the other brushes this colour is fixed and does not follow an AppMain setting.
         ''' </summary>
         Friend DisableCellBrush As New SolidBrush(Color.FromArgb(214, 214, 214))
 
-        Private _IsEditing As Boolean = False
+        Friend Overrides Property _IsEditing As Boolean = False
 
-        Private BeginEditValue As String
+        Friend Overrides Property BeginEditValue As String
 
-        Private Lock_VScrollBar1_ValueChanged As Boolean = False
-        Private Lock_HScrollBar1_ValueChanged As Boolean = False
+        Friend Overrides Property Lock_VScrollBar1_ValueChanged As Boolean = False
+        Friend Overrides Property Lock_HScrollBar1_ValueChanged As Boolean = False
 
-        Friend StartSelectedCell As New Range(-1, -1, 1, 1)
-        Private MouseDownPoint As New Point()
-        Private MouseMode As String = ""
+        Friend Overrides Property StartSelectedCell As New Range(-1, -1, 1, 1)
+        Friend Overrides Property MouseDownPoint As New Point()
+        Friend Overrides Property MouseMode As String = ""
         Friend CoTinhChiPhiBocDo As Boolean = True
         Friend CoTinhHaoHut As Boolean = True
         Friend CoTinhChiPhiKhac As Boolean = True

@@ -33,7 +33,7 @@ Partial Public MustInherit Class cCuocTCSheet
                     .Tag = ""
 
                     Select Case RangeSelected.ColumnIndex
-                        Case ColIndex_HSQuyDoiDonVi, ColIndex_HSHinhThucVC, ColIndex_CuLy, ColIndex_GiaCuoc, ColIndex_ChiPhiKhac
+                        Case ColIndex_HSQuyDoiDonVi, ColIndex_HSHinhThucVC, ColIndex_CuLy, ColIndex_GiaCuoc, ColIndex_ChiPhiKhac, ColIndex_KLDonVi, ColIndex_HSLoaiSong
                             ' Only data rows below row 4 are marked as number input.
                             If RangeSelected.RowIndex > 4 Then .Tag = "Number"
                     End Select
@@ -96,7 +96,7 @@ Partial Public MustInherit Class cCuocTCSheet
                                 Dim Value As Object = BrameNix.Converts.ToStr(Me.DataRow(RangeSelected.RowIndex).Item(RangeSelected.ColumnIndex), "")
                                 If (Value Is Nothing) Then Value = ""
                                 Select Case RangeSelected.ColumnIndex
-                                    Case ColIndex_HSQuyDoiDonVi, ColIndex_HSHinhThucVC, ColIndex_CuLy, ColIndex_GiaCuoc, ColIndex_ChiPhiKhac
+                                    Case ColIndex_HSQuyDoiDonVi, ColIndex_HSHinhThucVC, ColIndex_CuLy, ColIndex_GiaCuoc, ColIndex_ChiPhiKhac, ColIndex_KLDonVi, ColIndex_HSLoaiSong
                                         Value = BrameNix.Converts.ToStr(BrameNix.Converts.ToDbl(Value, 0), "")
                                         Value = Value.ToString.Replace(".", AppMain.Derchar)
                                 End Select
@@ -229,7 +229,7 @@ Partial Public MustInherit Class cCuocTCSheet
             If RowIndex = 4 Then Return HorizontalAlignment.Center
 
             Select Case ColumnIndex
-                Case Me.ColIndex_State, ColIndex_MSVT, ColIndex_TenVT, ColIndex_NhomHang, ColIndex_NguonMua, ColIndex_HinhThucVC
+                Case Me.ColIndex_State, ColIndex_MSVT, ColIndex_TenVT, ColIndex_NhomHang, ColIndex_NguonMua, ColIndex_HinhThucVC, ColIndex_BacHang, ColIndex_LoaiSong
                     Return HorizontalAlignment.Left
                 Case ColIndex_ChiPhiKhac, ColIndex_TongCuoc
                     Return HorizontalAlignment.Right
@@ -893,10 +893,10 @@ ve_luoi:
         'Combobox
         Dim vi As Boolean = False
         Try
-            ' The combo is offered only on the goods group, transport mode and terrain
-            ' columns (a sheet without a terrain column leaves ColIndex_DiaHinh at -1). It is
-            ' hidden everywhere else.
-            If Not (Me.RangeSelected.ColumnIndex = Me.ColIndex_NhomHang) And Not (Me.RangeSelected.ColumnIndex = Me.ColIndex_HinhThucVC) And Not (Me.RangeSelected.ColumnIndex = Me.ColIndex_DiaHinh) Then
+            ' The combo is offered only on the goods group, transport mode and terrain columns
+            ' (on the river sheet: goods class and river type). It is hidden everywhere else.
+            If Not (Me.RangeSelected.ColumnIndex = Me.ColIndex_NhomHang) And Not (Me.RangeSelected.ColumnIndex = Me.ColIndex_HinhThucVC) And Not (Me.RangeSelected.ColumnIndex = Me.ColIndex_DiaHinh) _
+                And Not (Me.RangeSelected.ColumnIndex = Me.ColIndex_BacHang) And Not (Me.RangeSelected.ColumnIndex = Me.ColIndex_LoaiSong) Then
                 If Me.cb_Focus.Visible Then Me.cb_Focus.Visible = False
                 Exit Sub
             End If
@@ -906,7 +906,7 @@ ve_luoi:
             Dim r As DataRow = Me.DataRow(Me.RangeSelected.RowIndex)
             If r Is Nothing Then Exit Sub
 
-            If Me.RangeSelected.ColumnIndex = Me.ColIndex_NhomHang Then
+            If Me.RangeSelected.ColumnIndex = Me.ColIndex_NhomHang OrElse Me.RangeSelected.ColumnIndex = Me.ColIndex_BacHang Then
                 ' A goods group choice is offered only on rows whose STT is above 0, which
                 ' ResetSTT gives only to visible VT rows.
                 If MiraLio.Converts.GetCellValue(r, Me.ColIndex_STT, 0, True) <= 0 Then
@@ -926,6 +926,8 @@ ve_luoi:
                     Case Me.ColIndex_NhomHang : .Items.AddRange(Me.NhomHangsArr)
                     Case Me.ColIndex_HinhThucVC : .Items.AddRange(Me.HinhThucVCsArr)
                     Case Me.ColIndex_DiaHinh : .Items.AddRange(Me.DiaHinhsArr)
+                    Case Me.ColIndex_BacHang : .Items.AddRange(Me.BacHangsArr)
+                    Case Me.ColIndex_LoaiSong : .Items.AddRange(Me.LoaiSongsArr)
                 End Select
                 .Text = MiraLio.Converts.GetCellValue(r, Me.RangeSelected.ColumnIndex, "", False)
                 .Location = Me.RangeSelected.Location
@@ -989,9 +991,9 @@ ve_luoi:
                     ' Below row 4, these columns are editable only while the row's STT is empty.
                     ' The columns in the next case are always editable, and all others are
                     ' read-only.
-                    Case ColIndex_NhomHang, ColIndex_HSQuyDoiDonVi, ColIndex_NguonMua, ColIndex_ChiPhiKhac
+                    Case ColIndex_NhomHang, ColIndex_HSQuyDoiDonVi, ColIndex_NguonMua, ColIndex_ChiPhiKhac, ColIndex_BacHang, ColIndex_KLDonVi
                         Return (BrameNix.Converts.ToStr(Me.DataRow(RowIndex).Item("STT"), "") = "")
-                    Case ColIndex_HinhThucVC, ColIndex_HSHinhThucVC, ColIndex_CuLy
+                    Case ColIndex_HinhThucVC, ColIndex_HSHinhThucVC, ColIndex_CuLy, ColIndex_LoaiSong, ColIndex_HSLoaiSong
                         Return False
                     Case Else
                         Return True
@@ -1027,7 +1029,7 @@ ve_luoi:
                 Return txt
             Else
                 Select Case Range.ColumnIndex
-                    Case ColIndex_HSQuyDoiDonVi, ColIndex_HSHinhThucVC, ColIndex_CuLy, ColIndex_GiaCuoc, ColIndex_ChiPhiKhac
+                    Case ColIndex_HSQuyDoiDonVi, ColIndex_HSHinhThucVC, ColIndex_CuLy, ColIndex_GiaCuoc, ColIndex_ChiPhiKhac, ColIndex_KLDonVi, ColIndex_HSLoaiSong, ColIndex_CuLyQuyDoi, ColIndex_TongCuLy
                         ' In data rows, empty numeric input is stored as 0, and text that cannot
                         ' be parsed also gives 0.
                         If txt = "" Then

@@ -1,6 +1,6 @@
 ' The manual-transport and river sheets' shared grid (cCuocTCSheet.Grid.vb): the members a sheet supplies and the
 ' state the grid uses. The state is Overridable: a sheet declares its own (its columns, its lists) as Overrides, so
-' the grid and the sheet share one value; a column a sheet lacks stays at -1.
+' the grid and the sheet share one value; a column a sheet lacks stays at NoColumn.
 Imports MiraLio.WelroVan
 
 Namespace CuocTC
@@ -33,28 +33,39 @@ Partial Public MustInherit Class cCuocTCSheet
     Friend Overridable Property MeLoadOK As Boolean = False
     Friend Overridable Property _UnRedo As New MiraLio.EtaUnReDo.cEtaUnReDo
 
+    ''' <summary>The index of a column a sheet lacks: no selection or cell has it (-1 is "no column selected").</summary>
+    Friend Const NoColumn As Integer = -2
+
     ' The columns: a sheet overrides those it has.
     Friend Overridable Property ColIndex_State As Integer = 0
     Friend Overridable Property ColIndex_STT As Integer = 1
     Friend Overridable Property ColIndex_MSVT As Integer = 2
     Friend Overridable Property ColIndex_TenVT As Integer = 3
     Friend Overridable Property ColIndex_DVTinh As Integer = 4
-    Friend Overridable Property ColIndex_NhomHang As Integer = -1
-    Friend Overridable Property ColIndex_HSQuyDoiDonVi As Integer = -1
-    Friend Overridable Property ColIndex_NguonMua As Integer = -1
-    Friend Overridable Property ColIndex_HinhThucVC As Integer = -1
-    Friend Overridable Property ColIndex_HSHinhThucVC As Integer = -1
-    Friend Overridable Property ColIndex_DiaHinh As Integer = -1
-    Friend Overridable Property ColIndex_CuLy As Integer = -1
-    Friend Overridable Property ColIndex_GiaCuoc As Integer = -1
-    Friend Overridable Property ColIndex_ChiPhiKhac As Integer = -1
-    Friend Overridable Property ColIndex_TongCuoc As Integer = -1
-    Friend Overridable Property ColIndex_MoreInfo As Integer = -1
+    Friend Overridable Property ColIndex_NhomHang As Integer = NoColumn
+    Friend Overridable Property ColIndex_HSQuyDoiDonVi As Integer = NoColumn
+    Friend Overridable Property ColIndex_NguonMua As Integer = NoColumn
+    Friend Overridable Property ColIndex_HinhThucVC As Integer = NoColumn
+    Friend Overridable Property ColIndex_HSHinhThucVC As Integer = NoColumn
+    Friend Overridable Property ColIndex_DiaHinh As Integer = NoColumn
+    Friend Overridable Property ColIndex_CuLy As Integer = NoColumn
+    Friend Overridable Property ColIndex_GiaCuoc As Integer = NoColumn
+    Friend Overridable Property ColIndex_ChiPhiKhac As Integer = NoColumn
+    Friend Overridable Property ColIndex_TongCuoc As Integer = NoColumn
+    Friend Overridable Property ColIndex_MoreInfo As Integer = NoColumn
+    Friend Overridable Property ColIndex_KLDonVi As Integer = NoColumn
+    Friend Overridable Property ColIndex_BacHang As Integer = NoColumn
+    Friend Overridable Property ColIndex_LoaiSong As Integer = NoColumn
+    Friend Overridable Property ColIndex_HSLoaiSong As Integer = NoColumn
+    Friend Overridable Property ColIndex_CuLyQuyDoi As Integer = NoColumn
+    Friend Overridable Property ColIndex_TongCuLy As Integer = NoColumn
 
     ' The choices of the drop-down columns.
     Friend Overridable Property NhomHangsArr() As String()
     Friend Overridable Property HinhThucVCsArr() As String()
     Friend Overridable Property DiaHinhsArr() As String()
+    Friend Overridable Property BacHangsArr() As String()
+    Friend Overridable Property LoaiSongsArr() As String()
 
     Public Overridable Property Lock_cb_Focus_SelectedIndexChanged As Boolean = False
     Friend Overridable Property GridRec As Rectangle

@@ -139,8 +139,7 @@ Partial Public MustInherit Class cCuocTCSheet
                         CalcRow(RowIndex + 1)
                     End If
                 End If
-                ' The work item takes the transport-charge grid's data again.
-                AppMain.CurentHM.get_GridData_CuocTC(True)
+                LayLaiGridDataHM()
                 RefreshScrollMap()
                 Dim g As Graphics = Nothing
                 Draw(g)
@@ -150,6 +149,11 @@ Partial Public MustInherit Class cCuocTCSheet
             End Try
 
         End Function
+
+        ''' <summary>The work item takes the transport-charge grid's data again (the river sheet: the river grid's).</summary>
+        Friend Overridable Sub LayLaiGridDataHM()
+            AppMain.CurentHM.get_GridData_CuocTC(True)
+        End Sub
 
         Friend Overridable Property PPNoiSuy() As PPNoiSuyEnum
             Get

@@ -227,7 +227,7 @@ Partial Public Class cCuocTC_DienBien
     Friend Overrides Property ColIndex_DiaHinh As Integer = 11
     Friend ColIndex_HSDiaHinh As Integer = 12
     Friend Overrides Property ColIndex_CuLy As Integer = 13
-    Friend ColIndex_CuLyQuyDoi As Integer = 14
+    Friend Overrides Property ColIndex_CuLyQuyDoi As Integer = 14
     Friend ColIndex_DMBocDo As Integer = 15
     Friend ColIndex_DMVanChuyen As Integer = 16
     Friend Overrides Property ColIndex_ChiPhiKhac As Integer = 17
