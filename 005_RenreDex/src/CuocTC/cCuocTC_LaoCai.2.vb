@@ -15,7 +15,7 @@ Imports BrameNix.Constants
 Imports System.IO
 Namespace CuocTC
 Partial Public Class cCuocTC_LaoCai
-    Inherits cBaseSheet
+    Inherits cCuocTCSheet
     Implements iSoltaVex
 #Region " MakeNew "
     Private Sub MakeNew()

@@ -10,7 +10,7 @@ Imports MiraLio.Skins.Cursors
 
 Namespace CuocTC
 	Partial Public Class cCuocTC_LaoCai
-		Inherits cBaseSheet
+		Inherits cCuocTCSheet
 		Implements MiraLio.Interfaces.iSoltaVex
 
 #Region "Him member"
@@ -45,7 +45,7 @@ Namespace CuocTC
 			End Try
 		End Function
 
-		Private Sub LuuLaiVTDaTinhCuoc()
+		Friend Overrides Sub LuuLaiVTDaTinhCuoc()
 			Try
 				VTDaTinhCuoc = New Hashtable
 				If _Data Is Nothing Then Return
@@ -100,7 +100,7 @@ Namespace CuocTC
 
 #Region "Common properties"
 
-		Private Property LuongNCBocXep() As Double
+		Friend Overrides Property LuongNCBocXep() As Double
 			Get
 				If _Infos Is Nothing Then Return 0
 				Return BrameNix.Converts.ToDbl(_Infos.Item("LuongNCBocXep", CStr(0), False), 0)
@@ -112,7 +112,7 @@ Namespace CuocTC
 		End Property
 
 
-		Private Property HSDieuChinhGiaCuoc() As Double
+		Friend Overrides Property HSDieuChinhGiaCuoc() As Double
 			Get
 				' The adjustment factor defaults to 1, so a missing setting leaves rates
 				' unchanged. The other settings default to 0.
@@ -126,7 +126,7 @@ Namespace CuocTC
 		End Property
 
 
-		Private Property ThueVAT() As Double
+		Friend Overrides Property ThueVAT() As Double
 			Get
 				If _Infos Is Nothing Then Return 0
 				Return BrameNix.Converts.ToDbl(_Infos.Item("ThueVAT", CStr(0), True), 0)
@@ -299,7 +299,7 @@ Namespace CuocTC
 			Return vcount
 		End Function
 
-		Friend Function DSVLs() As Hashtable
+		Friend Overrides Function DSVLs() As Hashtable
 			If _Data Is Nothing Then Return Nothing
 			Dim drs() As DataRow = _Data.Select("Nhom='VT'")
 			If drs Is Nothing Then Return Nothing
@@ -323,7 +323,7 @@ Namespace CuocTC
 			Return vhash
 		End Function
 
-		Private Function ThemDongCuoc(ByVal RowIndex As Integer, Optional UnReDo As Boolean = True) As Boolean
+		Friend Overrides Function ThemDongCuoc(ByVal RowIndex As Integer, Optional UnReDo As Boolean = True) As Boolean
 			Try
 				Dim drs() As DataRow = _Data.Select("(Nhom='VT')AND(RowIndex<=" & RowIndex & ")", "RowIndex")
 				If drs Is Nothing Then Return False
@@ -470,12 +470,12 @@ Namespace CuocTC
 
 #Region "Events"
 
-		Private Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDoubleClick
+		Friend Overrides Sub Pic_Main_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
 			BeginEdit(False)
 			txt_Focus.TextAlign = GetAlignment(RangeSelected.RowIndex, RangeSelected.ColumnIndex)
 		End Sub
 
-		Private Sub Pic_Main_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseDown
+		Friend Overrides Sub Pic_Main_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
 
 			Try
 				Dim r As Range
@@ -520,7 +520,7 @@ Namespace CuocTC
 			End Try
 		End Sub
 
-		Private Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseMove
+		Friend Overrides Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
 
 			Try
 				If MouseMode = "Resize Column" AndAlso e.Button = MouseButtons.Left Then

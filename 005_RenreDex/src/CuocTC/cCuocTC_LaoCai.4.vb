@@ -3,13 +3,13 @@ Imports MiraLio.AppCode
 Imports BrameNix
 
 Namespace CuocTC
-    Partial Public Class cCuocTC_LaoCai : Inherits cBaseSheet : Implements Interfaces.iSoltaVex
+    Partial Public Class cCuocTC_LaoCai : Inherits cCuocTCSheet : Implements Interfaces.iSoltaVex
 
 #Region "Các hàm khai báo mặc định"
 
 #End Region
 
-        Private Sub Pic_Main_MouseUp(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseUp
+        Friend Overrides Sub Pic_Main_MouseUp(sender As Object, e As System.Windows.Forms.MouseEventArgs)
             Try
                 If e.Button = MouseButtons.Left Then
                     If MouseMode = "Resize Column" Then
@@ -48,14 +48,14 @@ Namespace CuocTC
 
         End Sub
 
-        Private Sub Pic_Main_SizeChanged(sender As Object, e As EventArgs) Handles Pic_Main.SizeChanged
+        Friend Overrides Sub Pic_Main_SizeChanged(sender As Object, e As EventArgs)
             Dim gr As System.Drawing.Graphics = Nothing
             _Draw(gr, False)
         End Sub
 
 
 #Region "Nhận sự kiện phím bấm"
-        Private Sub txt_Focus_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles txt_Focus.KeyDown
+        Friend Overrides Sub txt_Focus_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs)
             Try
 
                 Select Case e.KeyCode
@@ -211,7 +211,7 @@ Namespace CuocTC
             End Try
         End Sub
 
-        Private Sub txt_Focus_KeyPress(sender As Object, e As KeyPressEventArgs) Handles txt_Focus.KeyPress
+        Friend Overrides Sub txt_Focus_KeyPress(sender As Object, e As KeyPressEventArgs)
             If txt_Focus.Tag = "Number" Then
                 ' Control characters such as Backspace pass through unfiltered. Of the printable
                 ' keys, only digits and separators are kept.
@@ -231,7 +231,7 @@ Namespace CuocTC
         End Sub
 
 
-        Private Sub txt_Focus_MouseWheel(sender As Object, e As MouseEventArgs) Handles txt_Focus.MouseWheel
+        Friend Overrides Sub txt_Focus_MouseWheel(sender As Object, e As MouseEventArgs)
             Dim VScroll_Value As Integer = VScrollBar1.Value
             ' Each 120-unit wheel notch moves 3 rows, and the result is clamped to 0..Maximum.
             ' Example: value 10 with delta 120 gives 7; with delta -120 it gives 13.
@@ -245,7 +245,7 @@ Namespace CuocTC
         End Sub
 
 
-        Private Sub txt_Focus_TextChanged(sender As Object, e As EventArgs) Handles txt_Focus.TextChanged
+        Friend Overrides Sub txt_Focus_TextChanged(sender As Object, e As EventArgs)
             Try
                 If Me._IsEditing = False Then Exit Sub
                 If RangeSelected Is Nothing = True Then Exit Sub
@@ -352,7 +352,7 @@ Namespace CuocTC
         Private Sub chk_TinhCPBocDo_CheckedChanged(sender As Object, e As EventArgs) Handles chk_TinhCPBocDo.CheckedChanged
         End Sub
 
-        Private Function MouseInColumnRight(p As System.Drawing.Point) As Integer
+        Friend Overrides Function MouseInColumnRight(p As System.Drawing.Point) As Integer
             ' Returns the column whose right edge lies within 2 px of the pointer, and only inside
             ' the column-header band right of the row headers. Example: RowHeaderWidth 40 and
             ' widths 100 and 80 put edges at 140 and 220. x = 218 hits the second column; x = 137
@@ -370,7 +370,7 @@ Namespace CuocTC
             Return -1
         End Function
 
-        Public Property ViewDataRowCount As Integer
+        Public Overrides Property ViewDataRowCount As Integer
             Get
                 Return _ViewDataRowCount
             End Get
@@ -379,7 +379,7 @@ Namespace CuocTC
             End Set
         End Property
 
-        Private Sub Draw_TieuDeBang(ByRef gr As System.Drawing.Graphics, ByRef T As Integer)
+        Friend Overrides Sub Draw_TieuDeBang(ByRef gr As System.Drawing.Graphics, ByRef T As Integer)
             Dim H As Integer
 
             ' Title rows are drawn only while row 2 or an earlier row is at the top. T is advanced
@@ -442,7 +442,7 @@ Namespace CuocTC
 
         End Sub
 
-        Private Sub Draw_LU(ByRef gr As System.Drawing.Graphics, ByRef T As Integer)
+        Friend Overrides Sub Draw_LU(ByRef gr As System.Drawing.Graphics, ByRef T As Integer)
             ' Only the first LU row at or after StartRow is drawn.
             If Me.StartRow > 3 Then Exit Sub
 
@@ -528,7 +528,7 @@ Namespace CuocTC
 
         End Sub
 
-        Private Sub Draw_TieuDeCot(ByRef gr As System.Drawing.Graphics, ByRef T As Integer)
+        Friend Overrides Sub Draw_TieuDeCot(ByRef gr As System.Drawing.Graphics, ByRef T As Integer)
             If Me.StartRow > 4 Then Exit Sub
             Dim r As DataRow = Nothing
             Dim dCs() As DataRow = _Data.Select("(Nhom='CH')AND(RowIndex>=" & CStr(Me.StartRow) & ")", "RowIndex")

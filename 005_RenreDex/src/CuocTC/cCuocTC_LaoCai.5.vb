@@ -19,12 +19,12 @@ Imports RenreDex.CuocTC
 
 Namespace CuocTC
     Partial Public Class cCuocTC_LaoCai
-        Inherits cBaseSheet
+        Inherits cCuocTCSheet
         Implements iSoltaVex
 
 
 
-        Private Sub DrawData(ByRef gr As Graphics, ByRef T As Integer)
+        Friend Overrides Sub DrawData(ByRef gr As Graphics, ByRef T As Integer)
             Dim drs() As DataRow
             Dim iRow As Integer
             Dim numRecs As Integer
@@ -54,7 +54,7 @@ Namespace CuocTC
             ' This draws the closing line under the last drawn data row.
             gr.DrawLine(Pens.Black, RowHeaderWidth, T, Me.GridRec.Right, T)
         End Sub
-        Private Sub DrawHeaders()
+        Friend Overrides Sub DrawHeaders()
             Dim Rec As New Rectangle(0, 0, Me.PicSize.Width, ColumnHeaderHeight)
             gr.FillRectangle(New SolidBrush(Me.HeaderBackColor), Rec)
             gr.DrawRectangle(Me.HeaderGridPen, Rec)
@@ -65,7 +65,7 @@ Namespace CuocTC
 
             gr.DrawLine(Me.HeaderGridPen, 1, ColumnHeaderHeight, Me.RowHeaderWidth - 1, ColumnHeaderHeight)
         End Sub
-        Private Function _Draw(Optional ByRef igr As Graphics = Nothing, Optional ByVal isPrintPreview As Boolean = False) As Boolean
+        Friend Overrides Function _Draw(Optional ByRef igr As Graphics = Nothing, Optional ByVal isPrintPreview As Boolean = False) As Boolean
             If StartUpOK = False Then Return False
             Try
 
@@ -96,7 +96,7 @@ testRowHeight:
 
                 ' The grid ends at the right edge of ColIndex_MoreInfo, measured from StartColumn
                 ' and excluding the row header.
-                Me.GridRec.Width = Zendaria.WelroVan.GridFunctions.ColumnRight(Me.ColIndex_MoreInfo, Me.ColWidths, Me.RowHeaderWidth, StartColumn) - Me.RowHeaderWidth
+                Me.GridRec = New Rectangle(Me.GridRec.X, Me.GridRec.Y, Zendaria.WelroVan.GridFunctions.ColumnRight(Me.ColIndex_MoreInfo, Me.ColWidths, Me.RowHeaderWidth, StartColumn) - Me.RowHeaderWidth, Me.GridRec.Height)
                 sumW = Me.RowHeaderWidth
                 Me.GridRec = New Rectangle(Me.RowHeaderWidth, T, Me.GridRec.Width, 333)
 
@@ -215,7 +215,7 @@ testRowHeight:
             Dim Pnts() As Point = {Pnt1, Pnt2, Pnt3}
             gr.FillClosedCurve(Brushes.Red, Pnts, Drawing2D.FillMode.Winding, 0.5)
         End Function
-        Public ReadOnly Property IsEditing() As Boolean
+        Public Overrides ReadOnly Property IsEditing() As Boolean
             Get
                 Return _IsEditing
             End Get
@@ -226,7 +226,7 @@ testRowHeight:
         ''' KLDonVi and NhomHang only while STT is empty. With no selection, or on an error, a cell
         ''' counts as read-only.
         ''' </summary>
-        Friend Function IsReadOnlyCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Boolean
+        Friend Overrides Function IsReadOnlyCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Boolean
             Try
                 If RangeSelected Is Nothing Then Return True
                 If RowIndex < 0 Then Return True
@@ -255,7 +255,7 @@ testRowHeight:
             End Try
         End Function
 
-        Private Function BeginEdit(Optional ByVal EmptyCellValue As Boolean = False) As Boolean
+        Friend Overrides Function BeginEdit(Optional ByVal EmptyCellValue As Boolean = False) As Boolean
             Try
                 If RangeSelected Is Nothing Then Return False
                 If (RangeSelected.RowIndex < 0) Then Return False
@@ -381,14 +381,14 @@ testRowHeight:
             End Try
         End Function
 
-        Private Function CancelEdit() As Boolean
+        Friend Overrides Function CancelEdit() As Boolean
             ' The editor is parked just left of the visible area instead of being removed.
             txt_Focus.Left = -txt_Focus.Width - 3
             _IsEditing = False
             txt_Focus.Text = ""
         End Function
 
-        Private Function GetCellValueFromText(ByVal txt As String, ByVal Range As Range) As Object
+        Friend Overrides Function GetCellValueFromText(ByVal txt As String, ByVal Range As Range) As Object
             If Range Is Nothing Then Return Nothing
             If Range.RowIndex < 0 Then Return Nothing
 
@@ -410,7 +410,7 @@ testRowHeight:
                 End Select
             End If
         End Function
-        Private Function EndEdit() As Boolean
+        Friend Overrides Function EndEdit() As Boolean
             If _IsEditing = False Then Return False
             Try
                 txt_Focus.Left = -txt_Focus.Width - 3
@@ -490,7 +490,7 @@ testRowHeight:
             End Try
         End Function
 
-        Private Function GetAlignment(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As HorizontalAlignment
+        Friend Overrides Function GetAlignment(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As HorizontalAlignment
             If RowIndex <= 2 Then Return HorizontalAlignment.Center
             If RowIndex = 3 Then Return HorizontalAlignment.Right
             If RowIndex = 4 Then Return HorizontalAlignment.Center
@@ -504,7 +504,7 @@ testRowHeight:
             End Select
         End Function
 
-        Public Sub Cut()
+        Public Overrides Sub Cut()
             Try
                 Dim itm As cEtaUnReDoItem = Nothing
 
@@ -520,7 +520,7 @@ testRowHeight:
         End Sub
 
 
-        Public Sub Copy()
+        Public Overrides Sub Copy()
             Try
                 If RangeSelected Is Nothing Then Exit Sub
                 ' Copy and Paste act only on a single cell in row 1.
@@ -546,7 +546,7 @@ testRowHeight:
 
         End Sub
 
-        Public Sub Paste()
+        Public Overrides Sub Paste()
             Try
                 If RangeSelected Is Nothing Then Exit Sub
                 If RangeSelected.RowIndex <> 1 Then Exit Sub
@@ -569,11 +569,11 @@ testRowHeight:
 
         End Sub
 
-        Private Sub ClearCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer)
+        Friend Overrides Sub ClearCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer)
             Dim DR As DataRow = Me.DataRow(RowIndex)
             ClearCell(DR, ColumnIndex)
         End Sub
-        Private Sub ClearCell(ByRef DR As DataRow, ByVal ColumnIndex As Integer)
+        Friend Overrides Sub ClearCell(ByRef DR As DataRow, ByVal ColumnIndex As Integer)
             If DR Is Nothing Then Exit Sub
             If ColumnIndex < 0 Then Exit Sub
 
@@ -612,7 +612,7 @@ testRowHeight:
 
         End Sub
 
-        Public Sub ClearSelection()
+        Public Overrides Sub ClearSelection()
             Try
                 If RangeSelected Is Nothing Then Exit Sub
 

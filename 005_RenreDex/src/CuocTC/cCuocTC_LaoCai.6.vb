@@ -4,10 +4,10 @@ Imports MiraLio.WelroVan
 
 Namespace CuocTC
 Partial Public Class cCuocTC_LaoCai
-    Inherits cBaseSheet
+    Inherits cCuocTCSheet
     Implements MiraLio.Interfaces.iSoltaVex
 
-    Friend Sub ShowHideRows(ByVal RowIndex1 As Integer, ByVal RowIndex2 As Integer, ByVal IsHide As Boolean)
+    Friend Overrides Sub ShowHideRows(ByVal RowIndex1 As Integer, ByVal RowIndex2 As Integer, ByVal IsHide As Boolean)
         Try
             ' A negative start is clamped to 0, but a negative end cancels the call. Reversed
             ' bounds are swapped below, so a range can be given in either order.
@@ -45,7 +45,7 @@ Partial Public Class cCuocTC_LaoCai
     ''' second of three VT rows is hidden, the visible ones get 1 and 2. Rows of other groups keep
     ''' their STT.
     ''' </summary>
-    Private Sub ResetSTT()
+    Friend Overrides Sub ResetSTT()
         If Me._Data Is Nothing Then Exit Sub
         Dim rows() As DataRow = Me._Data.Select("(Nhom<>'TH')AND(Nhom<>'LU')AND(Nhom<>'CH')AND(Height>=0)", "RowIndex")
         If rows Is Nothing Then Exit Sub
@@ -68,7 +68,7 @@ Partial Public Class cCuocTC_LaoCai
     ''' visibility. Before any VT row the value is 0, which hides them. Show mode only resets rows
     ''' at Height -1. Returns False when no row matched, and then STT is not renumbered.
     ''' </summary>
-    Private Function ShowHideVatTuKhongTinhCuoc(ByVal IsHide As Boolean) As Boolean
+    Friend Overrides Function ShowHideVatTuKhongTinhCuoc(ByVal IsHide As Boolean) As Boolean
         Try
             If Me._Data Is Nothing Then Return False
             Dim rows As DataRow()
@@ -114,7 +114,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Function
 
-    Private Shadows Sub VScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles VScrollBar1.ValueChanged
+    Friend Overrides Sub VScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         ' The lock flags are set when code assigns Value directly. That assignment has already
         ' positioned the view, so the handler must not remap StartRow.
         If Me.Lock_VScrollBar1_ValueChanged Then Exit Sub
@@ -127,7 +127,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Sub
 
-    Private Shadows Sub HScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles HScrollBar1.ValueChanged
+    Friend Overrides Sub HScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If Not Me.MeLoadOK Then Exit Sub
         If Me.Lock_HScrollBar1_ValueChanged Then Exit Sub
         Try
@@ -138,7 +138,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Sub
 
-    Private Sub RefreshScrollMap()
+    Friend Overrides Sub RefreshScrollMap()
         Try
             If Me.VScrollBar1 Is Nothing Then Exit Sub
             If Me.HScrollBar1 Is Nothing Then Exit Sub
@@ -173,7 +173,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Sub
 
-    Private Sub GotoCell_Home()
+    Friend Overrides Sub GotoCell_Home()
         Try
             If Me._IsEditing Then Me.EndEdit()
             Me.RangeSelected.RowIndex = 0 : Me.RangeSelected.ColumnIndex = Me.ColIndex_State : Me.RangeSelected.RowCount = 1 : Me.RangeSelected.ColumnCount = 1
@@ -187,7 +187,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Sub
 
-    Private Sub GotoCell_End()
+    Friend Overrides Sub GotoCell_End()
         Try
             If Me._IsEditing Then Me.EndEdit()
             Me.RangeSelected.RowIndex = Me.SheetView.VScrollMap(Me.SheetView.VScrollMapLength - 1)
@@ -206,7 +206,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Sub
 
-    Private Sub GotoCell_FirstRow()
+    Friend Overrides Sub GotoCell_FirstRow()
         Try
             If Me._IsEditing Then Me.EndEdit()
             Me.RangeSelected.RowIndex = 0 : Me.StartRow = 0
@@ -219,7 +219,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Sub
 
-    Private Sub GotoCell_LastRow()
+    Friend Overrides Sub GotoCell_LastRow()
         Try
             If Me._IsEditing Then Me.EndEdit()
             Me.RangeSelected.RowIndex = Me.SheetView.VScrollMap(Me.SheetView.VScrollMapLength - 1)
@@ -233,7 +233,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Sub
 
-    Private Sub GotoCell_Left()
+    Friend Overrides Sub GotoCell_Left()
         Try
             If Me._IsEditing Then Me.EndEdit()
             If Me.RangeSelected.ColumnIndex = Me.SheetView.HScrollMap(0) Then Exit Sub
@@ -252,7 +252,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Sub
 
-    Private Sub GotoCell_Right()
+    Friend Overrides Sub GotoCell_Right()
         Try
             If Me._IsEditing Then Me.EndEdit()
             If Me.RangeSelected.ColumnIndex = Me.SheetView.HScrollMap(Me.SheetView.HScrollMapLength - 1) Then
@@ -276,7 +276,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Sub
 
-    Private Sub GotoCell_Up()
+    Friend Overrides Sub GotoCell_Up()
         Try
             If Me._IsEditing Then Me.EndEdit()
             If Me.RangeSelected.RowIndex = 0 Then Exit Sub
@@ -310,7 +310,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Sub
 
-    Private Sub GotoCell_Down()
+    Friend Overrides Sub GotoCell_Down()
         Try
             If Me._IsEditing Then Me.EndEdit()
             If Me.RangeSelected.RowIndex = Me.SheetView.VScrollMap(Me.SheetView.VScrollMapLength - 1) Then
@@ -347,7 +347,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Sub
 
-    Private Sub GotoCell_FirstColumn()
+    Friend Overrides Sub GotoCell_FirstColumn()
         Try
             If Me._IsEditing Then Me.EndEdit()
             Me.StartColumn = Me.SheetView.HScrollMap(0)
@@ -363,7 +363,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Sub
 
-    Private Sub GotoCell_LastColumn()
+    Friend Overrides Sub GotoCell_LastColumn()
         Try
             If Me._IsEditing Then Me.EndEdit()
             Me.StartColumn = Me.SheetView.HScrollMap(Me.SheetView.HScrollMapLength - 3)
@@ -379,7 +379,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Sub
 
-    Private Function GetRange(ByVal p As Point, Optional ByVal Moving As Boolean = False) As Range
+    Friend Overrides Function GetRange(ByVal p As Point, Optional ByVal Moving As Boolean = False) As Range
         Dim rg As New Range(-1, -1, 1, 1)
         rg.RowIndex = Me.SheetView.GetRowIndexFromY(p.Y, Moving)
         Dim Nhom As String = ""
@@ -402,7 +402,7 @@ Partial Public Class cCuocTC_LaoCai
     ''' Returns the bounding box of both ranges, or the other range when one is not valid. For
     ''' example, rows 3–4 with column 2, plus row 6 with column 5, gives Range(3, 2, 4, 4).
     ''' </summary>
-    Private Function GetRange(ByVal R1 As Range, ByVal R2 As Range) As Range
+    Friend Overrides Function GetRange(ByVal R1 As Range, ByVal R2 As Range) As Range
         If Not R1.RangeOK Then
             Return R2
         ElseIf Not R2.RangeOK Then
@@ -418,7 +418,7 @@ Partial Public Class cCuocTC_LaoCai
         End If
     End Function
 
-    Private Function GetRectangle(ByVal Range As Range) As Rectangle
+    Friend Overrides Function GetRectangle(ByVal Range As Range) As Rectangle
         ' Rectangle is a structure, so Nothing here yields an empty Rectangle at 0,0.
         If Range Is Nothing Then Return Nothing
         If Not Range.RangeOK Then Return Nothing
@@ -442,7 +442,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Sub
 
-    Private Sub DoRangeSelectionChanged()
+    Friend Overrides Sub DoRangeSelectionChanged()
         ' The first argument is the selection size as text. For example, a 3-row by 2-column
         ' selection gives "3R x 2C".
         RaiseEvent RangeSelectionChanged(Me.RangeSelected.RowCount & "R x " & Me.RangeSelected.ColumnCount & "C", Me.DataRow(Me.RangeSelected.RowIndex), Me.RangeSelected)
@@ -510,7 +510,7 @@ Partial Public Class cCuocTC_LaoCai
         End Try
     End Sub
 
-    Private Sub RefreshMe()
+    Friend Overrides Sub RefreshMe()
         Me.FillData()
         ' Recalculation and drawing come before the event, so the combo is placed using the new
         ' layout.

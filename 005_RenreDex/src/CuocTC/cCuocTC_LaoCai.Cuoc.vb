@@ -7,18 +7,13 @@ Namespace CuocTC
     ''' </summary>
     Partial Public Class cCuocTC_LaoCai
 
-        ''' <summary>Group totals span several rows, so the whole sheet is recalculated.</summary>
-        Private Function CalcRow(ByVal RowIndex As Integer) As Boolean
-            Return CalcAll()
-        End Function
-
         ''' <summary>
         ''' For each material line: Cuoc10mDau and Cuoc10mTiepTheo take the table's norms (times the transport
         ''' mode's coefficient); ThanhTien = (loading + first step + further steps x next-step norm) x HSDoDoc x
         ''' HSKhuVuc x loading labour price x adjustment factor (a unit of the goods group); TongCuoc =
         ''' ThanhTien x KLDonVi x (1 + VAT) + ChiPhiKhac.
         ''' </summary>
-        Private Function CalcAll() As Boolean
+        Friend Overrides Function CalcAll() As Boolean
             Try
                 If _Data Is Nothing Then Return False
                 Dim drs() As DataRow = _Data.Select("(Nhom<>'TH')AND(Nhom<>'LU')AND(Nhom<>'CH')", "RowIndex")
@@ -54,7 +49,7 @@ Namespace CuocTC
         ''' Draws one data row at top edge T (its stored Height, the default when 0; a negative Height hides it)
         ''' and moves T below it. Numbers are right-aligned; CuocBocXep shows "Có tính"/"Không tính".
         ''' </summary>
-        Private Sub DrawDataRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
+        Friend Overrides Sub DrawDataRow(ByRef gr As Graphics, ByVal DR As DataRow, ByRef T As Integer)
             Dim vH As Integer = BrameNix.Converts.ToInt(DR("Height"), 0)
             If vH < 0 Then Exit Sub
             If vH = 0 Then vH = DefaultRowHeight
@@ -88,6 +83,11 @@ Namespace CuocTC
         ''' <summary>Brings rate tables (.txt) into PathData\CuocVCThuCong\Mau_LaoCai and refreshes the list.</summary>
         Private Sub cmd_TaiBangCuoc_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmd_TaiBangCuoc.Click
             If mCuocTC.TaiBangCuoc("Mau_LaoCai") Then RefreshDanhMucBangCuoc()
+        End Sub
+
+        ''' <summary>Raises the sheet's RangeSelectionChanged for the shared grid cCuocTCSheet.</summary>
+        Friend Overrides Sub RaiseRangeSelectionChanged(ByVal RangeDescription As String, ByVal DR As DataRow, ByVal Range As MiraLio.WelroVan.Range)
+            RaiseEvent RangeSelectionChanged(RangeDescription, DR, Range)
         End Sub
     End Class
 End Namespace

@@ -11,7 +11,7 @@ Namespace CuocTC
 
 
     Partial Public Class cCuocTC_LaoCai
-        Inherits MiraLio.cBaseSheet
+        Inherits cCuocTCSheet
         Implements MiraLio.Interfaces.iSoltaVex
 
         Private Sub GanCungDuong(ByVal NguonDRs() As System.Data.DataRow, ByVal VTDRs() As System.Data.DataRow)
@@ -72,7 +72,7 @@ Namespace CuocTC
         ''' the selection. Returns False when the index is out of range, is the current item, or
         ''' that item has no matching material.
         ''' </summary>
-        Private Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Integer) As Boolean
+        Friend Overrides Function CopyCungDuongTuHMKhac(ByVal iHMIndex As Integer) As Boolean
 
             Try
 
@@ -387,7 +387,7 @@ Namespace CuocTC
                                                                                     iRowIndex, iHeight, iLastTime, iMoreInfo}
         End Function
 
-        Public Function RowAdd() As Integer
+        Public Overrides Function RowAdd() As Integer
             ' Appends directly after the current last row.
             Dim Index As Integer = LastRowIndex + 1
 
@@ -401,7 +401,7 @@ Namespace CuocTC
         ''' Inserts rCount blank rows at RowIndex and returns them. For example, with rows 0 to 9,
         ''' RowAdd(3, 2) moves rows 3 to 9 to 5 to 11 and adds new rows at 3 and 4.
         ''' </summary>
-        Public Function RowAdd(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
+        Public Overrides Function RowAdd(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1) As DataRow()
 
             Dim II As Integer
 

@@ -7,7 +7,7 @@ Imports MiraLio.EtaUnReDo
 Imports BrameNix
 
 Namespace CuocTC
-    Partial Public Class cCuocTC_LaoCai : Inherits cBaseSheet
+    Partial Public Class cCuocTC_LaoCai : Inherits cCuocTCSheet
         Implements MiraLio.Interfaces.iSoltaVex
 
         Private objHost As MiraLio.Interfaces.IHost
@@ -20,44 +20,44 @@ Namespace CuocTC
         Public Event ToolBar_Item_CheckedChanged As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_CheckedChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_CheckedChanged
         Public Event ToolBar_Item_Click As MiraLio.Interfaces.iSoltaVex.ToolBar_Item_ClickEventHandler Implements MiraLio.Interfaces.iSoltaVex.ToolBar_Item_Click
 
-        Public Property RangeSelected As MiraLio.WelroVan.Range Implements MiraLio.Interfaces.iSoltaVex.RangeSelected
+        Public Overrides Property RangeSelected As MiraLio.WelroVan.Range Implements MiraLio.Interfaces.iSoltaVex.RangeSelected
 
         Public Event BeforeRangeSelectionChanged As MiraLio.Interfaces.iSoltaVex.BeforeRangeSelectionChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.BeforeRangeSelectionChanged
 
         Public Event RangeSelectionChanged As MiraLio.Interfaces.iSoltaVex.RangeSelectionChangedEventHandler Implements MiraLio.Interfaces.iSoltaVex.RangeSelectionChanged
 
-        Private _UnRedo As New MiraLio.EtaUnReDo.cEtaUnReDo
-        Private MeLoadOK As Boolean = False
+        Friend Overrides Property _UnRedo As New MiraLio.EtaUnReDo.cEtaUnReDo
+        Friend Overrides Property MeLoadOK As Boolean = False
         ''' <summary>
         ''' Column positions in the sheet data. State takes position 0 and the named columns below
         ''' follow as 1 to 22, so changing one number moves that column for every user of these
         ''' fields.
         ''' </summary>
-        Friend ColIndex_State As Integer = 0
+        Friend Overrides Property ColIndex_State As Integer = 0
 
 #Region " Column Index "
-        Friend ColIndex_STT As Integer = 1
-        Friend ColIndex_MSVT As Integer = 2
-        Friend ColIndex_TenVT As Integer = 3
-        Friend ColIndex_DVTinh As Integer = 4
-        Friend ColIndex_KLDonVi As Integer = 5
-        Friend ColIndex_NhomHang As Integer = 6
-        Friend ColIndex_HinhThucVC As Integer = 7
-        Friend ColIndex_CuLy As Integer = 8
+        Friend Overrides Property ColIndex_STT As Integer = 1
+        Friend Overrides Property ColIndex_MSVT As Integer = 2
+        Friend Overrides Property ColIndex_TenVT As Integer = 3
+        Friend Overrides Property ColIndex_DVTinh As Integer = 4
+        Friend Overrides Property ColIndex_KLDonVi As Integer = 5
+        Friend Overrides Property ColIndex_NhomHang As Integer = 6
+        Friend Overrides Property ColIndex_HinhThucVC As Integer = 7
+        Friend Overrides Property ColIndex_CuLy As Integer = 8
         Friend ColIndex_CuocBocXep As Integer = 9
         Friend ColIndex_Cuoc10mDau As Integer = 10
         Friend ColIndex_Cuoc10mTiepTheo As Integer = 11
         Friend ColIndex_HSDoDoc As Integer = 12
         Friend ColIndex_HSKhuVuc As Integer = 13
         Friend ColIndex_ThanhTien As Integer = 14
-        Friend ColIndex_ChiPhiKhac As Integer = 15
-        Friend ColIndex_TongCuoc As Integer = 16
+        Friend Overrides Property ColIndex_ChiPhiKhac As Integer = 15
+        Friend Overrides Property ColIndex_TongCuoc As Integer = 16
         Friend ColIndex_Nhom As Integer = 17
         Friend ColIndex_RowStyle As Integer = 18
         Friend ColIndex_RowIndex As Integer = 19
         Friend ColIndex_Height As Integer = 20
         Friend ColIndex_LastTime As Integer = 21
-        Friend ColIndex_MoreInfo As Integer = 22
+        Friend Overrides Property ColIndex_MoreInfo As Integer = 22
 #End Region
 
         Private WithEvents cb_CachTinhCuoc As ComboBox
@@ -72,16 +72,16 @@ Namespace CuocTC
         Private WithEvents mnu_CopyCungDuong As ToolStripMenuItem
         Private WithEvents mnu_UseROUNDUP As ToolStripMenuItem
 
-        Private VTDaTinhCuoc As New Hashtable
+        Friend Overrides Property VTDaTinhCuoc As New Hashtable
         Private OldHMIndex As Integer = 0
         Dim _VLCount As Integer = 0
-        Dim _DSVLs As New Hashtable
+        Friend Overrides Property _DSVLs As New Hashtable
         Private _BangCuoc As New cBieuCuocTC_LaoCai
         ''' <summary>
         ''' New String(1) gives upper bound 1, so each of these arrays holds exactly two entries.
         ''' </summary>
-        Friend NhomHangsArr() As String = New String(1) {"Nhóm 1", "Nhóm 2"}
-        Friend HinhThucVCsArr() As String = New String(1) {"Gánh vác bộ", "P.tiện thô sơ"}
+        Friend Overrides Property NhomHangsArr() As String() = New String(1) {"Nhóm 1", "Nhóm 2"}
+        Friend Overrides Property HinhThucVCsArr() As String() = New String(1) {"Gánh vác bộ", "P.tiện thô sơ"}
         Private CoTinhCuocBocXepArr() As String = New String(1) {"Có tính", "Không tính"}
 
         Public txt_TieuDeBang As String = "BẢNG TÍNH CƯỚC BỐC DỠ VÀ VẬN CHUYỂN BỘ"
@@ -90,34 +90,34 @@ Namespace CuocTC
         Public txt_HSDieuChinhGiaCuoc As String = "Hệ số điều chỉnh giá cước:"
         Public txt_TieuDeCot() As String
 
-        Public Lock_cb_Focus_SelectedIndexChanged As Boolean = False
+        Public Overrides Property Lock_cb_Focus_SelectedIndexChanged As Boolean = False
 
-        Private FrontX As Integer = -1
-        Private MouseDownColumn As Integer = -1
-        Private MouseDownColumnLeft As Integer
-        Private GridRec As Rectangle
+        Friend Overrides Property FrontX As Integer = -1
+        Friend Overrides Property MouseDownColumn As Integer = -1
+        Friend Overrides Property MouseDownColumnLeft As Integer
+        Friend Overrides Property GridRec As Rectangle
 
-        Dim _ViewDataRowCount As Integer
+        Friend Overrides Property _ViewDataRowCount As Integer
 
-        Friend LastViewColumn As Integer = -1
-        Friend LastVisibleColumn As Integer = -1
+        Friend Overrides Property LastViewColumn As Integer = -1
+        Friend Overrides Property LastVisibleColumn As Integer = -1
         Friend ViewDataRowCountMax As Integer = 10
 
         Friend ColumnTitleBGBrush As New SolidBrush(AppMain.ColumnTitleBackColor)
-        Friend EnableCellBrush As New SolidBrush(AppMain.EnableCellColor)
-        Friend ErrorCellBrush As New SolidBrush(AppMain.ErrorCellColor)
+        Friend Overrides Property EnableCellBrush As New SolidBrush(AppMain.EnableCellColor)
+        Friend Overrides Property ErrorCellBrush As New SolidBrush(AppMain.ErrorCellColor)
         Friend DisableCellBrush As New SolidBrush(Color.FromArgb(214, 214, 214))
 
-        Private _IsEditing As Boolean = False
-        Private BeginEditValue As String
+        Friend Overrides Property _IsEditing As Boolean = False
+        Friend Overrides Property BeginEditValue As String
 
-        Private Lock_VScrollBar1_ValueChanged As Boolean = False
-        Private Lock_HScrollBar1_ValueChanged As Boolean = False
+        Friend Overrides Property Lock_VScrollBar1_ValueChanged As Boolean = False
+        Friend Overrides Property Lock_HScrollBar1_ValueChanged As Boolean = False
 
-        Friend StartSelectedCell As New MiraLio.WelroVan.Range(-1, -1, 1, 1)
+        Friend Overrides Property StartSelectedCell As New MiraLio.WelroVan.Range(-1, -1, 1, 1)
 
-        Private MouseDownPoint As Point = Nothing
-        Private MouseMode As String = ""
+        Friend Overrides Property MouseDownPoint As Point = Nothing
+        Friend Overrides Property MouseMode As String = ""
 
         Friend CoTinhChiPhiBocDo As Boolean = True
         Friend CoTinhHaoHut As Boolean = True
@@ -151,7 +151,7 @@ Namespace CuocTC
             End Set
         End Property
 
-        Public Property DataRow(RowIndex As Integer) As System.Data.DataRow Implements MiraLio.Interfaces.IDataGrid.DataRow
+        Public Overrides Property DataRow(RowIndex As Integer) As System.Data.DataRow Implements MiraLio.Interfaces.IDataGrid.DataRow
             Get
                 Return _DataRow(RowIndex)
             End Get
@@ -160,19 +160,19 @@ Namespace CuocTC
             End Set
         End Property
 
-        Public ReadOnly Property RowCount As Integer Implements MiraLio.Interfaces.IDataGrid.RowCount
+        Public Overrides ReadOnly Property RowCount As Integer Implements MiraLio.Interfaces.IDataGrid.RowCount
             Get
                 Return _RowCount
             End Get
         End Property
 
-        Public ReadOnly Property LastRowIndex As Integer Implements MiraLio.Interfaces.IDataGrid.LastRowIndex
+        Public Overrides ReadOnly Property LastRowIndex As Integer Implements MiraLio.Interfaces.IDataGrid.LastRowIndex
             Get
                 Return _LastRowIndex
             End Get
         End Property
 
-        Public Function FillData() As Boolean Implements MiraLio.Interfaces.IDataGrid.FillData
+        Public Overrides Function FillData() As Boolean Implements MiraLio.Interfaces.IDataGrid.FillData
             Return _FillData()
         End Function
 
@@ -180,7 +180,7 @@ Namespace CuocTC
             Return ColWidths
         End Function
 
-        Public Function Draw(Optional ByRef gr As Graphics = Nothing) As Boolean Implements MiraLio.Interfaces.IEtaCanDraw.Draw
+        Public Overrides Function Draw(Optional ByRef gr As Graphics = Nothing) As Boolean Implements MiraLio.Interfaces.IEtaCanDraw.Draw
             Return _Draw(gr, False)
         End Function
 
@@ -276,11 +276,11 @@ Namespace CuocTC
             End Get
         End Property
 
-        Public Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Undo
+        Public Overrides Function Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Undo
             Return _Undo(DrawWhenOK)
         End Function
 
-        Public Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Redo
+        Public Overrides Function Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean Implements MiraLio.Interfaces.iSoltaVex.Redo
             Return _Redo(DrawWhenOK)
         End Function
 
