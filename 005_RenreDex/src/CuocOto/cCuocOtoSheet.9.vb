@@ -115,6 +115,18 @@ Partial Public MustInherit Class cCuocOtoSheet
         Friend Overridable Function CalcRow(ByVal RowIndex As Integer) As Boolean
             Call CalcAll()
         End Function
+
+        ''' <summary>The item's data of this sheet, taken again from the sheet once CalcAll is done (the road freight
+        ''' grid's; a sheet that keeps its data elsewhere overrides it).</summary>
+        Friend Overridable Function LayLaiGridDataHM() As StringHash
+            Return AppMain.CurentHM.GridData_CuocOto(True)
+        End Function
+
+        ''' <summary>The item's freight prices that CalcAll fills from the totals (the road freight prices).</summary>
+        Friend Overridable Function GiaCuocHM() As Hashtable
+            Return AppMain.CurentHM.VL_CuocOto
+        End Function
+
         Friend Overridable Function CalcAll() As Boolean
             Try
                 If _Data Is Nothing Then Return False
@@ -314,21 +326,21 @@ Partial Public MustInherit Class cCuocOtoSheet
                     ' Here RowIndex is the last data row, so a difference of 0 means the final
                     ' group is just its "VT" row. Otherwise the range must end at RowIndex + 1.
                     If RowIndex - RowIndexOld = 0 Then
-                        TongCuocVC = "=Q" & (RowIndexOld + 1) & "+T" & (RowIndexOld + 1) & "+U" & (RowIndexOld + 1)
+                        TongCuocVC = "=Q" & (RowIndexOld + 1) & "+T" & (RowIndexOld + 1) & "+X" & (RowIndexOld + 1)
                         If Not CoTinhChiPhiBocDo Then
-                            TongCuocVC = "=Q" & (RowIndexOld + 1) & "+U" & (RowIndexOld + 1)
+                            TongCuocVC = "=Q" & (RowIndexOld + 1) & "+X" & (RowIndexOld + 1)
                         End If
                     ElseIf RowIndex - RowIndexOld > 0 Then
-                        TongCuocVC = "=SUM(Q" & (RowIndexOld + 1) & ":Q" & (RowIndex + 1) & ")+SUM(T" & (RowIndexOld + 1) & ":T" & (RowIndex + 1) & ")+SUM(U" & (RowIndexOld + 1) & ":U" & (RowIndex + 1) & ")"
+                        TongCuocVC = "=SUM(Q" & (RowIndexOld + 1) & ":Q" & (RowIndex + 1) & ")+SUM(T" & (RowIndexOld + 1) & ":T" & (RowIndex + 1) & ")+SUM(X" & (RowIndexOld + 1) & ":X" & (RowIndex + 1) & ")"
                         If Not CoTinhChiPhiBocDo Then
-                            TongCuocVC = "=SUM(Q" & (RowIndexOld + 1) & ":Q" & (RowIndex + 1) & ")+SUM(U" & (RowIndexOld + 1) & ":U" & (RowIndex + 1) & ")"
+                            TongCuocVC = "=SUM(Q" & (RowIndexOld + 1) & ":Q" & (RowIndex + 1) & ")+SUM(X" & (RowIndexOld + 1) & ":X" & (RowIndex + 1) & ")"
                         End If
                     End If
 
                     vRowsVC(vTongCuocVCRowIndex)(ColIndex_TongCuoc) = TongCuocRow & sp_iCell & TongCuocVC
                 End If
 
-                Dim vGridData As StringHash = AppMain.CurentHM.GridData_CuocOto(True)
+                Dim vGridData As StringHash = LayLaiGridDataHM()
             Catch ex As Exception
                 mEEr.Report(ex, "GridCuocOto.CalcAll")
                 Return False
@@ -337,7 +349,7 @@ Partial Public MustInherit Class cCuocOtoSheet
                 ' collection is always refreshed from the current data.
                 If Not AppMain.CurentHM Is Nothing Then
                     With AppMain.CurentHM
-                        .SetGiaCollections(.VL_CuocOto, Me._Data, "Nhom='VT'", "MSVT", "TenVT", "DVTinh", "TongCuoc")
+                        .SetGiaCollections(GiaCuocHM(), Me._Data, "Nhom='VT'", "MSVT", "TenVT", "DVTinh", "TongCuoc")
                     End With
                 End If
             End Try
