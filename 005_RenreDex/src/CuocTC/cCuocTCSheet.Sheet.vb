@@ -71,7 +71,7 @@ Partial Public MustInherit Class cCuocTCSheet
                     End If
                 End If
             Catch ex As Exception
-                mEEr.Report(ex, "cCuocTC_DienBien.LuuLaiVTDaTinhCuoc", "", Nothing)
+                mEEr.Report(ex, "cCuocTCSheet.LuuLaiVTDaTinhCuoc", "", Nothing)
             End Try
         End Sub
 
