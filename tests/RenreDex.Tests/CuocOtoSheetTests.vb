@@ -100,4 +100,81 @@ Public Class CuocOtoSheetTests
         Assert.Equal("Block", CStr(b("GiaVLBQDenChanCT")))
     End Sub
 
+    ' Cao Bằng: a material of 1.5 t per unit (goods class factor 1.1) goes 2 km on a class 1 road, then 1 km on a class 2
+    ' road; each leg takes its class's rate at the whole route (3 km, linear). Loading 0.5 workday at the wage of row 3,
+    ' loss 2% of the price.
+    <Fact>
+    Public Sub CaoBang_RoutePricedByTotalDistanceWithLoadingAndLoss()
+        Dim s As New cCuocOto_CaoBang
+        s.DataClear()
+        Dim t As DataTable = s.Data
+        t.Rows.Add(s.NewRowArr("", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "200000", "LU", "", 3, 20, "", ""))
+        t.Rows.Add(s.NewRowArr("", "1", "C1", "Cát vàng", "m3", "1.5", "", "100000", "Bậc 2", "1.1", "Ô tô", "1", "Loại 1", "2", "", "", "", _
+                               "0.5", "", "2%", "", "0", "", "VT", "", 8, 20, "", ""))
+        t.Rows.Add(s.NewRowArr("", "", "C1", "Cát vàng", "m3", "", "", "", "", "", "Ô tô", "1", "Loại 2", "1", "", "", "", _
+                               "", "", "", "", "", "", "", "", 9, 20, "", ""))
+        s.Data = t
+        s.BangCuoc = Bang()
+        s.CalcAll()
+        Assert.Equal(5000.0, Value(t.Rows(1)("CuocCoBan")), 6)
+        Assert.Equal(16500.0, Value(t.Rows(1)("ThanhTienVC")), 6)
+        Assert.Equal(9900.0, Value(t.Rows(2)("ThanhTienVC")), 6)
+        Assert.Equal(128400.0, Value(t.Rows(1)("TongCuoc")), 6)
+    End Sub
+
+    ' Cao Bằng thêm: the same route with the fuel price (rows 3 and 5) 2,500 above the table's (a band of 5.76%): each
+    ' rate is raised by that much before it is multiplied out.
+    <Fact>
+    Public Sub CaoBangThem_FuelPriceChangeRaisesTheRates()
+        Dim s As New cCuocOto_CaoBangThem
+        s.DataClear()
+        Dim t As DataTable = s.Data
+        t.Rows.Add(s.NewRowArr("", "", "Giá NL gốc", "20000", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "200000", "LU", "", 3, 20, "", ""))
+        t.Rows.Add(s.NewRowArr("", "", "Giá NL hiện tại", "22500", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "1", "LU", "", 5, 20, "", ""))
+        t.Rows.Add(s.NewRowArr("", "1", "C1", "Cát vàng", "m3", "1.5", "", "100000", "Bậc 2", "1.1", "Ô tô", "1", "Loại 1", "2", "", "", "", "", _
+                               "0.5", "", "2%", "", "0", "", "VT", "", 8, 20, "", ""))
+        t.Rows.Add(s.NewRowArr("", "", "C1", "Cát vàng", "m3", "", "", "", "", "", "Ô tô", "1", "Loại 2", "1", "", "", "", "", _
+                               "", "", "", "", "", "", "", "", 9, 20, "", ""))
+        s.Data = t
+        s.BangCuoc = Bang()
+        s.CalcAll()
+        Assert.Equal(288.0, Value(t.Rows(2)("CuocThem")), 6)
+        Assert.Equal(17450.4, Value(t.Rows(2)("ThanhTienVC")), 6)
+        Assert.Equal(10470.24, Value(t.Rows(3)("ThanhTienVC")), 6)
+        Assert.Equal(129920.64, Value(t.Rows(2)("TongCuoc")), 6)
+    End Sub
+
+    ' Quảng Ninh: the goods groups of its rate table are offered on a material's group cell; choosing one gives the
+    ' material the group's unit and the factor to it, and the material's legs are priced: factor x distance x rate,
+    ' plus its other costs.
+    <Fact>
+    Public Sub QuangNinh_GroupFromRateTableAndLegsPriced()
+        Dim s As New cCuocOto_QuangNinh
+        s.DataClear()
+        Dim t As DataTable = s.Data
+        Dim VT(20) As String
+        VT(1) = "1" : VT(2) = "X1" : VT(3) = "Xi măng" : VT(4) = "tấn" : VT(19) = "1000"
+        t.Rows.Add(s.NewRowArr(VT, "VT", "", 6, 0))
+        t.Rows.Add(s.NewRowArr(New String() {"", "", "", "", "", "", "", "", "Mỏ A", "Ô tô", "10", "2000"}, "", "", 7, 0))
+        t.Rows.Add(s.NewRowArr(New String() {"", "", "", "", "", "", "", "", "", "Ô tô", "5", "3000"}, "", "", 8, 0))
+        s.Data = t
+        Dim b As New cNoiSuyCuoc89
+        b.BacHangAdd("Hàng bậc 1", 1, "", "", "")
+        s.BangCuoc = b
+        s.InitNhomHang()
+        s.cb_Focus = New Windows.Forms.ComboBox
+        Try
+            s.RangeSelected = New MiraLio.WelroVan.Range(6, s.ColIndex_NhomHang, 1, 1)
+            s.InitShowComboBox()
+            Assert.Equal(New Object() {"Hàng bậc 1"}, s.cb_Focus.Items.Cast(Of Object).ToArray())
+            s.cb_Focus.SelectedIndex = 0
+            Assert.Equal("tấn", CStr(t.Rows(0)("DVTinhNhomHang")))
+            Assert.Equal(1.0, Value(t.Rows(0)("HSQuyDoiDonVi")), 6)
+            Assert.Equal(35000.0, Value(t.Rows(0)("ThanhTien")), 6)
+            Assert.Equal(36000.0, Value(t.Rows(0)("TongCuoc")), 6)
+        Finally
+            s.cb_Focus.Dispose()
+        End Try
+    End Sub
+
 End Class
