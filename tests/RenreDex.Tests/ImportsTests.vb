@@ -98,8 +98,12 @@ Public Class ImportsTests
     t.Columns.Add("MSCV", GetType(String))
     t.Columns.Add("KL", GetType(Double))
     For i As Integer = 1 To 25 : t.Rows.Add("AB." & i, i * 1.5) : Next
+    t.Rows.Add("", DBNull.Value)
     Dim back As DataTable = RenreDex.EtaMDB.MDBFunctions.Str2DataTable(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(t))
-    Assert.Equal(25, back.Rows.Count)
+    Assert.Equal(26, back.Rows.Count)
+    ' An empty number (written as an empty cell) comes back empty, also through the base part's pair (the exports' tables).
+    Assert.True(IsDBNull(back.Rows(25)("KL")))
+    Assert.True(IsDBNull(MiraLio.EtaDataTable.mDataTable.DataTableFromStr(MiraLio.EtaDataTable.mDataTable.DataTable2Str(t)).Rows(25)("KL")))
     Assert.Equal(GetType(Double), back.Columns("KL").DataType)
     Assert.Equal("AB.25", back.Rows(24)("MSCV"))
     Assert.Equal(37.5, back.Rows(24)("KL"))

@@ -131,8 +131,13 @@ Phuong_Phap_Ve_Cong:
             Dim cRow As DataRowCollection = tb.Rows
             For iRow As Integer = 1 To _aRows.Length - 1
                 _aCols = Split(_aRows(iRow), iDataRow)
-                ' Cells are added as strings and converted by the DataTable to each column's type.
-                cRow.Add(_aCols)
+                ' Cells are added as strings and converted by the DataTable to each column's type; an empty cell of a
+                ' column of another type (a DBNull, which DataTable2Str writes as "") is read back as DBNull.
+                Dim v(_aCols.Length - 1) As Object
+                For iCol As Integer = 0 To _aCols.Length - 1
+                    v(iCol) = If(_aCols(iCol) = "" AndAlso iCol < tb.Columns.Count AndAlso tb.Columns(iCol).DataType IsNot GetType(String), DBNull.Value, CObj(_aCols(iCol)))
+                Next
+                cRow.Add(v)
             Next
             cRow = Nothing
 

@@ -238,10 +238,14 @@ NormalWrite:
                     'Sao lại phải cần giá trị trắng, nếu chỉ cần Tên và kiểu dữ liệu thì sao @@.
                     For i As Integer = 1 To sRows.Length - 1
                         sCols = Split(sRows(i), BrameNix.ConstDefinition.sp_iDataRow)
-                        ' Fields are added as strings and converted to each column's type. An
-                        ' empty field in a non-string column, or more fields than columns, fails
-                        ' the whole call.
-                        .Add(sCols)
+                        ' Fields are added as strings and converted to each column's type; an empty
+                        ' field in a non-string column (a DBNull, which DataTable2Str writes as "") is
+                        ' read back as DBNull. More fields than columns fail the whole call.
+                        Dim v(sCols.Length - 1) As Object
+                        For c As Integer = 0 To sCols.Length - 1
+                            v(c) = If(sCols(c) = "" AndAlso c < Tb.Columns.Count AndAlso Tb.Columns(c).DataType IsNot GetType(String), DBNull.Value, CObj(sCols(c)))
+                        Next
+                        .Add(v)
                     Next
                 End If
             End With
