@@ -43,7 +43,7 @@ Friend Module AppMain
     End Property
     Friend StartUpOK As Boolean = False
     ''' <summary>The item editor on screen (quantities, labour, machines, summary tabs); set by the main window.</summary>
-    Friend MyHMEditor As Object
+    Friend MyHMEditor As uHMEditor
     Friend TL_RangeSelected As MiraLio.WelroVan.Range
     Friend cbTinhTP As New ComboBox
 

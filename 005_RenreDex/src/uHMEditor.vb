@@ -1,8 +1,7 @@
 ' Written for the build (the first commit has no uHMEditor): the editor of one item of the project (AppMain.MyHMEditor),
 ' in its plainest working form, from what Form1 and the sheets call on it. TabControl_Content holds the item's
 ' screens: 0 quantities (UTienLuong1), 1 materials (UVatLieu1 As uVatLieuQT), 2 labour (UNhanCong1 As uNhanCongQT), 3 machines (UMay1 As uMayQT),
-' 4 bid unit prices (UDuThau1), 5 item cost summary (UTHKPHM1), 6 materials summary (UTongHopVT1). Callers reach the
-' screens late-bound (MyHMEditor is an Object), which finds public members only: those screens are Public.
+' 4 bid unit prices (UDuThau1), 5 item cost summary (UTHKPHM1), 6 materials summary (UTongHopVT1).
 Imports System.Windows.Forms
 
 Public Class uHMEditor

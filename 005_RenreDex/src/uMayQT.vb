@@ -7,7 +7,7 @@ Imports System.Windows.Forms
 Public Class uMayQT
     Inherits UserControl
 
-    Friend WithEvents InvTabControl1 As New TabControl With {.Dock = DockStyle.Fill, .Alignment = TabAlignment.Bottom}
+    Friend WithEvents InvTabControl1 As New InvTabControl With {.Dock = DockStyle.Fill, .Alignment = TabAlignment.Bottom}
     Friend WithEvents GridGiaM1 As GridGiaMQT
     Friend WithEvents GridTHM1 As GridTHMQT
     Friend WithEvents GridBGCM1 As GridBGCMQT

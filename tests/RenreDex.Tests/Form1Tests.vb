@@ -111,6 +111,19 @@ Public Class Form1Tests
   End Sub
 
   <Fact>
+  Public Sub GoingToACellOfTheMachinesSummaryOpensTheMachinesScreenOnItsTab()
+    Dim ed = Started().UMainContents1.UHMEditor1
+    Dim tab As Integer = ed.TabControl_Content.SelectedIndex
+    Try
+      Zendaria.WelroVan.GridFunctions.GotoGridCell("='Tổng hợp máy'!B6")
+      Assert.Equal(3, ed.TabControl_Content.SelectedIndex)
+      Assert.Equal("Tab_THM", ed.UMay1.InvTabControl1.SelectedTab.Name)
+    Finally
+      ed.UMay1.InvTabControl1.SelectedIndex = 0 : ed.TabControl_Content.SelectedIndex = tab
+    End Try
+  End Sub
+
+  <Fact>
   Public Sub ExportToExcelWritesTheProjectAndItsItemIntoTheWorkbookNamed()
     Dim f = Started()
     Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "form1_" & Now.Ticks & ".xls")
@@ -118,6 +131,11 @@ Public Class Form1Tests
     Dim tpl As String = BrameNix.ZentaLio.PathData() & "Export.xls"
     IO.File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Form1Tests).Assembly.Location), "..", "Data", "Export.xls"), tpl, True)
     AppMain.MyCT.TenCT = "Nhà B" : AppMain.CurentHM.TenHM = "Móng"
+    ' A work typed into the item's quantities sheet (name in column D, quantity in column M).
+    With f.UMainContents1.UHMEditor1.UTienLuong1.GridTL1
+      .TLData.RowAdd()
+      .CellValue(.TLData.LastRowIndex, 3) = "Đào móng" : .CellValue(.TLData.LastRowIndex, 12) = "7"
+    End With
     ' The user names the file in the save box and keeps every sheet the settings box offers.
     Dim answer As New Timer With {.Interval = 100}
     AddHandler answer.Tick,
@@ -137,6 +155,8 @@ Public Class Form1Tests
     Dim wb = SpreadsheetGear.Factory.GetWorkbook(file)
     Assert.Equal("Nhà B", CStr(wb.Worksheets("Thông tin").Cells("E5").Value))
     Assert.Equal("HẠNG MỤC: Móng", CStr(wb.Worksheets("Tiên lượng").Cells("D6").Value))
+    Dim ws = wb.Worksheets("Tiên lượng")
+    Assert.Contains(Enumerable.Range(6, 20), Function(r) CStr(ws.Cells(r, 3).Value) = "Đào móng" AndAlso Equals(ws.Cells(r, 12).Value, 7.0))
   End Sub
 
 End Class
