@@ -112,14 +112,16 @@ Public Class Form1Tests
 
   <Fact>
   Public Sub GoingToACellOfTheMachinesSummaryOpensTheMachinesScreenOnItsTab()
-    Dim ed = Started().UMainContents1.UHMEditor1
+    ' The main window's editor, as the sheets reach it (a window another class made since may have been the last one).
+    Dim ed = Started().UMainContents1.UHMEditor1, old = AppMain.MyHMEditor
     Dim tab As Integer = ed.TabControl_Content.SelectedIndex
+    AppMain.MyHMEditor = ed
     Try
       Zendaria.WelroVan.GridFunctions.GotoGridCell("='Tổng hợp máy'!B6")
       Assert.Equal(3, ed.TabControl_Content.SelectedIndex)
       Assert.Equal("Tab_THM", ed.UMay1.InvTabControl1.SelectedTab.Name)
     Finally
-      ed.UMay1.InvTabControl1.SelectedIndex = 0 : ed.TabControl_Content.SelectedIndex = tab
+      ed.UMay1.InvTabControl1.SelectedIndex = 0 : ed.TabControl_Content.SelectedIndex = tab : AppMain.MyHMEditor = old
     End Try
   End Sub
 
