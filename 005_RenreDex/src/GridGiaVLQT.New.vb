@@ -265,6 +265,7 @@ Partial Public Class GridGiaVLQT
     End Sub
 
     Private Sub Pic_Main_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseDown
+        If RowCount = 0 Then Exit Sub
         If IsEditingCell Then EndEdit()
         Dim R As Range = GetRange(e.Location, False)
         If R Is Nothing OrElse R.RowIndex < StartDataRow Then Exit Sub
@@ -283,6 +284,7 @@ Partial Public Class GridGiaVLQT
     ''' the note kept for the cell under the mouse (mnu_Comment) shows beside it.
     ''' </summary>
     Private Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseMove
+        If RowCount = 0 Then Exit Sub
         If e.Button = MouseButtons.Left AndAlso MouseDownRange IsNot Nothing Then
             Dim R As Range = GetRange(e.Location, True)
             If R Is Nothing OrElse R.RowIndex < StartDataRow Then Exit Sub

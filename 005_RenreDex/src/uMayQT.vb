@@ -23,8 +23,8 @@ Public Class uMayQT
 
     Public Sub New()
         GridGiaM1 = New GridGiaMQT With {.Dock = DockStyle.Fill, .MyParent = Me}
-        GridTHM1 = New GridTHMQT With {.Dock = DockStyle.Fill}
-        GridBGCM1 = New GridBGCMQT With {.Dock = DockStyle.Fill}
+        GridTHM1 = New GridTHMQT With {.Dock = DockStyle.Fill, .MyParent = Me}
+        GridBGCM1 = New GridBGCMQT With {.Dock = DockStyle.Fill, .MyParent = Me}
         GridTinhGiaM1 = New GridTinhGiaMQT With {.Dock = DockStyle.Fill, .MyParent = Me}
         Tab_GiaM.Controls.Add(GridGiaM1)
         Tab_THM.Controls.Add(GridTHM1)
