@@ -32,6 +32,10 @@ Friend Module mTongHopVT
     Friend Function Fill(ByVal Data As DataTable, ByVal CTVT As DataTable, ByVal StartDataRow As Integer,
                          ByVal Groups()() As String, ByVal SapXepTheoTenVT As Boolean, ByVal ChiHienVTCoCL As Boolean) As Boolean
         If Data Is Nothing OrElse CTVT Is Nothing Then Return False
+        ' The sheets draw each number of every row (work quantities, supplements too): what a row leaves unset is 0.
+        For Each c As DataColumn In Data.Columns
+            If c.DataType Is GetType(Double) Then c.DefaultValue = 0.0
+        Next
         Dim RowIndex As Integer = StartDataRow, STT As Integer = 0
         Dim Tong As New Dictionary(Of String, Double)
         For Each c As String In New String() {"TTGiaGoc", "TTGiaTB", "TTCLGiaTB", "TTGiaTBxHS", "TTCLGiaTBxHS", "TTGiaHT", "TTCLGiaHT"}
