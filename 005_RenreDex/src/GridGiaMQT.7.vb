@@ -112,6 +112,7 @@ Partial Public Class GridGiaMQT
 
     Private Sub chk_HienGiaTBxHS_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chk_HienGiaTBxHS.CheckedChanged
         If StartUpOK = False Then Exit Sub
+        If Not MeLoadOK Then Exit Sub
         Try
             ' Whenever the average price column is hidden, the coefficient and product columns
             ' stay hidden too, whatever this checkbox says.

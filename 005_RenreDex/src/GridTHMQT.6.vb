@@ -165,6 +165,7 @@ Partial Public Class GridTHMQT
     End Sub
     Private Sub chk_HienGTB_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chk_HienGTB.CheckedChanged
         pn_GTB_Chks.Enabled = chk_HienGTB.Checked
+        If Not MeLoadOK Then Exit Sub
         If AppMain.StartUpOK = True Then
             TenMnuBangDangXem = ""
             GetColWidthsFromChks()
@@ -175,6 +176,7 @@ Partial Public Class GridTHMQT
     End Sub
     Private Sub chk_HienCLGTB_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chk_HienCLGTB.CheckedChanged
         pn_CLGTB_Chks.Enabled = chk_HienCLGTB.Checked
+        If Not MeLoadOK Then Exit Sub
         If AppMain.StartUpOK = True Then
             TenMnuBangDangXem = ""
             GetColWidthsFromChks()
@@ -185,6 +187,7 @@ Partial Public Class GridTHMQT
     End Sub
     Private Sub chk_HienBuGia_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chk_HienBuGia.CheckedChanged
         pn_BuGia_Chks.Enabled = chk_HienBuGia.Checked
+        If Not MeLoadOK Then Exit Sub
         If AppMain.StartUpOK = True Then
             TenMnuBangDangXem = ""
             GetColWidthsFromChks()
