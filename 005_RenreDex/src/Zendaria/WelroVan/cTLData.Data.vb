@@ -150,7 +150,7 @@ Namespace Zendaria.WelroVan
 
     ''' <summary>
     ''' Adds rCount blank rows at RowIndex (at the end when RowIndex is -1 or past the end), shifting the rows at
-    ''' and after it down; a blank row has the coefficients HSVL, HSNC, HSM at 1 and the amounts GTVL, GTVLp, GTNC, GTM at 0
+    ''' and after it down; a blank row has STT 0 (the sheet's totals filter on STT>=0), the coefficients HSVL, HSNC, HSM at 1 and the amounts GTVL, GTVLp, GTNC, GTM at 0
     ''' (the sheet draws them as numbers). Returns the new rows.
     ''' </summary>
     Friend Function RowAdd(Optional ByVal RowIndex As Integer = -1, Optional ByVal rCount As Integer = 1) As DataRow()
@@ -165,7 +165,7 @@ Namespace Zendaria.WelroVan
             For Each c As DataColumn In _Data.Columns
                 If c.DataType Is GetType(String) Then dr(c) = ""
             Next
-            dr("HSVL") = "1" : dr("HSNC") = "1" : dr("HSM") = "1"
+            dr("STT") = "0" : dr("HSVL") = "1" : dr("HSNC") = "1" : dr("HSM") = "1"
             dr("GTVL") = "0" : dr("GTVLp") = "0" : dr("GTNC") = "0" : dr("GTM") = "0"
             dr("RowIndex") = RowIndex + i
             dr("Height") = 0
