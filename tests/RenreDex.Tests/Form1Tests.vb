@@ -4,7 +4,7 @@ Imports Xunit
 
 ' The main window's menus, run through Form1's own handlers on the project the program starts with.
 Public Class Form1Tests
-  Implements IDisposable
+  Implements IDisposable, IClassFixture(Of Form1Tests.MainWindowCloses)
 
   Private Shared Main As Form1, StartedOn As String
   Private Shared WithEvents CloseBoxes As New Timer With {.Interval = 200}
@@ -45,6 +45,20 @@ Public Class Form1Tests
     CloseBoxes.Stop()
     AppMain.StartUpOK = False
   End Sub
+
+  ' After the class the main window goes (with its timers), as when the program closes, so that the classes after
+  ' this one find no window started on the data this one left.
+  Public NotInheritable Class MainWindowCloses
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+      CloseBoxes.Stop()
+      If Main Is Nothing Then Exit Sub
+      RenreDex.My.MyProject.Forms.Form1 = Nothing
+      Main = Nothing
+      AppMain.StartUpOK = False
+    End Sub
+  End Class
 
   Private Shared Function Rows() As DataTable
     Return AppMain.CurentHM.TLData.Data

@@ -169,8 +169,13 @@ Public Class ImportsTests
     Dim upd As String = BrameNix.ZentaLio.PathApp() & "Update"
     Dim hadUpdate As Boolean = IO.Directory.Exists(upd)
     Dim got As String = BrameNix.ZentaLio.PathData() & name & ".txt"
+    ' Its progress window as the program has it before its first check (each check closes it, and a closed one
+    ' fetches no data: the main window's start-up check in another class closed it).
+    Dim po As Reflection.FieldInfo = GetType(RenreDex.frmProgressOne).Assembly.GetType("RenreDex.quadeVia.mUpdate").GetField("frmPO", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+    Dim keepPO As Object = po.GetValue(Nothing)
     Try
       url.SetValue(Nothing, "http://127.0.0.1:" & port & "/") : BrameNix.ZentaLio.IsNetworkAvailable = True
+      po.SetValue(Nothing, New RenreDex.frmProgressOne)
       For i As Integer = 1 To 50
         Try
           Using c As New Net.Sockets.TcpClient("127.0.0.1", port) : End Using
@@ -182,7 +187,7 @@ Public Class ImportsTests
       Assert.Equal("Bạn đang sử dụng phiên bản dự toán ETA mới nhất", RenreDex.quadeVia.mUpdate.checkUpdate())
       Assert.Equal("v2", IO.File.ReadAllText(got))
     Finally
-      url.SetValue(Nothing, keepUrl) : BrameNix.ZentaLio.IsNetworkAvailable = keepNet
+      url.SetValue(Nothing, keepUrl) : BrameNix.ZentaLio.IsNetworkAvailable = keepNet : po.SetValue(Nothing, keepPO)
       py.Kill() : py.WaitForExit()
       IO.File.Delete(got)
       IO.Directory.Delete(root, True)

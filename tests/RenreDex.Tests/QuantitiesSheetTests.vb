@@ -37,8 +37,11 @@ Public Class QuantitiesSheetTests
     Private ReadOnly OldBooks As RenreDex.Zendaria.EtaData.cDonGiaCollection = RenreDex.DGCollection.DGCollect
     Private ReadOnly OldEditor As Object = AppMain.MyHMEditor
     Private ReadOnly OldSoCVMax As Integer = FenveVia.mThongTinPB.SoCVMax
+    Private ReadOnly HadMain As Boolean = RenreDex.My.MyProject.Forms.m_Form1 IsNot Nothing
 
     Friend Sub New()
+      ' The main window is made first, as the program's start makes it (the sheets reach it as Form1).
+      If Not HadMain Then RenreDex.My.MyProject.Forms.Form1.ToString()
       AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
       AppMain.DA.CreateDefault()
       AppMain.HMIndex = 0
@@ -81,6 +84,7 @@ Public Class QuantitiesSheetTests
       Frm.Close()
       Frm.Dispose()
       AppMain.StartUpOK = False
+      If Not HadMain Then RenreDex.My.MyProject.Forms.Form1 = Nothing
       AppMain.MyHMEditor = OldEditor
       FenveVia.mThongTinPB.SoCVMax = OldSoCVMax
       RenreDex.DGCollection.DGCollect = OldBooks
