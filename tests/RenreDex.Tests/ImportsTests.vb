@@ -174,6 +174,9 @@ Public Class ImportsTests
     Dim po As Reflection.FieldInfo = GetType(RenreDex.frmProgressOne).Assembly.GetType("RenreDex.quadeVia.mUpdate").GetField("frmPO", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
     Dim keepPO As Object = po.GetValue(Nothing)
     Try
+      ' A ping that a main window started (each of its messages starts one) ends first, so it cannot clear the flag.
+      Dim ping As Threading.Thread = CType(GetType(BrameNix.ZentaLio).GetField("thread", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), Threading.Thread)
+      If ping.IsAlive Then ping.Join()
       url.SetValue(Nothing, "http://127.0.0.1:" & port & "/") : BrameNix.ZentaLio.IsNetworkAvailable = True
       po.SetValue(Nothing, New RenreDex.frmProgressOne)
       For i As Integer = 1 To 50
