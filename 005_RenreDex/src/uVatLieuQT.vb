@@ -12,7 +12,7 @@ Public Class uVatLieuQT
     Friend WithEvents GridTHVL1 As GridTHVLQT
     Friend WithEvents es_CuocOto As New SoltaVex With {.Dock = DockStyle.Fill}
     Friend es_CuocSong As New SoltaVex With {.Dock = DockStyle.Fill}
-    Friend es_CuocTC As New SoltaVex With {.Dock = DockStyle.Fill}
+    Friend WithEvents es_CuocTC As New SoltaVex With {.Dock = DockStyle.Fill}
     ''' <summary>The item's road freight sheet by decision 588 (read by the exports only, not shown).</summary>
     Friend UcCuocOtoNew_5881 As New ucCuocOtoNew
     Public MeLoadOK As Boolean
@@ -45,18 +45,34 @@ Public Class uVatLieuQT
         If Tab_Main.TabPages.ContainsKey(tab) Then Tab_Main.SelectedTab = Tab_Main.TabPages(tab)
     End Sub
 
-    ''' <summary>The road freight tab opens the item's sheet by the method it was kept with (its Infos' SheetType).</summary>
+    ''' <summary>Each freight tab opens the item's sheet on first showing: road and manual transport by the method it
+    ''' was kept with (its Infos' SheetType), river transport in its one sheet.</summary>
     Private Sub Tab_Main_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Tab_Main.SelectedIndexChanged
-        If Tab_Main.SelectedTab Is Nothing OrElse Tab_Main.SelectedTab.Name <> "CuocOto" OrElse es_CuocOto.Sheet IsNot Nothing Then Exit Sub
-        Dim Infos As String = AppMain.CurentHM.GridData_CuocOto(False).Item("Infos", "", True)
-        If Infos <> "" Then Infos = FenveVia.Compression.CompressFuns.DeCompressString(Infos, "")
-        es_CuocOto.Sheet = CuocOto.mCuocOto.NewSheet(New MiraLio.EtaData.StringHash(Infos).Item("SheetType", "", True))
+        If Tab_Main.SelectedTab Is Nothing Then Exit Sub
+        Select Case Tab_Main.SelectedTab.Name
+            Case "CuocOto" : If es_CuocOto.Sheet Is Nothing Then es_CuocOto.Sheet = CuocOto.mCuocOto.NewSheet(SheetType(AppMain.CurentHM.GridData_CuocOto(False)))
+            Case "CuocSong" : If es_CuocSong.Sheet Is Nothing Then es_CuocSong.Sheet = New CuocSong.cCuocSong
+            Case "CuocBo" : If es_CuocTC.Sheet Is Nothing Then es_CuocTC.Sheet = CuocTC.mCuocTC.NewSheet(SheetType(AppMain.CurentHM.GridData_CuocTC(False)))
+        End Select
     End Sub
+
+    ''' <summary>The sheet type an item's kept freight sheet (GridData) names in its Infos ("" if none).</summary>
+    Private Function SheetType(ByVal GridData As MiraLio.EtaData.StringHash) As String
+        Dim Infos As String = GridData.Item("Infos", "", True)
+        If Infos <> "" Then Infos = FenveVia.Compression.CompressFuns.DeCompressString(Infos, "")
+        Return New MiraLio.EtaData.StringHash(Infos).Item("SheetType", "", True)
+    End Function
 
     ''' <summary>A method chosen on the road freight sheet's toolbar (cb_CachTinhCuocOto) opens that method's sheet.</summary>
     Private Sub es_CuocOto_ToolBar_Item_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles es_CuocOto.ToolBar_Item_SelectedIndexChanged
         Dim cb As ComboBox = TryCast(sender, ComboBox)
         If cb IsNot Nothing AndAlso cb.Name = "cb_CachTinhCuocOto" Then es_CuocOto.Sheet = CuocOto.mCuocOto.NewSheet(cb.Text)
+    End Sub
+
+    ''' <summary>A method chosen on the manual transport sheet's toolbar (cb_CachTinhCuocTC) opens that method's sheet.</summary>
+    Private Sub es_CuocTC_ToolBar_Item_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles es_CuocTC.ToolBar_Item_SelectedIndexChanged
+        Dim cb As ComboBox = TryCast(sender, ComboBox)
+        If cb IsNot Nothing AndAlso cb.Name = "cb_CachTinhCuocTC" Then es_CuocTC.Sheet = CuocTC.mCuocTC.NewSheet(cb.Text)
     End Sub
 
     ''' <summary>Called by the material price sheet when the price method changes: the sheets are shown again.</summary>

@@ -18,6 +18,22 @@ Namespace CuocTC
         End Function
 
         ''' <summary>
+        ''' The sheet of a method: by its name in DSCachTinhCuocTC, or by the sheet's type as its Infos keep it
+        ''' (SheetType); the TT 442 sheet for any other.
+        ''' </summary>
+        Friend Function NewSheet(ByVal CachTinhCuocTC As String) As MiraLio.Interfaces.iSoltaVex
+            Dim i As Integer = Array.IndexOf(DSCachTinhCuocTC, CachTinhCuocTC)
+            If i < 0 Then i = Array.IndexOf(DSSheetCuocTC, CachTinhCuocTC.Substring(CachTinhCuocTC.LastIndexOf(".") + 1))
+            Select Case i
+                Case 1 : Return New cCuocTC_1778
+                Case 2 : Return New cCuocTC_DienBien
+                Case 3 : Return New cCuocTC_DongThap
+                Case 4 : Return New cCuocTC_LaoCai
+            End Select
+            Return New cCuocTC442
+        End Function
+
+        ''' <summary>
         ''' Fills the sheet's toolbar: the method combo (showing CachTinhCuocTC), the combo of rate tables and the
         ''' add, edit and load buttons. The controls come back to the caller's variables (ByRef), so the sheet's
         ''' WithEvents handlers take them.
