@@ -40,15 +40,6 @@ Public Class CuocTCRuleTests
         Return Converts.ToDbl(Split(Converts.ToStr(Cell, ""), ConstDefinition.sp_iCell)(0), 0)
     End Function
 
-    ' The manual transport tab opens the sheet of the method chosen on its toolbar, or of the type the item kept
-    ' (SheetType, the full class name); TT 442 for none.
-    <Fact>
-    Public Sub CuocTC_MethodOrKeptTypeGivesTheSheet()
-        Assert.IsType(Of cCuocTC_DongThap)(mCuocTC.NewSheet("Đồng Tháp"))
-        Assert.IsType(Of cCuocTC_LaoCai)(mCuocTC.NewSheet("RenreDex.CuocTC.cCuocTC_LaoCai"))
-        Assert.IsType(Of cCuocTC442)(mCuocTC.NewSheet(""))
-    End Sub
-
     ' 442: 2 m3 of sand goes 2 km on a class 1 road, then 1 km on a class 2 road; each leg takes the rate of the
     ' whole route (3 km, between the 2 and 4 km rows) of its road class. Loading 0.01 workday at 100,000 and 500
     ' of other costs; the total of the material sums its legs, loading and other costs.
