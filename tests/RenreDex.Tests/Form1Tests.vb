@@ -140,6 +140,20 @@ Public Class Form1Tests
   End Sub
 
   <Fact>
+  Public Sub GoingToACellOfTheUnitPriceSummaryOpensTheUnitPriceScreenOnItsTab()
+    Dim ed = Started().UMainContents1.UHMEditor1, old = AppMain.MyHMEditor
+    Dim tab As Integer = ed.TabControl_Content.SelectedIndex
+    AppMain.MyHMEditor = ed
+    Try
+      Assert.True(Zendaria.WelroVan.GridFunctions.GotoGridCell("='ĐG tổng hợp'!B6"))
+      Assert.Equal(4, ed.TabControl_Content.SelectedIndex)
+      Assert.Equal("Tab_DGDuThau", ed.UDuThau1.InvTabControl1.SelectedTab.Name)
+    Finally
+      ed.UDuThau1.InvTabControl1.SelectedIndex = 0 : ed.TabControl_Content.SelectedIndex = tab : AppMain.MyHMEditor = old
+    End Try
+  End Sub
+
+  <Fact>
   Public Sub ExportToExcelWritesTheProjectAndItsItemIntoTheWorkbookNamed()
     Dim f = Started()
     Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "form1_" & Now.Ticks & ".xls")

@@ -574,15 +574,18 @@ Friend Module GridFunctions
     Private Function _GotoGridCell_DuThau(sheetName As String, cell As String) As Boolean
         With MyHMEditor
             .TabControl_Content.SelectedIndex = 4
-            Dim eGrid As Object = Nothing
+            Dim eGrid As Object = Nothing, tab As String = ""
             Select Case sheetName.ToLower
-                Case "Chiết tính".ToLower : eGrid = .UDuThau1.GridChietTinh1.BangChietTinh
-                Case "ĐG tổng hợp".ToLower : eGrid = .UDuThau1.GridDGTH1
+                Case "Chiết tính".ToLower : tab = "ChietTinh" : eGrid = .UDuThau1.GridChietTinh1.BangChietTinh
+                Case "ĐG tổng hợp".ToLower : tab = "DGDuThau" : eGrid = .UDuThau1.GridDGTH1
             End Select
+            .UDuThau1.InvTabControl1.SelectedTabName = tab
             Dim pp As Point = _GetCellRowCol(cell)
             If eGrid Is Nothing OrElse pp.X < 0 OrElse pp.Y < 0 Then Return False
             With eGrid
-                .RangeSelected = New Range(pp.X, pp.Y)
+                ' Of these sheets only the breakdown table cChietTinhTheoTHKPHM keeps a selection (RangeSelected);
+                ' cChietTinhDoc and the unit price summary keep none, so they are only scrolled and redrawn.
+                If ContainsMethodOrProperty(eGrid, "RangeSelected") Then .RangeSelected = New Range(pp.X, pp.Y)
                 If ContainsMethodOrProperty(eGrid, "ViewDataRowCount") Then
                     If .StartRow + .ViewDataRowCount <= pp.X Then
                         .StartRow = Math.Max(5, pp.X - .ViewDataRowCount + 2)
