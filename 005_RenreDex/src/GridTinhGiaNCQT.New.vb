@@ -328,10 +328,12 @@ Partial Public Class GridTinhGiaNCQT
         FillAndDraw()
     End Sub
 
-    ''' <summary>A user's tick puts the item's labour price on TT 01/2015 through the wage document list (its handler
-    ''' works the sheet and the allowance boxes out again). Only clicks react, as on Form1's box; an untick changes nothing.</summary>
+    ''' <summary>A user's tick puts the item's labour price on TT 01/2015; FillData shows it in the wage document list and
+    ''' works the sheet and the allowance boxes out again. Only clicks react, as on Form1's box; an untick changes nothing.</summary>
     Private Sub chk_TinhTheoTT012015_MouseClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles chk_TinhTheoTT012015.MouseClick
-        If chk_TinhTheoTT012015.Checked Then ucs_LuongNCs.Text = Zendaria.NhanCongs.mNhanCongs.VanbanGiaNCs_GetValue("TT012015")
+        If Not chk_TinhTheoTT012015.Checked OrElse AppMain.MyGD Is Nothing Then Exit Sub
+        VanBanTinhGiaNC = "TT012015" : DA.Changed = True
+        FillData() : Draw()
     End Sub
 
     ''' <summary>Flat allowances on the regional instead of the general minimum wage, or back.</summary>

@@ -91,6 +91,23 @@ Public Class PriceSheetTests
   End Sub
 
   <Fact>
+  Public Sub ClickingTheTT012015BoxPutsTheItemOnItsMonthlyWageAndLocksTheOtherAllowances()
+    Dim hm As cHangMuc = LabourItem("TT062010")
+    hm.PCDocHai = 0.2
+    Dim g As New RenreDex.GridTinhGiaNCQT
+    g.chk_PC_DocHai.Checked = True
+    g.FillAndDraw()
+    Dim before As Double = CDbl(LabourRow(g)("TongLuong"))
+    g.chk_TinhTheoTT012015.Checked = True
+    GetType(Windows.Forms.Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g.chk_TinhTheoTT012015, {New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 0, 0, 0)})
+    Assert.Equal("TT012015", hm.VanBanTinhGiaNC)
+    ' (TT01/2015 coefficient + area 0) x regional wage 2000000; the 20% toxic allowance is left out.
+    Assert.Equal(Math.Round(RenreDex.Zendaria.NhanCongs.mNhanCongs.GetHSLuong("N1307", "TT012015") * 2000000.0), CDbl(LabourRow(g)("TongLuong")))
+    Assert.NotEqual(before, CDbl(LabourRow(g)("TongLuong")))
+    Assert.False(g.chk_PC_DocHai.Enabled)
+  End Sub
+
+  <Fact>
   Public Sub TheChosenProvinceAndDistrictGiveTheRegionsEntryWageAndTheLabourPriceFollows()
     Dim hm As cHangMuc = LabourItem("TT052016")
     hm.PCKhuVuc_TT012015 = 0.5
