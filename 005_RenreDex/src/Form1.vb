@@ -208,6 +208,8 @@ Partial Public Class Form1
             End If
 
             ToolBar.mToolBar.RecentProjects_Init()
+            ' The wage and machine price documents the price sheets list and look up by key.
+            Zendaria.NhanCongs.mNhanCongs.VanbanGiaNCs_Inits() : Zendaria.Mays.mMays.VanbanGiaCMs_Inits()
 
             ' The heavy startup work runs in this timer after Load has returned, rather than
             ' inside Load.
