@@ -207,40 +207,6 @@ Namespace CuocTC
         End Sub
 
 
-        Friend Overrides Property LuongNCBocXep As Double
-            Get
-                ' With no _Infos the wage reads 0. Setting it creates _Infos.
-                If _Infos Is Nothing Then Return 0
-                Return Converts.ToDbl(_Infos.Item("LuongNCBocXep", 0, False), 0)
-            End Get
-            Set(ByVal value As Double)
-                If _Infos Is Nothing Then _Infos = New MiraLio.EtaData.StringHash("")
-                _Infos.Item("LuongNCBocXep", "", True) = value
-            End Set
-        End Property
-        Friend Overrides Property HSDieuChinhGiaCuoc As Double
-            Get
-                'Dựa vào _Infos hơn là gọi từ methods để tăng tứoc độ
-                If _Infos Is Nothing Then Return 1
-                Return Converts.ToDbl(_Infos.Item("HSDieuChinhGiaCuoc", 1, True), 1)
-            End Get
-            Set(ByVal value As Double)
-                If _Infos Is Nothing Then _Infos = New MiraLio.EtaData.StringHash("")
-                _Infos.Item("HSDieuChinhGiaCuoc", "", True) = value
-            End Set
-        End Property
-        Friend Overrides Property ThueVAT As Double
-            Get
-                'Dựa vào _Infos hơn là gọi từ methods để tăng tứoc độ
-                If _Infos Is Nothing Then Return 0
-                Return Converts.ToDbl(_Infos.Item("ThueVAT", 0, True), 0)
-            End Get
-            Set(ByVal value As Double)
-                If _Infos Is Nothing Then _Infos = New MiraLio.EtaData.StringHash("")
-                _Infos.Item("ThueVAT", "", True) = value
-            End Set
-        End Property
-
         ''' <summary>
         ''' Tính toán cước cho tất cả vật tư trong bảng tính, khi nạp bảng tính lên
         ''' </summary>
@@ -425,39 +391,6 @@ Namespace CuocTC
             End If
         End Function
 
-        Friend Overrides Function DSVLs() As Hashtable
-            If _Data Is Nothing Then
-                Return Nothing
-            End If
-
-            ' With no material rows the result is Nothing, not an empty table.
-            Dim DRS() As DataRow = _Data.Select("Nhom='VT'")
-
-            If DRS Is Nothing Then
-                Return Nothing
-            ElseIf DRS.Length = 0 Then
-                Return Nothing
-            End If
-
-            Dim DSVT As New Hashtable
-            Dim Key As String
-
-            For i As Integer = 0 To DRS.Length - 1
-
-                With DRS(i)
-                    ' Each distinct code, name and unit maps to the RowIndex of its first line.
-                    ' Later lines of the same material are skipped.
-                    Key = Converts.ToStr(.Item("MSVT"), "").Trim.ToUpper & sp_iDataRow & Converts.ToStr(.Item("TenVT"), "").Trim & sp_iDataRow & Converts.ToStr(.Item("DVTinh"), "").Trim
-                    If Not DSVT.ContainsKey(Key) Then
-                        DSVT.Add(Key, .Item("RowIndex"))
-                    End If
-                End With
-            Next
-            DRS = Nothing
-            _DSVLs = DSVT
-            Return DSVT
-        End Function
-
 #End Region 'Programing Methods
 
 #Region "RowAdd"
@@ -521,28 +454,6 @@ Namespace CuocTC
                     Return _Data.Columns.Count
                 End If
             End Get
-        End Property
-
-        Friend Overrides Property PPNoiSuy() As PPNoiSuyEnum
-            Get
-                ' A stored value ending in "can_duoi" or "can_tren" selects that method. Anything
-                ' else, or no value, gives linear interpolation.
-                If _Infos Is Nothing Then Return PPNoiSuyEnum.TuyenTinh
-                If _Infos.Count = 0 Then Return PPNoiSuyEnum.TuyenTinh
-                If Not _Infos.ContainsKey("PPNoiSuy") Then Return PPNoiSuyEnum.TuyenTinh
-                Dim TempStr As String = _Infos.Item("PPNoiSuy", "", True)
-                If TempStr.ToLower.EndsWith("can_duoi") Then Return PPNoiSuyEnum.Can_Duoi
-                If TempStr.ToLower.EndsWith("can_tren") Then Return PPNoiSuyEnum.Can_Tren
-                Return PPNoiSuyEnum.TuyenTinh
-            End Get
-            Set(ByVal value As PPNoiSuyEnum)
-                If _Infos Is Nothing Then _Infos = New MiraLio.EtaData.StringHash("")
-                If _Infos.ContainsKey("PPNoiSuy") Then
-                    _Infos.Item("PPNoiSuy", "", True) = value.ToString
-                Else
-                    _Infos.Add("PPNoiSuy", value.ToString)
-                End If
-            End Set
         End Property
 
         Friend Property BangCuoc() As cBieuCuocTC_DienBien

@@ -410,22 +410,6 @@ Partial Public Class cCuocTC_DienBien
     End Sub
 
     'Tim dong va cot tuong ung voi toa do Point. 
-    Friend Overrides Function MouseInColumnRight(ByVal p As System.Drawing.Point) As Integer
-        ' Edges are only detected in the column header band and right of the row header.
-        If p.Y > ColumnHeaderHeight Then Return -1 'Excell hidden
-        If p.X < RowHeaderWidth Then Return -1 'Excell hidden
-        Dim Left As Integer = RowHeaderWidth
-        For j As Integer = StartColumn To ColIndex_MoreInfo
-            Left += ColWidth(j)
-            ' Left is RowHeaderWidth plus the widths of StartColumn..j, i.e. the right edge of
-            ' column j. A point within 3 px of that edge counts as being on it.
-            If Math.Abs(Left - p.X) < 3 Then
-                Return j
-            End If
-        Next
-        Return -1
-    End Function
-
     Public Overrides Property ViewDataRowCount As Integer
         Get
             Return _ViewDataRowCount

@@ -44,138 +44,6 @@ Namespace CuocTC
             gr.DrawLine(Pens.Black, Me.RowHeaderWidth, T, Me.GridRec.Right, T)
         End Sub
 
-        Friend Overrides Sub DrawHeaders()
-            Dim rec As Rectangle
-
-            rec = New Rectangle(0, 0, Me.PicSize.Width, Me.ColumnHeaderHeight)
-            gr.FillRectangle(New SolidBrush(Me.HeaderBackColor), rec)
-            gr.DrawRectangle(Me.HeaderGridPen, rec)
-
-            rec = New Rectangle(0, 0, Me.RowHeaderWidth, Me.PicSize.Height)
-            gr.FillRectangle(New SolidBrush(Me.HeaderBackColor), rec)
-            gr.DrawRectangle(Me.HeaderGridPen, rec)
-
-            gr.DrawLine(Me.HeaderGridPen, 1, Me.ColumnHeaderHeight, Me.RowHeaderWidth - 1, Me.ColumnHeaderHeight)
-        End Sub
-
-        Friend Overrides Function _Draw(Optional ByRef igr As Graphics = Nothing, Optional isPrintPreview As Boolean = False) As Boolean
-            Dim i As Integer
-            Dim Y As Integer
-            Dim T As Integer
-            Dim L As Integer
-            Dim rec As Rectangle
-
-            If Not AppMain.StartUpOK Then Return False
-            Try
-                If (Pic_Main Is Nothing) Then Return False
-                PicSize = Pic_Main.Size
-
-                ' The picture must be taller than the column header, or there is nowhere to draw
-                ' rows.
-                If (PicSize.Width < 1) Or (PicSize.Height <= Me.ColumnHeaderHeight) Then Return False
-
-                bmp = New Bitmap(Pic_Main.Width, Pic_Main.Height)
-                If (igr Is Nothing) Then
-                    gr = Graphics.FromImage(bmp)
-                Else
-                    gr = igr
-                End If
-
-ChuanBi:
-                gr.Clear(Color.White)
-                Me.SheetView.RowClear()
-
-                gr.TextContrast = 10
-                GridRec = New Rectangle(GridRec.X, GridRec.Y, Zendaria.WelroVan.GridFunctions.ColumnRight(ColIndex_MoreInfo, Me.ColWidths, Me.RowHeaderWidth, Me.StartColumn) - Me.RowHeaderWidth, GridRec.Height)
-                ' L is reset on every pass so the column lines start after the header width in use
-                ' on that pass.
-                L = Me.RowHeaderWidth
-                GridRec = New Rectangle(Me.RowHeaderWidth, Y, Me.GridRec.Width, 333)
-                Me.SheetView.SetColumns(Me.ColWidths, Me.RowHeaderWidth, Me.StartColumn)
-
-                DrawHeaders()
-                Y = Me.ColumnHeaderHeight
-                ' The headers are drawn before this check, so an empty sheet still shows them.
-                If (_Data Is Nothing) Then Return False
-                Call Draw_TieuDeBang(gr, Y)
-                Call Draw_LU(gr, Y)
-                Call Draw_TieuDeCot(gr, Y)
-
-                Call DrawData(gr, Y)
-
-                Dim RowIndex As Integer = (Me.StartRow + ViewDataRowCount) - 1
-                If RowIndex + 1 < 1000 Then
-                    ' After the data is drawn, the header is sized to fit the last shown row
-                    ' number. If the width changes, the whole grid is drawn again from ChuanBi so
-                    ' columns shift with it. The second pass finds the width already set and goes
-                    ' on to ve_luoi, so the loop ends. For example, StartRow 995 with 10 rows
-                    ' shown gives 1005, which is below 10000, so the width becomes 34.
-                    If RowHeaderWidth = 27 Then GoTo ve_luoi
-                    RowHeaderWidth = 27
-                    Me.SheetView.RowHeaderWidth = RowHeaderWidth
-                ElseIf RowIndex + 1 < 10000 Then
-                    If RowHeaderWidth = 34 Then GoTo ve_luoi
-                    RowHeaderWidth = 34
-                    Me.SheetView.RowHeaderWidth = RowHeaderWidth
-                ElseIf RowIndex + 1 < 100000 Then
-                    If RowHeaderWidth = 40 Then GoTo ve_luoi
-                    RowHeaderWidth = 40
-                    Me.SheetView.RowHeaderWidth = RowHeaderWidth
-                ElseIf RowIndex + 1 < 1000000 Then
-                    If RowHeaderWidth = 47 Then GoTo ve_luoi
-                    RowHeaderWidth = 47
-                    Me.SheetView.RowHeaderWidth = RowHeaderWidth
-                ElseIf RowIndex + 1 < 10000000 Then
-                    If RowHeaderWidth = 54 Then GoTo ve_luoi
-                    RowHeaderWidth = 54
-                    Me.SheetView.RowHeaderWidth = RowHeaderWidth
-                Else
-                    GoTo ve_luoi
-                End If
-                GoTo ChuanBi
-
-ve_luoi:
-                gr.DrawLine(Me.GridPen, Me.GridRec.Left + 1, Y, Me.GridRec.Right, Y)
-
-                For i = 0 To ColWidths.Length - 1
-                    If (i >= Me.StartColumn) AndAlso (Me.ColWidths(i) > 0) Then
-                        L += Me.ColWidth(i)
-                        gr.DrawLine(Me.HeaderGridPen, L, 1, L, Me.ColumnHeaderHeight - 1)
-                        rec = New Rectangle(L - Me.ColWidth(i), 0, Me.ColWidth(i), Me.ColumnHeaderHeight)
-                        gr.DrawString(mMath.ABCHex(i), MiraLio.mFonts.HeaderFont, Brushes.Black, rec, MiraLio.mStringFormats.StrFormatMiddleCenter)
-                        LastVisibleColumn = i
-                        ' LastVisibleColumn is the last column of non-zero width from StartColumn
-                        ' on. LastViewColumn is the last one whose right edge falls inside the
-                        ' bitmap.
-                        If (L < bmp.Width) Then LastViewColumn = i
-                    End If
-                Next
-
-                Pic_Main.Image = bmp
-            Catch ex As Exception
-                BrameNix.mEEr.Report(ex, "GridGiaVL.Draw")
-                Return False
-            Finally
-                SheetView.DrawRangeSelected(Pic_Main, gr, RangeSelected, StartRow)
-                If RangeSelected IsNot Nothing Then
-                    If _IsEditing AndAlso txt_Focus IsNot Nothing Then
-                        txt_Focus.Location = RangeSelected.Location
-                        txt_Focus.Size = RangeSelected.Size
-                    End If
-                    If cb_Focus IsNot Nothing AndAlso cb_Focus.Visible Then
-                        cb_Focus.Location = RangeSelected.Location
-                        cb_Focus.Size = RangeSelected.Size
-                    End If
-                End If
-                RefreshScrollMap()
-            End Try
-        End Function
-
-        Public Overrides ReadOnly Property IsEditing As Boolean
-            Get
-                Return _IsEditing
-            End Get
-        End Property
         ''' <summary>
         ''' With no selection every cell counts as read-only, whatever the arguments. Rows 0 to 2
         ''' and row 4 are editable in every column. Row 3 is editable only in ChiPhiKhac and
@@ -336,14 +204,6 @@ ve_luoi:
             End Try
         End Function
 
-        Friend Overrides Function CancelEdit() As Boolean
-            ' The textbox is moved just left of the grid rather than hidden. The function always
-            ' returns False.
-            txt_Focus.Left = 0 - txt_Focus.Width - 3
-            _IsEditing = False
-            txt_Focus.Text = ""
-        End Function
-
         ''' <summary>
         ''' Chuyển dữ liệu nhập từ TextBox sang dữ liệu đưa vào phần tử dữ liệu
         ''' </summary>
@@ -474,22 +334,6 @@ ve_luoi:
             End Select
         End Function
 
-        Public Overrides Sub Cut()
-            Try
-                Dim UnReDoItem As MiraLio.EtaUnReDo.cEtaUnReDoItem = Nothing
-                'Lưu dữ liệu chưa đổi để khi undo:
-                UnReDoItem = New MiraLio.EtaUnReDo.cEtaUnReDoItem("", "DataTable", "", "", MiraLio.EtaDataTable.mDataTable.Clone(_Data), Nothing, Nothing)
-
-                Me.Copy()
-                Me.ClearSelection()
-
-                'Lưu lại UnReDoItem: 
-                Me._UnRedo.Store(UnReDoItem, MiraLio.EtaDataTable.mDataTable.Clone(_Data))
-            Catch ex As Exception
-                BrameNix.mEEr.Report(ex, "cCuocOto_89.Cut")
-            End Try
-        End Sub
-
         Public Overrides Sub Copy()
             Dim DR As DataRow
             Dim Value As String
@@ -618,45 +462,6 @@ ve_luoi:
                 Me._UnRedo.Store(UnReDoItem, MiraLio.EtaDataTable.mDataTable.Clone(_Data))
             Catch ex As Exception
                 BrameNix.mEEr.Report(ex, "GridCuocTC.ClearSelection")
-            End Try
-        End Sub
-
-        Friend Overrides Sub ShowHideRows(ByVal RowIndex1 As Integer, ByVal RowIndex2 As Integer, ByVal IsHide As Boolean)
-
-            Dim whereClause As String
-            Dim DrArr() As DataRow
-            Dim i As Integer
-            Dim UnReDoItem As MiraLio.EtaUnReDo.cEtaUnReDoItem = Nothing
-
-            Try
-                ' A negative start is clamped to 0, but a negative end stops the call. The bounds
-                ' may come in either order and both are inclusive.
-                If RowIndex1 < 0 Then RowIndex1 = 0
-                If RowIndex2 < 0 Then Exit Sub
-
-                whereClause = "(RowIndex>=" & RowIndex1 & ")AND(RowIndex<=" & RowIndex2 & ")"
-                If RowIndex1 > RowIndex2 Then whereClause = "(RowIndex>=" & RowIndex2 & ")AND(RowIndex<=" & RowIndex1 & ")"
-
-                If _Data Is Nothing Then Exit Sub
-                DrArr = _Data.Select(whereClause)
-                If DrArr Is Nothing Then Exit Sub
-                ' If no rows match, nothing changes and no undo entry is stored.
-                If DrArr.Length = 0 Then Exit Sub
-
-                'Lưu dữ liệu chưa đổi để khi undo:
-                UnReDoItem = New MiraLio.EtaUnReDo.cEtaUnReDoItem("", "DataTable", "", "", MiraLio.EtaDataTable.mDataTable.Clone(_Data), Nothing, Nothing)
-
-                For i = 0 To DrArr.Length - 1
-                    ' Height -1 is written for hide and 0 for show.
-                    DrArr(i).Item("Height") = IIf(IsHide, -1, 0)
-                Next
-
-                DrArr = Nothing
-                _Data.AcceptChanges()
-                'Lưu lại UnReDoItem: 
-                Me._UnRedo.Store(UnReDoItem, MiraLio.EtaDataTable.mDataTable.Clone(_Data))
-            Catch ex As Exception
-                BrameNix.mEEr.Report(ex, "GridCuocTC.ShowHideRows")
             End Try
         End Sub
 
