@@ -12,38 +12,6 @@ Namespace CuocTC
         Inherits cCuocTCSheet
         Implements MiraLio.Interfaces.iSoltaVex
 
-        Friend Overrides Sub DrawData(ByRef gr As Graphics, ByRef T As Integer)
-            Dim i As Integer
-            Dim RowCount As Integer
-            Dim DrArr() As DataRow
-            Dim RowHeaderRect As Rectangle
-            Dim DR As DataRow
-
-            If (Me.RowCount <= 0) Then Exit Sub
-            ' Rows of groups TH, LU and CH are left out here. The remaining rows are drawn in
-            ' RowIndex order starting from StartRow.
-            DrArr = _Data.Select("(RowIndex>=" & StartRow & ")AND(Nhom<>'TH')AND(Nhom<>'LU')AND(Nhom<>'CH')", "RowIndex")
-            If (DrArr Is Nothing) Then Exit Sub
-            RowCount = DrArr.Length
-            If (RowCount = 0) Then Exit Sub
-            RowHeaderRect = New Rectangle(0, 0, Me.RowHeaderWidth, 0)
-            For i = 0 To RowCount - 1
-                ' T is passed by reference and moves down by each row's height.
-                Call Me.DrawDataRow(gr, DrArr(i), T)   'Vẽ Data trong Me.GridRec. Cập nhật vào T
-                ' The row that crosses the bottom edge is still counted in ViewDataRowCount, so
-                ' the count includes a partly shown last row.
-                If (T >= Me.Pic_Main.Height) Then
-                    Me.ViewDataRowCount = i + 1
-                    Exit For
-                Else
-                    Me.ViewDataRowCount = i + 1
-                End If
-            Next
-
-            ' This closes the grid at the final T, just under the last row drawn.
-            gr.DrawLine(Pens.Black, Me.RowHeaderWidth, T, Me.GridRec.Right, T)
-        End Sub
-
         ''' <summary>
         ''' With no selection every cell counts as read-only, whatever the arguments. Rows 0 to 2
         ''' and row 4 are editable in every column. Row 3 is editable only in ChiPhiKhac and
