@@ -110,15 +110,15 @@ Public Class Form1Tests
   <Fact>
   Public Sub DeleteEmptyRowsKeepsOnlyTheRowWithANameOrQuantityAndUndoesInOneStep()
     Dim f = Started()
-    Dim n As Integer = Rows().Rows.Count
-    ' Rows as the sheet keeps them: each with its RowIndex (the position the sheet reads them by).
+    Dim n As Integer = Rows().Rows.Count, first As Integer = CInt(Rows().Compute("Min(RowIndex)", ""))
+    ' Rows as the sheet adds them, each under its RowIndex (the position the sheet reads them by).
     For Each tc As String In {"", "", "Đào đất"}
-      Dim dr = Rows().NewRow : dr("RowIndex") = Rows().Rows.Count : dr("TenCV") = tc : dr("KL") = If(tc = "", "", "12")
-      Rows().Rows.Add(dr)
+      Dim dr = AppMain.CurentHM.TLData.RowAdd()(0) : dr("TenCV") = tc : dr("KL") = If(tc = "", "", "12")
     Next
     f.mnu_XoaCacDongTLTrong.PerformClick()
     Assert.Equal(1, Rows().Rows.Count)
-    Assert.Equal(1, Rows().Select("TenCV='Đào đất'").Length)
+    ' The kept row moves up to the sheet's first row, where Copy and the drawing read it.
+    Assert.Equal("Đào đất", AppMain.CurentHM.TLData(first)("TenCV"))
     ToolBar.mToolBar.ResetUndoRedoEnable()
     f.mnu_Undo.PerformClick()
     Assert.Equal(n + 3, Rows().Rows.Count)
