@@ -54,7 +54,8 @@ Public Class uToolBar
     Private Sub Button_Click(ByVal sender As Object, ByVal e As EventArgs)
         Dim f As Form = FindForm()
         If f Is Nothing Then Exit Sub
-        Dim found() As ToolStripItem = f.MainMenuStrip.Items.Find(CStr(CType(sender, ToolStripItem).Tag), True)
+        ' The items of each menu of the bar (Mono's Find(key, True) looks only below the items that bear the key).
+        Dim found() As ToolStripItem = f.MainMenuStrip.Items.OfType(Of ToolStripMenuItem).SelectMany(Function(m) m.DropDownItems.Find(CStr(CType(sender, ToolStripItem).Tag), True)).ToArray
         If found.Length > 0 Then found(0).PerformClick()
     End Sub
 

@@ -91,6 +91,15 @@ Public Class Form1Tests
   End Sub
 
   <Fact>
+  Public Sub TheToolBarsSaveButtonRunsFileSave()
+    Dim f = Started()
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "form1_" & Now.Ticks & ".eta")
+    AppMain.DA.FullName = file
+    f.UToolBar1.TS_Standard.Items.Cast(Of ToolStripItem).First(Function(b) CStr(b.Tag) = "mnu_Save").PerformClick()
+    Assert.True(IO.File.Exists(file))
+  End Sub
+
+  <Fact>
   Public Sub InsertAndDeleteRowThenUndoAndRedoGoThroughTheQuantitiesSheet()
     Dim f = Started()
     Dim n As Integer = Rows().Rows.Count
