@@ -406,7 +406,9 @@ Public Class cPrintBase
             Return MinWidth
         End If
         Try
-            Return MinWidth
+            ' Through a local: Mono's JIT (6.8) aborts the process on a try that returns just what the guard above returns.
+            Dim Width As Integer = MinWidth
+            Return Width
         Catch ex As Exception
             mEEr.Report(ex, "cPrintBase.ColumnAutoWith", "", Nothing)
             Return MinWidth

@@ -100,6 +100,26 @@ Public Class Form1Tests
   End Sub
 
   <Fact>
+  Public Sub PrintShowsThePreviewOfTheItemsQuantities()
+    Dim f = Started()
+    Dim shown As Boolean = False
+    Dim answer As New Timer With {.Interval = 100}
+    AddHandler answer.Tick,
+      Sub()
+        For Each b As Form In Application.OpenForms.Cast(Of Form).Where(Function(p) p.GetType.Name = "frmPrintPreview" AndAlso p.Modal).ToList()
+          shown = True : b.Close()
+        Next
+      End Sub
+    answer.Start()
+    Try
+      f.mnu_Print.PerformClick()
+    Finally
+      answer.Dispose()
+    End Try
+    Assert.True(shown)
+  End Sub
+
+  <Fact>
   Public Sub InsertAndDeleteRowThenUndoAndRedoGoThroughTheQuantitiesSheet()
     Dim f = Started()
     Dim n As Integer = Rows().Rows.Count
