@@ -36,6 +36,8 @@ Friend Module mForm1
     ''' <summary>Reads the settings file and the values the main window needs before it shows.</summary>
     Friend Sub SetBasicSettings()
         MySettings.Load(ZentaLio.PathData() & "EtaSettings.ess")
+        ' The default values (Settings.ini) that Settings_ini_Save writes.
+        If File.Exists(ZentaLio.PathData() & "Settings.ini") Then AppMain.Settings_ini = New MiraLio.EtaData.StringHash(File.ReadAllText(ZentaLio.PathData() & "Settings.ini"))
         AutoSaveTime = BrameNix.Converts.ToInt(MySettings.Item("AutoSaveTime", "0"), 0)
         FormulaBar_Visible = BrameNix.Converts.ToBool(MySettings.Item("FormulaBar_Visible", "True"), True)
         If MySettings.Item("DefaultFontName", "") <> "" Then AppMain.DefaultFontName = MySettings.Item("DefaultFontName", "")

@@ -59,4 +59,20 @@ Public Class DuAnTests
     Assert.Equal(0, tl(0)("Height"))
   End Sub
 
+  <Fact>
+  Public Sub ADefaultValueSavedIsReadBackAtTheNextStart()
+    Dim kept As MiraLio.EtaData.StringHash = RenreDex.AppMain.Settings_ini
+    Try
+      ' A phase's choice is also the default value (Settings.ini) for phases that keep none.
+      Dim gd As New RenreDex.Zendaria.ZendariaData.cGiaiDoan()
+      gd.TuDongNoiSuyNguyenGiaGoc = False
+      RenreDex.AppMain.Settings_ini = New MiraLio.EtaData.StringHash("")
+      RenreDex.mForm1.SetBasicSettings()
+      Assert.False(New RenreDex.Zendaria.ZendariaData.cGiaiDoan().TuDongNoiSuyNguyenGiaGoc)
+    Finally
+      IO.File.Delete(BrameNix.ZentaLio.PathData() & "Settings.ini")
+      RenreDex.AppMain.Settings_ini = kept
+    End Try
+  End Sub
+
 End Class
