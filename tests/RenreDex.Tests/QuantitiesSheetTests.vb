@@ -141,4 +141,18 @@ Public Class QuantitiesSheetTests
     End Using
   End Sub
 
+  <Fact>
+  Public Sub TheSheetDrawnToItsEndShowsTheTotalsOfItsWorks()
+    Using s As New SheetOnScreen
+      s.Type(5, 2, "AB.11111")
+      s.Type(5, 12, "2")
+      s.Type(6, 2, "AB.11111")
+      s.Type(6, 12, "3")
+      s.Sheet.SUM_RowCount = 0
+      s.Sheet.Draw()
+      Assert.Equal(1, s.Sheet.SUM_RowCount)
+      Assert.Equal(100000.0, AppMain.MyGD.TLData.Data.Compute("Sum(GTNC)", ""))
+    End Using
+  End Sub
+
 End Class

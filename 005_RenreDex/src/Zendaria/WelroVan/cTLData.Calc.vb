@@ -57,7 +57,7 @@ Partial Public Class cTLData
         For Each r As DataRow In WorkRows(RowIndex)
             Dim kl As Double = CellValue(r(12))
             For Each c As Integer In cols
-                r(c + 4) = CStr(RoundTo(kl * CellValue(r(c)), True))
+                r(c + 4) = RoundTo(kl * CellValue(r(c)), True)
             Next
         Next
     End Sub

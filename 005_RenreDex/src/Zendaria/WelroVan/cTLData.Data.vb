@@ -3,12 +3,14 @@ Imports BrameNix.ConstDefinition
 Namespace Zendaria.WelroVan
 ''' <summary>
 ''' The table behind the quantities data: one DataRow per sheet row, found by its RowIndex, with the columns of
-''' the quantities sheet (as GridTL's DataClear lays them out) and RowID. Stored by DataClass as the rows in
+''' the quantities sheet (as GridTL's DataClear lays them out, the amounts GTVL..GTM and coefficients HSVL..HSM as Double) and RowID. Stored by DataClass as the rows in
 ''' RowIndex order joined by sp_oDataRow, each row's cells joined by sp_iDataRow; New(Str) reads that back.
 ''' </summary>
 <Serializable()> Partial Public Class cTLData
 
     Private Shared ReadOnly IntColumns() As String = {"RowIndex", "Height", "RowID"}
+    ' The amounts and coefficients are numbers (ClearCell resets them to 0, HSVL/HSNC/HSM to 1; the sheet sums GT*).
+    Private Shared ReadOnly DoubleColumns() As String = {"GTVL", "GTVLp", "GTNC", "GTM", "HSVL", "HSNC", "HSM"}
     Private Shared ReadOnly ColumnNames() As String = {"State", "STT", "MSCV", "TenCV", "DVTinh", "TenCK", "SoCK", "Dai", "Rong", "Cao",
         "HSPhu", "KLPhu", "KL", "DGVL", "DGVLp", "DGNC", "DGM", "GTVL", "GTVLp", "GTNC", "GTM", "HSVL", "HSNC", "HSM",
         "RowIndex", "Height", "TenTinh", "TenDG", "DG_Goc", "DG_TB", "DG_HT", "VTs", "TienDo", "DGChietTinh", "Infos",
@@ -34,6 +36,8 @@ Namespace Zendaria.WelroVan
             For i As Integer = 0 To Math.Min(cells.Length, ColumnNames.Length) - 1
                 If Array.IndexOf(IntColumns, ColumnNames(i)) >= 0 Then
                     dr(i) = BrameNix.Converts.ToInt(cells(i), 0)
+                ElseIf Array.IndexOf(DoubleColumns, ColumnNames(i)) >= 0 Then
+                    dr(i) = BrameNix.Converts.ToDbl(cells(i), If(ColumnNames(i).StartsWith("HS"), 1, 0))
                 Else
                     dr(i) = cells(i)
                 End If
@@ -48,6 +52,8 @@ Namespace Zendaria.WelroVan
         For Each c As String In ColumnNames
             If Array.IndexOf(IntColumns, c) >= 0 Then
                 _Data.Columns.Add(c, GetType(Int32))
+            ElseIf Array.IndexOf(DoubleColumns, c) >= 0 Then
+                _Data.Columns.Add(c, GetType(Double))
             Else
                 _Data.Columns.Add(c, GetType(String))
             End If
@@ -165,8 +171,8 @@ Namespace Zendaria.WelroVan
             For Each c As DataColumn In _Data.Columns
                 If c.DataType Is GetType(String) Then dr(c) = ""
             Next
-            dr("STT") = "0" : dr("HSVL") = "1" : dr("HSNC") = "1" : dr("HSM") = "1"
-            dr("GTVL") = "0" : dr("GTVLp") = "0" : dr("GTNC") = "0" : dr("GTM") = "0"
+            dr("STT") = "0" : dr("HSVL") = 1 : dr("HSNC") = 1 : dr("HSM") = 1
+            dr("GTVL") = 0 : dr("GTVLp") = 0 : dr("GTNC") = 0 : dr("GTM") = 0
             dr("RowIndex") = RowIndex + i
             dr("Height") = 0
             dr("RowID") = RowIndex + i
@@ -252,8 +258,8 @@ Namespace Zendaria.WelroVan
         For Each c As DataColumn In _Data.Columns
             If c.DataType Is GetType(String) Then dr(c) = ""
         Next
-        dr("HSVL") = "1" : dr("HSNC") = "1" : dr("HSM") = "1"
-        dr("GTVL") = "0" : dr("GTVLp") = "0" : dr("GTNC") = "0" : dr("GTM") = "0"
+        dr("HSVL") = 1 : dr("HSNC") = 1 : dr("HSM") = 1
+        dr("GTVL") = 0 : dr("GTVLp") = 0 : dr("GTNC") = 0 : dr("GTM") = 0
         dr("Height") = 0
     End Sub
 
