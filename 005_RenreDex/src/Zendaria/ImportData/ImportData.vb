@@ -127,7 +127,7 @@ Namespace Zendaria.ImportData
         ''' <summary>
         ''' A DCR reader's rows (packed with the readers' key) into quantity rows: fields 0-2 are the code, name and
         ''' unit, 3-7 the dimensions (SoCK, Dai, Rong, Cao, HSPhu), 8-12 the quantity and the unit prices (KL, DGVL,
-        ''' DGVLp, DGNC, DGM), 13-15 the factors (HSVL, HSNC, HSM). Rows of ten fields or fewer are skipped.
+        ''' DGVLp, DGNC, DGM), 13-15 the factors (HSVL, HSNC, HSM; numbers, 1 where not one). Rows of ten fields or fewer are skipped.
         ''' </summary>
         Private Function AddRows(ByVal s() As Byte, ByVal Data As DataTable) As Integer
             s = FenveVia.Compression.CompressFuns.DecompressByte(s, FenveVia.Paende.PAEnde.GS(""))
@@ -139,7 +139,7 @@ Namespace Zendaria.ImportData
                 If f.Length <= 10 Then Continue For
                 Dim dr As DataRow = Data.NewRow
                 For i As Integer = 0 To Math.Min(f.Length, Cols.Length) - 1
-                    dr(Cols(i)) = f(i)
+                    dr(Cols(i)) = If(i >= 13, CObj(BrameNix.Converts.ToDbl(f(i), 1)), f(i))
                 Next
                 dr("RowIndex") = Data.Rows.Count
                 Data.Rows.Add(dr)

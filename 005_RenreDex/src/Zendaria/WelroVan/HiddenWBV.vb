@@ -6,7 +6,7 @@ Imports BrameNix.ConstDefinition
 ''' the table's sheet columns (A = column 0 .. X = column 23) at sheet row RowIndex + 1, a cell's formula where it has
 ''' one, else its value, with the amounts of the work rows (R-U = KL x unit price, columns M x N..Q) as formulas;
 ''' TienLuong_From_WS reads the worked-out values of those formula cells back into the same cells ("value" &amp;
-''' sp_iCell &amp; "formula", the amounts as plain numbers). Formulas are written as the sheet keeps them (";" between
+''' sp_iCell &amp; "formula", the amounts as numbers, 0 for an error). Formulas are written as the sheet keeps them (";" between
 ''' arguments, the culture of AppMain.OpenExcelCultureInfo).
 ''' </summary>
 Friend Module HiddenWBV
@@ -82,7 +82,7 @@ Friend Module HiddenWBV
             Dim v As String = If(o Is Nothing, "0", If(TypeOf o Is Double, CStr(CDbl(o)), o.ToString))
             Dim s As String = Converts.ToStr(r(p.Y), "")
             If p.Y >= 17 AndAlso p.Y <= 20 AndAlso IsWorkRow(r) Then
-                r(p.Y) = v
+                r(p.Y) = Converts.ToDbl(v, 0)
             ElseIf Split(s, sp_iCell).Length >= 8 Then
                 ' The full cell layout (font, colours) keeps everything but its value.
                 Dim rg As New MiraLio.WelroVan.Range(p.X, p.Y, s)
