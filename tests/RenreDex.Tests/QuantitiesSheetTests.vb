@@ -141,6 +141,7 @@ Public Class QuantitiesSheetTests
     End Using
   End Sub
 
+  ' Drawn to the end of its data, the sheet sums its works' amounts (GTVL..GTM) and draws the totals row.
   <Fact>
   Public Sub TheSheetDrawnToItsEndShowsTheTotalsOfItsWorks()
     Using s As New SheetOnScreen
