@@ -61,6 +61,11 @@ Public Class uMayQT
         End If
     End Sub
 
+    ''' <summary>The screen, once shown, fills the sheet of its tab on screen as a change of tab does.</summary>
+    Private Sub uMayQT_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.VisibleChanged
+        If Visible Then InvTabControl1_SelectedIndexChanged(sender, e)
+    End Sub
+
     Private Sub InvTabControl1_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles InvTabControl1.SelectedIndexChanged
         If InvTabControl1.SelectedTab IsNot Nothing Then FillData(InvTabControl1.SelectedTab.Name)
     End Sub

@@ -48,6 +48,11 @@ Public Class uNhanCongQT
         End Select
     End Sub
 
+    ''' <summary>The screen, once shown, fills the sheet of its tab on screen as a change of tab does.</summary>
+    Private Sub uNhanCongQT_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.VisibleChanged
+        If Visible Then Tab_Main_SelectedIndexChanged(sender, e)
+    End Sub
+
     Private Sub Tab_Main_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Tab_Main.SelectedIndexChanged
         If Tab_Main.SelectedTab IsNot Nothing Then FillData(Tab_Main.SelectedTab.Name)
     End Sub

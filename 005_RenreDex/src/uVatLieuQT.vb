@@ -50,10 +50,17 @@ Public Class uVatLieuQT
     Private Sub Tab_Main_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Tab_Main.SelectedIndexChanged
         If Tab_Main.SelectedTab Is Nothing Then Exit Sub
         Select Case Tab_Main.SelectedTab.Name
+            Case "GiaVL" : GridGiaVL1.FillData() : GridGiaVL1.Draw()
+            Case "THVL" : GridTHVL1.FillData(GridTHVL1.TachVLChinhPhu) : GridTHVL1.Draw()
             Case "CuocOto" : If es_CuocOto.Sheet Is Nothing Then es_CuocOto.Sheet = CuocOto.mCuocOto.NewSheet(SheetType(AppMain.CurentHM.GridData_CuocOto(False)))
             Case "CuocSong" : If es_CuocSong.Sheet Is Nothing Then es_CuocSong.Sheet = New CuocSong.cCuocSong
             Case "CuocBo" : If es_CuocTC.Sheet Is Nothing Then es_CuocTC.Sheet = CuocTC.mCuocTC.NewSheet(SheetType(AppMain.CurentHM.GridData_CuocTC(False)))
         End Select
+    End Sub
+
+    ''' <summary>The screen, once shown, fills the sheet of its tab on screen as a change of tab does.</summary>
+    Private Sub uVatLieuQT_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.VisibleChanged
+        If Visible Then Tab_Main_SelectedIndexChanged(sender, e)
     End Sub
 
     ''' <summary>The sheet type an item's kept freight sheet (GridData) names in its Infos ("" if none).</summary>

@@ -156,4 +156,33 @@ Public Class PriceSheetTests
     Assert.StartsWith("354000;", CStr(AppMain.MyGD.May_GiaTrucTieps("M101" & BrameNix.ConstDefinition.sp_iDataRow & "Máy trộn" & BrameNix.ConstDefinition.sp_iDataRow & "ca")))
   End Sub
 
+  ' The item's materials and labour screens, once shown (as the item editor's tab shows them), fill the price sheet
+  ' of their tab on screen from the item's work: the sand and the worker are there to be priced.
+  <Fact>
+  Public Sub AnItemsMaterialsOrLabourScreenShownFillsItsPriceSheet()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim r As DataRow = AppMain.CurentHM.TLData(0)
+    r("MSCV") = "AF.11111" : r("KL") = "10"
+    r("VTs") = New ElriNia.cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿" &
+      New ElriNia.cHP("", "N1307", "", "Nhân công 3,5/7", "công", 2, 200, 200, 200, "NC", "", "", "").ToStrX & "§¿"
+    AppMain.CurentHM.CTVT = Nothing
+    Dim ed As New RenreDex.uHMEditor With {.Dock = Windows.Forms.DockStyle.Fill}
+    Dim Frm As New Windows.Forms.Form
+    Try
+      ' The sheets fill once the program has started (their MeLoadOK).
+      AppMain.StartUpOK = True
+      Frm.Controls.Add(ed)
+      Frm.Show()
+      ed.TabControl_Content.SelectedIndex = 1
+      Assert.Equal(1, ed.UVatLieu1.GridGiaVL1.Data.Select("MSVT='A01'").Length)
+      ed.TabControl_Content.SelectedIndex = 2
+      Assert.Equal(1, ed.UNhanCong1.GridGiaNC1.Data.Select("MSVT='N1307'").Length)
+    Finally
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+    End Try
+  End Sub
+
 End Class
