@@ -47,8 +47,8 @@ Partial Public Class GridBGCMQT
         ColIndex_GiaHT = 10 : ColIndex_CLGia = 11 : ColIndex_BuGia = 12 : ColIndex_LoaiHP = 13
         ColIndex_RowIndex = 14 : ColIndex_Height = 15 : ColIndex_LastTime = 16 : ColIndex_MoreInfo = 17
         ColWidths = New Integer() {0, 35, 70, 260, 50, 70, 60, 80, 90, 0, 90, 90, 100, 0, 0, 0, 0, 0}
-        RowHeights = New Integer() {30, 20, 20, 24}
-        StartDataRow = 4
+        RowHeights = New Integer() {30, 20, 20, 0, 24}
+        StartDataRow = 5
         StartRow = StartDataRow
         RowHeaderWidth = 27
         ColumnHeaderHeight = 20
@@ -174,7 +174,7 @@ Partial Public Class GridBGCMQT
     End Sub
 
 #Region "Headers"
-    ''' <summary>The title, project and item rows over the whole width, and one title cell a column (row 3).</summary>
+    ''' <summary>The title, project and item rows over the whole width, and one title cell a column (row 4, as GetRange reads it; the group titles of row 3 take no height).</summary>
     Private Sub InitHeaderRanges()
         If MyGD Is Nothing Then Exit Sub
         If txt_ColHeaders Is Nothing Then TaoMangTieuDeCot()
@@ -190,13 +190,13 @@ Partial Public Class GridBGCMQT
         Dim x As Integer = RowHeaderWidth
         For i As Integer = 0 To ColIndex_MoreInfo
             Dim cw As Integer = If(i >= StartColumn, Me(i), 0)
-            rTieuDeCot(i) = New Range(3, i, 1, 1, x, dy, cw, RowHeights(3), txt_ColHeaders(i), "", TieuDeCotFont, StrFormatMiddleCenter)
+            rTieuDeCot(i) = New Range(4, i, 1, 1, x, dy, cw, RowHeights(4), txt_ColHeaders(i), "", TieuDeCotFont, StrFormatMiddleCenter)
             x += cw
         Next
         InitHeaderRangesOK = True
     End Sub
 
-    ''' <summary>Paints the header band and the four header rows.</summary>
+    ''' <summary>Paints the header band and the header rows.</summary>
     Private Sub DrawHeaders()
         If Not InitHeaderRangesOK Then Exit Sub
         Dim back As New SolidBrush(AppMain.ColumnTitleBackColor)

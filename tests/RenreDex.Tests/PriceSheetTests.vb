@@ -185,4 +185,37 @@ Public Class PriceSheetTests
     End Try
   End Sub
 
+  ' The machine price supplement sheet (shown when the item's machines are priced by supplement) draws its five
+  ' heading rows and its data below them without an error (mEEr.Report shows one where ShowMSG.txt is).
+  <Fact>
+  Public Sub TheMachinePriceSupplementSheetDrawsWithoutAnError()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim Flag As String = BrameNix.ZentaLio.PathRoot() & "ShowMSG.txt"
+    Dim Shown As String = ""
+    Dim Boxes As New Windows.Forms.Timer With {.Interval = 100}
+    AddHandler Boxes.Tick, Sub()
+                             For Each b As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
+                               If b.Modal Then Shown &= Convert.ToString(b.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(b)) : b.Close()
+                             Next
+                           End Sub
+    Dim Frm As New Windows.Forms.Form
+    Try
+      AppMain.StartUpOK = True
+      Dim g As New RenreDex.GridBGCMQT With {.Dock = Windows.Forms.DockStyle.Fill}
+      Frm.Controls.Add(g)
+      Frm.Show()
+      IO.File.WriteAllText(Flag, "")
+      Boxes.Start()
+      g.Draw()
+      Assert.Equal("", Shown)
+    Finally
+      Boxes.Dispose()
+      IO.File.Delete(Flag)
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+    End Try
+  End Sub
+
 End Class
