@@ -243,6 +243,14 @@ Partial Public Class GridTHKPHM
         mnu_RowDelete.Enabled = HasRow : mnu_RowHide.Enabled = HasRow : mnu_RowUnHide.Enabled = HasRow
         mnu_CoInChuKy.Checked = CoInChuKy
         DSMau2ContextMenu(mnu_MauChon)
+        ' The project's items under "take the cost coefficients from item ...", each with its index in Tag as
+        ' mnu_LayHSCPTuHMKhac_DropDownItemClicked reads it (the designer leaves one placeholder there).
+        mnu_LayHSCPTuHMKhac.DropDownItems.Clear()
+        For I As Integer = 0 To AppMain.MyCT.HangMucs.Count - 1
+            Dim Item As ToolStripItem = mnu_LayHSCPTuHMKhac.DropDownItems.Add(AppMain.MyCT.HangMucs(I).TenHM)
+            Item.Tag = I
+            Item.Enabled = I <> AppMain.HMIndex
+        Next
     End Sub
 
     Private Sub Pic_Main_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Pic_Main.Resize

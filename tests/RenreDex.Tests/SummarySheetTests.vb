@@ -161,4 +161,26 @@ Public Class SummarySheetTests
             RenreDex.My.MyProject.Forms.Form1 = Nothing
         End Try
     End Sub
+
+    ' The item cost summary's menu "take the cost coefficients from item ..." lists the project's items; choosing
+    ' another item gives this item, whose template has none, that item's coefficients.
+    <Fact>
+    Public Sub THKPHM_CoefficientsAreTakenFromTheItemChosenInTheMenu()
+        Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
+        Try
+            RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+            RenreDex.AppMain.MyCT.HangMucs.Add(New RenreDex.Zendaria.EtaData.cHangMuc("") With {.TenHM = "Móng", .TLData = New RenreDex.Zendaria.WelroVan.cTLData(10)})
+            RenreDex.AppMain.MyCT.HangMucs(1).MauTHKPHM = New cMauTHKPHM With {.HeSo = New Hashtable From {{"hsCPC", "7%Æ7%ÆChi phí chung"}}}
+            RenreDex.AppMain.HMIndex = 0
+            RenreDex.AppMain.CurentHM.MauTHKPHM = New cMauTHKPHM With {.HeSo = New Hashtable}
+            Dim g As New GridTHKPHM
+            GetType(System.Windows.Forms.ToolStripDropDown).GetMethod("OnOpening", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g.CMS_Grid, {New System.ComponentModel.CancelEventArgs()})
+            Dim Mong = g.mnu_LayHSCPTuHMKhac.DropDownItems.Cast(Of System.Windows.Forms.ToolStripItem).Single(Function(i) i.Text = "Móng")
+            Mong.PerformClick()
+            Dim m As cMauTHKPHM = RenreDex.AppMain.CurentHM.MauTHKPHM
+            Assert.Equal(0.07, m("hsCPC"), 6)
+        Finally
+            RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
+        End Try
+    End Sub
 End Class
