@@ -2,8 +2,9 @@
 ' of the item's summary sheets of materials (GridTHVLQT), machines (GridTHMQT) and labour (GridTHNC) from the item's
 ' CTVT (one row for each norm item of each work: LoaiHP, MSVT, name, unit, KL, prices): one row per item kind (MSVT,
 ' name, unit) with its quantity (KLVT = sum of KL), its prices (GiaGoc base, GiaTB announced, HSGiaTB, GiaHT site),
-' each amount = quantity x price and each difference = price - base price, then a total row (MSVT "SUMVT"). A kind's
-' row has TLRowIndex -1, as the sheets and the summary tab (uTongHopVT) find kinds.
+' each amount = quantity x price and each difference = price - base price, then a total row (MSVT "SUMVT", named
+' TenTong). A kind's row and the total row have TLRowIndex -1, as the sheets and the summary tab (uTongHopVT) read
+' them: the sheets show those rows and number the kinds up to SUMVT, the tab finds the total by its name.
 ' Works priced directly (VTGroup "TT") are left out, as the price sheets leave them out.
 Imports System.Globalization
 
@@ -30,11 +31,13 @@ Friend Module mTongHopVT
     ''' precedes its rows; Nothing for no headings. ChiHienVTCoCL hides (Height -1) rows without a site price difference.
     ''' </summary>
     Friend Function Fill(ByVal Data As DataTable, ByVal CTVT As DataTable, ByVal StartDataRow As Integer,
-                         ByVal Groups()() As String, ByVal SapXepTheoTenVT As Boolean, ByVal ChiHienVTCoCL As Boolean) As Boolean
+                         ByVal Groups()() As String, ByVal SapXepTheoTenVT As Boolean, ByVal ChiHienVTCoCL As Boolean, ByVal TenTong As String) As Boolean
         If Data Is Nothing OrElse CTVT Is Nothing Then Return False
-        ' The sheets draw each number of every row (work quantities, supplements too): what a row leaves unset is 0.
+        ' The sheets draw each cell of every row (work quantities, supplements, the total row's too): what a row leaves
+        ' unset is 0, or empty text.
         For Each c As DataColumn In Data.Columns
             If c.DataType Is GetType(Double) Then c.DefaultValue = 0.0
+            If c.DataType Is GetType(String) Then c.DefaultValue = ""
         Next
         Dim RowIndex As Integer = StartDataRow, STT As Integer = 0
         Dim Tong As New Dictionary(Of String, Double)
@@ -86,11 +89,11 @@ Friend Module mTongHopVT
             Next
         Next
         Dim s As DataRow = Data.NewRow
-        SetCell(s, "MSVT", "SUMVT") : SetCell(s, "TenVT", "Tổng cộng") : SetCell(s, "State", "")
+        SetCell(s, "MSVT", "SUMVT") : SetCell(s, "TenVT", TenTong) : SetCell(s, "State", "") : SetCell(s, "STT", 0) : SetCell(s, "KLVT", 0.0)
         For Each c As String In Tong.Keys
             SetCell(s, c, Tong(c))
         Next
-        SetCell(s, "RowIndex", RowIndex) : SetCell(s, "Height", 0) : SetCell(s, "TLRowIndex", 0)
+        SetCell(s, "RowIndex", RowIndex) : SetCell(s, "Height", 0) : SetCell(s, "TLRowIndex", -1)
         Data.Rows.Add(s)
         Data.AcceptChanges()
         Return True
@@ -107,7 +110,7 @@ Friend Module mTongHopVT
 
     ''' <summary>The machines' summary (LoaiHP M).</summary>
     Friend Function FillTHM(ByVal Data As DataTable, ByVal h As Hashtable, ByVal CTVT As DataTable) As Boolean
-        Return Fill(Data, CTVT, StartRowOf(h, 5), New String()() {New String() {"LoaiHP='M'", ""}}, False, Opt(h, "ChiHienVTCoCL"))
+        Return Fill(Data, CTVT, StartRowOf(h, 5), New String()() {New String() {"LoaiHP='M'", ""}}, False, Opt(h, "ChiHienVTCoCL"), "TỔNG MÁY THI CÔNG")
     End Function
 
     ''' <summary>The materials' summary (LoaiHP VL and VLP; split into main and auxiliary materials with CoTachVLChinhPhu).</summary>
@@ -118,7 +121,7 @@ Friend Module mTongHopVT
         Else
             Groups = New String()() {New String() {"LoaiHP='VL' OR LoaiHP='VLP'", ""}}
         End If
-        Return Fill(Data, CTVT, StartRowOf(h, 5), Groups, Opt(h, "SapXepTheoTenVT"), Opt(h, "ChiHienVTCoCL"))
+        Return Fill(Data, CTVT, StartRowOf(h, 5), Groups, Opt(h, "SapXepTheoTenVT"), Opt(h, "ChiHienVTCoCL"), "TỔNG VẬT LIỆU")
     End Function
 End Module
 

@@ -183,4 +183,44 @@ Public Class SummarySheetTests
             RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
         End Try
     End Sub
+
+    ' The materials summary shows its total row and draws its detailed table (menu "1) Bảng khối lượng chi tiết"),
+    ' which draws every row, the total too, without an error (mEEr.Report shows one where ShowMSG.txt is).
+    <Fact>
+    Public Sub THVL_TotalRowIsShownAndTheDetailedTableDrawsWithoutAnError()
+        Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
+        Dim Flag As String = ZentaLio.PathRoot() & "ShowMSG.txt"
+        Dim Shown As String = ""
+        Dim Boxes As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler Boxes.Tick, Sub()
+                                   For Each b As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+                                       If b.Modal Then Shown &= Convert.ToString(b.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(b)) : b.Close()
+                                   Next
+                               End Sub
+        Dim Frm As New System.Windows.Forms.Form
+        Try
+            RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+            RenreDex.AppMain.HMIndex = 0
+            Dim r As DataRow = RenreDex.AppMain.CurentHM.TLData(0)
+            r("MSCV") = "AF.11111" : r("KL") = "10"
+            r("VTs") = New cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿§¿"
+            RenreDex.AppMain.CurentHM.CTVT = Nothing
+            Dim g As New GridTHVLQT With {.Dock = System.Windows.Forms.DockStyle.Fill}
+            RenreDex.AppMain.StartUpOK = True
+            Frm.Controls.Add(g)
+            Frm.Show()
+            Assert.True(g.FillData())
+            Assert.Equal(1, g.Data.Select("MSVT='SUMVT' AND TLRowIndex<0").Length)
+            System.IO.File.WriteAllText(Flag, "")
+            Boxes.Start()
+            g.mnu_BangKLVTChiTiet.PerformClick()
+            Assert.Equal("", Shown)
+        Finally
+            Boxes.Dispose()
+            System.IO.File.Delete(Flag)
+            Frm.Dispose()
+            RenreDex.AppMain.StartUpOK = False
+            RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
+        End Try
+    End Sub
 End Class
