@@ -23,7 +23,7 @@ Partial Public Class GridTinhGiaMQT
         ColIndex_Nhom = 10 : ColIndex_RowIndex = 11 : ColIndex_Height = 12 : ColIndex_LastTime = 13 : ColIndex_MoreInfo = 14
         ColWidths = New Integer() {0, 35, 70, 280, 50, 80, 90, 70, 60, 100, 0, 0, 0, 0, 0}
         RowHeights = New Integer() {30, 20, 20, 24}
-        StartRow = 4
+        StartRow = 0
         RowHeaderWidth = 27
         ColumnHeaderHeight = 20
         HeaderBackColor = AppMain.ColumnTitleBackColor
@@ -58,7 +58,7 @@ Partial Public Class GridTinhGiaMQT
                 If .isLock Then Return False
                 If .CTVT Is Nothing OrElse .CTVT.Data Is Nothing OrElse .CTVT.Data.Rows.Count = 0 Then AppMain.TaoCTVT()
                 Dim rows() As DataRow = .CTVT.Data.Select("(LoaiHP='M')AND(MSVT<>'ZM999')AND(VTGroup<>'TT')", "MSVT, TenVT, DVTinh, GiaGoc")
-                Dim RowIndex As Integer = StartRow
+                Dim RowIndex As Integer = 0
                 Dim STT As Integer = 1
                 Dim PrRecord As String = ""
                 For Each r As DataRow In rows

@@ -218,4 +218,43 @@ Public Class PriceSheetTests
     End Try
   End Sub
 
+  ' The machine price calculation sheet (shown when the item's machines are priced directly) fills the item's machine
+  ' from its first row, as its drawing reads the rows (by position), and draws without an error.
+  <Fact>
+  Public Sub TheMachinePriceCalculationSheetFillsTheItemsMachineAndDrawsWithoutAnError()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim r As DataRow = AppMain.CurentHM.TLData(0)
+    r("MSCV") = "AF.11111" : r("KL") = "10"
+    r("VTs") = "§¿§¿§¿" & New ElriNia.cHP("", "M101", "", "Máy trộn", "ca", 0.1, 500, 500, 500, "M", "", "", "").ToStrX
+    AppMain.CurentHM.CTVT = Nothing
+    Dim Flag As String = BrameNix.ZentaLio.PathRoot() & "ShowMSG.txt"
+    Dim Shown As String = ""
+    Dim Boxes As New Windows.Forms.Timer With {.Interval = 100}
+    AddHandler Boxes.Tick, Sub()
+                             For Each b As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
+                               If b.Modal Then Shown &= Convert.ToString(b.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(b)) : b.Close()
+                             Next
+                           End Sub
+    Dim Frm As New Windows.Forms.Form
+    Try
+      AppMain.StartUpOK = True
+      Dim g As New RenreDex.GridTinhGiaMQT With {.Dock = Windows.Forms.DockStyle.Fill}
+      Frm.Controls.Add(g)
+      Frm.Show()
+      g.FillData()
+      Assert.Equal("M101", g.Data.Select("", "RowIndex")(0)("MSVT"))
+      IO.File.WriteAllText(Flag, "")
+      Boxes.Start()
+      g.Draw()
+      Assert.Equal("", Shown)
+    Finally
+      Boxes.Dispose()
+      IO.File.Delete(Flag)
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+    End Try
+  End Sub
+
 End Class
