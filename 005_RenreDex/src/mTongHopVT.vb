@@ -26,13 +26,15 @@ Friend Module mTongHopVT
     End Function
 
     ''' <summary>
-    ''' Fills Data (the sheet's empty table) from CTVT rows matching LoaiHPFilter, from row StartDataRow on, sorted by
+    ''' Fills Data (the sheet's table, emptied first) from CTVT rows matching LoaiHPFilter, from row StartDataRow on, sorted by
     ''' name (SapXepTheoTenVT) or code. Groups: for each (Filter, title) pair of Groups a heading row (State "Nhom")
     ''' precedes its rows; Nothing for no headings. ChiHienVTCoCL hides (Height -1) rows without a site price difference.
     ''' </summary>
     Friend Function Fill(ByVal Data As DataTable, ByVal CTVT As DataTable, ByVal StartDataRow As Integer,
                          ByVal Groups()() As String, ByVal SapXepTheoTenVT As Boolean, ByVal ChiHienVTCoCL As Boolean, ByVal TenTong As String) As Boolean
         If Data Is Nothing OrElse CTVT Is Nothing Then Return False
+        ' A sheet filled again (each showing of its tab fills it) starts from no rows: the rows are keyed by RowIndex.
+        Data.Rows.Clear()
         ' The sheets draw each cell of every row (work quantities, supplements, the total row's too): what a row leaves
         ' unset is 0, or empty text.
         For Each c As DataColumn In Data.Columns

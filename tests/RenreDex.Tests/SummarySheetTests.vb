@@ -223,4 +223,28 @@ Public Class SummarySheetTests
             RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
         End Try
     End Sub
+
+    ' The machines summary is filled again each time its tab is shown: a machine changed in the item's work since
+    ' replaces the one listed before.
+    <Fact>
+    Public Sub THM_FilledAgainListsTheItemsMachineOfNow()
+        Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
+        Try
+            RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+            RenreDex.AppMain.HMIndex = 0
+            Dim r As DataRow = RenreDex.AppMain.CurentHM.TLData(0)
+            r("MSCV") = "AF.11111" : r("KL") = "10"
+            r("VTs") = "§¿§¿§¿" & New cHP("", "M01", "", "Máy trộn", "ca", 0.1, 500, 500, 500, "M", "", "", "").ToStrX
+            RenreDex.AppMain.CurentHM.CTVT = Nothing
+            Dim u As New RenreDex.uMayQT
+            u.GridTHM1.FillData()
+            r("VTs") = "§¿§¿§¿" & New cHP("", "M02", "", "Máy đầm", "ca", 0.2, 300, 300, 300, "M", "", "", "").ToStrX
+            RenreDex.AppMain.CurentHM.CTVT = Nothing
+            u.GridTHM1.FillData()
+            Assert.Equal(1, u.GridTHM1.Data.Select("MSVT='M02'").Length)
+            Assert.Empty(u.GridTHM1.Data.Select("MSVT='M01'"))
+        Finally
+            RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
+        End Try
+    End Sub
 End Class
