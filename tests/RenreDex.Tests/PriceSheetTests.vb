@@ -156,4 +156,105 @@ Public Class PriceSheetTests
     Assert.StartsWith("354000;", CStr(AppMain.MyGD.May_GiaTrucTieps("M101" & BrameNix.ConstDefinition.sp_iDataRow & "Máy trộn" & BrameNix.ConstDefinition.sp_iDataRow & "ca")))
   End Sub
 
+  ' The item's materials and labour screens, once shown (as the item editor's tab shows them), fill the price sheet
+  ' of their tab on screen from the item's work: the sand and the worker are there to be priced.
+  <Fact>
+  Public Sub AnItemsMaterialsOrLabourScreenShownFillsItsPriceSheet()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim r As DataRow = AppMain.CurentHM.TLData(0)
+    r("MSCV") = "AF.11111" : r("KL") = "10"
+    r("VTs") = New ElriNia.cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿" &
+      New ElriNia.cHP("", "N1307", "", "Nhân công 3,5/7", "công", 2, 200, 200, 200, "NC", "", "", "").ToStrX & "§¿"
+    AppMain.CurentHM.CTVT = Nothing
+    Dim ed As New RenreDex.uHMEditor With {.Dock = Windows.Forms.DockStyle.Fill}
+    Dim Frm As New Windows.Forms.Form
+    Try
+      ' The sheets fill once the program has started (their MeLoadOK).
+      AppMain.StartUpOK = True
+      Frm.Controls.Add(ed)
+      Frm.Show()
+      ed.TabControl_Content.SelectedIndex = 1
+      Assert.Equal(1, ed.UVatLieu1.GridGiaVL1.Data.Select("MSVT='A01'").Length)
+      ed.TabControl_Content.SelectedIndex = 2
+      Assert.Equal(1, ed.UNhanCong1.GridGiaNC1.Data.Select("MSVT='N1307'").Length)
+    Finally
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+    End Try
+  End Sub
+
+  ' The machine price supplement sheet (shown when the item's machines are priced by supplement) draws its five
+  ' heading rows and its data below them without an error (mEEr.Report shows one where ShowMSG.txt is).
+  <Fact>
+  Public Sub TheMachinePriceSupplementSheetDrawsWithoutAnError()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim Flag As String = BrameNix.ZentaLio.PathRoot() & "ShowMSG.txt"
+    Dim Shown As String = ""
+    Dim Boxes As New Windows.Forms.Timer With {.Interval = 100}
+    AddHandler Boxes.Tick, Sub()
+                             For Each b As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
+                               If b.Modal Then Shown &= Convert.ToString(b.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(b)) : b.Close()
+                             Next
+                           End Sub
+    Dim Frm As New Windows.Forms.Form
+    Try
+      AppMain.StartUpOK = True
+      Dim g As New RenreDex.GridBGCMQT With {.Dock = Windows.Forms.DockStyle.Fill}
+      Frm.Controls.Add(g)
+      Frm.Show()
+      IO.File.WriteAllText(Flag, "")
+      Boxes.Start()
+      g.Draw()
+      Assert.Equal("", Shown)
+    Finally
+      Boxes.Dispose()
+      IO.File.Delete(Flag)
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+    End Try
+  End Sub
+
+  ' The machine price calculation sheet (shown when the item's machines are priced directly) fills the item's machine
+  ' from its first row, as its drawing reads the rows (by position), and draws without an error.
+  <Fact>
+  Public Sub TheMachinePriceCalculationSheetFillsTheItemsMachineAndDrawsWithoutAnError()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim r As DataRow = AppMain.CurentHM.TLData(0)
+    r("MSCV") = "AF.11111" : r("KL") = "10"
+    r("VTs") = "§¿§¿§¿" & New ElriNia.cHP("", "M101", "", "Máy trộn", "ca", 0.1, 500, 500, 500, "M", "", "", "").ToStrX
+    AppMain.CurentHM.CTVT = Nothing
+    Dim Flag As String = BrameNix.ZentaLio.PathRoot() & "ShowMSG.txt"
+    Dim Shown As String = ""
+    Dim Boxes As New Windows.Forms.Timer With {.Interval = 100}
+    AddHandler Boxes.Tick, Sub()
+                             For Each b As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
+                               If b.Modal Then Shown &= Convert.ToString(b.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(b)) : b.Close()
+                             Next
+                           End Sub
+    Dim Frm As New Windows.Forms.Form
+    Try
+      AppMain.StartUpOK = True
+      Dim g As New RenreDex.GridTinhGiaMQT With {.Dock = Windows.Forms.DockStyle.Fill}
+      Frm.Controls.Add(g)
+      Frm.Show()
+      g.FillData()
+      Assert.Equal("M101", g.Data.Select("", "RowIndex")(0)("MSVT"))
+      IO.File.WriteAllText(Flag, "")
+      Boxes.Start()
+      g.Draw()
+      Assert.Equal("", Shown)
+    Finally
+      Boxes.Dispose()
+      IO.File.Delete(Flag)
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+    End Try
+  End Sub
+
 End Class

@@ -161,4 +161,90 @@ Public Class SummarySheetTests
             RenreDex.My.MyProject.Forms.Form1 = Nothing
         End Try
     End Sub
+
+    ' The item cost summary's menu "take the cost coefficients from item ..." lists the project's items; choosing
+    ' another item gives this item, whose template has none, that item's coefficients.
+    <Fact>
+    Public Sub THKPHM_CoefficientsAreTakenFromTheItemChosenInTheMenu()
+        Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
+        Try
+            RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+            RenreDex.AppMain.MyCT.HangMucs.Add(New RenreDex.Zendaria.EtaData.cHangMuc("") With {.TenHM = "Móng", .TLData = New RenreDex.Zendaria.WelroVan.cTLData(10)})
+            RenreDex.AppMain.MyCT.HangMucs(1).MauTHKPHM = New cMauTHKPHM With {.HeSo = New Hashtable From {{"hsCPC", "7%Æ7%ÆChi phí chung"}}}
+            RenreDex.AppMain.HMIndex = 0
+            RenreDex.AppMain.CurentHM.MauTHKPHM = New cMauTHKPHM With {.HeSo = New Hashtable}
+            Dim g As New GridTHKPHM
+            GetType(System.Windows.Forms.ToolStripDropDown).GetMethod("OnOpening", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g.CMS_Grid, {New System.ComponentModel.CancelEventArgs()})
+            Dim Mong = g.mnu_LayHSCPTuHMKhac.DropDownItems.Cast(Of System.Windows.Forms.ToolStripItem).Single(Function(i) i.Text = "Móng")
+            Mong.PerformClick()
+            Dim m As cMauTHKPHM = RenreDex.AppMain.CurentHM.MauTHKPHM
+            Assert.Equal(0.07, m("hsCPC"), 6)
+        Finally
+            RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
+        End Try
+    End Sub
+
+    ' The materials summary shows its total row and draws its detailed table (menu "1) Bảng khối lượng chi tiết"),
+    ' which draws every row, the total too, without an error (mEEr.Report shows one where ShowMSG.txt is).
+    <Fact>
+    Public Sub THVL_TotalRowIsShownAndTheDetailedTableDrawsWithoutAnError()
+        Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
+        Dim Flag As String = ZentaLio.PathRoot() & "ShowMSG.txt"
+        Dim Shown As String = ""
+        Dim Boxes As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler Boxes.Tick, Sub()
+                                   For Each b As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+                                       If b.Modal Then Shown &= Convert.ToString(b.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(b)) : b.Close()
+                                   Next
+                               End Sub
+        Dim Frm As New System.Windows.Forms.Form
+        Try
+            RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+            RenreDex.AppMain.HMIndex = 0
+            Dim r As DataRow = RenreDex.AppMain.CurentHM.TLData(0)
+            r("MSCV") = "AF.11111" : r("KL") = "10"
+            r("VTs") = New cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿§¿"
+            RenreDex.AppMain.CurentHM.CTVT = Nothing
+            Dim g As New GridTHVLQT With {.Dock = System.Windows.Forms.DockStyle.Fill}
+            RenreDex.AppMain.StartUpOK = True
+            Frm.Controls.Add(g)
+            Frm.Show()
+            Assert.True(g.FillData())
+            Assert.Equal(1, g.Data.Select("MSVT='SUMVT' AND TLRowIndex<0").Length)
+            System.IO.File.WriteAllText(Flag, "")
+            Boxes.Start()
+            g.mnu_BangKLVTChiTiet.PerformClick()
+            Assert.Equal("", Shown)
+        Finally
+            Boxes.Dispose()
+            System.IO.File.Delete(Flag)
+            Frm.Dispose()
+            RenreDex.AppMain.StartUpOK = False
+            RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
+        End Try
+    End Sub
+
+    ' The machines summary is filled again each time its tab is shown: a machine changed in the item's work since
+    ' replaces the one listed before.
+    <Fact>
+    Public Sub THM_FilledAgainListsTheItemsMachineOfNow()
+        Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
+        Try
+            RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+            RenreDex.AppMain.HMIndex = 0
+            Dim r As DataRow = RenreDex.AppMain.CurentHM.TLData(0)
+            r("MSCV") = "AF.11111" : r("KL") = "10"
+            r("VTs") = "§¿§¿§¿" & New cHP("", "M01", "", "Máy trộn", "ca", 0.1, 500, 500, 500, "M", "", "", "").ToStrX
+            RenreDex.AppMain.CurentHM.CTVT = Nothing
+            Dim u As New RenreDex.uMayQT
+            u.GridTHM1.FillData()
+            r("VTs") = "§¿§¿§¿" & New cHP("", "M02", "", "Máy đầm", "ca", 0.2, 300, 300, 300, "M", "", "", "").ToStrX
+            RenreDex.AppMain.CurentHM.CTVT = Nothing
+            u.GridTHM1.FillData()
+            Assert.Equal(1, u.GridTHM1.Data.Select("MSVT='M02'").Length)
+            Assert.Empty(u.GridTHM1.Data.Select("MSVT='M01'"))
+        Finally
+            RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
+        End Try
+    End Sub
 End Class
