@@ -66,6 +66,13 @@ Partial Public Class GridTLQT
         End Get
     End Property
 
+    ''' <summary>The sheet's table (the item's quantities, TLData.Data), as callers that take any sheet read it late-bound (Form1's save of the sheet to a file).</summary>
+    Public ReadOnly Property Data() As DataTable
+        Get
+            Return TLData.Data
+        End Get
+    End Property
+
     Public ReadOnly Property ReportHeaderHeight() As Integer
         Get
             ' Rows 0-2 make up the report header. With the defaults this is 26 + 20 + 28 = 74.

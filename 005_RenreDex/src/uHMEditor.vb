@@ -52,9 +52,16 @@ Friend Class uHMEditor
         Set(ByVal value As Zendaria.EtaData.cHangMuc)
             _HM = value
             TabControl_Content.SelectedIndex = 0
+            TabControl_Content_SelectedIndexChanged(Nothing, Nothing)
             UTienLuong1.GridTL1.Draw()
         End Set
     End Property
+
+    ''' <summary>The item's sheet on screen (cGiaiDoan.ActiveSheet, which Form1's menus act on): the quantities on their tab.</summary>
+    Private Sub TabControl_Content_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TabControl_Content.SelectedIndexChanged
+        If _HM Is Nothing Then Exit Sub
+        _HM.ActiveSheet = If(TabControl_Content.SelectedIndex = 0, UTienLuong1.GridTL1, Nothing)
+    End Sub
 
     ''' <summary>
     ''' Reads the editor's fields back into the item before another item is shown. This editor shows the item

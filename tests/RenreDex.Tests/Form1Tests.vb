@@ -189,4 +189,38 @@ Public Class Form1Tests
     Assert.Contains(Enumerable.Range(6, 20), Function(r) CStr(ws.Cells(r, 3).Value) = "Đào móng" AndAlso Equals(ws.Cells(r, 12).Value, 7.0))
   End Sub
 
+  <Fact>
+  Public Sub SaveSheetToFileRunsTheExporterOfTestEtaExportOnTheQuantitiesSheet()
+    Dim f = Started()
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "form1_" & Now.Ticks & ".xlsx")
+    ' The exporter's command as the build writes it beside the program's Data folder, where the program reads it.
+    Dim cmd As String = BrameNix.ZentaLio.PathRoot() & "testEtaExport.txt"
+    IO.File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Form1Tests).Assembly.Location), "..", "testEtaExport.txt"), cmd, True)
+    AppMain.MyCT.TenCT = "Nhà C"
+    With f.UMainContents1.UHMEditor1.UTienLuong1.GridTL1
+      .TLData.RowAdd()
+      .CellValue(.TLData.LastRowIndex, 3) = "Lát gạch"
+    End With
+    ' The user names the file in the save box.
+    Dim answer As New Timer With {.Interval = 100}
+    AddHandler answer.Tick,
+      Sub()
+        For Each b As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType.Name = "DialogForm").ToList()
+          b.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+          b.AcceptButton.PerformClick()
+        Next
+      End Sub
+    answer.Start()
+    Try
+      f.mnu_SaveSheetToFile.PerformClick()
+    Finally
+      answer.Dispose()
+      IO.File.Delete(cmd)
+    End Try
+    Dim ws = SpreadsheetGear.Factory.GetWorkbook(file).Worksheets(0)
+    Assert.Equal("Nhà C", CStr(ws.Cells(0, 0).Value))
+    Dim col As Integer = Enumerable.Range(0, 60).First(Function(c) CStr(ws.Cells(3, c).Value) = "TenCV")
+    Assert.Contains(Enumerable.Range(4, 30), Function(r) CStr(ws.Cells(r, col).Value) = "Lát gạch")
+  End Sub
+
 End Class

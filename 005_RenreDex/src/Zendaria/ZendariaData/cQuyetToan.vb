@@ -66,13 +66,13 @@ Namespace Zendaria.ZendariaData
         Friend ReadOnly Property ActiveSheet
             Get
                 ' The node type is read from AppMain.DA.QuyetToans, not from this instance. Only
-                ' "QT" returns a sheet, and only when MyGD exists.
+                ' "QT" and an item's node ("HM", as Form1 names it) return a sheet, and only when MyGD exists.
                 Select Case AppMain.DA.QuyetToans.ActiveNodeType
                     Case "QuyetToan"
                         Return Nothing
                     Case "ThongTinQuyetToan"
                         Return Nothing
-                    Case "QT"
+                    Case "QT", "HM"
                         If AppMain.MyGD Is Nothing Then Return Nothing
                         Return AppMain.MyGD.ActiveSheet
                     Case Else
