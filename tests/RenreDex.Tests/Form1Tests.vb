@@ -197,10 +197,9 @@ Public Class Form1Tests
     Dim cmd As String = BrameNix.ZentaLio.PathRoot() & "testEtaExport.txt"
     IO.File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Form1Tests).Assembly.Location), "..", "testEtaExport.txt"), cmd, True)
     AppMain.MyCT.TenCT = "Nhà C"
-    With f.UMainContents1.UHMEditor1.UTienLuong1.GridTL1
-      .TLData.RowAdd()
-      .CellValue(.TLData.LastRowIndex, 3) = "Lát gạch"
-    End With
+    Dim tl = f.UMainContents1.UHMEditor1.UTienLuong1.GridTL1
+    tl.TLData.RowAdd()
+    tl.CellValue(tl.TLData.LastRowIndex, 3) = "Lát gạch"
     ' The user names the file in the save box.
     Dim answer As New Timer With {.Interval = 100}
     AddHandler answer.Tick,
@@ -216,6 +215,7 @@ Public Class Form1Tests
     Finally
       answer.Dispose()
       IO.File.Delete(cmd)
+      tl.TLData.RowRemove(tl.TLData.LastRowIndex)
     End Try
     Dim ws = SpreadsheetGear.Factory.GetWorkbook(file).Worksheets(0)
     Assert.Equal("Nhà C", CStr(ws.Cells(0, 0).Value))
