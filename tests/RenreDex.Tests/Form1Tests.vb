@@ -91,6 +91,35 @@ Public Class Form1Tests
   End Sub
 
   <Fact>
+  Public Sub TheToolBarsSaveButtonRunsFileSave()
+    Dim f = Started()
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "form1_" & Now.Ticks & ".eta")
+    AppMain.DA.FullName = file
+    f.UToolBar1.TS_Standard.Items.Cast(Of ToolStripItem).First(Function(b) CStr(b.Tag) = "mnu_Save").PerformClick()
+    Assert.True(IO.File.Exists(file))
+  End Sub
+
+  <Fact>
+  Public Sub PrintShowsThePreviewOfTheItemsQuantities()
+    Dim f = Started()
+    Dim shown As Boolean = False
+    Dim answer As New Timer With {.Interval = 100}
+    AddHandler answer.Tick,
+      Sub()
+        For Each b As Form In Application.OpenForms.Cast(Of Form).Where(Function(p) p.GetType.Name = "frmPrintPreview" AndAlso p.Modal).ToList()
+          shown = True : b.Close()
+        Next
+      End Sub
+    answer.Start()
+    Try
+      f.mnu_Print.PerformClick()
+    Finally
+      answer.Dispose()
+    End Try
+    Assert.True(shown)
+  End Sub
+
+  <Fact>
   Public Sub InsertAndDeleteRowThenUndoAndRedoGoThroughTheQuantitiesSheet()
     Dim f = Started()
     Dim n As Integer = Rows().Rows.Count
@@ -110,15 +139,15 @@ Public Class Form1Tests
   <Fact>
   Public Sub DeleteEmptyRowsKeepsOnlyTheRowWithANameOrQuantityAndUndoesInOneStep()
     Dim f = Started()
-    Dim n As Integer = Rows().Rows.Count
-    ' Rows as the sheet keeps them: each with its RowIndex (the position the sheet reads them by).
+    Dim n As Integer = Rows().Rows.Count, first As Integer = CInt(Rows().Compute("Min(RowIndex)", ""))
+    ' Rows as the sheet adds them, each under its RowIndex (the position the sheet reads them by).
     For Each tc As String In {"", "", "Đào đất"}
-      Dim dr = Rows().NewRow : dr("RowIndex") = Rows().Rows.Count : dr("TenCV") = tc : dr("KL") = If(tc = "", "", "12")
-      Rows().Rows.Add(dr)
+      Dim dr = AppMain.CurentHM.TLData.RowAdd()(0) : dr("TenCV") = tc : dr("KL") = If(tc = "", "", "12")
     Next
     f.mnu_XoaCacDongTLTrong.PerformClick()
     Assert.Equal(1, Rows().Rows.Count)
-    Assert.Equal(1, Rows().Select("TenCV='Đào đất'").Length)
+    ' The kept row moves up to the sheet's first row, where Copy and the drawing read it.
+    Assert.Equal("Đào đất", AppMain.CurentHM.TLData(first)("TenCV"))
     ToolBar.mToolBar.ResetUndoRedoEnable()
     f.mnu_Undo.PerformClick()
     Assert.Equal(n + 3, Rows().Rows.Count)
