@@ -42,4 +42,42 @@ Public Class ChietTinhTests
     Assert.Equal(CStr(ct.Data.Select("Nhom='CV'")(0)("RowIndex")), saved(2))
   End Sub
 
+  ' The item editor's unit prices tab, shown, breaks the item's work down on its breakdown page (a table of the
+  ' type the item keeps, cChietTinhDoc when none, drawn on the page): the sand, the worker and the mixer priced.
+  <Fact>
+  Public Sub TheUnitPricesTabShowsTheItemsWorkBrokenDownIntoMaterialLabourAndMachine()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim r As DataRow = AppMain.CurentHM.TLData(0)
+    r("MSCV") = "AF.11111" : r("TenCV") = "Bê tông lót" : r("DVTinh") = "m3" : r("KL") = "10"
+    r("VTs") = New ElriNia.cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿" &
+      New ElriNia.cHP("", "N1307", "", "Nhân công 3,5/7", "công", 2, 200, 200, 200, "NC", "", "", "").ToStrX & "§¿" &
+      New ElriNia.cHP("", "M101", "", "Máy trộn", "ca", 0.1, 300, 300, 300, "M", "", "", "").ToStrX
+    AppMain.CurentHM.CTVT = Nothing
+    Dim ed As New RenreDex.uHMEditor With {.Dock = Windows.Forms.DockStyle.Fill}
+    Dim Frm As New Windows.Forms.Form
+    Try
+      Frm.Controls.Add(ed)
+      Frm.Show()
+      ed.TabControl_Content.SelectedIndex = 4
+      Dim g As RenreDex.GridChietTinh = ed.UDuThau1.GridChietTinh1
+      Dim ct As RenreDex.cChietTinhDoc = Assert.IsType(Of RenreDex.cChietTinhDoc)(g.BangChietTinh)
+      Assert.Same(g, ct.Pic_Main.Parent)
+      Assert.Equal("M101", CStr(ct.Data.Select("Nhom='VT'")(2)("MSVT")))
+      Assert.Equal(30.0, Amount(ct, "NhomM"), 6)
+      Assert.Equal(495.0, Amount(ct, "TongCP"), 6)
+      ' Another item shown (the editor goes back to its quantities), the tab shows that item's works: none.
+      AppMain.DA.CongTrinh.HangMucs.Add(New cHangMuc(""))
+      AppMain.HMIndex = 1
+      ed.HM = AppMain.CurentHM
+      ed.TabControl_Content.SelectedIndex = 4
+      Assert.NotSame(ct, g.BangChietTinh)
+      Assert.Empty(g.BangChietTinh.Data.Select("Nhom='CV'"))
+    Finally
+      Frm.Dispose()
+      AppMain.HMIndex = 0
+    End Try
+  End Sub
+
 End Class
