@@ -2,8 +2,7 @@ Imports RenreDex.Zendaria.EtaData
 Imports RenreDex.Zendaria.WelroVan
 Imports Xunit
 
-' The unit price breakdown (cChietTinhDoc on cBaseChietTinh): out of the test build until AppMain and the data
-' model compile (they wait on the sheets that cGiaiDoan names, see NAMES-core.md).
+' The unit price breakdown (cChietTinhDoc on cBaseChietTinh).
 Public Class ChietTinhTests
 
   Private Shared Function Amount(ByVal ct As cChietTinhDoc, ByVal Nhom As String) As Double

@@ -2,8 +2,7 @@ Imports RenreDex.Zendaria.EtaData
 Imports RenreDex.Zendaria.WelroVan
 Imports Xunit
 
-' The item's materials list (cCTVT) and the quantities sheet's sums (cTLData.CalcSheet): out of the test build
-' until AppMain and the data model compile (they wait on the sheets that cGiaiDoan names, see NAMES-core.md).
+' The item's materials list (cCTVT) and the quantities sheet's sums (cTLData.CalcSheet).
 Public Class CoreCalcTests
 
   Private Shared Function Norms(ByVal ParamArray hps() As ElriNia.cHP) As String

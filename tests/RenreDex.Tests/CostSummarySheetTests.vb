@@ -1,8 +1,7 @@
 Imports Xunit
 Imports BrameNix
 
-' The project's cost summary (GridTHKP) and equipment cost summary (GridTHCPTB): out of the test build until the
-' 005 block compiles (they wait on the core, see NAMES-sheets2.md).
+' The project's cost summary (GridTHKP) and equipment cost summary (GridTHCPTB).
 Public Class CostSummarySheetTests
 
     Private Shared Function Cell(ByVal Formula As String) As String

@@ -2,8 +2,7 @@ Imports RenreDex.Zendaria.EtaData
 Imports RenreDex.Zendaria.WelroVan
 Imports Xunit
 
-' The project data model of 005: out of the test build until AppMain and the data model compile (they wait on
-' the sheets that cGiaiDoan names, see NAMES-core.md).
+' The project data model of 005.
 Public Class DuAnTests
 
   <Fact>
