@@ -408,10 +408,9 @@ Partial Public Class GridGiaVLQT
             dlg.FilterIndex = 1
             If dlg.ShowDialog <> Windows.Forms.DialogResult.OK Then Exit Sub
             strFileExcel = dlg.FileName
-            ' The empty workbook template is stored compressed in resources and is written out
-            ' under the chosen name before being opened and filled.
+            ' The empty workbook template is stored in resources as it is (Form1 writes it out the same way) and is
+            ' written out under the chosen name before being opened and filled.
             Dim bytZipped() As Byte = My.Resources.EmptyXLS
-            bytZipped = CompressFuns.DecompressByte(bytZipped, "YOUR_ARCHIVE_PASSWORD")
             System.IO.File.WriteAllBytes(strFileExcel, bytZipped)
             System.Threading.Thread.Sleep(10)
             bytZipped = Nothing

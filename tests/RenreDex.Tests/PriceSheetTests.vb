@@ -257,4 +257,38 @@ Public Class PriceSheetTests
     End Try
   End Sub
 
+  ' The materials price sheet's "save to an Excel file": the file named in the save box holds its materials'
+  ' average prices (written over the program's own empty workbook); a box then offers to open it.
+  <Fact>
+  Public Sub SavingTheMaterialPricesToExcelWritesThemIntoTheWorkbookNamed()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "giavl" & Guid.NewGuid().ToString("N") & ".xls")
+    Dim g As New RenreDex.GridGiaVLQT
+    Dim r As DataRow = g.Data.NewRow
+    r("MSVT") = "A01" : r("TenVT") = "Cát vàng" : r("DVTinh") = "m3" : r("GiaTB") = "120" : r("Nhom") = "VL" : r("RowIndex") = 0
+    g.Data.Rows.Add(r)
+    Dim answer As New Windows.Forms.Timer With {.Interval = 100}
+    AddHandler answer.Tick,
+      Sub()
+        For Each b As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
+          ' The box offering to open the file in Excel is closed (no other program started).
+          If b.GetType.Name = "MessageBoxForm" Then b.Close()
+          If b.GetType.Name <> "DialogForm" Then Continue For
+          b.Controls.OfType(Of Windows.Forms.ComboBox).First(Function(c) c.DropDownStyle = Windows.Forms.ComboBoxStyle.DropDown).Text = file
+          b.AcceptButton.PerformClick()
+        Next
+      End Sub
+    answer.Start()
+    Try
+      g.mnu_SaveExcel.PerformClick()
+    Finally
+      answer.Dispose()
+    End Try
+    Dim ws = SpreadsheetGear.Factory.GetWorkbook(file).Worksheets("Giá VL")
+    Assert.Equal("Cát vàng", CStr(ws.Cells(4, 2).Value))
+    IO.File.Delete(file)
+  End Sub
+
 End Class
