@@ -192,7 +192,7 @@ Partial Public Class GridGiaNCQT
 
             ' Tag holds the stage index as set when the submenu is built. A tag that is not a
             ' number gives -1 and ends here.
-            Dim GiaTBs As Hashtable = CType(DA.QuyetToans.GiaiDoans(GDIndex).gtxgbsfmn()(True), Hashtable)
+            Dim GiaTBs As Hashtable = DA.QuyetToans.GiaiDoans(GDIndex).gtxgbsfmn()
 
             ' Rows are matched on MSVT, TenVT, DVTinh and GiaGoc together, and the matched price
             ' goes into GiaTB.

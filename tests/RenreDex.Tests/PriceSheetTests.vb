@@ -291,4 +291,38 @@ Public Class PriceSheetTests
     IO.File.Delete(file)
   End Sub
 
+  ' The labour sheet's "take the average prices from item ...": item 2's labour takes the price its twin has in item 1's
+  ' work (matched on code, name, unit and base price).
+  <Fact>
+  Public Sub LabourPricesTakenFromAnotherItemAreThatItemsPricesOfTheSameLabour()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.DA.CongTrinh.HangMucs.Add(New cHangMuc(""))
+    Dim r As DataRow = AppMain.DA.CongTrinh.HangMucs(0).TLData(0)
+    r("MSCV") = "AF.1" : r("KL") = "1"
+    Dim hpcv As New cHPCV("")
+    hpcv.NhanCongs = {New ElriNia.cHP("", "N1307", "", "Nhân công 3,5/7", "công", 1, 200000, 250000, 250000, "NC", "", "", "")}
+    r("VTs") = hpcv.ToStrX
+    Dim Shown As String = ""
+    Dim Boxes As New Windows.Forms.Timer With {.Interval = 100}
+    AddHandler Boxes.Tick, Sub()
+                             For Each b As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
+                               If b.Modal Then Shown &= Convert.ToString(b.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(b)) : b.Close()
+                             Next
+                           End Sub
+    Try
+      AppMain.HMIndex = 1
+      Dim g As New RenreDex.GridGiaNCQT
+      g.Data.Rows.Add("", "1", "N1307", "Nhân công 3,5/7", "công", "200000", "200000", "", "", "", "NC", 4, 0, "", "", "")
+      Boxes.Start()
+      Dim item As New Windows.Forms.ToolStripMenuItem With {.Tag = 0}
+      GetType(RenreDex.GridGiaNCQT).GetMethod("mnu_LayGiaTBTuHMKhac_DropDownItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {g.mnu_LayGiaTBTuHMKhac, New Windows.Forms.ToolStripItemClickedEventArgs(item)})
+      Assert.Equal("", Shown)
+      Assert.Equal(250000.0, CDbl(AppMain.MyGD.GiaTBs("N1307" & BrameNix.ConstDefinition.sp_iDataRow & "Nhân công 3,5/7" & BrameNix.ConstDefinition.sp_iDataRow & "công" & BrameNix.ConstDefinition.sp_iDataRow & "200000")))
+    Finally
+      Boxes.Dispose()
+      AppMain.HMIndex = 0
+    End Try
+  End Sub
+
 End Class
