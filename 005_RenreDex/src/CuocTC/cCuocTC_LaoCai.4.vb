@@ -370,15 +370,6 @@ Namespace CuocTC
             Return -1
         End Function
 
-        Public Overrides Property ViewDataRowCount As Integer
-            Get
-                Return _ViewDataRowCount
-            End Get
-            Set(value As Integer)
-                _ViewDataRowCount = value
-            End Set
-        End Property
-
         Friend Overrides Sub Draw_TieuDeBang(ByRef gr As System.Drawing.Graphics, ByRef T As Integer)
             Dim H As Integer
 
