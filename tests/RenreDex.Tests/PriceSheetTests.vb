@@ -192,27 +192,14 @@ Public Class PriceSheetTests
     AppMain.DA = New cDuAn
     AppMain.DA.CreateDefault()
     AppMain.HMIndex = 0
-    Dim Flag As String = BrameNix.ZentaLio.PathRoot() & "ShowMSG.txt"
-    Dim Shown As String = ""
-    Dim Boxes As New Windows.Forms.Timer With {.Interval = 100}
-    AddHandler Boxes.Tick, Sub()
-                             For Each b As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
-                               If b.Modal Then Shown &= Convert.ToString(b.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(b)) : b.Close()
-                             Next
-                           End Sub
     Dim Frm As New Windows.Forms.Form
     Try
       AppMain.StartUpOK = True
       Dim g As New RenreDex.GridBGCMQT With {.Dock = Windows.Forms.DockStyle.Fill}
       Frm.Controls.Add(g)
       Frm.Show()
-      IO.File.WriteAllText(Flag, "")
-      Boxes.Start()
-      g.Draw()
-      Assert.Equal("", Shown)
+      Assert.Equal("", BoxesShownBy(Sub() g.Draw(), True))
     Finally
-      Boxes.Dispose()
-      IO.File.Delete(Flag)
       Frm.Dispose()
       AppMain.StartUpOK = False
     End Try
@@ -229,14 +216,6 @@ Public Class PriceSheetTests
     r("MSCV") = "AF.11111" : r("KL") = "10"
     r("VTs") = "§¿§¿§¿" & New ElriNia.cHP("", "M101", "", "Máy trộn", "ca", 0.1, 500, 500, 500, "M", "", "", "").ToStrX
     AppMain.CurentHM.CTVT = Nothing
-    Dim Flag As String = BrameNix.ZentaLio.PathRoot() & "ShowMSG.txt"
-    Dim Shown As String = ""
-    Dim Boxes As New Windows.Forms.Timer With {.Interval = 100}
-    AddHandler Boxes.Tick, Sub()
-                             For Each b As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
-                               If b.Modal Then Shown &= Convert.ToString(b.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(b)) : b.Close()
-                             Next
-                           End Sub
     Dim Frm As New Windows.Forms.Form
     Try
       AppMain.StartUpOK = True
@@ -245,13 +224,8 @@ Public Class PriceSheetTests
       Frm.Show()
       g.FillData()
       Assert.Equal("M101", g.Data.Select("", "RowIndex")(0)("MSVT"))
-      IO.File.WriteAllText(Flag, "")
-      Boxes.Start()
-      g.Draw()
-      Assert.Equal("", Shown)
+      Assert.Equal("", BoxesShownBy(Sub() g.Draw(), True))
     Finally
-      Boxes.Dispose()
-      IO.File.Delete(Flag)
       Frm.Dispose()
       AppMain.StartUpOK = False
     End Try
@@ -303,24 +277,14 @@ Public Class PriceSheetTests
     Dim hpcv As New cHPCV("")
     hpcv.NhanCongs = {New ElriNia.cHP("", "N1307", "", "Nhân công 3,5/7", "công", 1, 200000, 250000, 250000, "NC", "", "", "")}
     r("VTs") = hpcv.ToStrX
-    Dim Shown As String = ""
-    Dim Boxes As New Windows.Forms.Timer With {.Interval = 100}
-    AddHandler Boxes.Tick, Sub()
-                             For Each b As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
-                               If b.Modal Then Shown &= Convert.ToString(b.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(b)) : b.Close()
-                             Next
-                           End Sub
     Try
       AppMain.HMIndex = 1
       Dim g As New RenreDex.GridGiaNCQT
       g.Data.Rows.Add("", "1", "N1307", "Nhân công 3,5/7", "công", "200000", "200000", "", "", "", "NC", 4, 0, "", "", "")
-      Boxes.Start()
       Dim item As New Windows.Forms.ToolStripMenuItem With {.Tag = 0}
-      GetType(RenreDex.GridGiaNCQT).GetMethod("mnu_LayGiaTBTuHMKhac_DropDownItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {g.mnu_LayGiaTBTuHMKhac, New Windows.Forms.ToolStripItemClickedEventArgs(item)})
-      Assert.Equal("", Shown)
+      Assert.Equal("", BoxesShownBy(Sub() GetType(RenreDex.GridGiaNCQT).GetMethod("mnu_LayGiaTBTuHMKhac_DropDownItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {g.mnu_LayGiaTBTuHMKhac, New Windows.Forms.ToolStripItemClickedEventArgs(item)})))
       Assert.Equal(250000.0, CDbl(AppMain.MyGD.GiaTBs("N1307" & BrameNix.ConstDefinition.sp_iDataRow & "Nhân công 3,5/7" & BrameNix.ConstDefinition.sp_iDataRow & "công" & BrameNix.ConstDefinition.sp_iDataRow & "200000")))
     Finally
-      Boxes.Dispose()
       AppMain.HMIndex = 0
     End Try
   End Sub

@@ -46,18 +46,7 @@ Public Class SettlementExportTests
         ' The progress form cEta3ExcelIO.WriteExport shows for the settlement template (its owner, Form1, left out): it writes the workbook when shown.
         Dim frm As New frmExportExcelProgress With {.MauExcel = MauExcelExportEnum.QuyetToan, .Data = b, .Filename = f}
         ' A message the export shows is answered as a user's OK, so the test fails rather than waits.
-        Dim Boxes As New System.Windows.Forms.Timer With {.Interval = 200}
-        AddHandler Boxes.Tick, Sub()
-                                   For Each m As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
-                                       If m.Modal AndAlso m.GetType.Name = "MessageBoxForm" Then m.Close()
-                                   Next
-                               End Sub
-        Boxes.Start()
-        Try
-            Assert.Equal(System.Windows.Forms.DialogResult.OK, frm.ShowDialog())
-        Finally
-            Boxes.Dispose()
-        End Try
+        BoxesShownBy(Sub() Assert.Equal(System.Windows.Forms.DialogResult.OK, frm.ShowDialog()))
 
         Dim wb As IWorkbook = Factory.GetWorkbook(f, ZentaLio.GetCultureInfos)
         wb.WorkbookSet.Calculate()

@@ -80,13 +80,6 @@ Public Class SummarySheetTests
     <Fact>
     Public Sub TongHopVT_TabFillsTheTemplateWithTheItemsMaterialsLabourAndMachines()
         Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
-        Dim Boxes As New System.Windows.Forms.Timer With {.Interval = 200}
-        Dim Shown As String = ""
-        AddHandler Boxes.Tick, Sub()
-                                   For Each b As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
-                                       If b.Modal Then Shown &= Convert.ToString(b.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(b)) : b.Close()
-                                   Next
-                               End Sub
         ' The template as the program's set-up puts it in its Data folder.
         Dim Mau As String = ZentaLio.PathData() & "TongHopVT.xls"
         System.IO.File.Copy(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(GetType(SummarySheetTests).Assembly.Location), "..", "Data", "TongHopVT.xls"), Mau, True)
@@ -100,10 +93,8 @@ Public Class SummarySheetTests
                 New cHP("", "M01", "", "Máy trộn", "ca", 0.1, 500, 500, 500, "M", "", "", "").ToStrX
             RenreDex.AppMain.CurentHM.CTVT = Nothing
             Dim u As RenreDex.uTongHopVT = RenreDex.My.MyProject.Forms.Form1.UMainContents1.UHMEditor1.UTongHopVT1
-            Boxes.Start()
-            Dim ws As SpreadsheetGear.IWorksheet = u.GetWB(0).Worksheets("Tổng hợp VT")
-            Boxes.Stop()
-            Assert.Equal("", Shown)
+            Dim ws As SpreadsheetGear.IWorksheet = Nothing
+            Assert.Equal("", BoxesShownBy(Sub() ws = u.GetWB(0).Worksheets("Tổng hợp VT")))
             Assert.EndsWith("Hạng mục 1", CStr(ws.Cells("A3").Value))
             Assert.Equal("A01", CStr(ws.Cells("B7").Value).TrimStart("'"c))
             Assert.Equal(650.0, Converts.ToDbl(ws.Cells("H7").Value, 0), 6)
@@ -112,7 +103,6 @@ Public Class SummarySheetTests
             Assert.Equal("MÁY THI CÔNG", CStr(ws.Cells("C12").Value))
             Assert.Equal("M01", CStr(ws.Cells("B13").Value).TrimStart("'"c))
         Finally
-            Boxes.Dispose()
             System.IO.File.Delete(Mau)
             RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
             RenreDex.My.MyProject.Forms.Form1 = Nothing
@@ -189,14 +179,6 @@ Public Class SummarySheetTests
     <Fact>
     Public Sub THVL_TotalRowIsShownAndTheDetailedTableDrawsWithoutAnError()
         Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
-        Dim Flag As String = ZentaLio.PathRoot() & "ShowMSG.txt"
-        Dim Shown As String = ""
-        Dim Boxes As New System.Windows.Forms.Timer With {.Interval = 100}
-        AddHandler Boxes.Tick, Sub()
-                                   For Each b As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
-                                       If b.Modal Then Shown &= Convert.ToString(b.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(b)) : b.Close()
-                                   Next
-                               End Sub
         Dim Frm As New System.Windows.Forms.Form
         Try
             RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
@@ -211,13 +193,8 @@ Public Class SummarySheetTests
             Frm.Show()
             Assert.True(g.FillData())
             Assert.Equal(1, g.Data.Select("MSVT='SUMVT' AND TLRowIndex<0").Length)
-            System.IO.File.WriteAllText(Flag, "")
-            Boxes.Start()
-            g.mnu_BangKLVTChiTiet.PerformClick()
-            Assert.Equal("", Shown)
+            Assert.Equal("", BoxesShownBy(Sub() g.mnu_BangKLVTChiTiet.PerformClick(), True))
         Finally
-            Boxes.Dispose()
-            System.IO.File.Delete(Flag)
             Frm.Dispose()
             RenreDex.AppMain.StartUpOK = False
             RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex

@@ -179,13 +179,6 @@ Public Class WeltaFenExportTests
     <Fact>
     Public Sub EstimateExport_TwoItemsToOneWorkbook()
         Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
-        Dim Boxes As New System.Windows.Forms.Timer With {.Interval = 200}
-        ' Messages the export shows (a template missing here, sheets not yet worked out) are answered as a user's OK.
-        AddHandler Boxes.Tick, Sub()
-                                   For Each b As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
-                                       If b.Modal AndAlso b.GetType.Name = "MessageBoxForm" Then b.Close()
-                                   Next
-                               End Sub
         Try
             RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
             With RenreDex.AppMain.MyCT
@@ -225,9 +218,8 @@ Public Class WeltaFenExportTests
             IO.File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(WeltaFenExportTests).Assembly.Location), "..", "Data", "Export.xls"), f, True)
             Dim frm As New RenreDex.frmExportExcelProgress With {.MauExcel = BrameNix.mEnums.MauExcelExportEnum.Eta, .Filename = f,
                 .Data = FenveVia.Compression.CompressFuns.CompressByte(System.Text.Encoding.UTF8.GetBytes(s), "alkjsgdauhsdvfuga")}
-            Boxes.Start()
-            Assert.Equal(System.Windows.Forms.DialogResult.OK, frm.ShowDialog())
-            Boxes.Stop()
+            ' Messages the export shows (a template missing here, sheets not yet worked out) are answered as a user's OK.
+            BoxesShownBy(Sub() Assert.Equal(System.Windows.Forms.DialogResult.OK, frm.ShowDialog()))
 
             Dim wb As IWorkbook = Factory.GetWorkbook(f, ZentaLio.GetCultureInfos)
             Assert.Equal("Trường tiểu học", CStr(wb.Worksheets("Thông tin").Cells("E5").Value))
@@ -246,7 +238,6 @@ Public Class WeltaFenExportTests
             Assert.Equal("='Tiên lượng'!C13", wb.Worksheets("Chiết tính").Cells("C15").Formula)
             Assert.Equal("='Tiên lượng'!N13", wb.Worksheets("Chiết tính").Cells("H17").Formula)
         Finally
-            Boxes.Dispose()
             RenreDex.AppMain.Lock_GridData_SaveAll = False
             RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
             ' The writers reach the main window's pages (RenreDex.Form1): its instance made here goes with the test.
