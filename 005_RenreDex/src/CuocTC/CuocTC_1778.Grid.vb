@@ -613,47 +613,6 @@ Partial Public Class cCuocTC_1778
 
 #Region " ***** Clear Data in Range ***** "
 
-    Friend Overrides Sub ClearCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer)
-        Dim DR As DataRow = DataRow(RowIndex)
-        ClearCell(DR, ColumnIndex)
-    End Sub
-    Friend Overrides Sub ClearCell(ByRef DR As DataRow, ByVal ColumnIndex As Integer)
-        If DR Is Nothing Then Exit Sub
-        If ColumnIndex < 0 Then Exit Sub
-        Dim cValue As String
-        Dim TmpRange As Range = New Range(-1, -1, 0, 0)
-        Dim NhomHang As String = DR.Item("Nhom")
-
-        Select Case NhomHang
-            ' Only the Value part of the encoded STT text is emptied. Alignment and the other
-            ' parts are kept.
-            Case "TH"
-                cValue = DR.Item("STT")
-                TmpRange.FromStr(1, 1, cValue)
-                TmpRange.Value = ""
-                DR.Item("STT") = TmpRange.ToStrX
-            Case "LU"
-                ' In LU rows, columns other than ChiPhiKhac and TongCuoc are left as they are.
-                If ColumnIndex = ColIndex_ChiPhiKhac Then
-                    DR.Item(ColumnIndex) = ""
-                ElseIf ColumnIndex = ColIndex_TongCuoc Then
-                    ' This choice depends on the top row of the selection, RangeSelected.RowIndex,
-                    ' not on DR. Row 4 is reset to "0%", and other rows to "0".
-                    If RangeSelected.RowIndex = 4 Then
-                        DR.Item(ColumnIndex) = "0%"
-                    Else
-
-                        DR.Item(ColumnIndex) = "0"
-                    End If
-                End If
-            Case "CH"
-                DR.Item(ColumnIndex) = ""
-
-            Case Else
-                DR.Item(ColumnIndex) = ""
-        End Select
-    End Sub
-
     Public Overrides Sub ClearSelection()
         Try
             If RangeSelected Is Nothing Then Exit Sub
