@@ -3,7 +3,7 @@
 ' GridTHCPXD, GridTHGiaDuThau): a DataTable (Data) drawn on Pic_Main with its column headers, row numbers and
 ' scroll bars. Rows are drawn in RowIndex order where the table has that column; a "Height" column gives a row's
 ' height (negative: hidden). ColWidths holds one width per column of Data (0 hides it). A sheet given the phase's
-' kept copy (SavedData) shows it when it comes into view.
+' kept copy (SavedData) shows it when it comes into view; one with none fills itself (FillData) then.
 Imports System.Drawing
 Imports System.Windows.Forms
 
@@ -166,14 +166,63 @@ Public Class GridSheetBase
         Draw()
     End Sub
     ''' <summary>
+    ''' A project summary's table as the export's writers read it (Write_THGiaDuThau, Write_THCPXD: cells by position,
+    ''' rows in RowIndex order, items from row 10, the total row Nhom "SUM", the amount in words in B of the last row):
+    ''' one column a caption, those from FirstAmount on (Count of them) amounts; then Nhom, Height, RowIndex; rows 0-9
+    ''' the titles, the table's Title and the project's name in column TextCol, the others hidden.
+    ''' </summary>
+    Protected Shared Function SummaryTable(ByVal Title As String, ByVal Captions() As String, ByVal FirstAmount As Integer, ByVal Count As Integer, ByVal TextCol As Integer) As DataTable
+        Dim t As New DataTable
+        For i As Integer = 0 To Captions.Length - 1
+            Dim Amount As Boolean = i >= FirstAmount AndAlso i < FirstAmount + Count
+            t.Columns.Add("C" & i, If(Amount, GetType(Double), GetType(String))).Caption = Captions(i)
+        Next
+        t.Columns.Add("Nhom", GetType(String)) : t.Columns.Add("Height", GetType(Integer)) : t.Columns.Add("RowIndex", GetType(Integer))
+        For r As Integer = 0 To 9
+            Dim dr As DataRow = AddSummaryRow(t, "TH")
+            If r = 0 Then dr(TextCol) = Title
+            If r = 1 Then dr(TextCol) = AppMain.BeginCTHeader & MyCT.TenCT
+            If r > 1 Then dr("Height") = -1
+        Next
+        Return t
+    End Function
+
+    ''' <summary>A row of a summary table after its last one: empty texts, then Values from the first column on.</summary>
+    Protected Shared Function AddSummaryRow(ByVal t As DataTable, ByVal Nhom As String, ByVal ParamArray Values() As Object) As DataRow
+        Dim dr As DataRow = t.NewRow
+        For c As Integer = 0 To t.Columns.Count - 4
+            If t.Columns(c).DataType Is GetType(String) Then dr(c) = ""
+            If c < Values.Length AndAlso Values(c) IsNot Nothing Then dr(c) = Values(c)
+        Next
+        dr("Nhom") = Nhom : dr("Height") = 0 : dr("RowIndex") = t.Rows.Count
+        t.Rows.Add(dr)
+        Return dr
+    End Function
+
+    ''' <summary>The last row of a summary table: the total in words, in column B (as the export reads it) and TextCol.</summary>
+    Protected Shared Sub AddWordsRow(ByVal t As DataTable, ByVal Total As Double, ByVal TextCol As Integer)
+        Dim dr As DataRow = AddSummaryRow(t, "@TT")
+        dr(1) = "Bằng chữ: " & TienBangChu(mMath.Round(Total, 0)) & " chẵn./."
+        dr(TextCol) = dr(1)
+    End Sub
+
+    ''' <summary>
     ''' The phase's kept copy of this sheet (a GridData_* of cGiaiDoan: "Data" the compressed table text, "ColWidths"),
     ''' set by the page that holds the sheet; the sheet shows it when it comes into view.
     ''' </summary>
     Friend SavedData As Func(Of StringHash)
 
+    ''' <summary>Fills a project summary from the project's items (GridTHGiaDuThau, GridTHCPXD); the others have none.</summary>
+    Friend Overridable Sub FillData()
+    End Sub
+
     Protected Overrides Sub OnVisibleChanged(ByVal e As EventArgs)
         MyBase.OnVisibleChanged(e)
-        If Not Visible OrElse SavedData Is Nothing Then Return
+        If Not Visible Then Return
+        If SavedData Is Nothing Then
+            If StartUpOK AndAlso MyCT IsNot Nothing Then FillData()
+            Return
+        End If
         Dim sh As StringHash = SavedData()
         If sh Is Nothing OrElse Not sh.ContainsKey("Data") Then Return
         Dim s As String = sh.Item("Data", "", False)

@@ -1,8 +1,8 @@
 ' Written for the build: the members of GridTHCPTB (the equipment cost summary) that its first-commit files call and
 ' the first commit lacks: set-up (controls, table, column layout), the table's accessors, the page (MyParent,
 ' uTHCPTB, whose print switches cGiaiDoan saves), FillData/FillAndDraw (Form1.4 calls FillAndDraw on the active
-' sheet), Draw through the summary sheets' shared mSheetDraw, and selecting and editing its equipment lines (mouse, keys,
-' cSheetEdit).
+' sheet; it runs too when the sheet comes into view), Draw through the summary sheets' shared mSheetDraw, and
+' selecting and editing its equipment lines (mouse, keys, cSheetEdit).
 ' Columns (A = State): STT, TenTB, DVTinh, KL, DGTT (unit price before tax), DGVAT (its tax, e.g. =F12*10%),
 ' DGST (after tax), TTTT, TTVAT, TTST (amounts, K), then Nhom (TH title, TB equipment, SUM total, @TT total in
 ' words), RowIndex, Height, MoreInfo. Equipment rows start at row 12 (RowIndex 11), as the total's =SUM(K12:K..) says.
@@ -131,6 +131,12 @@ Partial Public Class GridTHCPTB
     Friend Sub FillAndDraw()
         FillData()
         Draw()
+    End Sub
+
+    ''' <summary>Fills and works the sheet out when it comes into view.</summary>
+    Protected Overrides Sub OnVisibleChanged(ByVal e As EventArgs)
+        MyBase.OnVisibleChanged(e)
+        If Visible AndAlso StartUpOK AndAlso MyCT IsNot Nothing Then FillAndDraw()
     End Sub
 
     Friend Sub Draw()

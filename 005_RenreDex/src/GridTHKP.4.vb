@@ -95,6 +95,8 @@ Partial Public Class GridTHKP
     Friend Function FillData() As Boolean
         DataClear()
         If MyCT Is Nothing Then Return False
+        ' The construction costs its lines name (#CPXDTruocThue ...), worked out from the items as they are now.
+        GridTHCPXD.TinhCPXD()
         Dim Title As String = Zendaria.TelteTro.mTelteTro.TieuDeBang("GridTHKP")
         If Title = "" Then Title = "BẢNG TỔNG HỢP KINH PHÍ"
         AddTitleRow(0, Title)

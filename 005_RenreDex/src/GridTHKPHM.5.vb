@@ -65,11 +65,33 @@ Partial Public Class GridTHKPHM
     ''' <summary>
     ''' Each line's amount (ThanhTien) from its formula, over the template's coefficients (hsCPC ...), the item's totals
     ''' (ThayThamChieuHM), the symbols (KyHieu) and cells (F..) of lines already worked out and the interpolated
-    ''' rates; passes repeat while lines get worked out. A line whose formula can't be worked out keeps it.
+    ''' rates; passes repeat while lines get worked out. A line whose formula can't be worked out keeps it. The item
+    ''' keeps the totals its lines give (T direct cost, G before tax, GTGT its tax, Gxdlt temporary works), which the
+    ''' project's summaries and the overhead rate's interpolation read.
     ''' </summary>
     Private Sub TinhToan()
+        TinhToan(_Data, MauTHKPHM(True), AppMain.CurentHM)
+    End Sub
+
+    ''' <summary>
+    ''' An item's cost summary worked out off screen (the project's summaries read every item's): its template's lines
+    ''' laid in from row 5, as appmtpll lays them, then worked out as the sheet works them out, over the item's
+    ''' materials, labour and machines as its quantities give them now (CTVT built again, as AppMain.TaoCTVT does).
+    ''' </summary>
+    Friend Shared Sub TinhToan(ByVal HM As Zendaria.ZendariaData.cGiaiDoan)
+        Dim Mau As Zendaria.cMauTHKPHM = HM.MauTHKPHM(True)
+        If Mau Is Nothing OrElse Mau.Lines Is Nothing Then Exit Sub
+        HM.CTVT = Nothing
+        Dim t As New DataTable
+        t.Columns.Add("KyHieu", GetType(String)) : t.Columns.Add("ThanhTien", GetType(String)) : t.Columns.Add("RowIndex", GetType(Integer))
+        For i As Integer = 0 To Mau.Lines.Length - 1
+            t.Rows.Add(Mau.Lines(i).KyHieu, Mau.Lines(i).ThanhTien, 5 + i)
+        Next
+        TinhToan(t, Mau, HM)
+    End Sub
+
+    Private Shared Sub TinhToan(ByVal Data As DataTable, ByVal Mau As Zendaria.cMauTHKPHM, ByVal HM As Zendaria.ZendariaData.cGiaiDoan)
         Dim htbOK As New Hashtable, OKCells As New Hashtable
-        Dim Mau As Zendaria.cMauTHKPHM = MauTHKPHM(True)
         If Mau IsNot Nothing AndAlso Mau.HeSo IsNot Nothing Then
             For Each k As String In Mau.HeSo.Keys
                 Dim v As Object = mMath.TinhBieuThuc(FormulaRepair(Split(CStr(Mau.HeSo(k)), "Æ")(0)), False)
@@ -77,8 +99,8 @@ Partial Public Class GridTHKPHM
             Next
         End If
         Dim Todo As New List(Of DataRow)
-        For Each DR As DataRow In _Data.Select("RowIndex>=" & StartDataRow, "RowIndex")
-            Dim r As New Range(1, 1, BrameNix.Converts.ToStr(DR(ColIndex_ThanhTien), ""))
+        For Each DR As DataRow In Data.Select("RowIndex>=5", "RowIndex")
+            Dim r As New Range(1, 1, BrameNix.Converts.ToStr(DR("ThanhTien"), ""))
             If r.Formula = "" Then
                 If BrameNix.Converts.ToStr(r.Value, "") <> "" AndAlso IsNumeric(r.Value) Then KnowLine(DR, CDbl(r.Value), htbOK, OKCells)
             Else
@@ -89,9 +111,9 @@ Partial Public Class GridTHKPHM
         Do While Found AndAlso Todo.Count > 0
             Found = False
             For Each DR As DataRow In Todo.ToArray
-                Dim r As New Range(1, 1, BrameNix.Converts.ToStr(DR(ColIndex_ThanhTien), ""))
+                Dim r As New Range(1, 1, BrameNix.Converts.ToStr(DR("ThanhTien"), ""))
                 Dim f As String = r.Formula.TrimStart("="c)
-                f = ThayThamChieuHM(f, AppMain.CurentHM)
+                f = ThayThamChieuHM(f, HM)
                 Dim t As String = oCellLone(f)
                 Do While t <> ""
                     Dim rate As Object = Calc_HamNoiSuy(t, htbOK)
@@ -104,18 +126,22 @@ Partial Public Class GridTHKPHM
                 Dim v As Object = mMath.TinhBieuThuc(FormulaRepair(f), False)
                 If v IsNot Nothing AndAlso IsNumeric(v) Then
                     r.Value = CDbl(v)
-                    DR(ColIndex_ThanhTien) = r.ToStrX
+                    DR("ThanhTien") = r.ToStrX
                     KnowLine(DR, CDbl(v), htbOK, OKCells)
                     Todo.Remove(DR)
                     Found = True
                 End If
             Next
         Loop
-        _Data.AcceptChanges()
+        Data.AcceptChanges()
+        If HM Is Nothing OrElse Data.Rows.Count = 0 Then Exit Sub
+        Dim G As Func(Of String, Double) = Function(k) If(htbOK.ContainsKey(k), CDbl(htbOK(k)), 0)
+        HM.ChiPhiTrucTiep = G("T") : HM.GiaTriXDTruocThue = G("G") : HM.GiaTriThueVAT = G("GTGT")
+        HM.GiaTriXDSauThue = G("G") + G("GTGT") : HM.GiaTriXDLanTrai = G("Gxdlt")
     End Sub
 
-    Private Sub KnowLine(ByVal DR As DataRow, ByVal Value As Double, ByVal htbOK As Hashtable, ByVal OKCells As Hashtable)
-        Dim k As String = BrameNix.Converts.ToStr(New Range(1, 1, BrameNix.Converts.ToStr(DR(ColIndex_KyHieu), "")).Value, "").Trim
+    Private Shared Sub KnowLine(ByVal DR As DataRow, ByVal Value As Double, ByVal htbOK As Hashtable, ByVal OKCells As Hashtable)
+        Dim k As String = BrameNix.Converts.ToStr(New Range(1, 1, BrameNix.Converts.ToStr(DR("KyHieu"), "")).Value, "").Trim
         If k <> "" AndAlso Not htbOK.ContainsKey(k) Then htbOK.Add(k, Value)
         Dim cell As String = "F" & (CInt(DR("RowIndex")) + 1)
         If Not OKCells.ContainsKey(cell) Then OKCells.Add(cell, Value)

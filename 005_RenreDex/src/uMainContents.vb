@@ -1,8 +1,9 @@
 ' Written for the build (the first commit has no uMainContents): the main area of Form1, in its plainest working
 ' form, from what Form1 and the sheets call on it. TabControl1 holds one page per kind of tree node (Form1's
-' ULeftPanel1_NodeMouseClick picks the page): 0 project, 1 item editor (UHMEditor1), 2 bid price summary,
-' 3 construction cost summary, 4 equipment cost summary, 5 shared item costs (UCPHMChung1), 6 package price,
-' 7 cost summary (UTHKP1), 8 cover. The page tabs are not shown: the tree chooses the page.
+' ULeftPanel1_NodeMouseClick picks the page): 0 project, 1 item editor (UHMEditor1), 2 bid price summary (UTHGiaDuThau1),
+' 3 construction cost summary (UTHCPXD1), 4 equipment cost summary (UTHCPTB1), 5 shared item costs (UCPHMChung1),
+' 6 package price, 7 cost summary (UTHKP1), 8 cover (the program holds no sheet for 6 and 8: they stay empty).
+' The page tabs are not shown: the tree chooses the page.
 Imports System.Windows.Forms
 
 Public Class uMainContents
@@ -12,6 +13,9 @@ Public Class uMainContents
     Friend WithEvents UHMEditor1 As uHMEditor
     Friend WithEvents UTHKP1 As uTHKP
     Friend WithEvents UCPHMChung1 As uCPHMChung
+    Friend WithEvents UTHGiaDuThau1 As New uTHGiaDuThau With {.Dock = DockStyle.Fill}
+    Friend WithEvents UTHCPXD1 As New uTHCPXD With {.Dock = DockStyle.Fill}
+    Friend WithEvents UTHCPTB1 As New uTHCPTB With {.Dock = DockStyle.Fill}
 
     Public Sub New()
         TabControl1 = New TabControl With {.Dock = DockStyle.Fill, .Appearance = TabAppearance.FlatButtons, .ItemSize = New Drawing.Size(0, 1), .SizeMode = TabSizeMode.Fixed}
@@ -22,6 +26,9 @@ Public Class uMainContents
         UCPHMChung1 = New uCPHMChung With {.Dock = DockStyle.Fill}
         UTHKP1 = New uTHKP With {.Dock = DockStyle.Fill}
         TabControl1.TabPages(1).Controls.Add(UHMEditor1)
+        TabControl1.TabPages(2).Controls.Add(UTHGiaDuThau1)
+        TabControl1.TabPages(3).Controls.Add(UTHCPXD1)
+        TabControl1.TabPages(4).Controls.Add(UTHCPTB1)
         TabControl1.TabPages(5).Controls.Add(UCPHMChung1)
         TabControl1.TabPages(7).Controls.Add(UTHKP1)
         Controls.Add(TabControl1)

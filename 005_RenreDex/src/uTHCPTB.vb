@@ -1,5 +1,5 @@
-' Written for the build (the first commit has no uTHCPTB): the settlement's equipment cost summary page
-' (UMainContentsQT1.UTHCPTB1): its sheet GridTHCPTB1 under the print switches of uTHSheetPanel.
+' Written for the build (the first commit has no uTHCPTB): the equipment cost summary page of the main window
+' (UMainContents1.UTHCPTB1) and the settlement's (UMainContentsQT1.UTHCPTB1): its sheet GridTHCPTB1 under the print switches of uTHSheetPanel.
 Imports System.Windows.Forms
 
 Public Class uTHCPTB

@@ -1,5 +1,6 @@
-' Written for the build (the first commit has none of these): the settlement's summary pages UTHGiaDuThau1,
-' UTHCPXD1 (and, in uTHCPTB.vb, UTHCPTB1) of UMainContentsQT1, in their plainest working form: the page's sheet (GridXXX1, whose
+' Written for the build (the first commit has none of these): the project's summary pages UTHGiaDuThau1,
+' UTHCPXD1 (and, in uTHCPTB.vb, UTHCPTB1) of the main window's UMainContents1 and the settlement's
+' UMainContentsQT1, in their plainest working form: the page's sheet (GridXXX1, whose
 ' MyParent is the page) under the two print switches that cGiaiDoan saves with the sheet's data
 ' (chk_CoInQuocHieu: print the national heading; chk_CoInChuKy: print the signatures).
 Imports System.Windows.Forms

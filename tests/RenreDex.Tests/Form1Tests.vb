@@ -38,6 +38,15 @@ Public Class Form1Tests
   ' item is selected), then stops answering, so the other classes' boxes stay theirs; they build their sheets as the
   ' program does before its start (StartUpOK False).
   Public Sub Dispose() Implements IDisposable.Dispose
+    If TwoItemsOpen Then
+      TwoItemsOpen = False
+      FenveVia.mThongTinPB.SoHM = OldSoHM
+      For Each m As String In {"MauTHKPHM", "MauTHKP"}
+        IO.File.Delete(BrameNix.ZentaLio.PathData() & m & "\Mac dinh.kphm")
+      Next
+      AppMain.DA.CreateDefault() : AppMain.HMIndex = 0
+      Main.ULeftPanel1.RefreshInfo() : Main.ULeftPanel1.SelectNode("n_hm0")
+    End If
     Dim t As Date = Now.AddSeconds(10)
     Do While (Main.Timer_MsgBox.Enabled OrElse Application.OpenForms.Cast(Of Form).Any(Function(b) b.Modal)) AndAlso Now < t
       Application.DoEvents()
@@ -63,6 +72,126 @@ Public Class Form1Tests
   Private Shared Function Rows() As DataTable
     Return AppMain.CurentHM.TLData.Data
   End Function
+
+  ' A project file of two items, each with one work of 10 (then 20) m3 holding 0.5 m3 of sand at 100 per m3, under the
+  ' shipped templates (the program's Data folder: the item's "Mặc định", 6.5% overheads, 5.5% pre-tax income, 10% VAT;
+  ' the project's), and one equipment line the project keeps (2 pumps at 100, tax 10%). Item 1 gives 561.79 before tax
+  ' and 617.97 after, item 2 twice that. The class's Dispose takes the templates away and puts a new project on screen again.
+  Private Shared TwoItemsOpen As Boolean, OldSoHM As Integer
+
+  Private Shared Function TwoItems() As Form1
+    Dim f = Started()
+    TwoItemsOpen = True
+    ' An edition of two items (the free one has none); Dispose puts it back.
+    OldSoHM = FenveVia.mThongTinPB.SoHM : FenveVia.mThongTinPB.SoHM = 2
+    Dim Bin As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Form1Tests).Assembly.Location), "..", "Data")
+    For Each m As String In {"MauTHKPHM", "MauTHKP"}
+      IO.Directory.CreateDirectory(BrameNix.ZentaLio.PathData() & m)
+      IO.File.Copy(IO.Path.Combine(Bin, m, "Mac dinh.kphm"), BrameNix.ZentaLio.PathData() & m & "\Mac dinh.kphm", True)
+    Next
+    Dim DA As New Zendaria.EtaData.cDuAn
+    DA.CongTrinh.HangMucs.Add(New Zendaria.EtaData.cHangMuc("") With {.TenHM = "Hạng mục 2", .TLData = New Zendaria.WelroVan.cTLData(10)})
+    For i As Integer = 0 To 1
+      Dim hm = DA.CongTrinh.HangMucs(i), r As DataRow = hm.TLData(5)
+      r("MSCV") = "AF.11111" : r("KL") = CStr(10 * (i + 1))
+      r("VTs") = New ElriNia.cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿§¿"
+      hm.MauTHKPHM(True) = New Zendaria.cMauTHKPHM
+      hm.MauTHKPHM(True).Open(BrameNix.ZentaLio.PathData() & "MauTHKPHM\Mac dinh.kphm")
+    Next
+    Dim c As String = BrameNix.ConstDefinition.sp_iCell
+    DA.CongTrinh.Infos.Item("CPTBs", "", True) = String.Join(BrameNix.ConstDefinition.sp_iDataRow, New String() {"011", "", "1", "Máy bơm", "cái", "2", "100",
+      c & "=F12*10%", "", "", "", "", "TB", "11", "0", ""})
+    ' The user opens it.
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "form1_" & Now.Ticks & ".eta")
+    DA.SaveAs(file)
+    AppMain.DA.Changed = False
+    Assert.True(Zendaria.ImportData.ImportData.Import(file, Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All))
+    Return f
+  End Function
+
+  ' Clicks the tree's node as a user does, once the edition's notice is gone, and gives the text of the boxes it brings
+  ' (the errors the handlers catch included).
+  Private Shared Function Click(ByVal f As Form1, ByVal Node As String) As String
+    Dim t As Date = Now.AddSeconds(10)
+    Do While f.Timer_MsgBox.Enabled AndAlso Now < t
+      Application.DoEvents()
+    Loop
+    CloseBoxes.Stop()
+    Try
+      Return BoxesShownBy(Sub() f.ULeftPanel1.SelectNode(Node), True)
+    Finally
+      CloseBoxes.Start()
+    End Try
+  End Function
+
+  Private Shared Function Amount(ByVal Sheet As DataTable, ByVal Nhom As String, ByVal Col As Integer, Optional ByVal i As Integer = 0) As Double
+    Return BrameNix.Converts.ToDbl(New MiraLio.WelroVan.Range(0, 0, BrameNix.Converts.ToStr(Sheet.Select("Nhom='" & Nhom & "'", "RowIndex")(i)(Col), "")).Value, 0)
+  End Function
+
+  <Fact>
+  Public Sub ConstructionCostsPageSumsTheItemsBeforeAndAfterTax()
+    Dim f = TwoItems()
+    Assert.Equal("", Click(f, "n_thcpxd"))
+    Assert.Equal(3, f.UMainContents1.TabControl1.SelectedIndex)
+    Dim d As DataTable = f.UMainContents1.UTHCPXD1.GridTHCPXD1.Data
+    Assert.Equal("Hạng mục 2", d.Select("Nhom='HM'", "RowIndex")(1)("C1"))
+    Assert.Equal(1123.58, Amount(d, "HM", 3, 1), 2)
+    Assert.Equal(1685.36, Amount(d, "SUM", 3), 2)
+    Assert.Equal(1853.9, Amount(d, "SUM", 5), 2)
+  End Sub
+
+  ' An edition of one item: the second, which the main window locks, is not worked out.
+  <Fact>
+  Public Sub ConstructionCostsPageLeavesTheItemPastTheEditionsLimitOut()
+    Dim f = TwoItems()
+    FenveVia.mThongTinPB.SoHM = 1
+    Assert.Equal("", Click(f, "n_thcpxd"))
+    Assert.Equal(561.79, Amount(f.UMainContents1.UTHCPXD1.GridTHCPXD1.Data, "SUM", 3), 2)
+  End Sub
+
+  <Fact>
+  Public Sub TenderPricePageGivesEachItemsPriceAfterTaxAndTheirSum()
+    Dim f = TwoItems()
+    Assert.Equal("", Click(f, "n_thgiaduthau"))
+    Assert.Equal(2, f.UMainContents1.TabControl1.SelectedIndex)
+    Dim d As DataTable = f.UMainContents1.UTHGiaDuThau1.GridTHGiaDuThau1.Data
+    Assert.Equal(617.97, Amount(d, "HM", 3), 2)
+    Assert.Equal(1853.9, Amount(d, "SUM", 3), 2)
+  End Sub
+
+  <Fact>
+  Public Sub EquipmentCostsPageWorksOutTheProjectsEquipmentLine()
+    Dim f = TwoItems()
+    Assert.Equal("", Click(f, "n_thcptb"))
+    Assert.Equal(4, f.UMainContents1.TabControl1.SelectedIndex)
+    Dim d As DataTable = f.UMainContents1.UTHCPTB1.GridTHCPTB1.Data
+    Assert.Equal(220.0, Amount(d, "TB", 10), 6)
+    Assert.Equal(200.0, Amount(d, "SUM", 8), 6)
+  End Sub
+
+  ' The project's cost summary takes the shipped template's lines: construction (the items' costs before tax),
+  ' equipment (as its sheet worked it out) and their total; saved and opened again, the pages give the same figures.
+  <Fact>
+  Public Sub CostSummaryPageHasTheTemplatesLinesAndTheFiguresSurviveSaveAndOpen()
+    Dim f = TwoItems()
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "form1_" & Now.Ticks & ".eta")
+    For Round As Integer = 0 To 1
+      ' The equipment's costs as the project keeps them once its sheet has worked them out.
+      If Round = 0 Then Assert.Equal("", Click(f, "n_thcptb"))
+      Assert.Equal("", Click(f, "n_thkp"))
+      Assert.Equal(7, f.UMainContents1.TabControl1.SelectedIndex)
+      Dim g As GridTHKP = f.UMainContents1.UTHKP1.GridTHKP1
+      Assert.Equal("Chi phí xây dựng", g(4)("KMCP"))
+      Assert.Equal(1685.36, Amount(g.Data, "", 6), 2)
+      Assert.Equal(200.0, Amount(g.Data, "", 6, 1), 6)
+      Assert.Equal(1885.36, Amount(g.Data, "", 6, 2), 2)
+      Assert.Equal("", Click(f, "n_thcpxd"))
+      Assert.Equal(1853.9, Amount(f.UMainContents1.UTHCPXD1.GridTHCPXD1.Data, "SUM", 5), 2)
+      AppMain.DA.FullName = file
+      f.mnu_Save.PerformClick()
+      Assert.True(Zendaria.ImportData.ImportData.Import(file, Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All))
+    Next
+  End Sub
 
   <Fact>
   Public Sub TheProgramStartsOnANewProjectWithItsItemInTheTree()

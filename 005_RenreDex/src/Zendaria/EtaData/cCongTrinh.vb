@@ -92,10 +92,16 @@ Namespace Zendaria.EtaData
             End Get
         End Property
 
-        ''' <summary>The works with their cost summary template (MauTHKP, of no file: Path ""), which the estimate export reads.</summary>
+        ''' <summary>
+        ''' The works with their cost summary template (MauTHKP, whose lines the cost summary GridTHKP shows and the
+        ''' estimate export reads): the default one of the Data folder (PathDataMauTHKP, "Mac dinh.kphm") where it is
+        ''' there, else one of no file (Path "").
+        ''' </summary>
         Friend Sub New()
             MyBase.New()
             MauTHKP = New cMauTHKP With {.Path = ""}
+            Dim f As String = BrameNix.ZentaLio.PathDataMauTHKP() & "Mac dinh.kphm"
+            If System.IO.File.Exists(f) Then MauTHKP.Open(f)
         End Sub
 
         Friend Sub New(ByVal Str As String)

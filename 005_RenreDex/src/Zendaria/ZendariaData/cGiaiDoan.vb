@@ -1013,7 +1013,7 @@ Namespace Zendaria.ZendariaData
             Get
                 If ReGetFromGrid = True Then
                     _GridData_THGiaDuThau = New StringHash("")
-                    Dim g As GridTHGiaDuThau = FrmQuyetToan.getInstance().UMainContentsQT1.UTHGiaDuThau1.GridTHGiaDuThau1
+                    Dim g As GridTHGiaDuThau = Form1.UMainContents1.UTHGiaDuThau1.GridTHGiaDuThau1
                     _GridData_THGiaDuThau.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THGiaDuThau.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     ' The print checkboxes are read only when the grid has a parent panel.
@@ -1037,7 +1037,7 @@ Namespace Zendaria.ZendariaData
             Get
                 If ReGetFromGrid = True Then
                     _GridData_THCPXD = New StringHash("")
-                    Dim g As GridTHCPXD = FrmQuyetToan.getInstance().UMainContentsQT1.UTHCPXD1.GridTHCPXD1
+                    Dim g As GridTHCPXD = Form1.UMainContents1.UTHCPXD1.GridTHCPXD1
                     _GridData_THCPXD.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THCPXD.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     If g.MyParent IsNot Nothing Then
@@ -1059,7 +1059,7 @@ Namespace Zendaria.ZendariaData
             Get
                 If ReGetFromGrid = True Then
                     _GridData_THCPTB = New StringHash("")
-                    Dim g As GridTHCPTB = FrmQuyetToan.getInstance().UMainContentsQT1.UTHCPTB1.GridTHCPTB1
+                    Dim g As GridTHCPTB = Form1.UMainContents1.UTHCPTB1.GridTHCPTB1
                     _GridData_THCPTB.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THCPTB.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     If g.MyParent IsNot Nothing Then
@@ -1081,7 +1081,7 @@ Namespace Zendaria.ZendariaData
             Get
                 If ReGetFromGrid = True Then
                     _GridData_THKP = New StringHash("")
-                    Dim g As GridTHKP = FrmQuyetToan.getInstance().UMainContentsQT1.UTHKP1.GridTHKP1
+                    Dim g As GridTHKP = Form1.UMainContents1.UTHKP1.GridTHKP1
                     _GridData_THKP.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THKP.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     ' Here the signature print flag comes from the grid itself.
