@@ -152,6 +152,8 @@ Partial Public Class GridPTVTQT
                                      IIf(IsCV, KL & sp_iCell & "='Tiên lượng'!M" & (TLRowIndex + 1), ""), "", "", "", _
                                      "", "", "", "", "", "", "", "", "", "", "CV", CVRowIndex, 0, CInt(-1), "", ""))
             If Not IsCV Then Return True
+            ' The work's row here and its row of the quantities, by item, as the export's analysis sheet links them.
+            mRowIndexs.PTVT_TienLuong.Item(AppMain.GDIndex & sp_iDataRow & CVRowIndex) = CStr(TLRowIndex)
             Dim VTs As String = BrameNix.Converts.ToStr(TLRow("VTs"), "")
             If VTs = "" Then Return True
             Dim HPCV As New cHPCV(VTs)

@@ -44,9 +44,13 @@ Partial Public Class GridTHKPHM
         End Get
     End Property
 
-    ''' <summary>Fills the sheet from the item's template once it is shown.</summary>
+    ''' <summary>
+    ''' Fills the sheet from the item's template once it is shown. The panel's template list, which both read, is
+    ''' filled first (a control loads before the panel around it).
+    ''' </summary>
     Friend Sub GridTHKPHM_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         If Not StartUpOK OrElse AppMain.CurentHM Is Nothing Then Exit Sub
+        If _mprnt IsNot Nothing Then _mprnt.uTHKPHM_Load(_mprnt, e)
         If _Data Is Nothing OrElse _Data.Rows.Count = 0 Then appmtpll()
         DSMau2ContextMenu(mnu_MauChon)
     End Sub

@@ -114,9 +114,14 @@ Partial Public Class GridTLQT
 
                         ' Moving below the last visible row scrolls one step. That scroll goes
                         ' through the unlocked ValueChanged handler, which redraws everything, so
-                        ' only the other case redraws the selection here.
-                        If RangeSelected.RowIndex > LastViewRowIndex Then
+                        ' only the other case redraws the selection here. At the bar's end (a
+                        ' window that shows fewer rows than the bar leaves below it) the rows
+                        ' move up one as a step down moves them.
+                        If RangeSelected.RowIndex > LastViewRowIndex AndAlso Me.VScrollBar1.Value < Me.VScrollBar1.Maximum Then
                             Me.VScrollBar1.Value += 1
+                        ElseIf RangeSelected.RowIndex > LastViewRowIndex Then
+                            Me.StartRow += 1
+                            Me.Draw()
                         Else
                             DrawRangeSelected(RangeSelected, True)
                         End If

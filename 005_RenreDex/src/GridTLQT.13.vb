@@ -193,6 +193,7 @@ Partial Public Class GridTLQT
             reRows = Nothing
             reCells = Nothing
             AppMain.DA.Changed = True
+            TLData.CalcSheet(-1)
             Me.Draw()
             ' The after-state is stored last, so undo covers the recalculations and group
             ' refreshes too. Any earlier failure leaves the writes in place with no undo entry.
@@ -290,8 +291,12 @@ Partial Public Class GridTLQT
                 End If
                 '++++++++++++++++++++++++++++++++++++++++++++++++
                 Dim _Calc As Boolean = False
+                ' Whole rows (a click on the row header selects columns 0 to 36) are emptied as the
+                ' "Ñ" rows above are, not cell by cell.
+                Dim WholeRows As Boolean = RangeSelected.ColumnIndex = 0 AndAlso RangeSelected.ColumnCount >= 37
                 For Row As Integer = 0 To RangeSelected.RowCount - 1
-                    For Col As Integer = 0 To RangeSelected.ColumnCount - 1
+                    If WholeRows Then .RowClear(RangeSelected.RowIndex + Row) : _Calc = True
+                    For Col As Integer = 0 To If(WholeRows, -1, RangeSelected.ColumnCount - 1)
                         ' Some columns carry linked cells: column 2 also clears 31, column 3
                         ' clears 11, and columns 21 to 23 rework columns 13 to 16.
                         .ClearCell(RangeSelected.RowIndex + Row, RangeSelected.ColumnIndex + Col)

@@ -800,7 +800,7 @@ Partial Public Class GridTLQT
                     If Infos <> "" AndAlso DGCollection.DGCollect(Infos) IsNot Nothing Then
                         ' The name and its applied norm are drawn in silver just right of the last
                         ' painted column, outside the grid cells.
-                        Infos &= "  " & DGCollection.DGCollect(Infos).Infos.Info("DinhMucApDung").InfoValue
+                        Infos &= "  " & DGCollection.DGCollect(Infos).InfoValue("DinhMucApDung")
                         gr.DrawString(Infos, mFonts.BaseFonts_Base, Brushes.Silver, By + Rect.Width, Y)
                     End If
                 End If

@@ -38,6 +38,8 @@ Partial Public Class GridTLQT
                 Return True
         End Select
 
+        ' A row past the data (the totals rows) has no cells to edit but the caption BeginEdit takes first.
+        If TLData(RowIndex) Is Nothing Then Return True
         Code = Converts.ToStr(TLData(RowIndex).Item("MSCV"), "")
         ' Code="S"=> sửa tất cả
         '       ="A"=> Group KQXD, các dòng NC, c854 đang còn làm trong bảng tổng hợp

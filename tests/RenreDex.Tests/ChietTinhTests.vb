@@ -79,4 +79,43 @@ Public Class ChietTinhTests
     End Try
   End Sub
 
+  ' A new item takes the default cost template that ships ("Mặc định", as its cost summary tab would take it): its
+  ' work's breakdown, shown first, adds overhead 6.5%, pre-tax income 5.5% and VAT 10% on the direct cost of 495,
+  ' and its cost summary tab fills without an error.
+  <Fact>
+  Public Sub ANewItemsBreakdownAddsTheOverheadsOfTheDefaultCostTemplate()
+    Dim Mau As String = BrameNix.ZentaLio.PathData() & "MauTHKPHM"
+    IO.Directory.CreateDirectory(Mau)
+    Mau = IO.Path.Combine(Mau, "Mac dinh.kphm")
+    IO.File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(ChietTinhTests).Assembly.Location), "..", "Data", "MauTHKPHM", "Mac dinh.kphm"), Mau, True)
+    Dim ed As New RenreDex.uHMEditor With {.Dock = Windows.Forms.DockStyle.Fill}
+    Dim Frm As New Windows.Forms.Form
+    Try
+      AppMain.DA = New cDuAn
+      AppMain.HMIndex = 0
+      Dim r As DataRow = AppMain.CurentHM.TLData(0)
+      r("MSCV") = "AF.11111" : r("TenCV") = "Bê tông lót" : r("DVTinh") = "m3" : r("KL") = "10"
+      r("VTs") = New ElriNia.cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿" &
+        New ElriNia.cHP("", "N1307", "", "Nhân công 3,5/7", "công", 2, 200, 200, 200, "NC", "", "", "").ToStrX & "§¿" &
+        New ElriNia.cHP("", "M101", "", "Máy trộn", "ca", 0.1, 300, 300, 300, "M", "", "", "").ToStrX
+      AppMain.CurentHM.CTVT = Nothing
+      Frm.Controls.Add(ed)
+      Frm.Show()
+      AppMain.StartUpOK = True
+      Assert.Equal("", BoxesShownBy(Sub()
+                                      ed.TabControl_Content.SelectedIndex = 4
+                                      ed.TabControl_Content.SelectedIndex = 5
+                                    End Sub, True))
+      Dim ct As RenreDex.cChietTinhDoc = Assert.IsType(Of RenreDex.cChietTinhDoc)(ed.UDuThau1.GridChietTinh1.BangChietTinh)
+      Assert.Equal(495.0, Amount(ct, "CPTrucTiep"), 6)
+      Assert.Equal(32.175, Amount(ct, "HSCP:hsCPC"), 6)
+      Assert.Equal(28.99, Amount(ct, "HSCP:hsTLTTT"), 2)
+      Assert.Equal(55.62, Amount(ct, "HSCP:hsVAT"), 2)
+    Finally
+      AppMain.StartUpOK = False
+      Frm.Dispose()
+      IO.File.Delete(Mau)
+    End Try
+  End Sub
+
 End Class

@@ -16,6 +16,7 @@ Public Class DuAnTests
     hm.TLData = New cTLData(0)
     Dim rows() As DataRow = hm.TLData.RowAdd(-1, 2)
     rows(0)("MSCV") = "AB.11312" : rows(0)("TenCV") = "Đào móng" : rows(0)("DVTinh") = "m3" : rows(0)("KL") = "12.5"
+    hm.MauTHKPHM = New RenreDex.Zendaria.cMauTHKPHM With {.TenMau = "Mặc định"}
     Assert.True(da.SaveAs(file))
     Assert.Equal(file, da.FullName)
 
@@ -25,6 +26,8 @@ Public Class DuAnTests
     Assert.Equal(1, back.CongTrinh.HangMucs.Count)
     Dim hm2 As cHangMuc = back.CongTrinh.HangMucs(0)
     Assert.Equal("Phần móng", hm2.TenHM)
+    ' The item keeps its cost template's name (the project-wide analysis reads it).
+    Assert.Equal("Mặc định", hm2.TenMauTHKPHM)
     Assert.Equal(2, hm2.TLData.RowCount)
     Assert.Equal("AB.11312", hm2.TLData(0)("MSCV"))
     Assert.Equal("12.5", hm2.TLData(0)("KL"))

@@ -182,6 +182,8 @@ Public Class Form1Tests
     End Try
   End Sub
 
+  ' The works typed in are analysed into the materials analysis sheet (PTVT) too, which links their rows to the
+  ' quantities; an edition with items and works (the item unlocked) lets the analysis have them. No error the handlers catch.
   <Fact>
   Public Sub ExportToExcelWritesTheProjectAndItsItemIntoTheWorkbookNamed()
     Dim f = Started()
@@ -190,11 +192,16 @@ Public Class Form1Tests
     Dim tpl As String = BrameNix.ZentaLio.PathData() & "Export.xls"
     IO.File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Form1Tests).Assembly.Location), "..", "Data", "Export.xls"), tpl, True)
     AppMain.MyCT.TenCT = "Nhà B" : AppMain.CurentHM.TenHM = "Móng"
-    ' A work typed into the item's quantities sheet (name in column D, quantity in column M).
+    ' Two works typed into the item's quantities sheet (code in column C, name in D, quantity in M).
     With f.UMainContents1.UHMEditor1.UTienLuong1.GridTL1
-      .TLData.RowAdd()
-      .CellValue(.TLData.LastRowIndex, 3) = "Đào móng" : .CellValue(.TLData.LastRowIndex, 12) = "7"
+      For Each KL As String In {"7", "3"}
+        .TLData.RowAdd()
+        .CellValue(.TLData.LastRowIndex, 2) = "AB.11111"
+        .CellValue(.TLData.LastRowIndex, 3) = "Đào móng" : .CellValue(.TLData.LastRowIndex, 12) = KL
+      Next
     End With
+    Dim OldSoHM As Integer = FenveVia.mThongTinPB.SoHM, OldSoCVMax As Integer = FenveVia.mThongTinPB.SoCVMax, OldLock As Boolean = AppMain.CurentHM.isLock
+    FenveVia.mThongTinPB.SoHM = 1 : FenveVia.mThongTinPB.SoCVMax = 200 : AppMain.CurentHM.isLock = False
     ' The user names the file in the save box and keeps every sheet the settings box offers.
     Dim answer As New Timer With {.Interval = 100}
     AddHandler answer.Tick,
@@ -205,12 +212,17 @@ Public Class Form1Tests
         Next
       End Sub
     answer.Start()
+    CloseBoxes.Stop()
+    Dim boxes As String
     Try
-      f.mnu_Export2Excel.PerformClick()
+      boxes = BoxesShownBy(Sub() f.mnu_Export2Excel.PerformClick(), True)
     Finally
       answer.Dispose()
       IO.File.Delete(tpl)
+      FenveVia.mThongTinPB.SoHM = OldSoHM : FenveVia.mThongTinPB.SoCVMax = OldSoCVMax : AppMain.CurentHM.isLock = OldLock
+      CloseBoxes.Start()
     End Try
+    Assert.DoesNotContain("Lỗi", boxes)
     Dim wb = SpreadsheetGear.Factory.GetWorkbook(file)
     Assert.Equal("Nhà B", CStr(wb.Worksheets("Thông tin").Cells("E5").Value))
     Assert.Equal("HẠNG MỤC: Móng", CStr(wb.Worksheets("Tiên lượng").Cells("D6").Value))

@@ -141,18 +141,73 @@ Public Class QuantitiesSheetTests
     End Using
   End Sub
 
-  ' Drawn to the end of its data, the sheet sums its works' amounts (GTVL..GTM) and draws the totals row.
+  ' Drawn to the end of its data, the sheet sums its works' amounts (GTVL..GTM) and draws the totals row, also
+  ' after a work was cut (its whole row, as a click on the row header selects it) and pasted lower down: the row it
+  ' leaves is emptied as a blank row is (no prices, number 0), so the totals' filter on the number reads it.
   <Fact>
-  Public Sub TheSheetDrawnToItsEndShowsTheTotalsOfItsWorks()
+  Public Sub TheSheetDrawnToItsEndShowsTheTotalsOfItsWorksAlsoAfterACutAndPaste()
     Using s As New SheetOnScreen
       s.Type(5, 2, "AB.11111")
       s.Type(5, 12, "2")
       s.Type(6, 2, "AB.11111")
       s.Type(6, 12, "3")
-      s.Sheet.SUM_RowCount = 0
-      s.Sheet.Draw()
+      Dim boxes As String = BoxesShownBy(Sub()
+                                           s.Sheet.RangeSelected = New MiraLio.WelroVan.Range(6, 0, 1, 37)
+                                           s.Sheet.Cut()
+                                           s.Sheet.GotoCell(9, 0)
+                                           s.Sheet.Paste()
+                                           s.Sheet.SUM_RowCount = 0
+                                           s.Sheet.Draw()
+                                         End Sub, True)
+      Assert.Equal("", boxes)
       Assert.Equal(1, s.Sheet.SUM_RowCount)
+      Assert.Equal("", AppMain.MyGD.TLData(6)("DGNC"))
+      Assert.Equal("AB.11111", AppMain.MyGD.TLData(9)("MSCV"))
       Assert.Equal(100000.0, AppMain.MyGD.TLData.Data.Compute("Sum(GTNC)", ""))
+    End Using
+  End Sub
+
+  ' Edit > Paste of a work and its quantity description (code to unit prices, as copied from the sheet) works them
+  ' out as the sheet's other edits do: the described quantity and the amounts at the book's prices, with nothing
+  ' that the handlers catch (the drawing of a work whose book names no applied norm among them).
+  <Fact>
+  Public Sub APastedWorkAndItsDescriptionAreWorkedOutIntoItsQuantityAndAmounts()
+    Using s As New SheetOnScreen
+      Dim boxes As String = BoxesShownBy(Sub()
+                                           s.Type(5, 2, "AB.11111")
+                                           s.Press(Keys.Enter)
+                                           s.Type(6, 3, "2*3+1")
+                                           s.Sheet.RangeSelected = New MiraLio.WelroVan.Range(5, 2, 2, 15)
+                                           s.Sheet.Copy()
+                                           s.Sheet.GotoCell(9, 2)
+                                           s.Sheet.Paste()
+                                         End Sub, True)
+      Assert.Equal("", boxes)
+      Assert.Equal("2*3+1 = 7", AppMain.MyGD.TLData(10)("TenCV"))
+      Assert.Equal(7.0, s.Value(9, "KL"))
+      Assert.Equal(7000.0, s.Value(9, "GTVL"))
+      Assert.Equal(140000.0, s.Value(9, "GTNC"))
+    End Using
+  End Sub
+
+  ' The sheet's edges, with what the handlers catch shown: in a window that shows few rows, Enter down past the
+  ' scroll bar's end moves the rows up as a step down does; a key on the totals row, past the data, edits nothing.
+  <Fact>
+  Public Sub EnterPastTheScrollBarsEndStillScrollsAndTheTotalsRowTakesNoTyping()
+    Using s As New SheetOnScreen
+      s.Sheet.FindForm().ClientSize = New Drawing.Size(1332, 300)
+      Application.DoEvents()
+      Dim boxes As String = BoxesShownBy(Sub()
+                                           s.Sheet.GotoCell(5, 4)
+                                           For i As Integer = 1 To 4
+                                             s.Press(Keys.Enter)
+                                           Next
+                                           s.Type(10, 3, "Đào")
+                                         End Sub, True)
+      Assert.Equal("", boxes)
+      Assert.True(s.Sheet.StartRow > s.Sheet.TLData.ScrollMap(s.Sheet.VScrollBar1.Maximum))
+      Assert.Equal(9, s.Sheet.TLData.LastRowIndex)
+      Assert.Empty(AppMain.MyGD.TLData.Data.Select("TenCV<>''"))
     End Using
   End Sub
 

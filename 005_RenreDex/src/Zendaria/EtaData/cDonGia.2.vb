@@ -82,7 +82,7 @@ Partial Friend Class cDonGia
     End Property
 
     ''' <summary>A value of the header table, or "" when the book has none.</summary>
-    Private Function InfoValue(ByVal InfoID As String) As String
+    Friend Function InfoValue(ByVal InfoID As String) As String
         If Infos Is Nothing Then Return ""
         Dim it As ElriNia.cInfoLine = Infos(InfoID)
         If it Is Nothing Then Return ""

@@ -251,14 +251,14 @@ Namespace Zendaria.WelroVan
         _Data.AcceptChanges()
     End Sub
 
-    ''' <summary>Empties the row at RowIndex: a blank row as RowAdd makes it (coefficients 1, amounts 0), its RowIndex and RowID kept.</summary>
+    ''' <summary>Empties the row at RowIndex: a blank row as RowAdd makes it (STT 0, coefficients 1, amounts 0), its RowIndex and RowID kept.</summary>
     Friend Sub RowClear(ByVal RowIndex As Integer)
         Dim dr As DataRow = DataRow(RowIndex)
         If dr Is Nothing Then Exit Sub
         For Each c As DataColumn In _Data.Columns
             If c.DataType Is GetType(String) Then dr(c) = ""
         Next
-        dr("HSVL") = 1 : dr("HSNC") = 1 : dr("HSM") = 1
+        dr("STT") = "0" : dr("HSVL") = 1 : dr("HSNC") = 1 : dr("HSM") = 1
         dr("GTVL") = 0 : dr("GTVLp") = 0 : dr("GTNC") = 0 : dr("GTM") = 0
         dr("Height") = 0
     End Sub

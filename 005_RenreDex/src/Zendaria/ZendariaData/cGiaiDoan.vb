@@ -403,6 +403,23 @@ Namespace Zendaria.ZendariaData
 #End Region
 
         ''' <summary>
+        ''' A new phase takes the default cost summary template (AppMain.TenMauTHKPHMMacDinh) of the templates folder,
+        ''' as its cost summary tab chooses it (uTHKPHM_Load: files without "_" in their names, by the template's name),
+        ''' and attaches it as a record read without a template attaches its own. No such file, no template.
+        ''' </summary>
+        Private Sub MauTHKPHMMacDinh()
+            For Each fileMau As String In AppMain.DSFileMauTHKPHM()
+                If System.IO.Path.GetFileName(fileMau).Contains("_") Then Continue For
+                Dim Mau As New cMauTHKPHM
+                If Not Mau.Open(fileMau) OrElse Mau.TenMau <> AppMain.TenMauTHKPHMMacDinh Then Continue For
+                MauTHKPHM(True) = Mau
+                Mau.ParentGD = Me
+                Mau.SetHeSosToParentHangMuc()
+                Exit Sub
+            Next
+        End Sub
+
+        ''' <summary>
         ''' Only called from FromStr, before any stored value is applied, so every field read from a
         ''' record lands on these defaults. _Properties is not reset here.
         ''' </summary>
@@ -1358,10 +1375,11 @@ Namespace Zendaria.ZendariaData
                 ' Defaults are set first; each entry found below overwrites only what it carries.
                 Clear()
                 If HMStr = "" Then
-                    ' A new phase rounds columns 6 and 7 of GridDGTH1 to whole numbers and returns
-                    ' False.
+                    ' A new phase rounds columns 6 and 7 of GridDGTH1 to whole numbers, takes the
+                    ' default cost summary template and returns False.
                     ColumnRound("GridDGTH1", 6) = 0
                     ColumnRound("GridDGTH1", 7) = 0
+                    MauTHKPHMMacDinh()
                     Return False
                 End If
                 Dim is1() As String = Split(HMStr, sp_oHMInfos)
@@ -1473,8 +1491,10 @@ Namespace Zendaria.ZendariaData
                 If shi.ContainsKey("May_TuDongNoiSuyGiaGocNC") Then TuDongNoiSuyGiaGocNC = Converts.ToBool(shi.Item("May_TuDongNoiSuyGiaGocNC"), True)
                 If shi.ContainsKey("MauTHKPHM") Then
                     Dim mat As String = shi.Item("MauTHKPHM")
-                    If MauTHKPHM(True) Is Nothing Then MauTHKPHM(True) = New cMauTHKPHM
-                    MauTHKPHM(True).FromStr(mat, "")
+                    ' Read before it is set, so that the item takes the template's name (TenMauTHKPHM).
+                    Dim Mau As cMauTHKPHM = If(MauTHKPHM(True), New cMauTHKPHM)
+                    Mau.FromStr(mat, "")
+                    MauTHKPHM(True) = Mau
                 End If
                 ' After loading, the phase always has a template object. If it has no lines, a
                 ' file is opened from the MauTHKPHM data folder. The order is: the fixed file
