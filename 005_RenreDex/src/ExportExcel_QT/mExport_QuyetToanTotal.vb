@@ -30,6 +30,7 @@ Module mExport_QuyetToanTotal
       Dim lstData As List(Of String) = _GetQTDataFromDGTH(WBV.ActiveWorkbook.Worksheets("ĐGTH"))
       Write_QuyetToan_PL03a(WBV.ActiveWorkbook.Worksheets("QT_PL03a"), lstData)
       Write_QuyetToan_PL08b(WBV.ActiveWorkbook.Worksheets("QT_PL08b"), lstData)
+      _Export = True
     Catch ex As Exception
       Call mEEr.Report(ex, "", "", Nothing)
     End Try
