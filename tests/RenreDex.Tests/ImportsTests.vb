@@ -150,7 +150,7 @@ Public Class ImportsTests
   End Sub
 
   <Fact>
-  Public Sub UpdateFetchesTheDataFilesTheServerHas()
+  Public Sub EachUpdateCheckFetchesTheDataFilesTheServerHas()
     ' The update stand-in (stubs/UpdateServer) on a free port of this machine serves one data file and no newer
     ' program; the program asks it at the address of its setting DataETAvn (set here to that port), with the network
     ' taken as there (as before the main window's first ping of the maker's host, which fails here).
@@ -168,17 +168,12 @@ Public Class ImportsTests
     Dim keepUrl As Object = url.GetValue(Nothing), keepNet As Boolean = BrameNix.ZentaLio.IsNetworkAvailable
     Dim upd As String = BrameNix.ZentaLio.PathApp() & "Update"
     Dim hadUpdate As Boolean = IO.Directory.Exists(upd)
-    Dim got As String = BrameNix.ZentaLio.PathData() & name & ".txt"
-    ' Its progress window as the program has it before its first check (each check closes it, and a closed one
-    ' fetches no data: the main window's start-up check in another class closed it).
-    Dim po As Reflection.FieldInfo = GetType(RenreDex.frmProgressOne).Assembly.GetType("RenreDex.quadeVia.mUpdate").GetField("frmPO", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
-    Dim keepPO As Object = po.GetValue(Nothing)
+    Dim got As String = BrameNix.ZentaLio.PathData() & name & ".txt", got2 As String = BrameNix.ZentaLio.PathData() & name & "b.txt"
     Try
       ' A ping that a main window started (each of its messages starts one) ends first, so it cannot clear the flag.
       Dim ping As Threading.Thread = CType(GetType(BrameNix.ZentaLio).GetField("thread", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), Threading.Thread)
       If ping.IsAlive Then ping.Join()
       url.SetValue(Nothing, "http://127.0.0.1:" & port & "/") : BrameNix.ZentaLio.IsNetworkAvailable = True
-      po.SetValue(Nothing, New RenreDex.frmProgressOne)
       For i As Integer = 1 To 50
         Try
           Using c As New Net.Sockets.TcpClient("127.0.0.1", port) : End Using
@@ -189,10 +184,14 @@ Public Class ImportsTests
       Next
       Assert.Equal("Bạn đang sử dụng phiên bản dự toán ETA mới nhất", RenreDex.quadeVia.mUpdate.checkUpdate())
       Assert.Equal("v2", IO.File.ReadAllText(got))
+      ' Each check closes the module's one progress window; the next check still fetches what the server offers since.
+      IO.File.WriteAllText(IO.Path.Combine(root, "data", name & "b.txt"), "v3")
+      RenreDex.quadeVia.mUpdate.checkUpdate()
+      Assert.Equal("v3", IO.File.ReadAllText(got2))
     Finally
-      url.SetValue(Nothing, keepUrl) : BrameNix.ZentaLio.IsNetworkAvailable = keepNet : po.SetValue(Nothing, keepPO)
+      url.SetValue(Nothing, keepUrl) : BrameNix.ZentaLio.IsNetworkAvailable = keepNet
       py.Kill() : py.WaitForExit()
-      IO.File.Delete(got)
+      IO.File.Delete(got) : IO.File.Delete(got2)
       IO.Directory.Delete(root, True)
       If Not hadUpdate AndAlso IO.Directory.Exists(upd) Then IO.Directory.Delete(upd, True)
     End Try

@@ -47,6 +47,14 @@ Public Class frmProgressOne
         End Set
     End Property
 
+    ''' <summary>
+    ''' Hides the window: mUpdate keeps one for all its checks and closes it after each, and a closed form is disposed
+    ''' (at once where it was never shown), so the next check could not show it again.
+    ''' </summary>
+    Friend Shadows Sub Close()
+        Hide()
+    End Sub
+
     Friend Sub setInfo(ByVal Info1 As String, ByVal Info2 As String)
         lb_Info1.Text = Info1
         lb_Info2.Text = Info2
