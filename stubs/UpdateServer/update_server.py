@@ -4,12 +4,14 @@
 #   ROOT/version.txt   the newest program version (e.g. 1.2.3.4); a program of a lower version is offered ROOT/app
 #   ROOT/app/...       program files (updateList, unpacked under PathApp\Update)
 #   ROOT/data/...      data files (updateData, unpacked under PathData; a subfolder becomes the file's DirName)
-# Any other address (the licence and online-mode calls among them) is refused.
+# The licence server's calls (postData/khachHangTN/, postData/registerKey/) get its refusal, in the form the program
+# reads as the server's answer (never "OK", never a key); any other address is refused.
 import argparse, base64, datetime, gzip, io, json, os, sys, zipfile
 from http.server import BaseHTTPRequestHandler, ThreadingHTTPServer
 from urllib.parse import urlsplit, unquote
 
 ROOT = None
+REFUSAL = "Máy chủ bản quyền từ chối đăng ký"
 
 
 def version_digits(v):
@@ -81,6 +83,11 @@ class Handler(BaseHTTPRequestHandler):
         self.send(403, b"refused")
 
     def do_POST(self):
+        self.rfile.read(int(self.headers.get("Content-Length") or 0))
+        parts = [unquote(p) for p in urlsplit(self.path).path.split("/") if p]
+        # The online licence (khachHangTN) shows any answer but "OK"; a key (registerKey) shows what follows "error: ".
+        if len(parts) >= 2 and parts[0] == "postData" and parts[1] in ("khachHangTN", "registerKey"):
+            return self.send(200, (("error: " if parts[1] == "registerKey" else "") + REFUSAL).encode("utf-8"))
         self.send(403, b"refused")
 
 
