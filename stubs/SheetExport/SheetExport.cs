@@ -4,7 +4,8 @@
 // sheet's table as mDataTable.WriteTempForSave writes it, compressed by CompressFuns.CompressByte with Form1's key), the
 // sheet's column widths joined by commas, and the sheet's info (a StringHash.ToStrX compressed by CompressString): the
 // project and item names and the price methods. It writes the project and item names, then the table's column names and
-// cells, into one worksheet named after the class, with the sheet's widths, as .xls or .xlsx by the output's extension.
+// cells (a packed cell's value), into one worksheet named after the class, with the sheet's widths, as .xls or .xlsx by
+// the output's extension.
 // A .pdf it does not write (Form1 then finds no file and says nothing).
 using System;
 using System.Globalization;
@@ -51,10 +52,16 @@ static class SheetExport
                     ws.Cells[3, c].Value = i < 0 ? cells[c] : cells[c].Substring(0, i);
                     continue;
                 }
+                // A packed cell (its value, formula, font... joined by sp_iCell) gives its value, as the program's cell
+                // reader (MiraLio.Converts.CellValue) reads it; a number there is written as a number.
+                bool packed = cells[c].Contains(ConstDefinition.sp_iCell);
+                object v = packed ? new MiraLio.WelroVan.Range(1, 1, cells[c]).Value : cells[c];
+                string s = Convert.ToString(v, CultureInfo.CurrentCulture);
                 double d = 0;
-                if (c < types.Length && types[c] != typeof(string) &&
-                    double.TryParse(cells[c], NumberStyles.Any, CultureInfo.CurrentCulture, out d)) ws.Cells[3 + r, c].Value = d;
-                else if (cells[c] != "") ws.Cells[3 + r, c].Value = cells[c];
+                if (v is double || v is int) ws.Cells[3 + r, c].Value = Convert.ToDouble(v);
+                else if ((packed || c < types.Length && types[c] != typeof(string)) &&
+                    double.TryParse(s, NumberStyles.Any, CultureInfo.CurrentCulture, out d)) ws.Cells[3 + r, c].Value = d;
+                else if (s != "") ws.Cells[3 + r, c].Value = s;
             }
         }
         string[] w = widths.Split(',');

@@ -229,6 +229,8 @@ Public Class Form1Tests
     Dim tl = f.UMainContents1.UHMEditor1.UTienLuong1.GridTL1
     tl.TLData.RowAdd()
     tl.CellValue(tl.TLData.LastRowIndex, 3) = "Lát gạch"
+    ' A price typed as a formula: the sheet keeps its worked-out value packed with it.
+    tl.TLData.CellFormula(tl.TLData.LastRowIndex, tl.TLData.Data.Columns("DGVL").Ordinal) = "=500*2"
     ' The user names the file in the save box.
     Dim answer As New Timer With {.Interval = 100}
     AddHandler answer.Tick,
@@ -249,7 +251,10 @@ Public Class Form1Tests
     Dim ws = SpreadsheetGear.Factory.GetWorkbook(file).Worksheets(0)
     Assert.Equal("Nhà C", CStr(ws.Cells(0, 0).Value))
     Dim col As Integer = Enumerable.Range(0, 60).First(Function(c) CStr(ws.Cells(3, c).Value) = "TenCV")
-    Assert.Contains(Enumerable.Range(4, 30), Function(r) CStr(ws.Cells(r, col).Value) = "Lát gạch")
+    Dim row As Integer = Enumerable.Range(4, 30).First(Function(r) CStr(ws.Cells(r, col).Value) = "Lát gạch")
+    ' The price cell holds its value, a number.
+    Dim dgvl As Integer = Enumerable.Range(0, 60).First(Function(c) CStr(ws.Cells(3, c).Value) = "DGVL")
+    Assert.Equal(1000.0, ws.Cells(row, dgvl).Value)
   End Sub
 
   <Fact>
