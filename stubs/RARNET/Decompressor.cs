@@ -20,7 +20,7 @@ namespace RARNET
         public delegate void OnUnpackEventHandler(RAREntry r);
         public delegate void UnpackingEventHandler(long fTotalSize, long fUnpackedSize, ref RarDisposition Disposition);
 
-        /// <summary>Raised after an entry has been written.</summary>
+        /// <summary>Raised after an entry (a file or a folder) has been written.</summary>
         public event OnUnpackEventHandler OnUnpack;
         /// <summary>Raised while an entry is being written, with its size and the bytes written so far.</summary>
         public event UnpackingEventHandler Unpacking;
@@ -31,10 +31,10 @@ namespace RARNET
         {
             _file = rarFile;
             using (var a = RarArchive.OpenArchive(rarFile))
-                RARTotalFiles = a.Entries.Count(e => !e.IsDirectory);
+                RARTotalFiles = a.Entries.Count();
         }
 
-        /// <summary>Number of files (not folders) in the archive.</summary>
+        /// <summary>Number of entries in the archive, folders included, as the library counts them (one OnUnpack each).</summary>
         public int RARTotalFiles { get; private set; }
 
         /// <summary>Writes every file of the archive below folder, keeping the archive's folders.</summary>
@@ -45,7 +45,7 @@ namespace RARNET
                 foreach (var e in a.Entries)
                 {
                     var target = Path.Combine(folder, e.Key.Replace('\\', Path.DirectorySeparatorChar));
-                    if (e.IsDirectory) { Directory.CreateDirectory(target); continue; }
+                    if (e.IsDirectory) { Directory.CreateDirectory(target); OnUnpack?.Invoke(new RAREntry { FileName = e.Key }); continue; }
                     Directory.CreateDirectory(Path.GetDirectoryName(target));
                     var d = RarDisposition.Continue;
                     using (var src = e.OpenEntryStream())

@@ -4,6 +4,7 @@
 #   ROOT/version.txt   the newest program version (e.g. 1.2.3.4); a program of a lower version is offered ROOT/app
 #   ROOT/app/...       program files (updateList, unpacked under PathApp\Update)
 #   ROOT/data/...      data files (updateData, unpacked under PathData; a subfolder becomes the file's DirName)
+#   ROOT/donGia/X.rar  the unit price set of province X (loadFile/donGia/X/X/rar/<key id>), as it is
 # The licence server's calls (postData/khachHangTN/, postData/registerKey/) get its refusal, in the form the program
 # reads as the server's answer (never "OK", never a key); any other address is refused.
 import argparse, base64, datetime, gzip, io, json, os, sys, zipfile
@@ -79,6 +80,11 @@ class Handler(BaseHTTPRequestHandler):
             p = os.path.join(base, *parts[4:], name)
             if inside(base, p) and os.path.isfile(p):
                 return self.send(200, zipped(p, name), "application/zip")
+            return self.send(404, b"not found")
+        if len(parts) >= 5 and parts[:2] == ["loadFile", "donGia"] and parts[4] == "rar":
+            p = os.path.join(ROOT, "donGia", parts[2] + ".rar")
+            if inside(ROOT, p) and os.path.isfile(p):
+                return self.send(200, open(p, "rb").read(), "application/octet-stream")
             return self.send(404, b"not found")
         self.send(403, b"refused")
 
