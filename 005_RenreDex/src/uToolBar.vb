@@ -65,6 +65,31 @@ Public Class uToolBar
         f.Show(FindForm())
     End Sub
 
+    ''' <summary>A province chosen: the book box lists its books (PathData\TinhTP\&lt;province&gt;\DonGia\*.dge).</summary>
+    Private Sub cb_TinhTP_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cb_TinhTP.SelectedIndexChanged
+        cb_DonGia.Items.Clear()
+        Dim p As String = ZentaLio.PathData() & "TinhTP\" & AppMain.TinhTP_FolderName & "\DonGia"
+        If Not IO.Directory.Exists(p) Then Exit Sub
+        For Each f As String In IO.Directory.GetFiles(p, "*.dge")
+            cb_DonGia.Items.Add(New DonGiaItem With {.Name = IO.Path.GetFileNameWithoutExtension(f)})
+        Next
+    End Sub
+
+    ''' <summary>A book chosen: it is loaded, and the project keeps the province and the book (Form1.SetDonGia reads them back).</summary>
+    Private Sub cb_DonGia_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cb_DonGia.SelectedIndexChanged
+        If cb_DonGia.SelectedItem Is Nothing Then Exit Sub
+        Dim Name As String = CType(cb_DonGia.SelectedItem, DonGiaItem).Name
+        DGCollection.DGCollect.Load(ZentaLio.PathData() & "TinhTP\" & AppMain.TinhTP_FolderName & "\DonGia\" & Name & ".dge")
+        DGCollection.DGCollect.ClearDTAll()
+        AppMain.DA.CongTrinh.Infos.Item("TinhTP", "", True) = cb_TinhTP.Text
+        AppMain.DA.CongTrinh.Infos.Item("TenDG", "", True) = Name
+    End Sub
+
+    ''' <summary>A book in the book box: Name is its file's name without extension.</summary>
+    Friend Class DonGiaItem
+        Public Property Name As String
+    End Class
+
     ''' <summary>The price sets of the province: items are the price-set files (their Name is the set's name); checking one selects it.</summary>
     Friend Class DonGiaComboBox
         Inherits ComboBox

@@ -1,0 +1,87 @@
+Imports System.Windows.Forms
+Imports Xunit
+
+' The unit price bar of the main window (uToolBar): the province, then its book, through the bar's own boxes, with the
+' book the program ships (Data\TinhTP\HaNoi\DonGia\HaNoi_2024.dge) put where the program's Data folder holds it.
+Public Class ToolBarBookTests
+  Implements IDisposable
+
+  Private ReadOnly Province As String = BrameNix.ZentaLio.PathDataTinhTP() & "HaNoi"
+  Private ReadOnly OldBooks As RenreDex.Zendaria.EtaData.cDonGiaCollection = RenreDex.DGCollection.DGCollect
+  Private ReadOnly OldSoCVMax As Integer = FenveVia.mThongTinPB.SoCVMax, OldSoHM As Integer = FenveVia.mThongTinPB.SoHM
+  Private ReadOnly Main As RenreDex.Form1
+
+  ' The book is in place before the main window starts, as after the install; the start lists the province folders.
+  Public Sub New()
+    Dim dir As String = IO.Path.Combine(Province, "DonGia")
+    IO.Directory.CreateDirectory(dir)
+    IO.File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(ToolBarBookTests).Assembly.Location), "..", "Data", "TinhTP", "HaNoi", "DonGia", "HaNoi_2024.dge"), IO.Path.Combine(dir, "HaNoi_2024.dge"), True)
+    RenreDex.DGCollection.DGCollect = New RenreDex.Zendaria.EtaData.cDonGiaCollection
+    ' The limits of an edition with an item and works (the free edition has none), for this run only.
+    FenveVia.mThongTinPB.SoCVMax = 200 : FenveVia.mThongTinPB.SoHM = 1
+    AppMain.StartUpOK = False
+    Main = RenreDex.My.MyProject.Forms.Form1
+    BoxesShownBy(Sub()
+                   Main.Show()
+                   Dim t As Date = Now.AddSeconds(30)
+                   Do Until AppMain.StartUpOK OrElse Now > t
+                     Application.DoEvents()
+                   Loop
+                 End Sub)
+    Assert.True(AppMain.StartUpOK)
+  End Sub
+
+  Public Sub Dispose() Implements IDisposable.Dispose
+    RenreDex.My.MyProject.Forms.Form1 = Nothing
+    AppMain.StartUpOK = False
+    FenveVia.mThongTinPB.SoCVMax = OldSoCVMax : FenveVia.mThongTinPB.SoHM = OldSoHM
+    RenreDex.DGCollection.DGCollect = OldBooks
+    IO.Directory.Delete(Province, True)
+  End Sub
+
+  ''' <summary>The user picks the province and its book on the bar.</summary>
+  Private Sub ChooseBook()
+    With Main.UToolBar1
+      .cb_TinhTP.SelectedItem = "HaNoi"
+      Assert.Equal({"HaNoi_2024"}, .cb_DonGia.Items.Cast(Of Object).Select(Function(i) CStr(i.Name)))
+      .cb_DonGia.SelectedIndex = 0
+    End With
+  End Sub
+
+  <Fact>
+  Public Sub TheChosenBookGivesATypedWorkCodeItsWorkAndPrices()
+    ChooseBook()
+    Dim tl = Main.UMainContents1.UHMEditor1.UTienLuong1.GridTL1
+    Dim key = Sub(k As Keys) GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tl.txt_Focus, {New KeyEventArgs(k)})
+    ' The code typed into the code cell of the first work row (a key starts the edit), then Enter.
+    Dim shown As String = BoxesShownBy(Sub()
+                                         tl.GotoCell(5, 2)
+                                         key(Keys.A)
+                                         tl.txt_Focus.Text = "AF.11111"
+                                         key(Keys.Enter)
+                                       End Sub, True)
+    Assert.Equal("", shown)
+    Dim dr As DataRow = AppMain.MyGD.TLData(5)
+    Assert.StartsWith("Bê tông lót móng", CStr(dr("TenCV")))
+    Assert.Equal(646118.0, MiraLio.GetCellDouble(CStr(dr("DGVL")), 0))
+    Assert.Equal(277228.0, MiraLio.GetCellDouble(CStr(dr("DGNC")), 0))
+    Assert.Equal(50780.0, MiraLio.GetCellDouble(CStr(dr("DGM")), 0))
+  End Sub
+
+  <Fact>
+  Public Sub ASavedProjectReopensWithItsBookChosen()
+    ChooseBook()
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "toolbar_" & Now.Ticks & ".eta")
+    AppMain.DA.FullName = file
+    Main.mnu_Save.PerformClick()
+    ' Another book state (none chosen, none loaded), then the project opened from the recent list.
+    Main.UToolBar1.cb_TinhTP.SelectedIndex = -1
+    RenreDex.DGCollection.DGCollect = New RenreDex.Zendaria.EtaData.cDonGiaCollection
+    ToolBar.mToolBar.RecentProjects_Add(file)
+    BoxesShownBy(Sub() Main.mnu_Recent1.PerformClick())
+    Assert.Equal("HaNoi", Main.UToolBar1.cb_TinhTP.Text)
+    Assert.Equal("HaNoi_2024", Main.UToolBar1.cb_DonGia.Text)
+    Assert.True(AppMain.IsMSCVChuan("AE.22114"))
+    IO.File.Delete(file)
+  End Sub
+End Class
