@@ -39,6 +39,8 @@ Public Class frmTraVT
     Private Sub LocVT()
         lst.Items.Clear()
         If AppMain.TDVT Is Nothing Then Exit Sub
+        ' The master table is read from PathData\TDVT.edb on first use, as the material dictionary reads it.
+        If AppMain.TDVT.VTArr Is Nothing Then AppMain.TDVT.Load(ZentaLio.PathData() & "TDVT.edb")
         Dim rows() As String = AppMain.TDVT.FilterVT(txt_Tim.Text, LoaiHP)
         If rows Is Nothing Then Exit Sub
         For Each r As String In rows
@@ -53,7 +55,8 @@ Public Class frmTraVT
 
     Friend Sub cmd_Chon_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmd_Chon.Click
         If lst.SelectedItem Is Nothing Then Exit Sub
-        Dim msvt As String = Split(CStr(lst.SelectedItem), " | ")(0).Trim
+        ' A row starts with its state, then the code.
+        Dim msvt As String = Split(CStr(lst.SelectedItem), " | ")(1).Trim
         ChuoiVTChon = AppMain.TDVT.VatTu(msvt)
         DialogResult = DialogResult.OK
         Close()

@@ -84,4 +84,17 @@ Public Class ToolBarBookTests
     Assert.True(AppMain.IsMSCVChuan("AE.22114"))
     IO.File.Delete(file)
   End Sub
+
+  <Fact>
+  Public Sub TheLabourCalculationTakesTheChosenBooksWagesWithoutAnError()
+    ChooseBook()
+    Dim ed = Main.UMainContents1.UHMEditor1
+    ' The labour tab, then its wage calculation page, as the user opens them.
+    Dim shown As String = BoxesShownBy(Sub()
+                                         ed.TabControl_Content.SelectedIndex = 2
+                                         ed.UNhanCong1.Tab_Main.SelectedIndex = 2
+                                       End Sub, True)
+    Assert.Equal("", shown)
+    Assert.Equal(1210000.0, CDbl(ed.UNhanCong1.GridTinhGiaNC1.Data.Select("TongLuong='Lương tối thiểu chung:'")(0)("LuongNgayCong")))
+  End Sub
 End Class
