@@ -76,4 +76,26 @@ Public Class SampleDataTests
     Assert.Equal(2, n)
     Assert.Equal("N1357", picker.ChuoiVTChon.MSVT)
   End Sub
+
+  ' The machine price worked out directly (GridTinhGiaMQT) under QD11342015: the book's norm of the machine, brought
+  ' up to the machine table's shifts a year, rates and price.
+  <Fact>
+  Public Sub TheDirectMachinePriceTakesTheMachineTablesShiftsRatesAndPrice()
+    Place("QD1134.edb")
+    RenreDex.DGCollection.DGCollect = New RenreDex.Zendaria.EtaData.cDonGiaCollection
+    Assert.True(RenreDex.DGCollection.DGCollect.Load(Shipped("TinhTP", "HaNoi", "DonGia", "HaNoi_2024.dge")))
+    AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim r As DataRow = AppMain.CurentHM.TLData(0)
+    r("MSCV") = "AF.11111" : r("KL") = "10"
+    r("VTs") = "§¿§¿§¿" & New ElriNia.cHP("", "M1201", "", "Máy trộn bê tông - dung tích 250 lít", "ca", 0.095, 305000, 305000, 305000, "M", "", "", "").ToStrX
+    AppMain.CurentHM.CTVT = Nothing
+    Dim g As New RenreDex.GridTinhGiaMQT
+    Assert.Equal("", BoxesShownBy(Sub() g.FillData(), True))
+    Dim m As DataRow = g.Data.Select("MSVT='M1201'")(0)
+    Assert.Equal(62000000.0, MiraLio.GetCellDouble(CStr(m("Gia")), 0))
+    Assert.Equal(200.0, MiraLio.GetCellDouble(CStr(m("SoCaTrenNam")), 0))
+    Assert.Equal(18.0, MiraLio.GetCellDouble(CStr(g.Data.Select("MSVT='CPKhauHao'")(0)("DinhMuc")), 0))
+  End Sub
 End Class
