@@ -45,13 +45,13 @@ Partial Public Class GridTHKPHM
     End Property
 
     ''' <summary>
-    ''' Fills the sheet from the item's template once it is shown. The panel's template list, which both read, is
-    ''' filled first (a control loads before the panel around it).
+    ''' Fills the sheet from the item's template once it is shown, its lines worked out (RefreshMe). The panel's template
+    ''' list, which both read, is filled first (a control loads before the panel around it).
     ''' </summary>
     Friend Sub GridTHKPHM_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         If Not StartUpOK OrElse AppMain.CurentHM Is Nothing Then Exit Sub
         If _mprnt IsNot Nothing Then _mprnt.uTHKPHM_Load(_mprnt, e)
-        If _Data Is Nothing OrElse _Data.Rows.Count = 0 Then appmtpll()
+        RefreshMe()
         DSMau2ContextMenu(mnu_MauChon)
     End Sub
 

@@ -44,23 +44,33 @@ Friend Class uHMEditor
         TabControl_Content.TabPages.Add(tp)
     End Sub
 
-    ''' <summary>The item on screen; setting it shows that item's quantities.</summary>
+    ''' <summary>The item on screen; setting it shows that item's quantities (its cost summary is laid out anew when shown).</summary>
     Friend Property HM() As Zendaria.EtaData.cHangMuc
         Get
             Return _HM
         End Get
         Set(ByVal value As Zendaria.EtaData.cHangMuc)
             _HM = value
+            UTHKPHM1.GridTHKPHM1.Data.Clear()
             TabControl_Content.SelectedIndex = 0
             TabControl_Content_SelectedIndexChanged(Nothing, Nothing)
             UTienLuong1.GridTL1.Draw()
         End Set
     End Property
 
-    ''' <summary>The item's sheet on screen (cGiaiDoan.ActiveSheet, which Form1's menus act on): the quantities on their tab.</summary>
+    ''' <summary>The sheet left hands its changes on (FillDataIfNeed) before the next page shows, so that page reads the item's materials list anew.</summary>
+    Private Sub TabControl_Content_Deselecting(ByVal sender As Object, ByVal e As TabControlCancelEventArgs) Handles TabControl_Content.Deselecting
+        FillDataIfNeed()
+    End Sub
+
+    ''' <summary>
+    ''' The item's sheet on screen (cGiaiDoan.ActiveSheet, which Form1's menus act on): the quantities on their tab. The
+    ''' materials summary, which fills only on demand, is filled when its tab is chosen.
+    ''' </summary>
     Private Sub TabControl_Content_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TabControl_Content.SelectedIndexChanged
         If _HM Is Nothing Then Exit Sub
         _HM.ActiveSheet = If(TabControl_Content.SelectedIndex = 0, UTienLuong1.GridTL1, Nothing)
+        If TabControl_Content.SelectedIndex = 6 Then UTongHopVT1.FillData()
     End Sub
 
     ''' <summary>
@@ -70,14 +80,13 @@ Friend Class uHMEditor
     Friend Sub GetInfos()
     End Sub
 
-    ''' <summary>Fills the sheet on screen from the item's data where it has not been filled yet.</summary>
+    ''' <summary>
+    ''' Fills the sheet on screen from the item's data where it has not been filled yet: the quantities sheet (the only one
+    ''' set as ActiveSheet) lets the item build its materials list again. Called typed, as late binding finds no Friend member.
+    ''' </summary>
     Friend Sub FillDataIfNeed()
         If _HM Is Nothing OrElse _HM.ActiveSheet Is Nothing Then Exit Sub
-        Try
-            _HM.ActiveSheet.FillDataIfNeed()
-        Catch ex As MissingMemberException
-            ' A sheet without FillDataIfNeed fills itself when drawn.
-        End Try
+        If TypeOf _HM.ActiveSheet Is GridTLQT Then CType(_HM.ActiveSheet, GridTLQT).FillDataIfNeed()
     End Sub
 
     ''' <summary>

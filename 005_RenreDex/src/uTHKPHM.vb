@@ -31,6 +31,11 @@ Public Class uTHKPHM
         MeLoadOK = True
     End Sub
 
+    ''' <summary>Shown again (after the quantities changed or another item came on screen), the lines are worked out again.</summary>
+    Private Sub uTHKPHM_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
+        If Visible AndAlso MeLoadOK Then GridTHKPHM1.RefreshMe()
+    End Sub
+
     Friend Sub cb_DSMau_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cb_DSBangCuoc.SelectedIndexChanged
         If Lock_cb_DSMau_SelectedIndexChanged Then Exit Sub
         If cb_DSBangCuoc.SelectedItem Is Nothing Then Exit Sub

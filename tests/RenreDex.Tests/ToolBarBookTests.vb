@@ -10,12 +10,18 @@ Public Class ToolBarBookTests
   Private ReadOnly OldBooks As RenreDex.Zendaria.EtaData.cDonGiaCollection = RenreDex.DGCollection.DGCollect
   Private ReadOnly OldSoCVMax As Integer = FenveVia.mThongTinPB.SoCVMax, OldSoHM As Integer = FenveVia.mThongTinPB.SoHM
   Private ReadOnly Main As RenreDex.Form1
+  Private Shared ReadOnly Shipped() As String = {IO.Path.Combine("MauTHKPHM", "Mac dinh.kphm"), "TongHopVT.xls"}
 
   ' The book is in place before the main window starts, as after the install; the start lists the province folders.
   Public Sub New()
     Dim dir As String = IO.Path.Combine(Province, "DonGia")
     IO.Directory.CreateDirectory(dir)
-    IO.File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(ToolBarBookTests).Assembly.Location), "..", "Data", "TinhTP", "HaNoi", "DonGia", "HaNoi_2024.dge"), IO.Path.Combine(dir, "HaNoi_2024.dge"), True)
+    Dim Data As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(ToolBarBookTests).Assembly.Location), "..", "Data")
+    IO.File.Copy(IO.Path.Combine(Data, "TinhTP", "HaNoi", "DonGia", "HaNoi_2024.dge"), IO.Path.Combine(dir, "HaNoi_2024.dge"), True)
+    ' The item's default cost summary template and the materials summary's workbook, where the install puts them.
+    For Each f As String In Shipped
+      IO.File.Copy(IO.Path.Combine(Data, f), BrameNix.ZentaLio.PathData() & f, True)
+    Next
     RenreDex.DGCollection.DGCollect = New RenreDex.Zendaria.EtaData.cDonGiaCollection
     ' The limits of an edition with an item and works (the free edition has none), for this run only.
     FenveVia.mThongTinPB.SoCVMax = 200 : FenveVia.mThongTinPB.SoHM = 1
@@ -37,6 +43,9 @@ Public Class ToolBarBookTests
     FenveVia.mThongTinPB.SoCVMax = OldSoCVMax : FenveVia.mThongTinPB.SoHM = OldSoHM
     RenreDex.DGCollection.DGCollect = OldBooks
     IO.Directory.Delete(Province, True)
+    For Each f As String In Shipped
+      IO.File.Delete(BrameNix.ZentaLio.PathData() & f)
+    Next
   End Sub
 
   ''' <summary>The user picks the province and its book on the bar.</summary>
@@ -96,5 +105,35 @@ Public Class ToolBarBookTests
                                        End Sub, True)
     Assert.Equal("", shown)
     Assert.Equal(1210000.0, CDbl(ed.UNhanCong1.GridTinhGiaNC1.Data.Select("TongLuong='Lương tối thiểu chung:'")(0)("LuongNgayCong")))
+  End Sub
+
+  ' The item's other screens read the works typed on its quantities sheet as their tabs are chosen: the material prices
+  ' list the work's materials, the cost summary (the default template a new item takes) works its lines out from the
+  ' work's amounts, and the materials summary lists the materials.
+  <Fact>
+  Public Sub TheItemsScreensShowTheTypedWorkAsTheirTabsAreChosen()
+    ChooseBook()
+    Dim ed = Main.UMainContents1.UHMEditor1, tl = ed.UTienLuong1.GridTL1
+    Dim key = Sub(k As Keys) GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tl.txt_Focus, {New KeyEventArgs(k)})
+    Dim shown As String = BoxesShownBy(Sub()
+                                         ed.TabControl_Content.SelectedIndex = 1
+                                         ed.TabControl_Content.SelectedIndex = 0
+                                         For Each c As String() In {New String() {"2", "AF.11111"}, New String() {"12", "2"}}
+                                           tl.GotoCell(5, CInt(c(0)))
+                                           key(Keys.A)
+                                           tl.txt_Focus.Text = c(1)
+                                           key(Keys.Enter)
+                                         Next
+                                         For Each t As Integer In {1, 3, 5, 6}
+                                           ed.TabControl_Content.SelectedIndex = t
+                                         Next
+                                       End Sub, True)
+    Assert.Equal("", shown)
+    Assert.Single(ed.UVatLieu1.GridGiaVL1.Data.Select("MSVT='V0002'"))
+    ' 2 m3 of its norms at the book's prices: 1,292,235 materials, 554,456.04 labour, 101,560 machines; 6.5% overheads,
+    ' 5.5% pre-tax income, 10% VAT.
+    Dim Gxd As DataRow = ed.UTHKPHM1.GridTHKPHM1.Data.Select("KyHieu='Gxd'")(0)
+    Assert.Equal(2407906.78, MiraLio.GetCellDouble(CStr(Gxd("ThanhTien")), 0), 2)
+    Assert.Equal("V0002", CStr(ed.UTongHopVT1.SgView1.WBV.ActiveWorkbook.Worksheets(0).Cells("B8").Value))
   End Sub
 End Class
