@@ -457,9 +457,8 @@ Partial Public Class GridGiaMQT
         Dim GTB As Double
         Dim CongTrinh As Zendaria.EtaData.cCongTrinh = DA.CongTrinh
         ' Item 0's table is the starting set. Items 1 to GDIndex-1 only add codes it lacks, so the
-        ' earliest work item holding a code wins.
-        HashTabl_Ctr = CongTrinh.HangMucs(0).GiaTBs
-        If HashTabl_Ctr Is Nothing Then HashTabl_Ctr = New Hashtable
+        ' earliest work item holding a code wins. The starting set is a copy: item 0's own prices stay as they are.
+        If CongTrinh.HangMucs(0).GiaTBs IsNot Nothing Then HashTabl_Ctr = New Hashtable(CongTrinh.HangMucs(0).GiaTBs)
 
         For I As Integer = 1 To GDIndex - 1
             GiaTBs = CongTrinh.HangMucs(I).GiaTBs

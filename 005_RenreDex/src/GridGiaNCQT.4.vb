@@ -372,7 +372,7 @@ Partial Public Class GridGiaNCQT
         End Try
     End Sub
 
-    Private Sub txt_Focus_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles txt_Focus.MouseWheel
+    Private Sub txt_Focus_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles txt_Focus.MouseWheel, Pic_Main.MouseWheel
         Dim v As Integer = Me.VScrollBar1.Value
         ' A standard wheel notch of 120 moves 3 rows (120 \ 40). Scrolling up lowers Value, and
         ' the result is clamped because setting Value past Maximum throws.

@@ -138,9 +138,9 @@ Partial Public Class GridGiaNCQT
         Dim tHT As New Hashtable, tB As New Hashtable
         With DA.QuyetToans
             ' Stage 0 seeds the lookup. Later stages below GDIndex add only codes that are not
-            ' present yet, so a code keeps the price from the lowest stage that has it.
-            tHT = .GiaiDoans(0).GiaTBs
-            If tHT Is Nothing Then tHT = New Hashtable
+            ' present yet, so a code keeps the price from the lowest stage that has it. The lookup is a copy:
+            ' stage 0's own prices stay as they are.
+            If .GiaiDoans(0).GiaTBs IsNot Nothing Then tHT = New Hashtable(.GiaiDoans(0).GiaTBs)
             For i As Integer = 1 To GDIndex - 1
                 tB = .GiaiDoans(i).GiaTBs
                 If (tB IsNot Nothing) AndAlso (tB.Count > 0) Then

@@ -1,4 +1,4 @@
-Imports MiraLio
+﻿Imports MiraLio
 Imports MiraLio.WelroVan
 Imports MiraLio.mFonts
 Imports MiraLio.mStringFormats
@@ -138,6 +138,9 @@ Partial Public Class GridGiaVLQT
                     tl("VTs") = HPCV.ToStrX
                 Next
             Next
+            ' The item's materials list is made again from the works at its next reading (this sheet's fill, the
+            ' summaries), as the labour sheet's UpdateData does.
+            AppMain.MyGD.CTVT = Nothing
             Return True
         Catch ex As Exception
             mEEr.Report(ex, "GridGiaVL.Update2TLData")
@@ -173,7 +176,13 @@ Partial Public Class GridGiaVLQT
             Next
         Next
         If tHT.Count = 0 Then Return False
-        Return ffaudgbsnn(tHT, "MSVT", "GiaTB")
+        ' The prices go into the rows here, as the labour and machine sheets take theirs; the fill that calls this
+        ' hands them on at its end (ffaudgbsnn's RefreshMe would fill the sheet again, and come back here).
+        Dim Rows As String = GiaTBIO.mGiaTBIO.FillGiaTris(_Data, tHT, "MSVT", "GiaTB")
+        For Each s As String In Split(Rows, ",")
+            If BrameNix.Converts.ToInt(s, -1) >= StartDataRow Then RefreshRow(CInt(s), AppMain.MyGD.VL_CachTinhGiaVL)
+        Next
+        Return Rows <> ""
     End Function
 #End Region
 
@@ -478,7 +487,7 @@ Partial Public Class GridGiaVLQT
     End Sub
 
     Private Sub mnu_TuDongLayGiaTBTuCacHMTren_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_TuDongLayGiaTBTuCacHMTren.Click
-        TuDongLayGiaTBTuCacHMTren()
+        If TuDongLayGiaTBTuCacHMTren() Then UpdateData() : Draw()
     End Sub
 
     Private Sub mnu_LayGiaTBTuHMKhac_DropDownItemClicked(ByVal sender As Object, ByVal e As ToolStripItemClickedEventArgs) Handles mnu_LayGiaTBTuHMKhac.DropDownItemClicked

@@ -5,6 +5,10 @@
 ' each amount = quantity x price and each difference = price - base price, then a total row (MSVT "SUMVT", named
 ' TenTong). A kind's row and the total row have TLRowIndex -1, as the sheets and the summary tab (uTongHopVT) read
 ' them: the sheets show those rows and number the kinds up to SUMVT, the tab finds the total by its name.
+' Given the item's quantities (TLData), each kind's row is followed by one row per work that uses it, as the
+' materials summary's detail ticks show them (works, work number/code/unit, quantities) and its formulas read them
+' (TLRowIndex = the work's row of the quantities): the work's STT, code (MSVT), name (TenVT) and unit (DVTinh), its
+' quantity (KLTC), the norm (KLDM), the coefficient (KLHS) and the kind's quantity in it (KLVT).
 ' Works priced directly (VTGroup "TT") are left out, as the price sheets leave them out.
 Imports System.Globalization
 
@@ -31,7 +35,8 @@ Friend Module mTongHopVT
     ''' precedes its rows; Nothing for no headings. ChiHienVTCoCL hides (Height -1) rows without a site price difference.
     ''' </summary>
     Friend Function Fill(ByVal Data As DataTable, ByVal CTVT As DataTable, ByVal StartDataRow As Integer,
-                         ByVal Groups()() As String, ByVal SapXepTheoTenVT As Boolean, ByVal ChiHienVTCoCL As Boolean, ByVal TenTong As String) As Boolean
+                         ByVal Groups()() As String, ByVal SapXepTheoTenVT As Boolean, ByVal ChiHienVTCoCL As Boolean, ByVal TenTong As String,
+                         Optional ByVal TLData As DataTable = Nothing) As Boolean
         If Data Is Nothing OrElse CTVT Is Nothing Then Return False
         ' A sheet filled again (each showing of its tab fills it) starts from no rows: the rows are keyed by RowIndex.
         Data.Rows.Clear()
@@ -47,7 +52,7 @@ Friend Module mTongHopVT
             Tong(c) = 0
         Next
         For Each G() As String In Groups
-            Dim Kinds As New List(Of DataRow), ByKey As New Dictionary(Of String, DataRow)
+            Dim Kinds As New List(Of DataRow), ByKey As New Dictionary(Of String, DataRow), Works As New Dictionary(Of DataRow, List(Of DataRow))
             For Each vt As DataRow In CTVT.Select("(" & G(0) & ")AND(VTGroup<>'TT')", If(SapXepTheoTenVT, "TenVT", "MSVT"))
                 Dim key As String = vt("MSVT") & vbTab & vt("TenVT") & vbTab & vt("DVTinh")
                 Dim r As DataRow = Nothing
@@ -61,8 +66,9 @@ Friend Module mTongHopVT
                     Next
                     If Num(vt, "HSGiaTB") = 0 Then SetCell(r, "HSGiaTB", 1.0)
                     SetCell(r, "KLVT", 0.0)
-                    ByKey.Add(key, r) : Kinds.Add(r)
+                    ByKey.Add(key, r) : Kinds.Add(r) : Works.Add(r, New List(Of DataRow))
                 End If
+                Works(r).Add(vt)
                 SetCell(r, "KLVT", Num(r, "KLVT") + Num(vt, "KL"))
             Next
             If Kinds.Count = 0 Then Continue For
@@ -85,6 +91,17 @@ Friend Module mTongHopVT
                 SetCell(r, "RowIndex", RowIndex) : SetCell(r, "TLRowIndex", -1)
                 SetCell(r, "Height", If(ChiHienVTCoCL AndAlso ht = goc, -1, 0))
                 Data.Rows.Add(r) : RowIndex += 1
+                If TLData IsNot Nothing Then
+                    For Each vt As DataRow In Works(r).OrderBy(Function(w) BrameNix.Converts.ToInt(w("DongTL"), 0))
+                        Dim w As DataRow = Data.NewRow
+                        SetCell(w, "State", "") : SetCell(w, "STT", TLSTT(TLData, BrameNix.Converts.ToInt(vt("DongTL"), -1)))
+                        SetCell(w, "MSVT", vt("MSCV")) : SetCell(w, "TenVT", vt("TenCV")) : SetCell(w, "DVTinh", vt("DVTinhCV"))
+                        SetCell(w, "KLTC", Num(vt, "KLCV")) : SetCell(w, "KLDM", Num(vt, "DinhMuc")) : SetCell(w, "KLHS", Num(vt, "HeSo"))
+                        SetCell(w, "KLVT", Num(vt, "KL")) : SetCell(w, "LoaiHP", vt("LoaiHP"))
+                        SetCell(w, "RowIndex", RowIndex) : SetCell(w, "TLRowIndex", BrameNix.Converts.ToInt(vt("DongTL"), -1)) : SetCell(w, "Height", r("Height"))
+                        Data.Rows.Add(w) : RowIndex += 1
+                    Next
+                End If
                 For Each c As String In New List(Of String)(Tong.Keys)
                     Tong(c) += Num(r, c)
                 Next
@@ -99,6 +116,15 @@ Friend Module mTongHopVT
         Data.Rows.Add(s)
         Data.AcceptChanges()
         Return True
+    End Function
+
+    ''' <summary>The number of the quantities' row TLRowIndex; a composite work's sub-item (numbered -7) shows its parent's.</summary>
+    Private Function TLSTT(ByVal TLData As DataTable, ByVal TLRowIndex As Integer) As Integer
+        For Each tl As DataRow In TLData.Select("RowIndex<=" & TLRowIndex, "RowIndex DESC")
+            Dim STT As Integer = CInt(MiraLio.GetCellDouble(BrameNix.Converts.ToStr(tl("STT"), ""), 0))
+            If STT <> -7 Then Return STT
+        Next
+        Return 0
     End Function
 
     Private Function Opt(ByVal h As Hashtable, ByVal key As String) As Boolean
@@ -116,14 +142,14 @@ Friend Module mTongHopVT
     End Function
 
     ''' <summary>The materials' summary (LoaiHP VL and VLP; split into main and auxiliary materials with CoTachVLChinhPhu).</summary>
-    Friend Function FillTHVL(ByVal Data As DataTable, ByVal h As Hashtable, ByVal CTVT As DataTable) As Boolean
+    Friend Function FillTHVL(ByVal Data As DataTable, ByVal h As Hashtable, ByVal CTVT As DataTable, ByVal TLData As DataTable) As Boolean
         Dim Groups()() As String
         If Opt(h, "CoTachVLChinhPhu") Then
             Groups = New String()() {New String() {"LoaiHP='VL'", "Vật liệu chính"}, New String() {"LoaiHP='VLP'", "Vật liệu phụ"}}
         Else
             Groups = New String()() {New String() {"LoaiHP='VL' OR LoaiHP='VLP'", ""}}
         End If
-        Return Fill(Data, CTVT, StartRowOf(h, 5), Groups, Opt(h, "SapXepTheoTenVT"), Opt(h, "ChiHienVTCoCL"), "TỔNG VẬT LIỆU")
+        Return Fill(Data, CTVT, StartRowOf(h, 5), Groups, Opt(h, "SapXepTheoTenVT"), Opt(h, "ChiHienVTCoCL"), "TỔNG VẬT LIỆU", TLData)
     End Function
 End Module
 
@@ -140,7 +166,7 @@ Namespace Global.Telraren.THVL
     Friend Module mTHVL
         Friend Function FillData(ByVal Data As DataTable, ByVal h As Hashtable, ByVal TLData As DataTable, ByVal CTVT As DataTable,
                                  ByVal Properties As MiraLio.EtaData.StringHash) As Boolean
-            Return RenreDex.mTongHopVT.FillTHVL(Data, h, CTVT)
+            Return RenreDex.mTongHopVT.FillTHVL(Data, h, CTVT, TLData)
         End Function
     End Module
 End Namespace

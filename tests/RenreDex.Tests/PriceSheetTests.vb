@@ -163,7 +163,7 @@ Public Class PriceSheetTests
     AppMain.DA = New cDuAn
     AppMain.DA.CreateDefault()
     AppMain.HMIndex = 0
-    Dim r As DataRow = AppMain.CurentHM.TLData(0)
+    Dim r As DataRow = AppMain.CurentHM.TLData(5)
     r("MSCV") = "AF.11111" : r("KL") = "10"
     r("VTs") = New ElriNia.cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿" &
       New ElriNia.cHP("", "N1307", "", "Nhân công 3,5/7", "công", 2, 200, 200, 200, "NC", "", "", "").ToStrX & "§¿"
@@ -285,6 +285,93 @@ Public Class PriceSheetTests
       Assert.Equal("", BoxesShownBy(Sub() GetType(RenreDex.GridGiaNCQT).GetMethod("mnu_LayGiaTBTuHMKhac_DropDownItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {g.mnu_LayGiaTBTuHMKhac, New Windows.Forms.ToolStripItemClickedEventArgs(item)})))
       Assert.Equal(250000.0, CDbl(AppMain.MyGD.GiaTBs("N1307" & BrameNix.ConstDefinition.sp_iDataRow & "Nhân công 3,5/7" & BrameNix.ConstDefinition.sp_iDataRow & "công" & BrameNix.ConstDefinition.sp_iDataRow & "200000")))
     Finally
+      AppMain.HMIndex = 0
+    End Try
+  End Sub
+
+  ' An item's materials tab on screen (the item editor shown, as the main window hosts it), for item HMIndex.
+  Private Shared Function MaterialsOnScreen(ByVal Frm As Windows.Forms.Form) As RenreDex.uVatLieuQT
+    Dim ed As New RenreDex.uHMEditor With {.Dock = Windows.Forms.DockStyle.Fill}
+    AppMain.StartUpOK = True
+    Frm.Controls.Add(ed)
+    Frm.Show()
+    ed.TabControl_Content.SelectedIndex = 1
+    Return ed.UVatLieu1
+  End Function
+
+  Private Shared Function SandWork() As String
+    Return New ElriNia.cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿§¿"
+  End Function
+
+  ' The materials sheet's "load average prices" (a .gvl file chosen in the open box): the sand's new price stays in
+  ' the sheet and reaches the item's works and the materials summary tab (10 m3 x 0.5 x 150).
+  <Fact>
+  Public Sub AverageMaterialPricesLoadedFromAFileReachTheMaterialsSummary()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim r As DataRow = AppMain.CurentHM.TLData(5)
+    r("MSCV") = "AF.11111" : r("KL") = "10" : r("VTs") = SandWork()
+    AppMain.CurentHM.CTVT = Nothing
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "gvl" & Guid.NewGuid().ToString("N") & ".gvl")
+    Dim src As New RenreDex.GridGiaVLQT
+    Dim p As DataRow = src.Data.NewRow
+    p("MSVT") = "A01" : p("TenVT") = "Cát vàng" : p("DVTinh") = "m3" : p("GiaTB") = "150" : p("Nhom") = "VL" : p("RowIndex") = 4
+    src.Data.Rows.Add(p)
+    RenreDex.GiaTBIO.mGiaTBIO.SaveGiaTB(src.Data, "MSVT", "TenVT", "DVTinh", "GiaTB", "VL", file)
+    Dim Frm As New Windows.Forms.Form With {.Width = 1000, .Height = 700}
+    Dim answer As New Windows.Forms.Timer With {.Interval = 100}
+    AddHandler answer.Tick,
+      Sub()
+        For Each b As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
+          If b.GetType.Name <> "DialogForm" Then Continue For
+          b.Controls.OfType(Of Windows.Forms.ComboBox).First(Function(c) c.DropDownStyle = Windows.Forms.ComboBoxStyle.DropDown).Text = file
+          b.AcceptButton.PerformClick()
+        Next
+      End Sub
+    Try
+      Dim u As RenreDex.uVatLieuQT = MaterialsOnScreen(Frm)
+      answer.Start()
+      Assert.Equal("", BoxesShownBy(Sub() u.GridGiaVL1.mnu_LoadGiaTB.PerformClick(), True))
+      answer.Stop()
+      Assert.Equal(150.0, CDbl(u.GridGiaVL1.Data.Select("MSVT='A01'")(0)("GiaTB")))
+      Assert.Equal(150.0, New cHPCV(CStr(AppMain.CurentHM.TLData(5)("VTs"))).VatLieuCs(0).GiaTB)
+      u.Tab_Main.SelectedIndex = 1
+      Dim vl As DataRow = u.GridTHVL1.Data.Select("MSVT='A01'")(0)
+      Assert.Equal(150.0, CDbl(vl("GiaTB")))
+      Assert.Equal(750.0, CDbl(vl("TTGiaTB")))
+    Finally
+      answer.Dispose()
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+      IO.File.Delete(file)
+    End Try
+  End Sub
+
+  ' Project > automatic average prices for materials: item 2's materials tab takes the sand's average price that item
+  ' 1 keeps, in its sheet and its works, and fills once (its fill handed the prices on and filled again, without end).
+  <Fact>
+  Public Sub WithAutomaticAveragePricesAnItemsMaterialsTabTakesThePriceOfTheItemAbove()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.DA.CongTrinh.HangMucs.Add(New cHangMuc("") With {.TLData = New RenreDex.Zendaria.WelroVan.cTLData(10)})
+    AppMain.DA.CongTrinh.TuDongLayGiaTBTuCacHMTren_VL = True
+    ' Item 1's sheet kept 150 for the sand (its average prices by code).
+    AppMain.DA.CongTrinh.HangMucs(0).GiaTBs.Add("A01", 150.0)
+    AppMain.HMIndex = 1
+    Dim r As DataRow = AppMain.CurentHM.TLData(5)
+    r("MSCV") = "AF.11111" : r("KL") = "10" : r("VTs") = SandWork()
+    AppMain.CurentHM.CTVT = Nothing
+    Dim Frm As New Windows.Forms.Form With {.Width = 1000, .Height = 700}
+    Try
+      Dim u As RenreDex.uVatLieuQT = Nothing
+      Assert.Equal("", BoxesShownBy(Sub() u = MaterialsOnScreen(Frm), True))
+      Assert.Equal(150.0, CDbl(u.GridGiaVL1.Data.Select("MSVT='A01'")(0)("GiaTB")))
+      Assert.Equal(150.0, New cHPCV(CStr(AppMain.CurentHM.TLData(5)("VTs"))).VatLieuCs(0).GiaTB)
+      Assert.Equal(150.0, CDbl(AppMain.MyGD.GiaTBs("A01")))
+    Finally
+      Frm.Dispose()
+      AppMain.StartUpOK = False
       AppMain.HMIndex = 0
     End Try
   End Sub

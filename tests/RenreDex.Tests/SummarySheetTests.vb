@@ -224,4 +224,47 @@ Public Class SummarySheetTests
             RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
         End Try
     End Sub
+
+    ' The materials summary lists under each material the works that use it, as its detail ticks show them: the sand
+    ' of two works (10 m3 x 0.5 and 4 m3 x 0.3), each work's row with its number, code, unit, quantity, norm and the
+    ' sand in it, and the sand's row their sum; ticked, the works are drawn without an error.
+    <Fact>
+    Public Sub THVL_WorkRowsUnderAMaterialHoldTheWorksUsingIt()
+        Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
+        Dim Frm As New System.Windows.Forms.Form
+        Try
+            RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+            RenreDex.AppMain.HMIndex = 0
+            Dim cat = Function(KL As Double) New cHP("", "A01", "", "Cát vàng", "m3", KL, 100, 120, 130, "VL", "", "", "").ToStrX
+            Dim tl = RenreDex.AppMain.CurentHM.TLData
+            tl(5)("STT") = "1" : tl(5)("MSCV") = "AF.11111" : tl(5)("TenCV") = "Bê tông" : tl(5)("DVTinh") = "m3" : tl(5)("KL") = "10"
+            tl(5)("VTs") = cat(0.5) & "§¶" & New cHP("", "A02", "", "Xi măng", "kg", 300, 1, 1, 1, "VL", "", "", "").ToStrX & "§¿§¿§¿"
+            tl(6)("STT") = "2" : tl(6)("MSCV") = "AE.22114" : tl(6)("TenCV") = "Xây gạch" : tl(6)("DVTinh") = "m3" : tl(6)("KL") = "4"
+            tl(6)("VTs") = cat(0.3) & "§¿§¿§¿"
+            RenreDex.AppMain.CurentHM.CTVT = Nothing
+            Dim g As New GridTHVLQT With {.Dock = System.Windows.Forms.DockStyle.Fill}
+            RenreDex.AppMain.StartUpOK = True
+            Frm.Controls.Add(g)
+            Frm.Show()
+            Assert.True(g.FillData())
+            Dim rows() As DataRow = g.Data.Select("", "RowIndex")
+            Dim i As Integer = Array.FindIndex(rows, Function(r) CStr(r("MSVT")) = "A01")
+            Assert.Equal(-1, CInt(rows(i)("TLRowIndex")))
+            Assert.Equal(6.2, Value(rows(i)("KLVT")), 6)
+            Assert.Equal({5, 6}, {CInt(rows(i + 1)("TLRowIndex")), CInt(rows(i + 2)("TLRowIndex"))})
+            Assert.Equal({"AF.11111", "AE.22114"}, {CStr(rows(i + 1)("MSVT")), CStr(rows(i + 2)("MSVT"))})
+            Assert.Equal({1, 2}, {CInt(rows(i + 1)("STT")), CInt(rows(i + 2)("STT"))})
+            Assert.Equal("Xây gạch", rows(i + 2)("TenVT"))
+            Assert.Equal("m3", rows(i + 2)("DVTinh"))
+            Assert.Equal(4.0, CDbl(rows(i + 2)("KLTC")), 6)
+            Assert.Equal(0.3, CDbl(rows(i + 2)("KLDM")), 6)
+            Assert.Equal(1.2, Value(rows(i + 2)("KLVT")), 6)
+            Assert.True(CInt(rows(i + 3)("TLRowIndex")) < 0)
+            Assert.Equal("", BoxesShownBy(Sub() g.chk_HienCV.Checked = True, True))
+        Finally
+            Frm.Dispose()
+            RenreDex.AppMain.StartUpOK = False
+            RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
+        End Try
+    End Sub
 End Class
