@@ -44,12 +44,13 @@ Friend Class uHMEditor
         TabControl_Content.TabPages.Add(tp)
     End Sub
 
-    ''' <summary>The item on screen; setting it shows that item's quantities.</summary>
+    ''' <summary>The item on screen; setting it shows that item's quantities (the freight sheets of another item go).</summary>
     Friend Property HM() As Zendaria.EtaData.cHangMuc
         Get
             Return _HM
         End Get
         Set(ByVal value As Zendaria.EtaData.cHangMuc)
+            If value IsNot _HM Then UVatLieu1.ClearCuocSheets()
             _HM = value
             TabControl_Content.SelectedIndex = 0
             TabControl_Content_SelectedIndexChanged(Nothing, Nothing)

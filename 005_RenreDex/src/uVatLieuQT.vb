@@ -45,16 +45,16 @@ Public Class uVatLieuQT
         If Tab_Main.TabPages.ContainsKey(tab) Then Tab_Main.SelectedTab = Tab_Main.TabPages(tab)
     End Sub
 
-    ''' <summary>Each freight tab opens the item's sheet on first showing: road and manual transport by the method it
-    ''' was kept with (its Infos' SheetType), river transport in its one sheet.</summary>
+    ''' <summary>Each freight tab opens the item's sheet when first shown for the item: road and manual transport by the
+    ''' method it was kept with (its Infos' SheetType), river transport in its one sheet; each holds the item's kept rows.</summary>
     Private Sub Tab_Main_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Tab_Main.SelectedIndexChanged
         If Tab_Main.SelectedTab Is Nothing Then Exit Sub
         Select Case Tab_Main.SelectedTab.Name
             Case "GiaVL" : GridGiaVL1.FillData() : GridGiaVL1.Draw()
             Case "THVL" : GridTHVL1.FillData(GridTHVL1.TachVLChinhPhu) : GridTHVL1.Draw()
-            Case "CuocOto" : If es_CuocOto.Sheet Is Nothing Then es_CuocOto.Sheet = CuocOto.mCuocOto.NewSheet(SheetType(AppMain.CurentHM.GridData_CuocOto(False)))
-            Case "CuocSong" : If es_CuocSong.Sheet Is Nothing Then es_CuocSong.Sheet = New CuocSong.cCuocSong
-            Case "CuocBo" : If es_CuocTC.Sheet Is Nothing Then es_CuocTC.Sheet = CuocTC.mCuocTC.NewSheet(SheetType(AppMain.CurentHM.GridData_CuocTC(False)))
+            Case "CuocOto" : If es_CuocOto.Sheet Is Nothing Then es_CuocOto.Sheet = KeptSheet(AppMain.CurentHM.GridData_CuocOto(False), AddressOf CuocOto.mCuocOto.NewSheet)
+            Case "CuocSong" : If es_CuocSong.Sheet Is Nothing Then es_CuocSong.Sheet = KeptSheet(AppMain.CurentHM.GridData_CuocSong(False), Function(t) New CuocSong.cCuocSong)
+            Case "CuocBo" : If es_CuocTC.Sheet Is Nothing Then es_CuocTC.Sheet = KeptSheet(AppMain.CurentHM.GridData_CuocTC(False), AddressOf CuocTC.mCuocTC.NewSheet)
         End Select
     End Sub
 
@@ -63,11 +63,21 @@ Public Class uVatLieuQT
         If Visible Then Tab_Main_SelectedIndexChanged(sender, e)
     End Sub
 
-    ''' <summary>The sheet type an item's kept freight sheet (GridData) names in its Infos ("" if none).</summary>
-    Private Function SheetType(ByVal GridData As MiraLio.EtaData.StringHash) As String
+    ''' <summary>The editor shows another item: the freight sheets go, and each tab opens that item's sheet when shown.</summary>
+    Friend Sub ClearCuocSheets()
+        es_CuocOto.Sheet = Nothing : es_CuocSong.Sheet = Nothing : es_CuocTC.Sheet = Nothing
+    End Sub
+
+    ''' <summary>The sheet of an item's kept freight (GridData): the one of the sheet type its Infos name ("" if none), given
+    ''' the kept Infos and rows before its first fill, which keeps the lines the user typed.</summary>
+    Private Function KeptSheet(ByVal GridData As MiraLio.EtaData.StringHash, ByVal NewSheet As Func(Of String, MiraLio.Interfaces.iSoltaVex)) As MiraLio.Interfaces.iSoltaVex
         Dim Infos As String = GridData.Item("Infos", "", True)
         If Infos <> "" Then Infos = FenveVia.Compression.CompressFuns.DeCompressString(Infos, "")
-        Return New MiraLio.EtaData.StringHash(Infos).Item("SheetType", "", True)
+        Dim s As MiraLio.Interfaces.iSoltaVex = NewSheet(New MiraLio.EtaData.StringHash(Infos).Item("SheetType", "", True))
+        If Infos <> "" Then s.Infos = New MiraLio.EtaData.StringHash(Infos)
+        Dim Data As String = GridData.Item("Data", "", True)
+        If Data <> "" Then s.Data = RenreDex.EtaMDB.MDBFunctions.Str2DataTable(FenveVia.Compression.CompressFuns.DeCompressString(Data, ""))
+        Return s
     End Function
 
     ''' <summary>A method chosen on the road freight sheet's toolbar (cb_CachTinhCuocOto) opens that method's sheet.</summary>

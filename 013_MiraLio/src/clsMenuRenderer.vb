@@ -65,7 +65,7 @@ Public Class clsMenuRenderer
 
             e.Graphics.FillRectangle(checkBorderBrush, checkBorderRect)
             e.Graphics.FillRectangle(checkBrush, checkRect)
-            e.Graphics.DrawImage(e.Image, New Point(5, 3))
+            If e.Image IsNot Nothing Then e.Graphics.DrawImage(e.Image, New Point(5, 3))
 
         Else
             Dim checkBorderRect As New Rectangle(3, 1, 20, 20)
@@ -76,7 +76,7 @@ Public Class clsMenuRenderer
 
             e.Graphics.FillRectangle(checkBorderBrush, checkBorderRect)
             e.Graphics.FillRectangle(checkBrush, checkRect)
-            e.Graphics.DrawImage(e.Image, New Point(5, 3))
+            If e.Image IsNot Nothing Then e.Graphics.DrawImage(e.Image, New Point(5, 3))
 
         End If
     End Sub

@@ -594,11 +594,12 @@ Namespace Zendaria.ZendariaData
         Friend Property GridData_CuocOto(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
                 If ReGetFromGrid = True Then
-                    Dim g As SoltaVex = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UVatLieu1.es_CuocOto
+                    ' The freight sheet of the main window's item editor, while the editor shows this item.
+                    Dim g As SoltaVex = If(AppMain.MyHMEditor IsNot Nothing AndAlso AppMain.MyHMEditor.HM Is Me, AppMain.MyHMEditor.UVatLieu1.es_CuocOto, Nothing)
                     ' The snapshot is replaced only when the sheet and its data exist. Otherwise
                     ' the previous snapshot stays, unlike the grids above, which are always reset
                     ' first.
-                    If g.Sheet IsNot Nothing AndAlso g.Data IsNot Nothing Then
+                    If g IsNot Nothing AndAlso g.Sheet IsNot Nothing AndAlso g.Data IsNot Nothing Then
                         _GridData_CuocOto = New StringHash("")
                         _GridData_CuocOto.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                         _GridData_CuocOto.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.Sheet.GetColWidths, ",")
@@ -633,10 +634,11 @@ Namespace Zendaria.ZendariaData
         Friend Property GridData_CuocSong(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
                 If ReGetFromGrid = True Then
-                    Dim g As SoltaVex = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UVatLieu1.es_CuocSong
+                    ' The freight sheet of the main window's item editor, while the editor shows this item.
+                    Dim g As SoltaVex = If(AppMain.MyHMEditor IsNot Nothing AndAlso AppMain.MyHMEditor.HM Is Me, AppMain.MyHMEditor.UVatLieu1.es_CuocSong, Nothing)
                     ' Same rule as the road freight snapshot: nothing changes while the sheet or
                     ' its data is missing.
-                    If g.Sheet IsNot Nothing AndAlso g.Data IsNot Nothing Then
+                    If g IsNot Nothing AndAlso g.Sheet IsNot Nothing AndAlso g.Data IsNot Nothing Then
                         _GridData_CuocSong = New StringHash("")
                         _GridData_CuocSong.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                         _GridData_CuocSong.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.Sheet.GetColWidths, ",")
@@ -668,10 +670,11 @@ Namespace Zendaria.ZendariaData
         Friend Property GridData_CuocTC(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
                 If ReGetFromGrid = True Then
-                    Dim g As SoltaVex = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UVatLieu1.es_CuocTC
+                    ' The freight sheet of the main window's item editor, while the editor shows this item.
+                    Dim g As SoltaVex = If(AppMain.MyHMEditor IsNot Nothing AndAlso AppMain.MyHMEditor.HM Is Me, AppMain.MyHMEditor.UVatLieu1.es_CuocTC, Nothing)
                     ' Same rule as the road freight snapshot: nothing changes while the sheet or
                     ' its data is missing.
-                    If g.Sheet IsNot Nothing AndAlso g.Data IsNot Nothing Then
+                    If g IsNot Nothing AndAlso g.Sheet IsNot Nothing AndAlso g.Data IsNot Nothing Then
                         _GridData_CuocTC = New StringHash("")
                         _GridData_CuocTC.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                         _GridData_CuocTC.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.Sheet.GetColWidths, ",")
