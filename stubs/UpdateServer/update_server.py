@@ -4,12 +4,15 @@
 #   ROOT/version.txt   the newest program version (e.g. 1.2.3.4); a program of a lower version is offered ROOT/app
 #   ROOT/app/...       program files (updateList, unpacked under PathApp\Update)
 #   ROOT/data/...      data files (updateData, unpacked under PathData; a subfolder becomes the file's DirName)
-# Any other address (the licence and online-mode calls among them) is refused.
+#   ROOT/donGia/X.rar  the unit price set of province X (loadFile/donGia/X/X/rar/<key id>), as it is
+# The licence server's calls (postData/khachHangTN/, postData/registerKey/) get its refusal, in the form the program
+# reads as the server's answer (never "OK", never a key); any other address is refused.
 import argparse, base64, datetime, gzip, io, json, os, sys, zipfile
 from http.server import BaseHTTPRequestHandler, ThreadingHTTPServer
 from urllib.parse import urlsplit, unquote
 
 ROOT = None
+REFUSAL = "Máy chủ bản quyền từ chối đăng ký"
 
 
 def version_digits(v):
@@ -78,9 +81,19 @@ class Handler(BaseHTTPRequestHandler):
             if inside(base, p) and os.path.isfile(p):
                 return self.send(200, zipped(p, name), "application/zip")
             return self.send(404, b"not found")
+        if len(parts) >= 5 and parts[:2] == ["loadFile", "donGia"] and parts[4] == "rar":
+            p = os.path.join(ROOT, "donGia", parts[2] + ".rar")
+            if inside(ROOT, p) and os.path.isfile(p):
+                return self.send(200, open(p, "rb").read(), "application/octet-stream")
+            return self.send(404, b"not found")
         self.send(403, b"refused")
 
     def do_POST(self):
+        self.rfile.read(int(self.headers.get("Content-Length") or 0))
+        parts = [unquote(p) for p in urlsplit(self.path).path.split("/") if p]
+        # The online licence (khachHangTN) shows any answer but "OK"; a key (registerKey) shows what follows "error: ".
+        if len(parts) >= 2 and parts[0] == "postData" and parts[1] in ("khachHangTN", "registerKey"):
+            return self.send(200, (("error: " if parts[1] == "registerKey" else "") + REFUSAL).encode("utf-8"))
         self.send(403, b"refused")
 
 
