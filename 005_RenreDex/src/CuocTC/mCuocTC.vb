@@ -6,9 +6,10 @@ Namespace CuocTC
     ''' </summary>
     Friend Module mCuocTC
 
-        ''' <summary>The methods the toolbar offers, in the order of DSSheetCuocTC (the sheet classes).</summary>
-        Friend DSCachTinhCuocTC() As String = New String() {"Theo TT 442", "Theo QĐ 1778", "Điện Biên", "Đồng Tháp", "Lào Cai"}
-        Private DSSheetCuocTC() As String = New String() {"cCuocTC442", "cCuocTC_1778", "cCuocTC_DienBien", "cCuocTC_DongThap", "cCuocTC_LaoCai"}
+        ''' <summary>The methods the toolbar offers, in the order of DSSheetCuocTC (the sheet classes; the workbook methods
+        ''' 588, TT 10 and TT 12 share the workbook sheet cCuocTC588, which keeps its method).</summary>
+        Friend DSCachTinhCuocTC() As String = New String() {"Theo TT 442", "Theo QĐ 1778", "Điện Biên", "Đồng Tháp", "Lào Cai", "Theo QĐ 588", "Theo TT 10", "Theo TT 12"}
+        Private DSSheetCuocTC() As String = New String() {"cCuocTC442", "cCuocTC_1778", "cCuocTC_DienBien", "cCuocTC_DongThap", "cCuocTC_LaoCai", "cCuocTC588", "cCuocTC588", "cCuocTC588"}
 
         ''' <summary>The method name of a sheet class ("" for an unknown class).</summary>
         Friend Function GetTenCachTinhCuocTC(ByVal SheetType As String) As String
@@ -29,6 +30,7 @@ Namespace CuocTC
                 Case 2 : Return New cCuocTC_DienBien
                 Case 3 : Return New cCuocTC_DongThap
                 Case 4 : Return New cCuocTC_LaoCai
+                Case 5, 6, 7 : Return New cCuocTC588(DSCachTinhCuocTC(i))
             End Select
             Return New cCuocTC442
         End Function

@@ -318,9 +318,9 @@ Module mExport_CuocOto
                 Dim keys(CuocOto_CotTongCuoc.Count - 1) As String
                 CuocOto_CotTongCuoc.Values.CopyTo(keys, 0)
                 ' This is a string sort, not a column order: with "W" and "AL" the last key is
-                ' "W". "Y" is used when no item set a column.
+                ' "W". "Y" is used when no item set a column (an item that kept no sheet gives "").
                 Array.Sort(keys)
-                CotTongCuoc = keys(keys.Length - 1)
+                If keys(keys.Length - 1) <> "" Then CotTongCuoc = keys(keys.Length - 1)
             End If
 
             Dim CoTinhChiPhiBocDo As Boolean = False

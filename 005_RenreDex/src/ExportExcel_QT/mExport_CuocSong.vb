@@ -191,9 +191,10 @@ Module mExport_CuocSong
             If CuocSong_CotTongCuoc.Count > 0 Then
                 Dim strVs(CuocSong_CotTongCuoc.Count - 1) As String
                 CuocSong_CotTongCuoc.Values.CopyTo(strVs, 0)
-                ' The largest by string order becomes the last print column, e.g. "P" beats "N".
+                ' The largest by string order becomes the last print column, e.g. "P" beats "N" ("" of
+                ' an item that kept no sheet leaves "P").
                 Array.Sort(strVs)
-                CotIdx = strVs(strVs.Length - 1)
+                If strVs(strVs.Length - 1) <> "" Then CotIdx = strVs(strVs.Length - 1)
             End If
 
             WS.Range("A4:A5").EntireColumn.Hidden = True
