@@ -177,4 +177,129 @@ Public Class CuocOtoSheetTests
         End Try
     End Sub
 
+    ''' <summary>A data file the program ships (005's Data, which the build puts beside the tests' folder).</summary>
+    Friend Shared Function Shipped(ByVal Name As String) As String
+        Return IO.Path.Combine(IO.Path.GetDirectoryName(GetType(CuocOtoSheetTests).Assembly.Location), "..", "Data", Name)
+    End Function
+
+    ''' <summary>
+    ''' Runs Act on the main window as the program starts it (Form1 shown, its start-up done), then on a new project of
+    ''' one item for each list of materials (each item one work using them), with the edition's item and work limits
+    ''' of an edition that has them (the free edition's are 0, which locks the items) and the shipped files the freight
+    ''' tabs read in the program's data folder, for this run only. The errors the handlers catch are shown as where
+    ''' ShowMSG.txt is; the text of the boxes comes back. The window goes afterwards, as when the program closes.
+    ''' </summary>
+    Friend Shared Function OnMainWindow(ByVal Act As Action(Of RenreDex.Form1), ByVal ParamArray Items()() As ElriNia.cHP) As String
+        Dim Placed As New List(Of String)
+        For Each f() As String In {New String() {"MauTHKPHM", "Mac dinh.kphm"}, New String() {"CuocVC", "Mau_CuocOto.CVC"}, _
+                                   New String() {"", "MauCuocTC588.xls"}, New String() {"", "MauCuocTCTT10.xls"}}
+            Dim t As String = ZentaLio.PathData & If(f(0) = "", "", f(0) & "\") & f(1)
+            If IO.File.Exists(t) Then Continue For
+            IO.Directory.CreateDirectory(ZentaLio.PathData & f(0))
+            IO.File.Copy(Shipped(IO.Path.Combine(f(0), f(1))), t)
+            Placed.Add(t)
+        Next
+        Dim OldSoHM As Integer = FenveVia.mThongTinPB.SoHM, OldSoCVMax As Integer = FenveVia.mThongTinPB.SoCVMax
+        Dim OldEditor As Object = AppMain.MyHMEditor, OldHMIndex As Integer = AppMain.HMIndex
+        FenveVia.mThongTinPB.SoHM = Items.Length : FenveVia.mThongTinPB.SoCVMax = 200
+        AppMain.StartUpOK = False
+        Dim Main As RenreDex.Form1 = RenreDex.My.MyProject.Forms.Form1
+        Try
+            Return BoxesShownBy(Sub()
+                                    Main.Show()
+                                    Dim t As Date = Now.AddSeconds(30)
+                                    Do Until AppMain.StartUpOK OrElse Now > t
+                                        Windows.Forms.Application.DoEvents()
+                                    Loop
+                                    AppMain.DA = New cDuAn
+                                    For i As Integer = 0 To Items.Length - 1
+                                        If i > 0 Then AppMain.DA.CongTrinh.HangMucs.Add(New cHangMuc(""))
+                                        Dim hm As cHangMuc = AppMain.DA.CongTrinh.HangMucs(i)
+                                        hm.TenHM = "Hạng mục " & (i + 1)
+                                        hm.TLData = New RenreDex.Zendaria.WelroVan.cTLData(10)
+                                        Dim hpcv As New cHPCV("")
+                                        hpcv.VatLieuCs = Items(i)
+                                        hm.TLData(5)("MSCV") = "AF.11111" : hm.TLData(5)("KL") = "10" : hm.TLData(5)("VTs") = hpcv.ToStrX
+                                    Next
+                                    Main.ULeftPanel1.RefreshInfo()
+                                    Main.ULeftPanel1.SelectNode("n_hm0")
+                                    Act(Main)
+                                End Sub, True)
+        Finally
+            AppMain.DA.Changed = False
+            RenreDex.My.MyProject.Forms.Form1 = Nothing
+            AppMain.StartUpOK = False
+            AppMain.MyHMEditor = OldEditor : AppMain.HMIndex = OldHMIndex
+            FenveVia.mThongTinPB.SoHM = OldSoHM : FenveVia.mThongTinPB.SoCVMax = OldSoCVMax
+            Placed.ForEach(Sub(f) IO.File.Delete(f))
+        End Try
+    End Function
+
+    ''' <summary>Text typed into a cell of a road freight sheet as a user does (F2, the text, Enter).</summary>
+    Private Shared Sub Type(ByVal s As cCuocOtoSheet, ByVal RowIndex As Integer, ByVal ColumnIndex As Integer, ByVal Text As String)
+        s.RangeSelected = New MiraLio.WelroVan.Range(RowIndex, ColumnIndex, 1, 1)
+        s.BeginEdit()
+        s.txt_Focus.Text = Text
+        s.EndEdit()
+    End Sub
+
+    ' Road freight (QĐ 89, the shipped sample table: 3,000 a tonne-km at 5 km, 2,000 at 10 km, class 1 road) typed on the
+    ' main window's road tab: item 1's cement (t) 5 km and its steel (kg) 10 km. Item 2, chosen in the tree, shows its own
+    ' materials with no freight, and takes item 1's route of the cement they share from the sheet's menu ("copy the freight
+    ' from item ..."); saved and opened again, each item shows its own freight.
+    <Fact>
+    Public Sub RoadFreightTypedOnAnItemIsKeptWithItThroughSaveAndOpenAndCopiedToAnotherItem()
+        Dim XiMang As New ElriNia.cHP("", "X1", "", "Xi măng PC30", "tấn", 0.3, 1000, 1000, 1000, "VL", "", "", "")
+        Dim Thep As New ElriNia.cHP("", "T1", "", "Thép tròn", "kg", 10, 10, 10, 10, "VL", "", "", "")
+        Dim Da As New ElriNia.cHP("", "D1", "", "Đá dăm", "tấn", 1, 10, 10, 10, "VL", "", "", "")
+        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "freight_" & Now.Ticks & ".eta")
+        Dim shown As String = OnMainWindow(
+            Sub(f)
+                Dim ed As RenreDex.uHMEditor = f.UMainContents1.UHMEditor1
+                ' The item's road tab; the freight of a material (its total) and the materials listed.
+                Dim Show = Sub(Node As String)
+                               f.ULeftPanel1.SelectNode(Node)
+                               ed.TabControl_Content.SelectedIndex = 1
+                               ed.UVatLieu1.SelectedTabChanged("CuocOto")
+                           End Sub
+                Dim Road = Function() DirectCast(ed.UVatLieu1.es_CuocOto.Sheet, cCuocOto_89)
+                Dim Freight = Function(MSVT As String) Value(ed.UVatLieu1.es_CuocOto.Data.Select("Nhom='VT' AND MSVT='" & MSVT & "'")(0)("TongCuoc"))
+                Dim Listed = Function() ed.UVatLieu1.es_CuocOto.Data.Select("Nhom='VT'", "RowIndex").Select(Function(r) CStr(r("MSVT"))).ToArray
+                Show("n_hm0")
+                Road.Invoke.cb_DSBangCuoc.SelectedItem = "Mau_CuocOto"
+                Type(Road.Invoke, 8, Road.Invoke.ColIndex_CuLy, "10")
+                Type(Road.Invoke, 9, Road.Invoke.ColIndex_CuLy, "5")
+                Assert.Equal(20.0, Freight("T1"), 6)
+                Assert.Equal(15000.0, Freight("X1"), 6)
+
+                Show("n_hm1")
+                Assert.Equal({"D1", "X1"}, Listed())
+                Assert.Equal(0.0, Freight("X1"), 6)
+                Dim s As cCuocOto_89 = Road.Invoke
+                s.cb_DSBangCuoc.SelectedItem = "Mau_CuocOto"
+                ' The sheet's right-click menu, drawn with its ticked item, then its list of the other items.
+                s.CMS_Main.Show(s.Pic_Main, New Drawing.Point(40, 200))
+                s.mnu_CopyCuoctuHM.ShowDropDown()
+                Windows.Forms.Application.DoEvents()
+                Assert.Equal("Hạng mục 1", s.mnu_CopyCuoctuHM.DropDownItems(0).Text)
+                s.mnu_CopyCuoctuHM.DropDownItems(0).PerformClick()
+                s.CMS_Main.Close()
+                Assert.Equal(15000.0, Freight("X1"), 6)
+                Assert.Equal(0.0, Freight("D1"), 6)
+
+                AppMain.DA.FullName = file
+                f.mnu_Save.PerformClick()
+                Assert.True(RenreDex.Zendaria.ImportData.ImportData.Import(file, RenreDex.Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All))
+                Show("n_hm0")
+                Assert.Equal({"T1", "X1"}, Listed())
+                Assert.Equal(20.0, Freight("T1"), 6)
+                Assert.Equal(15000.0, Freight("X1"), 6)
+                Show("n_hm1")
+                Assert.Equal({"D1", "X1"}, Listed())
+                Assert.Equal(15000.0, Freight("X1"), 6)
+            End Sub, {XiMang, Thep}, {XiMang, Da})
+        IO.File.Delete(file)
+        Assert.Equal("", shown)
+    End Sub
+
 End Class

@@ -37,4 +37,62 @@ Public Class CuocTCTests
         End Try
     End Sub
 
+    ' Manual transport by 588 on the main window's manual tab: the method chosen on the sheet's toolbar shows the 588
+    ' workbook (the shipped template) filled with the item's sand; the wage (H9, 100,000) and a distance of 30 m entered
+    ' price its line: 100,000 x (loading 0.35 + 0.15 + first 10 m 0.17 + two further 10 m at 0.1) = 87,000 a m3. The item
+    ' keeps the method, its line and the workbook: saved and opened again, the tab shows the line priced, and the
+    ' export's manual freight writer copies the workbook's sheet with the figure.
+    <Fact>
+    Public Sub TheManualTabsMethod588PricesALineThatTheItemKeepsAndTheExportWrites()
+        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "cuoctc588_" & Now.Ticks & ".eta")
+        Dim shown As String = CuocOtoSheetTests.OnMainWindow(
+            Sub(f)
+                Dim ed As RenreDex.uHMEditor = f.UMainContents1.UHMEditor1
+                ' The item's manual tab and the sheet of the workbook it shows.
+                Dim ShowTab = Sub()
+                                  ed.TabControl_Content.SelectedIndex = 1
+                                  ed.UVatLieu1.SelectedTabChanged("CuocBo")
+                              End Sub
+                Dim Workbook = Function() View(ed.UVatLieu1.es_CuocTC).ActiveWorksheet
+                ShowTab()
+                Dim cb As Windows.Forms.ComboBox = ed.UVatLieu1.es_CuocTC.Controls.Find("cb_CachTinhCuocTC", True)(0)
+                cb.SelectedItem = "Theo QĐ 588"
+                Dim ws As SpreadsheetGear.IWorksheet = Workbook()
+                Assert.Equal("CuocVanChuyenTC", ws.Name)
+                Assert.Equal("Cát", CStr(ws.Cells("E12").Value))
+                ' The user's entries, as the workbook view hands them on.
+                Dim Enter As Reflection.MethodInfo = GetType(SpreadsheetGear.Windows.Forms.WorkbookView).GetMethod("Enter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Enter.Invoke(View(ed.UVatLieu1.es_CuocTC), {ws.Cells("H9"), "100000"})
+                Enter.Invoke(View(ed.UVatLieu1.es_CuocTC), {ws.Cells("H12"), "30"})
+                Assert.Equal(87000.0, Converts.ToDbl(ws.Cells("M12").Value, 0), 6)
+
+                AppMain.DA.FullName = file
+                f.mnu_Save.PerformClick()
+                Assert.True(RenreDex.Zendaria.ImportData.ImportData.Import(file, RenreDex.Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All))
+                ShowTab()
+                Assert.Equal(87000.0, Converts.ToDbl(Workbook().Cells("M12").Value, 0), 6)
+
+                ' The export of an item whose material prices add the freight.
+                AppMain.CurentHM.VL_CachTinhGiaVL = mEnums.CachTinhGiaVLEnum.CongCuocVC
+                Dim HMs() As RenreDex.Zendaria.EtaData.cHMData = Split(RenreDex.ExportExcel_QT.mHangMuc2Str.AllHM2Str(), ConstDefinition.sp_oDataRow).Select(Function(h) New RenreDex.Zendaria.EtaData.cHMData(h)).ToArray
+                Dim v As New SpreadsheetGear.Windows.Forms.WorkbookView With {.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbook(CuocOtoSheetTests.Shipped("Export.xls"), AppMain.OpenExcelCultureInfo)}
+                RenreDex.ExportExcel_QT.mExport_CuocTC.Write_CuocTC(HMs, v)
+                ws = v.ActiveWorkbook.Worksheets("Cước thủ công 588 (0)")
+                Assert.Equal("C1", CStr(ws.Cells("B12").Value))
+                Assert.Equal(87000.0, Converts.ToDbl(ws.Cells("M12").Value, 0), 6)
+            End Sub, {New ElriNia.cHP("", "C1", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "")})
+        IO.File.Delete(file)
+        Assert.Equal("", shown)
+    End Sub
+
+    ''' <summary>The workbook view a freight tab shows.</summary>
+    Private Shared Function View(ByVal c As Windows.Forms.Control) As SpreadsheetGear.Windows.Forms.WorkbookView
+        If TypeOf c Is SpreadsheetGear.Windows.Forms.WorkbookView Then Return DirectCast(c, SpreadsheetGear.Windows.Forms.WorkbookView)
+        For Each x As Windows.Forms.Control In c.Controls
+            Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = View(x)
+            If v IsNot Nothing Then Return v
+        Next
+        Return Nothing
+    End Function
+
 End Class
