@@ -492,12 +492,12 @@ Partial Public MustInherit Class cCuocOtoSheet
                         MSVT = BrameNix.Converts.ToStr(.Item("MSVT"), "")
 
                         ' For material rows, editing KLDonVi also writes the density (TyTrong)
-                        ' into the TDVT_User catalog. A catalog entry is created first if the code
-                        ' is missing. The catalog is saved at once, so an undo of this sheet does
-                        ' not take it back.
-                        If DGCollection.DGCollect("TDVT_User").GetVatTu(MSVT) Is Nothing Then
-                            Dim tmp As New ElriNia.cVatTu("")
-                            DGCollection.DGCollect("TDVT_User").SetVatTu(New ElriNia.cVatTu("", MSVT, "", .Item("TenVT"), .Item("DVTinh"), "VL", "0", "", "", "", ""))
+                        ' into the material's row: of the book that lists it, else of the user's
+                        ' master table (the dictionary behind the books), where an entry is created
+                        ' first if the code is missing. The books are saved at once, so an undo of
+                        ' this sheet does not take it back.
+                        If DGCollection.DGCollect.GetVatTuFromAll(MSVT) Is Nothing Then
+                            AppMain.TDVT.VatTu(MSVT) = New ElriNia.cVatTu("", MSVT, "", .Item("TenVT"), .Item("DVTinh"), "VL", "0", "", "", "", "")
                         End If
                         DGCollection.DGCollect.VTInfos(MSVT, "TyTrong") = TempValue
                         DGCollection.DGCollect.Changed = True

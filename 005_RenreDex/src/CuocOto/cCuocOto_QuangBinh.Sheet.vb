@@ -234,8 +234,8 @@ Namespace CuocOto
                     If BrameNix.Converts.ToStr(DR.Item("Nhom"), "") = "VT" AndAlso Col = ColIndex_KLDonVi Then
                         ' As on the other sheets: the weight of a unit is kept as the material's density.
                         Dim MSVT As String = BrameNix.Converts.ToStr(DR.Item("MSVT"), "")
-                        If DGCollection.DGCollect("TDVT_User").GetVatTu(MSVT) Is Nothing Then
-                            DGCollection.DGCollect("TDVT_User").SetVatTu(New ElriNia.cVatTu("", MSVT, "", DR.Item("TenVT"), DR.Item("DVTinh"), "VL", "0", "", "", "", ""))
+                        If DGCollection.DGCollect.GetVatTuFromAll(MSVT) Is Nothing Then
+                            AppMain.TDVT.VatTu(MSVT) = New ElriNia.cVatTu("", MSVT, "", DR.Item("TenVT"), DR.Item("DVTinh"), "VL", "0", "", "", "", "")
                         End If
                         DGCollection.DGCollect.VTInfos(MSVT, "TyTrong") = TempValue
                         DGCollection.DGCollect.Changed = True
