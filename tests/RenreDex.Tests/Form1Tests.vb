@@ -38,6 +38,15 @@ Public Class Form1Tests
   ' item is selected), then stops answering, so the other classes' boxes stay theirs; they build their sheets as the
   ' program does before its start (StartUpOK False).
   Public Sub Dispose() Implements IDisposable.Dispose
+    If TwoItemsOpen Then
+      TwoItemsOpen = False
+      FenveVia.mThongTinPB.SoHM = OldSoHM
+      For Each m As String In {"MauTHKPHM", "MauTHKP"}
+        IO.File.Delete(BrameNix.ZentaLio.PathData() & m & "\Mac dinh.kphm")
+      Next
+      AppMain.DA.CreateDefault() : AppMain.HMIndex = 0
+      Main.ULeftPanel1.RefreshInfo() : Main.ULeftPanel1.SelectNode("n_hm0")
+    End If
     Dim t As Date = Now.AddSeconds(10)
     Do While (Main.Timer_MsgBox.Enabled OrElse Application.OpenForms.Cast(Of Form).Any(Function(b) b.Modal)) AndAlso Now < t
       Application.DoEvents()
@@ -63,6 +72,126 @@ Public Class Form1Tests
   Private Shared Function Rows() As DataTable
     Return AppMain.CurentHM.TLData.Data
   End Function
+
+  ' A project file of two items, each with one work of 10 (then 20) m3 holding 0.5 m3 of sand at 100 per m3, under the
+  ' shipped templates (the program's Data folder: the item's "Mặc định", 6.5% overheads, 5.5% pre-tax income, 10% VAT;
+  ' the project's), and one equipment line the project keeps (2 pumps at 100, tax 10%). Item 1 gives 561.79 before tax
+  ' and 617.97 after, item 2 twice that. The class's Dispose takes the templates away and puts a new project on screen again.
+  Private Shared TwoItemsOpen As Boolean, OldSoHM As Integer
+
+  Private Shared Function TwoItems() As Form1
+    Dim f = Started()
+    TwoItemsOpen = True
+    ' An edition of two items (the free one has none); Dispose puts it back.
+    OldSoHM = FenveVia.mThongTinPB.SoHM : FenveVia.mThongTinPB.SoHM = 2
+    Dim Bin As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Form1Tests).Assembly.Location), "..", "Data")
+    For Each m As String In {"MauTHKPHM", "MauTHKP"}
+      IO.Directory.CreateDirectory(BrameNix.ZentaLio.PathData() & m)
+      IO.File.Copy(IO.Path.Combine(Bin, m, "Mac dinh.kphm"), BrameNix.ZentaLio.PathData() & m & "\Mac dinh.kphm", True)
+    Next
+    Dim DA As New Zendaria.EtaData.cDuAn
+    DA.CongTrinh.HangMucs.Add(New Zendaria.EtaData.cHangMuc("") With {.TenHM = "Hạng mục 2", .TLData = New Zendaria.WelroVan.cTLData(10)})
+    For i As Integer = 0 To 1
+      Dim hm = DA.CongTrinh.HangMucs(i), r As DataRow = hm.TLData(5)
+      r("MSCV") = "AF.11111" : r("KL") = CStr(10 * (i + 1))
+      r("VTs") = New ElriNia.cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿§¿"
+      hm.MauTHKPHM(True) = New Zendaria.cMauTHKPHM
+      hm.MauTHKPHM(True).Open(BrameNix.ZentaLio.PathData() & "MauTHKPHM\Mac dinh.kphm")
+    Next
+    Dim c As String = BrameNix.ConstDefinition.sp_iCell
+    DA.CongTrinh.Infos.Item("CPTBs", "", True) = String.Join(BrameNix.ConstDefinition.sp_iDataRow, New String() {"011", "", "1", "Máy bơm", "cái", "2", "100",
+      c & "=F12*10%", "", "", "", "", "TB", "11", "0", ""})
+    ' The user opens it.
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "form1_" & Now.Ticks & ".eta")
+    DA.SaveAs(file)
+    AppMain.DA.Changed = False
+    Assert.True(Zendaria.ImportData.ImportData.Import(file, Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All))
+    Return f
+  End Function
+
+  ' Clicks the tree's node as a user does, once the edition's notice is gone, and gives the text of the boxes it brings
+  ' (the errors the handlers catch included).
+  Private Shared Function Click(ByVal f As Form1, ByVal Node As String) As String
+    Dim t As Date = Now.AddSeconds(10)
+    Do While f.Timer_MsgBox.Enabled AndAlso Now < t
+      Application.DoEvents()
+    Loop
+    CloseBoxes.Stop()
+    Try
+      Return BoxesShownBy(Sub() f.ULeftPanel1.SelectNode(Node), True)
+    Finally
+      CloseBoxes.Start()
+    End Try
+  End Function
+
+  Private Shared Function Amount(ByVal Sheet As DataTable, ByVal Nhom As String, ByVal Col As Integer, Optional ByVal i As Integer = 0) As Double
+    Return BrameNix.Converts.ToDbl(New MiraLio.WelroVan.Range(0, 0, BrameNix.Converts.ToStr(Sheet.Select("Nhom='" & Nhom & "'", "RowIndex")(i)(Col), "")).Value, 0)
+  End Function
+
+  <Fact>
+  Public Sub ConstructionCostsPageSumsTheItemsBeforeAndAfterTax()
+    Dim f = TwoItems()
+    Assert.Equal("", Click(f, "n_thcpxd"))
+    Assert.Equal(3, f.UMainContents1.TabControl1.SelectedIndex)
+    Dim d As DataTable = f.UMainContents1.UTHCPXD1.GridTHCPXD1.Data
+    Assert.Equal("Hạng mục 2", d.Select("Nhom='HM'", "RowIndex")(1)("C1"))
+    Assert.Equal(1123.58, Amount(d, "HM", 3, 1), 2)
+    Assert.Equal(1685.36, Amount(d, "SUM", 3), 2)
+    Assert.Equal(1853.9, Amount(d, "SUM", 5), 2)
+  End Sub
+
+  ' An edition of one item: the second, which the main window locks, is not worked out.
+  <Fact>
+  Public Sub ConstructionCostsPageLeavesTheItemPastTheEditionsLimitOut()
+    Dim f = TwoItems()
+    FenveVia.mThongTinPB.SoHM = 1
+    Assert.Equal("", Click(f, "n_thcpxd"))
+    Assert.Equal(561.79, Amount(f.UMainContents1.UTHCPXD1.GridTHCPXD1.Data, "SUM", 3), 2)
+  End Sub
+
+  <Fact>
+  Public Sub TenderPricePageGivesEachItemsPriceAfterTaxAndTheirSum()
+    Dim f = TwoItems()
+    Assert.Equal("", Click(f, "n_thgiaduthau"))
+    Assert.Equal(2, f.UMainContents1.TabControl1.SelectedIndex)
+    Dim d As DataTable = f.UMainContents1.UTHGiaDuThau1.GridTHGiaDuThau1.Data
+    Assert.Equal(617.97, Amount(d, "HM", 3), 2)
+    Assert.Equal(1853.9, Amount(d, "SUM", 3), 2)
+  End Sub
+
+  <Fact>
+  Public Sub EquipmentCostsPageWorksOutTheProjectsEquipmentLine()
+    Dim f = TwoItems()
+    Assert.Equal("", Click(f, "n_thcptb"))
+    Assert.Equal(4, f.UMainContents1.TabControl1.SelectedIndex)
+    Dim d As DataTable = f.UMainContents1.UTHCPTB1.GridTHCPTB1.Data
+    Assert.Equal(220.0, Amount(d, "TB", 10), 6)
+    Assert.Equal(200.0, Amount(d, "SUM", 8), 6)
+  End Sub
+
+  ' The project's cost summary takes the shipped template's lines: construction (the items' costs before tax),
+  ' equipment (as its sheet worked it out) and their total; saved and opened again, the pages give the same figures.
+  <Fact>
+  Public Sub CostSummaryPageHasTheTemplatesLinesAndTheFiguresSurviveSaveAndOpen()
+    Dim f = TwoItems()
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "form1_" & Now.Ticks & ".eta")
+    For Round As Integer = 0 To 1
+      ' The equipment's costs as the project keeps them once its sheet has worked them out.
+      If Round = 0 Then Assert.Equal("", Click(f, "n_thcptb"))
+      Assert.Equal("", Click(f, "n_thkp"))
+      Assert.Equal(7, f.UMainContents1.TabControl1.SelectedIndex)
+      Dim g As GridTHKP = f.UMainContents1.UTHKP1.GridTHKP1
+      Assert.Equal("Chi phí xây dựng", g(4)("KMCP"))
+      Assert.Equal(1685.36, Amount(g.Data, "", 6), 2)
+      Assert.Equal(200.0, Amount(g.Data, "", 6, 1), 6)
+      Assert.Equal(1885.36, Amount(g.Data, "", 6, 2), 2)
+      Assert.Equal("", Click(f, "n_thcpxd"))
+      Assert.Equal(1853.9, Amount(f.UMainContents1.UTHCPXD1.GridTHCPXD1.Data, "SUM", 5), 2)
+      AppMain.DA.FullName = file
+      f.mnu_Save.PerformClick()
+      Assert.True(Zendaria.ImportData.ImportData.Import(file, Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All))
+    Next
+  End Sub
 
   <Fact>
   Public Sub TheProgramStartsOnANewProjectWithItsItemInTheTree()
@@ -182,6 +311,8 @@ Public Class Form1Tests
     End Try
   End Sub
 
+  ' The works typed in are analysed into the materials analysis sheet (PTVT) too, which links their rows to the
+  ' quantities; an edition with items and works (the item unlocked) lets the analysis have them. No error the handlers catch.
   <Fact>
   Public Sub ExportToExcelWritesTheProjectAndItsItemIntoTheWorkbookNamed()
     Dim f = Started()
@@ -190,11 +321,16 @@ Public Class Form1Tests
     Dim tpl As String = BrameNix.ZentaLio.PathData() & "Export.xls"
     IO.File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Form1Tests).Assembly.Location), "..", "Data", "Export.xls"), tpl, True)
     AppMain.MyCT.TenCT = "Nhà B" : AppMain.CurentHM.TenHM = "Móng"
-    ' A work typed into the item's quantities sheet (name in column D, quantity in column M).
+    ' Two works typed into the item's quantities sheet (code in column C, name in D, quantity in M).
     With f.UMainContents1.UHMEditor1.UTienLuong1.GridTL1
-      .TLData.RowAdd()
-      .CellValue(.TLData.LastRowIndex, 3) = "Đào móng" : .CellValue(.TLData.LastRowIndex, 12) = "7"
+      For Each KL As String In {"7", "3"}
+        .TLData.RowAdd()
+        .CellValue(.TLData.LastRowIndex, 2) = "AB.11111"
+        .CellValue(.TLData.LastRowIndex, 3) = "Đào móng" : .CellValue(.TLData.LastRowIndex, 12) = KL
+      Next
     End With
+    Dim OldSoHM As Integer = FenveVia.mThongTinPB.SoHM, OldSoCVMax As Integer = FenveVia.mThongTinPB.SoCVMax, OldLock As Boolean = AppMain.CurentHM.isLock
+    FenveVia.mThongTinPB.SoHM = 1 : FenveVia.mThongTinPB.SoCVMax = 200 : AppMain.CurentHM.isLock = False
     ' The user names the file in the save box and keeps every sheet the settings box offers.
     Dim answer As New Timer With {.Interval = 100}
     AddHandler answer.Tick,
@@ -205,12 +341,17 @@ Public Class Form1Tests
         Next
       End Sub
     answer.Start()
+    CloseBoxes.Stop()
+    Dim boxes As String
     Try
-      f.mnu_Export2Excel.PerformClick()
+      boxes = BoxesShownBy(Sub() f.mnu_Export2Excel.PerformClick(), True)
     Finally
       answer.Dispose()
       IO.File.Delete(tpl)
+      FenveVia.mThongTinPB.SoHM = OldSoHM : FenveVia.mThongTinPB.SoCVMax = OldSoCVMax : AppMain.CurentHM.isLock = OldLock
+      CloseBoxes.Start()
     End Try
+    Assert.DoesNotContain("Lỗi", boxes)
     Dim wb = SpreadsheetGear.Factory.GetWorkbook(file)
     Assert.Equal("Nhà B", CStr(wb.Worksheets("Thông tin").Cells("E5").Value))
     Assert.Equal("HẠNG MỤC: Móng", CStr(wb.Worksheets("Tiên lượng").Cells("D6").Value))
@@ -229,6 +370,8 @@ Public Class Form1Tests
     Dim tl = f.UMainContents1.UHMEditor1.UTienLuong1.GridTL1
     tl.TLData.RowAdd()
     tl.CellValue(tl.TLData.LastRowIndex, 3) = "Lát gạch"
+    ' A price typed as a formula: the sheet keeps its worked-out value packed with it.
+    tl.TLData.CellFormula(tl.TLData.LastRowIndex, tl.TLData.Data.Columns("DGVL").Ordinal) = "=500*2"
     ' The user names the file in the save box.
     Dim answer As New Timer With {.Interval = 100}
     AddHandler answer.Tick,
@@ -249,7 +392,51 @@ Public Class Form1Tests
     Dim ws = SpreadsheetGear.Factory.GetWorkbook(file).Worksheets(0)
     Assert.Equal("Nhà C", CStr(ws.Cells(0, 0).Value))
     Dim col As Integer = Enumerable.Range(0, 60).First(Function(c) CStr(ws.Cells(3, c).Value) = "TenCV")
-    Assert.Contains(Enumerable.Range(4, 30), Function(r) CStr(ws.Cells(r, col).Value) = "Lát gạch")
+    Dim row As Integer = Enumerable.Range(4, 30).First(Function(r) CStr(ws.Cells(r, col).Value) = "Lát gạch")
+    ' The price cell holds its value, a number.
+    Dim dgvl As Integer = Enumerable.Range(0, 60).First(Function(c) CStr(ws.Cells(3, c).Value) = "DGVL")
+    Assert.Equal(1000.0, ws.Cells(row, dgvl).Value)
+  End Sub
+
+  <Fact>
+  Public Sub AddToTheSettlementFileWritesTheUnitPriceRowsIntoBothSheetsAndSavesThem()
+    Dim f = Started()
+    ' A workbook the program exported: its sheet "ĐGTH" holds an item (name two rows above the header "STT") and one work.
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "form1_" & Now.Ticks & ".xls")
+    Dim wb = SpreadsheetGear.Factory.GetWorkbook()
+    With wb.Worksheets(0)
+      .Name = "ĐGTH"
+      .Cells("A3").Value = "HẠNG MỤC: Móng" : .Cells("B5").Value = "STT"
+      .Cells("B6").Value = 1 : .Cells("C6").Value = "Bê tông móng" : .Cells("D6").Value = "m3" : .Cells("E6").Value = 10 : .Cells("F6").Value = 1000000
+    End With
+    wb.SaveAs(file, SpreadsheetGear.FileFormat.Excel8)
+    ' The settlement template, where the program's install puts it (its Data folder).
+    Dim tpl As String = BrameNix.ZentaLio.PathData() & "QuyetToan.xls"
+    IO.File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Form1Tests).Assembly.Location), "..", "Data", "QuyetToan.xls"), tpl, True)
+    ' The user picks the workbook in the open box.
+    Dim answer As New Timer With {.Interval = 100}
+    AddHandler answer.Tick,
+      Sub()
+        For Each b As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType.Name = "DialogForm").ToList()
+          b.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+          b.AcceptButton.PerformClick()
+        Next
+      End Sub
+    answer.Start()
+    Try
+      Assert.Equal("", BoxesShownBy(Sub() f.mnuAddQT862011.PerformClick(), True))
+    Finally
+      answer.Dispose()
+      IO.File.Delete(tpl)
+    End Try
+    ' Each sheet lists the item, then its work (PL03a from row 17, PL08b from row 18).
+    wb = SpreadsheetGear.Factory.GetWorkbook(file)
+    For Each ws In {wb.Worksheets("QT_PL03a"), wb.Worksheets("QT_PL08b")}
+      Dim first As Integer = If(ws.Name = "QT_PL03a", 16, 17)
+      Assert.Equal("Móng", CStr(ws.Cells(first, 2).Value))
+      Assert.Equal("Bê tông móng", CStr(ws.Cells(first + 1, 1).Value))
+      Assert.Equal(1000000.0, BrameNix.Converts.ToDbl(ws.Cells(first + 1, 4).Value, 0))
+    Next
   End Sub
 
 End Class
