@@ -488,12 +488,15 @@ Partial Public Class GridGiaMQT
                     If HashTabl_Ctr.ContainsKey(MSVT) Then
                         GTB = CType(HashTabl_Ctr(MSVT), Double)
                         .Item("GiaTB") = GTB
+                        ' The row's site price follows its new average price, and both go to the works.
+                        RefreshRow(Rs(I), AppMain.MyGD.May_CachTinhGiaMay)
                     End If
                 End If
             End With
         Next
         HashTabl_Ctr = Nothing
         Rs = Nothing
+        UpdateData()
         Draw()
         Return True
     End Function

@@ -165,9 +165,12 @@ Partial Public Class GridGiaNCQT
                 If tHT.ContainsKey(MSVT) Then
                     GiaTB = tHT(MSVT)
                     dr("GiaTB") = GiaTB
+                    ' The row's site price follows its new average price, and both go to the works.
+                    RefreshRow(dr, MyGD.NC_CachTinhGiaNC)
                 End If
             End If
         Next
+        UpdateData(-1)
         Draw()
         Return True
     End Function

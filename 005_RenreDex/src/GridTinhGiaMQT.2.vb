@@ -198,6 +198,12 @@ Partial Public Class GridTinhGiaMQT
             Dim ZT As Double
 
             mMays.InitDinhMucMayInfo(SDTinhGia, gia, GiaNangSuatDinhMucCT, CPKhauHao, DinhMucKhauHao, DinhMucSuaChua, DinhMucKHac, SDTinhGiaNCLaiMay_Arr, SDTinhGiaNLMTLj_Arr)
+            ' The original price and shifts a year typed on this sheet for the machine under its document (EndEdit keeps
+            ' them in the machine's infos) stand over those of the norm, which a machine table of the document sets.
+            Dim GiaNhap As Double = BrameNix.Converts.ToDbl(DGCollection.DGCollect.VTInfos(MSVT, "NguyenGia" & _VanBanTinhGiaCM), 0)
+            If GiaNhap > 0 Then gia = GiaNhap
+            GiaNhap = BrameNix.Converts.ToDbl(DGCollection.DGCollect.VTInfos(MSVT, "SoCaTrenNam" & _VanBanTinhGiaCM), 0)
+            If GiaNhap > 0 Then GiaNangSuatDinhMucCT = GiaNhap
             ' The resolved pricing string is saved into the project under the machine code and
             ' document.
             If SDTinhGia <> "" Then

@@ -71,6 +71,57 @@ Partial Public Class GridTinhGiaMQT
             ReportError(ex, "GridBGCM.UApGiaTBList_ApGiaMaxEvent")
         End Try
     End Sub
+    Private WithEvents UApGiaMayList As frmEtaGiaTBMay
+    Private WithEvents UApGiaTBNCList As frmEtaGiaTBMay
+    ''' <summary>The machines' original prices from a price list file (code, name, price).</summary>
+    Private Sub mnu_GiaMFromEtaCloud_Click(sender As Object, e As EventArgs) Handles mnu_GiaMFromEtaCloud.Click
+        UApGiaMayList = New frmEtaGiaTBMay With {.fileExt = "GMayx"}
+        UApGiaMayList.ShowDialog(Me)
+    End Sub
+    ''' <summary>Each machine of the sheet the file lists takes the file's price as its typed original price does.</summary>
+    Private Sub UApGiaMayList_ApGiaSelectedEvent(ByVal file As String) Handles UApGiaMayList.ApGiaSelectedEvent
+        Try
+            If Not TT152019M.LoadData(file) Then Exit Sub
+            For Each DR As DataRow In _Data.Select("Nhom='M'")
+                Dim m As cGiaMay = TT152019M.GetGM(Converts.ToStr(DR("MSVT"), "").Trim.ToUpper)
+                If m IsNot Nothing AndAlso m.Gia > 0 Then DGCollection.DGCollect.VTInfos(CStr(DR("MSVT")), "NguyenGia" & _VanBanTinhGiaCM) = CStr(m.Gia)
+            Next
+            DGCollection.DGCollect.Save("", True)
+            FillAndDraw()
+        Catch ex As Exception
+            ReportError(ex, "GridTinhGiaM.UApGiaMayList_ApGiaSelectedEvent")
+        End Try
+    End Sub
+    ''' <summary>The operators' labour prices from a price list file.</summary>
+    Private Sub mnu_GiaNCFromEtaCloud_Click(sender As Object, e As EventArgs) Handles mnu_GiaNCFromEtaCloud.Click
+        UApGiaTBNCList = New frmEtaGiaTBMay With {.fileExt = "GNCx"}
+        UApGiaTBNCList.ShowDialog(Me)
+    End Sub
+    ''' <summary>
+    ''' The file's labour prices become the item's labour average prices, which this sheet prices the operators by
+    ''' (TheoGiaTBNC), as the labour sheet's loaded price file sets them.
+    ''' </summary>
+    Private Sub UApGiaTBNCList_ApGiaSelectedEvent(ByVal file As String) Handles UApGiaTBNCList.ApGiaSelectedEvent
+        Try
+            Dim Keys As String = "", Cancelled As Boolean
+            Dim ht As Hashtable = GiaTBIO.mGiaTBIO.OpenFromFile(file, Keys, Cancelled)
+            If Cancelled OrElse ht Is Nothing OrElse ht.Count = 0 Then
+                MsgBox("Không tìm thấy giá NC nào trong file.")
+                Exit Sub
+            End If
+            With AppMain.MyGD
+                .gbsxjRemoveAllNC()
+                For Each k As Object In ht.Keys
+                    .GiaTBs(k) = ht(k)
+                Next
+                .CachTinhGiaHTNCLaiMay = "TheoGiaTBNC: " & IO.Path.GetFileNameWithoutExtension(file)
+            End With
+            AppMain.DA.Changed = True
+            FillAndDraw()
+        Catch ex As Exception
+            ReportError(ex, "GridTinhGiaM.UApGiaTBNCList_ApGiaSelectedEvent")
+        End Try
+    End Sub
     Private Sub ucs_DMHaoPhi_SelectedIndexChanged() Handles ucs_DMHaoPhi.SelectedIndexChanged
         If Lock_ucs_DMHaoPhi_SelectedIndexChanged Then Return
         Dim s As String = ucs_DMHaoPhi.Text

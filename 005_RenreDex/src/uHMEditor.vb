@@ -65,6 +65,14 @@ Friend Class uHMEditor
     End Sub
 
     ''' <summary>
+    ''' The quantities left (before the next tab shows and fills its sheets), the item's materials list is made again
+    ''' from them, as leaving the item in the project tree does, so the other tabs show the works typed there.
+    ''' </summary>
+    Private Sub TabControl_Content_Deselecting(ByVal sender As Object, ByVal e As TabControlCancelEventArgs) Handles TabControl_Content.Deselecting
+        FillDataIfNeed()
+    End Sub
+
+    ''' <summary>
     ''' Reads the editor's fields back into the item before another item is shown. This editor shows the item
     ''' only through its sheets, which the item saves itself (cGiaiDoan.GridData_SaveAll): there is no field to read.
     ''' </summary>
@@ -74,11 +82,9 @@ Friend Class uHMEditor
     ''' <summary>Fills the sheet on screen from the item's data where it has not been filled yet.</summary>
     Friend Sub FillDataIfNeed()
         If _HM Is Nothing OrElse _HM.ActiveSheet Is Nothing Then Exit Sub
-        Try
-            _HM.ActiveSheet.FillDataIfNeed()
-        Catch ex As MissingMemberException
-            ' A sheet without FillDataIfNeed fills itself when drawn.
-        End Try
+        ' The one sheet the editor sets is the quantities sheet, called as such: a late-bound call finds public members
+        ' only, and its FillDataIfNeed (which makes the item's materials list again) is Friend.
+        If _HM.ActiveSheet Is UTienLuong1.GridTL1 Then UTienLuong1.GridTL1.FillDataIfNeed()
     End Sub
 
     ''' <summary>

@@ -376,4 +376,156 @@ Public Class PriceSheetTests
     End Try
   End Sub
 
+  ' The same switches for labour and machines: item 2's labour and machine tabs take item 1's average prices, their
+  ' site prices follow (the default methods take the average price) and reach the works; item 1's prices stay its own.
+  <Fact>
+  Public Sub WithAutomaticAveragePricesTheLabourAndMachineTabsPriceTheWorksByTheItemAbove()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.DA.CongTrinh.HangMucs.Add(New cHangMuc("") With {.TLData = New RenreDex.Zendaria.WelroVan.cTLData(10)})
+    AppMain.DA.CongTrinh.TuDongLayGiaTBTuCacHMTren_NC = True
+    AppMain.DA.CongTrinh.TuDongLayGiaTBTuCacHMTren_M = True
+    AppMain.DA.CongTrinh.HangMucs(0).GiaTBs.Add("N1307", 250000.0)
+    AppMain.DA.CongTrinh.HangMucs(0).GiaTBs.Add("M101", 900.0)
+    AppMain.HMIndex = 1
+    Dim r As DataRow = AppMain.CurentHM.TLData(5)
+    r("MSCV") = "AF.11111" : r("KL") = "10"
+    r("VTs") = "§¿§¿" & New ElriNia.cHP("", "N1307", "", "Nhân công 3,5/7", "công", 2, 200000, 200000, 200000, "NC", "", "", "").ToStrX & "§¿" &
+      New ElriNia.cHP("", "M101", "", "Máy trộn", "ca", 0.1, 500, 500, 500, "M", "", "", "").ToStrX
+    AppMain.CurentHM.CTVT = Nothing
+    Dim ed As New RenreDex.uHMEditor With {.Dock = Windows.Forms.DockStyle.Fill}
+    Dim Frm As New Windows.Forms.Form
+    Try
+      AppMain.StartUpOK = True
+      Frm.Controls.Add(ed)
+      Frm.Show()
+      Assert.Equal("", BoxesShownBy(Sub()
+                                      ed.TabControl_Content.SelectedIndex = 2
+                                      ed.TabControl_Content.SelectedIndex = 3
+                                    End Sub, True))
+      Dim work As New cHPCV(CStr(AppMain.CurentHM.TLData(5)("VTs")))
+      Assert.Equal({250000.0, 250000.0}, {work.NhanCongs(0).GiaTB, work.NhanCongs(0).GiaHT})
+      Assert.Equal({900.0, 900.0}, {work.Mays(0).GiaTB, work.Mays(0).GiaHT})
+      Assert.Equal(2, AppMain.DA.CongTrinh.HangMucs(0).GiaTBs.Count)
+    Finally
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+      AppMain.HMIndex = 0
+    End Try
+  End Sub
+
+  ' The item editor: a work typed on the quantities tab after the item's lists were made (the tab on screen) is on the
+  ' materials tab once shown.
+  <Fact>
+  Public Sub AWorkTypedOnTheQuantitiesTabIsOnTheMaterialsTab()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim ed As New RenreDex.uHMEditor With {.Dock = Windows.Forms.DockStyle.Fill}
+    Dim Frm As New Windows.Forms.Form
+    Try
+      AppMain.StartUpOK = True
+      Frm.Controls.Add(ed)
+      Frm.Show()
+      ed.HM = AppMain.CurentHM
+      Assert.Equal(0, AppMain.CurentHM.CTVT.Data.Rows.Count)
+      Dim r As DataRow = AppMain.CurentHM.TLData(5)
+      r("MSCV") = "AF.11111" : r("KL") = "10" : r("VTs") = SandWork()
+      ed.TabControl_Content.SelectedIndex = 1
+      Assert.Equal(1, ed.UVatLieu1.GridGiaVL1.Data.Select("MSVT='A01'").Length)
+    Finally
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+    End Try
+  End Sub
+
+  ' The machine price calculation sheet (direct method) of an item whose work needs the shipped book's mixer M1201,
+  ' priced under QD11342015 by the shipped machine table (Data\QD1134.edb, put in the program's Data folder), the
+  ' book a copy (the sheet saves the books). Act runs with it on screen; the files go after.
+  Private Shared Sub WithMachineSheet(ByVal Act As Action(Of RenreDex.GridTinhGiaMQT))
+    Dim Shipped As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(PriceSheetTests).Assembly.Location), "..", "Data")
+    Dim Table As String = BrameNix.ZentaLio.PathData() & "QD1134.edb"
+    Dim Book As String = IO.Path.Combine(IO.Path.GetTempPath(), "dg" & Guid.NewGuid().ToString("N") & ".dge")
+    IO.File.Copy(IO.Path.Combine(Shipped, "QD1134.edb"), Table, True)
+    IO.File.Copy(IO.Path.Combine(Shipped, "TinhTP", "HaNoi", "DonGia", "HaNoi_2024.dge"), Book)
+    Dim OldBooks = RenreDex.DGCollection.DGCollect
+    RenreDex.DGCollection.DGCollect = New RenreDex.Zendaria.EtaData.cDonGiaCollection
+    Dim Frm As New Windows.Forms.Form With {.Width = 1000, .Height = 700}
+    Try
+      Assert.True(RenreDex.DGCollection.DGCollect.Load(Book))
+      AppMain.DA = New cDuAn
+      AppMain.DA.CreateDefault()
+      AppMain.HMIndex = 0
+      Dim r As DataRow = AppMain.CurentHM.TLData(5)
+      r("MSCV") = "AF.11111" : r("KL") = "10"
+      r("VTs") = "§¿§¿§¿" & New ElriNia.cHP("", "M1201", "", "Máy trộn bê tông - dung tích 250 lít", "ca", 0.095, 305000, 305000, 305000, "M", "", "", "").ToStrX
+      AppMain.CurentHM.CTVT = Nothing
+      Dim g As New RenreDex.GridTinhGiaMQT With {.Dock = Windows.Forms.DockStyle.Fill}
+      AppMain.StartUpOK = True
+      Frm.Controls.Add(g)
+      Frm.Show()
+      g.FillAndDraw()
+      Act(g)
+    Finally
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+      RenreDex.DGCollection.DGCollect = OldBooks
+      IO.File.Delete(Table) : IO.File.Delete(Book)
+    End Try
+  End Sub
+
+  Private Shared Function MachineRow(ByVal g As RenreDex.GridTinhGiaMQT, ByVal MSVT As String) As DataRow
+    Return g.Data.Select("MSVT='" & MSVT & "'")(0)
+  End Function
+
+  ' An original price typed for the mixer stays when the sheet fills again (the table's 62,000,000 gave way to it once
+  ' only): its depreciation is 70,000,000 x 18% x the recovery coefficient / 200 shifts a year.
+  <Fact>
+  Public Sub AnOriginalPriceTypedForAMachineStaysWhenItsSheetFillsAgain()
+    WithMachineSheet(
+      Sub(g)
+        Assert.Equal(62000000.0, MiraLio.GetCellDouble(CStr(MachineRow(g, "M1201")("Gia")), 0))
+        g.GotoCell(CInt(MachineRow(g, "M1201")("RowIndex")), g.ColIndex_Gia)
+        GetType(RenreDex.GridTinhGiaMQT).GetMethod("BeginEdit", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {True})
+        g.txt_Focus.Text = "70000000"
+        Assert.Equal("", BoxesShownBy(Sub() GetType(Windows.Forms.Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g.txt_Focus, {New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.Enter)}), True))
+        g.FillData()
+        Assert.Equal(70000000.0, MiraLio.GetCellDouble(CStr(MachineRow(g, "M1201")("Gia")), 0))
+        Dim KhauHao As DataRow = MachineRow(g, "CPKhauHao")
+        Assert.Equal(70000000.0 * 0.18 * MiraLio.GetCellDouble(CStr(KhauHao("HSPhu")), 0) / 200, MiraLio.GetCellDouble(CStr(KhauHao("ThanhTien")), 0), 3)
+      End Sub)
+  End Sub
+
+  ' The sheet's menu items "machine prices / operators' labour prices from the database": the files chosen (a packed
+  ' price list of machines, code-name-price, and one of labour) price the mixer at 30,000,000 and its operator N1307 at
+  ' 300,000, which the operators take by the item's labour average prices.
+  <Fact>
+  Public Sub MachineAndOperatorPricesComeFromThePriceListFilesChosen()
+    WithMachineSheet(
+      Sub(g)
+        Dim Machines As String = TT152019Tests.PackedFile(".GMayx", {New Object() {"Mã", "Tên", "Giá"}, New Object() {"M1201", "Máy trộn", 30000000.0}})
+        Dim Labour As String = TT152019Tests.PackedFile(".GNCx", {New Object() {"Mã", "Tên", "ĐV", "x", "y", "Giá"}, New Object() {"N1307", "Nhân công", "công", 1.0, 1.0, 300000.0}})
+        For Each Choice As Object() In {New Object() {g.mnu_GiaMFromEtaCloud, Machines}, New Object() {g.mnu_GiaNCFromEtaCloud, Labour}}
+          Dim answer As New Windows.Forms.Timer With {.Interval = 100}
+          AddHandler answer.Tick,
+            Sub()
+              For Each b As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
+                If b.GetType.Name <> "DialogForm" Then Continue For
+                b.Controls.OfType(Of Windows.Forms.ComboBox).First(Function(c) c.DropDownStyle = Windows.Forms.ComboBoxStyle.DropDown).Text = CStr(Choice(1))
+                b.AcceptButton.PerformClick()
+              Next
+            End Sub
+          answer.Start()
+          Try
+            Assert.Equal("", BoxesShownBy(Sub() CType(Choice(0), Windows.Forms.ToolStripMenuItem).PerformClick(), True))
+          Finally
+            answer.Dispose()
+            IO.File.Delete(CStr(Choice(1)))
+          End Try
+        Next
+        Assert.Equal(30000000.0, MiraLio.GetCellDouble(CStr(MachineRow(g, "M1201")("Gia")), 0))
+        Assert.Equal(300000.0, MiraLio.GetCellDouble(CStr(MachineRow(g, "N1307")("Gia")), 0))
+      End Sub)
+  End Sub
+
 End Class

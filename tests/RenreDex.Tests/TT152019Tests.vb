@@ -3,7 +3,7 @@ Imports Xunit
 ' The TT15/2019 price tables (005 TT152019CM, TT152019NC) read through the program's own entry, mGiaTBIO.OpenFromFile,
 ' from a packed workbook file as the price-list download gives it (.gcmx / .gncx).
 Public Class TT152019Tests
-  Private Shared Function PackedFile(ext As String, rows As Object()()) As String
+  Friend Shared Function PackedFile(ext As String, rows As Object()()) As String
     Dim ci As New Globalization.CultureInfo("en-US")
     ci.TextInfo.ListSeparator = ";"
     Dim wb As SpreadsheetGear.IWorkbook = SpreadsheetGear.Factory.GetWorkbookSet(ci).Workbooks.Add()
