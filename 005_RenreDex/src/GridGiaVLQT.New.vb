@@ -150,6 +150,7 @@ Partial Public Class GridGiaVLQT
         If _Data Is Nothing OrElse AppMain.MyGD Is Nothing Then Exit Sub
         AppMain.MyGD.updttodbss(_Data, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
         Update2TLData(RowIndex)
+        AppMain.TaoCTVT()
         AppMain.DA.Changed = True
     End Sub
 

@@ -17,8 +17,8 @@ Public Class uVatLieuQT
     Friend UcCuocOtoNew_5881 As New ucCuocOtoNew
     Public MeLoadOK As Boolean
 
-    ''' <summary>Freight totals by material code, and the column letter of each freight sheet's total: empty until a
-    ''' freight sheet hands them on.</summary>
+    ''' <summary>Freight totals by material key, and the column letter of each freight sheet's total, which the item's
+    ''' freight sheets hand on when the material price tab is shown (NhanCuocVC).</summary>
     Friend CuocOtoValues As Hashtable, CuocSongValues As Hashtable, CuocTCValues As Hashtable
     Friend CotTongCuocOto As String = "", CotTongCuocSong As String = "", CotTongCuocTC As String = "", CotTongCuocOto588 As String = ""
 
@@ -50,13 +50,46 @@ Public Class uVatLieuQT
     Private Sub Tab_Main_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Tab_Main.SelectedIndexChanged
         If Tab_Main.SelectedTab Is Nothing Then Exit Sub
         Select Case Tab_Main.SelectedTab.Name
-            Case "GiaVL" : GridGiaVL1.FillData() : GridGiaVL1.Draw()
+            Case "GiaVL" : NhanCuocVC() : GridGiaVL1.FillData() : GridGiaVL1.Draw()
             Case "THVL" : GridTHVL1.FillData(GridTHVL1.TachVLChinhPhu) : GridTHVL1.Draw()
-            Case "CuocOto" : If es_CuocOto.Sheet Is Nothing Then es_CuocOto.Sheet = KeptSheet(AppMain.CurentHM.GridData_CuocOto(False), AddressOf CuocOto.mCuocOto.NewSheet)
-            Case "CuocSong" : If es_CuocSong.Sheet Is Nothing Then es_CuocSong.Sheet = KeptSheet(AppMain.CurentHM.GridData_CuocSong(False), Function(t) New CuocSong.cCuocSong)
-            Case "CuocBo" : If es_CuocTC.Sheet Is Nothing Then es_CuocTC.Sheet = KeptSheet(AppMain.CurentHM.GridData_CuocTC(False), AddressOf CuocTC.mCuocTC.NewSheet)
+            Case Else : MoSheetCuoc(Tab_Main.SelectedTab.Name, False)
         End Select
     End Sub
+
+    ''' <summary>Opens the item's sheet on the freight tab named tab when none is open (with KeptOnly, only one the item keeps).</summary>
+    Private Sub MoSheetCuoc(ByVal tab As String, ByVal KeptOnly As Boolean)
+        Dim es As SoltaVex, GridData As MiraLio.EtaData.StringHash, NewSheet As Func(Of String, MiraLio.Interfaces.iSoltaVex)
+        Select Case tab
+            Case "CuocOto" : es = es_CuocOto : GridData = AppMain.CurentHM.GridData_CuocOto(False) : NewSheet = AddressOf CuocOto.mCuocOto.NewSheet
+            Case "CuocSong" : es = es_CuocSong : GridData = AppMain.CurentHM.GridData_CuocSong(False) : NewSheet = Function(t) New CuocSong.cCuocSong
+            Case "CuocBo" : es = es_CuocTC : GridData = AppMain.CurentHM.GridData_CuocTC(False) : NewSheet = AddressOf CuocTC.mCuocTC.NewSheet
+            Case Else : Exit Sub
+        End Select
+        If es.Sheet Is Nothing AndAlso (Not KeptOnly OrElse GridData.Item("Data", "", True) <> "") Then es.Sheet = KeptSheet(GridData, NewSheet)
+    End Sub
+
+    ''' <summary>
+    ''' The freight sheets hand the item's freight on to the material price sheet: the sheets the item keeps are opened
+    ''' (each fill works its sheet out into the item's prices VL_CuocOto, VL_CuocSong, VL_CuocTC, "price&lt;&gt;row"), and
+    ''' each material's freight goes on as amount &amp; sp_iDataRow &amp; row, with its sheet's total column (CotTongCuoc).
+    ''' </summary>
+    Private Sub NhanCuocVC()
+        For Each tab As String In {"CuocOto", "CuocSong", "CuocBo"}
+            MoSheetCuoc(tab, True)
+        Next
+        CuocOtoValues = CuocValues(AppMain.CurentHM.VL_CuocOto, es_CuocOto, CotTongCuocOto)
+        CuocSongValues = CuocValues(AppMain.CurentHM.VL_CuocSong, es_CuocSong, CotTongCuocSong)
+        CuocTCValues = CuocValues(AppMain.CurentHM.VL_CuocTC, es_CuocTC, CotTongCuocTC)
+    End Sub
+
+    Private Function CuocValues(ByVal Gias As Hashtable, ByVal es As SoltaVex, ByRef CotTong As String) As Hashtable
+        CotTong = If(es.Infos Is Nothing, "", es.Infos.Item("CotTongCuoc", "", True))
+        Dim r As New Hashtable
+        For Each k As Object In Gias.Keys
+            r(k) = Replace(CStr(Gias(k)), "<>", BrameNix.ConstDefinition.sp_iDataRow)
+        Next
+        Return r
+    End Function
 
     ''' <summary>The screen, once shown, fills the sheet of its tab on screen as a change of tab does.</summary>
     Private Sub uVatLieuQT_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.VisibleChanged

@@ -302,4 +302,33 @@ Public Class CuocOtoSheetTests
         Assert.Equal("", shown)
     End Sub
 
+    ' The cement's road freight (15,000 a tonne, 5 km on the shipped table) worked out on the item's road tab shows on its
+    ' material price sheet as its road freight, taken from the road sheet's total, and raises its site price (1,000 +
+    ' 15,000, the item's price method NhapTay adding freight), which the materials summary takes; the steel carried nowhere
+    ' keeps its price.
+    <Fact>
+    Public Sub RoadFreightWorkedOutRaisesTheSitePriceOnTheItemsMaterialPriceSheet()
+        Dim XiMang As New ElriNia.cHP("", "X1", "", "Xi măng PC30", "tấn", 0.3, 1000, 1000, 1000, "VL", "", "", "")
+        Dim Thep As New ElriNia.cHP("", "T1", "", "Thép tròn", "kg", 10, 10, 10, 10, "VL", "", "", "")
+        Dim shown As String = OnMainWindow(
+            Sub(f)
+                Dim vl As RenreDex.uVatLieuQT = f.UMainContents1.UHMEditor1.UVatLieu1
+                f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1
+                vl.SelectedTabChanged("CuocOto")
+                Dim s As cCuocOto_89 = DirectCast(vl.es_CuocOto.Sheet, cCuocOto_89)
+                s.cb_DSBangCuoc.SelectedItem = "Mau_CuocOto"
+                Type(s, 9, s.ColIndex_CuLy, "5")
+                vl.SelectedTabChanged("GiaVL")
+                Dim Row = Function(MSVT As String) vl.GridGiaVL1.Data.Select("MSVT='" & MSVT & "'")(0)
+                Assert.Equal(mEnums.CachTinhGiaVLEnum.NhapTay, AppMain.CurentHM.VL_CachTinhGiaVL)
+                Assert.Equal(15000.0, Value(Row("X1")("CuocOto")), 6)
+                Assert.EndsWith("'Cước ô tô'!Y10", CStr(Row("X1")("CuocOto")))
+                Assert.Equal(16000.0, Value(Row("X1")("GiaHT")), 6)
+                Assert.Equal(10.0, Value(Row("T1")("GiaHT")), 6)
+                vl.SelectedTabChanged("THVL")
+                Assert.Equal(16000.0, Value(vl.GridTHVL1.Data.Select("MSVT='X1'")(0)("GiaHT")), 6)
+            End Sub, {XiMang, Thep})
+        Assert.Equal("", shown)
+    End Sub
+
 End Class

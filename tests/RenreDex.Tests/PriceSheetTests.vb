@@ -157,13 +157,14 @@ Public Class PriceSheetTests
   End Sub
 
   ' The item's materials and labour screens, once shown (as the item editor's tab shows them), fill the price sheet
-  ' of their tab on screen from the item's work: the sand and the worker are there to be priced.
+  ' of their tab on screen from the item's work (on the quantities sheet's first data row, which its showing keeps):
+  ' the sand and the worker are there to be priced.
   <Fact>
   Public Sub AnItemsMaterialsOrLabourScreenShownFillsItsPriceSheet()
     AppMain.DA = New cDuAn
     AppMain.DA.CreateDefault()
     AppMain.HMIndex = 0
-    Dim r As DataRow = AppMain.CurentHM.TLData(0)
+    Dim r As DataRow = AppMain.CurentHM.TLData(5)
     r("MSCV") = "AF.11111" : r("KL") = "10"
     r("VTs") = New ElriNia.cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿" &
       New ElriNia.cHP("", "N1307", "", "Nhân công 3,5/7", "công", 2, 200, 200, 200, "NC", "", "", "").ToStrX & "§¿"
