@@ -157,7 +157,8 @@ Public Class PriceSheetTests
   End Sub
 
   ' The item's materials and labour screens, once shown (as the item editor's tab shows them), fill the price sheet
-  ' of their tab on screen from the item's work: the sand and the worker are there to be priced.
+  ' of their tab on screen from the item's work (on the quantities sheet's first data row, which its showing keeps):
+  ' the sand and the worker are there to be priced.
   <Fact>
   Public Sub AnItemsMaterialsOrLabourScreenShownFillsItsPriceSheet()
     AppMain.DA = New cDuAn
