@@ -1,13 +1,19 @@
+Imports System.Drawing
 Imports System.Windows.Forms
 Imports Xunit
 
 ' The small data files shipped under 005_RenreDex/src/Data (copied beside the program), each through the job that reads it.
 Public Class DataFilesTests
 
+  ''' <summary>A file the build copies from 005_RenreDex/src/Data.</summary>
+  Private Shared Function InData(ParamArray Path() As String) As String
+    Return IO.Path.Combine({IO.Path.GetDirectoryName(GetType(DataFilesTests).Assembly.Location), "..", "Data"}.Concat(Path).ToArray)
+  End Function
+
   ''' <summary>Puts the shipped file into the program's data folder (ZentaLio.PathData), as the build puts it beside the program.</summary>
   Private Shared Function Shipped(ByVal Name As String) As String
     Dim f As String = BrameNix.ZentaLio.PathData() & Name
-    IO.File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(DataFilesTests).Assembly.Location), "..", "Data", Name), f, True)
+    IO.File.Copy(InData(Name), f, True)
     Return f
   End Function
 
@@ -43,6 +49,30 @@ Public Class DataFilesTests
       IO.File.Delete(f)
       Unload.Invoke(Nothing, Nothing)
     End Try
+  End Sub
+
+  ' DMSuaDois.edb: a work whose norm differs from the changed norm the file lists for its code (here a project's older
+  ' cement quantity) shows the note on its code cell under the mouse, and "apply" lays in the book's norm.
+  <Fact>
+  Public Sub ApplyingAChangedNormLaysInTheBooksNormOfTheWork()
+    Dim f As String = Shipped("DMSuaDois.edb")
+    Using s As New QuantitiesSheetTests.SheetOnScreen
+      RenreDex.DGCollection.DGCollect = New RenreDex.Zendaria.EtaData.cDonGiaCollection
+      Assert.True(RenreDex.DGCollection.DGCollect.Load(InData("TinhTP", "HaNoi", "DonGia", "HaNoi_2024.dge")))
+      s.Type(5, 2, "AF.11111")
+      Dim dr As DataRow = AppMain.MyGD.TLData(5)
+      Dim hp As New RenreDex.Zendaria.EtaData.cHPCV(CStr(dr("VTs")))
+      Assert.Equal("V0001", hp.VatLieuCs(0).MSVT)
+      hp.VatLieuCs(0).KL = 180
+      dr("VTs") = hp.ToStrX
+      Dim r As Rectangle = CType(GetType(RenreDex.GridTLQT).GetMethod("GetRectangle", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(s.Sheet, {New MiraLio.WelroVan.Range(5, 2, "")}), Rectangle)
+      Assert.Equal("", BoxesShownBy(Sub() GetType(Control).GetMethod("OnMouseMove", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(s.Sheet.Pic_Main, {New MouseEventArgs(MouseButtons.None, 0, r.X + 3, r.Y + 3, 0)}), True))
+      Assert.True(s.Sheet.pn_DMNote.Visible)
+      Assert.Contains("'AF.11111' đã được sửa đổi", s.Sheet.rtxt_DMInfo.Text)
+      Assert.Equal("", BoxesShownBy(Sub() s.Sheet.cmd_ApDungDM.PerformClick(), True))
+      Assert.Equal(200.85, New RenreDex.Zendaria.EtaData.cHPCV(CStr(AppMain.MyGD.TLData(5)("VTs"))).VatLieuCs(0).KL)
+    End Using
+    IO.File.Delete(f)
   End Sub
 
 End Class

@@ -29,7 +29,7 @@ Public Class QuantitiesSheetTests
   ''' after the program's start, with a one-work unit-price book loaded as the program loads one (DGCollect.Load of a
   ''' .dge file) and the work limit of an edition that has works (the free edition has none). Dispose puts all back.
   ''' </summary>
-  Private NotInheritable Class SheetOnScreen
+  Friend NotInheritable Class SheetOnScreen
     Implements IDisposable
     Friend ReadOnly Sheet As RenreDex.GridTLQT
     Private ReadOnly Frm As New Form With {.Width = 1200, .Height = 800}

@@ -457,7 +457,7 @@ Module mDMSuaDoiNote
                 .Item("MSCV") = MSDM
                 If ThayTenCVKhiTraLaiCV Then
                     .Item("TenCV") = Cv.TenCV
-                    .Item("DVT") = Cv.DVTinh
+                    .Item("DVTinh") = Cv.DVTinh
                 End If
                 '=======================================================
                 If SetDGs_Bang_0 Then
@@ -513,7 +513,7 @@ Module mDMSuaDoiNote
                 End If
 
                 If HPCVt Is Nothing Then
-                    .Item("BPGVT") = ""
+                    .Item("VTs") = ""
                 Else
                     '-------------------------------------------------
                     Dim GVT3 As New Hashtable
@@ -562,7 +562,7 @@ Module mDMSuaDoiNote
                         End If
                     End If
                     '-------------------------------------------------
-                    .Item("BPGVT") = HPCVt.ToStrX
+                    .Item("VTs") = HPCVt.ToStrX
                     HPCVt = Nothing
                 End If
 
