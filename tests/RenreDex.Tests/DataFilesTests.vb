@@ -75,4 +75,47 @@ Public Class DataFilesTests
     IO.File.Delete(f)
   End Sub
 
+  ' TT132021.xls, TT112019.edb: the machine price calculation sheet, its circular chosen, prices the item's machine
+  ' with that circular's table (purchase price in thousands, shifts a year, depreciation) in place of the book's.
+  <Fact>
+  Public Sub AChosenCircularPricesTheMachineWithItsTable()
+    Dim files() As String = {Shipped("TT132021.xls"), Shipped("TT112019.edb")}
+    Dim OldBooks As RenreDex.Zendaria.EtaData.cDonGiaCollection = RenreDex.DGCollection.DGCollect
+    RenreDex.DGCollection.DGCollect = New RenreDex.Zendaria.EtaData.cDonGiaCollection
+    Assert.True(RenreDex.DGCollection.DGCollect.Load(InData("TinhTP", "HaNoi", "DonGia", "HaNoi_2024.dge")))
+    RenreDex.Zendaria.Mays.mMays.VanbanGiaCMs_Inits()
+    AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim hp As New RenreDex.Zendaria.EtaData.cHPCV
+    Assert.True(hp.FromMSDM("AB.11312", RenreDex.DGCollection.DGCollect))
+    Dim r As DataRow = AppMain.CurentHM.TLData(0)
+    r("MSCV") = "AB.11312" : r("KL") = "100" : r("VTs") = hp.ToStrX
+    AppMain.CurentHM.CTVT = Nothing
+    Dim Frm As New Form
+    Try
+      AppMain.StartUpOK = True
+      Dim g As New RenreDex.GridTinhGiaMQT With {.Dock = DockStyle.Fill}
+      Frm.Controls.Add(g)
+      Frm.Show()
+      BoxesShownBy(Sub() g.FillData())
+      For Each c As String() In {({"TT 13/2021/TT-BXD", "1800000000", "15", "M101.0101"}), ({"TT 11/2019/TT-BXD", "1750000000", "16", "M101.0101"})}
+        Assert.Equal("", BoxesShownBy(Sub() g.ucs_DMHaoPhi.Text = c(0), True))
+        Dim rows() As DataRow = g.Data.Select("", "RowIndex")
+        Assert.Equal("M0101", rows(0)("MSVT"))
+        Assert.Equal(c(1), rows(0)("Gia"))
+        Assert.Equal("280", rows(0)("SoCaTrenNam"))
+        Assert.Equal(c(2), rows(2)("DinhMuc"))
+        Assert.Equal("ApDungVanBan: " & c(3), rows(0)("MoreInfo"))
+      Next
+    Finally
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+      RenreDex.DGCollection.DGCollect = OldBooks
+      For Each f As String In files
+        IO.File.Delete(f)
+      Next
+    End Try
+  End Sub
+
 End Class
