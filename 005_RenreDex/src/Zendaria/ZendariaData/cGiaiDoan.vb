@@ -611,11 +611,12 @@ Namespace Zendaria.ZendariaData
         Friend Property GridData_CuocOto(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
                 If ReGetFromGrid = True Then
-                    Dim g As SoltaVex = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UVatLieu1.es_CuocOto
+                    ' The freight sheet of the main window's item editor, while the editor shows this item.
+                    Dim g As SoltaVex = If(AppMain.MyHMEditor IsNot Nothing AndAlso AppMain.MyHMEditor.HM Is Me, AppMain.MyHMEditor.UVatLieu1.es_CuocOto, Nothing)
                     ' The snapshot is replaced only when the sheet and its data exist. Otherwise
                     ' the previous snapshot stays, unlike the grids above, which are always reset
                     ' first.
-                    If g.Sheet IsNot Nothing AndAlso g.Data IsNot Nothing Then
+                    If g IsNot Nothing AndAlso g.Sheet IsNot Nothing AndAlso g.Data IsNot Nothing Then
                         _GridData_CuocOto = New StringHash("")
                         _GridData_CuocOto.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                         _GridData_CuocOto.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.Sheet.GetColWidths, ",")
@@ -650,10 +651,11 @@ Namespace Zendaria.ZendariaData
         Friend Property GridData_CuocSong(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
                 If ReGetFromGrid = True Then
-                    Dim g As SoltaVex = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UVatLieu1.es_CuocSong
+                    ' The freight sheet of the main window's item editor, while the editor shows this item.
+                    Dim g As SoltaVex = If(AppMain.MyHMEditor IsNot Nothing AndAlso AppMain.MyHMEditor.HM Is Me, AppMain.MyHMEditor.UVatLieu1.es_CuocSong, Nothing)
                     ' Same rule as the road freight snapshot: nothing changes while the sheet or
                     ' its data is missing.
-                    If g.Sheet IsNot Nothing AndAlso g.Data IsNot Nothing Then
+                    If g IsNot Nothing AndAlso g.Sheet IsNot Nothing AndAlso g.Data IsNot Nothing Then
                         _GridData_CuocSong = New StringHash("")
                         _GridData_CuocSong.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                         _GridData_CuocSong.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.Sheet.GetColWidths, ",")
@@ -685,10 +687,11 @@ Namespace Zendaria.ZendariaData
         Friend Property GridData_CuocTC(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
                 If ReGetFromGrid = True Then
-                    Dim g As SoltaVex = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UVatLieu1.es_CuocTC
+                    ' The freight sheet of the main window's item editor, while the editor shows this item.
+                    Dim g As SoltaVex = If(AppMain.MyHMEditor IsNot Nothing AndAlso AppMain.MyHMEditor.HM Is Me, AppMain.MyHMEditor.UVatLieu1.es_CuocTC, Nothing)
                     ' Same rule as the road freight snapshot: nothing changes while the sheet or
                     ' its data is missing.
-                    If g.Sheet IsNot Nothing AndAlso g.Data IsNot Nothing Then
+                    If g IsNot Nothing AndAlso g.Sheet IsNot Nothing AndAlso g.Data IsNot Nothing Then
                         _GridData_CuocTC = New StringHash("")
                         _GridData_CuocTC.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                         _GridData_CuocTC.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.Sheet.GetColWidths, ",")
@@ -1030,7 +1033,7 @@ Namespace Zendaria.ZendariaData
             Get
                 If ReGetFromGrid = True Then
                     _GridData_THGiaDuThau = New StringHash("")
-                    Dim g As GridTHGiaDuThau = FrmQuyetToan.getInstance().UMainContentsQT1.UTHGiaDuThau1.GridTHGiaDuThau1
+                    Dim g As GridTHGiaDuThau = Form1.UMainContents1.UTHGiaDuThau1.GridTHGiaDuThau1
                     _GridData_THGiaDuThau.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THGiaDuThau.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     ' The print checkboxes are read only when the grid has a parent panel.
@@ -1054,7 +1057,7 @@ Namespace Zendaria.ZendariaData
             Get
                 If ReGetFromGrid = True Then
                     _GridData_THCPXD = New StringHash("")
-                    Dim g As GridTHCPXD = FrmQuyetToan.getInstance().UMainContentsQT1.UTHCPXD1.GridTHCPXD1
+                    Dim g As GridTHCPXD = Form1.UMainContents1.UTHCPXD1.GridTHCPXD1
                     _GridData_THCPXD.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THCPXD.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     If g.MyParent IsNot Nothing Then
@@ -1076,7 +1079,7 @@ Namespace Zendaria.ZendariaData
             Get
                 If ReGetFromGrid = True Then
                     _GridData_THCPTB = New StringHash("")
-                    Dim g As GridTHCPTB = FrmQuyetToan.getInstance().UMainContentsQT1.UTHCPTB1.GridTHCPTB1
+                    Dim g As GridTHCPTB = Form1.UMainContents1.UTHCPTB1.GridTHCPTB1
                     _GridData_THCPTB.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THCPTB.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     If g.MyParent IsNot Nothing Then
@@ -1098,7 +1101,7 @@ Namespace Zendaria.ZendariaData
             Get
                 If ReGetFromGrid = True Then
                     _GridData_THKP = New StringHash("")
-                    Dim g As GridTHKP = FrmQuyetToan.getInstance().UMainContentsQT1.UTHKP1.GridTHKP1
+                    Dim g As GridTHKP = Form1.UMainContents1.UTHKP1.GridTHKP1
                     _GridData_THKP.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THKP.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     ' Here the signature print flag comes from the grid itself.
