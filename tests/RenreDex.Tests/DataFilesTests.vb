@@ -22,6 +22,8 @@ Public Class DataFilesTests
   <Fact>
   Public Sub TheRegionSelectorOffersTheShippedRegionsAndOpensTheAddRegionDialog()
     Dim f As String = Shipped("luongcbs.dat")
+    ' 006 keeps the list it has read for the whole run: it is emptied before and after, so the file is read and other
+    ' tests' lists stay theirs.
     Dim Unload As Reflection.MethodInfo = GetType(CyriTix.LuongCB.Selector).Assembly.GetType("CyriTix.LuongCB.mData").GetMethod("_StartInits", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
     Unload.Invoke(Nothing, Nothing)
     Dim Title As String = ""
