@@ -44,12 +44,16 @@ Friend Class uHMEditor
         TabControl_Content.TabPages.Add(tp)
     End Sub
 
-    ''' <summary>The item on screen; setting it shows that item's quantities (its cost summary is laid out anew when shown).</summary>
+    ''' <summary>
+    ''' The item on screen; setting it shows that item's quantities (the freight sheets of another item go, its cost
+    ''' summary is laid out anew when shown).
+    ''' </summary>
     Friend Property HM() As Zendaria.EtaData.cHangMuc
         Get
             Return _HM
         End Get
         Set(ByVal value As Zendaria.EtaData.cHangMuc)
+            If value IsNot _HM Then UVatLieu1.ClearCuocSheets()
             _HM = value
             UTHKPHM1.GridTHKPHM1.Data.Clear()
             TabControl_Content.SelectedIndex = 0
@@ -57,11 +61,6 @@ Friend Class uHMEditor
             UTienLuong1.GridTL1.Draw()
         End Set
     End Property
-
-    ''' <summary>The sheet left hands its changes on (FillDataIfNeed) before the next page shows, so that page reads the item's materials list anew.</summary>
-    Private Sub TabControl_Content_Deselecting(ByVal sender As Object, ByVal e As TabControlCancelEventArgs) Handles TabControl_Content.Deselecting
-        FillDataIfNeed()
-    End Sub
 
     ''' <summary>
     ''' The item's sheet on screen (cGiaiDoan.ActiveSheet, which Form1's menus act on): the quantities on their tab. The
@@ -74,19 +73,26 @@ Friend Class uHMEditor
     End Sub
 
     ''' <summary>
+    ''' The quantities left (before the next tab shows and fills its sheets), the item's materials list is made again
+    ''' from them, as leaving the item in the project tree does, so the other tabs show the works typed there.
+    ''' </summary>
+    Private Sub TabControl_Content_Deselecting(ByVal sender As Object, ByVal e As TabControlCancelEventArgs) Handles TabControl_Content.Deselecting
+        FillDataIfNeed()
+    End Sub
+
+    ''' <summary>
     ''' Reads the editor's fields back into the item before another item is shown. This editor shows the item
     ''' only through its sheets, which the item saves itself (cGiaiDoan.GridData_SaveAll): there is no field to read.
     ''' </summary>
     Friend Sub GetInfos()
     End Sub
 
-    ''' <summary>
-    ''' Fills the sheet on screen from the item's data where it has not been filled yet: the quantities sheet (the only one
-    ''' set as ActiveSheet) lets the item build its materials list again. Called typed, as late binding finds no Friend member.
-    ''' </summary>
+    ''' <summary>Fills the sheet on screen from the item's data where it has not been filled yet.</summary>
     Friend Sub FillDataIfNeed()
         If _HM Is Nothing OrElse _HM.ActiveSheet Is Nothing Then Exit Sub
-        If TypeOf _HM.ActiveSheet Is GridTLQT Then CType(_HM.ActiveSheet, GridTLQT).FillDataIfNeed()
+        ' The one sheet the editor sets is the quantities sheet, called as such: a late-bound call finds public members
+        ' only, and its FillDataIfNeed (which makes the item's materials list again) is Friend.
+        If _HM.ActiveSheet Is UTienLuong1.GridTL1 Then UTienLuong1.GridTL1.FillDataIfNeed()
     End Sub
 
     ''' <summary>

@@ -1,0 +1,123 @@
+Imports System.Drawing
+Imports System.Windows.Forms
+Imports Xunit
+
+' The small data files shipped under 005_RenreDex/src/Data (copied beside the program), each through the job that reads it.
+Public Class DataFilesTests
+
+  ''' <summary>A file the build copies from 005_RenreDex/src/Data.</summary>
+  Private Shared Function InData(ParamArray Path() As String) As String
+    Return IO.Path.Combine({IO.Path.GetDirectoryName(GetType(DataFilesTests).Assembly.Location), "..", "Data"}.Concat(Path).ToArray)
+  End Function
+
+  ''' <summary>Puts the shipped file into the program's data folder (ZentaLio.PathData), as the build puts it beside the program.</summary>
+  Private Shared Function Shipped(ByVal Name As String) As String
+    Dim f As String = BrameNix.ZentaLio.PathData() & Name
+    IO.File.Copy(InData(Name), f, True)
+    Return f
+  End Function
+
+  ' luongcbs.dat: the region selector offers the shipped regions (common to all provinces) and its last item opens the
+  ' add-region dialog.
+  <Fact>
+  Public Sub TheRegionSelectorOffersTheShippedRegionsAndOpensTheAddRegionDialog()
+    Dim f As String = Shipped("luongcbs.dat")
+    ' 006 keeps the list it has read for the whole run: it is emptied before and after, so the file is read and other
+    ' tests' lists stay theirs.
+    Dim Unload As Reflection.MethodInfo = GetType(CyriTix.LuongCB.Selector).Assembly.GetType("CyriTix.LuongCB.mData").GetMethod("_StartInits", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+    Unload.Invoke(Nothing, Nothing)
+    Dim Title As String = ""
+    Dim Dialog As New Timer With {.Interval = 100}
+    AddHandler Dialog.Tick, Sub()
+                              For Each d As CyriTix.LuongCB.frmThemVungMoi In Application.OpenForms.OfType(Of CyriTix.LuongCB.frmThemVungMoi).ToList()
+                                Title = d.lbTitle.Text
+                                d.cmdCancel.PerformClick()
+                              Next
+                            End Sub
+    Try
+      Using Frm As New Form
+        Dim sel As New CyriTix.LuongCB.Selector
+        Frm.Controls.Add(sel)
+        Frm.Show()
+        sel.TinhTP = "Hà Nội"
+        Assert.Equal({"Click để chọn vùng...", "4.680.000đ   Vùng I", "4.160.000đ   Vùng II", "3.640.000đ   Vùng III", "3.250.000đ   Vùng IV", "Thêm mới..."},
+                     sel.ComboBox1.Items.Cast(Of String)().ToArray())
+        Dialog.Start()
+        sel.ComboBox1.SelectedIndex = sel.ComboBox1.Items.Count - 1
+        Assert.Equal("Thêm mức lương đầu vào của Hà Nội", Title)
+      End Using
+    Finally
+      Dialog.Dispose()
+      IO.File.Delete(f)
+      Unload.Invoke(Nothing, Nothing)
+    End Try
+  End Sub
+
+  ' DMSuaDois.edb: a work whose norm differs from the changed norm the file lists for its code (here a project's older
+  ' cement quantity) shows the note on its code cell under the mouse, and "apply" lays in the book's norm.
+  <Fact>
+  Public Sub ApplyingAChangedNormLaysInTheBooksNormOfTheWork()
+    Dim f As String = Shipped("DMSuaDois.edb")
+    Using s As New QuantitiesSheetTests.SheetOnScreen
+      RenreDex.DGCollection.DGCollect = New RenreDex.Zendaria.EtaData.cDonGiaCollection
+      Assert.True(RenreDex.DGCollection.DGCollect.Load(InData("TinhTP", "HaNoi", "DonGia", "HaNoi_2024.dge")))
+      s.Type(5, 2, "AF.11111")
+      Dim dr As DataRow = AppMain.MyGD.TLData(5)
+      Dim hp As New RenreDex.Zendaria.EtaData.cHPCV(CStr(dr("VTs")))
+      Assert.Equal("V0001", hp.VatLieuCs(0).MSVT)
+      hp.VatLieuCs(0).KL = 180
+      dr("VTs") = hp.ToStrX
+      Dim r As Rectangle = CType(GetType(RenreDex.GridTLQT).GetMethod("GetRectangle", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(s.Sheet, {New MiraLio.WelroVan.Range(5, 2, "")}), Rectangle)
+      Assert.Equal("", BoxesShownBy(Sub() GetType(Control).GetMethod("OnMouseMove", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(s.Sheet.Pic_Main, {New MouseEventArgs(MouseButtons.None, 0, r.X + 3, r.Y + 3, 0)}), True))
+      Assert.True(s.Sheet.pn_DMNote.Visible)
+      Assert.Contains("'AF.11111' đã được sửa đổi", s.Sheet.rtxt_DMInfo.Text)
+      Assert.Equal("", BoxesShownBy(Sub() s.Sheet.cmd_ApDungDM.PerformClick(), True))
+      Assert.Equal(200.85, New RenreDex.Zendaria.EtaData.cHPCV(CStr(AppMain.MyGD.TLData(5)("VTs"))).VatLieuCs(0).KL)
+    End Using
+    IO.File.Delete(f)
+  End Sub
+
+  ' TT132021.xls, TT112019.edb: the machine price calculation sheet, its circular chosen, prices the item's machine
+  ' with that circular's table (purchase price in thousands, shifts a year, depreciation) in place of the book's.
+  <Fact>
+  Public Sub AChosenCircularPricesTheMachineWithItsTable()
+    Dim files() As String = {Shipped("TT132021.xls"), Shipped("TT112019.edb")}
+    Dim OldBooks As RenreDex.Zendaria.EtaData.cDonGiaCollection = RenreDex.DGCollection.DGCollect
+    RenreDex.DGCollection.DGCollect = New RenreDex.Zendaria.EtaData.cDonGiaCollection
+    Assert.True(RenreDex.DGCollection.DGCollect.Load(InData("TinhTP", "HaNoi", "DonGia", "HaNoi_2024.dge")))
+    RenreDex.Zendaria.Mays.mMays.VanbanGiaCMs_Inits()
+    AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim hp As New RenreDex.Zendaria.EtaData.cHPCV
+    Assert.True(hp.FromMSDM("AB.11312", RenreDex.DGCollection.DGCollect))
+    Dim r As DataRow = AppMain.CurentHM.TLData(0)
+    r("MSCV") = "AB.11312" : r("KL") = "100" : r("VTs") = hp.ToStrX
+    AppMain.CurentHM.CTVT = Nothing
+    Dim Frm As New Form
+    Try
+      AppMain.StartUpOK = True
+      Dim g As New RenreDex.GridTinhGiaMQT With {.Dock = DockStyle.Fill}
+      Frm.Controls.Add(g)
+      Frm.Show()
+      BoxesShownBy(Sub() g.FillData())
+      For Each c As String() In {({"TT 13/2021/TT-BXD", "1800000000", "15", "M101.0101"}), ({"TT 11/2019/TT-BXD", "1750000000", "16", "M101.0101"})}
+        Assert.Equal("", BoxesShownBy(Sub() g.ucs_DMHaoPhi.Text = c(0), True))
+        Dim rows() As DataRow = g.Data.Select("", "RowIndex")
+        Assert.Equal("M0101", rows(0)("MSVT"))
+        Assert.Equal(c(1), rows(0)("Gia"))
+        Assert.Equal("280", rows(0)("SoCaTrenNam"))
+        Assert.Equal(c(2), rows(2)("DinhMuc"))
+        Assert.Equal("ApDungVanBan: " & c(3), rows(0)("MoreInfo"))
+      Next
+    Finally
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+      RenreDex.DGCollection.DGCollect = OldBooks
+      For Each f As String In files
+        IO.File.Delete(f)
+      Next
+    End Try
+  End Sub
+
+End Class
