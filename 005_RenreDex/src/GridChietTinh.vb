@@ -28,13 +28,18 @@ Public Class GridChietTinh
     End Property
 
     ''' <summary>
-    ''' Coming into view, the page shows the breakdown of the item on screen: a table of the type the item keeps
-    ''' (GridData_ChietTinh "BangChietTinh"; cChietTinhDoc when none), set up as the exports set it up and filled
-    ''' (FillData takes the item's cost coefficients, MauTHKPHM.HeSo, as the exports give them).
+    ''' Coming into view (and before the item keeps it, cGiaiDoan.GridData_ChietTinh), the page shows the breakdown of
+    ''' the item on screen: a table of the type the item keeps (GridData_ChietTinh "BangChietTinh"; cChietTinhDoc when
+    ''' none), set up as the exports set it up and filled (FillData takes the item's cost coefficients, MauTHKPHM.HeSo,
+    ''' as the exports give them).
     ''' </summary>
     Protected Overrides Sub OnVisibleChanged(ByVal e As EventArgs)
         MyBase.OnVisibleChanged(e)
-        If Not Visible OrElse AppMain.DA Is Nothing OrElse AppMain.CurentHM Is Nothing Then Exit Sub
+        If Visible Then FillData()
+    End Sub
+
+    Friend Sub FillData()
+        If AppMain.DA Is Nothing OrElse AppMain.CurentHM Is Nothing Then Exit Sub
         Dim sh = AppMain.CurentHM.GridData_ChietTinh
         Dim Kieu As String = sh.Item("BangChietTinh", "", False)
         Dim Bang As cBaseChietTinh = If(Kieu = "", Nothing, TryCast(GetType(cBaseChietTinh).Assembly.CreateInstance(Kieu), cBaseChietTinh))

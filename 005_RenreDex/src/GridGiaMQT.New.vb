@@ -20,6 +20,8 @@ Partial Public Class GridGiaMQT
         ColIndex_BuGiaNG = 10 : ColIndex_BuGiaNC = 11 : ColIndex_BuGiaNL = 12 : ColIndex_BuGia = 13 : ColIndex_GiaHT = 14
         ColIndex_LoaiHP = 15 : ColIndex_LVL = 16 : ColIndex_Nhom = 17 : ColIndex_RowIndex = 18 : ColIndex_Height = 19
         ColIndex_LastTime = 20 : ColIndex_MoreInfo = 21 : ColIndex_TLRowIndexes = 22
+        ' The column titles the fill writes, before the sheet is first shown (another sheet may fill it first).
+        TaoMangTieuDeCot()
         ColWidths = New Integer() {0, 35, 70, 0, 280, 50, 90, 90, 0, 0, 0, 0, 0, 0, 90, 0, 0, 0, 0, 0, 0, 0, 0}
         RowHeights = New Integer() {26, 20, 20, 24}
         StartDataRow = 4

@@ -130,7 +130,8 @@ Partial Public Class GridTHNC
         If CurentHM Is Nothing Then Return False
         If CurentHM.CTVT Is Nothing OrElse CurentHM.CTVT.Data Is Nothing OrElse CurentHM.CTVT.Data.Rows.Count = 0 Then TaoCTVT()
         If CurentHM.CTVT Is Nothing OrElse CurentHM.CTVT.Data Is Nothing Then Return False
-        mTongHopVT.Fill(_Data, CurentHM.CTVT.Data, StartDataRow, New String()() {New String() {"LoaiHP='NC'", ""}}, False, False, "TỔNG NHÂN CÔNG")
+        ' Each labour kind with the works that use it below, which the export's totals of a kind add up (mExport_THNC).
+        mTongHopVT.Fill(_Data, CurentHM.CTVT.Data, StartDataRow, New String()() {New String() {"LoaiHP='NC'", ""}}, False, False, "TỔNG NHÂN CÔNG", CurentHM.TLData.Data)
         If ChiHienVTCoCL Then mnu_ChiHienVTCoCL_Click(Nothing, Nothing)
         VScrollBar1.Maximum = Math.Max(0, _Data.Rows.Count - 1)
         HScrollBar1.Maximum = ColIndex_MoreInfo

@@ -1,7 +1,7 @@
 ' Written for the build (the first commit has no uDuThau): the item editor's bid unit price page
 ' (AppMain.MyHMEditor.UDuThau1), in its plainest working form: the callers (the exports mExport_ChietTinh,
 ' the print prChietTinhDoc_Chuan) reach its breakdown sheet GridChietTinh1; the sheets' go-to-cell its unit price
-' summary GridDGTH1 (the item's kept copy), on the tabs of InvTabControl1 (ChietTinh, DGDuThau).
+' summary GridDGTH1 (filled from the item's works when shown), on the tabs of InvTabControl1 (ChietTinh, DGDuThau).
 Imports System.Windows.Forms
 
 Public Class uDuThau
@@ -19,7 +19,6 @@ Public Class uDuThau
         InvTabControl1.TabPages.Add("Tab_DGDuThau", "Đơn giá dự thầu")
         InvTabControl1.TabPages(0).Controls.Add(GridChietTinh1)
         InvTabControl1.TabPages(1).Controls.Add(GridDGTH1)
-        GridDGTH1.SavedData = Function() If(MyGD Is Nothing, Nothing, MyGD.GridData_DGTH)
         Controls.Add(InvTabControl1)
     End Sub
 End Class

@@ -73,7 +73,7 @@ Public Class uVatLieuQT
     ''' (each fill works its sheet out into the item's prices VL_CuocOto, VL_CuocSong, VL_CuocTC, "price&lt;&gt;row"), and
     ''' each material's freight goes on as amount &amp; sp_iDataRow &amp; row, with its sheet's total column (CotTongCuoc).
     ''' </summary>
-    Private Sub NhanCuocVC()
+    Friend Sub NhanCuocVC()
         For Each tab As String In {"CuocOto", "CuocSong", "CuocBo"}
             MoSheetCuoc(tab, True)
         Next

@@ -246,10 +246,20 @@ namespace SpreadsheetGear
                     int n0 = arr.GetLength(0), n1 = arr.GetLength(1);
                     for (int r = 0; r < Math.Min(n0, RowCount); r++) for (int c = 0; c < Math.Min(n1, ColumnCount); c++) SetCellValue(GetCell(R1 + r, C1 + c, true), arr[r + arr.GetLowerBound(0), c + arr.GetLowerBound(1)]);
                 }
-                // A leading apostrophe is Excel's quote prefix: the text after it is the value (the parts write "'" & code).
-                else foreach (var c in All()) SetCellValue(c, value is string s && s.StartsWith("'") ? s.Substring(1) : value);
+                // A string is taken as Excel's object model takes a Value: a leading apostrophe is the quote prefix (the text
+                // after it is the value; the parts write "'" & code), a number or percentage in the invariant culture is a
+                // number (the parts write numbers as text, and percentages as "6.5%").
+                else foreach (var c in All()) SetCellValue(c, value is string s ? Typed(s) : value);
                 B.Changed();
             }
+        }
+
+        static object Typed(string s)
+        {
+            if (s.StartsWith("'")) return s.Substring(1);
+            if (double.TryParse(s, NumberStyles.Float, CultureInfo.InvariantCulture, out double d)) return d;
+            if (s.EndsWith("%") && double.TryParse(s.TrimEnd('%'), NumberStyles.Float, CultureInfo.InvariantCulture, out d)) return d / 100;
+            return s;
         }
 
         string FormulaOf(N.ICell c)

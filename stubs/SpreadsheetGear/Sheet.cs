@@ -26,7 +26,17 @@ namespace SpreadsheetGear
         internal int Index
         {
             get { return B.W.GetSheetIndex(S); }
-            set { B.W.SetSheetOrder(S.SheetName, value); B.Reorder(); }
+            set
+            {
+                // NPOI keeps the references to a moved sheet only in part (a sheet moved after others were removed and added
+                // loses them to #REF!): every formula is set again from its text, by sheet names, after the move.
+                var fs = new System.Collections.Generic.List<System.Tuple<N.ICell, string>>();
+                for (int i = 0; i < B.W.NumberOfSheets; i++)
+                    foreach (N.IRow r in B.W.GetSheetAt(i)) foreach (N.ICell c in r) if (c.CellType == CellType.Formula) fs.Add(System.Tuple.Create(c, c.CellFormula));
+                B.W.SetSheetOrder(S.SheetName, value);
+                foreach (var f in fs) f.Item1.SetCellFormula(f.Item2);
+                B.Reorder();
+            }
         }
         public SheetVisibility Visible
         {

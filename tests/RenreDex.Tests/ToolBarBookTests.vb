@@ -10,7 +10,7 @@ Public Class ToolBarBookTests
   Private ReadOnly OldBooks As RenreDex.Zendaria.EtaData.cDonGiaCollection = RenreDex.DGCollection.DGCollect
   Private ReadOnly OldSoCVMax As Integer = FenveVia.mThongTinPB.SoCVMax, OldSoHM As Integer = FenveVia.mThongTinPB.SoHM
   Private ReadOnly Main As RenreDex.Form1
-  Private Shared ReadOnly Shipped() As String = {IO.Path.Combine("MauTHKPHM", "Mac dinh.kphm"), "TongHopVT.xls"}
+  Private Shared ReadOnly Shipped() As String = {IO.Path.Combine("MauTHKPHM", "Mac dinh.kphm"), "TongHopVT.xls", "Export.xls"}
 
   ' The book is in place before the main window starts, as after the install; the start lists the province folders.
   Public Sub New()
@@ -18,7 +18,8 @@ Public Class ToolBarBookTests
     IO.Directory.CreateDirectory(dir)
     Dim Data As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(ToolBarBookTests).Assembly.Location), "..", "Data")
     IO.File.Copy(IO.Path.Combine(Data, "TinhTP", "HaNoi", "DonGia", "HaNoi_2024.dge"), IO.Path.Combine(dir, "HaNoi_2024.dge"), True)
-    ' The item's default cost summary template and the materials summary's workbook, where the install puts them.
+    ' The item's default cost summary template, the materials summary's and the export's workbooks, where the install
+    ' puts them.
     For Each f As String In Shipped
       IO.File.Copy(IO.Path.Combine(Data, f), BrameNix.ZentaLio.PathData() & f, True)
     Next
@@ -135,5 +136,105 @@ Public Class ToolBarBookTests
     Dim Gxd As DataRow = ed.UTHKPHM1.GridTHKPHM1.Data.Select("KyHieu='Gxd'")(0)
     Assert.Equal(2407906.78, MiraLio.GetCellDouble(CStr(Gxd("ThanhTien")), 0), 2)
     Assert.Equal("V0002", CStr(ed.UTongHopVT1.SgView1.WBV.ActiveWorkbook.Worksheets(0).Cells("B8").Value))
+  End Sub
+
+  ''' <summary>Types a work into row Row of the item on screen: its code, then its quantity (a key starts each edit).</summary>
+  Private Sub TypeWork(ByVal Row As Integer, ByVal Code As String, ByVal KL As String)
+    Dim tl = Main.UMainContents1.UHMEditor1.UTienLuong1.GridTL1
+    Dim key = Sub(k As Keys) GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tl.txt_Focus, {New KeyEventArgs(k)})
+    For Each c As String() In {New String() {"2", Code}, New String() {"12", KL}}
+      tl.GotoCell(Row, CInt(c(0)))
+      key(Keys.A)
+      tl.txt_Focus.Text = c(1)
+      key(Keys.Enter)
+    Next
+  End Sub
+
+  ''' <summary>The first row from From on whose cell in column Col reads Text.</summary>
+  Private Shared Function RowOf(ByVal ws As SpreadsheetGear.IWorksheet, ByVal Col As Integer, ByVal Text As String, Optional ByVal From As Integer = 0) As Integer
+    Return Enumerable.Range(From, 300).First(Function(r) CStr(ws.Cells(r, Col).Value) = Text)
+  End Function
+
+  ' A project of two items with two works each typed from the book, exported through File > export to Excel (the user
+  ' names the file and keeps every sheet): each item's sheets hold its own materials, labour, machines and prices (the
+  ' item on screen's and the other's, kept when it was left), the materials analysis its works; saved and opened
+  ' again, the export gives them again (the item not on screen since is worked out first). No error the handlers catch.
+  <Fact>
+  Public Sub TheExportHoldsEachItemsSheetsAlsoAfterSaveAndOpen()
+    FenveVia.mThongTinPB.SoHM = 2
+    Dim DA As New RenreDex.Zendaria.EtaData.cDuAn
+    DA.CongTrinh.HangMucs.Add(New RenreDex.Zendaria.EtaData.cHangMuc("") With {.TenHM = "Hạng mục 2", .TLData = New RenreDex.Zendaria.WelroVan.cTLData(10)})
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "toolbar_" & Now.Ticks & ".eta")
+    DA.SaveAs(file)
+    Dim Open = Function() RenreDex.Zendaria.ImportData.ImportData.Import(file, RenreDex.Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All)
+    Try
+      Assert.True(Open())
+      ChooseBook()
+      Assert.Equal("", BoxesShownBy(Sub()
+                                      For Each w As String() In {New String() {"AF.11111", "2", "AE.22114", "3"}, New String() {"AB.11312", "5", "AF.11111", "4"}}
+                                        Main.ULeftPanel1.SelectNode("n_hm" & If(w(0) = "AF.11111", 0, 1))
+                                        TypeWork(5, w(0), w(1))
+                                        TypeWork(6, w(2), w(3))
+                                      Next
+                                    End Sub, True))
+      For Round As Integer = 0 To 1
+        Dim xls As String = IO.Path.Combine(IO.Path.GetTempPath(), "toolbar_" & Now.Ticks & ".xls")
+        Dim answer As New Timer With {.Interval = 100}
+        AddHandler answer.Tick,
+          Sub()
+            For Each b As Form In Application.OpenForms.Cast(Of Form).ToList()
+              If b.GetType.Name = "DialogForm" Then b.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = xls
+              If b.GetType.Name = "DialogForm" OrElse TypeOf b Is RenreDex.ExportExcel_QT.frmExportSettings Then b.AcceptButton.PerformClick()
+            Next
+          End Sub
+        answer.Start()
+        Try
+          Assert.DoesNotContain("Lỗi", BoxesShownBy(Sub() Main.mnu_Export2Excel.PerformClick(), True))
+        Finally
+          answer.Dispose()
+        End Try
+        Dim wb = SpreadsheetGear.Factory.GetWorkbook(xls)
+        ' The prices of the materials, labour and machines of both items (the brick, mason and excavator of one each).
+        For Each p As Object() In {New Object() {"Giá VL", "V0005", 1200.0}, New Object() {"Giá NC", "N1357", 212856.0}, New Object() {"Giá Máy", "M0101", 2850000.0}}
+          Dim ws = wb.Worksheets(CStr(p(0)))
+          Assert.Equal(p(2), ws.Cells(RowOf(ws, 2, CStr(p(1))), 6).Value)
+        Next
+        ' Item 2's materials summary: its cement, 4 m3 of lean concrete at 200.85 kg.
+        Dim th = wb.Worksheets("THVL")
+        Assert.Equal(803.4, CDbl(th.Cells(RowOf(th, 2, "V0001", RowOf(th, 1, "HẠNG MỤC: Hạng mục 2")), 9).Value), 6)
+        ' Item 2's breakdown: the excavator's norm and price under its earthwork.
+        Dim ct = wb.Worksheets("Chiết tính"), m As Integer = RowOf(ct, 3, "M0101", RowOf(ct, 1, "Hạng mục: Hạng mục 2"))
+        Assert.Equal(0.0032, CDbl(ct.Cells(m, 6).Value), 6)
+        Assert.Equal(2850000.0, ct.Cells(m, 7).Value)
+        ' The unit price summary: each work's unit price as its breakdown works it out (6.5% overheads, 5.5% income,
+        ' 10% VAT) and its amount: item 1's 2 m3 of lean concrete, item 2's 5 m3 of earthwork.
+        Dim dg = wb.Worksheets("ĐGTH"), r1 As Integer = RowOf(dg, 2, "AF.11111"), r2 As Integer = RowOf(dg, 2, "AB.11312", RowOf(dg, 0, "Hạng mục: Hạng mục 2"))
+        Assert.Equal(2407906.78, CDbl(dg.Cells(r1, 7).Value), 2)
+        Assert.Equal(5.0, dg.Cells(r2, 5).Value)
+        Assert.Equal(95724.02, CDbl(dg.Cells(r2, 6).Value), 2)
+        ' The materials analysis gives each work its code and quantity (from the settled quantities sheet).
+        Dim pt = wb.Worksheets("PTVT")
+        Assert.Equal(2.0, pt.Cells(RowOf(pt, 2, "AF.11111"), 5).Value)
+        AppMain.DA.FullName = file
+        Main.mnu_Save.PerformClick()
+        Assert.True(Open())
+      Next
+    Finally
+      AppMain.DA.CreateDefault() : AppMain.HMIndex = 0
+    End Try
+  End Sub
+
+  ' The materials summary tab chosen first on an item: its machines come through the machine price sheet, filled before
+  ' it was ever shown (its column titles were set only when shown, so the fill stopped at a null reference).
+  <Fact>
+  Public Sub TheMaterialsSummaryListsTheMachinesBeforeTheMachinesTabWasShown()
+    ChooseBook()
+    Dim ed = Main.UMainContents1.UHMEditor1
+    Assert.Equal("", BoxesShownBy(Sub()
+                                    TypeWork(5, "AF.11111", "2")
+                                    ed.TabControl_Content.SelectedIndex = 6
+                                  End Sub, True))
+    Dim ws = ed.UTongHopVT1.SgView1.WBV.ActiveWorkbook.Worksheets(0)
+    Assert.Contains(Enumerable.Range(0, 60), Function(r) CStr(ws.Cells(r, 1).Value) = "M1201")
   End Sub
 End Class

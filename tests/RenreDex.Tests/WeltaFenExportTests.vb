@@ -24,12 +24,12 @@ Public Class WeltaFenExportTests
     ' One item as the export data holds it: its name, then the machine price table (GridGiaM) with its pricing method.
     Private Shared Function Item(ByVal Name As String, ByVal Method As String, ByVal ParamArray Machines()() As String) As RenreDex.Zendaria.EtaData.cHMData
         Dim tb As New DataTable
-        For Each c As String In New String() {"State", "STT", "MSVT", "MSDM", "TenVT", "DVTinh", "GiaGoc", "GiaTB", "HSGiaTB", "GiaTBxHS", "BuGiaNG", "BuGiaNC", "BuGiaNL", "BuGia", "GiaHT", "RowIndex"}
+        For Each c As String In New String() {"State", "STT", "MSVT", "MSDM", "TenVT", "DVTinh", "GiaGoc", "GiaTB", "HSGiaTB", "GiaTBxHS", "BuGiaNG", "BuGiaNC", "BuGiaNL", "BuGia", "GiaHT", "Nhom", "RowIndex"}
             tb.Columns.Add(c, GetType(String))
         Next
         For i As Integer = 0 To Machines.Length - 1
             Dim m() As String = Machines(i)
-            tb.Rows.Add("", CStr(i + 1), m(0), "", m(1), "ca", m(2), m(3), m(4), "", "0", "0", "0", "0", m(5), CStr(i))
+            tb.Rows.Add("", CStr(i + 1), m(0), "", m(1), "ca", m(2), m(3), m(4), "", "0", "0", "0", "0", m(5), "VT", CStr(i))
         Next
         Dim s As String = MiraLio.EtaDataTable.mDataTable.DataTable2Str(tb)
         Return New RenreDex.Zendaria.EtaData.cHMData(Name & ConstDefinition.sp_oHMInfos & "GridGiaM" & ConstDefinition.sp_iHMInfos & Method & ConstDefinition.sp_iHMInfos & FenveVia.Compression.CompressFuns.CompressString(s))

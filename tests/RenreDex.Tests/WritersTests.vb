@@ -32,6 +32,8 @@ Public Class WritersTests
     <Fact>
     Public Sub THKPHM_LineFormulasLinkSymbolRows()
         If RenreDex.AppMain.MyCT Is Nothing Then RenreDex.AppMain.DA.CreateDefault()
+        ' This workbook has no information sheet, so none of its rate rows (an earlier export's stay in the map).
+        RenreDex.ExportExcel_QT.mExport_THKPHM.HSCP_Map.Clear()
         Dim mau As New RenreDex.Zendaria.cMauTHKPHM
         mau.Lines = New RenreDex.Zendaria.cMauTHKPHMLine() {
             New RenreDex.Zendaria.cMauTHKPHMLine("", "1", "Chi phí vật liệu", "VL", "", "1000", "1000"),

@@ -156,6 +156,8 @@ Module mExportExcFile
             Prog.Value = 5
             lb_Status.Text = "Xuất sheet Tiên lượng..."
             lb_Status.Refresh()
+            ' The settled quantities, which the later sheets link their works to by the rows of the quantities sheet.
+            Write_TienLuong(dHMDatas, dWBV.ActiveWorkbook.Worksheets(WSName_KLQT))
             Write_TienLuong(dHMDatas, dWBV.ActiveWorkbook.Worksheets("Tiên lượng"))
             '-
             Prog.Value = 6

@@ -157,7 +157,7 @@ Partial Module mExport_ChietTinh
                 Return OldFormula
             End If
             If OldFormula = "=" Then
-                Return "=0"
+                Return "0"
             End If
             ' Empty parentheses become a literal 0 before any matching is done.
             OldFormula = OldFormula.Replace("()", "0")

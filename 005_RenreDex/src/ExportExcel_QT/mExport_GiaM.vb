@@ -63,7 +63,7 @@ Module mExport_GiaM
                 Dim dt As DataTable = HMDatas(iHM).Datas("GridGiaM")
                 If dt Is Nothing Then Continue For
                 Dim Method As String = Converts.ToStr(HMDatas(iHM).DatasInfos("GridGiaM"), "")
-                For Each DR As DataRow In dt.Select("", "MSVT")
+                For Each DR As DataRow In dt.Select("Nhom='VT'", "MSVT")
                     Dim F As New List(Of String)
                     For Each c As String In New String() {"MSVT", "MSDM", "TenVT", "DVTinh"}
                         Cell = New WelroVan.Range(1, 1, Converts.ToStr(DR.Item(c), ""))

@@ -15,6 +15,9 @@ Module mHangMuc2Str
   Friend Function AllHM2Str() As String
     Try
       If AppMain.DA.QuyetToans Is Nothing OrElse AppMain.DA.QuyetToans.GiaiDoans Is Nothing Then Return ""
+      ' An item not on screen since the project came keeps none of its sheets (its quantities not even): the project
+      ' is worked out first, each item on screen in turn, as the export does when the editor's screens were never shown.
+      If AppMain.DA.QuyetToans.GiaiDoans.Exists(Function(g) g IsNot AppMain.MyGD AndAlso g.GridData_TienLuong.Item("Data", "", False) = "") Then Form1.PhanTichAll_CongTrinh(False)
       ' The phase on screen keeps its sheets' tables in the grids until they are saved.
       If AppMain.MyGD IsNot Nothing Then AppMain.MyGD.GridData_SaveAll()
       Dim HMs As New List(Of String)

@@ -530,6 +530,18 @@ Namespace Zendaria.ZendariaData
         End Sub
 
 #Region "Grid Data"
+        ''' <summary>
+        ''' The main window's item editor while it shows this item, else Nothing. Its sheets fill for the item on screen
+        ''' (AppMain.MyGD) when their tab is shown and hold it until filled for another, so the item's sheets are kept
+        ''' from them only then, each filled for the item first; otherwise the item keeps what it held.
+        ''' </summary>
+        Private ReadOnly Property Editor() As uHMEditor
+            Get
+                If AppMain.MyHMEditor Is Nothing OrElse AppMain.MyHMEditor.HM IsNot Me Then Return Nothing
+                Return AppMain.MyHMEditor
+            End Get
+        End Property
+
         Dim _GridData_TienLuong As New StringHash("")
         ''' <summary>
         ''' item(Key) giá trị kiểu: StringHash gồm 2 key: Data, ColWidths, trường hợp tạo bảng trong SG tạm không copy đc, phần lưu thì lưu ở SG chính
@@ -540,14 +552,14 @@ Namespace Zendaria.ZendariaData
         ''' <remarks></remarks>
         Friend Property GridData_TienLuong(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
-                ' Pattern shared by the grid properties below. With ReGetFromGrid True, the stored
-                ' hash is replaced by a new one built from the live editor on the FrmQuyetToan
-                ' instance, so any extra key set on the old hash is lost. "Data" is the grid table
-                ' turned into text and compressed. "ColWidths" is a comma list such as
-                ' "40,120,60". With False, the last snapshot is returned as it is.
-                If ReGetFromGrid = True Then
+                ' Pattern shared by the grid properties below. With ReGetFromGrid True, while the main
+                ' window's item editor shows this item, the stored hash is replaced by a new one built
+                ' from the editor's sheet, so any extra key set on the old hash is lost. "Data" is the
+                ' grid table turned into text and compressed. "ColWidths" is a comma list such as
+                ' "40,120,60". Otherwise the last snapshot is returned as it is.
+                If ReGetFromGrid = True AndAlso Editor IsNot Nothing Then
                     _GridData_TienLuong = New StringHash("")
-                    Dim g As GridTLQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UTienLuong1.GridTL1
+                    Dim g As GridTLQT = Editor.UTienLuong1.GridTL1
                     _GridData_TienLuong.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.TLData.Data), "")
                     _GridData_TienLuong.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     g = Nothing
@@ -563,9 +575,10 @@ Namespace Zendaria.ZendariaData
 
         Friend Property GridData_GiaVL(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
-                If ReGetFromGrid = True Then
+                If ReGetFromGrid = True AndAlso Editor IsNot Nothing Then
                     _GridData_GiaVL = New StringHash("")
-                    Dim g As GridGiaVLQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UVatLieu1.GridGiaVL1
+                    Dim g As GridGiaVLQT = Editor.UVatLieu1.GridGiaVL1
+                    Editor.UVatLieu1.NhanCuocVC() : g.FillData()
                     _GridData_GiaVL.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_GiaVL.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     ' The material price method is saved with the grid as the enum member name.
@@ -584,10 +597,11 @@ Namespace Zendaria.ZendariaData
 
         Friend Property GridData_THVL(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
-                If ReGetFromGrid = True Then
+                If ReGetFromGrid = True AndAlso Editor IsNot Nothing Then
                     _GridData_THVL = New StringHash("")
-                    Dim g As GridTHVLQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UVatLieu1.GridTHVL1
-                    _GridData_THVL.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    Dim g As GridTHVLQT = Editor.UVatLieu1.GridTHVL1
+                    ' A fill that finds nothing to sum (a locked item, no works) leaves the rows it held.
+                    If g.FillData(g.TachVLChinhPhu) Then _GridData_THVL.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THVL.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     ' Whether the quantity detail is shown is kept with the snapshot.
                     _GridData_THVL.Item("HienChiTietKL", "", True) = g.HienChiTietKL.ToString
@@ -716,9 +730,10 @@ Namespace Zendaria.ZendariaData
 
         Friend Property GridData_GiaNC(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
-                If ReGetFromGrid = True Then
+                If ReGetFromGrid = True AndAlso Editor IsNot Nothing Then
                     _GridData_GiaNC = New StringHash("")
-                    Dim g As GridGiaNCQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UNhanCong1.GridGiaNC1
+                    Dim g As GridGiaNCQT = Editor.UNhanCong1.GridGiaNC1
+                    g.FillData()
                     _GridData_GiaNC.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_GiaNC.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     ' The labour price method is stored as the raw field value.
@@ -736,9 +751,10 @@ Namespace Zendaria.ZendariaData
 
         Friend Property GridData_THNC(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
-                If ReGetFromGrid = True Then
+                If ReGetFromGrid = True AndAlso Editor IsNot Nothing Then
                     _GridData_THNC = New StringHash("")
-                    Dim g As GridTHNC = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UNhanCong1.GridTHNC1
+                    Dim g As GridTHNC = Editor.UNhanCong1.GridTHNC1
+                    g.FillData()
                     _GridData_THNC.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THNC.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     _GridData_THVL.Item("HienChiTietKL", "", True) = g.HienChiTietKL.ToString
@@ -755,9 +771,11 @@ Namespace Zendaria.ZendariaData
 
         Friend Property GridData_TinhGiaNC(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
-                If ReGetFromGrid = True Then
+                ' The calculation sheets are kept where the item's price method uses them (its price sheet
+                ' fills them then); otherwise the item keeps what it had.
+                If ReGetFromGrid = True AndAlso Editor IsNot Nothing AndAlso NC_CachTinhGiaNC = CachTinhGiaNCEnum.TinhTrucTiep Then
                     _GridData_TinhGiaNC = New StringHash("")
-                    Dim g As uNhanCongQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UNhanCong1
+                    Dim g As uNhanCongQT = Editor.UNhanCong1
                     ' Only when the province text equals this exact literal, the Infos and the
                     ' labour list are stored, joined by sp_oDataRow and compressed, with no
                     ' ColWidths. Every other case stores the usual table and widths.
@@ -767,6 +785,7 @@ Namespace Zendaria.ZendariaData
                         t = Nothing
                     Else
                         Dim t As GridTinhGiaNCQT = g.GridTinhGiaNC1
+                        t.FillData()
                         _GridData_TinhGiaNC.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(t.Data), "")
                         _GridData_TinhGiaNC.Item("ColWidths", "", True) = Converts.ArrayInt2Str(t.ColWidths, ",")
                         t = Nothing
@@ -784,9 +803,10 @@ Namespace Zendaria.ZendariaData
 
         Friend Property GridData_GiaM(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
-                If ReGetFromGrid = True Then
+                If ReGetFromGrid = True AndAlso Editor IsNot Nothing Then
                     _GridData_GiaM = New StringHash("")
-                    Dim g As GridGiaMQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UMay1.GridGiaM1
+                    Dim g As GridGiaMQT = Editor.UMay1.GridGiaM1
+                    g.FillData()
                     _GridData_GiaM.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_GiaM.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     g = Nothing
@@ -802,10 +822,11 @@ Namespace Zendaria.ZendariaData
 
         Friend Property GridData_THM(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
-                If ReGetFromGrid = True Then
+                If ReGetFromGrid = True AndAlso Editor IsNot Nothing Then
                     _GridData_THM = New StringHash("")
-                    Dim g As GridTHMQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UMay1.GridTHM1
-                    _GridData_THM.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
+                    Dim g As GridTHMQT = Editor.UMay1.GridTHM1
+                    ' As the materials summary, a fill that finds nothing leaves the rows it held.
+                    If g.FillData() Then _GridData_THM.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THM.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     _GridData_THVL.Item("HienChiTietKL", "", True) = g.HienChiTietKL.ToString
                     g = Nothing
@@ -821,9 +842,10 @@ Namespace Zendaria.ZendariaData
 
         Friend Property GridData_BuGiaCM(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
-                If ReGetFromGrid = True Then
+                If ReGetFromGrid = True AndAlso Editor IsNot Nothing AndAlso (May_CachTinhGiaMay = CachTinhGiaMayEnum.TinhTheoBuGia OrElse May_CachTinhGiaMay = CachTinhGiaMayEnum.NhanHeSoVaBuGia) Then
                     _GridData_BuGiaCM = New StringHash("")
-                    Dim g As GridBGCMQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UMay1.GridBGCM1
+                    Dim g As GridBGCMQT = Editor.UMay1.GridBGCM1
+                    g.FillData()
                     _GridData_BuGiaCM.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_BuGiaCM.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     ' Taken from AppMain.MyGD, the phase open in the editor, not from Me.
@@ -842,9 +864,10 @@ Namespace Zendaria.ZendariaData
 
         Friend Property GridData_TinhGiaM(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
-                If ReGetFromGrid = True Then
+                If ReGetFromGrid = True AndAlso Editor IsNot Nothing AndAlso May_CachTinhGiaMay = CachTinhGiaMayEnum.TinhTrucTiepTuNguyenGia Then
                     _GridData_TinhGiaM = New StringHash("")
-                    Dim g As GridTinhGiaMQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UMay1.GridTinhGiaM1
+                    Dim g As GridTinhGiaMQT = Editor.UMay1.GridTinhGiaM1
+                    g.FillData()
                     _GridData_TinhGiaM.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_TinhGiaM.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     g = Nothing
@@ -860,9 +883,9 @@ Namespace Zendaria.ZendariaData
 
         Friend Property GridData_THNL(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
-                If ReGetFromGrid = True Then
+                If ReGetFromGrid = True AndAlso Editor IsNot Nothing AndAlso Editor.UMay1.GridTHNL1 IsNot Nothing Then
                     _GridData_THNL = New StringHash("")
-                    Dim g As GridTHNLQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UMay1.GridTHNL1
+                    Dim g As GridTHNLQT = Editor.UMay1.GridTHNL1
                     _GridData_THNL.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THNL.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     g = Nothing
@@ -878,9 +901,9 @@ Namespace Zendaria.ZendariaData
 
         Friend Property GridData_THTL(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
-                If ReGetFromGrid = True Then
+                If ReGetFromGrid = True AndAlso Editor IsNot Nothing AndAlso Editor.UMay1.GridTHTL1 IsNot Nothing Then
                     _GridData_THTL = New StringHash("")
-                    Dim g As GridTHTLQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UMay1.GridTHTL1
+                    Dim g As GridTHTLQT = Editor.UMay1.GridTHTL1
                     _GridData_THTL.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THTL.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     g = Nothing
@@ -896,9 +919,11 @@ Namespace Zendaria.ZendariaData
 
         Friend Property GridData_ChietTinh(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
-                If ReGetFromGrid = True Then
+                If ReGetFromGrid = True AndAlso Editor IsNot Nothing Then
+                    Dim g As GridChietTinh = Editor.UDuThau1.GridChietTinh1
+                    ' Filled with the table type and settings the item keeps, before they are reset.
+                    g.FillData()
                     _GridData_ChietTinh = New StringHash("")
-                    Dim g As GridChietTinhQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UDuThau1.GridChietTinh1
                     ' With no table built, the snapshot stays empty after the reset above.
                     If g.BangChietTinh IsNot Nothing Then
                         _GridData_ChietTinh.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.BangChietTinh.Data), "")
@@ -923,9 +948,11 @@ Namespace Zendaria.ZendariaData
 
         Friend Property GridData_DGTH(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
-                If ReGetFromGrid = True Then
+                If ReGetFromGrid = True AndAlso Editor IsNot Nothing Then
                     _GridData_DGTH = New StringHash("")
-                    Dim g As GridDGTH = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UDuThau1.GridDGTH1
+                    Dim g As GridDGTH = Editor.UDuThau1.GridDGTH1
+                    ' From the works' unit prices that the breakdown (kept just before) worked out.
+                    g.FillData()
                     _GridData_DGTH.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_DGTH.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     g = Nothing
@@ -941,7 +968,9 @@ Namespace Zendaria.ZendariaData
 
         Friend Property GridData_DGTH99(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
-                If ReGetFromGrid = True Then
+                If ReGetFromGrid = True AndAlso FrmQuyetToan.getInstance().Visible Then
+                    ' The settlement window's sheets (the main window holds none of these) while it is open;
+                    ' otherwise the item keeps what it has.
                     _GridData_DGTH99 = New StringHash("")
                     Dim g As GridDGTH99 = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UDuThau1.GridDGTH991
                     _GridData_DGTH99.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
@@ -959,7 +988,7 @@ Namespace Zendaria.ZendariaData
 
         Friend Property GridData_QTKLHT(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
-                If ReGetFromGrid = True Then
+                If ReGetFromGrid = True AndAlso FrmQuyetToan.getInstance().Visible Then
                     _GridData_QTKLHT = New StringHash("")
                     Dim g As GridQTKLHT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UQTKLHThanh1.GridQTKLHT1
                     ' Draw runs before Data is read, so the snapshot holds the table as last
@@ -986,7 +1015,7 @@ Namespace Zendaria.ZendariaData
 
         Friend Property GridData_QTKLPS(Optional ByVal ReGetFromGrid As Boolean = False) As StringHash
             Get
-                If ReGetFromGrid = True Then
+                If ReGetFromGrid = True AndAlso FrmQuyetToan.getInstance().Visible Then
                     _GridData_QTKLPS = New StringHash("")
                     Dim g As GridQTKLPS = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UQTKLPSinh1.GridQTKLPS1
                     g.Draw()
@@ -1245,9 +1274,9 @@ Namespace Zendaria.ZendariaData
 
         Private Function GetGridTLInfos() As String
             Try
-                ' Reads the live tender grid. On any exception it reports and returns "", and
+                ' Reads the main window's quantities sheet. On any exception it reports and returns "", and
                 ' DataClass still writes the entry with an empty value.
-                Dim g As GridTLQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UTienLuong1.GridTL1
+                Dim g As GridTLQT = AppMain.MyHMEditor.UTienLuong1.GridTL1
                 Dim shinfos As New StringHash("")
                 shinfos.Add("chk_AnDienGiaiKL", g.chk_AnDienGiaiKL.Checked)
                 shinfos.Add("chk_ShowCols_DonGia", g.chk_ShowCols_DonGia.Checked)
@@ -1279,7 +1308,7 @@ Namespace Zendaria.ZendariaData
                 ' Text that does not parse gives False or 0.
                 Dim shinfos As New StringHash(str)
                 Dim ss As String
-                Dim g As GridTLQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UTienLuong1.GridTL1
+                Dim g As GridTLQT = AppMain.MyHMEditor.UTienLuong1.GridTL1
                 ' MeLoadOK stays False while the controls are set. It goes back to True only when
                 ' loading finishes, so an exception leaves it False.
                 g.MeLoadOK = False
