@@ -151,12 +151,12 @@ Public Module ZentaLio
   End Sub
 
   Private Sub CheckInternet()
-    ' IsAvailable only reports a connected network interface. The ping confirms an outside host is
-    ' reachable.
+    ' IsAvailable only reports a connected network interface. The ping confirms that the host of the data
+    ' service (the setting DataETAvn) is reachable.
     If My.Computer.Network.IsAvailable Then
       Try
         Dim p As New Net.NetworkInformation.Ping
-        Dim r As Net.NetworkInformation.PingReply = p.Send("status.example")
+        Dim r As Net.NetworkInformation.PingReply = p.Send(New Uri(ConstDefinition.DataETAvn).Host)
         ' 0 is IPStatus.Success.
         If r.Status = 0 Then
           IsNetworkAvailable = True
