@@ -35,7 +35,7 @@ Partial Public Class GridGiaVLQT
         ColIndex_TLRowIndexes = 29
         ColWidths = New Integer() {0, 35, 70, 0, 260, 50, 90, 0, 0, 90, 0, 0, 80, 0, 0, 0, 0, 0, 0, 0, 90, 90, 0, 0, 0, 0, 0, 0, 0, 0}
         RowHeights = New Integer() {26, 20, 20, 24}
-        StartRow = StartDataRow
+        StartRow = 0
         RowHeaderWidth = 27
         ColumnHeaderHeight = 20
         DefaultRowHeight = 20
@@ -243,13 +243,14 @@ Partial Public Class GridGiaVLQT
         End Try
     End Function
 
-    ''' <summary>The vertical bar runs over the material rows.</summary>
+    ''' <summary>The vertical bar runs over the sheet's rows, its title rows first (StartRow, the first row shown, is its
+    ''' value, as the title drawing and the find read it).</summary>
     Private Sub RefreshScrollMap()
         Lock_VScrollBar1_ValueChanged = True
         Dim n As Integer = 0
         If _Data IsNot Nothing Then n = _Data.Select("RowIndex>=" & StartDataRow).Length
         VScrollBar1.Minimum = 0
-        VScrollBar1.Maximum = Math.Max(0, n - 1)
+        VScrollBar1.Maximum = Math.Max(0, StartDataRow + n - 1)
         If VScrollBar1.Value > VScrollBar1.Maximum Then VScrollBar1.Value = VScrollBar1.Maximum
         Lock_VScrollBar1_ValueChanged = False
         Lock_HScrollBar1_ValueChanged = True
@@ -260,7 +261,7 @@ Partial Public Class GridGiaVLQT
 
     Private Sub VScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles VScrollBar1.ValueChanged
         If Lock_VScrollBar1_ValueChanged Then Exit Sub
-        StartRow = StartDataRow + VScrollBar1.Value
+        StartRow = VScrollBar1.Value
         Draw()
     End Sub
 

@@ -159,7 +159,7 @@ Partial Public Class GridTHKP
         mSheetDraw.DrawLetters(gr, SheetView, ColWidths, RowHeaderWidth, ColumnHeaderHeight, StartColumn, ColIndex_ThanhTienSauThue, PicSize.Width, Pic_Main.Font)
         ViewDataRowCount = mSheetDraw.DrawRows(gr, SheetView, _Data, ColWidths, RowHeaderWidth, DefaultRowHeight, StartRow, StartColumn,
                                                ColIndex_ThanhTienSauThue, ColumnHeaderHeight, PicSize.Width, PicSize.Height, Pic_Main.Font,
-                                               AddressOf GetAlignment)
+                                               AddressOf GetAlignment, "", {ColIndex_ThanhTien, 7, ColIndex_ThanhTienSauThue})
         If RangeSelected IsNot Nothing AndAlso RangeSelected.RangeOK Then
             RangeSelected.Rectangle = GetRectangle(RangeSelected)
             SheetView.DrawRangeSelected(Pic_Main, gr, RangeSelected, StartRow, True, False)

@@ -227,7 +227,7 @@ Partial Public Class GridTHKPHM
         If _Data IsNot Nothing Then
             ViewDataRowCount = mSheetDraw.DrawRows(gr, SheetView, _Data, ColWidths, RowHeaderWidth, DefaultRowHeight,
                                                    Math.Max(StartRow, StartDataRow), StartColumn, ColIndex_ThanhTien, top,
-                                                   PicSize.Width, PicSize.Height, Pic_Main.Font, AddressOf GetAlignment)
+                                                   PicSize.Width, PicSize.Height, Pic_Main.Font, AddressOf GetAlignment, "", {ColIndex_ThanhTien})
         End If
         If RangeSelected IsNot Nothing AndAlso RangeSelected.RangeOK Then
             RangeSelected.Rectangle = GetRectangle(RangeSelected)

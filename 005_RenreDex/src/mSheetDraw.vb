@@ -12,14 +12,17 @@ Friend Module mSheetDraw
     Private ReadOnly fmtR As New StringFormat With {.Alignment = StringAlignment.Far, .LineAlignment = StringAlignment.Center, .Trimming = StringTrimming.EllipsisCharacter}
 
     ''' <summary>The shown text of a cell: a number of a Double column with thousands separators (0 blank), else the
-    ''' value of the Range string the cell holds.</summary>
-    Friend Function CellText(ByVal DR As DataRow, ByVal ColumnIndex As Integer) As String
+    ''' value of the Range string the cell holds; a number in an amount column (Amount) rounded to whole units with the
+    ''' program's separators (FormatDouble, 0 blank), as the quantities sheet and the exports show amounts.</summary>
+    Friend Function CellText(ByVal DR As DataRow, ByVal ColumnIndex As Integer, Optional ByVal Amount As Boolean = False) As String
         If DR.IsNull(ColumnIndex) Then Return ""
         If DR.Table.Columns(ColumnIndex).DataType Is GetType(Double) Then
             Dim d As Double = CDbl(DR(ColumnIndex))
             Return If(d = 0, "", d.ToString("#,##0.###"))
         End If
-        Return BrameNix.Converts.ToStr(New MiraLio.WelroVan.Range(0, ColumnIndex, BrameNix.Converts.ToStr(DR(ColumnIndex), "")).Value, "")
+        Dim v As Object = New MiraLio.WelroVan.Range(0, ColumnIndex, BrameNix.Converts.ToStr(DR(ColumnIndex), "")).Value
+        If Amount AndAlso BrameNix.Converts.ToStr(v, "") <> "" AndAlso IsNumeric(v) Then Return BrameNix.Converts.FormatDouble(CDbl(v), 0)
+        Return BrameNix.Converts.ToStr(v, "")
     End Function
 
     ''' <summary>Paints the letter row (A, B, ...) of the columns StartColumn..LastColumn with a width above 0.</summary>
@@ -43,14 +46,15 @@ Friend Module mSheetDraw
     ''' <summary>
     ''' Paints the table's rows from StartRow on, in RowIndex order, from Top down (a row with a negative Height is
     ''' hidden, 0 takes DefaultRowHeight), registering each in SheetView. Columns StartColumn..LastColumn with a width
-    ''' above 0 are drawn. Align gives a cell's alignment (Nothing: numbers right, text left). Returns the rows drawn.
+    ''' above 0 are drawn. Align gives a cell's alignment (Nothing: numbers right, text left); the columns Amounts
+    ''' show their numbers as amounts (CellText). Returns the rows drawn.
     ''' </summary>
     Friend Function DrawRows(ByVal gr As Graphics, ByVal SheetView As MiraLio.cSheetView, ByVal Data As DataTable,
                              ByVal ColWidths() As Integer, ByVal RowHeaderWidth As Integer, ByVal DefaultRowHeight As Integer,
                              ByVal StartRow As Integer, ByVal StartColumn As Integer, ByVal LastColumn As Integer,
                              ByVal Top As Integer, ByVal W As Integer, ByVal H As Integer, ByVal fnt As Font,
                              Optional ByVal Align As Func(Of Integer, Integer, HorizontalAlignment) = Nothing,
-                             Optional ByVal Filter As String = "") As Integer
+                             Optional ByVal Filter As String = "", Optional ByVal Amounts() As Integer = Nothing) As Integer
         If Data Is Nothing OrElse Not Data.Columns.Contains("RowIndex") Then Return 0
         LastColumn = Math.Min(LastColumn, ColWidths.Length - 1)
         Dim n As Integer = 0
@@ -83,7 +87,7 @@ Friend Module mSheetDraw
                     ElseIf DR.Table.Columns(c).DataType Is GetType(Double) Then
                         f = fmtR
                     End If
-                    gr.DrawString(CellText(DR, c), fnt, Brushes.Black, rc, f)
+                    gr.DrawString(CellText(DR, c, Amounts IsNot Nothing AndAlso Array.IndexOf(Amounts, c) >= 0), fnt, Brushes.Black, rc, f)
                     gr.DrawRectangle(Pens.LightGray, rc)
                     x += ColWidths(c)
                     If x > W Then Exit For

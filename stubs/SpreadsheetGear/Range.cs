@@ -195,7 +195,7 @@ namespace SpreadsheetGear
                             case CellType.Numeric: return v.NumberValue;
                             case CellType.String: return v.StringValue;
                             case CellType.Boolean: return v.BooleanValue;
-                            case CellType.Error: return FormulaError.ForInt(v.ErrorValue).String;
+                            case CellType.Error: return Circular(v) ? 0.0 : (object)FormulaError.ForInt(v.ErrorValue).String;
                             default: return null;
                         }
                     }
@@ -212,6 +212,9 @@ namespace SpreadsheetGear
             }
             return null;
         }
+        // NPOI gives a formula that reaches its own cell (and those that read it) its own error "~CIRCULAR~REF~", which
+        // Excel has not: there, with no iterative calculation, such a formula gives 0.
+        static bool Circular(N.CellValue v) => v != null && v.CellType == CellType.Error && FormulaError.ForInt(v.ErrorValue) == FormulaError.CIRCULAR_REF;
         internal void SetCellValue(N.ICell c, object v)
         {
             if (v is DBNull) v = null;
@@ -301,7 +304,12 @@ namespace SpreadsheetGear
             {
                 var c = GetCell(R1, C1, false);
                 if (c == null) return "";
-                try { return new DataFormatter(B.Culture).FormatCellValue(c, B.Evaluator); }
+                try
+                {
+                    var f = new DataFormatter(B.Culture);
+                    if (c.CellType == CellType.Formula && Circular(B.Evaluator.Evaluate(c))) return f.FormatRawCellContents(0, c.CellStyle.DataFormat, c.CellStyle.GetDataFormatString());
+                    return f.FormatCellValue(c, B.Evaluator);
+                }
                 catch { return Convert.ToString(CellValue(c), B.Culture) ?? ""; }
             }
         }

@@ -134,6 +134,32 @@ Public Class ToolBarBookTests
     ' 5.5% pre-tax income, 10% VAT.
     Dim Gxd As DataRow = ed.UTHKPHM1.GridTHKPHM1.Data.Select("KyHieu='Gxd'")(0)
     Assert.Equal(2407906.78, MiraLio.GetCellDouble(CStr(Gxd("ThanhTien")), 0), 2)
+    ' The amount as the sheet draws it: whole units with the program's separators.
+    Assert.Equal("2.407.907", mSheetDraw.CellText(Gxd, ed.UTHKPHM1.GridTHKPHM1.ColIndex_ThanhTien, True))
     Assert.Equal("V0002", CStr(ed.UTongHopVT1.SgView1.WBV.ActiveWorkbook.Worksheets(0).Cells("B8").Value))
+  End Sub
+
+  ' An item whose one work (earth, AB.11312) uses no material: the materials summary's empty block keeps its total row,
+  ' whose sum takes in its own cell, which gives 0 as in Excel.
+  <Fact>
+  Public Sub TheMaterialsSummaryTotalsAnEmptyBlockAsNought()
+    ChooseBook()
+    Dim ed = Main.UMainContents1.UHMEditor1, tl = ed.UTienLuong1.GridTL1
+    Dim key = Sub(k As Keys) GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tl.txt_Focus, {New KeyEventArgs(k)})
+    Dim shown As String = BoxesShownBy(Sub()
+                                         ed.TabControl_Content.SelectedIndex = 1
+                                         ed.TabControl_Content.SelectedIndex = 0
+                                         tl.GotoCell(5, 2)
+                                         key(Keys.A)
+                                         tl.txt_Focus.Text = "AB.11312"
+                                         key(Keys.Enter)
+                                         For Each t As Integer In {3, 6}
+                                           ed.TabControl_Content.SelectedIndex = t
+                                         Next
+                                       End Sub, True)
+    Assert.Equal("", shown)
+    Dim total = ed.UTongHopVT1.SgView1.WBV.ActiveWorkbook.Worksheets(0).Cells("G6")
+    Assert.Equal(0.0, total.Value)
+    Assert.Equal("0,00", total.Text)
   End Sub
 End Class
