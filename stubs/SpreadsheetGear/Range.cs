@@ -249,8 +249,9 @@ namespace SpreadsheetGear
                     int n0 = arr.GetLength(0), n1 = arr.GetLength(1);
                     for (int r = 0; r < Math.Min(n0, RowCount); r++) for (int c = 0; c < Math.Min(n1, ColumnCount); c++) SetCellValue(GetCell(R1 + r, C1 + c, true), arr[r + arr.GetLowerBound(0), c + arr.GetLowerBound(1)]);
                 }
-                // A leading apostrophe is Excel's quote prefix: the text after it is the value (the parts write "'" & code).
-                else foreach (var c in All()) SetCellValue(c, value is string s && s.StartsWith("'") ? s.Substring(1) : value);
+                // A text is taken as Excel takes a text given as a cell's value: as entered (a number in the set's culture is a
+                // number, a leading apostrophe is the quote prefix, so the parts write "'" & code to keep a code as text).
+                else foreach (var c in All()) { if (value is string s) Enter(c, s, 0, 0); else SetCellValue(c, value); }
                 B.Changed();
             }
         }

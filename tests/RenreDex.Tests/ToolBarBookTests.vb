@@ -140,7 +140,7 @@ Public Class ToolBarBookTests
   End Sub
 
   ' An item whose one work (earth, AB.11312) uses no material: the materials summary's empty block keeps its total row,
-  ' whose sum takes in its own cell, which gives 0 as in Excel.
+  ' whose sum takes in its own cell, which gives 0 as in Excel; the labour block sums its row's price (written as text).
   <Fact>
   Public Sub TheMaterialsSummaryTotalsAnEmptyBlockAsNought()
     ChooseBook()
@@ -161,5 +161,6 @@ Public Class ToolBarBookTests
     Dim total = ed.UTongHopVT1.SgView1.WBV.ActiveWorkbook.Worksheets(0).Cells("G6")
     Assert.Equal(0.0, total.Value)
     Assert.Equal("0,00", total.Text)
+    Assert.Equal(195231.0, ed.UTongHopVT1.SgView1.WBV.ActiveWorkbook.Worksheets(0).Cells("G8").Value)
   End Sub
 End Class
