@@ -195,7 +195,7 @@ namespace SpreadsheetGear
                             case CellType.Numeric: return v.NumberValue;
                             case CellType.String: return v.StringValue;
                             case CellType.Boolean: return v.BooleanValue;
-                            case CellType.Error: return FormulaError.ForInt(v.ErrorValue).String;
+                            case CellType.Error: return Circular(v) ? 0.0 : (object)FormulaError.ForInt(v.ErrorValue).String;
                             default: return null;
                         }
                     }
@@ -212,6 +212,9 @@ namespace SpreadsheetGear
             }
             return null;
         }
+        // NPOI gives a formula that reaches its own cell (and those that read it) its own error "~CIRCULAR~REF~", which
+        // Excel has not: there, with no iterative calculation, such a formula gives 0.
+        static bool Circular(N.CellValue v) => v != null && v.CellType == CellType.Error && FormulaError.ForInt(v.ErrorValue) == FormulaError.CIRCULAR_REF;
         internal void SetCellValue(N.ICell c, object v)
         {
             if (v is DBNull) v = null;
@@ -246,20 +249,20 @@ namespace SpreadsheetGear
                     int n0 = arr.GetLength(0), n1 = arr.GetLength(1);
                     for (int r = 0; r < Math.Min(n0, RowCount); r++) for (int c = 0; c < Math.Min(n1, ColumnCount); c++) SetCellValue(GetCell(R1 + r, C1 + c, true), arr[r + arr.GetLowerBound(0), c + arr.GetLowerBound(1)]);
                 }
-                // A string is taken as Excel's object model takes a Value: a leading apostrophe is the quote prefix (the text
-                // after it is the value; the parts write "'" & code), a number or percentage in the invariant culture is a
-                // number (the parts write numbers as text, and percentages as "6.5%").
-                else foreach (var c in All()) SetCellValue(c, value is string s ? Typed(s) : value);
+                // A text is taken as Excel takes a text given as a cell's value: as entered (a number in the set's culture is a
+                // number, a leading apostrophe is the quote prefix, so the parts write "'" & code to keep a code as text); a
+                // number or percentage in the invariant culture, as the parts write numbers (and rates as "6.5%"), is that number.
+                else foreach (var c in All()) { if (value is string s) { object n = Invariant(c, s); if (n != null) SetCellValue(c, n); else Enter(c, s, 0, 0); } else SetCellValue(c, value); }
                 B.Changed();
             }
         }
 
-        static object Typed(string s)
+        object Invariant(N.ICell c, string s)
         {
-            if (s.StartsWith("'")) return s.Substring(1);
+            if (B.KeyOf(c.CellStyle).Format == "@") return null;
             if (double.TryParse(s, NumberStyles.Float, CultureInfo.InvariantCulture, out double d)) return d;
             if (s.EndsWith("%") && double.TryParse(s.TrimEnd('%'), NumberStyles.Float, CultureInfo.InvariantCulture, out d)) return d / 100;
-            return s;
+            return null;
         }
 
         string FormulaOf(N.ICell c)
@@ -311,7 +314,12 @@ namespace SpreadsheetGear
             {
                 var c = GetCell(R1, C1, false);
                 if (c == null) return "";
-                try { return new DataFormatter(B.Culture).FormatCellValue(c, B.Evaluator); }
+                try
+                {
+                    var f = new DataFormatter(B.Culture);
+                    if (c.CellType == CellType.Formula && Circular(B.Evaluator.Evaluate(c))) return f.FormatRawCellContents(0, c.CellStyle.DataFormat, c.CellStyle.GetDataFormatString());
+                    return f.FormatCellValue(c, B.Evaluator);
+                }
                 catch { return Convert.ToString(CellValue(c), B.Culture) ?? ""; }
             }
         }
