@@ -1,6 +1,7 @@
-' Written for the build (the first commit has no GridDGTH): the unit price summary sheet (UDuThau1.GridDGTH1 of the item
-' editor and of the settlement editor). In its plainest working form: the shared sheet GridSheetBase showing the table
-' (Data, ColWidths) that cGiaiDoan saves with the item, which the export's ĐGTH sheet writes (mExport_DGTH).
+' Written for the build (the first commit has no GridDGTH nor code that fills it): the unit price summary sheet
+' (UDuThau1.GridDGTH1 of the item editor, which fills it from the item's works when shown, and of the settlement editor,
+' which shows the item's kept copy). In its plainest working form: the shared sheet GridSheetBase showing the table
+' (Data, ColWidths) that cGiaiDoan keeps with the item and the export's ĐGTH sheet writes (mExport_DGTH).
 Public Class GridDGTH
     Inherits GridSheetBase
 
@@ -12,6 +13,9 @@ Public Class GridDGTH
     ''' </summary>
     Friend Overrides Sub FillData()
         If CurentHM Is Nothing OrElse CurentHM.TLData Is Nothing Then Exit Sub
+        ' A locked item (past the edition's limit) or one with no works has no summary, as its price sheets have none.
+        Dim Works() As DataRow = CurentHM.TLData.Data.Select("(MSCV<>'')AND(MSCV<>'Ñ')", "RowIndex")
+        If CurentHM.isLock OrElse Works.Length = 0 Then Data = Nothing : Exit Sub
         Dim t As New DataTable
         For Each c As String In {"State", "STT", "MSCV", "TenCV", "DVTinh", "KL", "DonGia", "ThanhTien", "Nhom", "MoreInfo", "RowIndex"}
             t.Columns.Add(c, If(c = "RowIndex", GetType(Integer), GetType(String)))
@@ -21,7 +25,7 @@ Public Class GridDGTH
         Next
         t.Rows.Add("", "STT", "Mã hiệu", "Tên công tác", "Đơn vị", "Khối lượng", "Đơn giá", "Thành tiền", "CH", "", t.Rows.Count)
         Dim Tong As Double = 0
-        For Each DR As DataRow In CurentHM.TLData.Data.Select("(MSCV<>'')AND(MSCV<>'Ñ')", "RowIndex")
+        For Each DR As DataRow In Works
             Dim MSCV As String = CStr(MiraLio.Converts.GetCellValue(DR, "MSCV", ""))
             Dim Ten As String = CStr(MiraLio.Converts.GetCellValue(DR, "TenCV", ""))
             If MSCV.StartsWith("#") Then t.Rows.Add("", "", MSCV, Ten, "", "", "", "", "CV", "", t.Rows.Count) : Continue For
@@ -32,6 +36,7 @@ Public Class GridDGTH
                        CStr(KL), CStr(DG), CStr(KL * DG), "CV", "", t.Rows.Count)
         Next
         t.Rows.Add("", "", "", "TỔNG CỘNG", "", "", "", CStr(Tong), "SUM", "", t.Rows.Count)
+        ColWidths = New Integer() {0, 40, 80, 300, 50, 80, 110, 120, 0, 0, 0}
         Data = t
     End Sub
 End Class

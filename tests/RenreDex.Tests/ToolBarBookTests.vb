@@ -185,12 +185,15 @@ Public Class ToolBarBookTests
   ' A project of two items with two works each typed from the book, exported through File > export to Excel (the user
   ' names the file and keeps every sheet): each item's sheets hold its own materials, labour, machines and prices (the
   ' item on screen's and the other's, kept when it was left), the materials analysis its works; saved and opened
-  ' again, the export gives them again (the item not on screen since is worked out first). No error the handlers catch.
+  ' again, the export gives them again (the items not on screen since are worked out first). A third item has no works
+  ' (no unit price summary). No error the handlers catch.
   <Fact>
   Public Sub TheExportHoldsEachItemsSheetsAlsoAfterSaveAndOpen()
-    FenveVia.mThongTinPB.SoHM = 2
+    FenveVia.mThongTinPB.SoHM = 3
     Dim DA As New RenreDex.Zendaria.EtaData.cDuAn
-    DA.CongTrinh.HangMucs.Add(New RenreDex.Zendaria.EtaData.cHangMuc("") With {.TenHM = "Hạng mục 2", .TLData = New RenreDex.Zendaria.WelroVan.cTLData(10)})
+    For Each n As String In {"Hạng mục 2", "Hạng mục 3"}
+      DA.CongTrinh.HangMucs.Add(New RenreDex.Zendaria.EtaData.cHangMuc("") With {.TenHM = n, .TLData = New RenreDex.Zendaria.WelroVan.cTLData(10)})
+    Next
     Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "toolbar_" & Now.Ticks & ".eta")
     DA.SaveAs(file)
     Dim Open = Function() RenreDex.Zendaria.ImportData.ImportData.Import(file, RenreDex.Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All)
