@@ -1,5 +1,5 @@
 ' Written for the build (the first commit has none of these): the settlement window FrmQuyetToan, reached through
-' its one instance (getInstance) by cGiaiDoan (which reads the phase's sheets from it when it keeps their data), the
+' its one instance (getInstance) by cGiaiDoan (which keeps the sheets only this window holds from it while it is open), the
 ' settlement export and the settlement sheets, in its plainest working form: the contents UMainContentsQT1 with the
 ' phase editor UGDEditor1 (quantities, materials, labour, machines, unit prices, material analysis, completed and
 ' extra quantities) and the project summaries (tender price, construction costs, equipment costs, cost summary).
