@@ -1,4 +1,4 @@
-﻿Imports MiraLio
+Imports MiraLio
 Imports MiraLio.WelroVan
 Imports MiraLio.mFonts
 Imports MiraLio.mStringFormats
@@ -153,7 +153,6 @@ Partial Public Class GridGiaVLQT
         If _Data Is Nothing OrElse AppMain.MyGD Is Nothing Then Exit Sub
         AppMain.MyGD.updttodbss(_Data, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
         Update2TLData(RowIndex)
-        AppMain.TaoCTVT()
         AppMain.DA.Changed = True
     End Sub
 

@@ -68,7 +68,7 @@ Public Class uToolBar
     ''' <summary>A province chosen: the book box lists its books (PathData\TinhTP\&lt;province&gt;\DonGia\*.dge).</summary>
     Private Sub cb_TinhTP_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cb_TinhTP.SelectedIndexChanged
         cb_DonGia.Items.Clear()
-        Dim p As String = ZentaLio.PathData() & "TinhTP\" & AppMain.TinhTP_FolderName & "\DonGia"
+        Dim p As String = ZentaLio.PathDataTinhTP() & AppMain.TinhTP_FolderName & "\DonGia"
         If Not IO.Directory.Exists(p) Then Exit Sub
         For Each f As String In IO.Directory.GetFiles(p, "*.dge")
             cb_DonGia.Items.Add(New DonGiaItem With {.Name = IO.Path.GetFileNameWithoutExtension(f)})
@@ -79,7 +79,7 @@ Public Class uToolBar
     Private Sub cb_DonGia_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cb_DonGia.SelectedIndexChanged
         If cb_DonGia.SelectedItem Is Nothing Then Exit Sub
         Dim Name As String = CType(cb_DonGia.SelectedItem, DonGiaItem).Name
-        DGCollection.DGCollect.Load(ZentaLio.PathData() & "TinhTP\" & AppMain.TinhTP_FolderName & "\DonGia\" & Name & ".dge")
+        DGCollection.DGCollect.Load(ZentaLio.PathDataTinhTP() & AppMain.TinhTP_FolderName & "\DonGia\" & Name & ".dge")
         DGCollection.DGCollect.ClearDTAll()
         AppMain.DA.CongTrinh.Infos.Item("TinhTP", "", True) = cb_TinhTP.Text
         AppMain.DA.CongTrinh.Infos.Item("TenDG", "", True) = Name

@@ -332,21 +332,11 @@ Public Class Form1Tests
     Dim OldSoHM As Integer = FenveVia.mThongTinPB.SoHM, OldSoCVMax As Integer = FenveVia.mThongTinPB.SoCVMax, OldLock As Boolean = AppMain.CurentHM.isLock
     FenveVia.mThongTinPB.SoHM = 1 : FenveVia.mThongTinPB.SoCVMax = 200 : AppMain.CurentHM.isLock = False
     ' The user names the file in the save box and keeps every sheet the settings box offers.
-    Dim answer As New Timer With {.Interval = 100}
-    AddHandler answer.Tick,
-      Sub()
-        For Each b As Form In Application.OpenForms.Cast(Of Form).ToList()
-          If b.GetType.Name = "DialogForm" Then b.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-          If b.GetType.Name = "DialogForm" OrElse TypeOf b Is ExportExcel_QT.frmExportSettings Then b.AcceptButton.PerformClick()
-        Next
-      End Sub
-    answer.Start()
     CloseBoxes.Stop()
     Dim boxes As String
     Try
-      boxes = BoxesShownBy(Sub() f.mnu_Export2Excel.PerformClick(), True)
+      boxes = ExportBoxes(f, file)
     Finally
-      answer.Dispose()
       IO.File.Delete(tpl)
       FenveVia.mThongTinPB.SoHM = OldSoHM : FenveVia.mThongTinPB.SoCVMax = OldSoCVMax : AppMain.CurentHM.isLock = OldLock
       CloseBoxes.Start()

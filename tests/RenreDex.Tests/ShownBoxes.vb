@@ -25,4 +25,25 @@ Friend Module ShownBoxes
     End Try
     Return Shown
   End Function
+
+  ''' <summary>
+  ''' File > export to Excel of the main window, the user naming File in the save box and keeping every sheet the
+  ''' settings box offers: the boxes shown (BoxesShownBy, with the caught errors).
+  ''' </summary>
+  Friend Function ExportBoxes(ByVal Main As RenreDex.Form1, ByVal File As String) As String
+    Dim answer As New Timer With {.Interval = 100}
+    AddHandler answer.Tick,
+      Sub()
+        For Each b As Form In Application.OpenForms.Cast(Of Form).ToList()
+          If b.GetType.Name = "DialogForm" Then b.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = File
+          If b.GetType.Name = "DialogForm" OrElse TypeOf b Is RenreDex.ExportExcel_QT.frmExportSettings Then b.AcceptButton.PerformClick()
+        Next
+      End Sub
+    answer.Start()
+    Try
+      Return BoxesShownBy(Sub() Main.mnu_Export2Excel.PerformClick(), True)
+    Finally
+      answer.Dispose()
+    End Try
+  End Function
 End Module

@@ -61,15 +61,8 @@ Public Class ToolBarBookTests
   <Fact>
   Public Sub TheChosenBookGivesATypedWorkCodeItsWorkAndPrices()
     ChooseBook()
-    Dim tl = Main.UMainContents1.UHMEditor1.UTienLuong1.GridTL1
-    Dim key = Sub(k As Keys) GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tl.txt_Focus, {New KeyEventArgs(k)})
     ' The code typed into the code cell of the first work row (a key starts the edit), then Enter.
-    Dim shown As String = BoxesShownBy(Sub()
-                                         tl.GotoCell(5, 2)
-                                         key(Keys.A)
-                                         tl.txt_Focus.Text = "AF.11111"
-                                         key(Keys.Enter)
-                                       End Sub, True)
+    Dim shown As String = BoxesShownBy(Sub() Type(5, 2, "AF.11111"), True)
     Assert.Equal("", shown)
     Dim dr As DataRow = AppMain.MyGD.TLData(5)
     Assert.StartsWith("Bê tông lót móng", CStr(dr("TenCV")))
@@ -114,17 +107,11 @@ Public Class ToolBarBookTests
   <Fact>
   Public Sub TheItemsScreensShowTheTypedWorkAsTheirTabsAreChosen()
     ChooseBook()
-    Dim ed = Main.UMainContents1.UHMEditor1, tl = ed.UTienLuong1.GridTL1
-    Dim key = Sub(k As Keys) GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tl.txt_Focus, {New KeyEventArgs(k)})
+    Dim ed = Main.UMainContents1.UHMEditor1
     Dim shown As String = BoxesShownBy(Sub()
                                          ed.TabControl_Content.SelectedIndex = 1
                                          ed.TabControl_Content.SelectedIndex = 0
-                                         For Each c As String() In {New String() {"2", "AF.11111"}, New String() {"12", "2"}}
-                                           tl.GotoCell(5, CInt(c(0)))
-                                           key(Keys.A)
-                                           tl.txt_Focus.Text = c(1)
-                                           key(Keys.Enter)
-                                         Next
+                                         TypeWork(5, "AF.11111", "2")
                                          For Each t As Integer In {1, 3, 5, 6}
                                            ed.TabControl_Content.SelectedIndex = t
                                          Next
@@ -145,15 +132,11 @@ Public Class ToolBarBookTests
   <Fact>
   Public Sub TheMaterialsSummaryTotalsAnEmptyBlockAsNought()
     ChooseBook()
-    Dim ed = Main.UMainContents1.UHMEditor1, tl = ed.UTienLuong1.GridTL1
-    Dim key = Sub(k As Keys) GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tl.txt_Focus, {New KeyEventArgs(k)})
+    Dim ed = Main.UMainContents1.UHMEditor1
     Dim shown As String = BoxesShownBy(Sub()
                                          ed.TabControl_Content.SelectedIndex = 1
                                          ed.TabControl_Content.SelectedIndex = 0
-                                         tl.GotoCell(5, 2)
-                                         key(Keys.A)
-                                         tl.txt_Focus.Text = "AB.11312"
-                                         key(Keys.Enter)
+                                         Type(5, 2, "AB.11312")
                                          For Each t As Integer In {3, 6}
                                            ed.TabControl_Content.SelectedIndex = t
                                          Next
@@ -165,16 +148,20 @@ Public Class ToolBarBookTests
     Assert.Equal(195231.0, ed.UTongHopVT1.SgView1.WBV.ActiveWorkbook.Worksheets(0).Cells("G8").Value)
   End Sub
 
-  ''' <summary>Types a work into row Row of the item on screen: its code, then its quantity (a key starts each edit).</summary>
-  Private Sub TypeWork(ByVal Row As Integer, ByVal Code As String, ByVal KL As String)
+  ''' <summary>Types Text into a cell of the item on screen's quantities (a key starts the edit), then Enter.</summary>
+  Private Sub Type(ByVal Row As Integer, ByVal Col As Integer, ByVal Text As String)
     Dim tl = Main.UMainContents1.UHMEditor1.UTienLuong1.GridTL1
     Dim key = Sub(k As Keys) GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tl.txt_Focus, {New KeyEventArgs(k)})
-    For Each c As String() In {New String() {"2", Code}, New String() {"12", KL}}
-      tl.GotoCell(Row, CInt(c(0)))
-      key(Keys.A)
-      tl.txt_Focus.Text = c(1)
-      key(Keys.Enter)
-    Next
+    tl.GotoCell(Row, Col)
+    key(Keys.A)
+    tl.txt_Focus.Text = Text
+    key(Keys.Enter)
+  End Sub
+
+  ''' <summary>Types a work into row Row of the item on screen: its code, then its quantity.</summary>
+  Private Sub TypeWork(ByVal Row As Integer, ByVal Code As String, ByVal KL As String)
+    Type(Row, 2, Code)
+    Type(Row, 12, KL)
   End Sub
 
   ''' <summary>The first row from From on whose cell in column Col reads Text.</summary>
@@ -209,20 +196,7 @@ Public Class ToolBarBookTests
                                     End Sub, True))
       For Round As Integer = 0 To 1
         Dim xls As String = IO.Path.Combine(IO.Path.GetTempPath(), "toolbar_" & Now.Ticks & ".xls")
-        Dim answer As New Timer With {.Interval = 100}
-        AddHandler answer.Tick,
-          Sub()
-            For Each b As Form In Application.OpenForms.Cast(Of Form).ToList()
-              If b.GetType.Name = "DialogForm" Then b.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = xls
-              If b.GetType.Name = "DialogForm" OrElse TypeOf b Is RenreDex.ExportExcel_QT.frmExportSettings Then b.AcceptButton.PerformClick()
-            Next
-          End Sub
-        answer.Start()
-        Try
-          Assert.DoesNotContain("Lỗi", BoxesShownBy(Sub() Main.mnu_Export2Excel.PerformClick(), True))
-        Finally
-          answer.Dispose()
-        End Try
+        Assert.DoesNotContain("Lỗi", ExportBoxes(Main, xls))
         Dim wb = SpreadsheetGear.Factory.GetWorkbook(xls)
         ' The prices of the materials, labour and machines of both items (the brick, mason and excavator of one each).
         For Each p As Object() In {New Object() {"Giá VL", "V0005", 1200.0}, New Object() {"Giá NC", "N1357", 212856.0}, New Object() {"Giá Máy", "M0101", 2850000.0}}

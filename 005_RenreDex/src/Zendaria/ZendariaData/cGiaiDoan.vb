@@ -626,7 +626,7 @@ Namespace Zendaria.ZendariaData
             Get
                 If ReGetFromGrid = True Then
                     ' The freight sheet of the main window's item editor, while the editor shows this item.
-                    Dim g As SoltaVex = If(AppMain.MyHMEditor IsNot Nothing AndAlso AppMain.MyHMEditor.HM Is Me, AppMain.MyHMEditor.UVatLieu1.es_CuocOto, Nothing)
+                    Dim g As SoltaVex = If(Editor IsNot Nothing, Editor.UVatLieu1.es_CuocOto, Nothing)
                     ' The snapshot is replaced only when the sheet and its data exist. Otherwise
                     ' the previous snapshot stays, unlike the grids above, which are always reset
                     ' first.
@@ -666,7 +666,7 @@ Namespace Zendaria.ZendariaData
             Get
                 If ReGetFromGrid = True Then
                     ' The freight sheet of the main window's item editor, while the editor shows this item.
-                    Dim g As SoltaVex = If(AppMain.MyHMEditor IsNot Nothing AndAlso AppMain.MyHMEditor.HM Is Me, AppMain.MyHMEditor.UVatLieu1.es_CuocSong, Nothing)
+                    Dim g As SoltaVex = If(Editor IsNot Nothing, Editor.UVatLieu1.es_CuocSong, Nothing)
                     ' Same rule as the road freight snapshot: nothing changes while the sheet or
                     ' its data is missing.
                     If g IsNot Nothing AndAlso g.Sheet IsNot Nothing AndAlso g.Data IsNot Nothing Then
@@ -702,7 +702,7 @@ Namespace Zendaria.ZendariaData
             Get
                 If ReGetFromGrid = True Then
                     ' The freight sheet of the main window's item editor, while the editor shows this item.
-                    Dim g As SoltaVex = If(AppMain.MyHMEditor IsNot Nothing AndAlso AppMain.MyHMEditor.HM Is Me, AppMain.MyHMEditor.UVatLieu1.es_CuocTC, Nothing)
+                    Dim g As SoltaVex = If(Editor IsNot Nothing, Editor.UVatLieu1.es_CuocTC, Nothing)
                     ' Same rule as the road freight snapshot: nothing changes while the sheet or
                     ' its data is missing.
                     If g IsNot Nothing AndAlso g.Sheet IsNot Nothing AndAlso g.Data IsNot Nothing Then
