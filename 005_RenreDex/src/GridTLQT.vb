@@ -114,11 +114,11 @@ Partial Public Class GridTLQT
     ''' Only rTieuDeCot is an array. The other three names each hold a single Range and are Nothing
     ''' until assigned.
     ''' </summary>
-    Dim rTieuDeBang As MiraLio.WelroVan.Range
-    Dim rTenCongTrinh As MiraLio.WelroVan.Range
-    Dim rTenHangMuc As MiraLio.WelroVan.Range
+    Friend rTieuDeBang As MiraLio.WelroVan.Range
+    Friend rTenCongTrinh As MiraLio.WelroVan.Range
+    Friend rTenHangMuc As MiraLio.WelroVan.Range
 
-    Dim rDienGiaiKL, rDonGia, rThanhTien, rHeSoDieuChinh As MiraLio.WelroVan.Range
+    Friend rDienGiaiKL, rDonGia, rThanhTien, rHeSoDieuChinh As MiraLio.WelroVan.Range
 
 #End Region
 

@@ -142,6 +142,8 @@ Friend Class frmPrintPreview
             nud_Adjust.Value = pct
             Lock_nud_Adjust_ValueChanged = False
 
+            ' A page laid out from a sheet's table (the quantities sheet's) has no worksheet.
+            If ZendariaPrintPreview1.prPage.WS Is Nothing Then Exit Sub
             With CType(ZendariaPrintPreview1.prPage.WS, IWorksheet)
                 With .PageSetup
                     chk_BlackAndWhite.Checked = .BlackAndWhite

@@ -685,6 +685,9 @@ Public Class cPrintSettings
     End Sub
     Public Property PrintableArea() As RectangleF
         Get
+            ' Where no printer gives one (none installed), the page is the whole paper, as a printer without hard
+            ' margins gives it; an empty area would leave no room for a row.
+            If _PrintableArea.IsEmpty Then Return New RectangleF(0, 0, mZendariaPrint.PrintPaperSize.Width, mZendariaPrint.PrintPaperSize.Height)
             Return _PrintableArea
         End Get
         Set(ByVal value As RectangleF)

@@ -28,8 +28,8 @@ Public Class MireVelPrintTests
     Assert.True(Paged(600).PagesBreak() > pages)
   End Sub
 
-  <Fact>
-  Public Sub PrintPreviewOpensOnASheet()
+  ''' <summary>The print preview that Show opens (modal), closed as soon as it shows.</summary>
+  Private Shared Function Preview(ByVal Show As Action) As MireVel.frmPrintPreview
     Dim shown As MireVel.frmPrintPreview = Nothing
     Dim tm As New System.Windows.Forms.Timer With {.Interval = 300}
     AddHandler tm.Tick,
@@ -39,9 +39,37 @@ Public Class MireVelPrintTests
         Next
       End Sub
     tm.Start()
-    Assert.True(MireVel.mZendariaPrint.ShowPreview(Sheet(120)))
-    tm.Stop()
+    Show()
+    tm.Dispose()
     Assert.NotNull(shown)
-    Assert.True(shown.prPage.PageCount > 1)
+    Return shown
+  End Function
+
+  <Fact>
+  Public Sub PrintPreviewOpensOnASheet()
+    Assert.True(Preview(Sub() Assert.True(MireVel.mZendariaPrint.ShowPreview(Sheet(120)))).prPage.PageCount > 1)
+  End Sub
+
+  ' File > Print of the main window over an item of three works, two with their quantities described (no printer
+  ' here): one page that holds, over the works, the title, project and item lines and column heads as the sheet shows
+  ' them, with nothing the handlers catch.
+  <Fact>
+  Public Sub FilePrintLaysTheItemsWorksOnAPageUnderTheSheetsTitleAndColumnHeads()
+    Using s As New QuantitiesSheetTests.SheetOnScreen
+      Dim page As MireVel.cPrintBase = Nothing
+      Dim boxes As String = BoxesShownBy(Sub()
+                                           For Each r As Integer In {5, 7, 9}
+                                             s.Type(r, 2, "AB.11111")
+                                             If r < 9 Then s.Type(r + 1, 3, "2*3+" & r)
+                                           Next
+                                           page = Preview(Sub() RenreDex.My.MyProject.Forms.Form1.mnu_Print.PerformClick()).prPage
+                                         End Sub, True)
+      Assert.Equal("", boxes)
+      Assert.Equal(1, page.PageCount)
+      Assert.Equal({"BẢNG DỰ TOÁN HẠNG MỤC CÔNG TRÌNH", "Công trình: " & AppMain.MyCT.TenCT, "Hạng mục: " & AppMain.MyGD.TenHM},
+                   page.Data.Select("Nhom='TH'", "RowIndex").Select(Function(r) CStr(New MiraLio.WelroVan.Range(CStr(r("STT"))).Value)))
+      Dim heads() As DataRow = page.Data.Select("Nhom='CH'", "RowIndex")
+      Assert.Equal({"Tên công việc", "Đơn giá", "Nhân công"}, {heads(0)("TenCV"), heads(0)("DGVL"), heads(1)("DGNC")})
+    End Using
   End Sub
 End Class

@@ -72,15 +72,52 @@ Public Class prTienLuong
     ''' so Draw cannot run.
     ''' </summary>
     Public Sub New(Optional ByVal iData As DataTable = Nothing)
-        Me.Data = iData
         ' Column widths start from the form's grid GridTL1; PagesBreak reads them from the grid
         ' again.
         Me.gTL = Form1.UMainContents1.UHMEditor1.UTienLuong1.GridTL1
+        Me.Data = CoTieuDe(iData)
 
         PagesBreak()
 
         ReportFooter.Visible = False
     End Sub
+
+    ''' <summary>
+    ''' The sheet's rows from RowIndex 5 under the title rows (Nhom 'TH', RowIndex 0 to 2: title, project and item,
+    ''' each in STT) and the column-head rows (Nhom 'CH', RowIndex 3: the captions of the single columns and of the
+    ''' groups over their first columns, RowIndex 4: those of the group columns) that Draw_TieuDeBang and Draw_TieuDeCot
+    ''' read, as the sheet (gTL) shows them: the sheet keeps them on itself, not in its table. The amounts and
+    ''' coefficients, numbers in the sheet's table, are text here, as the captions are.
+    ''' </summary>
+    Private Function CoTieuDe(ByVal iData As DataTable) As DataTable
+        If iData Is Nothing Then Return Nothing
+        If gTL.rTieuDeBang Is Nothing Then gTL.InitHeaderRanges()
+        Dim D As DataTable = iData.Clone
+        For Each C As DataColumn In D.Columns
+            If C.DataType Is GetType(Double) Then C.DataType = GetType(String)
+        Next
+        Dim TieuDe() As MiraLio.WelroVan.Range = {gTL.rTieuDeBang, gTL.rTenCongTrinh, gTL.rTenHangMuc}
+        Dim TieuDeCot() As MiraLio.WelroVan.Range = gTL.rTieuDeCot.Concat({gTL.rDienGiaiKL, gTL.rDonGia, gTL.rThanhTien, gTL.rHeSoDieuChinh}).ToArray
+        For RowIndex As Integer = 0 To 4
+            Dim DR As DataRow = D.NewRow
+            DR("RowIndex") = RowIndex
+            DR("Height") = gTL.RowHeights(RowIndex)
+            If RowIndex < 3 Then
+                DR("Nhom") = "TH"
+                DR("STT") = TieuDe(RowIndex).ToStrX
+            Else
+                DR("Nhom") = "CH"
+                For Each R As MiraLio.WelroVan.Range In TieuDeCot
+                    If R.RowIndex = RowIndex Then DR(R.ColumnIndex) = R.Value
+                Next
+            End If
+            D.Rows.Add(DR)
+        Next
+        For Each DR As DataRow In iData.Select("RowIndex>=5")
+            D.Rows.Add(DR.ItemArray)
+        Next
+        Return D
+    End Function
     ''' <summary>
     ''' Returns the height a data row needs when printed; only paging uses it. Hidden rows (negative
     ''' Height) return 0; any other row returns at least DefaultRowHeight.
