@@ -56,7 +56,8 @@ Public Class uVatLieuQT
         End Select
     End Sub
 
-    ''' <summary>Opens the item's sheet on the freight tab named tab when none is open (with KeptOnly, only one the item keeps).</summary>
+    ''' <summary>Opens the item's sheet on the freight tab named tab when none is open (with KeptOnly, only one the item keeps:
+    ''' its rows, or its Infos alone for a workbook method's sheet, whose lines are the workbook's).</summary>
     Private Sub MoSheetCuoc(ByVal tab As String, ByVal KeptOnly As Boolean)
         Dim es As SoltaVex, GridData As MiraLio.EtaData.StringHash, NewSheet As Func(Of String, MiraLio.Interfaces.iSoltaVex)
         Select Case tab
@@ -65,7 +66,7 @@ Public Class uVatLieuQT
             Case "CuocBo" : es = es_CuocTC : GridData = AppMain.CurentHM.GridData_CuocTC(False) : NewSheet = AddressOf CuocTC.mCuocTC.NewSheet
             Case Else : Exit Sub
         End Select
-        If es.Sheet Is Nothing AndAlso (Not KeptOnly OrElse GridData.Item("Data", "", True) <> "") Then es.Sheet = KeptSheet(GridData, NewSheet)
+        If es.Sheet Is Nothing AndAlso (Not KeptOnly OrElse GridData.Item("Data", "", True) & GridData.Item("Infos", "", True) <> "") Then es.Sheet = KeptSheet(GridData, NewSheet)
     End Sub
 
     ''' <summary>

@@ -186,13 +186,14 @@ Public Class CuocOtoSheetTests
     ''' Runs Act on the main window as the program starts it (Form1 shown, its start-up done), then on a new project of
     ''' one item for each list of materials (each item one work using them), with the edition's item and work limits
     ''' of an edition that has them (the free edition's are 0, which locks the items) and the shipped files the freight
-    ''' tabs read in the program's data folder, for this run only. The errors the handlers catch are shown as where
+    ''' tabs and the export read in the program's data folder, for this run only. The errors the handlers catch are shown as where
     ''' ShowMSG.txt is; the text of the boxes comes back. The window goes afterwards, as when the program closes.
     ''' </summary>
     Friend Shared Function OnMainWindow(ByVal Act As Action(Of RenreDex.Form1), ByVal ParamArray Items()() As ElriNia.cHP) As String
         Dim Placed As New List(Of String)
         For Each f() As String In {New String() {"MauTHKPHM", "Mac dinh.kphm"}, New String() {"CuocVC", "Mau_CuocOto.CVC"}, _
-                                   New String() {"", "MauCuocTC588.xls"}, New String() {"", "MauCuocTCTT10.xls"}}
+                                   New String() {"", "MauCuocTC588.xls"}, New String() {"", "MauCuocTCTT10.xls"}, _
+                                   New String() {"", "Export.xls"}, New String() {"", "TongHopVT.xls"}}
             Dim t As String = ZentaLio.PathData & If(f(0) = "", "", f(0) & "\") & f(1)
             If IO.File.Exists(t) Then Continue For
             IO.Directory.CreateDirectory(ZentaLio.PathData & f(0))
@@ -328,6 +329,35 @@ Public Class CuocOtoSheetTests
                 vl.SelectedTabChanged("THVL")
                 Assert.Equal(16000.0, Value(vl.GridTHVL1.Data.Select("MSVT='X1'")(0)("GiaHT")), 6)
             End Sub, {XiMang, Thep})
+        Assert.Equal("", shown)
+    End Sub
+
+    ' Road freight by Quảng Ninh: the item's road method switched from Quảng Bình (whose sheet hands on each material's
+    ' price at the site) to Quảng Ninh, and the sand's first leg typed there, 10 km at 2 a km (unit factor 1): its total,
+    ' 20, is the sand's road freight on the material price sheet, taken from the sheet's total column U (site price 100 +
+    ' 20); the cement carried nowhere keeps its price of 1,000 (Quảng Bình's site price is no freight of Quảng Ninh's).
+    <Fact>
+    Public Sub QuangNinhRoadFreightChosenAfterQuangBinhReachesThePriceSheet()
+        Dim Cat As New ElriNia.cHP("", "V0001", "", "Cát vàng", "m3", 0.5, 100, 100, 100, "VL", "", "", "")
+        Dim XiMang As New ElriNia.cHP("", "V0002", "", "Xi măng", "kg", 0.5, 1000, 1000, 1000, "VL", "", "", "")
+        Dim shown As String = OnMainWindow(
+            Sub(f)
+                Dim vl As RenreDex.uVatLieuQT = f.UMainContents1.UHMEditor1.UVatLieu1
+                f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1
+                vl.SelectedTabChanged("CuocOto")
+                For Each Method As String In {"Quảng Bình", "Quảng Ninh"}
+                    DirectCast(vl.es_CuocOto.Controls.Find("cb_CachTinhCuocOto", True)(0), Windows.Forms.ComboBox).SelectedItem = Method
+                Next
+                Dim s As cCuocOto_QuangNinh = DirectCast(vl.es_CuocOto.Sheet, cCuocOto_QuangNinh)
+                Type(s, 7, s.ColIndex_CuLy, "10")
+                Type(s, 7, s.ColIndex_GiaCuoc, "2")
+                Assert.Equal(20.0, Value(vl.es_CuocOto.Data.Select("RowIndex=6")(0)("TongCuoc")), 6)
+                vl.SelectedTabChanged("GiaVL")
+                Dim Row = Function(MSVT As String) vl.GridGiaVL1.Data.Select("MSVT='" & MSVT & "'")(0)
+                Assert.Equal("20" & ConstDefinition.sp_iCell & "='Cước ô tô'!U7", CStr(Row("V0001")("CuocOto")))
+                Assert.Equal(120.0, Value(Row("V0001")("GiaHT")), 6)
+                Assert.Equal(1000.0, Value(Row("V0002")("GiaHT")), 6)
+            End Sub, {Cat, XiMang})
         Assert.Equal("", shown)
     End Sub
 

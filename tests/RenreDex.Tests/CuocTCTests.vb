@@ -39,51 +39,80 @@ Public Class CuocTCTests
 
     ' Manual transport by 588 on the main window's manual tab: the method chosen on the sheet's toolbar shows the 588
     ' workbook (the shipped template) filled with the item's sand; the wage (H9, 100,000) and a distance of 30 m entered
-    ' price its line: 100,000 x (loading 0.35 + 0.15 + first 10 m 0.17 + two further 10 m at 0.1) = 87,000 a m3. The item
-    ' keeps the method, its line and the workbook: saved and opened again, the tab shows the line priced, and the
-    ' export's manual freight writer copies the workbook's sheet with the figure.
+    ' price its line: 100,000 x (loading 0.35 + 0.15 + first 10 m 0.17 + two further 10 m at 0.1) = 87,000 a m3, which the
+    ' material price sheet takes as the sand's manual freight (its site price 120 + 87,000, the item's price method NhapTay
+    ' adding freight). The item keeps the method, its line and the workbook: saved and opened again, the price sheet
+    ' takes it again and the tab shows the line priced; the export (File > export to Excel) copies the workbook's sheet.
     <Fact>
-    Public Sub TheManualTabsMethod588PricesALineThatTheItemKeepsAndTheExportWrites()
+    Public Sub TheManualTabsMethod588PricesALineThatReachesThePriceSheetAndTheExport()
         Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "cuoctc588_" & Now.Ticks & ".eta")
+        Dim xls As String = IO.Path.ChangeExtension(file, ".xls")
         Dim shown As String = CuocOtoSheetTests.OnMainWindow(
             Sub(f)
-                Dim ed As RenreDex.uHMEditor = f.UMainContents1.UHMEditor1
-                ' The item's manual tab and the sheet of the workbook it shows.
-                Dim ShowTab = Sub()
-                                  ed.TabControl_Content.SelectedIndex = 1
-                                  ed.UVatLieu1.SelectedTabChanged("CuocBo")
-                              End Sub
-                Dim Workbook = Function() View(ed.UVatLieu1.es_CuocTC).ActiveWorksheet
-                ShowTab()
-                Dim cb As Windows.Forms.ComboBox = ed.UVatLieu1.es_CuocTC.Controls.Find("cb_CachTinhCuocTC", True)(0)
-                cb.SelectedItem = "Theo QĐ 588"
-                Dim ws As SpreadsheetGear.IWorksheet = Workbook()
+                Dim vl As RenreDex.uVatLieuQT = f.UMainContents1.UHMEditor1.UVatLieu1
+                Dim ws As SpreadsheetGear.IWorksheet = Priced(f, "Theo QĐ 588")
                 Assert.Equal("CuocVanChuyenTC", ws.Name)
                 Assert.Equal("Cát", CStr(ws.Cells("E12").Value))
-                ' The user's entries, as the workbook view hands them on.
-                Dim Enter As Reflection.MethodInfo = GetType(SpreadsheetGear.Windows.Forms.WorkbookView).GetMethod("Enter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                Enter.Invoke(View(ed.UVatLieu1.es_CuocTC), {ws.Cells("H9"), "100000"})
-                Enter.Invoke(View(ed.UVatLieu1.es_CuocTC), {ws.Cells("H12"), "30"})
                 Assert.Equal(87000.0, Converts.ToDbl(ws.Cells("M12").Value, 0), 6)
+                Dim Sand = Function() vl.GridGiaVL1.Data.Select("MSVT='C1'")(0)
+                vl.SelectedTabChanged("GiaVL")
+                Assert.Equal("87000" & ConstDefinition.sp_iCell & "='Cước TC'!M12", CStr(Sand()("CuocSucNguoi")))
+                Assert.Equal(87120.0, Converts.ToDbl(Split(CStr(Sand()("GiaHT")), ConstDefinition.sp_iCell)(0), 0), 6)
 
                 AppMain.DA.FullName = file
                 f.mnu_Save.PerformClick()
                 Assert.True(RenreDex.Zendaria.ImportData.ImportData.Import(file, RenreDex.Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All))
-                ShowTab()
-                Assert.Equal(87000.0, Converts.ToDbl(Workbook().Cells("M12").Value, 0), 6)
+                f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1
+                vl.SelectedTabChanged("GiaVL")
+                Assert.StartsWith("87000" & ConstDefinition.sp_iCell, CStr(Sand()("CuocSucNguoi")))
+                vl.SelectedTabChanged("CuocBo")
+                Assert.Equal(87000.0, Converts.ToDbl(View(vl.es_CuocTC).ActiveWorksheet.Cells("M12").Value, 0), 6)
 
-                ' The export of an item whose material prices add the freight.
-                AppMain.CurentHM.VL_CachTinhGiaVL = mEnums.CachTinhGiaVLEnum.CongCuocVC
-                Dim HMs() As RenreDex.Zendaria.EtaData.cHMData = Split(RenreDex.ExportExcel_QT.mHangMuc2Str.AllHM2Str(), ConstDefinition.sp_oDataRow).Select(Function(h) New RenreDex.Zendaria.EtaData.cHMData(h)).ToArray
-                Dim v As New SpreadsheetGear.Windows.Forms.WorkbookView With {.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbook(CuocOtoSheetTests.Shipped("Export.xls"), AppMain.OpenExcelCultureInfo)}
-                RenreDex.ExportExcel_QT.mExport_CuocTC.Write_CuocTC(HMs, v)
-                ws = v.ActiveWorkbook.Worksheets("Cước thủ công 588 (0)")
+                Assert.DoesNotContain("Lỗi", ExportBoxes(f, xls))
+                ws = SpreadsheetGear.Factory.GetWorkbook(xls).Worksheets("Cước thủ công 588 (0)")
                 Assert.Equal("C1", CStr(ws.Cells("B12").Value))
                 Assert.Equal(87000.0, Converts.ToDbl(ws.Cells("M12").Value, 0), 6)
+            End Sub, {New ElriNia.cHP("", "C1", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "")})
+        IO.File.Delete(file) : IO.File.Delete(xls)
+        Assert.DoesNotContain("Lỗi", shown)
+    End Sub
+
+    ' Manual transport by TT 10 and by TT 12 (the TT 10 template, whose columns both take): the sand's line priced at
+    ' 30 m (the same norms, 87,000 a m3 in Q) is saved with the item, with no error box, and comes back on the tab.
+    <Fact>
+    Public Sub TheManualTabsTT10AndTT12LinesAreKeptThroughSaveAndOpen()
+        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "cuoctctt10_" & Now.Ticks & ".eta")
+        Dim shown As String = CuocOtoSheetTests.OnMainWindow(
+            Sub(f)
+                For Each Method As String In {"Theo TT 10", "Theo TT 12"}
+                    Assert.Equal(87000.0, Converts.ToDbl(Priced(f, Method).Cells("Q12").Value, 0), 6)
+                    AppMain.DA.FullName = file
+                    f.mnu_Save.PerformClick()
+                    Assert.True(RenreDex.Zendaria.ImportData.ImportData.Import(file, RenreDex.Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All))
+                    f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1
+                    f.UMainContents1.UHMEditor1.UVatLieu1.SelectedTabChanged("CuocBo")
+                    Dim ws As SpreadsheetGear.IWorksheet = View(f.UMainContents1.UHMEditor1.UVatLieu1.es_CuocTC).ActiveWorksheet
+                    Assert.Equal(30.0, Converts.ToDbl(ws.Cells("H12").Value, 0), 6)
+                    Assert.Equal(87000.0, Converts.ToDbl(ws.Cells("Q12").Value, 0), 6)
+                Next
             End Sub, {New ElriNia.cHP("", "C1", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "")})
         IO.File.Delete(file)
         Assert.Equal("", shown)
     End Sub
+
+    ''' <summary>The item's manual tab on the main window with Method chosen on its toolbar, the wage (H9, 100,000) and the
+    ''' distance of the first material (H12, 30 m) entered as the workbook view hands a user's entries on: its sheet.</summary>
+    Private Shared Function Priced(ByVal f As RenreDex.Form1, ByVal Method As String) As SpreadsheetGear.IWorksheet
+        Dim vl As RenreDex.uVatLieuQT = f.UMainContents1.UHMEditor1.UVatLieu1
+        f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1
+        vl.SelectedTabChanged("CuocBo")
+        DirectCast(vl.es_CuocTC.Controls.Find("cb_CachTinhCuocTC", True)(0), Windows.Forms.ComboBox).SelectedItem = Method
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = View(vl.es_CuocTC)
+        Dim Enter As Reflection.MethodInfo = GetType(SpreadsheetGear.Windows.Forms.WorkbookView).GetMethod("Enter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Enter.Invoke(v, {v.ActiveWorksheet.Cells("H9"), "100000"})
+        Enter.Invoke(v, {v.ActiveWorksheet.Cells("H12"), "30"})
+        Return v.ActiveWorksheet
+    End Function
 
     ''' <summary>The workbook view a freight tab shows.</summary>
     Private Shared Function View(ByVal c As Windows.Forms.Control) As SpreadsheetGear.Windows.Forms.WorkbookView

@@ -328,6 +328,9 @@ Namespace CuocOto
             Catch ex As Exception
                 BrameNix.mEEr.Report(ex, "cCuocOto_QuangNinh.CalcAll", "", Nothing)
                 Return False
+            Finally
+                ' The totals go to the material price sheet as the other road sheets hand them (VL_CuocOto, "price<>row").
+                If AppMain.CurentHM IsNot Nothing Then AppMain.CurentHM.SetGiaCollections(AppMain.CurentHM.VL_CuocOto, _Data, "Nhom='VT'", "MSVT", "TenVT", "DVTinh", "TongCuoc")
             End Try
         End Function
 

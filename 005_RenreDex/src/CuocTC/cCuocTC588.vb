@@ -194,9 +194,18 @@ Namespace CuocTC
             End Try
         End Sub
 
-        ''' <summary>The rule's lines (GetCurData), this sheet (GridData_CuocTC) and the workbook (the export's key) kept.</summary>
+        ''' <summary>The rule's lines (GetCurData), this sheet (GridData_CuocTC) and the workbook (the export's key) kept; each
+        ''' material's total goes to the item's manual freight (VL_CuocTC, "price&lt;&gt;row") as the other manual sheets hand it
+        ''' to the material price sheet.</summary>
         Private Sub Keep()
             Rule.GetCurData(WBV)
+            Dim ws As IWorksheet = WBV.ActiveWorksheet
+            AppMain.CurentHM.VL_CuocTC.Clear()
+            For r As Integer = 11 To ws.UsedRange.Row + ws.UsedRange.RowCount
+                Dim VT() As String = {Rule.Col_MSVT, Rule.Col_TenVT, Rule.Col_DVTinh}.Select(Function(c) BrameNix.Converts.ToStr(ws.Cells(r, c).Value, "").Trim).ToArray
+                Dim Key As String = String.Join(BrameNix.ConstDefinition.sp_iDataRow, VT)
+                If VT(0) <> "" AndAlso Not AppMain.CurentHM.VL_CuocTC.ContainsKey(Key) Then AppMain.CurentHM.VL_CuocTC.Add(Key, BrameNix.Converts.ToDbl(ws.Cells(r, Rule.Col_TongCuoc).Value, 0) & "<>" & r)
+            Next
             AppMain.CurentHM.get_GridData_CuocTC(True)
             AppMain.MyCT.ExcelAdditions("HM." & AppMain.HMIndex & ".CuocTC588WB") = WBV.ActiveWorkbook
         End Sub

@@ -9,7 +9,8 @@ Namespace Zendaria.EtaData
     ''' An item of work of the works (cCongTrinh.HangMucs). It holds what a settlement stage (cGiaiDoan) holds:
     ''' quantities (TLData), prices, labour and machine settings, summaries, all written by DataClass and read
     ''' back by New(HMStr) in the same layout; and the transport-cost data of the TT10/2020 and 588 sheets, which
-    ''' DataClass appends as entries named "cHangMuc.*" (tables as StringHash, road lists as JSON).
+    ''' DataClass appends as entries named "cHangMuc.*" (tables as StringHash, road lists and the TT 10/TT 12 manual
+    ''' lines as JSON).
     ''' </summary>
     <Serializable()> Friend Class cHangMuc
         Inherits cGiaiDoan
@@ -33,7 +34,7 @@ Namespace Zendaria.EtaData
         Friend NhanCongGiaGocs As New Hashtable
         Friend NguyenGiaMay As New Hashtable
 
-        Private Shared ReadOnly TableNames() As String = {"VL_CuocTCTT10", "GiaNhienLieuLaiXeTT10", "GiaNhanCongLaiXeTT10", "DonGiaVanChuyenTT10",
+        Private Shared ReadOnly TableNames() As String = {"GiaNhienLieuLaiXeTT10", "GiaNhanCongLaiXeTT10", "DonGiaVanChuyenTT10",
             "VL_CuocTC588", "VL_CuocBien588", "DonGiaVanChuyen588", "NhanCongGiaGocs", "NguyenGiaMay"}
 
         Friend Sub New(Optional ByVal HMStr As String = "")
@@ -47,6 +48,14 @@ Namespace Zendaria.EtaData
                         DataCuocTT10 = JsonConvert.DeserializeObject(Of List(Of CuocUser))(s(1))
                     Case "DataCuoc588"
                         DataCuoc588 = JsonConvert.DeserializeObject(Of List(Of CuocUser))(s(1))
+                    Case "VL_CuocTCTT10"
+                        ' The TT 10/TT 12 manual lines (CuocTC588 by the material's key) and the wage kept with them (H9LuongNC).
+                        VL_CuocTCTT10 = New Hashtable
+                        If s(1).StartsWith("{") Then
+                            For Each p As Linq.JProperty In Linq.JObject.Parse(s(1)).Properties
+                                VL_CuocTCTT10(p.Name) = If(p.Value.Type = Linq.JTokenType.Object, p.Value.ToObject(Of CuocTC588)(), DirectCast(p.Value, Linq.JValue).Value)
+                            Next
+                        End If
                     Case "HiddenColTT10"
                         HiddenColTT10 = New List(Of String)(Split(s(1), sp_iDataRow))
                         HiddenColTT10.RemoveAll(Function(c) c = "")
@@ -65,7 +74,6 @@ Namespace Zendaria.EtaData
         Private Property Table(ByVal name As String) As Hashtable
             Get
                 Select Case name
-                    Case "VL_CuocTCTT10" : Return VL_CuocTCTT10
                     Case "GiaNhienLieuLaiXeTT10" : Return GiaNhienLieuLaiXeTT10
                     Case "GiaNhanCongLaiXeTT10" : Return GiaNhanCongLaiXeTT10
                     Case "DonGiaVanChuyenTT10" : Return DonGiaVanChuyenTT10
@@ -79,7 +87,6 @@ Namespace Zendaria.EtaData
             End Get
             Set(ByVal value As Hashtable)
                 Select Case name
-                    Case "VL_CuocTCTT10" : VL_CuocTCTT10 = value
                     Case "GiaNhienLieuLaiXeTT10" : GiaNhienLieuLaiXeTT10 = value
                     Case "GiaNhanCongLaiXeTT10" : GiaNhanCongLaiXeTT10 = value
                     Case "DonGiaVanChuyenTT10" : DonGiaVanChuyenTT10 = value
@@ -106,6 +113,7 @@ Namespace Zendaria.EtaData
             If st = "" Then Return ""
             If DataCuocTT10 IsNot Nothing Then st &= sp_oHMInfos & "cHangMuc.DataCuocTT10" & sp_iHMInfos & JsonConvert.SerializeObject(DataCuocTT10)
             If DataCuoc588 IsNot Nothing Then st &= sp_oHMInfos & "cHangMuc.DataCuoc588" & sp_iHMInfos & JsonConvert.SerializeObject(DataCuoc588)
+            If VL_CuocTCTT10 IsNot Nothing Then st &= sp_oHMInfos & "cHangMuc.VL_CuocTCTT10" & sp_iHMInfos & JsonConvert.SerializeObject(VL_CuocTCTT10)
             st &= sp_oHMInfos & "cHangMuc.HiddenColTT10" & sp_iHMInfos & String.Join(sp_iDataRow, HiddenColTT10.ToArray)
             st &= sp_oHMInfos & "cHangMuc.VL_IsUseCuocBien" & sp_iHMInfos & VL_IsUseCuocBien.ToString
             st &= sp_oHMInfos & "cHangMuc.VL_CuocBienCachTinh" & sp_iHMInfos & VL_CuocBienCachTinh
