@@ -5,8 +5,8 @@ Partial Public Class GridTLQT
 
     ''' <summary>
     ''' Pastes tab- and line-separated clipboard text starting at the selected cell. Rows are
-    ''' written in RowIndex order, then the touched rows are recalculated and the touched groups
-    ''' refreshed. One undo entry holds the table before and after.
+    ''' written in RowIndex order, then the touched rows are recalculated, the touched groups
+    ''' refreshed and the works numbered. One undo entry holds the table before and after.
     ''' </summary>
     Public Sub Paste(Optional ByVal iAutoConvertFont As Boolean = False)
         Try
@@ -193,6 +193,7 @@ Partial Public Class GridTLQT
             reRows = Nothing
             reCells = Nothing
             AppMain.DA.Changed = True
+            TLData.AutoSTT(AppMain.MyGD, False)
             TLData.CalcSheet(-1)
             Me.Draw()
             ' The after-state is stored last, so undo covers the recalculations and group

@@ -211,4 +211,51 @@ Public Class QuantitiesSheetTests
     End Using
   End Sub
 
+  ' A quantity described with decimals counts as described (the project keeps no rounding of its descriptions: 4
+  ' decimals, as the settlement reads it), not rounded to whole units.
+  <Fact>
+  Public Sub ADecimalDescriptionCountsWithItsDecimals()
+    Using s As New SheetOnScreen
+      s.Type(5, 2, "AB.11111")
+      s.Press(Keys.Enter)
+      s.Type(6, 3, "2*3.5*0.22")
+      s.Type(7, 3, "1.5*0.22*2")
+      Assert.Equal(2.2, s.Value(5, "KL"), 6)
+      Assert.Equal(44000.0, s.Value(5, "GTNC"), 6)
+    End Using
+  End Sub
+
+  ' A work copied (its whole row) and pasted lower down is numbered as the sheet's works are, not by its copy's number.
+  <Fact>
+  Public Sub APastedWorkTakesTheNextNumber()
+    Using s As New SheetOnScreen
+      s.Type(5, 2, "AB.11111")
+      s.Sheet.RangeSelected = New MiraLio.WelroVan.Range(5, 0, 1, 37)
+      s.Sheet.Copy()
+      s.Sheet.GotoCell(8, 0)
+      s.Sheet.Paste()
+      Assert.Equal("2", CStr(AppMain.MyGD.TLData(8)("STT")))
+    End Using
+  End Sub
+
+  ' Quantities > delete the empty rows: the works that move up keep their formulas on their own rows (unit prices
+  ' by their coefficients, the described quantity by its description, which had run to the sheet's last row), so
+  ' the next recalculation (a quantity typed) gives each work its amounts.
+  <Fact>
+  Public Sub TheWorksMovedUpByDeletingTheEmptyRowsKeepTheirAmounts()
+    Using s As New SheetOnScreen
+      s.Type(5, 2, "AB.11111")
+      s.Type(5, 12, "2")
+      s.Type(9, 2, "AB.11111")
+      s.Press(Keys.Enter)
+      s.Type(10, 3, "2*3+1")
+      Assert.Equal("", BoxesShownBy(Sub() RenreDex.My.MyProject.Forms.Form1.mnu_XoaCacDongTLTrong.PerformClick(), True))
+      Assert.Equal(7, AppMain.MyGD.TLData.LastRowIndex)
+      s.Type(5, 12, "3")
+      Assert.Equal(7.0, s.Value(6, "KL"))
+      Assert.Equal(140000.0, s.Value(6, "GTNC"))
+      Assert.Equal(60000.0, s.Value(5, "GTNC"))
+    End Using
+  End Sub
+
 End Class

@@ -172,8 +172,8 @@ Public Class ToolBarBookTests
   ' A project of two items with two works each typed from the book, exported through File > export to Excel (the user
   ' names the file and keeps every sheet): each item's sheets hold its own materials, labour, machines and prices (the
   ' item on screen's and the other's, kept when it was left), the materials analysis its works; saved and opened
-  ' again, the export gives them again (the items not on screen since are worked out first). A third item has no works
-  ' (no unit price summary). No error the handlers catch.
+  ' again, the export gives them again (the items not on screen since are worked out first), its info sheet the province
+  ' and book. A third item has no works (no unit price summary). No error the handlers catch.
   <Fact>
   Public Sub TheExportHoldsEachItemsSheetsAlsoAfterSaveAndOpen()
     FenveVia.mThongTinPB.SoHM = 3
@@ -198,6 +198,8 @@ Public Class ToolBarBookTests
         Dim xls As String = IO.Path.Combine(IO.Path.GetTempPath(), "toolbar_" & Now.Ticks & ".xls")
         Assert.DoesNotContain("Lỗi", ExportBoxes(Main, xls))
         Dim wb = SpreadsheetGear.Factory.GetWorkbook(xls)
+        ' The project's info: the province and the book chosen on the bar.
+        Assert.Equal({"HaNoi", "HaNoi_2024"}, {wb.Worksheets("Thông tin").Cells("E18").Value, wb.Worksheets("Thông tin").Cells("E19").Value})
         ' The prices of the materials, labour and machines of both items (the brick, mason and excavator of one each).
         For Each p As Object() In {New Object() {"Giá VL", "V0005", 1200.0}, New Object() {"Giá NC", "N1357", 212856.0}, New Object() {"Giá Máy", "M0101", 2850000.0}}
           Dim ws = wb.Worksheets(CStr(p(0)))

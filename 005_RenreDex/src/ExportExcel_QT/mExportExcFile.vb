@@ -123,6 +123,9 @@ Module mExportExcFile
             Dim dDataRow() As String = Split(dCTXD(0), ConstDefinition.sp_oDataRow)
             ThongTinCT = dDataRow(0)
             TenCT = Split(dDataRow(0), ConstDefinition.sp_iDataRow)(0)
+            ' The province and the book chosen on the tool bar, as the project keeps them.
+            cbTinhTPText = AppMain.DA.CongTrinh.Infos.Item("TinhTP", "", True)
+            cbDonGiaText = AppMain.DA.CongTrinh.Infos.Item("TenDG", "", True)
             Prog.Value = 3
             lb_Status.Text = "Phân tích hạng mục..."
             lb_Status.Refresh()

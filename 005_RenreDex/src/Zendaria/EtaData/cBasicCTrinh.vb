@@ -49,7 +49,7 @@ Namespace Zendaria
         End Property
         Friend Property Round_DGKL() As Integer
             Get
-                Return BrameNix.Converts.ToInt(CTInfos("Round_DGKL", "0", False), 0)
+                Return BrameNix.Converts.ToInt(CTInfos("Round_DGKL", "4", False), 4)
             End Get
             Set(ByVal value As Integer)
                 CTInfos("Round_DGKL") = value.ToString

@@ -237,17 +237,23 @@ Namespace Zendaria.WelroVan
     End Sub
 
     ''' <summary>
-    ''' Removes rCount rows from RowIndex on; the rows after them move up (the reverse of RowAdd). The group rows'
-    ''' last rows are set again by ResetGroupsLastRow, as after RowAdd.
+    ''' Removes rCount rows from RowIndex on; the rows after them move up (the reverse of RowAdd) and the formulas
+    ''' follow the rows they name (by RowID: each row's RowIndex, a removed row's that of the row above, so that a
+    ''' range ending on it ends there). The group rows' last rows are set again by ResetGroupsLastRow, as after RowAdd.
     ''' </summary>
     Friend Sub RowRemove(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1)
         If _Data Is Nothing OrElse RowIndex < 0 OrElse rCount < 1 Then Exit Sub
+        For Each r As DataRow In _Data.Rows
+            r("RowID") = If(CInt(r("RowIndex")) >= RowIndex AndAlso CInt(r("RowIndex")) < RowIndex + rCount, RowIndex - 1, CInt(r("RowIndex")))
+        Next
+        IDFormula.mIDFormula.ConvertAllTo_IDFormulas(_Data)
         For Each r As DataRow In _Data.Select("(RowIndex>=" & RowIndex & ")AND(RowIndex<" & (RowIndex + rCount) & ")")
             _Data.Rows.Remove(r)
         Next
         For Each r As DataRow In _Data.Select("RowIndex>=" & (RowIndex + rCount))
             r("RowIndex") = CInt(r("RowIndex")) - rCount
         Next
+        IDFormula.mIDFormula.ConvertAllTo_NormalFormulas(_Data)
         _Data.AcceptChanges()
     End Sub
 
