@@ -120,4 +120,49 @@ Public Class DataFilesTests
     End Try
   End Sub
 
+  ' CuocVCThuCong\Mau_1778, Mau_DienBien, Mau_LaoCai: each of these methods, chosen on the item's manual tab, lists its
+  ' folder's table and takes it; the group drop-down offers the table's groups, and the sand is priced by it once the
+  ' user types the loading wage (100,000) and 20 m: loading 0.5 + first 10 m 0.2 + one more 0.1 a m3 (1778, Điện Biên);
+  ' Lào Cai leaves loading out and prices a tonne, 2 t a m3 typed. No error box.
+  <Fact>
+  Public Sub EachManualMethodListsItsTableAndPricesTheSandByIt()
+    Dim Placed As New List(Of String)
+    For Each d As String In {"Mau_1778", "Mau_DienBien", "Mau_LaoCai"}
+      IO.Directory.CreateDirectory(BrameNix.ZentaLio.PathData() & "CuocVCThuCong\" & d)
+      Placed.Add(Shipped(IO.Path.Combine("CuocVCThuCong", d, d & ".txt")))
+    Next
+    Try
+      Assert.Equal("", CuocOtoSheetTests.OnMainWindow(
+        Sub(f)
+          Dim es As MiraLio.SoltaVex = f.UMainContents1.UHMEditor1.UVatLieu1.es_CuocTC
+          f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1
+          f.UMainContents1.UHMEditor1.UVatLieu1.SelectedTabChanged("CuocBo")
+          For Each m As Object() In {New Object() {"Theo QĐ 1778", "Mau_1778", "Cát", 80000.0}, New Object() {"Điện Biên", "Mau_DienBien", "Cát", 80000.0}, New Object() {"Lào Cai", "Mau_LaoCai", "Nhóm 1", 60000.0}}
+            DirectCast(es.Controls.Find("cb_CachTinhCuocTC", True)(0), ComboBox).SelectedItem = m(0)
+            Dim Tables As ComboBox = es.Controls.Find("cb_DSBangCuoc", True)(0)
+            Assert.Equal({CStr(m(1))}, Tables.Items.Cast(Of String))
+            Assert.Equal(m(1), Tables.Text)
+            Dim s As RenreDex.CuocTC.cCuocTCSheet = es.Sheet
+            Dim r As DataRow = es.Data.Select("Nhom='VT'")(0)
+            Dim Type = Sub(Row As Integer, Col As Integer, Text As String)
+                         s.RangeSelected = New MiraLio.WelroVan.Range(Row, Col, 1, 1)
+                         s.BeginEdit()
+                         s.txt_Focus.Text = Text
+                         s.EndEdit()
+                       End Sub
+            Type(3, s.ColIndex_TongCuoc, "100000")
+            Type(CInt(r("RowIndex")), s.ColIndex_CuLy, "20")
+            If s.ColIndex_KLDonVi >= 0 Then Type(CInt(r("RowIndex")), s.ColIndex_KLDonVi, "2")
+            s.RangeSelected = New MiraLio.WelroVan.Range(CInt(r("RowIndex")), s.ColIndex_NhomHang, 1, 1)
+            s.DoRangeSelectionChanged()
+            Assert.Contains(CStr(m(2)), s.cb_Focus.Items.Cast(Of String))
+            Assert.Equal(m(2), MiraLio.Converts.GetCellValue(r, s.ColIndex_NhomHang, "", False))
+            Assert.Equal(m(3), MiraLio.GetCellDouble(CStr(r(s.ColIndex_TongCuoc)), 0), 6)
+          Next
+        End Sub, {New ElriNia.cHP("", "C1", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "")}))
+    Finally
+      Placed.ForEach(Sub(x) IO.File.Delete(x))
+    End Try
+  End Sub
+
 End Class

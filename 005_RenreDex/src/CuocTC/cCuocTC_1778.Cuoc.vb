@@ -141,13 +141,12 @@ Namespace CuocTC
                     End If
                 End If
                 ' With no rate-table lines loaded, setting SelectedIndex to 0 raises
-                ' SelectedIndexChanged unless index 0 is already selected. This call then returns
-                ' True without building any rows. With an empty list it carries on with no rate
-                ' table.
+                ' SelectedIndexChanged unless index 0 is already selected, which loads the first
+                ' table; the rows are then built on it. With an empty list it carries on with no
+                ' rate table.
                 If Not OKBC Then
                     If cb_DSBangCuoc.Items.Count > 0 Then
                         cb_DSBangCuoc.SelectedIndex = 0
-                        Return True
                     End If
                 End If
                 ' The cache is taken from the current grid, so it must run before DataClear
@@ -273,8 +272,8 @@ Namespace CuocTC
                 ' The rate-table folders are created if missing. Each .txt file name, without
                 ' extension, becomes one list entry.
                 If Not IO.Directory.Exists(ZentaLio.PathData() & "CuocVCThuCong") Then MkDir(ZentaLio.PathData() & "CuocVCThuCong")
-                If Not IO.Directory.Exists(ZentaLio.PathData() & "CuocVCThuCong\Mau_DienBien") Then MkDir(ZentaLio.PathData() & "CuocVCThuCong\Mau_DienBien")
-                Dim files() As String = IO.Directory.GetFiles(ZentaLio.PathData() & "CuocVCThuCong\Mau_DienBien", "*.txt")
+                If Not IO.Directory.Exists(ZentaLio.PathData() & "CuocVCThuCong\Mau_1778") Then MkDir(ZentaLio.PathData() & "CuocVCThuCong\Mau_1778")
+                Dim files() As String = IO.Directory.GetFiles(ZentaLio.PathData() & "CuocVCThuCong\Mau_1778", "*.txt")
                 If files Is Nothing Then Exit Sub
                 If files.Length = 0 Then Exit Sub
                 For i As Integer = 0 To files.Length - 1

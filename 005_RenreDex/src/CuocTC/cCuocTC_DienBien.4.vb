@@ -221,13 +221,12 @@ Namespace CuocTC
                     End If
                 End If
                 ' With no rate-table lines loaded, setting SelectedIndex to 0 raises
-                ' SelectedIndexChanged unless index 0 is already selected. This call then returns
-                ' True without building any rows. With an empty list it carries on with no rate
-                ' table.
+                ' SelectedIndexChanged unless index 0 is already selected, which loads the first
+                ' table; the rows are then built on it. With an empty list it carries on with no
+                ' rate table.
                 If Not OKBC Then
                     If cb_DSBangCuoc.Items.Count > 0 Then
                         cb_DSBangCuoc.SelectedIndex = 0
-                        Return True
                     End If
                 End If
                 ' The cache is taken from the current grid, so it must run before DataClear
