@@ -388,45 +388,4 @@ Public Class Form1Tests
     Assert.Equal(1000.0, ws.Cells(row, dgvl).Value)
   End Sub
 
-  <Fact>
-  Public Sub AddToTheSettlementFileWritesTheUnitPriceRowsIntoBothSheetsAndSavesThem()
-    Dim f = Started()
-    ' A workbook the program exported: its sheet "ĐGTH" holds an item (name two rows above the header "STT") and one work.
-    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "form1_" & Now.Ticks & ".xls")
-    Dim wb = SpreadsheetGear.Factory.GetWorkbook()
-    With wb.Worksheets(0)
-      .Name = "ĐGTH"
-      .Cells("A3").Value = "HẠNG MỤC: Móng" : .Cells("B5").Value = "STT"
-      .Cells("B6").Value = 1 : .Cells("C6").Value = "Bê tông móng" : .Cells("D6").Value = "m3" : .Cells("E6").Value = 10 : .Cells("F6").Value = 1000000
-    End With
-    wb.SaveAs(file, SpreadsheetGear.FileFormat.Excel8)
-    ' The settlement template, where the program's install puts it (its Data folder).
-    Dim tpl As String = BrameNix.ZentaLio.PathData() & "QuyetToan.xls"
-    IO.File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Form1Tests).Assembly.Location), "..", "Data", "QuyetToan.xls"), tpl, True)
-    ' The user picks the workbook in the open box.
-    Dim answer As New Timer With {.Interval = 100}
-    AddHandler answer.Tick,
-      Sub()
-        For Each b As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType.Name = "DialogForm").ToList()
-          b.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-          b.AcceptButton.PerformClick()
-        Next
-      End Sub
-    answer.Start()
-    Try
-      Assert.Equal("", BoxesShownBy(Sub() f.mnuAddQT862011.PerformClick(), True))
-    Finally
-      answer.Dispose()
-      IO.File.Delete(tpl)
-    End Try
-    ' Each sheet lists the item, then its work (PL03a from row 17, PL08b from row 18).
-    wb = SpreadsheetGear.Factory.GetWorkbook(file)
-    For Each ws In {wb.Worksheets("QT_PL03a"), wb.Worksheets("QT_PL08b")}
-      Dim first As Integer = If(ws.Name = "QT_PL03a", 16, 17)
-      Assert.Equal("Móng", CStr(ws.Cells(first, 2).Value))
-      Assert.Equal("Bê tông móng", CStr(ws.Cells(first + 1, 1).Value))
-      Assert.Equal(1000000.0, BrameNix.Converts.ToDbl(ws.Cells(first + 1, 4).Value, 0))
-    Next
-  End Sub
-
 End Class

@@ -63,4 +63,45 @@ Public Class SettlementExportTests
         Assert.Equal("Trường tiểu học", CStr(tt.Cells("E5").Value))
         Assert.Equal("UBND xã", CStr(tt.Cells("E7").Value))
     End Sub
+
+    ' Tools > add to the 86/2011 settlement file, on the workbook exported from the README's start (book HaNoi_2024, a work
+    ' typed, File > export to Excel): QT_PL03a and QT_PL08b list the work's name, unit, quantity and price under their
+    ' headings as the export's unit price summary (ĐGTH) holds them.
+    <Fact>
+    Public Sub The862011FileListsTheUnitPriceSummarysWorksUnderItsHeadings()
+        Dim tpl As String = ZentaLio.PathData() & "QuyetToan.xls", xls As String = IO.Path.Combine(IO.Path.GetTempPath(), "qt86_" & Now.Ticks & ".xls")
+        IO.File.Copy(Template("QuyetToan.xls"), tpl, True)
+        ' The user picks the exported workbook in the open box.
+        Dim answer As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler answer.Tick,
+            Sub()
+                For Each b As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).Where(Function(x) x.GetType.Name = "DialogForm").ToList()
+                    b.Controls.OfType(Of System.Windows.Forms.ComboBox).First(Function(c) c.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDown).Text = xls
+                    b.AcceptButton.PerformClick()
+                Next
+            End Sub
+        Try
+            Using t As New ToolBarBookTests
+                t.ChooseBook()
+                Assert.Equal("", BoxesShownBy(Sub() t.TypeWork(5, "AF.11111", "2"), True))
+                Assert.DoesNotContain("Lỗi", ExportBoxes(t.Main, xls))
+                answer.Start()
+                Assert.Equal("", BoxesShownBy(Sub() t.Main.mnuAddQT862011.PerformClick(), True))
+            End Using
+            Dim wb As IWorkbook = Factory.GetWorkbook(xls)
+            Dim dg As IWorksheet = wb.Worksheets("ĐGTH"), r As Integer = ToolBarBookTests.RowOf(dg, 2, "AF.11111")
+            Assert.StartsWith("Bê tông lót móng", CStr(dg.Cells(r, 3).Value))
+            For Each ws As IWorksheet In {wb.Worksheets("QT_PL03a"), wb.Worksheets("QT_PL08b")}
+                ' The headings' row, then the item's row and its work's.
+                Dim h As Integer = ToolBarBookTests.RowOf(ws, 0, "STT")
+                For c As Integer = 1 To 4
+                    Assert.Equal({"Nội dung", "Đơn vị", "Khối lượng", "Đơn giá"}(c - 1), CStr(ws.Cells(h, c).Value))
+                    Assert.Equal(dg.Cells(r, c + 2).Value, ws.Cells(h + 2, c).Value)
+                Next
+            Next
+        Finally
+            answer.Dispose()
+            IO.File.Delete(tpl) : IO.File.Delete(xls)
+        End Try
+    End Sub
 End Class

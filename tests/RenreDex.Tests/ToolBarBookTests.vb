@@ -9,7 +9,7 @@ Public Class ToolBarBookTests
   Private ReadOnly Province As String = BrameNix.ZentaLio.PathDataTinhTP() & "HaNoi"
   Private ReadOnly OldBooks As RenreDex.Zendaria.EtaData.cDonGiaCollection = RenreDex.DGCollection.DGCollect
   Private ReadOnly OldSoCVMax As Integer = FenveVia.mThongTinPB.SoCVMax, OldSoHM As Integer = FenveVia.mThongTinPB.SoHM
-  Private ReadOnly Main As RenreDex.Form1
+  Friend ReadOnly Main As RenreDex.Form1
   Private Shared ReadOnly Shipped() As String = {IO.Path.Combine("MauTHKPHM", "Mac dinh.kphm"), "TongHopVT.xls", "Export.xls"}
 
   ' The book is in place before the main window starts, as after the install; the start lists the province folders.
@@ -50,7 +50,7 @@ Public Class ToolBarBookTests
   End Sub
 
   ''' <summary>The user picks the province and its book on the bar.</summary>
-  Private Sub ChooseBook()
+  Friend Sub ChooseBook()
     With Main.UToolBar1
       .cb_TinhTP.SelectedItem = "HaNoi"
       Assert.Equal({"HaNoi_2024"}, .cb_DonGia.Items.Cast(Of Object).Select(Function(i) CStr(i.Name)))
@@ -159,13 +159,13 @@ Public Class ToolBarBookTests
   End Sub
 
   ''' <summary>Types a work into row Row of the item on screen: its code, then its quantity.</summary>
-  Private Sub TypeWork(ByVal Row As Integer, ByVal Code As String, ByVal KL As String)
+  Friend Sub TypeWork(ByVal Row As Integer, ByVal Code As String, ByVal KL As String)
     Type(Row, 2, Code)
     Type(Row, 12, KL)
   End Sub
 
   ''' <summary>The first row from From on whose cell in column Col reads Text.</summary>
-  Private Shared Function RowOf(ByVal ws As SpreadsheetGear.IWorksheet, ByVal Col As Integer, ByVal Text As String, Optional ByVal From As Integer = 0) As Integer
+  Friend Shared Function RowOf(ByVal ws As SpreadsheetGear.IWorksheet, ByVal Col As Integer, ByVal Text As String, Optional ByVal From As Integer = 0) As Integer
     Return Enumerable.Range(From, 300).First(Function(r) CStr(ws.Cells(r, Col).Value) = Text)
   End Function
 
