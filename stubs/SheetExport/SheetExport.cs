@@ -4,16 +4,21 @@
 // sheet's table as mDataTable.WriteTempForSave writes it, compressed by CompressFuns.CompressByte with Form1's key), the
 // sheet's column widths joined by commas, and the sheet's info (a StringHash.ToStrX compressed by CompressString): the
 // project and item names and the price methods. It writes the project and item names, then the table's column names and
-// cells (a packed cell's value), into one worksheet named after the class, with the sheet's widths, as .xls or .xlsx by
-// the output's extension.
-// A .pdf it does not write (Form1 then finds no file and says nothing).
+// cells (a packed cell's value) of the sheet's columns (the table's first ones, one a width), into one worksheet named
+// after the class, with the sheet's widths, as .xls or .xlsx by the output's extension; for .pdf the same on landscape A4
+// pages through PDFsharp, the columns the sheet shows (width above 0) as wide as there, scaled to the page.
 using System;
+using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
+using System.Linq;
 using System.Text;
 using BrameNix;
 using FenveVia.Compression;
 using MiraLio.EtaData;
+using PdfSharp.Drawing;
+using PdfSharp.Fonts;
+using PdfSharp.Pdf;
 using SpreadsheetGear;
 
 static class SheetExport
@@ -25,7 +30,10 @@ static class SheetExport
         // An empty width list leaves no argument of its own: the info is always the last one.
         string widths = args.Length > 4 ? args[3] : "", info = args[args.Length - 1];
         string ext = Path.GetExtension(output).ToLowerInvariant();
-        if (ext != ".xls" && ext != ".xlsx") return 0;
+        if (ext != ".xls" && ext != ".xlsx" && ext != ".pdf") return 0;
+        string[] w = widths.Split(',');
+        // The sheet's columns: as many as it gives widths (the table's own columns follow them).
+        int n = widths == "" ? int.MaxValue : w.Length;
 
         var hash = new StringHash(CompressFuns.DeCompressString(info, ""));
         byte[] data = CompressFuns.DecompressByte(File.ReadAllBytes(dataFile), "837246t1783as");
@@ -42,7 +50,7 @@ static class SheetExport
         {
             string[] cells = rows[r].Split(new[] { ConstDefinition.sp_iDataRow }, StringSplitOptions.None);
             if (r == 0) types = new Type[cells.Length];
-            for (int c = 0; c < cells.Length; c++)
+            for (int c = 0; c < Math.Min(cells.Length, n); c++)
             {
                 if (r == 0)
                 {
@@ -64,14 +72,68 @@ static class SheetExport
                 else if (s != "") ws.Cells[3 + r, c].Value = s;
             }
         }
-        string[] w = widths.Split(',');
         for (int c = 0; c < w.Length; c++)
         {
             int px;
             // The sheet's widths are pixels; a character of the default font is about 7.
             if (int.TryParse(w[c], out px) && px > 0) ws.Cells[0, c].ColumnWidth = px / 7.0;
         }
-        wb.SaveAs(output, ext == ".xls" ? FileFormat.Excel8 : FileFormat.OpenXMLWorkbook);
+        if (ext == ".pdf") WritePdf(ws, widths == "" ? Enumerable.Repeat("100", types.Length).ToArray() : w, rows.Length + 2, output);
+        else wb.SaveAs(output, ext == ".xls" ? FileFormat.Excel8 : FileFormat.OpenXMLWorkbook);
         return 0;
+    }
+
+    // The worksheet's rows 0 to last on landscape A4 pages: the names across the page, then the cells of each column
+    // of a width above 0 (100 px each where the sheet gives none), cut to its width.
+    static void WritePdf(IWorksheet ws, string[] w, int last, string output)
+    {
+        GlobalFontSettings.FontResolver = new OneFont();
+        var cols = new List<int>();
+        var px = new List<double>();
+        for (int c = 0; c < w.Length; c++)
+        {
+            int p;
+            if (int.TryParse(w[c], out p) && p > 0) { cols.Add(c); px.Add(p); }
+        }
+        var doc = new PdfDocument();
+        XGraphics g = null;
+        double margin = 28, width = 842 - 2 * margin, scale = 1, y = 0, total = 0;
+        px.ForEach(p => total += p);
+        if (total > 0) scale = width / total;
+        var font = new XFont("Sans", Math.Max(4, Math.Min(9, 9 * scale)), XFontStyle.Regular, new XPdfFontOptions(PdfFontEncoding.Unicode));
+        double h = font.Size * 1.6;
+        for (int r = 0; r <= last; r++)
+        {
+            if (g == null || y + h > 595 - margin)
+            {
+                PdfPage page = doc.AddPage();
+                page.Orientation = PdfSharp.PageOrientation.Landscape;
+                g = XGraphics.FromPdfPage(page);
+                y = margin;
+            }
+            double x = margin;
+            for (int i = 0; i < (r < 3 ? 1 : cols.Count); i++)
+            {
+                string t = Convert.ToString(ws.Cells[r, r < 3 ? 0 : cols[i]].Value, CultureInfo.CurrentCulture);
+                double cw = r < 3 ? width : px[i] * scale - 2;
+                while (t.Length > 0 && g.MeasureString(t, font).Width > cw) t = t.Substring(0, t.Length - 1);
+                g.DrawString(t, font, XBrushes.Black, x, y + font.Size);
+                if (r >= 3) x += px[i] * scale;
+            }
+            y += h;
+        }
+        doc.Save(output);
+    }
+}
+
+// The PDF's one font, with Vietnamese: DejaVu Sans (Debian's fonts-dejavu-core, which fontconfig brings), else Arial.
+class OneFont : IFontResolver
+{
+    public FontResolverInfo ResolveTypeface(string family, bool bold, bool italic) { return new FontResolverInfo("Sans"); }
+
+    public byte[] GetFont(string face)
+    {
+        string f = "/usr/share/fonts/truetype/dejavu/DejaVuSans.ttf";
+        return File.ReadAllBytes(File.Exists(f) ? f : Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Fonts), "arial.ttf"));
     }
 }
