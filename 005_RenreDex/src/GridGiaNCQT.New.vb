@@ -59,6 +59,7 @@ Partial Public Class GridGiaNCQT
         Dim CongTrinh As Zendaria.EtaData.cCongTrinh = DA.CongTrinh
         Me.mnu_LayGiaTBTuHMKhac.DropDownItems.Clear()
         Me.mnu_LayGiaTBTuHMKhac.Enabled = CongTrinh.HangMucs.Count > 1
+        Me.mnu_TuDongLayGiaTBTuCacHMTren.Checked = DA.QuyetToans.TuDongLayGiaTBTuCacHMTren_NC
         Me.mnu_TuDongLayGiaTBTuCacHMTren.Enabled = GDIndex > 0
         For I As Integer = 0 To CongTrinh.HangMucs.Count - 1
             Dim Item As ToolStripItem = Me.mnu_LayGiaTBTuHMKhac.DropDownItems.Add(CongTrinh.HangMucs(I).TenHM)

@@ -73,7 +73,8 @@ Public Class Form1Tests
     Return AppMain.CurentHM.TLData.Data
   End Function
 
-  ' A project file of two items, each with one work of 10 (then 20) m3 holding 0.5 m3 of sand at 100 per m3, under the
+  ' A project file of two items, each with one work of 10 (then 20) m3 holding 0.5 m3 of sand at 100 per m3 (its amount
+  ' on the quantities sheet 500, then 1000), under the
   ' shipped templates (the program's Data folder: the item's "Mặc định", 6.5% overheads, 5.5% pre-tax income, 10% VAT;
   ' the project's), and one equipment line the project keeps (2 pumps at 100, tax 10%). Item 1 gives 561.79 before tax
   ' and 617.97 after, item 2 twice that. The class's Dispose takes the templates away and puts a new project on screen again.
@@ -93,7 +94,7 @@ Public Class Form1Tests
     DA.CongTrinh.HangMucs.Add(New Zendaria.EtaData.cHangMuc("") With {.TenHM = "Hạng mục 2", .TLData = New Zendaria.WelroVan.cTLData(10)})
     For i As Integer = 0 To 1
       Dim hm = DA.CongTrinh.HangMucs(i), r As DataRow = hm.TLData(5)
-      r("MSCV") = "AF.11111" : r("KL") = CStr(10 * (i + 1))
+      r("MSCV") = "AF.11111" : r("KL") = CStr(10 * (i + 1)) : r("GTVL") = 500 * (i + 1)
       r("VTs") = New ElriNia.cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿§¿"
       hm.MauTHKPHM(True) = New Zendaria.cMauTHKPHM
       hm.MauTHKPHM(True).Open(BrameNix.ZentaLio.PathData() & "MauTHKPHM\Mac dinh.kphm")

@@ -440,6 +440,68 @@ Public Class PriceSheetTests
     End Try
   End Sub
 
+  ' The labour sheet's menu opens with "take the average prices from the items above" showing the project's switch (off
+  ' in a new project), so the first click turns it on.
+  <Fact>
+  Public Sub TheLabourSheetsAutomaticPriceSwitchShowsItsStateSoAClickTurnsItOn()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.DA.CongTrinh.HangMucs.Add(New cHangMuc("") With {.TLData = New RenreDex.Zendaria.WelroVan.cTLData(10)})
+    AppMain.HMIndex = 1
+    Try
+      Dim g As New RenreDex.GridGiaNCQT
+      g.CMS_Grid.Show(g, Drawing.Point.Empty)
+      Assert.False(g.mnu_TuDongLayGiaTBTuCacHMTren.Checked)
+      g.mnu_TuDongLayGiaTBTuCacHMTren.PerformClick()
+      Assert.True(AppMain.DA.QuyetToans.TuDongLayGiaTBTuCacHMTren_NC)
+    Finally
+      AppMain.HMIndex = 0
+    End Try
+  End Sub
+
+  ' A price typed on the materials price sheet, then the quantities sheet's "work the unit prices out again" by the
+  ' average prices: the item's cost summary (the shipped default template) takes the quantities sheet's materials total
+  ' (10 m3 x 0.5 x 150), not the works' base prices (500), and its direct cost follows.
+  <Fact>
+  Public Sub TheCostSummaryTakesTheQuantitiesSheetsTotalsAtThePricesSet()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim r As DataRow = AppMain.CurentHM.TLData(5)
+    r("MSCV") = "AF.11111" : r("KL") = "10" : r("VTs") = SandWork()
+    AppMain.CurentHM.CTVT = Nothing
+    AppMain.CurentHM.MauTHKPHM = New RenreDex.Zendaria.cMauTHKPHM
+    AppMain.CurentHM.MauTHKPHM.Open(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(PriceSheetTests).Assembly.Location), "..", "Data", "MauTHKPHM", "Mac dinh.kphm"))
+    Dim Frm As New Windows.Forms.Form With {.Width = 1000, .Height = 700}
+    Dim answer As New Windows.Forms.Timer With {.Interval = 100}
+    AddHandler answer.Tick,
+      Sub()
+        For Each b As RenreDex.frmTinhLaiDG In Windows.Forms.Application.OpenForms.OfType(Of RenreDex.frmTinhLaiDG).ToList()
+          b.opt_GiaTB.Checked = True
+          b.AcceptButton.PerformClick()
+        Next
+      End Sub
+    Try
+      Dim g As RenreDex.GridGiaVLQT = MaterialsOnScreen(Frm).GridGiaVL1
+      g.GotoCell(CInt(g.Data.Select("MSVT='A01'")(0)("RowIndex")), g.ColIndex_GiaTB)
+      g.BeginEdit(False) : g.txt_Focus.Text = "150" : g.EndEdit()
+      Dim ed As RenreDex.uHMEditor = CType(Frm.Controls(0), RenreDex.uHMEditor)
+      ed.TabControl_Content.SelectedIndex = 0
+      answer.Start()
+      Assert.Equal("", BoxesShownBy(Sub() ed.UTienLuong1.GridTL1.mnu_TinhLaiDG.PerformClick(), True))
+      answer.Stop()
+      Assert.Equal(750.0, CDbl(AppMain.CurentHM.TLData(5)("GTVL")))
+      ed.TabControl_Content.SelectedIndex = 5
+      Dim Amount = Function(k As String) MiraLio.GetCellDouble(CStr(ed.UTHKPHM1.GridTHKPHM1.Data.Select("KyHieu='" & k & "'")(0)("ThanhTien")), 0)
+      Assert.Equal(750.0, Amount("VL"), 6)
+      Assert.Equal(750.0, Amount("T"), 6)
+    Finally
+      answer.Dispose()
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+    End Try
+  End Sub
+
   ' The machine price calculation sheet (direct method) of an item whose work needs the shipped book's mixer M1201,
   ' priced under QD11342015 by the shipped machine table (Data\QD1134.edb, put in the program's Data folder), the
   ' book a copy (the sheet saves the books). Act runs with it on screen; the files go after.

@@ -37,15 +37,15 @@ Public Class SummarySheetTests
         Assert.Equal(60.0, Value(rows(1)("TTGiaGoc")), 6)
     End Sub
 
-    ' The item's cost summary (GridTHKPHM): a line from the item's materials total (TienLuong.GTVL: 10 m3 x 0.5 x 100),
-    ' a line from that line's symbol and the template's rate (VL x hsCPC, 6.5%), and a line summing both cells.
+    ' The item's cost summary (GridTHKPHM): a line from the quantities sheet's materials total (TienLuong.GTVL: 10 m3 x
+    ' 0.5 x 100), a line from that line's symbol and the template's rate (VL x hsCPC, 6.5%), and a line summing both cells.
     <Fact>
     Public Sub THKPHM_LinesAreWorkedOutFromTheItemsTotalsTheTemplatesRatesAndEachOther()
         RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
         RenreDex.AppMain.HMIndex = 0
         Dim hm As RenreDex.Zendaria.EtaData.cHangMuc = RenreDex.AppMain.CurentHM
         Dim r As DataRow = hm.TLData(0)
-        r("MSCV") = "AF.11111" : r("KL") = "10"
+        r("MSCV") = "AF.11111" : r("KL") = "10" : r("GTVL") = 500
         r("VTs") = New cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿§¿"
         hm.CTVT = Nothing
         hm.MauTHKPHM = New cMauTHKPHM With {.HeSo = New Hashtable From {{"hsCPC", "6.5%Æ6,5%ÆChi phí chung"}}}
@@ -110,7 +110,7 @@ Public Class SummarySheetTests
     End Sub
 
     ' A new project's cost summaries. The item's (its editor tab, as it loads) takes the shipped default template
-    ' (Data\MauTHKPHM, "Mặc định") and works its lines out from the item's materials: 10 m3 x 0.5 x 100 = 500, with
+    ' (Data\MauTHKPHM, "Mặc định") and works its lines out from the quantities sheet's materials: 10 m3 x 0.5 x 100 = 500, with
     ' 6.5% overheads, 5.5% pre-tax income and 10% VAT, 617.97 after tax. The works' summary exports (WeltaFen
     ' Write_THKP: its line of 1000 in G5) with the template the new works have.
     <Fact>
@@ -124,7 +124,7 @@ Public Class SummarySheetTests
             RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
             RenreDex.AppMain.HMIndex = 0
             Dim r As DataRow = RenreDex.AppMain.CurentHM.TLData(0)
-            r("MSCV") = "AF.11111" : r("KL") = "10"
+            r("MSCV") = "AF.11111" : r("KL") = "10" : r("GTVL") = 500
             r("VTs") = New cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿§¿"
             RenreDex.AppMain.CurentHM.CTVT = Nothing
             Dim u As RenreDex.uTHKPHM = RenreDex.My.MyProject.Forms.Form1.UMainContents1.UHMEditor1.UTHKPHM1

@@ -118,12 +118,12 @@ Public Class ToolBarBookTests
                                        End Sub, True)
     Assert.Equal("", shown)
     Assert.Single(ed.UVatLieu1.GridGiaVL1.Data.Select("MSVT='V0002'"))
-    ' 2 m3 of its norms at the book's prices: 1,292,235 materials, 554,456.04 labour, 101,560 machines; 6.5% overheads,
-    ' 5.5% pre-tax income, 10% VAT.
+    ' The quantities sheet's totals, 2 m3 at the book's unit prices: 1,292,236 materials, 554,456 labour, 101,560
+    ' machines; 6.5% overheads, 5.5% pre-tax income, 10% VAT.
     Dim Gxd As DataRow = ed.UTHKPHM1.GridTHKPHM1.Data.Select("KyHieu='Gxd'")(0)
-    Assert.Equal(2407906.78, MiraLio.GetCellDouble(CStr(Gxd("ThanhTien")), 0), 2)
+    Assert.Equal(2407907.96, MiraLio.GetCellDouble(CStr(Gxd("ThanhTien")), 0), 2)
     ' The amount as the sheet draws it: whole units with the program's separators.
-    Assert.Equal("2.407.907", mSheetDraw.CellText(Gxd, ed.UTHKPHM1.GridTHKPHM1.ColIndex_ThanhTien, True))
+    Assert.Equal("2.407.908", mSheetDraw.CellText(Gxd, ed.UTHKPHM1.GridTHKPHM1.ColIndex_ThanhTien, True))
     Assert.Equal("V0002", CStr(ed.UTongHopVT1.SgView1.WBV.ActiveWorkbook.Worksheets(0).Cells("B8").Value))
   End Sub
 

@@ -200,10 +200,11 @@ Namespace Zendaria.CalcFormula
         End Function
 
         ''' <summary>
-        ''' An item's totals that its cost summary names (the tokens the THKPHM export links to the item's sheets),
-        ''' worked out from the item's CTVT (quantity x price of every material, labour and machine row):
-        ''' TienLuong.GTVL / GTVLC / GTVLP / GTNC / GTM (the quantities sheet's values at base price, optionally
-        ''' (State='x') or (State&lt;&gt;'x')), and THVL. / THNC. / THM. with TTGiaGoc, TTGiaTB, TTGiaHT, TTGiaTBxHS,
+        ''' An item's totals that its cost summary names (the tokens the THKPHM export links to the item's sheets):
+        ''' TienLuong.GTVL / GTVLC / GTVLP / GTNC / GTM, the quantities sheet's totals (its total row, as the export links
+        ''' them: GTVL its materials and other materials columns, GTVLC, GTVLP each; optionally only the rows
+        ''' (State='x') or (State&lt;&gt;'x')), and, from the item's CTVT (quantity x price of every material, labour and
+        ''' machine row), THVL. / THNC. / THM. with TTGiaGoc, TTGiaTB, TTGiaHT, TTGiaTBxHS,
         ''' TTCLGiaTB, TTCLGiaHT (THVL also .VLC / .VLP). Other tokens (TienLuong.GTTB ...) stay as they are.
         ''' </summary>
         Friend Function ThayThamChieuHM(ByVal Formula As String, ByVal HM As cGiaiDoan) As String
@@ -225,7 +226,7 @@ Namespace Zendaria.CalcFormula
                         Dim e As Integer = Formula.IndexOf(")"c, j)
                         If e > j Then Filter = Formula.Substring(j + 1, e - j - 1) : j = e + 1
                     End If
-                    Dim v As Object = TongHM(CTVT, name, Filter)
+                    Dim v As Object = If(name.StartsWith("TienLuong."), TongTL(HM.TLData, name, Filter), TongHM(CTVT, name, Filter))
                     If v Is Nothing Then
                         sb.Append(Formula, i, j - i)
                     Else
@@ -239,21 +240,28 @@ Namespace Zendaria.CalcFormula
             Return sb.ToString
         End Function
 
+        ''' <summary>The quantities sheet's total of a TienLuong. token over the rows its total row sums (GridTLQT's).</summary>
+        Private Function TongTL(ByVal TL As RenreDex.Zendaria.WelroVan.cTLData, ByVal Name As String, ByVal Filter As String) As Object
+            Dim Cols() As String
+            Select Case Name
+                Case "TienLuong.GTVL" : Cols = {"GTVL", "GTVLp"}
+                Case "TienLuong.GTVLC" : Cols = {"GTVL"}
+                Case "TienLuong.GTVLP" : Cols = {"GTVLp"}
+                Case "TienLuong.GTNC" : Cols = {"GTNC"}
+                Case "TienLuong.GTM" : Cols = {"GTM"}
+                Case Else : Return Nothing
+            End Select
+            If TL Is Nothing OrElse TL.Data Is Nothing Then Return Nothing
+            Dim DK As String = "(((MSCV NOT LIKE '@*')AND(MSCV<>'Ñ')AND(MSCV NOT LIKE '#*')AND(STT>=0))" & If(AppMain.GridTL_SUMTB, "OR(MSCV LIKE '@*'))", ")")
+            If Filter <> "" Then DK &= "AND(" & Filter & ")"
+            Return Cols.Sum(Function(c) BrameNix.Converts.ToDbl(TL.Data.Compute("Sum(" & c & ")", DK), 0))
+        End Function
+
         Private Function TongHM(ByVal CTVT As DataTable, ByVal Name As String, ByVal Filter As String) As Object
             Dim p() As String = Name.Split("."c)
             If p.Length < 2 Then Return Nothing
             Dim LoaiHP As String, Col As String
             Select Case p(0)
-                Case "TienLuong"
-                    Col = "TTGiaGoc"
-                    Select Case p(1)
-                        Case "GTVL" : LoaiHP = "(LoaiHP='VL' OR LoaiHP='VLP')"
-                        Case "GTVLC" : LoaiHP = "(LoaiHP='VL')"
-                        Case "GTVLP" : LoaiHP = "(LoaiHP='VLP')"
-                        Case "GTNC" : LoaiHP = "(LoaiHP='NC')"
-                        Case "GTM" : LoaiHP = "(LoaiHP='M')"
-                        Case Else : Return Nothing
-                    End Select
                 Case "THVL", "THNC", "THM"
                     LoaiHP = If(p(0) = "THNC", "(LoaiHP='NC')", If(p(0) = "THM", "(LoaiHP='M')", "(LoaiHP='VL' OR LoaiHP='VLP')"))
                     If p.Length > 2 AndAlso p(0) = "THVL" Then
