@@ -130,6 +130,12 @@ Partial Public Class GridTinhGiaNCQT
                     For c As Integer = StartColumn To ColIndex_MoreInfo
                         Dim w As Integer = Me(c)
                         If w <= 0 Then Continue For
+                        If BrameNix.Converts.ToStr(DR(ColIndex_Nhom), "") = "TH" Then
+                            ' A title row spans STT to LuongNgayCong (as GetRange takes it): its packed cell's value in its font and alignment.
+                            Dim t As New Range(1, 1, BrameNix.Converts.ToStr(DR(ColIndex_STT), ""))
+                            gr.DrawString(BrameNix.Converts.ToStr(t.Value, ""), t.Font, Brushes.Black, New Rectangle(x, y, Enumerable.Range(c, Math.Max(0, ColIndex_LuongNgayCong - c + 1)).Sum(Function(i) Me(i)), h), t.StringFormat)
+                            Exit For
+                        End If
                         Dim r As New Rectangle(x, y, w, h)
                         If RangeSelected IsNot Nothing AndAlso ri >= RangeSelected.RowIndex AndAlso ri <= RangeSelected.BottomRowIndex AndAlso c >= RangeSelected.ColumnIndex AndAlso c <= RangeSelected.RightColumnIndex Then
                             gr.FillRectangle(Brushes.LightSteelBlue, r)
