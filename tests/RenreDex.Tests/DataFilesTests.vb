@@ -120,24 +120,33 @@ Public Class DataFilesTests
     End Try
   End Sub
 
-  ' CuocVCThuCong\Mau_1778, Mau_DienBien, Mau_LaoCai: each of these methods, chosen on the item's manual tab, lists its
-  ' folder's table and takes it; the group drop-down offers the table's groups, and the sand is priced by it once the
-  ' user types the loading wage (100,000) and 20 m: loading 0.5 + first 10 m 0.2 + one more 0.1 a m3 (1778, Điện Biên);
-  ' Lào Cai leaves loading out and prices a tonne, 2 t a m3 typed. No error box.
+  ' CuocVCThuCong\Mau_1778, Mau_Chung, Mau_DienBien, Mau_LaoCai: each of these methods, chosen on the item's manual tab,
+  ' lists its folder's table and takes it; the group drop-down offers the table's groups, and the sand is priced by it
+  ' once the user types the loading wage (100,000) and 20 m: loading 0.5 + first 10 m 0.2 + one more 0.1 a m3 (1778,
+  ' Điện Biên); Đồng Tháp's price of 20 m lies between 20,000 at 10 m and 60,000 at 50 m; Lào Cai leaves loading out and
+  ' prices a tonne, 2 t a m3 typed. The total is the sand's manual freight on the material price sheet, taken from the
+  ' sheet's total column, in place of the method chosen before, and its site price is 120 + it (the item's price method
+  ' NhapTay adding freight), also after File > Save and open; the export (File > export to Excel) writes the last one's
+  ' table on its "Cước TC" sheet under the item's name. No error box.
   <Fact>
   Public Sub EachManualMethodListsItsTableAndPricesTheSandByIt()
     Dim Placed As New List(Of String)
-    For Each d As String In {"Mau_1778", "Mau_DienBien", "Mau_LaoCai"}
-      IO.Directory.CreateDirectory(BrameNix.ZentaLio.PathData() & "CuocVCThuCong\" & d)
-      Placed.Add(Shipped(IO.Path.Combine("CuocVCThuCong", d, d & ".txt")))
+    For Each d As String() In {({"Mau_1778", "Mau_1778"}), ({"Mau_Chung", "Mau_CuocTC"}), ({"Mau_DienBien", "Mau_DienBien"}), ({"Mau_LaoCai", "Mau_LaoCai"})}
+      IO.Directory.CreateDirectory(BrameNix.ZentaLio.PathData() & "CuocVCThuCong\" & d(0))
+      Placed.Add(Shipped(IO.Path.Combine("CuocVCThuCong", d(0), d(1) & ".txt")))
     Next
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "cuoctc_" & Now.Ticks & ".eta")
+    Dim xls As String = IO.Path.ChangeExtension(file, ".xls")
     Try
-      Assert.Equal("", CuocOtoSheetTests.OnMainWindow(
+      Assert.DoesNotContain("Lỗi", CuocOtoSheetTests.OnMainWindow(
         Sub(f)
-          Dim es As MiraLio.SoltaVex = f.UMainContents1.UHMEditor1.UVatLieu1.es_CuocTC
-          f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1
-          f.UMainContents1.UHMEditor1.UVatLieu1.SelectedTabChanged("CuocBo")
-          For Each m As Object() In {New Object() {"Theo QĐ 1778", "Mau_1778", "Cát", 80000.0}, New Object() {"Điện Biên", "Mau_DienBien", "Cát", 80000.0}, New Object() {"Lào Cai", "Mau_LaoCai", "Nhóm 1", 60000.0}}
+          Dim vl As RenreDex.uVatLieuQT = f.UMainContents1.UHMEditor1.UVatLieu1
+          Dim es As MiraLio.SoltaVex = vl.es_CuocTC
+          Dim Sand = Function() vl.GridGiaVL1.Data.Select("MSVT='C1'")(0)
+          For Each m As Object() In {New Object() {"Theo QĐ 1778", "Mau_1778", "Cát", 80000.0, "R"}, New Object() {"Đồng Tháp", "Mau_CuocTC", "Cát", 30000.0, "O"},
+                                     New Object() {"Lào Cai", "Mau_LaoCai", "Nhóm 1", 60000.0, "Q"}, New Object() {"Điện Biên", "Mau_DienBien", "Cát", 80000.0, "S"}}
+            f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1
+            vl.SelectedTabChanged("CuocBo")
             DirectCast(es.Controls.Find("cb_CachTinhCuocTC", True)(0), ComboBox).SelectedItem = m(0)
             Dim Tables As ComboBox = es.Controls.Find("cb_DSBangCuoc", True)(0)
             Assert.Equal({CStr(m(1))}, Tables.Items.Cast(Of String))
@@ -158,10 +167,24 @@ Public Class DataFilesTests
             Assert.Contains(CStr(m(2)), s.cb_Focus.Items.Cast(Of String))
             Assert.Equal(m(2), MiraLio.Converts.GetCellValue(r, s.ColIndex_NhomHang, "", False))
             Assert.Equal(m(3), MiraLio.GetCellDouble(CStr(r(s.ColIndex_TongCuoc)), 0), 6)
+            vl.SelectedTabChanged("GiaVL")
+            Assert.Equal(m(3) & BrameNix.ConstDefinition.sp_iCell & "='Cước TC'!" & m(4) & (CInt(r("RowIndex")) + 1), CStr(Sand()("CuocSucNguoi")))
+            Assert.Equal(120 + m(3), MiraLio.GetCellDouble(CStr(Sand()("GiaHT")), 0), 6)
+            AppMain.DA.FullName = file
+            f.mnu_Save.PerformClick()
+            Assert.True(RenreDex.Zendaria.ImportData.ImportData.Import(file, RenreDex.Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All))
+            f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1
+            vl.SelectedTabChanged("GiaVL")
+            Assert.Equal(120 + m(3), MiraLio.GetCellDouble(CStr(Sand()("GiaHT")), 0), 6)
           Next
+          Assert.DoesNotContain("Lỗi", ExportBoxes(f, xls))
+          Dim ws As SpreadsheetGear.IWorksheet = SpreadsheetGear.Factory.GetWorkbook(xls).Worksheets("Cước TC")
+          Assert.Equal("C1", CStr(ws.Cells("C7").Value))
+          Assert.Equal(80000.0, BrameNix.Converts.ToDbl(ws.Cells("S7").Value, 0), 6)
         End Sub, {New ElriNia.cHP("", "C1", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "")}))
     Finally
       Placed.ForEach(Sub(x) IO.File.Delete(x))
+      IO.File.Delete(file) : IO.File.Delete(xls)
     End Try
   End Sub
 

@@ -40,6 +40,10 @@ Namespace CuocTC
             Catch ex As Exception
                 BrameNix.mEEr.Report(ex, "cCuocTC_1778.CalcAll", "", Nothing)
                 Return False
+            Finally
+                ' As the other manual sheets, the item keeps the sheet (GridData_CuocTC, which File > Save writes) and each
+                ' material's total goes to the material price sheet (VL_CuocTC, "price<>row").
+                If AppMain.CurentHM IsNot Nothing Then AppMain.CurentHM.SetGiaCollections(AppMain.CurentHM.VL_CuocTC, _Data, "Nhom='VT'", "MSVT", "TenVT", "DVTinh", "TongCuoc") : LayLaiGridDataHM()
             End Try
         End Function
 

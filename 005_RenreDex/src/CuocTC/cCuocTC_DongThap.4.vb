@@ -218,6 +218,9 @@ Public Function _FillData() As Boolean
         Dim NewRow As System.Data.DataRow
         NewRow = Nothing
 
+        ' With no table loaded, choosing the list's first table loads it (SelectedIndexChanged), as 1778 does; the rows
+        ' are then built on it (the goods groups were empty, so a drop-down cell showed an error box).
+        If (_BangCuoc.DataLines Is Nothing OrElse _BangCuoc.DataLines.Length = 0) AndAlso cb_DSBangCuoc.Items.Count > 0 Then cb_DSBangCuoc.SelectedIndex = 0
 
         _Infos("CotTongCuoc") = "O"
 

@@ -42,8 +42,8 @@ Partial Public Class cCuocTC_LaoCai
             SheetView.SetColumns(ColWidths, RowHeaderWidth, MyBase.StartColumn)
             'Khởi tạo các giá trị ở class này.
             _Infos = New MiraLio.EtaData.StringHash("")
-            ' The total charge comes from column "S" of the sheet.
-            _Infos.Add("CotTongCuoc", "S")
+            ' The total charge comes from column "Q" of the sheet (TongCuoc, column 16).
+            _Infos.Add("CotTongCuoc", "Q")
 
             MeLoadOK = True
         Catch ex As Exception

@@ -255,13 +255,14 @@ Module mExport_CuocTC
             Dim CotTongCuoc As Integer = mMath.ABCHexU(CType(CuocTC_CotTongCuoc.Item(0), String))
 
             Dim i2 As Integer
-            ' A 1 in column 1 starts a new item block. NumOfCot starts at -1, so the first block
-            ' reads key 0. Block n uses the column stored under key n, so blocks must appear in
-            ' item order with none skipped.
+            ' A 1 in column 1 starts a new item block (a text there, a heading or an item's title,
+            ' counts as no number). NumOfCot starts at -1, so the first block reads key 0. Block n
+            ' uses the column stored under key n, so blocks must appear in item order with none
+            ' skipped.
             For i2 = 5 To iRow
                 Dim wsTemp As IWorksheet = WS
                 Dim tID As Integer
-                tID = Converts.ToInt(wsTemp.Cells(i2, 1).Value, 0)
+                tID = Converts.ToDbl(wsTemp.Cells(i2, 1).Value, 0)
 
                 If tID = 1 Then
                     NumOfCot += 1
