@@ -233,7 +233,8 @@ Partial Public Class GridTinhGiaMQT
 
                         Else
                             ' Price lookup order: a project override, then the four built-in fuel
-                            ' prices, then the base price. -1 marks "not found yet".
+                            ' prices (the stage's, 0 when none is set), then the base price. -1 marks
+                            ' "not found yet"; 0, no site price, also takes the base price.
                             ZT = AppMain.MyGD.SpecialGia("GiaNLHT_" & DVTinhs, -1)
 
                             If ZT = -1 Then
@@ -251,7 +252,7 @@ Partial Public Class GridTinhGiaMQT
                                 End With
                             End If
 
-                            If ZT = -1 Then ZT = DGCollection.DGCollect.GiaGoc(DVTinhs, 0, "")
+                            If ZT <= 0 Then ZT = DGCollection.DGCollect.GiaGoc(DVTinhs, 0, "")
 
                             TongTien = dblth * KConvert * ZT
                         End If
@@ -509,7 +510,7 @@ Partial Public Class GridTinhGiaMQT
                             End With
                         End If
 
-                        If gt = -1 Then gt = DGCollection.DGCollect.GiaGoc(DVTinhs, 0, "")
+                        If gt <= 0 Then gt = DGCollection.DGCollect.GiaGoc(DVTinhs, 0, "")
 
                         GiaToiasCT = ""
                         TongTien = dblth * KConvert * gt

@@ -542,12 +542,14 @@ Public Class PriceSheetTests
   End Function
 
   ' An original price typed for the mixer stays when the sheet fills again (the table's 62,000,000 gave way to it once
-  ' only): its depreciation is 70,000,000 x 18% x the recovery coefficient / 200 shifts a year.
+  ' only): its depreciation is 70,000,000 x 18% x the recovery coefficient / 200 shifts a year. Its electricity, with no
+  ' site price set, is at the book's price (1,622): 10.8 kWh x 1,622 x 1.07 (it was 0).
   <Fact>
   Public Sub AnOriginalPriceTypedForAMachineStaysWhenItsSheetFillsAgain()
     WithMachineSheet(
       Sub(g)
         Assert.Equal(62000000.0, MiraLio.GetCellDouble(CStr(MachineRow(g, "M1201")("Gia")), 0))
+        Assert.Equal(10.8 * 1622 * 1.07, MiraLio.GetCellDouble(CStr(MachineRow(g, "Đ")("ThanhTien")), 0), 3)
         g.GotoCell(CInt(MachineRow(g, "M1201")("RowIndex")), g.ColIndex_Gia)
         GetType(RenreDex.GridTinhGiaMQT).GetMethod("BeginEdit", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {True})
         g.txt_Focus.Text = "70000000"
