@@ -483,8 +483,8 @@ Partial Public Class GridBGCMQT
                                             GiaHT = .GiaNLHT_Mazut
                                     End Select
                                 End With
-                                ' -1 means no current price is set, so the base price is used.
-                                If GiaHT = -1 Then
+                                ' The stage's prices are 0 where no current price is set, so the base price is used.
+                                If GiaHT <= 0 Then
                                     GiaHT = GiaGocTT
                                 End If
 
