@@ -194,6 +194,8 @@ Friend Class frmPrintPreview
             ' The setting and the worksheet orientation are flipped together, then the report is
             ' repaginated.
             mZendariaPrint.PrintSettings.Landscape = Not mZendariaPrint.PrintSettings.Landscape
+            ' A page without a worksheet has no page setup to turn: the shared setting lays it out.
+            If ZendariaPrintPreview1.prPage.WS Is Nothing Then Me.RePreview() : Exit Sub
             With CType(ZendariaPrintPreview1.prPage.WS, IWorksheet).PageSetup
                 If mZendariaPrint.PrintSettings.Landscape Then
                     .Orientation = SpreadsheetGear.PageOrientation.Landscape

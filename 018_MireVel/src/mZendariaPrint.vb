@@ -102,9 +102,10 @@ Public Class cPrintBase
     End Sub
     Public Sub SetMargin(ByVal MM As DockStyle, ByVal value As Single)
         Try
+            ' A page without a worksheet has no page setup: the shared PrintSettings hold its margins.
+            If WS Is Nothing Then Exit Sub
             With WS.PageSetup
-                ' Only the four edge DockStyle values are used; Fill and None change nothing. When
-                ' WS is Nothing the error is reported.
+                ' Only the four edge DockStyle values are used; Fill and None change nothing.
                 Select Case MM
                     Case DockStyle.Left
                         .LeftMargin = value
@@ -406,8 +407,30 @@ Public Class cPrintBase
             Return MinWidth
         End If
         Try
-            ' Through a local: Mono's JIT (6.8) aborts the process on a try that returns just what the guard above returns.
+            ' The widest of the column's values in Data as the report draws them (a "StringDouble" one as a number with
+            ' Round_Digits decimals), in the font drawn (the cell's; the base font for the sum), on the rows ColumnFilter
+            ' selects and, where SUMFilter is given, the column's sum over the rows it selects, plus AddDeltaWidth.
             Dim Width As Integer = MinWidth
+            Dim Cell As New MiraLio.WelroVan.Range(-1, -1, 0, 0)
+            Dim Sum As Double = 0
+            Dim gr As Graphics = Graphics.FromImage(New Bitmap(1, 1))
+            Dim Fit = Sub(Value As Object, F As Font)
+                          Dim Str As String = Converts.ToStr(Value, "")
+                          If ColType = "StringDouble" Then Str = Converts.FormatDouble(Converts.ToDbl(Str, 0), Round_Digits, False, True)
+                          If Str <> "" Then Width = Math.Max(Width, CInt(Math.Ceiling(gr.MeasureString(Str, F).Width)) + AddDeltaWidth)
+                      End Sub
+            For Each DR As DataRow In Data.Select(ColumnFilter)
+                Cell.FromStr(1, 1, Converts.ToStr(DR(ColumnIndex), ""))
+                Fit(Cell.Value, Cell.Font)
+            Next
+            If SUMFilter <> "" Then
+                For Each DR As DataRow In Data.Select(SUMFilter)
+                    Cell.FromStr(1, 1, Converts.ToStr(DR(ColumnIndex), ""))
+                    Sum += Converts.ToDbl(Cell.Value, 0)
+                Next
+                Fit(Sum, mFonts.BaseFonts_Base)
+            End If
+            gr.Dispose()
             Return Width
         Catch ex As Exception
             mEEr.Report(ex, "cPrintBase.ColumnAutoWith", "", Nothing)

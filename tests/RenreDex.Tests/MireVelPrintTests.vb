@@ -28,14 +28,14 @@ Public Class MireVelPrintTests
     Assert.True(Paged(600).PagesBreak() > pages)
   End Sub
 
-  ''' <summary>The print preview that Show opens (modal), closed as soon as it shows.</summary>
-  Private Shared Function Preview(ByVal Show As Action) As MireVel.frmPrintPreview
+  ''' <summary>The print preview that Show opens (modal), closed as soon as it shows (after Act on it, if given).</summary>
+  Private Shared Function Preview(ByVal Show As Action, Optional ByVal Act As Action(Of MireVel.frmPrintPreview) = Nothing) As MireVel.frmPrintPreview
     Dim shown As MireVel.frmPrintPreview = Nothing
     Dim tm As New System.Windows.Forms.Timer With {.Interval = 300}
     AddHandler tm.Tick,
       Sub()
         For Each f As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms
-          If TypeOf f Is MireVel.frmPrintPreview AndAlso f.Visible AndAlso f.Modal Then shown = f : f.Close() : Exit For
+          If TypeOf f Is MireVel.frmPrintPreview AndAlso f.Visible AndAlso f.Modal Then shown = f : Act?.Invoke(shown) : f.Close() : Exit For
         Next
       End Sub
     tm.Start()
@@ -52,17 +52,27 @@ Public Class MireVelPrintTests
 
   ' File > Print of the main window over an item of three works, two with their quantities described (no printer
   ' here): one page that holds, over the works, the title, project and item lines and column heads as the sheet shows
-  ' them, with nothing the handlers catch.
+  ' them, and the columns the sheet shows (the amounts among them) across the page's width; the landscape button
+  ' lays the pages out upright and back, with nothing the handlers catch.
   <Fact>
   Public Sub FilePrintLaysTheItemsWorksOnAPageUnderTheSheetsTitleAndColumnHeads()
     Using s As New QuantitiesSheetTests.SheetOnScreen
       Dim page As MireVel.cPrintBase = Nothing
+      Dim wide(), upright() As Integer, uprightWidth As Integer
       Dim boxes As String = BoxesShownBy(Sub()
                                            For Each r As Integer In {5, 7, 9}
                                              s.Type(r, 2, "AB.11111")
                                              If r < 9 Then s.Type(r + 1, 3, "2*3+" & r)
                                            Next
-                                           page = Preview(Sub() RenreDex.My.MyProject.Forms.Form1.mnu_Print.PerformClick()).prPage
+                                           page = Preview(Sub() RenreDex.My.MyProject.Forms.Form1.mnu_Print.PerformClick(),
+                                                          Sub(f)
+                                                            Dim p As MireVel.cPrintBase = f.prPage
+                                                            wide = p.ColWidths.ToArray()
+                                                            f.cmd_Landscape.PerformClick()
+                                                            upright = p.ColWidths.ToArray()
+                                                            uprightWidth = f.ZendariaPrintPreview1.pic_Main.Image.Width
+                                                            f.cmd_Landscape.PerformClick()
+                                                          End Sub).prPage
                                          End Sub, True)
       Assert.Equal("", boxes)
       Assert.Equal(1, page.PageCount)
@@ -70,6 +80,12 @@ Public Class MireVelPrintTests
                    page.Data.Select("Nhom='TH'", "RowIndex").Select(Function(r) CStr(New MiraLio.WelroVan.Range(CStr(r("STT"))).Value)))
       Dim heads() As DataRow = page.Data.Select("Nhom='CH'", "RowIndex")
       Assert.Equal({"Tên công việc", "Đơn giá", "Nhân công"}, {heads(0)("TenCV"), heads(0)("DGVL"), heads(1)("DGNC")})
+      Assert.Equal(s.Sheet.ColWidths.Skip(1).Select(Function(w) w > 0), wide.Skip(1).Select(Function(w) w > 0))
+      Assert.True(wide(page.Data.Columns("GTVL").Ordinal) > 0)
+      Assert.InRange(wide.Sum() - MireVel.mZendariaPrint.PrintSettings.PrintArea.Width, -6, 6)
+      Assert.Equal(MireVel.mZendariaPrint.PrintPaperSize.Width, uprightWidth)
+      Assert.True(upright(3) < wide(3))
+      Assert.Equal(wide, page.ColWidths)
     End Using
   End Sub
 End Class

@@ -324,6 +324,10 @@ Public Class prTienLuong
                 Round_Digits = Round_DonGia
                 Return "StringDouble"
                 '--------------------------------------------------
+            Case Me.ColIndex_GTVL To Me.ColIndex_GTM
+                Round_Digits = Round_ThanhTien
+                Return "StringDouble"
+                '--------------------------------------------------
             Case Else
                 Return "String"
         End Select
@@ -354,7 +358,8 @@ Public Class prTienLuong
                 If ColWidths(I) < 3 Then ColWidths(I) = 0
                 If ColWidths(I) > 0 Then
                     ColType = GetColumnType(I, Round_Digits)
-                    ColWidths(I) = ColumnAutoWith(I, ColType, MinColWidths(I), Round_Digits, "", "", 6)
+                    ' Measured over the sheet's rows that print (the title and head rows hold captions, not values).
+                    ColWidths(I) = ColumnAutoWith(I, ColType, MinColWidths(I), Round_Digits, "", "(RowIndex>=5)AND(Height>=0)", 6)
                     ' MinColWidths has 24 entries, for indexes 0 to 23. A visible column at index
                     ' 24 or beyond throws here, and the catch returns the input array.
                     If ColWidths(I) < MinColWidths(I) Then ColWidths(I) = MinColWidths(I)
