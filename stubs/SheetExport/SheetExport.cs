@@ -126,14 +126,16 @@ static class SheetExport
     }
 }
 
-// The PDF's one font, with Vietnamese: DejaVu Sans (Debian's fonts-dejavu-core, which fontconfig brings), else Arial.
+// The PDF's one font, with Vietnamese: Liberation Sans (Debian's fonts-liberation2, Arial's metrics), else Arial. Not
+// DejaVu Sans: it builds the letters with two marks (ấ, ề, ẳ) of composites nested in composites, and the font subset
+// PDFsharp 1.50 embeds takes only the first level's parts, so the marks were drawn without outline.
 class OneFont : IFontResolver
 {
     public FontResolverInfo ResolveTypeface(string family, bool bold, bool italic) { return new FontResolverInfo("Sans"); }
 
     public byte[] GetFont(string face)
     {
-        string f = "/usr/share/fonts/truetype/dejavu/DejaVuSans.ttf";
+        string f = "/usr/share/fonts/truetype/liberation2/LiberationSans-Regular.ttf";
         return File.ReadAllBytes(File.Exists(f) ? f : Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Fonts), "arial.ttf"));
     }
 }
