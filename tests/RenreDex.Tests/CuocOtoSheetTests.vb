@@ -191,7 +191,8 @@ Public Class CuocOtoSheetTests
     ''' </summary>
     Friend Shared Function OnMainWindow(ByVal Act As Action(Of RenreDex.Form1), ByVal ParamArray Items()() As ElriNia.cHP) As String
         Dim Placed As New List(Of String)
-        For Each f() As String In {New String() {"MauTHKPHM", "Mac dinh.kphm"}, New String() {"CuocVC", "Mau_CuocOto.CVC"}, _
+        For Each f() As String In {New String() {"MauTHKPHM", "Mac dinh.kphm"}, New String() {"CuocVC", "Mau_CuocOto.CVC"}, New String() {"CuocVCSong", "Mau_CuocSong.cse"}, _
+                                   New String() {IO.Path.Combine("CuocVCThuCong", "Mau_Chung"), "Mau_CuocTC.txt"}, _
                                    New String() {"", "MauCuocTC588.xls"}, New String() {"", "MauCuocTCTT10.xls"}, _
                                    New String() {"", "Export.xls"}, New String() {"", "TongHopVT.xls"}}
             Dim t As String = ZentaLio.PathData & If(f(0) = "", "", f(0) & "\") & f(1)
@@ -336,13 +337,21 @@ Public Class CuocOtoSheetTests
     ' price at the site) to Quảng Ninh, and the sand's first leg typed there, 10 km at 2 a km (unit factor 1): its total,
     ' 20, is the sand's road freight on the material price sheet, taken from the sheet's total column U (site price 100 +
     ' 20); the cement carried nowhere keeps its price of 1,000 (Quảng Bình's site price is no freight of Quảng Ninh's).
+    ' The item keeps Quảng Ninh and its lines: after item 2 is shown, and after File > Save and open, its road tab is
+    ' Quảng Ninh's with the sand's 20 and its price sheet takes it again.
     <Fact>
     Public Sub QuangNinhRoadFreightChosenAfterQuangBinhReachesThePriceSheet()
         Dim Cat As New ElriNia.cHP("", "V0001", "", "Cát vàng", "m3", 0.5, 100, 100, 100, "VL", "", "", "")
         Dim XiMang As New ElriNia.cHP("", "V0002", "", "Xi măng", "kg", 0.5, 1000, 1000, 1000, "VL", "", "", "")
+        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "quangninh_" & Now.Ticks & ".eta")
         Dim shown As String = OnMainWindow(
             Sub(f)
                 Dim vl As RenreDex.uVatLieuQT = f.UMainContents1.UHMEditor1.UVatLieu1
+                Dim Show = Sub(Node As String, Tab As String)
+                               f.ULeftPanel1.SelectNode(Node)
+                               f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1
+                               vl.SelectedTabChanged(Tab)
+                           End Sub
                 f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1
                 vl.SelectedTabChanged("CuocOto")
                 For Each Method As String In {"Quảng Bình", "Quảng Ninh"}
@@ -357,7 +366,21 @@ Public Class CuocOtoSheetTests
                 Assert.Equal("20" & ConstDefinition.sp_iCell & "='Cước ô tô'!U7", CStr(Row("V0001")("CuocOto")))
                 Assert.Equal(120.0, Value(Row("V0001")("GiaHT")), 6)
                 Assert.Equal(1000.0, Value(Row("V0002")("GiaHT")), 6)
-            End Sub, {Cat, XiMang})
+                For Each Again As Integer In {1, 2}
+                    If Again = 1 Then Show("n_hm1", "CuocOto")
+                    If Again = 2 Then
+                        AppMain.DA.FullName = file
+                        f.mnu_Save.PerformClick()
+                        Assert.True(RenreDex.Zendaria.ImportData.ImportData.Import(file, RenreDex.Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All))
+                    End If
+                    Show("n_hm0", "CuocOto")
+                    Assert.IsType(Of cCuocOto_QuangNinh)(vl.es_CuocOto.Sheet)
+                    Assert.Equal(20.0, Value(vl.es_CuocOto.Data.Select("RowIndex=6")(0)("TongCuoc")), 6)
+                    vl.SelectedTabChanged("GiaVL")
+                    Assert.Equal(120.0, Value(Row("V0001")("GiaHT")), 6)
+                Next
+            End Sub, {Cat, XiMang}, {Cat})
+        IO.File.Delete(file)
         Assert.Equal("", shown)
     End Sub
 

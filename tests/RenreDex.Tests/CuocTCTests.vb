@@ -100,6 +100,83 @@ Public Class CuocTCTests
         Assert.Equal("", shown)
     End Sub
 
+    ' River freight on the item's river tab (the shipped sample table: class 1, 20,000 a tonne at 10 km, 60,000 at 50 km,
+    ' river type 1 factor 1): the cement (kg, 0.001 t) carried 30 km is priced 40,000 a tonne, 40 a kg, which the material
+    ' price sheet takes as its river freight from the sheet's total column (site price 1,000 + 40); the stone with no
+    ' distance has none. The item keeps them: after item 2 is shown, and after File > Save and open, its price sheet takes
+    ' the 40 again and the river tab shows it.
+    <Fact>
+    Public Sub RiverFreightReachesThePriceSheetAndStaysWithTheItem()
+        Dim XiMang As New ElriNia.cHP("", "V0001", "", "Xi măng PC30", "kg", 0.5, 1000, 1000, 1000, "VL", "", "", "")
+        Dim Da As New ElriNia.cHP("", "V0002", "", "Đá dăm", "tấn", 0.5, 100, 100, 100, "VL", "", "", "")
+        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "cuocsong_" & Now.Ticks & ".eta")
+        Dim shown As String = CuocOtoSheetTests.OnMainWindow(
+            Sub(f)
+                Dim vl As RenreDex.uVatLieuQT = f.UMainContents1.UHMEditor1.UVatLieu1
+                Dim Show = Sub(Node As String, Tab As String)
+                               f.ULeftPanel1.SelectNode(Node)
+                               f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1
+                               vl.SelectedTabChanged(Tab)
+                           End Sub
+                Dim Row = Function(MSVT As String) vl.GridGiaVL1.Data.Select("MSVT='" & MSVT & "'")(0)
+                Dim Freight = Function(MSVT As String) MiraLio.GetCellDouble(CStr(vl.es_CuocSong.Data.Select("MSVT='" & MSVT & "'")(0)("TongCuoc")), 0)
+                Show("n_hm0", "CuocSong")
+                Dim s As RenreDex.CuocTC.cCuocTCSheet = vl.es_CuocSong.Sheet
+                s.RangeSelected = New MiraLio.WelroVan.Range(CInt(vl.es_CuocSong.Data.Select("MSVT='V0001'")(0)("RowIndex")), s.ColIndex_CuLy, 1, 1)
+                s.BeginEdit()
+                s.txt_Focus.Text = "30"
+                s.EndEdit()
+                Assert.Equal(40.0, Freight("V0001"), 6)
+                Assert.Equal(0.0, Freight("V0002"), 6)
+                For Each Again As Integer In {0, 1, 2}
+                    If Again = 1 Then Show("n_hm1", "GiaVL")
+                    If Again = 2 Then
+                        AppMain.DA.FullName = file
+                        f.mnu_Save.PerformClick()
+                        Assert.True(RenreDex.Zendaria.ImportData.ImportData.Import(file, RenreDex.Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All))
+                    End If
+                    Show("n_hm0", "GiaVL")
+                    Assert.Equal("40" & ConstDefinition.sp_iCell & "='Cước sông'!Y" & (CInt(vl.es_CuocSong.Data.Select("MSVT='V0001'")(0)("RowIndex")) + 1), CStr(Row("V0001")("CuocDuongSong")))
+                    Assert.Equal(1040.0, MiraLio.GetCellDouble(CStr(Row("V0001")("GiaHT")), 0), 6)
+                    Assert.Equal(100.0, MiraLio.GetCellDouble(CStr(Row("V0002")("GiaHT")), 0), 6)
+                Next
+                vl.SelectedTabChanged("CuocSong")
+                Assert.Equal(40.0, Freight("V0001"), 6)
+            End Sub, {XiMang, Da}, {Da})
+        IO.File.Delete(file)
+        Assert.Equal("", shown)
+    End Sub
+
+    ' Đồng Tháp on the item's manual tab (the shipped sample table: sand 20,000 at 10 m, 60,000 at 50 m): the sand with no
+    ' distance has no manual freight (its site price stays 120); 5 m, up to the table's first distance, takes its first
+    ' price, 20,000 (site price 20,120).
+    <Fact>
+    Public Sub AMaterialWithNoDistanceHasNoManualFreight()
+        Dim shown As String = CuocOtoSheetTests.OnMainWindow(
+            Sub(f)
+                Dim vl As RenreDex.uVatLieuQT = f.UMainContents1.UHMEditor1.UVatLieu1
+                f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1
+                vl.SelectedTabChanged("CuocBo")
+                DirectCast(vl.es_CuocTC.Controls.Find("cb_CachTinhCuocTC", True)(0), Windows.Forms.ComboBox).SelectedItem = "Đồng Tháp"
+                Dim s As RenreDex.CuocTC.cCuocTCSheet = vl.es_CuocTC.Sheet
+                Dim r As DataRow = vl.es_CuocTC.Data.Select("Nhom='VT'")(0)
+                For Each CuLy As String In {"", "5"}
+                    If CuLy <> "" Then
+                        vl.SelectedTabChanged("CuocBo")
+                        s.RangeSelected = New MiraLio.WelroVan.Range(CInt(r("RowIndex")), s.ColIndex_CuLy, 1, 1)
+                        s.BeginEdit()
+                        s.txt_Focus.Text = CuLy
+                        s.EndEdit()
+                    End If
+                    Dim Freight As Double = If(CuLy = "", 0, 20000)
+                    Assert.Equal(Freight, MiraLio.GetCellDouble(CStr(r(s.ColIndex_TongCuoc)), 0), 6)
+                    vl.SelectedTabChanged("GiaVL")
+                    Assert.Equal(120 + Freight, MiraLio.GetCellDouble(CStr(vl.GridGiaVL1.Data.Select("MSVT='C1'")(0)("GiaHT")), 0), 6)
+                Next
+            End Sub, {New ElriNia.cHP("", "C1", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "")})
+        Assert.Equal("", shown)
+    End Sub
+
     ''' <summary>The item's manual tab on the main window with Method chosen on its toolbar, the wage (H9, 100,000) and the
     ''' distance of the first material (H12, 30 m) entered as the workbook view hands a user's entries on: its sheet.</summary>
     Private Shared Function Priced(ByVal f As RenreDex.Form1, ByVal Method As String) As SpreadsheetGear.IWorksheet

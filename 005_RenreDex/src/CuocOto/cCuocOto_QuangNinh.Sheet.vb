@@ -329,8 +329,9 @@ Namespace CuocOto
                 BrameNix.mEEr.Report(ex, "cCuocOto_QuangNinh.CalcAll", "", Nothing)
                 Return False
             Finally
-                ' The totals go to the material price sheet as the other road sheets hand them (VL_CuocOto, "price<>row").
-                If AppMain.CurentHM IsNot Nothing Then AppMain.CurentHM.SetGiaCollections(AppMain.CurentHM.VL_CuocOto, _Data, "Nhom='VT'", "MSVT", "TenVT", "DVTinh", "TongCuoc")
+                ' As the other road sheets, the item keeps the sheet (GridData_CuocOto, which File > Save writes) and the
+                ' totals go to the material price sheet (VL_CuocOto, "price<>row").
+                If AppMain.CurentHM IsNot Nothing Then AppMain.CurentHM.SetGiaCollections(AppMain.CurentHM.VL_CuocOto, _Data, "Nhom='VT'", "MSVT", "TenVT", "DVTinh", "TongCuoc") : LayLaiGridDataHM()
             End Try
         End Function
 

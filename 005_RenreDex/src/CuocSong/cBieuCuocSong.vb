@@ -41,8 +41,8 @@ Namespace CuocSong
 
         ''' <summary>
         ''' Rate of the class BacHang for the distance CuLy, linear between the table's distances (the first rate
-        ''' below the first distance, the last one beyond the last; 0 for a class without lines). Formula gets
-        ''' the rate as the sheet shows it.
+        ''' up to the first distance, the last one beyond the last; 0 for a class without lines or no distance).
+        ''' Formula gets the rate as the sheet shows it.
         ''' </summary>
         Friend Function TinhCuocVCSong(ByVal BacHang As String, ByVal CuLy As Double, ByRef Formula As String, ByVal RowIndex As Integer) As Double
             Dim X As New List(Of Double), Y As New List(Of Double)
@@ -52,7 +52,7 @@ Namespace CuocSong
                 Y.Add(BrameNix.Converts.ToDbl(P(2).Trim.Replace(",", "."), 0))
             Next
             Dim Gia As Double = 0
-            If X.Count > 0 Then
+            If X.Count > 0 AndAlso CuLy > 0 Then
                 If CuLy <= X(0) Then
                     Gia = Y(0)
                 ElseIf CuLy >= X(X.Count - 1) Then

@@ -23,6 +23,10 @@ Namespace CuocSong
             Catch ex As Exception
                 BrameNix.mEEr.Report(ex, "cCuocSong.CalcAll", "", Nothing)
                 Return False
+            Finally
+                ' As the manual sheets, the item keeps the sheet (GridData_CuocSong, which File > Save writes) and each
+                ' material's total goes to the material price sheet (VL_CuocSong, "price<>row").
+                If AppMain.CurentHM IsNot Nothing Then AppMain.CurentHM.SetGiaCollections(AppMain.CurentHM.VL_CuocSong, _Data, "Nhom='VT'", "MSVT", "TenVT", "DVTinh", "TongCuoc") : LayLaiGridDataHM()
             End Try
         End Function
 

@@ -137,8 +137,8 @@ Namespace CuocTC
 
         ''' <summary>
         ''' Price of the goods group for the distance CuLy from the [GiaCuoc] lines: the price of the nearest
-        ''' distance below (Can_Duoi) or above (Can_Tren), or linear between the two (TuyenTinh); below the first
-        ''' distance the first price, beyond the last the last price; 0 for a group without lines.
+        ''' distance below (Can_Duoi) or above (Can_Tren), or linear between the two (TuyenTinh); up to the first
+        ''' distance the first price, beyond the last the last price; 0 for a group without lines or no distance.
         ''' </summary>
         Friend Function GiaCuoc(ByVal NhomHang As String, ByVal CuLy As Double, ByVal PPNoiSuy As BrameNix.mEnums.PPNoiSuyEnum) As Double
             Dim X As New List(Of Double), Y As New List(Of Double)
@@ -147,7 +147,7 @@ Namespace CuocTC
                 X.Add(BrameNix.Converts.ToDbl(P(1).Trim.Replace(",", "."), 0))
                 Y.Add(BrameNix.Converts.ToDbl(P(2).Trim.Replace(",", "."), 0))
             Next
-            If X.Count = 0 Then Return 0
+            If X.Count = 0 OrElse CuLy <= 0 Then Return 0
             If CuLy <= X(0) Then Return Y(0)
             If CuLy >= X(X.Count - 1) Then Return Y(X.Count - 1)
             For i As Integer = 1 To X.Count - 1
