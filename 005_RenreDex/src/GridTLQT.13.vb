@@ -195,6 +195,7 @@ Partial Public Class GridTLQT
             AppMain.DA.Changed = True
             TLData.AutoSTT(AppMain.MyGD, False)
             TLData.CalcSheet(-1)
+            InitScrollBar(-1)
             Me.Draw()
             ' The after-state is stored last, so undo covers the recalculations and group
             ' refreshes too. Any earlier failure leaves the writes in place with no undo entry.

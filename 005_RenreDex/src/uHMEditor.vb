@@ -45,8 +45,8 @@ Friend Class uHMEditor
     End Sub
 
     ''' <summary>
-    ''' The item on screen; setting it shows that item's quantities (the freight sheets of another item go, its cost
-    ''' summary is laid out anew when shown).
+    ''' The item on screen; setting it shows that item's quantities under its name, with the scroll bar over its rows
+    ''' (the freight sheets of another item go, its cost summary is laid out anew when shown).
     ''' </summary>
     Friend Property HM() As Zendaria.EtaData.cHangMuc
         Get
@@ -58,6 +58,8 @@ Friend Class uHMEditor
             UTHKPHM1.GridTHKPHM1.Data.Clear()
             TabControl_Content.SelectedIndex = 0
             TabControl_Content_SelectedIndexChanged(Nothing, Nothing)
+            UTienLuong1.GridTL1.InitHeaderRanges()
+            UTienLuong1.GridTL1.InitScrollBar(-1)
             UTienLuong1.GridTL1.Draw()
         End Set
     End Property

@@ -258,4 +258,46 @@ Public Class QuantitiesSheetTests
     End Using
   End Sub
 
+  ' Rows inserted above a work (the sheet's Insert) take its formulas down with it: its unit prices keep naming its own
+  ' coefficients, so "recalculate all quantity formulas" leaves its labour amount at its coefficient.
+  <Fact>
+  Public Sub AWorkPushedDownByInsertedRowsKeepsItsCoefficient()
+    Using s As New SheetOnScreen
+      s.Type(5, 2, "AB.11111")
+      s.Type(5, 12, "2")
+      s.Type(5, 22, "1.2")
+      Assert.Equal(48000.0, s.Value(5, "GTNC"), 6)
+      Dim boxes As String = BoxesShownBy(Sub()
+                                           s.Sheet.GotoCell(5, 0)
+                                           s.Press(Keys.Insert)
+                                           s.Sheet.mnu_TinhLaiDGKL.PerformClick()
+                                         End Sub, True)
+      Assert.Equal("", boxes)
+      Assert.Equal("AB.11111", AppMain.MyGD.TLData(6)("MSCV"))
+      Assert.Equal(48000.0, s.Value(6, "GTNC"), 6)
+    End Using
+  End Sub
+
+  ' A long item that is not the first, chosen (the item editor's switch): the sheet names it, and PageDown moves its
+  ' rows up a page at a time with the scroll bar until its totals row shows, with no error box.
+  <Fact>
+  Public Sub PageDownOnALongItemChosenAfterTheFirstReachesItsTotals()
+    Using s As New SheetOnScreen
+      AppMain.DA.CongTrinh.HangMucs.Add(New RenreDex.Zendaria.EtaData.cHangMuc("") With {.TenHM = "Hạng mục 2", .TLData = New RenreDex.Zendaria.WelroVan.cTLData(55)})
+      AppMain.HMIndex = 1
+      Dim boxes As String = BoxesShownBy(Sub()
+                                           AppMain.MyHMEditor.HM = AppMain.CurentHM
+                                           s.Sheet.GotoCell(5, 2)
+                                           s.Sheet.SUM_RowCount = 0
+                                           For i As Integer = 1 To 3
+                                             s.Press(Keys.PageDown)
+                                           Next
+                                         End Sub, True)
+      Assert.Equal("", boxes)
+      Assert.Equal("Hạng mục: Hạng mục 2", s.Sheet.rTenHangMuc.Value)
+      Assert.True(s.Sheet.VScrollBar1.Value > 0)
+      Assert.Equal(1, s.Sheet.SUM_RowCount)
+    End Using
+  End Sub
+
 End Class

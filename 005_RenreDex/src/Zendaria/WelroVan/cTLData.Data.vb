@@ -156,12 +156,16 @@ Namespace Zendaria.WelroVan
 
     ''' <summary>
     ''' Adds rCount blank rows at RowIndex (at the end when RowIndex is -1 or past the end), shifting the rows at
-    ''' and after it down; a blank row has STT 0 (the sheet's totals filter on STT>=0), the coefficients HSVL, HSNC, HSM at 1 and the amounts GTVL, GTVLp, GTNC, GTM at 0
+    ''' and after it down with the formulas that name them (by RowID: each row's RowIndex after the insert); a blank row has STT 0 (the sheet's totals filter on STT>=0), the coefficients HSVL, HSNC, HSM at 1 and the amounts GTVL, GTVLp, GTNC, GTM at 0
     ''' (the sheet draws them as numbers). Returns the new rows.
     ''' </summary>
     Friend Function RowAdd(Optional ByVal RowIndex As Integer = -1, Optional ByVal rCount As Integer = 1) As DataRow()
         Dim last As Integer = LastRowIndex
         If RowIndex < 0 OrElse RowIndex > last Then RowIndex = last + 1
+        For Each r As DataRow In _Data.Rows
+            r("RowID") = If(CInt(r("RowIndex")) >= RowIndex, CInt(r("RowIndex")) + rCount, CInt(r("RowIndex")))
+        Next
+        IDFormula.mIDFormula.ConvertAllTo_IDFormulas(_Data)
         For Each r As DataRow In _Data.Select("RowIndex>=" & RowIndex)
             r("RowIndex") = CInt(r("RowIndex")) + rCount
         Next
@@ -179,6 +183,7 @@ Namespace Zendaria.WelroVan
             _Data.Rows.Add(dr)
             added.Add(dr)
         Next
+        IDFormula.mIDFormula.ConvertAllTo_NormalFormulas(_Data)
         _Data.AcceptChanges()
         Return added.ToArray
     End Function
