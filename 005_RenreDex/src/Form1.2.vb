@@ -466,6 +466,23 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
+    ''' The three automatic average price switches show the project's values each time the menu opens, set under the
+    ''' lock so that setting them stores nothing.
+    ''' </summary>
+    Private Sub mnu_CongTrinh_DropDownOpening(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnu_CongTrinh.DropDownOpening
+        Try
+            Lock_mnu_TuDongCapNhatGiaTB_VT_CheckedChanged = True
+            mnu_TuDongCapNhatGiaTB_VL.Checked = DA.CongTrinh.TuDongLayGiaTBTuCacHMTren_VL
+            mnu_TuDongCapNhatGiaTB_NC.Checked = DA.CongTrinh.TuDongLayGiaTBTuCacHMTren_NC
+            mnu_TuDongCapNhatGiaTB_M.Checked = DA.CongTrinh.TuDongLayGiaTBTuCacHMTren_M
+        Catch ex As Exception
+            BrameNix.mEEr.Report(ex, "Form1.mnu_CongTrinh_DropDownOpening", "", Nothing)
+        Finally
+            Lock_mnu_TuDongCapNhatGiaTB_VT_CheckedChanged = False
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' One handler serves three menu items and dispatches on sender.Name. It is skipped during
     ''' start-up and while the lock flag is set, so check changes made in code do not mark the
     ''' project as changed.

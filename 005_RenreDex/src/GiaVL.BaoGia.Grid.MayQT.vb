@@ -74,9 +74,10 @@ Partial Class GridGiaMQT
                                             txt_ColHeaders(ColIndex_BuGia), txt_ColHeaders(ColIndex_GiaHT), txt_ColHeaders(ColIndex_LoaiHP), txt_ColHeaders(ColIndex_LVL), _
                                            "CH", RowNum, 24, "", "", ""))
             RowNum += 1
-            ' A locked stage shows only the title and header rows. The Exit skips the checkbox
-            ' and flag updates below, but Finally still refreshes the scroll map.
+            ' A locked stage shows only the title and header rows (and the stage's method). The Exit skips the
+            ' checkbox and flag updates below, but Finally still refreshes the scroll map.
             If MyGD.isLock Then
+                CheckPPTinhGiaMayANDopts()
                 Exit Sub
             End If
             If MyGD.CTVT.Data.Rows.Count > 0 Then
@@ -318,6 +319,8 @@ Partial Class GridGiaMQT
             ' This is reached only when the fill completes. An early exit or an exception
             ' leaves the flag as it was.
             _MyParent.CanTaoLai_GridGiaM = False
+            ' Last, once the sheet holds the item's machines: a method button checked here works them out again.
+            CheckPPTinhGiaMayANDopts()
 
         Catch ex As Exception
             mEEr.Report(ex, "GridGiaM.FillData", "", Nothing)

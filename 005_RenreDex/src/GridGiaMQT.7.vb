@@ -51,6 +51,25 @@ Partial Public Class GridGiaMQT
     Private Sub mnuPP_NhanHeSoVaBuGia_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuPP_NhanHeSoVaBuGia.Click
         opt_NhanHeSoVaBuGia.Checked = True
     End Sub
+
+    ''' <summary>
+    ''' Makes the option buttons show the method of the item on screen, as the material price sheet does. A button
+    ''' checked here works the sheet out by that method (opt_BuGia_CheckedChanged).
+    ''' </summary>
+    Private Sub CheckPPTinhGiaMayANDopts()
+        Select Case MyGD.May_CachTinhGiaMay
+            Case CachTinhGiaMayEnum.NhapTay
+                If opt_NhapTay.Checked = False Then opt_NhapTay.Checked = True
+            Case CachTinhGiaMayEnum.TinhTheoBuGia
+                If opt_BuGia.Checked = False Then opt_BuGia.Checked = True
+            Case CachTinhGiaMayEnum.TinhTrucTiepTuNguyenGia
+                If opt_TrucTiep.Checked = False Then opt_TrucTiep.Checked = True
+            Case CachTinhGiaMayEnum.NhanHeSo
+                If opt_NhanHeSo.Checked = False Then opt_NhanHeSo.Checked = True
+            Case CachTinhGiaMayEnum.NhanHeSoVaBuGia
+                If opt_NhanHeSoVaBuGia.Checked = False Then opt_NhanHeSoVaBuGia.Checked = True
+        End Select
+    End Sub
 #End Region
 
     Private Sub txt_Focus_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txt_Focus.TextChanged

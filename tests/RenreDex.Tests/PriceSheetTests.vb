@@ -593,4 +593,43 @@ Public Class PriceSheetTests
       End Sub)
   End Sub
 
+  ' The machine price sheet's method buttons show the method of the item on screen: item 1 chose "Tính trực tiếp", item 2
+  ' (still "Nhập tay") shows "Nhập tay" when the editor switches to it, so choosing "Tính trực tiếp" there works at once;
+  ' item 1 shows its own method again.
+  <Fact>
+  Public Sub TheMachineSheetsMethodButtonsShowTheItemsMethodSoChoosingAnotherWorksAtOnce()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.DA.CongTrinh.HangMucs.Add(New cHangMuc("") With {.TLData = New RenreDex.Zendaria.WelroVan.cTLData(10)})
+    Dim ed As New RenreDex.uHMEditor With {.Dock = Windows.Forms.DockStyle.Fill}
+    Dim Frm As New Windows.Forms.Form With {.Width = 1000, .Height = 700}
+    Dim ShowItem = Sub(i As Integer)
+                     AppMain.HMIndex = i
+                     ed.HM = AppMain.CurentHM
+                     ed.TabControl_Content.SelectedIndex = 3
+                   End Sub
+    Try
+      AppMain.StartUpOK = True
+      Frm.Controls.Add(ed)
+      Frm.Show()
+      Dim g As RenreDex.GridGiaMQT = ed.UMay1.GridGiaM1
+      Assert.Equal("", BoxesShownBy(Sub()
+                                      ShowItem(0)
+                                      g.opt_TrucTiep.PerformClick()
+                                      ShowItem(1)
+                                    End Sub, True))
+      Assert.Equal(BrameNix.mEnums.CachTinhGiaMayEnum.TinhTrucTiepTuNguyenGia, AppMain.DA.CongTrinh.HangMucs(0).May_CachTinhGiaMay)
+      Assert.True(g.opt_NhapTay.Checked)
+      Assert.Equal("", BoxesShownBy(Sub() g.opt_TrucTiep.PerformClick(), True))
+      Assert.Equal(BrameNix.mEnums.CachTinhGiaMayEnum.TinhTrucTiepTuNguyenGia, AppMain.DA.CongTrinh.HangMucs(1).May_CachTinhGiaMay)
+      AppMain.DA.CongTrinh.HangMucs(0).May_CachTinhGiaMay = BrameNix.mEnums.CachTinhGiaMayEnum.NhanHeSo
+      ShowItem(0)
+      Assert.True(g.opt_NhanHeSo.Checked)
+    Finally
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+      AppMain.HMIndex = 0
+    End Try
+  End Sub
+
 End Class
