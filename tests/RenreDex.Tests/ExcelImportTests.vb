@@ -1,4 +1,5 @@
 Imports Xunit
+Imports System.Windows.Forms
 Imports NPOI.HSSF.UserModel
 
 Public Class ExcelImportTests
@@ -22,6 +23,62 @@ Public Class ExcelImportTests
         Assert.Equal(file, frm.txt_FilePath.Text)
       End Using
     Finally
+      IO.File.Delete(file)
+    End Try
+  End Sub
+
+  ' File > import from Excel into the item on screen, from the README's start (book HaNoi_2024, a work typed): the user
+  ' picks the file, its sheet, its columns (code B, name C, unit D, quantity G, labour price I) and the first data row,
+  ' then keeps the file's data. Its work comes after the typed one with the file's quantity and labour price, the typed
+  ' work keeps its own, and the item's unit price breakdown (its bid prices tab) takes both; no error box.
+  <Fact>
+  Public Sub ExcelWorksComeAfterTheItemsWorksWithTheFilesPrices()
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "TienLuong" & Guid.NewGuid().ToString("N") & ".xls")
+    Dim wb As New HSSFWorkbook()
+    Dim ws = wb.CreateSheet("Tiên lượng")
+    ws.CreateRow(0).CreateCell(1).SetCellValue("Mã hiệu")
+    Dim r = ws.CreateRow(1)
+    r.CreateCell(1).SetCellValue("AB.11312") : r.CreateCell(2).SetCellValue("Đào móng") : r.CreateCell(3).SetCellValue("m3")
+    r.CreateCell(6).SetCellValue(25.0) : r.CreateCell(8).SetCellValue(85000.0)
+    Using fs As New IO.FileStream(file, IO.FileMode.Create)
+      wb.Write(fs)
+    End Using
+    Dim answer As New Timer With {.Interval = 100}
+    AddHandler answer.Tick,
+      Sub()
+        For Each b As Form In Application.OpenForms.Cast(Of Form).ToList()
+          If b.GetType.Name = "DialogForm" Then
+            b.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+            b.AcceptButton.PerformClick()
+          ElseIf TypeOf b Is DalleRa.ExcelIO.frmCustomImport Then
+            Dim f = CType(b, DalleRa.ExcelIO.frmCustomImport)
+            f.cb_TenSheet.SelectedIndex = 0 : f.DongBD = "2"
+            f.txt_MSCV.Text = "B" : f.txt_TenCV.Text = "C" : f.txt_DVTinh.Text = "D" : f.txt_KL.Text = "G" : f.txt_DGNC.Text = "I"
+            f.cmd_OK.PerformClick()
+          ElseIf TypeOf b Is RenreDex.MsgBoxYesNo Then
+            CType(b, RenreDex.MsgBoxYesNo).cmd_No.PerformClick()
+          End If
+        Next
+      End Sub
+    Try
+      Using t As New ToolBarBookTests
+        t.ChooseBook()
+        t.TypeWork(5, "AF.11111", "2")
+        Dim typed As Double = MiraLio.GetCellDouble(CStr(AppMain.CurentHM.TLData(5)("GTNC")), 0)
+        answer.Start()
+        Assert.Equal("", BoxesShownBy(Sub()
+                                        t.Main.mnu_OpenExcelToCurTienLuong.PerformClick()
+                                        t.Main.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 4
+                                      End Sub, True))
+        Dim w As DataRow = AppMain.CurentHM.TLData.Data.Select("MSCV='AB.11312'").Single()
+        Assert.True(CInt(w("RowIndex")) > 5)
+        Assert.Equal(2125000.0, MiraLio.GetCellDouble(CStr(w("GTNC")), 0))
+        Assert.Equal(typed, MiraLio.GetCellDouble(CStr(AppMain.CurentHM.TLData(5)("GTNC")), 0))
+        Dim bang As DataTable = t.Main.UMainContents1.UHMEditor1.UDuThau1.GridChietTinh1.BangChietTinh.Data
+        Assert.Equal({"AF.11111", "AB.11312"}, bang.Select("Nhom='CV'", "RowIndex").Select(Function(x) Split(CStr(x("MSCV")), BrameNix.ConstDefinition.sp_iCell)(0)))
+      End Using
+    Finally
+      answer.Dispose()
       IO.File.Delete(file)
     End Try
   End Sub

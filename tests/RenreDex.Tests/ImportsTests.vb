@@ -149,6 +149,29 @@ Public Class ImportsTests
     End Try
   End Sub
 
+  ' A saved project with a work, from the README's start (book HaNoi_2024), opened from the recent list as File > Open
+  ' opens it: it opens unchanged, so opening it again asks nothing (the item's sheets, filled for the item the tree
+  ' shows, marked it changed as they laid their columns out: "Dữ liệu công trình đã có sự thay đổi…").
+  <Fact>
+  Public Sub AnOpenedProjectOpensAgainWithoutAskingToSave()
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "imp" & Guid.NewGuid().ToString("N") & ".eta")
+    Try
+      Using t As New ToolBarBookTests
+        t.ChooseBook()
+        t.TypeWork(5, "AF.11111", "2")
+        AppMain.DA.FullName = file
+        t.Main.mnu_Save.PerformClick()
+        ToolBar.mToolBar.RecentProjects_Add(file)
+        For i As Integer = 1 To 2
+          Assert.Equal("", BoxesShownBy(Sub() t.Main.mnu_Recent1.PerformClick(), True))
+        Next
+        Assert.False(AppMain.DA.Changed)
+      End Using
+    Finally
+      IO.File.Delete(file)
+    End Try
+  End Sub
+
   <Fact>
   Public Sub EachUpdateCheckFetchesTheDataFilesTheServerHas()
     ' The update stand-in (stubs/UpdateServer) on a free port of this machine serves one data file and no newer

@@ -125,7 +125,8 @@ Namespace Zendaria.ImportData
         End Function
 
         ''' <summary>
-        ''' A DCR reader's rows (packed with the readers' key) into quantity rows: fields 0-2 are the code, name and
+        ''' A DCR reader's rows (packed with the readers' key) into quantity rows, each a blank row that cTLData.RowAdd
+        ''' adds after the last row of Data (its text cells empty, not null): fields 0-2 are the code, name and
         ''' unit, 3-7 the dimensions (SoCK, Dai, Rong, Cao, HSPhu), 8-12 the quantity and the unit prices (KL, DGVL,
         ''' DGVLp, DGNC, DGM), 13-15 the factors (HSVL, HSNC, HSM; numbers, 1 where not one). Rows of ten fields or fewer are skipped.
         ''' </summary>
@@ -133,16 +134,15 @@ Namespace Zendaria.ImportData
             s = FenveVia.Compression.CompressFuns.DecompressByte(s, FenveVia.Paende.PAEnde.GS(""))
             If s Is Nothing Then Return 0
             Dim n As Integer = 0
+            Dim TLData As New WelroVan.cTLData With {.Data = Data}
             Dim Cols() As String = {"MSCV", "TenCV", "DVTinh", "SoCK", "Dai", "Rong", "Cao", "HSPhu", "KL", "DGVL", "DGVLp", "DGNC", "DGM", "HSVL", "HSNC", "HSM"}
             For Each rowStr As String In Split(System.Text.Encoding.UTF8.GetString(s), ConstDefinition.sp_oDataRow)
                 Dim f() As String = Split(rowStr, ConstDefinition.sp_iDataRow)
                 If f.Length <= 10 Then Continue For
-                Dim dr As DataRow = Data.NewRow
+                Dim dr As DataRow = TLData.RowAdd()(0)
                 For i As Integer = 0 To Math.Min(f.Length, Cols.Length) - 1
                     dr(Cols(i)) = If(i >= 13, CObj(BrameNix.Converts.ToDbl(f(i), 1)), f(i))
                 Next
-                dr("RowIndex") = Data.Rows.Count
-                Data.Rows.Add(dr)
                 n += 1
             Next
             Return n

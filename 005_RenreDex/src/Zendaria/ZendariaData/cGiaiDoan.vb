@@ -483,6 +483,9 @@ Namespace Zendaria.ZendariaData
 #End Region
 
         Friend Sub GridData_SaveAll()
+            ' The getters fill the item's sheets for the snapshot; a fill that lays a sheet's columns out anew marks the
+            ' project changed, which a snapshot (as on opening a project or choosing an item) is not: it stays as it was.
+            Dim Changed As Boolean = AppMain.DA.Changed
             Try
                 ' When this flag is set, the whole snapshot is skipped.
                 If AppMain.Lock_GridData_SaveAll Then Exit Sub
@@ -526,6 +529,8 @@ Namespace Zendaria.ZendariaData
                 ' An exception stops the sequence, and the grids after the failing one keep their
                 ' previous snapshot.
                 mEEr.Report(ex, "cGiaiDoan.GridData_SaveAll", "", Nothing)
+            Finally
+                AppMain.DA.Changed = Changed
             End Try
         End Sub
 
