@@ -65,10 +65,11 @@ Public Class SettlementExportTests
     End Sub
 
     ' Tools > add to the 86/2011 settlement file, on the workbook exported from the README's start (book HaNoi_2024, a work
-    ' typed, File > export to Excel): QT_PL03a and QT_PL08b list the work's name, unit, quantity and price under their
-    ' headings as the export's unit price summary (ĐGTH) holds them.
+    ' typed, File > export to Excel): QT_PL03a and QT_PL08b list the work of the export's unit price summary (ĐGTH) under
+    ' the headings of the columns their writers fill, its code, name, unit, quantity and price, and its amount and the
+    ' item's total as ĐGTH works them out (25 m3 x 95,724.0227).
     <Fact>
-    Public Sub The862011FileListsTheUnitPriceSummarysWorksUnderItsHeadings()
+    Public Sub The862011FileListsTheUnitPriceSummarysWorksWithTheirAmounts()
         Dim tpl As String = ZentaLio.PathData() & "QuyetToan.xls", xls As String = IO.Path.Combine(IO.Path.GetTempPath(), "qt86_" & Now.Ticks & ".xls")
         IO.File.Copy(Template("QuyetToan.xls"), tpl, True)
         ' The user picks the exported workbook in the open box.
@@ -83,21 +84,28 @@ Public Class SettlementExportTests
         Try
             Using t As New ToolBarBookTests
                 t.ChooseBook()
-                Assert.Equal("", BoxesShownBy(Sub() t.TypeWork(5, "AF.11111", "2"), True))
+                Assert.Equal("", BoxesShownBy(Sub() t.TypeWork(5, "AB.11312", "25"), True))
                 Assert.DoesNotContain("Lỗi", ExportBoxes(t.Main, xls))
                 answer.Start()
                 Assert.Equal("", BoxesShownBy(Sub() t.Main.mnuAddQT862011.PerformClick(), True))
             End Using
             Dim wb As IWorkbook = Factory.GetWorkbook(xls)
-            Dim dg As IWorksheet = wb.Worksheets("ĐGTH"), r As Integer = ToolBarBookTests.RowOf(dg, 2, "AF.11111")
-            Assert.StartsWith("Bê tông lót móng", CStr(dg.Cells(r, 3).Value))
-            For Each ws As IWorksheet In {wb.Worksheets("QT_PL03a"), wb.Worksheets("QT_PL08b")}
-                ' The headings' row, then the item's row and its work's.
+            wb.WorkbookSet.Calculate()
+            Dim dg As IWorksheet = wb.Worksheets("ĐGTH"), r As Integer = ToolBarBookTests.RowOf(dg, 2, "AB.11312")
+            Assert.Equal(2393100.567, CDbl(dg.Cells(r, 7).Value), 3)
+            ' Each sheet's price and first amount column: I and K in QT_PL03a, J and L in QT_PL08b.
+            For Each s As Object() In {New Object() {"QT_PL03a", 8, 10}, New Object() {"QT_PL08b", 9, 11}}
+                Dim ws As IWorksheet = wb.Worksheets(CStr(s(0))), Price As Integer = CInt(s(1)), Amount As Integer = CInt(s(2))
+                ' The headings' row, then the item's row, its work's and the item's total.
                 Dim h As Integer = ToolBarBookTests.RowOf(ws, 0, "STT")
+                Assert.Equal({"Mã hiệu", "Nội dung", "Đơn vị", "Khối lượng theo hợp đồng", "Đơn giá", "Thành tiền theo hợp đồng"},
+                             {1, 2, 3, 4, Price, Amount}.Select(Function(c) CStr(ws.Cells(h, c).Value)))
                 For c As Integer = 1 To 4
-                    Assert.Equal({"Nội dung", "Đơn vị", "Khối lượng", "Đơn giá"}(c - 1), CStr(ws.Cells(h, c).Value))
-                    Assert.Equal(dg.Cells(r, c + 2).Value, ws.Cells(h + 2, c).Value)
+                    Assert.Equal(dg.Cells(r, c + 1).Value, ws.Cells(h + 2, c).Value)
                 Next
+                Assert.Equal(dg.Cells(r, 6).Value, ws.Cells(h + 2, Price).Value)
+                Assert.Equal(2393100.567, CDbl(ws.Cells(h + 2, Amount).Value), 3)
+                Assert.Equal(2393100.567, CDbl(ws.Cells(h + 3, Amount).Value), 3)
             Next
         Finally
             answer.Dispose()

@@ -240,12 +240,11 @@ Module mExport_QuyetToanTotal
             If sHM <> "" Then sHM = sHM.Replace("HẠNG MỤC: ", "").Trim
             lst.Add(String.Concat("HM", ConstDefinition.sp_iDataRow, sHM, ConstDefinition.sp_iDataRow, ConstDefinition.sp_iDataRow, ConstDefinition.sp_iDataRow) & "")
           ElseIf Converts.ToDbl(sTT, 0) > 0 Then
-            ' ĐGTH as mExport_DGTH writes it: STT B, code C, name D, unit E, quantity F, price G, then H.
-            sHM = .Cells(i, 3).Formula
-            sDonVi = .Cells(i, 4).Formula
-            sKhoiLuong = .Cells(i, 5).Formula
-            sDonGia = .Cells(i, 6).Formula
-            pp = .Cells(i, 7).Formula
+            sHM = .Cells(i, 2).Formula
+            sDonVi = .Cells(i, 3).Formula
+            sKhoiLuong = .Cells(i, 4).Formula
+            sDonGia = .Cells(i, 5).Formula
+            pp = .Cells(i, 6).Formula
             lst.Add(String.Concat(sHM, ConstDefinition.sp_iDataRow, sDonVi, ConstDefinition.sp_iDataRow, sKhoiLuong, ConstDefinition.sp_iDataRow, sDonGia, ConstDefinition.sp_iDataRow, pp))
           End If
         Next
