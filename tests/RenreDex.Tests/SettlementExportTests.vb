@@ -112,4 +112,27 @@ Public Class SettlementExportTests
             IO.File.Delete(tpl) : IO.File.Delete(xls)
         End Try
     End Sub
+
+    ' File > export to Excel from the README's start (book HaNoi_2024, a work typed): the materials and machines summaries
+    ' (THVL, THM) end the item with its total ("CỘNG HẠNG MỤC") right under its last kind, or that kind's last work; the
+    ' total row of the item's summary table ("SUMVT") is no kind of 0 above it.
+    <Fact>
+    Public Sub TheMaterialsAndMachinesSummariesEndTheItemWithItsTotalRowAlone()
+        Dim xls As String = IO.Path.Combine(IO.Path.GetTempPath(), "thvt_" & Now.Ticks & ".xls")
+        Try
+            Using t As New ToolBarBookTests
+                t.ChooseBook()
+                Assert.Equal("", BoxesShownBy(Sub() t.TypeWork(5, "AF.11111", "3.5"), True))
+                Assert.DoesNotContain("Lỗi", ExportBoxes(t.Main, xls))
+            End Using
+            Dim wb As IWorkbook = Factory.GetWorkbook(xls)
+            For Each n As String In {"THVL", "THM"}
+                Dim ws As IWorksheet = wb.Worksheets(n), Total As Integer = ToolBarBookTests.RowOf(ws, 4, "CỘNG HẠNG MỤC")
+                Assert.DoesNotContain("SUMVT", Enumerable.Range(0, Total).Select(Function(r) CStr(ws.Cells(r, 2).Value)))
+                Assert.True(Converts.ToDbl(ws.Cells(Total - 1, 9).Value, 0) > 0)
+            Next
+        Finally
+            IO.File.Delete(xls)
+        End Try
+    End Sub
 End Class

@@ -43,6 +43,7 @@ Partial Friend Module mExport_THVL
                     Dim TLRow As Integer = Converts.ToInt(DR.Item("TLRowIndex"), 0)
                     If TLRow < 0 Then
                         MSVT = THVT_Text(DR.Item("MSVT"))
+                        If MSVT = "SUMVT" Then Continue For ' the table's total row: the item's total is written below
                         For c As Integer = 1 To 5
                             WS.Cells(RowIndex, c).Value = THVT_Text(DR.Item(c))
                         Next
