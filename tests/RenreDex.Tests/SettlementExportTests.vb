@@ -135,4 +135,38 @@ Public Class SettlementExportTests
             IO.File.Delete(xls)
         End Try
     End Sub
+
+    ' File > export to Excel from the README's start (book HaNoi_2024, a work typed, the program's machine table
+    ' Data\QD1134.edb in place) with the item's machines priced directly (the machines sheet's "Tính trực tiếp", the
+    ' mixer M1201's original price typed: 70,000,000): the machine price sheet ("Tính giá CM") holds each machine's
+    ' calculation, the mixer's at its price and at the price the machine prices sheet gives it; no error box.
+    <Fact>
+    Public Sub TheExportHoldsTheCalculationOfEachDirectlyPricedMachine()
+        Dim xls As String = IO.Path.Combine(IO.Path.GetTempPath(), "tgcm_" & Now.Ticks & ".xls"), Table As String = ZentaLio.PathData() & "QD1134.edb"
+        IO.File.Copy(Template("QD1134.edb"), Table, True)
+        Try
+            Using t As New ToolBarBookTests
+                t.ChooseBook()
+                Dim ed = t.Main.UMainContents1.UHMEditor1, g As GridTinhGiaMQT = ed.UMay1.GridTinhGiaM1
+                Assert.Equal("", BoxesShownBy(Sub()
+                                                  t.TypeWork(5, "AF.11111", "3.5")
+                                                  ed.TabControl_Content.SelectedIndex = 3
+                                                  ed.UMay1.GridGiaM1.opt_TrucTiep.Checked = True
+                                              End Sub, True))
+                g.GotoCell(CInt(g.Data.Select("MSVT='M1201'")(0)("RowIndex")), g.ColIndex_Gia)
+                GetType(GridTinhGiaMQT).GetMethod("BeginEdit", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {True})
+                g.txt_Focus.Text = "70000000"
+                Assert.Equal("", BoxesShownBy(Sub() GetType(System.Windows.Forms.Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g.txt_Focus, {New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Enter)}), True))
+                Assert.DoesNotContain("Lỗi", ExportBoxes(t.Main, xls))
+            End Using
+            Dim wb As IWorkbook = Factory.GetWorkbook(xls)
+            Dim ws As IWorksheet = wb.Worksheets("Tính giá CM"), gm As IWorksheet = wb.Worksheets("Giá Máy")
+            Dim m As Integer = ToolBarBookTests.RowOf(ws, 2, "M1201")
+            Assert.Equal(70000000.0, Converts.ToDbl(ws.Cells(m, 6).Value, 0))
+            Assert.Equal(Converts.ToDbl(gm.Cells(ToolBarBookTests.RowOf(gm, 2, "M1201"), 14).Value, 0), Converts.ToDbl(ws.Cells(m, 9).Value, 0), 0)
+            Assert.Equal("M1301", CStr(ws.Cells(ToolBarBookTests.RowOf(ws, 1, "2"), 2).Value))
+        Finally
+            IO.File.Delete(xls) : IO.File.Delete(Table)
+        End Try
+    End Sub
 End Class

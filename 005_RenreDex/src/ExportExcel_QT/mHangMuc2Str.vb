@@ -67,7 +67,12 @@ Module mHangMuc2Str
       Add(s, "GridTHM", "", .GridData_THM)
       sh = .GridData_BuGiaCM
       Add(s, "GridBGCM", .CachTinhGiaMay.ToString & ";" & sh.Item("CachTinhGiaHTNCLaiMay", "", False) & ";" & sh.Item("txt_TieuDeBang", "", False), sh)
-      Add(s, "Data13", .CachTinhGiaMay.ToString & ";" & .VanBanTinhGiaCM, .GridData_TinhGiaM)
+      ' Its writer (WeltaFen mExport_TinhGiaM) takes the first five rows for the titles and the column headings, which the
+      ' sheet's table leaves out (its first machine is its row 0).
+      Add(s, "Data13", .CachTinhGiaMay.ToString & ";" & .VanBanTinhGiaCM, .GridData_TinhGiaM, New String()() {
+          New String() {"", "BẢNG TÍNH GIÁ CA MÁY"}, New String() {"", AppMain.BeginCTHeader & AppMain.MyCT.TenCT},
+          New String() {"", AppMain.BeginHMHeader & .TenHM}, New String() {"", "Đơn vị tính: đồng"},
+          New String() {"", "STT", "Mã hiệu", "Nội dung", "Đơn vị", "Định mức", "Giá", "Số ca trên năm", "Hệ số", "Thành tiền"}})
       sh = .GridData_ChietTinh
       Add(s, "GridChietTinh", sh.Item("BangChietTinh", "", False) & ";" & sh.Item("CoPhanTichBuGia", "", False) & ";" _
           & sh.Item("NhanHeSoTruocBuGiaCM", "", False) & ";" & ChiTinhCPVatTu.ToString & ";" & sh.Item("HienMSVT", "", False) _
@@ -82,13 +87,23 @@ Module mHangMuc2Str
 
   ''' <summary>
   ''' One table entry: Name, settings text and the table, the saved sheet table re-packed in the text form cHMData
-  ''' reads (an empty table when the sheet saved none).
+  ''' reads (an empty table when the sheet saved none); HeadRows, where given, go before the rows of a table that has any.
   ''' </summary>
-  Private Sub Add(ByVal s As System.Text.StringBuilder, ByVal Name As String, ByVal Info As String, ByVal GridData As MiraLio.EtaData.StringHash)
+  Private Sub Add(ByVal s As System.Text.StringBuilder, ByVal Name As String, ByVal Info As String, ByVal GridData As MiraLio.EtaData.StringHash, Optional ByVal HeadRows()() As String = Nothing)
     Dim tb As String = ""
     Dim Data As String = GridData.Item("Data", "", False)
     If Data <> "" Then
       Dim dt As DataTable = RenreDex.EtaMDB.MDBFunctions.Str2DataTable(FenveVia.Compression.CompressFuns.DeCompressString(Data, ""))
+      If dt IsNot Nothing AndAlso dt.Rows.Count > 0 AndAlso HeadRows IsNot Nothing Then
+        For i As Integer = 0 To HeadRows.Length - 1
+          Dim r As DataRow = dt.NewRow
+          For c As Integer = 0 To HeadRows(i).Length - 1
+            r(c) = HeadRows(i)(c)
+          Next
+          r("RowIndex") = i - HeadRows.Length
+          dt.Rows.InsertAt(r, i)
+        Next
+      End If
       If dt IsNot Nothing Then tb = FenveVia.Compression.CompressFuns.CompressString(MiraLio.EtaDataTable.mDataTable.DataTable2Str(dt), mHangMuc2StrPass)
     End If
     s.Append(ConstDefinition.sp_oHMInfos & Name & ConstDefinition.sp_iHMInfos & Info & ConstDefinition.sp_iHMInfos & tb)
