@@ -181,6 +181,12 @@ Public Class CuocOtoSheetTests
     Friend Shared Function Shipped(ByVal Name As String) As String
         Return IO.Path.Combine(IO.Path.GetDirectoryName(GetType(CuocOtoSheetTests).Assembly.Location), "..", "Data", Name)
     End Function
+    ''' <summary>The item chosen in the project tree, its materials page and there the tab Tab.</summary>
+    Friend Shared Sub ShowTab(ByVal f As RenreDex.Form1, ByVal Node As String, ByVal Tab As String)
+        f.ULeftPanel1.SelectNode(Node)
+        f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1
+        f.UMainContents1.UHMEditor1.UVatLieu1.SelectedTabChanged(Tab)
+    End Sub
 
     ''' <summary>
     ''' Runs Act on the main window as the program starts it (Form1 shown, its start-up done), then on a new project of
@@ -347,11 +353,6 @@ Public Class CuocOtoSheetTests
         Dim shown As String = OnMainWindow(
             Sub(f)
                 Dim vl As RenreDex.uVatLieuQT = f.UMainContents1.UHMEditor1.UVatLieu1
-                Dim Show = Sub(Node As String, Tab As String)
-                               f.ULeftPanel1.SelectNode(Node)
-                               f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1
-                               vl.SelectedTabChanged(Tab)
-                           End Sub
                 f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1
                 vl.SelectedTabChanged("CuocOto")
                 For Each Method As String In {"Quảng Bình", "Quảng Ninh"}
@@ -367,13 +368,13 @@ Public Class CuocOtoSheetTests
                 Assert.Equal(120.0, Value(Row("V0001")("GiaHT")), 6)
                 Assert.Equal(1000.0, Value(Row("V0002")("GiaHT")), 6)
                 For Each Again As Integer In {1, 2}
-                    If Again = 1 Then Show("n_hm1", "CuocOto")
+                    If Again = 1 Then ShowTab(f, "n_hm1", "CuocOto")
                     If Again = 2 Then
                         AppMain.DA.FullName = file
                         f.mnu_Save.PerformClick()
                         Assert.True(RenreDex.Zendaria.ImportData.ImportData.Import(file, RenreDex.Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All))
                     End If
-                    Show("n_hm0", "CuocOto")
+                    ShowTab(f, "n_hm0", "CuocOto")
                     Assert.IsType(Of cCuocOto_QuangNinh)(vl.es_CuocOto.Sheet)
                     Assert.Equal(20.0, Value(vl.es_CuocOto.Data.Select("RowIndex=6")(0)("TongCuoc")), 6)
                     vl.SelectedTabChanged("GiaVL")

@@ -113,14 +113,9 @@ Public Class CuocTCTests
         Dim shown As String = CuocOtoSheetTests.OnMainWindow(
             Sub(f)
                 Dim vl As RenreDex.uVatLieuQT = f.UMainContents1.UHMEditor1.UVatLieu1
-                Dim Show = Sub(Node As String, Tab As String)
-                               f.ULeftPanel1.SelectNode(Node)
-                               f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1
-                               vl.SelectedTabChanged(Tab)
-                           End Sub
                 Dim Row = Function(MSVT As String) vl.GridGiaVL1.Data.Select("MSVT='" & MSVT & "'")(0)
                 Dim Freight = Function(MSVT As String) MiraLio.GetCellDouble(CStr(vl.es_CuocSong.Data.Select("MSVT='" & MSVT & "'")(0)("TongCuoc")), 0)
-                Show("n_hm0", "CuocSong")
+                CuocOtoSheetTests.ShowTab(f, "n_hm0", "CuocSong")
                 Dim s As RenreDex.CuocTC.cCuocTCSheet = vl.es_CuocSong.Sheet
                 s.RangeSelected = New MiraLio.WelroVan.Range(CInt(vl.es_CuocSong.Data.Select("MSVT='V0001'")(0)("RowIndex")), s.ColIndex_CuLy, 1, 1)
                 s.BeginEdit()
@@ -129,13 +124,13 @@ Public Class CuocTCTests
                 Assert.Equal(40.0, Freight("V0001"), 6)
                 Assert.Equal(0.0, Freight("V0002"), 6)
                 For Each Again As Integer In {0, 1, 2}
-                    If Again = 1 Then Show("n_hm1", "GiaVL")
+                    If Again = 1 Then CuocOtoSheetTests.ShowTab(f, "n_hm1", "GiaVL")
                     If Again = 2 Then
                         AppMain.DA.FullName = file
                         f.mnu_Save.PerformClick()
                         Assert.True(RenreDex.Zendaria.ImportData.ImportData.Import(file, RenreDex.Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All))
                     End If
-                    Show("n_hm0", "GiaVL")
+                    CuocOtoSheetTests.ShowTab(f, "n_hm0", "GiaVL")
                     Assert.Equal("40" & ConstDefinition.sp_iCell & "='Cước sông'!Y" & (CInt(vl.es_CuocSong.Data.Select("MSVT='V0001'")(0)("RowIndex")) + 1), CStr(Row("V0001")("CuocDuongSong")))
                     Assert.Equal(1040.0, MiraLio.GetCellDouble(CStr(Row("V0001")("GiaHT")), 0), 6)
                     Assert.Equal(100.0, MiraLio.GetCellDouble(CStr(Row("V0002")("GiaHT")), 0), 6)
