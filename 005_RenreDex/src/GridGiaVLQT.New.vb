@@ -409,6 +409,7 @@ Partial Public Class GridGiaVLQT
         mnu_TuDongLayGiaTBTuCacHMTren.Enabled = GDIndex > 0
         mnu_LayGiaTBTuHMKhac.DropDownItems.Clear()
         If DA Is Nothing Then Exit Sub
+        mnu_TuDongLayGiaTBTuCacHMTren.Checked = DA.QuyetToans.TuDongLayGiaTBTuCacHMTren_VL
         For I As Integer = 0 To DA.QuyetToans.GiaiDoans.Count - 1
             Dim Item As ToolStripItem = mnu_LayGiaTBTuHMKhac.DropDownItems.Add(DA.QuyetToans.GiaiDoans(I).TenHM)
             Item.Tag = I
@@ -488,7 +489,8 @@ Partial Public Class GridGiaVLQT
     End Sub
 
     Private Sub mnu_TuDongLayGiaTBTuCacHMTren_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_TuDongLayGiaTBTuCacHMTren.Click
-        If TuDongLayGiaTBTuCacHMTren() Then UpdateData() : Draw()
+        DA.QuyetToans.TuDongLayGiaTBTuCacHMTren_VL = mnu_TuDongLayGiaTBTuCacHMTren.Checked
+        If mnu_TuDongLayGiaTBTuCacHMTren.Checked AndAlso TuDongLayGiaTBTuCacHMTren() Then UpdateData() : Draw()
     End Sub
 
     Private Sub mnu_LayGiaTBTuHMKhac_DropDownItemClicked(ByVal sender As Object, ByVal e As ToolStripItemClickedEventArgs) Handles mnu_LayGiaTBTuHMKhac.DropDownItemClicked

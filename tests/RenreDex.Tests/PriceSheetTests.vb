@@ -459,6 +459,26 @@ Public Class PriceSheetTests
     End Try
   End Sub
 
+  ' The materials sheet's menu shows the project's materials switch (Project menu, on here) ticked, and a click there
+  ' turns the project's switch off.
+  <Fact>
+  Public Sub TheMaterialsSheetsAutomaticPriceSwitchShowsAndSetsTheProjectsSwitch()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.DA.CongTrinh.HangMucs.Add(New cHangMuc("") With {.TLData = New RenreDex.Zendaria.WelroVan.cTLData(10)})
+    AppMain.DA.CongTrinh.TuDongLayGiaTBTuCacHMTren_VL = True
+    AppMain.HMIndex = 1
+    Try
+      Dim g As New RenreDex.GridGiaVLQT
+      g.CMS_Grid.Show(g, Drawing.Point.Empty)
+      Assert.True(g.mnu_TuDongLayGiaTBTuCacHMTren.Checked)
+      Assert.Equal("", BoxesShownBy(Sub() g.mnu_TuDongLayGiaTBTuCacHMTren.PerformClick(), True))
+      Assert.False(AppMain.DA.CongTrinh.TuDongLayGiaTBTuCacHMTren_VL)
+    Finally
+      AppMain.HMIndex = 0
+    End Try
+  End Sub
+
   ' A price typed on the materials price sheet, then the quantities sheet's "work the unit prices out again" by the
   ' average prices: the item's cost summary (the shipped default template) takes the quantities sheet's materials total
   ' (10 m3 x 0.5 x 150), not the works' base prices (500), and its direct cost follows.
