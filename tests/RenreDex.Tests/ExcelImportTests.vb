@@ -27,12 +27,8 @@ Public Class ExcelImportTests
     End Try
   End Sub
 
-  ' File > import from Excel into the item on screen, from the README's start (book HaNoi_2024, a work typed): the user
-  ' picks the file, its sheet, its columns (code B, name C, unit D, quantity G, labour price I) and the first data row,
-  ' then keeps the file's data. Its work comes after the typed one with the file's quantity and labour price, the typed
-  ' work keeps its own, and the item's unit price breakdown (its bid prices tab) takes both; no error box.
-  <Fact>
-  Public Sub ExcelWorksComeAfterTheItemsWorksWithTheFilesPrices()
+  ' A workbook of one work on its sheet "Tiên lượng": AB.11312, Đào móng, m3 (B-D), quantity 25 (G), labour price 85,000 (I).
+  Private Shared Function WorkFile() As String
     Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "TienLuong" & Guid.NewGuid().ToString("N") & ".xls")
     Dim wb As New HSSFWorkbook()
     Dim ws = wb.CreateSheet("Tiên lượng")
@@ -43,12 +39,18 @@ Public Class ExcelImportTests
     Using fs As New IO.FileStream(file, IO.FileMode.Create)
       wb.Write(fs)
     End Using
+    Return file
+  End Function
+
+  ' The user's answers to File > import from Excel into the item on screen (started): File, its sheet, its columns
+  ' (code B, name C, unit D, quantity G, labour price I) and the first data row, then keeps the file's data.
+  Private Shared Function Answering(ByVal File As String) As Timer
     Dim answer As New Timer With {.Interval = 100}
     AddHandler answer.Tick,
       Sub()
         For Each b As Form In Application.OpenForms.Cast(Of Form).ToList()
           If b.GetType.Name = "DialogForm" Then
-            b.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+            b.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = File
             b.AcceptButton.PerformClick()
           ElseIf TypeOf b Is DalleRa.ExcelIO.frmCustomImport Then
             Dim f = CType(b, DalleRa.ExcelIO.frmCustomImport)
@@ -60,12 +62,23 @@ Public Class ExcelImportTests
           End If
         Next
       End Sub
+    answer.Start()
+    Return answer
+  End Function
+
+  ' File > import from Excel into the item on screen, from the README's start (book HaNoi_2024, a work typed), the
+  ' file's data kept: its work comes after the typed one with the file's quantity and labour price, the typed
+  ' work keeps its own, and the item's unit price breakdown (its bid prices tab) takes both; no error box.
+  <Fact>
+  Public Sub ExcelWorksComeAfterTheItemsWorksWithTheFilesPrices()
+    Dim file As String = WorkFile()
+    Dim answer As Timer = Nothing
     Try
       Using t As New ToolBarBookTests
         t.ChooseBook()
         t.TypeWork(5, "AF.11111", "2")
         Dim typed As Double = MiraLio.GetCellDouble(CStr(AppMain.CurentHM.TLData(5)("GTNC")), 0)
-        answer.Start()
+        answer = Answering(file)
         Assert.Equal("", BoxesShownBy(Sub()
                                         t.Main.mnu_OpenExcelToCurTienLuong.PerformClick()
                                         t.Main.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 4
@@ -78,8 +91,30 @@ Public Class ExcelImportTests
         Assert.Equal({"AF.11111", "AB.11312"}, bang.Select("Nhom='CV'", "RowIndex").Select(Function(x) Split(CStr(x("MSCV")), BrameNix.ConstDefinition.sp_iCell)(0)))
       End Using
     Finally
-      answer.Dispose()
+      answer?.Dispose()
       IO.File.Delete(file)
+    End Try
+  End Sub
+
+  ' The same import into a project just saved (unchanged) leaves it changed, so File > Open, New and Exit ask to save
+  ' it ("Dữ liệu công trình đã có sự thay đổi…") and the imported works are not lost.
+  <Fact>
+  Public Sub ExcelWorksLeaveTheProjectChanged()
+    Dim file As String = WorkFile(), eta As String = IO.Path.ChangeExtension(file, ".eta")
+    Dim answer As Timer = Nothing
+    Try
+      Using t As New ToolBarBookTests
+        t.ChooseBook()
+        AppMain.DA.FullName = eta : t.Main.mnu_Save.PerformClick()
+        Assert.False(AppMain.DA.Changed)
+        answer = Answering(file)
+        Assert.Equal("", BoxesShownBy(Sub() t.Main.mnu_OpenExcelToCurTienLuong.PerformClick(), True))
+        Assert.Equal(1, AppMain.CurentHM.TLData.Data.Select("MSCV='AB.11312'").Length)
+        Assert.True(AppMain.DA.Changed)
+      End Using
+    Finally
+      answer?.Dispose()
+      IO.File.Delete(file) : IO.File.Delete(eta)
     End Try
   End Sub
 End Class

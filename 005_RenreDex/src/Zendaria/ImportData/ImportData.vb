@@ -90,7 +90,7 @@ Namespace Zendaria.ImportData
             End Try
         End Function
 
-        ''' <summary>Adds the quantities of an Excel file to the end of Data (a quantities table); True when rows came.</summary>
+        ''' <summary>Adds the quantities of an Excel file to the end of Data (a quantities table); True, and the project changed, when rows came.</summary>
         Friend Function ImportExcelToHM(ByVal FileName As String, ByVal Data As DataTable) As Boolean
             Try
                 If FileName = "" Then
@@ -102,7 +102,9 @@ Namespace Zendaria.ImportData
                 End If
                 Dim s() As Byte = DCR.GetStandard_Excel(FileName, Form1)
                 If s Is Nothing Then Return False
-                Return AddRows(s, Data) > 0
+                If AddRows(s, Data) = 0 Then Return False
+                AppMain.DA.Changed = True
+                Return True
             Catch ex As Exception
                 BrameNix.mEEr.Report(ex, "ImportData.ImportExcelToHM", FileName, Nothing)
                 Return False
