@@ -350,6 +350,7 @@ Partial Public Class GridTLQT
                     ' 20, Maximum 50 gives Min(60, 47) = 47.
                     Dim NewValue As Integer = VScrollBar1.Value + ViewDataRowCount
                     NewValue = Math.Min(NewValue, VScrollBar1.Maximum - 3)
+                    If NewValue < 0 Then NewValue = 0
 
                     ' The lock stops VScrollBar1_ValueChanged from remapping and redrawing; this
                     ' branch sets StartRow itself through ScrollMap, because a scroll position is

@@ -45,8 +45,9 @@ Friend Class uHMEditor
     End Sub
 
     ''' <summary>
-    ''' The item on screen; setting it shows that item's quantities under its name, with the scroll bar over its rows
-    ''' (the freight sheets of another item go, its cost summary is laid out anew when shown).
+    ''' The item on screen; setting it shows that item's quantities under its name from their top, with the scroll bar
+    ''' over its rows (made after the draw, which takes an item's head rows 0-4 out of its table; the freight sheets of
+    ''' another item go, its cost summary is laid out anew when shown).
     ''' </summary>
     Friend Property HM() As Zendaria.EtaData.cHangMuc
         Get
@@ -59,8 +60,10 @@ Friend Class uHMEditor
             TabControl_Content.SelectedIndex = 0
             TabControl_Content_SelectedIndexChanged(Nothing, Nothing)
             UTienLuong1.GridTL1.InitHeaderRanges()
-            UTienLuong1.GridTL1.InitScrollBar(-1)
+            UTienLuong1.GridTL1.StartRow = 5
             UTienLuong1.GridTL1.Draw()
+            UTienLuong1.GridTL1.InitScrollBar(-1)
+            UTienLuong1.GridTL1.VScrollBar1.Value = 0
         End Set
     End Property
 

@@ -279,11 +279,13 @@ Public Class QuantitiesSheetTests
   End Sub
 
   ' A long item that is not the first, chosen (the item editor's switch): the sheet names it, and PageDown moves its
-  ' rows up a page at a time with the scroll bar until its totals row shows, with no error box.
+  ' rows up a page at a time with the scroll bar until its totals row shows, with no error box. A new short item
+  ' chosen next shows from its top, and PageDown over its own rows (not its table's head rows 0-4) leaves it there.
   <Fact>
   Public Sub PageDownOnALongItemChosenAfterTheFirstReachesItsTotals()
     Using s As New SheetOnScreen
       AppMain.DA.CongTrinh.HangMucs.Add(New RenreDex.Zendaria.EtaData.cHangMuc("") With {.TenHM = "Hạng mục 2", .TLData = New RenreDex.Zendaria.WelroVan.cTLData(55)})
+      AppMain.DA.CongTrinh.HangMucs.Add(New RenreDex.Zendaria.EtaData.cHangMuc("") With {.TLData = New RenreDex.Zendaria.WelroVan.cTLData(10)})
       AppMain.HMIndex = 1
       Dim boxes As String = BoxesShownBy(Sub()
                                            AppMain.MyHMEditor.HM = AppMain.CurentHM
@@ -297,6 +299,21 @@ Public Class QuantitiesSheetTests
       Assert.Equal("Hạng mục: Hạng mục 2", s.Sheet.rTenHangMuc.Value)
       Assert.True(s.Sheet.VScrollBar1.Value > 0)
       Assert.Equal(1, s.Sheet.SUM_RowCount)
+      AppMain.HMIndex = 2
+      AppMain.MyHMEditor.HM = AppMain.CurentHM
+      Assert.Equal(5, s.Sheet.StartRow)
+      Assert.Equal("", BoxesShownBy(Sub() s.Press(Keys.PageDown), True))
+      Assert.Equal(5, s.Sheet.StartRow)
+    End Using
+  End Sub
+
+  ' PageDown on a short item (a new project's item, its five rows fewer than a page) leaves it at its top, with no
+  ' error box.
+  <Fact>
+  Public Sub PageDownOnAShortItemStaysAtItsTop()
+    Using s As New SheetOnScreen
+      Assert.Equal("", BoxesShownBy(Sub() s.Press(Keys.PageDown), True))
+      Assert.Equal(5, s.Sheet.StartRow)
     End Using
   End Sub
 
