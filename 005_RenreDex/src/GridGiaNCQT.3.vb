@@ -38,10 +38,14 @@ Partial Public Class GridGiaNCQT
     Public Sub FillData()
         Try
             ' The table and code list are cleared before the lock check, so a locked project shows
-            ' an empty grid. MyGD.NhanCongs is cleared only when the project is not locked.
+            ' an empty grid (and its method on the buttons). MyGD.NhanCongs is cleared only when the
+            ' project is not locked.
             DataClear()
             AllMSVTs = New List(Of String)
-            If MyGD.isLock Then Exit Sub
+            If MyGD.isLock Then
+                CheckPPTinhGiaNCANDopts()
+                Exit Sub
+            End If
             Dim GhiChuTLs As New Hashtable
             Dim A() As String
             Dim isLaiMay As Boolean = False
@@ -258,6 +262,8 @@ Partial Public Class GridGiaNCQT
             If AppMain.DA.QuyetToans.TuDongLayGiaTBTuCacHMTren_NC Then
                 TuDongLayGiaTBTuCacHMTren()
             End If
+            ' Last, once the sheet holds the item's labour: a method button checked here works them out again.
+            CheckPPTinhGiaNCANDopts()
         Catch ex As Exception
             mEEr.Report(ex, "GridGiaNC.FillData")
         Finally

@@ -367,6 +367,24 @@ Partial Public Class GridGiaNCQT
 
 #End Region
 
+    ''' <summary>
+    ''' Makes the option buttons show the labour method of the item on screen, as the material and machine price sheets
+    ''' do. A button checked here works the sheet out by that method (opts_CheckedChanged); showing the item's own
+    ''' method changes nothing in the project, so DA.Changed stays as it was.
+    ''' </summary>
+    Private Sub CheckPPTinhGiaNCANDopts()
+        Dim Changed As Boolean = DA.Changed
+        Select Case MyGD.NC_CachTinhGiaNC
+            Case CachTinhGiaNCEnum.NhapTay
+                opt_NhapTay.Checked = True
+            Case CachTinhGiaNCEnum.TinhTrucTiep
+                opt_TrucTiep.Checked = True
+            Case CachTinhGiaNCEnum.NhanHeSo
+                opt_NhanHeSo.Checked = True
+        End Select
+        DA.Changed = Changed
+    End Sub
+
     Private Sub RefreshCachTinhGiaNC()
         If MeLoadOK = False Then Exit Sub
         Try

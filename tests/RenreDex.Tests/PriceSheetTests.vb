@@ -632,4 +632,43 @@ Public Class PriceSheetTests
     End Try
   End Sub
 
+  ' The labour price sheet's method buttons show the method of the item on screen (book HaNoi_2024, a work on each item):
+  ' Móng on "Tính trực tiếp", Thân (still "Nhập tay") shows "Nhập tay" when chosen in the tree, so "Tính trực tiếp"
+  ' there prices its worker at once, as Móng's; Móng shows its own method again.
+  <Fact>
+  Public Sub TheLabourSheetsMethodButtonsShowTheItemsMethodSoChoosingAnotherWorksAtOnce()
+    Using t As New ToolBarBookTests
+      FenveVia.mThongTinPB.SoHM = 2
+      AppMain.DA.CongTrinh.HangMucs.Add(New cHangMuc("") With {.TenHM = "Thân", .TLData = New RenreDex.Zendaria.WelroVan.cTLData(10)})
+      t.Main.ULeftPanel1.RefreshInfo()
+      t.ChooseBook()
+      Dim ed As RenreDex.uHMEditor = t.Main.UMainContents1.UHMEditor1, g As RenreDex.GridGiaNCQT = ed.UNhanCong1.GridGiaNC1
+      Dim ShowItem = Sub(i As Integer)
+                       t.Main.ULeftPanel1.SelectNode("n_hm" & i)
+                       ed.TabControl_Content.SelectedIndex = 2
+                     End Sub
+      Dim Price = Function() MiraLio.GetCellDouble(CStr(g.Data.Select("MSVT='N1307'")(0)("GiaHT")), 0)
+      Try
+        Assert.Equal("", BoxesShownBy(Sub()
+                                        For i As Integer = 0 To 1
+                                          t.Main.ULeftPanel1.SelectNode("n_hm" & i)
+                                          t.TypeWork(5, "AF.11111", "2")
+                                        Next
+                                        ShowItem(0)
+                                        g.opt_TrucTiep.PerformClick()
+                                      End Sub, True))
+        Assert.Equal(157846.0, Price())
+        Assert.Equal("", BoxesShownBy(Sub() ShowItem(1), True))
+        Assert.True(g.opt_NhapTay.Checked)
+        Assert.Equal(195231.0, Price())
+        Assert.Equal("", BoxesShownBy(Sub() g.opt_TrucTiep.PerformClick(), True))
+        Assert.Equal(157846.0, Price())
+        ShowItem(0)
+        Assert.True(g.opt_TrucTiep.Checked)
+      Finally
+        AppMain.DA.CreateDefault() : AppMain.HMIndex = 0
+      End Try
+    End Using
+  End Sub
+
 End Class
