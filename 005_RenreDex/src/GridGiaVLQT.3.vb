@@ -257,10 +257,10 @@ Partial Public Class GridGiaVLQT
                                                 ' material pricing method. ByGiaKCT never adds
                                                 ' freight.
                                                 Select Case .VL_CachTinhGiaVL
-                                                    Case mEnums.CachTinhGiaVLEnum.CongCuocVC
+                                                    Case mEnums.CachTinhGiaVLEnum.NhapTay
                                                         t_TongCuocVC = GiaHT & sp_iCell & "=J" & (RowIndex + 1) & "+U" & (RowIndex + 1)
 
-                                                    Case mEnums.CachTinhGiaVLEnum.NhapTay
+                                                    Case mEnums.CachTinhGiaVLEnum.CongCuocVC
                                                         Dim MaVT As String = GetVTKey(aRs(i), "MSVT", "TenVT", "DVTinh")
                                                         ' In linked mode the total price comes straight from
                                                         ' VL_CuocOto. The entry must have the form

@@ -93,7 +93,7 @@ Partial Public Class GridGiaVLQT
         Next
         DR(ColIndex_TongCuocVC) = Cuoc
         Select Case CachTinh
-            Case BrameNix.mEnums.CachTinhGiaVLEnum.CongCuocVC : DR(ColIndex_GiaHT) = GiaTB + Cuoc
+            Case BrameNix.mEnums.CachTinhGiaVLEnum.CongCuocVC, BrameNix.mEnums.CachTinhGiaVLEnum.NhapTay : DR(ColIndex_GiaHT) = GiaTB + Cuoc
             Case BrameNix.mEnums.CachTinhGiaVLEnum.NhanHeSo : DR(ColIndex_GiaHT) = GiaTB * HSTB
             Case BrameNix.mEnums.CachTinhGiaVLEnum.NhanHeSoVaCongCuocVC : DR(ColIndex_GiaHT) = GiaTB * HSTB + Cuoc
             Case Else : DR(ColIndex_GiaHT) = GiaTB

@@ -312,8 +312,8 @@ Public Class CuocOtoSheetTests
 
     ' The cement's road freight (15,000 a tonne, 5 km on the shipped table) worked out on the item's road tab shows on its
     ' material price sheet as its road freight, taken from the road sheet's total, and raises its site price (1,000 +
-    ' 15,000, the item's price method NhapTay adding freight), which the materials summary takes; the steel carried nowhere
-    ' keeps its price.
+    ' 15,000, "Cộng cước VC" chosen on the sheet), which the materials summary takes; the steel carried nowhere keeps its
+    ' price.
     <Fact>
     Public Sub RoadFreightWorkedOutRaisesTheSitePriceOnTheItemsMaterialPriceSheet()
         Dim XiMang As New ElriNia.cHP("", "X1", "", "Xi măng PC30", "tấn", 0.3, 1000, 1000, 1000, "VL", "", "", "")
@@ -326,9 +326,9 @@ Public Class CuocOtoSheetTests
                 Dim s As cCuocOto_89 = DirectCast(vl.es_CuocOto.Sheet, cCuocOto_89)
                 s.cb_DSBangCuoc.SelectedItem = "Mau_CuocOto"
                 Type(s, 9, s.ColIndex_CuLy, "5")
-                vl.SelectedTabChanged("GiaVL")
+                vl.SelectedTabChanged("GiaVL") : vl.GridGiaVL1.opt_CuocVC.PerformClick()
                 Dim Row = Function(MSVT As String) vl.GridGiaVL1.Data.Select("MSVT='" & MSVT & "'")(0)
-                Assert.Equal(mEnums.CachTinhGiaVLEnum.NhapTay, AppMain.CurentHM.VL_CachTinhGiaVL)
+                Assert.Equal(mEnums.CachTinhGiaVLEnum.CongCuocVC, AppMain.CurentHM.VL_CachTinhGiaVL)
                 Assert.Equal(15000.0, Value(Row("X1")("CuocOto")), 6)
                 Assert.EndsWith("'Cước ô tô'!Y10", CStr(Row("X1")("CuocOto")))
                 Assert.Equal(16000.0, Value(Row("X1")("GiaHT")), 6)
@@ -339,10 +339,36 @@ Public Class CuocOtoSheetTests
         Assert.Equal("", shown)
     End Sub
 
+    ' The material price sheet's method decides whose freight its site price adds: the cement's road freight worked out on
+    ' the item's road tab (15,000) is not taken under "Nhập tay" (a new item's), whose site price adds the freight typed on
+    ' the cement's own row (1,000 + 500); "Cộng cước VC" adds the road sheet's (1,000 + 15,000).
+    <Fact>
+    Public Sub TheSitePriceAddsTheFreightSheetsUnderCongCuocVCAndTheRowsOwnUnderNhapTay()
+        Dim shown As String = OnMainWindow(
+            Sub(f)
+                Dim vl As RenreDex.uVatLieuQT = f.UMainContents1.UHMEditor1.UVatLieu1
+                ShowTab(f, "n_hm0", "CuocOto")
+                Dim s As cCuocOto_89 = DirectCast(vl.es_CuocOto.Sheet, cCuocOto_89)
+                s.cb_DSBangCuoc.SelectedItem = "Mau_CuocOto"
+                Type(s, CInt(vl.es_CuocOto.Data.Select("Nhom='VT' AND MSVT='X1'")(0)("RowIndex")), s.ColIndex_CuLy, "5")
+                vl.SelectedTabChanged("GiaVL")
+                Dim g As RenreDex.GridGiaVLQT = vl.GridGiaVL1
+                Dim X1 = Function() g.Data.Select("MSVT='X1'")(0)
+                Assert.Equal(1000.0, Value(X1()("GiaHT")), 6)
+                g.GotoCell(CInt(X1()("RowIndex")), g.ColIndex_CuocOto)
+                g.BeginEdit(False) : g.txt_Focus.Text = "500" : g.EndEdit()
+                Assert.Equal(1500.0, Value(X1()("GiaHT")), 6)
+                g.opt_CuocVC.PerformClick()
+                Assert.Equal(15000.0, Value(X1()("CuocOto")), 6)
+                Assert.Equal(16000.0, Value(X1()("GiaHT")), 6)
+            End Sub, {New ElriNia.cHP("", "X1", "", "Xi măng PC30", "tấn", 0.3, 1000, 1000, 1000, "VL", "", "", "")})
+        Assert.Equal("", shown)
+    End Sub
+
     ' Road freight by Quảng Ninh: the item's road method switched from Quảng Bình (whose sheet hands on each material's
     ' price at the site) to Quảng Ninh, and the sand's first leg typed there, 10 km at 2 a km (unit factor 1): its total,
-    ' 20, is the sand's road freight on the material price sheet, taken from the sheet's total column U (site price 100 +
-    ' 20); the cement carried nowhere keeps its price of 1,000 (Quảng Bình's site price is no freight of Quảng Ninh's).
+    ' 20, is the sand's road freight on the material price sheet ("Cộng cước VC"), taken from the sheet's total column U
+    ' (site price 100 + 20); the cement carried nowhere keeps its price of 1,000 (Quảng Bình's site price is no freight of Quảng Ninh's).
     ' The item keeps Quảng Ninh and its lines: after item 2 is shown, and after File > Save and open, its road tab is
     ' Quảng Ninh's with the sand's 20 and its price sheet takes it again.
     <Fact>
@@ -362,7 +388,7 @@ Public Class CuocOtoSheetTests
                 Type(s, 7, s.ColIndex_CuLy, "10")
                 Type(s, 7, s.ColIndex_GiaCuoc, "2")
                 Assert.Equal(20.0, Value(vl.es_CuocOto.Data.Select("RowIndex=6")(0)("TongCuoc")), 6)
-                vl.SelectedTabChanged("GiaVL")
+                vl.SelectedTabChanged("GiaVL") : vl.GridGiaVL1.opt_CuocVC.PerformClick()
                 Dim Row = Function(MSVT As String) vl.GridGiaVL1.Data.Select("MSVT='" & MSVT & "'")(0)
                 Assert.Equal("20" & ConstDefinition.sp_iCell & "='Cước ô tô'!U7", CStr(Row("V0001")("CuocOto")))
                 Assert.Equal(120.0, Value(Row("V0001")("GiaHT")), 6)

@@ -40,9 +40,9 @@ Public Class CuocTCTests
     ' Manual transport by 588 on the main window's manual tab: the method chosen on the sheet's toolbar shows the 588
     ' workbook (the shipped template) filled with the item's sand; the wage (H9, 100,000) and a distance of 30 m entered
     ' price its line: 100,000 x (loading 0.35 + 0.15 + first 10 m 0.17 + two further 10 m at 0.1) = 87,000 a m3, which the
-    ' material price sheet takes as the sand's manual freight (its site price 120 + 87,000, the item's price method NhapTay
-    ' adding freight). The item keeps the method, its line and the workbook: saved and opened again, the price sheet
-    ' takes it again and the tab shows the line priced; the export (File > export to Excel) copies the workbook's sheet.
+    ' material price sheet takes as the sand's manual freight (its site price 120 + 87,000, "Cộng cước VC" chosen on the
+    ' sheet). The item keeps the method, its line and the workbook: saved and opened again, the price sheet takes it
+    ' again and the tab shows the line priced; the export (File > export to Excel) copies the workbook's sheet.
     <Fact>
     Public Sub TheManualTabsMethod588PricesALineThatReachesThePriceSheetAndTheExport()
         Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "cuoctc588_" & Now.Ticks & ".eta")
@@ -55,7 +55,7 @@ Public Class CuocTCTests
                 Assert.Equal("Cát", CStr(ws.Cells("E12").Value))
                 Assert.Equal(87000.0, Converts.ToDbl(ws.Cells("M12").Value, 0), 6)
                 Dim Sand = Function() vl.GridGiaVL1.Data.Select("MSVT='C1'")(0)
-                vl.SelectedTabChanged("GiaVL")
+                vl.SelectedTabChanged("GiaVL") : vl.GridGiaVL1.opt_CuocVC.PerformClick()
                 Assert.Equal("87000" & ConstDefinition.sp_iCell & "='Cước TC'!M12", CStr(Sand()("CuocSucNguoi")))
                 Assert.Equal(87120.0, Converts.ToDbl(Split(CStr(Sand()("GiaHT")), ConstDefinition.sp_iCell)(0), 0), 6)
 
@@ -102,14 +102,17 @@ Public Class CuocTCTests
 
     ' River freight on the item's river tab (the shipped sample table: class 1, 20,000 a tonne at 10 km, 60,000 at 50 km,
     ' river type 1 factor 1): the cement (kg, 0.001 t) carried 30 km is priced 40,000 a tonne, 40 a kg, which the material
-    ' price sheet takes as its river freight from the sheet's total column (site price 1,000 + 40); the stone with no
-    ' distance has none. The item keeps them: after item 2 is shown, and after File > Save and open, its price sheet takes
-    ' the 40 again and the river tab shows it.
+    ' price sheet ("Cộng cước VC" chosen) takes as its river freight from the sheet's total column P (site price 1,000 +
+    ' 40); the stone with no distance has none. The item keeps them: after item 2 is shown, and after File > Save and
+    ' open, its price sheet takes the 40 again and the river tab shows it. The export (File > export to Excel; its box
+    ' asking to work the sheets out again aside) links the cement's river freight on "Giá VL" to the river sheet's total:
+    ' 40, site price 1,040.
     <Fact>
     Public Sub RiverFreightReachesThePriceSheetAndStaysWithTheItem()
         Dim XiMang As New ElriNia.cHP("", "V0001", "", "Xi măng PC30", "kg", 0.5, 1000, 1000, 1000, "VL", "", "", "")
         Dim Da As New ElriNia.cHP("", "V0002", "", "Đá dăm", "tấn", 0.5, 100, 100, 100, "VL", "", "", "")
         Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "cuocsong_" & Now.Ticks & ".eta")
+        Dim xls As String = IO.Path.ChangeExtension(file, ".xls")
         Dim shown As String = CuocOtoSheetTests.OnMainWindow(
             Sub(f)
                 Dim vl As RenreDex.uVatLieuQT = f.UMainContents1.UHMEditor1.UVatLieu1
@@ -123,6 +126,7 @@ Public Class CuocTCTests
                 s.EndEdit()
                 Assert.Equal(40.0, Freight("V0001"), 6)
                 Assert.Equal(0.0, Freight("V0002"), 6)
+                vl.SelectedTabChanged("GiaVL") : vl.GridGiaVL1.opt_CuocVC.PerformClick()
                 For Each Again As Integer In {0, 1, 2}
                     If Again = 1 Then CuocOtoSheetTests.ShowTab(f, "n_hm1", "GiaVL")
                     If Again = 2 Then
@@ -131,26 +135,31 @@ Public Class CuocTCTests
                         Assert.True(RenreDex.Zendaria.ImportData.ImportData.Import(file, RenreDex.Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All))
                     End If
                     CuocOtoSheetTests.ShowTab(f, "n_hm0", "GiaVL")
-                    Assert.Equal("40" & ConstDefinition.sp_iCell & "='Cước sông'!Y" & (CInt(vl.es_CuocSong.Data.Select("MSVT='V0001'")(0)("RowIndex")) + 1), CStr(Row("V0001")("CuocDuongSong")))
+                    Assert.Equal("40" & ConstDefinition.sp_iCell & "='Cước sông'!P" & (CInt(vl.es_CuocSong.Data.Select("MSVT='V0001'")(0)("RowIndex")) + 1), CStr(Row("V0001")("CuocDuongSong")))
                     Assert.Equal(1040.0, MiraLio.GetCellDouble(CStr(Row("V0001")("GiaHT")), 0), 6)
                     Assert.Equal(100.0, MiraLio.GetCellDouble(CStr(Row("V0002")("GiaHT")), 0), 6)
                 Next
                 vl.SelectedTabChanged("CuocSong")
                 Assert.Equal(40.0, Freight("V0001"), 6)
+                Assert.DoesNotContain("Lỗi", ExportBoxes(f, xls))
+                Dim ws As SpreadsheetGear.IWorksheet = SpreadsheetGear.Factory.GetWorkbook(xls).Worksheets("Giá VL")
+                Assert.Equal("V0001", CStr(ws.Cells("C5").Value))
+                Assert.Equal(40.0, Converts.ToDbl(ws.Cells("N5").Value, 0), 6)
+                Assert.Equal(1040.0, Converts.ToDbl(ws.Cells("V5").Value, 0), 6)
             End Sub, {XiMang, Da}, {Da})
-        IO.File.Delete(file)
-        Assert.Equal("", shown)
+        IO.File.Delete(file) : IO.File.Delete(xls)
+        Assert.DoesNotContain("Lỗi", shown)
     End Sub
 
     ' Đồng Tháp on the item's manual tab (the shipped sample table: sand 20,000 at 10 m, 60,000 at 50 m): the sand with no
-    ' distance has no manual freight (its site price stays 120); 5 m, up to the table's first distance, takes its first
-    ' price, 20,000 (site price 20,120).
+    ' distance has no manual freight (its site price stays 120, "Cộng cước VC" chosen); 5 m, up to the table's first
+    ' distance, takes its first price, 20,000 (site price 20,120).
     <Fact>
     Public Sub AMaterialWithNoDistanceHasNoManualFreight()
         Dim shown As String = CuocOtoSheetTests.OnMainWindow(
             Sub(f)
                 Dim vl As RenreDex.uVatLieuQT = f.UMainContents1.UHMEditor1.UVatLieu1
-                f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1
+                CuocOtoSheetTests.ShowTab(f, "n_hm0", "GiaVL") : vl.GridGiaVL1.opt_CuocVC.PerformClick()
                 vl.SelectedTabChanged("CuocBo")
                 DirectCast(vl.es_CuocTC.Controls.Find("cb_CachTinhCuocTC", True)(0), Windows.Forms.ComboBox).SelectedItem = "Đồng Tháp"
                 Dim s As RenreDex.CuocTC.cCuocTCSheet = vl.es_CuocTC.Sheet

@@ -125,8 +125,8 @@ Public Class DataFilesTests
   ' once the user types the loading wage (100,000) and 20 m: loading 0.5 + first 10 m 0.2 + one more 0.1 a m3 (1778,
   ' Điện Biên); Đồng Tháp's price of 20 m lies between 20,000 at 10 m and 60,000 at 50 m; Lào Cai leaves loading out and
   ' prices a tonne, 2 t a m3 typed. The total is the sand's manual freight on the material price sheet, taken from the
-  ' sheet's total column, in place of the method chosen before, and its site price is 120 + it (the item's price method
-  ' NhapTay adding freight), also after File > Save and open; the export (File > export to Excel) writes the last one's
+  ' sheet's total column, in place of the method chosen before, and its site price is 120 + it ("Cộng cước VC" chosen on
+  ' the price sheet), also after File > Save and open; the export (File > export to Excel) writes the last one's
   ' table on its "Cước TC" sheet under the item's name. No error box.
   <Fact>
   Public Sub EachManualMethodListsItsTableAndPricesTheSandByIt()
@@ -143,6 +143,7 @@ Public Class DataFilesTests
           Dim vl As RenreDex.uVatLieuQT = f.UMainContents1.UHMEditor1.UVatLieu1
           Dim es As MiraLio.SoltaVex = vl.es_CuocTC
           Dim Sand = Function() vl.GridGiaVL1.Data.Select("MSVT='C1'")(0)
+          CuocOtoSheetTests.ShowTab(f, "n_hm0", "GiaVL") : vl.GridGiaVL1.opt_CuocVC.PerformClick()
           For Each m As Object() In {New Object() {"Theo QĐ 1778", "Mau_1778", "Cát", 80000.0, "R"}, New Object() {"Đồng Tháp", "Mau_CuocTC", "Cát", 30000.0, "O"},
                                      New Object() {"Lào Cai", "Mau_LaoCai", "Nhóm 1", 60000.0, "Q"}, New Object() {"Điện Biên", "Mau_DienBien", "Cát", 80000.0, "S"}}
             f.UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex = 1

@@ -23,7 +23,7 @@ Partial Public Class cCuocSong
             SheetView.SetColumns(ColWidths, RowHeaderWidth, StartColumn)
 
             _Infos = New MiraLio.EtaData.StringHash()
-            _Infos.Add("CotTongCuoc", "Y")
+            _Infos.Add("CotTongCuoc", "P")
 
             MeLoadOK = True
         Catch ex As Exception

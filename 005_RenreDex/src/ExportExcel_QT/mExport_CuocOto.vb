@@ -126,9 +126,8 @@ Module mExport_CuocOto
     Private Function Write_CuocOto_HM(ByVal HMData As cHMData, ByVal WS As IWorksheet, ByRef RowIndex As Integer, ByVal iHMIndex As Integer) As Boolean
         Try
             If HMData Is Nothing Then Return False
-            ' Only items whose material price adds the freight get a haulage table: a method that mentions CuocVC, or NhapTay,
-            ' whose price sheet adds the freight sheets' totals.
-            If Not ToStr(HMData.DatasInfos("GridGiaVL"), "").Contains("CuocVC") AndAlso Not ToStr(HMData.DatasInfos("GridGiaVL"), "").StartsWith("NhapTay") Then
+            ' Only items whose material price grid mentions CuocVC get a haulage table.
+            If Not ToStr(HMData.DatasInfos("GridGiaVL"), "").Contains("CuocVC") Then
                 Return False
             End If
 

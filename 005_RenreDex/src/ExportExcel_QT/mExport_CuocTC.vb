@@ -141,8 +141,7 @@ Module mExport_CuocTC
                                               ByVal iHMIndex As Integer) As Boolean
         Try
             If HMData Is Nothing Then Return False
-            ' As the road freight: only items whose material price adds the freight (CuocVC, NhapTay).
-            If Not Converts.ToStr(HMData.DatasInfos("GridGiaVL")).Contains("CuocVC") AndAlso Not Converts.ToStr(HMData.DatasInfos("GridGiaVL")).StartsWith("NhapTay") Then Return False
+            If Not Converts.ToStr(HMData.DatasInfos("GridGiaVL")).Contains("CuocVC") Then Return False
 
             Dim rRowHead As Color = Color.FromArgb(CType(CType(238, Byte), Integer), CType(CType(238, Byte), Integer), CType(CType(238, Byte), Integer))
             Dim rRowHead2 As Color = Color.FromArgb(CType(CType(200, Byte), Integer), CType(CType(200, Byte), Integer), CType(CType(200, Byte), Integer))

@@ -402,13 +402,13 @@ Module mExport_GiaVL
                         End If
                     Else
                         Select Case CachTinhGiaVL
-                            Case CachTinhGiaVLEnum.NhanHeSo.ToString
-                                iStr = "=Jz+Uz".Replace("z", RowIndex + 1)
                             Case CachTinhGiaVLEnum.CongCuocVC.ToString
+                                iStr = "=Jz+Uz".Replace("z", RowIndex + 1)
+                            Case CachTinhGiaVLEnum.NhanHeSo.ToString
                                 iStr = "=L" & RowIndex + 1
-                            Case CachTinhGiaVLEnum.NhapTay.ToString
-                                iStr = "=Lz+Uz".Replace("z", RowIndex + 1)
                             Case CachTinhGiaVLEnum.NhanHeSoVaCongCuocVC.ToString
+                                iStr = "=Lz+Uz".Replace("z", RowIndex + 1)
+                            Case CachTinhGiaVLEnum.NhapTay.ToString
                                 iStr = "=Jz+Uz".Replace("z", RowIndex + 1)
                             Case Else
                                 iStr = "=Lz+Uz".Replace("z", RowIndex + 1)
