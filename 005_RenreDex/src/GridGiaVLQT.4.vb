@@ -196,14 +196,14 @@ Partial Public Class GridGiaVLQT : Inherits System.Windows.Forms.UserControl
 
             Dim S = Me.RangeSelected.ColumnIndex + 1
             ' Zero-width columns are hidden and skipped. If none remain to the right, the
-            ' selection stays put and StartColumn advances by one, but only while it is left of
-            ' the selected column.
+            ' selection stays put and the bar scrolls one column shown (as GotoCell_Left steps it
+            ' back), but only while StartColumn is left of the selected column.
             While ColWidths(S) <= 0
                 S += 1
                 If S > ColWidths.Length - 1 Then
                     S = Me.RangeSelected.ColumnIndex
                     If StartColumn >= S Then Exit While
-                    StartColumn += 1
+                    HScrollBar1.Value += 1
                     Exit While
                 End If
             End While

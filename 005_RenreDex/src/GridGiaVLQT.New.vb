@@ -187,11 +187,14 @@ Partial Public Class GridGiaVLQT
 #End Region
 
 #Region "Draw, scroll, select"
-    ''' <summary>The title rows, the column titles, then the material rows from StartRow on.</summary>
+    ''' <summary>The title rows, the column titles, then the material rows from StartRow on; the rows and columns drawn
+    ''' go to SheetView, where GetRange finds the cell under the mouse.</summary>
     Public Function Draw() As Boolean
         Try
             If _Data Is Nothing OrElse Pic_Main.Width <= 0 OrElse Pic_Main.Height <= 0 Then Return False
             PicSize = Pic_Main.Size
+            SheetView.SetColumns(ColWidths, RowHeaderWidth, StartColumn)
+            SheetView.RowClear()
             Dim bmp As New Bitmap(PicSize.Width, PicSize.Height)
             gr = Graphics.FromImage(bmp)
             gr.Clear(Color.White)
@@ -206,6 +209,7 @@ Partial Public Class GridGiaVLQT
                 If h < 0 Then Continue For
                 If h = 0 Then h = DefaultRowHeight
                 Dim ri As Integer = BrameNix.Converts.ToInt(DR(ColIndex_RowIndex), 0)
+                SheetView.RowAdd(ri, New Rectangle(0, T, RowHeaderWidth, h))
                 gr.FillRectangle(ColumnTitleBGBrush, 0, T, RowHeaderWidth, h)
                 gr.DrawRectangle(HeaderGridPen, 0, T, RowHeaderWidth, h)
                 gr.DrawString(CStr(ri + 1), CellFont, Brushes.Black, New Rectangle(0, T, RowHeaderWidth, h), StrFormatMiddleCenter)
@@ -228,6 +232,7 @@ Partial Public Class GridGiaVLQT
                     End If
                     gr.DrawString(s, CellFont, Brushes.Black, r, sf)
                     x += w
+                    If x < PicSize.Width Then LastViewColumn = c
                 Next
                 T += h
                 shown += 1
@@ -243,7 +248,8 @@ Partial Public Class GridGiaVLQT
     End Function
 
     ''' <summary>The vertical bar runs over the sheet's rows, its title rows first (StartRow, the first row shown, is its
-    ''' value, as the title drawing and the find read it).</summary>
+    ''' value, as the title drawing and the find read it); the horizontal one over the columns shown (SheetView's map,
+    ''' as GotoCell_Left and GotoCell_Right step it).</summary>
     Private Sub RefreshScrollMap()
         Lock_VScrollBar1_ValueChanged = True
         Dim n As Integer = 0
@@ -252,9 +258,10 @@ Partial Public Class GridGiaVLQT
         VScrollBar1.Maximum = Math.Max(0, StartDataRow + n - 1)
         If VScrollBar1.Value > VScrollBar1.Maximum Then VScrollBar1.Value = VScrollBar1.Maximum
         Lock_VScrollBar1_ValueChanged = False
+        SheetView.MakeHScrollMap(ColWidths)
         Lock_HScrollBar1_ValueChanged = True
         HScrollBar1.Minimum = 0
-        HScrollBar1.Maximum = ColIndex_MoreInfo
+        HScrollBar1.Maximum = Math.Max(0, SheetView.HScrollMapLength - 1)
         Lock_HScrollBar1_ValueChanged = False
     End Sub
 
@@ -266,7 +273,7 @@ Partial Public Class GridGiaVLQT
 
     Private Sub HScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles HScrollBar1.ValueChanged
         If Lock_HScrollBar1_ValueChanged Then Exit Sub
-        StartColumn = HScrollBar1.Value
+        StartColumn = SheetView.HScrollMap(HScrollBar1.Value)
         Draw()
     End Sub
 
@@ -352,7 +359,7 @@ Partial Public Class GridGiaVLQT
     ''' <summary>Opens the selected cell for typing (over the cell, with its value when KeepValue).</summary>
     Friend Function BeginEdit(ByVal KeepValue As Boolean) As Boolean
         If RangeSelected Is Nothing OrElse IsReadOnlyCell(RangeSelected.RowIndex, RangeSelected.ColumnIndex) Then Return False
-        Dim rec As Rectangle = GetRectangle(RangeSelected)
+        Dim rec As Rectangle = SheetView.GetRectangle(RangeSelected)
         txt_Focus.SetBounds(rec.Left, rec.Top, Math.Max(rec.Width, 40), rec.Height)
         txt_Focus.TextAlign = GetAlignment(RangeSelected.RowIndex, RangeSelected.ColumnIndex)
         txt_Focus.Text = If(KeepValue, CStr(So(DataRow(RangeSelected.RowIndex)(RangeSelected.ColumnIndex))), "")
@@ -377,7 +384,8 @@ Partial Public Class GridGiaVLQT
         Return True
     End Function
 
-    ''' <summary>Enter ends the edit, Escape drops it, the arrows move the selection; typing starts an edit.</summary>
+    ''' <summary>Enter ends the edit, Escape drops it, the arrows move the selection (left and right over the columns
+    ''' shown); typing starts an edit.</summary>
     Private Sub txt_Focus_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles txt_Focus.KeyDown
         Select Case e.KeyCode
             Case Keys.Enter
@@ -393,6 +401,10 @@ Partial Public Class GridGiaVLQT
                 If IsEditingCell Then EndEdit()
                 Dim r As Integer = RangeSelected.RowIndex + If(e.KeyCode = Keys.Up, -1, 1)
                 If DataRow(r) IsNot Nothing AndAlso r >= StartDataRow Then GotoCell(r, RangeSelected.ColumnIndex)
+                e.Handled = True
+            Case Keys.Left, Keys.Right
+                If IsEditingCell Then EndEdit()
+                If e.KeyCode = Keys.Left Then GotoCell_Left() Else GotoCell_Right()
                 e.Handled = True
         End Select
     End Sub

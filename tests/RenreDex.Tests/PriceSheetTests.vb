@@ -502,6 +502,41 @@ Public Class PriceSheetTests
     End Try
   End Sub
 
+  ' The materials price sheet on screen, the selection on the sand's average price: a click on the base price cell left
+  ' of it selects that cell, a price typed there is the sand's base price, and the right arrow goes back to the average
+  ' price (over the hidden columns), with no error box (the click left the selection where it was).
+  <Fact>
+  Public Sub AClickOnAMaterialsCellSelectsItSoAPriceTypedGoesThere()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim r As DataRow = AppMain.CurentHM.TLData(5)
+    r("MSCV") = "AF.11111" : r("KL") = "10" : r("VTs") = SandWork()
+    AppMain.CurentHM.CTVT = Nothing
+    Dim Frm As New Windows.Forms.Form With {.Width = 1000, .Height = 700}
+    Try
+      Dim g As RenreDex.GridGiaVLQT = MaterialsOnScreen(Frm).GridGiaVL1
+      Dim Sand As DataRow = g.Data.Select("MSVT='A01'")(0)
+      g.GotoCell(CInt(Sand("RowIndex")), g.ColIndex_GiaTB)
+      Dim Cell As Drawing.Rectangle = g.RangeSelected.Rectangle
+      Dim Fire = Function(Name As String) GetType(Windows.Forms.Control).GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+      Assert.Equal("", BoxesShownBy(Sub()
+                                      For Each Name As String In {"OnMouseDown", "OnMouseUp"}
+                                        Fire(Name).Invoke(g.Pic_Main, {New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, Cell.Left - 10, Cell.Top + Cell.Height \ 2, 0)})
+                                      Next
+                                      Fire("OnKeyPress").Invoke(g.txt_Focus, {New Windows.Forms.KeyPressEventArgs("9"c)})
+                                      g.txt_Focus.Text = "90"
+                                      Fire("OnKeyDown").Invoke(g.txt_Focus, {New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.Enter)})
+                                      Fire("OnKeyDown").Invoke(g.txt_Focus, {New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.Right)})
+                                    End Sub, True))
+      Assert.Equal(90.0, CDbl(Sand("GiaGoc")))
+      Assert.Equal({CInt(Sand("RowIndex")), g.ColIndex_GiaTB}, {g.RangeSelected.RowIndex, g.RangeSelected.ColumnIndex})
+    Finally
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+    End Try
+  End Sub
+
   ' The machine price calculation sheet (direct method) of an item whose work needs the shipped book's mixer M1201,
   ' priced under QD11342015 by the shipped machine table (Data\QD1134.edb, put in the program's Data folder), the
   ' book a copy (the sheet saves the books). Act runs with it on screen; the files go after.
