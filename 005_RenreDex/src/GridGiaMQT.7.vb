@@ -54,9 +54,11 @@ Partial Public Class GridGiaMQT
 
     ''' <summary>
     ''' Makes the option buttons show the method of the item on screen, as the material price sheet does. A button
-    ''' checked here works the sheet out by that method (opt_BuGia_CheckedChanged).
+    ''' checked here works the sheet out by that method (opt_BuGia_CheckedChanged); showing the item's own method changes
+    ''' nothing in the project, so DA.Changed stays as it was.
     ''' </summary>
     Private Sub CheckPPTinhGiaMayANDopts()
+        Dim Changed As Boolean = DA.Changed
         Select Case MyGD.May_CachTinhGiaMay
             Case CachTinhGiaMayEnum.NhapTay
                 If opt_NhapTay.Checked = False Then opt_NhapTay.Checked = True
@@ -69,6 +71,7 @@ Partial Public Class GridGiaMQT
             Case CachTinhGiaMayEnum.NhanHeSoVaBuGia
                 If opt_NhanHeSoVaBuGia.Checked = False Then opt_NhanHeSoVaBuGia.Checked = True
         End Select
+        DA.Changed = Changed
     End Sub
 #End Region
 

@@ -650,7 +650,7 @@ Public Class PriceSheetTests
 
   ' The machine price sheet's method buttons show the method of the item on screen: item 1 chose "Tính trực tiếp", item 2
   ' (still "Nhập tay") shows "Nhập tay" when the editor switches to it, so choosing "Tính trực tiếp" there works at once;
-  ' item 1 shows its own method again.
+  ' item 1 shows its own method again and leaves the project unchanged.
   <Fact>
   Public Sub TheMachineSheetsMethodButtonsShowTheItemsMethodSoChoosingAnotherWorksAtOnce()
     AppMain.DA = New cDuAn
@@ -678,8 +678,10 @@ Public Class PriceSheetTests
       Assert.Equal("", BoxesShownBy(Sub() g.opt_TrucTiep.PerformClick(), True))
       Assert.Equal(BrameNix.mEnums.CachTinhGiaMayEnum.TinhTrucTiepTuNguyenGia, AppMain.DA.CongTrinh.HangMucs(1).May_CachTinhGiaMay)
       AppMain.DA.CongTrinh.HangMucs(0).May_CachTinhGiaMay = BrameNix.mEnums.CachTinhGiaMayEnum.NhanHeSo
+      AppMain.DA.Changed = False
       ShowItem(0)
       Assert.True(g.opt_NhanHeSo.Checked)
+      Assert.False(AppMain.DA.Changed)
     Finally
       Frm.Dispose()
       AppMain.StartUpOK = False
