@@ -304,16 +304,21 @@ Public Class PriceSheetTests
     Return New ElriNia.cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿§¿"
   End Function
 
-  ' The materials sheet's "load average prices" (a .gvl file chosen in the open box): the sand's new price stays in
-  ' the sheet and reaches the item's works and the materials summary tab (10 m3 x 0.5 x 150).
-  <Fact>
-  Public Sub AverageMaterialPricesLoadedFromAFileReachTheMaterialsSummary()
+  ' A new project whose first item holds 10 m3 of a work that takes the sand, its materials not yet summed.
+  Private Shared Sub NewProjectWithSand()
     AppMain.DA = New cDuAn
     AppMain.DA.CreateDefault()
     AppMain.HMIndex = 0
     Dim r As DataRow = AppMain.CurentHM.TLData(5)
     r("MSCV") = "AF.11111" : r("KL") = "10" : r("VTs") = SandWork()
     AppMain.CurentHM.CTVT = Nothing
+  End Sub
+
+  ' The materials sheet's "load average prices" (a .gvl file chosen in the open box): the sand's new price stays in
+  ' the sheet and reaches the item's works and the materials summary tab (10 m3 x 0.5 x 150).
+  <Fact>
+  Public Sub AverageMaterialPricesLoadedFromAFileReachTheMaterialsSummary()
+    NewProjectWithSand()
     Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "gvl" & Guid.NewGuid().ToString("N") & ".gvl")
     Dim src As New RenreDex.GridGiaVLQT
     Dim p As DataRow = src.Data.NewRow
@@ -484,12 +489,7 @@ Public Class PriceSheetTests
   ' (10 m3 x 0.5 x 150), not the works' base prices (500), and its direct cost follows.
   <Fact>
   Public Sub TheCostSummaryTakesTheQuantitiesSheetsTotalsAtThePricesSet()
-    AppMain.DA = New cDuAn
-    AppMain.DA.CreateDefault()
-    AppMain.HMIndex = 0
-    Dim r As DataRow = AppMain.CurentHM.TLData(5)
-    r("MSCV") = "AF.11111" : r("KL") = "10" : r("VTs") = SandWork()
-    AppMain.CurentHM.CTVT = Nothing
+    NewProjectWithSand()
     AppMain.CurentHM.MauTHKPHM = New RenreDex.Zendaria.cMauTHKPHM
     AppMain.CurentHM.MauTHKPHM.Open(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(PriceSheetTests).Assembly.Location), "..", "Data", "MauTHKPHM", "Mac dinh.kphm"))
     Dim Frm As New Windows.Forms.Form With {.Width = 1000, .Height = 700}
@@ -527,12 +527,7 @@ Public Class PriceSheetTests
   ' price (over the hidden columns), with no error box (the click left the selection where it was).
   <Fact>
   Public Sub AClickOnAMaterialsCellSelectsItSoAPriceTypedGoesThere()
-    AppMain.DA = New cDuAn
-    AppMain.DA.CreateDefault()
-    AppMain.HMIndex = 0
-    Dim r As DataRow = AppMain.CurentHM.TLData(5)
-    r("MSCV") = "AF.11111" : r("KL") = "10" : r("VTs") = SandWork()
-    AppMain.CurentHM.CTVT = Nothing
+    NewProjectWithSand()
     Dim Frm As New Windows.Forms.Form With {.Width = 1000, .Height = 700}
     Try
       Dim g As RenreDex.GridGiaVLQT = MaterialsOnScreen(Frm).GridGiaVL1
