@@ -198,7 +198,7 @@ Partial Public Class Form1
             ' In EtaLAN mode, Open offers only the EtaLAN estimate filter instead of all estimate
             ' types.
             If aPublic.IOMode = aPublic.IOModeEnum.LAN Then filter = ImportData.FileFilterEnum.DuToan_EtaLAN
-            If ImportData.Import("", filter) Then SetDonGia()
+            ImportData.Import("", filter)
         Catch ex As Exception
             BrameNix.mEEr.Report(ex, "Form1.mnu_Open_Click", "", Nothing)
         End Try

@@ -453,7 +453,7 @@ Partial Public Class GridTLQT
         Try
             ' Only the first dropped file is imported, and any failure produces the same generic
             ' message.
-            If Zendaria.ImportData.ImportData.Import(DirectCast(e.Data.GetData(DataFormats.FileDrop), Array).GetValue(0).ToString, Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All) Then Form1.SetDonGia()
+            Zendaria.ImportData.ImportData.Import(DirectCast(e.Data.GetData(DataFormats.FileDrop), Array).GetValue(0).ToString, Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All)
         Catch
             MessageBox.Show("Error Doing Drag/Drop")
         End Try

@@ -723,4 +723,37 @@ Public Class PriceSheetTests
     End Using
   End Sub
 
+  ' A project saved with its labour on "Tính trực tiếp" (book HaNoi_2024), opened by File > Open where no book is loaded:
+  ' its own book is chosen before its item is worked out, so no box, the worker's price and the labour summary's site
+  ' amount are as saved, and the project is unchanged.
+  <Fact>
+  Public Sub AProjectOpenedWithItsLabourWorkedOutDirectlyIsWorkedOutWithItsOwnBook()
+    Using t As New ToolBarBookTests
+      t.ChooseBook()
+      Dim ed As RenreDex.uHMEditor = t.Main.UMainContents1.UHMEditor1, g As RenreDex.GridGiaNCQT = ed.UNhanCong1.GridGiaNC1
+      Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "direct_" & Now.Ticks & ".eta")
+      Try
+        Assert.Equal("", BoxesShownBy(Sub()
+                                        t.TypeWork(5, "AF.11111", "2")
+                                        ed.TabControl_Content.SelectedIndex = 2
+                                        g.opt_TrucTiep.PerformClick()
+                                        ed.TabControl_Content.SelectedIndex = 0
+                                      End Sub, True))
+        AppMain.DA.FullName = file
+        t.Main.mnu_Save.PerformClick()
+        t.Main.UToolBar1.cb_TinhTP.SelectedIndex = -1
+        RenreDex.DGCollection.DGCollect = New cDonGiaCollection
+        Assert.Equal("", ExportBoxes(t.Main, file, t.Main.mnu_Open))
+        ed.TabControl_Content.SelectedIndex = 2
+        Assert.Equal(157846.0, MiraLio.GetCellDouble(CStr(g.Data.Select("MSVT='N1307'")(0)("GiaHT")), 0))
+        ed.UNhanCong1.Tab_Main.SelectedIndex = 1
+        Assert.Equal(448282.64, CDbl(ed.UNhanCong1.GridTHNC1.Data.Select("MSVT='SUMVT'")(0)("TTGiaHT")), 2)
+        Assert.False(AppMain.DA.Changed)
+      Finally
+        AppMain.DA.CreateDefault() : AppMain.HMIndex = 0
+        IO.File.Delete(file)
+      End Try
+    End Using
+  End Sub
+
 End Class

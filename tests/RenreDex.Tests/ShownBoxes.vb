@@ -27,10 +27,10 @@ Friend Module ShownBoxes
   End Function
 
   ''' <summary>
-  ''' File > export to Excel of the main window, the user naming File in the save box and keeping every sheet the
-  ''' settings box offers: the boxes shown (BoxesShownBy, with the caught errors).
+  ''' File > export to Excel of the main window (or the file command Menu), the user naming File in the file box and
+  ''' keeping every sheet the settings box offers: the boxes shown (BoxesShownBy, with the caught errors).
   ''' </summary>
-  Friend Function ExportBoxes(ByVal Main As RenreDex.Form1, ByVal File As String) As String
+  Friend Function ExportBoxes(ByVal Main As RenreDex.Form1, ByVal File As String, Optional ByVal Menu As ToolStripMenuItem = Nothing) As String
     Dim answer As New Timer With {.Interval = 100}
     AddHandler answer.Tick,
       Sub()
@@ -41,7 +41,7 @@ Friend Module ShownBoxes
       End Sub
     answer.Start()
     Try
-      Return BoxesShownBy(Sub() Main.mnu_Export2Excel.PerformClick(), True)
+      Return BoxesShownBy(Sub() Call If(Menu, Main.mnu_Export2Excel).PerformClick(), True)
     Finally
       answer.Dispose()
     End Try

@@ -23,7 +23,7 @@ Namespace ToolBar
         End Sub
 
         Private Sub mnu_Recent_Click(ByVal sender As Object, ByVal e As EventArgs)
-            If Zendaria.ImportData.ImportData.Import(CType(sender, ToolStripMenuItem).Text, Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All) Then Form1.SetDonGia()
+            Zendaria.ImportData.ImportData.Import(CType(sender, ToolStripMenuItem).Text, Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All)
         End Sub
 
         ''' <summary>Puts FileName first in the recent projects (once), keeping ten.</summary>

@@ -77,6 +77,8 @@ Namespace Zendaria.ImportData
                 End If
 
                 With Form1
+                    ' The project's own book (TinhTP, TenDG) is chosen before its first item is shown and worked out.
+                    .SetDonGia()
                     .ULeftPanel1.RefreshInfo()
                     .ULeftPanel1.SelectNode("n_hm0")
                     .UMainContents1.UHMEditor1.UTienLuong1.GridTL1.Draw()
