@@ -257,6 +257,7 @@ Partial Public Class GridTLQT
             RangeSelected.RowCount = 1
 
             TLData.ResetGroupsLastRow()
+            TLData.CalcSheet(-1)
             InitScrollBar(-1)
 
             RaiseEvent RangeSelectionChanged(RangeSelected.Description, TLData(RangeSelected.RowIndex), RangeSelected.RowIndex, RangeSelected.ColumnIndex)

@@ -148,6 +148,27 @@ Public Class ToolBarBookTests
     Assert.Equal(195231.0, ed.UTongHopVT1.SgView1.WBV.ActiveWorkbook.Worksheets(0).Cells("G8").Value)
   End Sub
 
+  ' Edit > Xóa dòng on one of a work's description rows works the work out again from the rows left, its amounts and the
+  ' sheet's totals with it; Edit > Undo brings the row and the old figures back.
+  <Fact>
+  Public Sub DeletingADescriptionRowWorksTheWorkOutAgainAndUndoBringsItBack()
+    ChooseBook()
+    Type(5, 2, "AB.11312")
+    Type(6, 3, "2*3+1")
+    Type(7, 3, "4.5*2")
+    Dim tl = AppMain.MyGD.TLData
+    Assert.Equal(1093296.0, MiraLio.GetCellDouble(CStr(tl(5)("GTNC")), 0))
+    Main.UMainContents1.UHMEditor1.UTienLuong1.GridTL1.GotoCell(7, 3)
+    Assert.Equal("", BoxesShownBy(Sub() Main.mnu_XoaDong.PerformClick(), True))
+    Assert.Equal(7.0, MiraLio.GetCellDouble(CStr(tl(5)("KL")), 0))
+    Assert.Equal(478317.0, MiraLio.GetCellDouble(CStr(tl(5)("GTNC")), 0))
+    Assert.Equal(478317.0, tl.Data.Compute("Sum(GTNC)", ""))
+    Main.mnu_Undo.PerformClick()
+    Assert.EndsWith("5*2 = 9", CStr(AppMain.MyGD.TLData(7)("TenCV")))
+    Assert.Equal(16.0, MiraLio.GetCellDouble(CStr(AppMain.MyGD.TLData(5)("KL")), 0))
+    Assert.Equal(1093296.0, AppMain.MyGD.TLData.Data.Compute("Sum(GTNC)", ""))
+  End Sub
+
   ''' <summary>Types Text into a cell of the item on screen's quantities (a key starts the edit), then Enter.</summary>
   Private Sub Type(ByVal Row As Integer, ByVal Col As Integer, ByVal Text As String)
     Dim tl = Main.UMainContents1.UHMEditor1.UTienLuong1.GridTL1
