@@ -230,6 +230,13 @@ Partial Public Class GridGiaVLQT
                                             CuocKhac = 0
                                             TongCuocVC = 0
                                             If CuocOtoLinkToGiaHT = False AndAlso MyGD.VL_CachTinhGiaVL <> mEnums.CachTinhGiaVLEnum.NhanHeSo Then 'chí ko cộng cước ở dòng KCT, dòng TT
+                                                ' Under NhapTay the freight typed on the row, kept with the material.
+                                                If MyGD.VL_CachTinhGiaVL = mEnums.CachTinhGiaVLEnum.NhapTay Then
+                                                    CuocOto = BrameNix.Converts.ToDbl(TLString("CuocOto", "", True), 0)
+                                                    CuocSong = BrameNix.Converts.ToDbl(TLString("CuocSong", "", True), 0)
+                                                    CuocTC = BrameNix.Converts.ToDbl(TLString("CuocBo", "", True), 0)
+                                                    CuocSucNguoi = BrameNix.Converts.ToDbl(TLString("CuocNoiBo", "", True), 0)
+                                                End If
                                                 Cuoc_VC_NoiBo = 0
                                                 CuocTemp1 = 0
                                                 CuocTemp3 = 0
@@ -258,6 +265,7 @@ Partial Public Class GridGiaVLQT
                                                 ' freight.
                                                 Select Case .VL_CachTinhGiaVL
                                                     Case mEnums.CachTinhGiaVLEnum.NhapTay
+                                                        GiaHT = GiaTB + CuocKhac
                                                         t_TongCuocVC = GiaHT & sp_iCell & "=J" & (RowIndex + 1) & "+U" & (RowIndex + 1)
 
                                                     Case mEnums.CachTinhGiaVLEnum.CongCuocVC

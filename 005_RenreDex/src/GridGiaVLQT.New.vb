@@ -129,6 +129,11 @@ Partial Public Class GridGiaVLQT
                             hp.GiaTB = So(R(ColIndex_GiaTB))
                             hp.HSGiaTB = If(BrameNix.Converts.ToStr(R(ColIndex_HSGiaTB), "") = "", 1, So(R(ColIndex_HSGiaTB)))
                             hp.GiaHT = So(R(ColIndex_GiaHT))
+                            ' Freight typed under NhapTay stays with the material, where the sheet's fill reads it back.
+                            If AppMain.MyGD.VL_CachTinhGiaVL = BrameNix.mEnums.CachTinhGiaVLEnum.NhapTay Then
+                                hp.Properties.Item("CuocOto") = So(R(ColIndex_CuocOto)) : hp.Properties.Item("CuocSong") = So(R(ColIndex_CuocDuongSong))
+                                hp.Properties.Item("CuocBo") = So(R(ColIndex_CuocSucNguoi)) : hp.Properties.Item("CuocNoiBo") = So(R(ColIndex_CuocVCNoiBo))
+                            End If
                         Next
                     Next
                     For Each ge As BrameNix.mEnums.GiaEnum In New BrameNix.mEnums.GiaEnum() {BrameNix.mEnums.GiaEnum.GiaGoc, BrameNix.mEnums.GiaEnum.GiaTB, BrameNix.mEnums.GiaEnum.GiaHT}
@@ -344,8 +349,6 @@ Partial Public Class GridGiaVLQT
         Select Case ColumnIndex
             Case ColIndex_GiaGoc, ColIndex_HSGiaGoc, ColIndex_GiaTB, ColIndex_HSGiaTB, ColIndex_CuocOto To ColIndex_CuocKhac
                 Return False
-            Case ColIndex_GiaHT
-                Return AppMain.MyGD.VL_CachTinhGiaVL <> BrameNix.mEnums.CachTinhGiaVLEnum.NhapTay
         End Select
         Return True
     End Function

@@ -365,6 +365,75 @@ Public Class CuocOtoSheetTests
         Assert.Equal("", shown)
     End Sub
 
+    ' A coefficient typed under "Nhân hệ số" (1.1 on the cement's Giá TB 1,000: 1,100) is no part of the site price under
+    ' "Nhập tay", which is its formula =J+U, Giá TB + the row's freight (1,000 + 500): on the sheet as in the export's
+    ' "Giá VL". The site price cell does not open for typing there.
+    <Fact>
+    Public Sub UnderNhapTayTheSitePriceIsGiaTBPlusFreightOnTheSheetAndInTheExportWhateverTheCoefficient()
+        Dim xls As String = IO.Path.Combine(IO.Path.GetTempPath(), "nhaptay_hs_" & Now.Ticks & ".xls")
+        Dim shown As String = OnMainWindow(
+            Sub(f)
+                Dim g As RenreDex.GridGiaVLQT = f.UMainContents1.UHMEditor1.UVatLieu1.GridGiaVL1
+                Dim X1 = Function() g.Data.Select("MSVT='X1'")(0)
+                Dim Enter = Sub(Col As Integer, Text As String)
+                                g.GotoCell(CInt(X1()("RowIndex")), Col)
+                                g.BeginEdit(False) : g.txt_Focus.Text = Text : g.EndEdit()
+                            End Sub
+                ShowTab(f, "n_hm0", "GiaVL")
+                g.opt_NhanHeSo.PerformClick()
+                Enter(g.ColIndex_HSGiaTB, "1.1")
+                Assert.Equal(1100.0, Value(X1()("GiaHT")), 6)
+                g.opt_NhapTay.PerformClick()
+                Assert.Equal(1000.0, Value(X1()("GiaHT")), 6)
+                Enter(g.ColIndex_CuocOto, "500")
+                Assert.Equal(1500.0, Value(X1()("GiaHT")), 6)
+                g.GotoCell(CInt(X1()("RowIndex")), g.ColIndex_GiaHT)
+                Assert.False(g.BeginEdit(True))
+                Assert.DoesNotContain("Lỗi", ExportBoxes(f, xls))
+                Dim ws As SpreadsheetGear.IWorksheet = SpreadsheetGear.Factory.GetWorkbook(xls).Worksheets("Giá VL")
+                Assert.Equal("X1", CStr(ws.Cells("C5").Value))
+                Assert.Equal(1500.0, Converts.ToDbl(ws.Cells("V5").Value, 0), 6)
+            End Sub, {New ElriNia.cHP("", "X1", "", "Xi măng PC30", "tấn", 0.3, 1000, 1000, 1000, "VL", "", "", "")})
+        IO.File.Delete(xls)
+        Assert.DoesNotContain("Lỗi", shown)
+    End Sub
+
+    ' Freight typed on a row under "Nhập tay" stays with the item's material: the cement's road freight typed (500, site
+    ' price 1,000 + 500) is there again when the sheet fills again after item 2 is shown, after File > Save and open,
+    ' and in the export's "Giá VL".
+    <Fact>
+    Public Sub AFreightTypedUnderNhapTayStaysWithTheMaterialWhenTheSheetFillsAgainAndAfterSaveAndOpen()
+        Dim XiMang As New ElriNia.cHP("", "X1", "", "Xi măng PC30", "tấn", 0.3, 1000, 1000, 1000, "VL", "", "", "")
+        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "nhaptay_" & Now.Ticks & ".eta")
+        Dim xls As String = IO.Path.ChangeExtension(file, ".xls")
+        Dim shown As String = OnMainWindow(
+            Sub(f)
+                Dim g As RenreDex.GridGiaVLQT = f.UMainContents1.UHMEditor1.UVatLieu1.GridGiaVL1
+                Dim X1 = Function() g.Data.Select("MSVT='X1'")(0)
+                ShowTab(f, "n_hm0", "GiaVL")
+                g.GotoCell(CInt(X1()("RowIndex")), g.ColIndex_CuocOto)
+                g.BeginEdit(False) : g.txt_Focus.Text = "500" : g.EndEdit()
+                For Each Again As Integer In {1, 2}
+                    If Again = 1 Then ShowTab(f, "n_hm1", "GiaVL")
+                    If Again = 2 Then
+                        AppMain.DA.FullName = file
+                        f.mnu_Save.PerformClick()
+                        Assert.True(RenreDex.Zendaria.ImportData.ImportData.Import(file, RenreDex.Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All))
+                    End If
+                    ShowTab(f, "n_hm0", "GiaVL")
+                    Assert.Equal(500.0, Value(X1()("CuocOto")), 6)
+                    Assert.Equal(1500.0, Value(X1()("GiaHT")), 6)
+                Next
+                Assert.DoesNotContain("Lỗi", ExportBoxes(f, xls))
+                Dim ws As SpreadsheetGear.IWorksheet = SpreadsheetGear.Factory.GetWorkbook(xls).Worksheets("Giá VL")
+                Assert.Equal("X1", CStr(ws.Cells("C5").Value))
+                Assert.Equal(500.0, Converts.ToDbl(ws.Cells("M5").Value, 0), 6)
+                Assert.Equal(1500.0, Converts.ToDbl(ws.Cells("V5").Value, 0), 6)
+            End Sub, {XiMang}, {New ElriNia.cHP("", "Y1", "", "Đá dăm", "tấn", 1, 10, 10, 10, "VL", "", "", "")})
+        IO.File.Delete(file) : IO.File.Delete(xls)
+        Assert.DoesNotContain("Lỗi", shown)
+    End Sub
+
     ' Road freight by Quảng Ninh: the item's road method switched from Quảng Bình (whose sheet hands on each material's
     ' price at the site) to Quảng Ninh, and the sand's first leg typed there, 10 km at 2 a km (unit factor 1): its total,
     ' 20, is the sand's road freight on the material price sheet ("Cộng cước VC"), taken from the sheet's total column U
