@@ -307,6 +307,7 @@ Partial Public Class GridGiaVLQT
             ' them through RowState.
             _Data.AcceptChanges()
             UpdateData(-1)
+            AppMain.DA.Changed = True
             FillData()
             Draw()
             dr = Nothing
@@ -328,6 +329,7 @@ Partial Public Class GridGiaVLQT
             Next
             _Data.AcceptChanges()
             UpdateData(-1)
+            AppMain.DA.Changed = True
             FillData()
             Draw()
             dr = Nothing

@@ -148,17 +148,19 @@ Partial Public Class GridGiaVLQT
         End Try
     End Function
 
-    ''' <summary>Keeps the average prices with the item and hands the prices to its works.</summary>
+    ''' <summary>Keeps the average prices with the item and hands the prices to its works. The fill does so too, so
+    ''' the project is marked changed by the edits, not here, as the labour and machine sheets do.</summary>
     Friend Sub UpdateData(Optional ByVal RowIndex As Integer = -1)
         If _Data Is Nothing OrElse AppMain.MyGD Is Nothing Then Exit Sub
         AppMain.MyGD.updttodbss(_Data, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
         Update2TLData(RowIndex)
-        AppMain.DA.Changed = True
     End Sub
 
-    ''' <summary>Hands the prices on, fills the sheet again from the item and draws it.</summary>
+    ''' <summary>Hands the prices on, fills the sheet again from the item and draws it: the average prices taken change
+    ''' the project.</summary>
     Public Sub RefreshMe()
         UpdateData()
+        AppMain.DA.Changed = True
         FillData()
         RefreshScrollMap()
         Draw()
@@ -188,7 +190,8 @@ Partial Public Class GridGiaVLQT
 
 #Region "Draw, scroll, select"
     ''' <summary>The title rows, the column titles, then the material rows from StartRow on; the rows and columns drawn
-    ''' go to SheetView, where GetRange finds the cell under the mouse.</summary>
+    ''' go to SheetView, where GetRange finds the cell under the mouse, and the selection is framed by SheetView (as
+    ''' GotoCell_Up and GotoCell_Down take the frame off and put it on again).</summary>
     Public Function Draw() As Boolean
         Try
             If _Data Is Nothing OrElse Pic_Main.Width <= 0 OrElse Pic_Main.Height <= 0 Then Return False
@@ -218,9 +221,6 @@ Partial Public Class GridGiaVLQT
                     Dim w As Integer = Me(c)
                     If w <= 0 Then Continue For
                     Dim r As New Rectangle(x, T, w, h)
-                    If RangeSelected IsNot Nothing AndAlso ri >= RangeSelected.RowIndex AndAlso ri <= RangeSelected.BottomRowIndex AndAlso c >= RangeSelected.ColumnIndex AndAlso c <= RangeSelected.RightColumnIndex Then
-                        gr.FillRectangle(Brushes.LightSteelBlue, r)
-                    End If
                     gr.DrawRectangle(GridDotPen, r)
                     Dim s As String
                     If c >= ColIndex_GiaGoc AndAlso c <= ColIndex_GiaHT AndAlso BrameNix.Converts.ToStr(DR(c), "") <> "" Then
@@ -240,6 +240,7 @@ Partial Public Class GridGiaVLQT
             Next
             ViewDataRowCount = shown
             Pic_Main.Image = bmp
+            SheetView.DrawRangeSelected(Pic_Main, gr, RangeSelected, StartRow, True, True)
             Return True
         Catch ex As Exception
             mEEr.Report(ex, "GridGiaVL.Draw")
@@ -247,15 +248,14 @@ Partial Public Class GridGiaVLQT
         End Try
     End Function
 
-    ''' <summary>The vertical bar runs over the sheet's rows, its title rows first (StartRow, the first row shown, is its
-    ''' value, as the title drawing and the find read it); the horizontal one over the columns shown (SheetView's map,
-    ''' as GotoCell_Left and GotoCell_Right step it).</summary>
+    ''' <summary>The vertical bar runs over the rows shown, its title rows first (SheetView's map, as GotoCell_Up and
+    ''' GotoCell_Down step it; StartRow, the first row shown, is the map's row at the bar's value, as the title drawing
+    ''' reads it); the horizontal one over the columns shown (SheetView's map, as GotoCell_Left and GotoCell_Right step it).</summary>
     Private Sub RefreshScrollMap()
+        If _Data IsNot Nothing Then SheetView.MakeVScrollMap(_Data.Select("Height>=0", "RowIndex"))
         Lock_VScrollBar1_ValueChanged = True
-        Dim n As Integer = 0
-        If _Data IsNot Nothing Then n = _Data.Select("RowIndex>=" & StartDataRow).Length
         VScrollBar1.Minimum = 0
-        VScrollBar1.Maximum = Math.Max(0, StartDataRow + n - 1)
+        VScrollBar1.Maximum = Math.Max(0, SheetView.VScrollMapLength - 1)
         If VScrollBar1.Value > VScrollBar1.Maximum Then VScrollBar1.Value = VScrollBar1.Maximum
         Lock_VScrollBar1_ValueChanged = False
         SheetView.MakeHScrollMap(ColWidths)
@@ -267,7 +267,7 @@ Partial Public Class GridGiaVLQT
 
     Private Sub VScrollBar1_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles VScrollBar1.ValueChanged
         If Lock_VScrollBar1_ValueChanged Then Exit Sub
-        StartRow = VScrollBar1.Value
+        StartRow = SheetView.VScrollMap(VScrollBar1.Value)
         Draw()
     End Sub
 
@@ -285,6 +285,7 @@ Partial Public Class GridGiaVLQT
         If RowCount = 0 Then Exit Sub
         If IsEditingCell Then EndEdit()
         Dim R As Range = GetRange(e.Location, False)
+        If e.Button = MouseButtons.Right AndAlso RangeSelected IsNot Nothing AndAlso RangeSelected.ContainsCell(R) Then Exit Sub
         If R Is Nothing OrElse R.RowIndex < StartDataRow Then Exit Sub
         RangeSelected = R
         MouseDownRange = R
@@ -379,6 +380,7 @@ Partial Public Class GridGiaVLQT
         DR(RangeSelected.ColumnIndex) = v
         RefreshRow(RangeSelected.RowIndex, AppMain.MyGD.VL_CachTinhGiaVL)
         UpdateData(RangeSelected.RowIndex)
+        AppMain.DA.Changed = True
         txt_Focus.Text = ""
         Draw()
         Return True
@@ -399,8 +401,7 @@ Partial Public Class GridGiaVLQT
                 BeginEdit(True)
             Case Keys.Up, Keys.Down
                 If IsEditingCell Then EndEdit()
-                Dim r As Integer = RangeSelected.RowIndex + If(e.KeyCode = Keys.Up, -1, 1)
-                If DataRow(r) IsNot Nothing AndAlso r >= StartDataRow Then GotoCell(r, RangeSelected.ColumnIndex)
+                If e.KeyCode = Keys.Down Then GotoCell_Down() Else If RangeSelected.RowIndex > StartDataRow Then GotoCell_Up()
                 e.Handled = True
             Case Keys.Left, Keys.Right
                 If IsEditingCell Then EndEdit()
@@ -438,6 +439,7 @@ Partial Public Class GridGiaVLQT
             DR(RangeSelected.ColumnIndex) = ""
             RefreshRow(RangeSelected.RowIndex, AppMain.MyGD.VL_CachTinhGiaVL)
             UpdateData(RangeSelected.RowIndex)
+            AppMain.DA.Changed = True
             Draw()
         End If
     End Sub
@@ -455,6 +457,7 @@ Partial Public Class GridGiaVLQT
             r += 1
         Next
         UpdateData()
+        AppMain.DA.Changed = True
         Draw()
     End Sub
 
@@ -483,6 +486,7 @@ Partial Public Class GridGiaVLQT
             RefreshRow(CInt(DR(ColIndex_RowIndex)), AppMain.MyGD.VL_CachTinhGiaVL)
         Next
         UpdateData()
+        AppMain.DA.Changed = True
         Draw()
     End Sub
 
@@ -502,7 +506,7 @@ Partial Public Class GridGiaVLQT
 
     Private Sub mnu_TuDongLayGiaTBTuCacHMTren_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_TuDongLayGiaTBTuCacHMTren.Click
         DA.QuyetToans.TuDongLayGiaTBTuCacHMTren_VL = mnu_TuDongLayGiaTBTuCacHMTren.Checked
-        If mnu_TuDongLayGiaTBTuCacHMTren.Checked AndAlso TuDongLayGiaTBTuCacHMTren() Then UpdateData() : Draw()
+        If mnu_TuDongLayGiaTBTuCacHMTren.Checked AndAlso TuDongLayGiaTBTuCacHMTren() Then UpdateData() : AppMain.DA.Changed = True : Draw()
     End Sub
 
     Private Sub mnu_LayGiaTBTuHMKhac_DropDownItemClicked(ByVal sender As Object, ByVal e As ToolStripItemClickedEventArgs) Handles mnu_LayGiaTBTuHMKhac.DropDownItemClicked

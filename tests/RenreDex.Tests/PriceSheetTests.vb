@@ -552,6 +552,95 @@ Public Class PriceSheetTests
     End Try
   End Sub
 
+  ' A drag on the sand's row from its road freight to its total freight selects the hidden freight columns between them;
+  ' a right click on that selection keeps it, so the sheet's menu "Hiện cột ẩn" shows the river freight column.
+  <Fact>
+  Public Sub ARightClickOnSelectedMaterialsCellsKeepsThemForTheSheetsMenu()
+    NewProjectWithSand()
+    Dim Frm As New Windows.Forms.Form With {.Width = 1000, .Height = 700}
+    Try
+      Dim g As RenreDex.GridGiaVLQT = MaterialsOnScreen(Frm).GridGiaVL1
+      Dim Row As Integer = CInt(g.Data.Select("MSVT='A01'")(0)("RowIndex"))
+      Dim At = Function(c As Integer) As Drawing.Point
+                 g.GotoCell(Row, c)
+                 Return g.RangeSelected.Rectangle.Location + New Drawing.Size(5, 5)
+               End Function
+      Dim Road As Drawing.Point = At(g.ColIndex_CuocOto), Total As Drawing.Point = At(g.ColIndex_TongCuocVC)
+      Dim Mouse = Sub(Name As String, b As Windows.Forms.MouseButtons, p As Drawing.Point) GetType(Windows.Forms.Control).GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g.Pic_Main, {New Windows.Forms.MouseEventArgs(b, 1, p.X, p.Y, 0)})
+      Mouse("OnMouseDown", Windows.Forms.MouseButtons.Left, Road)
+      Mouse("OnMouseMove", Windows.Forms.MouseButtons.Left, Total)
+      Mouse("OnMouseUp", Windows.Forms.MouseButtons.Left, Total)
+      Mouse("OnMouseDown", Windows.Forms.MouseButtons.Right, Road)
+      g.mnu_ColumnShow.PerformClick()
+      Assert.Equal(75, g.ColWidths(g.ColIndex_CuocDuongSong))
+    Finally
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+    End Try
+  End Sub
+
+  ' The materials sheet on screen with 40 materials, more than it shows: Down from the last row drawn goes on down and
+  ' the view scrolls with it, Up goes back up, and the row selected stays among the rows drawn, with no error box.
+  <Fact>
+  Public Sub UpAndDownOnTheMaterialsSheetScrollItSoTheSelectedRowStaysInView()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim hpcv As New cHPCV("") With {.VatLieuCs = Enumerable.Range(1, 40).Select(Function(i) New ElriNia.cHP("", "V" & i.ToString("0000"), "", "Vật liệu " & i, "kg", 1, 100, 100, 100, "VL", "", "", "")).ToArray()}
+    Dim r As DataRow = AppMain.CurentHM.TLData(5)
+    r("MSCV") = "AF.11111" : r("KL") = "10" : r("VTs") = hpcv.ToStrX
+    AppMain.CurentHM.CTVT = Nothing
+    Dim Frm As New Windows.Forms.Form With {.Width = 1000, .Height = 700}
+    Try
+      Dim g As RenreDex.GridGiaVLQT = MaterialsOnScreen(Frm).GridGiaVL1
+      Dim LastDrawn = Function() Math.Max(g.StartRow, 4) + g.ViewDataRowCount - 1
+      Dim Press = Sub(k As Windows.Forms.Keys)
+                    Assert.Equal("", BoxesShownBy(Sub() GetType(Windows.Forms.Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g.txt_Focus, {New Windows.Forms.KeyEventArgs(k)}), True))
+                    Assert.InRange(g.RangeSelected.RowIndex, Math.Max(g.StartRow, 4), LastDrawn())
+                  End Sub
+      Dim Last As Integer = LastDrawn()
+      g.GotoCell(Last, g.ColIndex_GiaTB)
+      For i As Integer = 1 To 5
+        Press(Windows.Forms.Keys.Down)
+      Next
+      Assert.Equal(Last + 5, g.RangeSelected.RowIndex)
+      Assert.True(g.StartRow > 0)
+      For i As Integer = 1 To Last + 5
+        Press(Windows.Forms.Keys.Up)
+      Next
+      Assert.Equal(4, g.RangeSelected.RowIndex)
+    Finally
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+    End Try
+  End Sub
+
+  ' A project saved and opened again on the main window is unchanged after its item's materials sheet is shown (Open
+  ' and Exit ask nothing), and changed once a price is typed there.
+  <Fact>
+  Public Sub AnOpenedProjectStaysUnchangedWhenItsMaterialsSheetIsShownAndChangesWhenAPriceIsTyped()
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "vl" & Guid.NewGuid().ToString("N") & ".eta")
+    Try
+      Assert.Equal("", CuocOtoSheetTests.OnMainWindow(
+        Sub(f)
+          AppMain.DA.SaveAs(file)
+          Assert.True(Zendaria.ImportData.ImportData.Import(file, Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All))
+          AppMain.DA.Changed = False
+          CuocOtoSheetTests.ShowTab(f, "n_hm0", "GiaVL")
+          Assert.False(AppMain.DA.Changed)
+          Dim g As RenreDex.GridGiaVLQT = f.UMainContents1.UHMEditor1.UVatLieu1.GridGiaVL1
+          g.GotoCell(CInt(g.Data.Select("MSVT='A01'")(0)("RowIndex")), g.ColIndex_GiaTB)
+          Dim Key = Function(Name As String) GetType(Windows.Forms.Control).GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+          Key("OnKeyPress").Invoke(g.txt_Focus, {New Windows.Forms.KeyPressEventArgs("1"c)})
+          g.txt_Focus.Text = "150"
+          Key("OnKeyDown").Invoke(g.txt_Focus, {New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.Enter)})
+          Assert.True(AppMain.DA.Changed)
+        End Sub, {New ElriNia.cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "")}))
+    Finally
+      IO.File.Delete(file)
+    End Try
+  End Sub
+
   ' The machine price calculation sheet (direct method) of an item whose work needs the shipped book's mixer M1201,
   ' priced under QD11342015 by the shipped machine table (Data\QD1134.edb, put in the program's Data folder), the
   ' book a copy (the sheet saves the books). Act runs with it on screen; the files go after.
