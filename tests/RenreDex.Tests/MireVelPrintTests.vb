@@ -88,4 +88,27 @@ Public Class MireVelPrintTests
       Assert.Equal(wide, page.ColWidths)
     End Using
   End Sub
+
+  ' File > Print of an item of 50 rows (two landscape pages), its page break again and again while garbage is collected
+  ' (forced from another thread): the page it measures on, which takes the second page's column heads, stays its own,
+  ' so each break gives the same two pages and the program lives.
+  <Fact>
+  Public Sub FilePrintOfATwoPageItemBreaksItsPagesWhileGarbageIsCollected()
+    Using s As New QuantitiesSheetTests.SheetOnScreen
+      AppMain.DA.CongTrinh.HangMucs(0).TLData = New RenreDex.Zendaria.WelroVan.cTLData(55)
+      AppMain.MyHMEditor.HM = AppMain.CurentHM
+      Dim pages As New List(Of Integer)
+      Preview(Sub() RenreDex.My.MyProject.Forms.Form1.mnu_Print.PerformClick(),
+              Sub(f)
+                Dim collecting As Boolean = True
+                Dim collector As New Threading.Thread(Sub()
+                                                        While collecting : GC.Collect() : GC.WaitForPendingFinalizers() : End While
+                                                      End Sub)
+                collector.Start()
+                For i As Integer = 1 To 100 : pages.Add(f.prPage.PagesBreak()) : Next
+                collecting = False : collector.Join()
+              End Sub)
+      Assert.Equal(Enumerable.Repeat(2, 100), pages)
+    End Using
+  End Sub
 End Class

@@ -69,7 +69,8 @@ Namespace Zendaria.EtaPrint
                 ' This scratch bitmap graphics is used only for measuring. The title, LU and
                 ' header drawing calls here mirror _Draw, so T ends where data starts on a real
                 ' page.
-                Dim grr As Graphics = Graphics.FromImage(New Bitmap(mEtaPrint.PrintSettings.PageWidth, mEtaPrint.PrintSettings.PageHeight))
+                Dim Bmp As New Bitmap(mEtaPrint.PrintSettings.PageWidth, mEtaPrint.PrintSettings.PageHeight)
+                Dim grr As Graphics = Graphics.FromImage(Bmp)
                 RowIndex = 0
                 PageNo = 0 : IsBreak = True
                 ' Coordinates are divided by ScaleFactor to match the drawing space after
@@ -185,6 +186,7 @@ Namespace Zendaria.EtaPrint
                 Next stt
 
                 grr.Dispose() : grr = Nothing
+                Bmp.Dispose()
                 ' The page count may have shrunk, so the current page is pulled back within range.
                 If PageIndex > BreakIndexs.Length - 1 Then PageIndex = BreakIndexs.Length - 1
                 Return BreakIndexs.Length

@@ -82,7 +82,8 @@ Public Class prChietTinhDoc_Chuan
             MinColWidths = New Integer() {0, 38, 83, 55, 100, 55, 73, 60, 45, 80, 0, 0, 0, 0, 0, 0}
             BreakIndexs = Nothing
             Dim PrintArea As Rectangle = mZendariaPrint.PrintSettings.PrintArea
-            Dim gr As Graphics = Graphics.FromImage(New Bitmap(mZendariaPrint.PrintSettings.PageWidth, mZendariaPrint.PrintSettings.PageHeight))
+            Dim B As New Bitmap(mZendariaPrint.PrintSettings.PageWidth, mZendariaPrint.PrintSettings.PageHeight)
+            Dim gr As Graphics = Graphics.FromImage(B)
 
             ' Pagination covers body rows only, ordered by RowIndex. Title (TH) and column-header
             ' (CH) rows are placed by their own drawing routines.
@@ -185,6 +186,7 @@ Public Class prChietTinhDoc_Chuan
                 End With
             Next
             gr.Dispose()
+            B.Dispose()
             ' The number of pages equals the number of recorded break rows.
             Return Me.BreakIndexs.Length
         Catch ex As Exception

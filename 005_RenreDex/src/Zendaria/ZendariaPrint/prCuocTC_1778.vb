@@ -70,7 +70,8 @@ Public Class prCuocTC_1778
             BreakIndexs = Nothing
             Dim PrintArea As Rectangle = mZendariaPrint.PrintSettings.PrintArea
 
-            Dim gr As Graphics = Graphics.FromImage(New Bitmap(mZendariaPrint.PrintSettings.PageWidth, mZendariaPrint.PrintSettings.PageHeight))
+            Dim rBM As New Bitmap(mZendariaPrint.PrintSettings.PageWidth, mZendariaPrint.PrintSettings.PageHeight)
+            Dim gr As Graphics = Graphics.FromImage(rBM)
             Dim RowHeight As Integer, RowIndex As Integer = 0, rStr As String
             Dim PageIndex As Integer = 0, NewPage As Boolean = True
             Dim FromTop As Integer = mZendariaPrint.PrintSettings.PrintArea.Top / ScaleFactor
@@ -229,6 +230,7 @@ Public Class prCuocTC_1778
                 End With
             Next
             gr.Dispose()
+            rBM.Dispose()
 
             ' Keeps the current page index inside the new page count after the rows are paginated
             ' again.

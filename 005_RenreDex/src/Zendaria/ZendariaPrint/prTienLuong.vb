@@ -214,7 +214,8 @@ Public Class prTienLuong
             Me.ColWidths = AutoColWidths(Me.Data, Me.ColWidths, MinColWidths)
 
             Dim vPrintArea As Rectangle = mZendariaPrint.PrintSettings.PrintArea
-            Dim gr As Graphics = Graphics.FromImage(New Bitmap(mZendariaPrint.PrintSettings.PageWidth, mZendariaPrint.PrintSettings.PageHeight))
+            Dim bm As New Bitmap(mZendariaPrint.PrintSettings.PageWidth, mZendariaPrint.PrintSettings.PageHeight)
+            Dim gr As Graphics = Graphics.FromImage(bm)
             '-----------------------------------------
             Dim T As Integer = ReportHeaderTop
             Me.ReportFooter.Visible = False
@@ -287,6 +288,7 @@ Public Class prTienLuong
                 End If
             Next
             gr.Dispose()
+            bm.Dispose()
 
             ' Leaves the preview on the first page.
             Me.PageIndex = 0
