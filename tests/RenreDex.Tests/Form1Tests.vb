@@ -220,6 +220,15 @@ Public Class Form1Tests
     Assert.Equal(file, f.mnu_Recent1.Text)
   End Sub
 
+  ' File > Save As, the user naming the file in the save box: the title names it, as after File > Open.
+  <Fact>
+  Public Sub SaveAsNamesTheFileInTheTitle()
+    Dim f = Started()
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "form1_" & Now.Ticks & ".eta")
+    Assert.Equal("", ExportBoxes(f, file, f.mnu_SaveAs))
+    Assert.Contains(file, f.Text)
+  End Sub
+
   <Fact>
   Public Sub TheToolBarsSaveButtonRunsFileSave()
     Dim f = Started()

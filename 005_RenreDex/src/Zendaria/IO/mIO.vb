@@ -17,13 +17,17 @@ Namespace Zendaria.IO
         ''' no file yet. Returns False when the user cancels or the file can't be written.
         ''' </summary>
         Friend Function SaveDA(ByVal SaveAs As Boolean) As Boolean
-            If Not SaveAs Then Return AppMain.DA.Save() = DialogResult.OK
-            Using dlg As New SaveFileDialog
-                dlg.Filter = "Dự toán (*.eta)|*.eta"
-                dlg.FileName = System.IO.Path.GetFileName(AppMain.DA.FullName)
-                If dlg.ShowDialog() <> DialogResult.OK Then Return False
-                Return AppMain.DA.SaveAs(dlg.FileName, False, True, False)
-            End Using
+            Try
+                If Not SaveAs Then Return AppMain.DA.Save() = DialogResult.OK
+                Using dlg As New SaveFileDialog
+                    dlg.Filter = "Dự toán (*.eta)|*.eta"
+                    dlg.FileName = System.IO.Path.GetFileName(AppMain.DA.FullName)
+                    If dlg.ShowDialog() <> DialogResult.OK Then Return False
+                    Return AppMain.DA.SaveAs(dlg.FileName, False, True, False)
+                End Using
+            Finally
+                Form1.RefreshTitle()
+            End Try
         End Function
     End Module
 
