@@ -370,9 +370,11 @@ Partial Public Class GridGiaNCQT
     ''' <summary>
     ''' Makes the option buttons show the labour method of the item on screen, as the material and machine price sheets
     ''' do. A button checked here works the sheet out by that method (opts_CheckedChanged); showing the item's own
-    ''' method changes nothing in the project, so DA.Changed stays as it was.
+    ''' method changes nothing in the project, so DA.Changed stays as it was. Before the sheet's Load the buttons stay
+    ''' as they are, so its first fill once loaded checks them and gives the sheet that method's columns.
     ''' </summary>
     Private Sub CheckPPTinhGiaNCANDopts()
+        If MeLoadOK = False Then Exit Sub
         Dim Changed As Boolean = DA.Changed
         Select Case MyGD.NC_CachTinhGiaNC
             Case CachTinhGiaNCEnum.NhapTay

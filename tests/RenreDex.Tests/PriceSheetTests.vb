@@ -845,4 +845,33 @@ Public Class PriceSheetTests
     End Using
   End Sub
 
+  ' The same project opened by File > Open in a program that has not shown the labour sheet yet: the sheet, once shown,
+  ' has the columns of "Tính trực tiếp" (Giá TB hidden, Giá HT 80), as a click on it gives.
+  <Fact>
+  Public Sub AProjectOpenedWithItsLabourWorkedOutDirectlyShowsThatMethodsColumns()
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "directcols_" & Now.Ticks & ".eta")
+    Try
+      Using t As New ToolBarBookTests
+        t.ChooseBook()
+        Dim ed As RenreDex.uHMEditor = t.Main.UMainContents1.UHMEditor1
+        Assert.Equal("", BoxesShownBy(Sub()
+                                        t.TypeWork(5, "AF.11111", "2")
+                                        ed.TabControl_Content.SelectedIndex = 2
+                                        ed.UNhanCong1.GridGiaNC1.opt_TrucTiep.PerformClick()
+                                      End Sub, True))
+        AppMain.DA.FullName = file
+        t.Main.mnu_Save.PerformClick()
+      End Using
+      Using t As New ToolBarBookTests
+        Dim ed As RenreDex.uHMEditor = t.Main.UMainContents1.UHMEditor1, g As RenreDex.GridGiaNCQT = ed.UNhanCong1.GridGiaNC1
+        Assert.Equal("", ExportBoxes(t.Main, file, t.Main.mnu_Open))
+        ed.TabControl_Content.SelectedIndex = 2
+        Assert.Equal({0, 80}, {g.ColWidths(g.ColIndex_GiaTB), g.ColWidths(g.ColIndex_GiaHT)})
+      End Using
+    Finally
+      AppMain.DA.CreateDefault() : AppMain.HMIndex = 0
+      IO.File.Delete(file)
+    End Try
+  End Sub
+
 End Class
