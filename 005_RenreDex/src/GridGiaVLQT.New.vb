@@ -211,7 +211,7 @@ Partial Public Class GridGiaVLQT
             Draw_TieuDeBang(gr, T)
             Draw_TieuDeCot(gr, T)
             Dim sf As New StringFormat With {.LineAlignment = StringAlignment.Center, .Trimming = StringTrimming.EllipsisCharacter}
-            Dim shown As Integer = 0
+            Dim shown As Integer = Math.Max(0, StartDataRow - StartRow)
             For Each DR As DataRow In _Data.Select("(RowIndex>=" & Math.Max(StartRow, StartDataRow) & ")", "RowIndex")
                 Dim h As Integer = BrameNix.Converts.ToInt(DR(ColIndex_Height), 0)
                 If h < 0 Then Continue For

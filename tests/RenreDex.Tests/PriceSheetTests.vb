@@ -579,21 +579,26 @@ Public Class PriceSheetTests
     End Try
   End Sub
 
+  ' A new project whose first item holds a work of Count materials, V0001 on.
+  Private Shared Sub NewProjectWithMaterials(ByVal Count As Integer)
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim hpcv As New cHPCV("") With {.VatLieuCs = Enumerable.Range(1, Count).Select(Function(i) New ElriNia.cHP("", "V" & i.ToString("0000"), "", "Vật liệu " & i, "kg", 1, 100, 100, 100, "VL", "", "", "")).ToArray()}
+    Dim r As DataRow = AppMain.CurentHM.TLData(5)
+    r("MSCV") = "AF.11111" : r("KL") = "10" : r("VTs") = hpcv.ToStrX
+    AppMain.CurentHM.CTVT = Nothing
+  End Sub
+
   ' The materials sheet on screen with 40 materials, more than it shows: Down from the last row drawn goes on down and
   ' the view scrolls with it, Up goes back up, and the row selected stays among the rows drawn, with no error box.
   <Fact>
   Public Sub UpAndDownOnTheMaterialsSheetScrollItSoTheSelectedRowStaysInView()
-    AppMain.DA = New cDuAn
-    AppMain.DA.CreateDefault()
-    AppMain.HMIndex = 0
-    Dim hpcv As New cHPCV("") With {.VatLieuCs = Enumerable.Range(1, 40).Select(Function(i) New ElriNia.cHP("", "V" & i.ToString("0000"), "", "Vật liệu " & i, "kg", 1, 100, 100, 100, "VL", "", "", "")).ToArray()}
-    Dim r As DataRow = AppMain.CurentHM.TLData(5)
-    r("MSCV") = "AF.11111" : r("KL") = "10" : r("VTs") = hpcv.ToStrX
-    AppMain.CurentHM.CTVT = Nothing
+    NewProjectWithMaterials(40)
     Dim Frm As New Windows.Forms.Form With {.Width = 1000, .Height = 700}
     Try
       Dim g As RenreDex.GridGiaVLQT = MaterialsOnScreen(Frm).GridGiaVL1
-      Dim LastDrawn = Function() Math.Max(g.StartRow, 4) + g.ViewDataRowCount - 1
+      Dim LastDrawn = Function() g.StartRow + g.ViewDataRowCount - 1
       Dim Press = Sub(k As Windows.Forms.Keys)
                     Assert.Equal("", BoxesShownBy(Sub() GetType(Windows.Forms.Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g.txt_Focus, {New Windows.Forms.KeyEventArgs(k)}), True))
                     Assert.InRange(g.RangeSelected.RowIndex, Math.Max(g.StartRow, 4), LastDrawn())
@@ -609,6 +614,24 @@ Public Class PriceSheetTests
         Press(Windows.Forms.Keys.Up)
       Next
       Assert.Equal(4, g.RangeSelected.RowIndex)
+    Finally
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+    End Try
+  End Sub
+
+  ' The materials sheet on screen with 6 materials, all drawn below the table's title rows: Down from V0002 selects V0003
+  ' and the title rows stay in view.
+  <Fact>
+  Public Sub DownOnAMaterialsSheetShowingEveryRowKeepsItsTitleRowsInView()
+    NewProjectWithMaterials(6)
+    Dim Frm As New Windows.Forms.Form With {.Width = 1000, .Height = 700}
+    Try
+      Dim g As RenreDex.GridGiaVLQT = MaterialsOnScreen(Frm).GridGiaVL1
+      g.GotoCell(CInt(g.Data.Select("MSVT='V0002'")(0)("RowIndex")), g.ColIndex_GiaTB)
+      Assert.Equal("", BoxesShownBy(Sub() GetType(Windows.Forms.Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g.txt_Focus, {New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.Down)}), True))
+      Assert.Equal("V0003", g.Data.Select("RowIndex=" & g.RangeSelected.RowIndex)(0)("MSVT"))
+      Assert.Equal(0, g.StartRow)
     Finally
       Frm.Dispose()
       AppMain.StartUpOK = False
