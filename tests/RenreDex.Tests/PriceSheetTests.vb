@@ -641,6 +641,28 @@ Public Class PriceSheetTests
     End Try
   End Sub
 
+  ' Project A0 (both items "Nhập tay", no widths kept) saved; item 2's materials on "Nhân hệ số" and its sheet shown;
+  ' File > Open of A0 and a look at item 2's materials sheet leave A0 unchanged (Open and Exit ask nothing).
+  <Fact>
+  Public Sub AProjectOpenedAfterAnothersMaterialsSheetWasShownStaysUnchangedWhenItsSheetIsShown()
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "vl" & Guid.NewGuid().ToString("N") & ".eta")
+    Dim Sand = {New ElriNia.cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "")}
+    Try
+      Assert.Equal("", CuocOtoSheetTests.OnMainWindow(
+        Sub(f)
+          AppMain.DA.SaveAs(file)
+          AppMain.DA.CongTrinh.HangMucs(1).VL_CachTinhGiaVL = BrameNix.mEnums.CachTinhGiaVLEnum.NhanHeSo
+          CuocOtoSheetTests.ShowTab(f, "n_hm1", "GiaVL")
+          AppMain.DA.Changed = False
+          Assert.Equal("", ExportBoxes(f, file, f.mnu_Open))
+          CuocOtoSheetTests.ShowTab(f, "n_hm1", "GiaVL")
+          Assert.False(AppMain.DA.Changed)
+        End Sub, Sand, Sand))
+    Finally
+      IO.File.Delete(file)
+    End Try
+  End Sub
+
   ' The machine price calculation sheet (direct method) of an item whose work needs the shipped book's mixer M1201,
   ' priced under QD11342015 by the shipped machine table (Data\QD1134.edb, put in the program's Data folder), the
   ' book a copy (the sheet saves the books). Act runs with it on screen; the files go after.

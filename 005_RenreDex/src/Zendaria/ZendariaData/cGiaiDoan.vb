@@ -583,7 +583,11 @@ Namespace Zendaria.ZendariaData
                 If ReGetFromGrid = True AndAlso Editor IsNot Nothing Then
                     _GridData_GiaVL = New StringHash("")
                     Dim g As GridGiaVLQT = Editor.UVatLieu1.GridGiaVL1
+                    ' A fill that lays the columns out for the item's method keeps their widths with the item, which a
+                    ' snapshot does not: the item keeps the widths it had, or none.
+                    Dim Widths As String = _Properties.Item("GridGiaVL.ColWidths", Nothing)
                     Editor.UVatLieu1.NhanCuocVC() : g.FillData()
+                    If Widths Is Nothing Then _Properties.Remove("GridGiaVL.ColWidths") Else _Properties.Item("GridGiaVL.ColWidths") = Widths
                     _GridData_GiaVL.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_GiaVL.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
                     ' The material price method is saved with the grid as the enum member name.
