@@ -257,6 +257,8 @@ Partial Public Class GridTLQT
             RangeSelected.RowCount = 1
 
             TLData.ResetGroupsLastRow()
+            TLData.updateColKLuong()
+            TLData.AutoSTT(AppMain.MyGD, False)
             TLData.CalcSheet(-1)
             InitScrollBar(-1)
 

@@ -169,6 +169,48 @@ Public Class ToolBarBookTests
     Assert.Equal(1093296.0, AppMain.MyGD.TLData.Data.Compute("Sum(GTNC)", ""))
   End Sub
 
+  ' Edit > Xóa dòng with the column titles selected (rows 3 and 4, before the table's first row) deletes nothing.
+  <Fact>
+  Public Sub DeletingWithTheColumnTitlesSelectedLeavesTheWorks()
+    TypeTwoDescribedWorks()
+    Main.UMainContents1.UHMEditor1.UTienLuong1.GridTL1.RangeSelected = New MiraLio.WelroVan.Range(3, 2, 2, 1)
+    Assert.Equal("", BoxesShownBy(Sub() Main.mnu_XoaDong.PerformClick(), True))
+    Assert.Equal(16.0, MiraLio.GetCellDouble(CStr(AppMain.MyGD.TLData(5)("KL")), 0))
+    Assert.Equal("AF.11111", CStr(AppMain.MyGD.TLData(8)("MSCV")))
+  End Sub
+
+  ' A deleted work's description row left under the work above counts in its quantity (7 + 6), as the full
+  ' recalculation gives it; Edit > Undo brings the old quantity back.
+  <Fact>
+  Public Sub DeletingAWorkLeavesItsDescriptionRowInTheQuantityAbove()
+    TypeTwoDescribedWorks()
+    Main.UMainContents1.UHMEditor1.UTienLuong1.GridTL1.RangeSelected = New MiraLio.WelroVan.Range(7, 0, 2, 37)
+    Assert.Equal("", BoxesShownBy(Sub() Main.mnu_XoaDong.PerformClick(), True))
+    Assert.Equal(13.0, MiraLio.GetCellDouble(CStr(AppMain.MyGD.TLData(5)("KL")), 0))
+    Assert.Equal(888303.0, AppMain.MyGD.TLData.Data.Compute("Sum(GTNC)", ""))
+    Main.mnu_Undo.PerformClick()
+    Assert.Equal(16.0, MiraLio.GetCellDouble(CStr(AppMain.MyGD.TLData(5)("KL")), 0))
+  End Sub
+
+  ' The work moved up to the first row by deleting the one above is numbered 1.
+  <Fact>
+  Public Sub AWorkMovedUpByADeleteIsNumberedAgain()
+    TypeTwoDescribedWorks()
+    Main.UMainContents1.UHMEditor1.UTienLuong1.GridTL1.RangeSelected = New MiraLio.WelroVan.Range(5, 0, 3, 37)
+    Assert.Equal("", BoxesShownBy(Sub() Main.mnu_XoaDong.PerformClick(), True))
+    Assert.Equal("AF.11111", CStr(AppMain.MyGD.TLData(5)("MSCV")))
+    Assert.Equal("1", CStr(AppMain.MyGD.TLData(5)("STT")))
+  End Sub
+
+  ''' <summary>AB.11312 on row 5 with two description rows (16), AF.11111 on row 8 with one (6).</summary>
+  Private Sub TypeTwoDescribedWorks()
+    ChooseBook()
+    Dim i As Integer = 5
+    For Each t As String In {"AB.11312", "2*3+1", "4.5*2", "AF.11111", "(1.2+0.8)*3"}
+      Type(i, If(t.StartsWith("A"), 2, 3), t) : i += 1
+    Next
+  End Sub
+
   ''' <summary>Types Text into a cell of the item on screen's quantities (a key starts the edit), then Enter.</summary>
   Private Sub Type(ByVal Row As Integer, ByVal Col As Integer, ByVal Text As String)
     Dim tl = Main.UMainContents1.UHMEditor1.UTienLuong1.GridTL1

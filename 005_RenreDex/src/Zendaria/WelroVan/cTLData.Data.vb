@@ -245,9 +245,10 @@ Namespace Zendaria.WelroVan
     ''' Removes rCount rows from RowIndex on; the rows after them move up (the reverse of RowAdd) and the formulas
     ''' follow the rows they name (by RowID: each row's RowIndex, a removed row's that of the row above, so that a
     ''' range ending on it ends there). The group rows' last rows are set again by ResetGroupsLastRow, as after RowAdd.
+    ''' Nothing is removed when the table holds no row at RowIndex (the sheet's title rows come before its first row).
     ''' </summary>
     Friend Sub RowRemove(ByVal RowIndex As Integer, Optional ByVal rCount As Integer = 1)
-        If _Data Is Nothing OrElse RowIndex < 0 OrElse rCount < 1 Then Exit Sub
+        If _Data Is Nothing OrElse DataRow(RowIndex) Is Nothing OrElse rCount < 1 Then Exit Sub
         For Each r As DataRow In _Data.Rows
             r("RowID") = If(CInt(r("RowIndex")) >= RowIndex AndAlso CInt(r("RowIndex")) < RowIndex + rCount, RowIndex - 1, CInt(r("RowIndex")))
         Next
