@@ -21,7 +21,7 @@ Partial Public Class GridGiaNCQT
         ColIndex_GiaGoc = 5 : ColIndex_GiaTB = 6 : ColIndex_HSGiaTB = 7 : ColIndex_GiaTBxHS = 8 : ColIndex_GiaHT = 9
         ColIndex_Nhom = 10 : ColIndex_RowIndex = 11 : ColIndex_Height = 12 : ColIndex_LastTime = 13
         ColIndex_MoreInfo = 14 : ColIndex_TLRowIndexes = 15
-        ColWidths = New Integer() {0, 35, 70, 280, 50, 90, 90, 0, 0, 90, 0, 0, 0, 0, 0, 0}
+        ColWidths = New Integer() {0, 35, 70, 280, 50, 90, 80, 0, 0, 0, 0, 0, 0, 0, 0, 0}
         RowHeights = New Integer() {26, 20, 20, 24}
         StartDataRow = 4
         StartRow = StartDataRow

@@ -33,7 +33,7 @@ Partial Public Class GridGiaVLQT
         ColIndex_CuocKhac = 19 : ColIndex_TongCuocVC = 20 : ColIndex_GiaHT = 21 : ColIndex_LoaiHP = 22 : ColIndex_LVL = 23
         ColIndex_Nhom = 24 : ColIndex_RowIndex = 25 : ColIndex_Height = 26 : ColIndex_LastTime = 27 : ColIndex_MoreInfo = 28
         ColIndex_TLRowIndexes = 29
-        ColWidths = New Integer() {0, 35, 70, 0, 260, 50, 90, 0, 0, 90, 0, 0, 80, 0, 0, 0, 0, 0, 0, 0, 90, 90, 0, 0, 0, 0, 0, 0, 0, 0}
+        ColWidths = New Integer() {0, 35, 70, 0, 260, 50, 90, 0, 0, 90, 0, 0, 70, 0, 0, 67, 0, 0, 0, 0, 80, 80, 0, 0, 0, 0, 0, 0, 0, 0}
         RowHeights = New Integer() {26, 20, 20, 24}
         StartRow = 0
         RowHeaderWidth = 27
@@ -240,7 +240,7 @@ Partial Public Class GridGiaVLQT
                     If x < PicSize.Width Then LastViewColumn = c
                 Next
                 T += h
-                shown += 1
+                If T <= PicSize.Height Then shown += 1
                 If T >= PicSize.Height Then Exit For
             Next
             ViewDataRowCount = shown

@@ -638,6 +638,28 @@ Public Class PriceSheetTests
     End Try
   End Sub
 
+  ' The materials sheet in a window so low that V0004's row is drawn only in part at its bottom: Down from V0003
+  ' selects V0004 and scrolls the sheet so that the row is drawn whole.
+  <Fact>
+  Public Sub DownOntoARowTheWindowCutsScrollsItIntoViewWhole()
+    NewProjectWithMaterials(6)
+    Dim Frm As New Windows.Forms.Form With {.Width = 1000, .Height = 700}
+    Try
+      Dim g As RenreDex.GridGiaVLQT = MaterialsOnScreen(Frm).GridGiaVL1
+      Dim V4 As Integer = CInt(g.Data.Select("MSVT='V0004'")(0)("RowIndex"))
+      g.GotoCell(V4, g.ColIndex_GiaTB)
+      Frm.Height -= g.Pic_Main.Height - (g.RangeSelected.Bottom - 10)
+      g.GotoCell(V4 - 1, g.ColIndex_GiaTB)
+      Assert.Equal("", BoxesShownBy(Sub() GetType(Windows.Forms.Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g.txt_Focus, {New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.Down)}), True))
+      Assert.Equal(V4, g.RangeSelected.RowIndex)
+      Assert.True(g.StartRow > 0)
+      Assert.InRange(g.RangeSelected.Bottom, 0, g.Pic_Main.Height)
+    Finally
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+    End Try
+  End Sub
+
   ' A project saved and opened again on the main window is unchanged after its item's materials sheet is shown (Open
   ' and Exit ask nothing), and changed once a price is typed there.
   <Fact>
@@ -917,6 +939,32 @@ Public Class PriceSheetTests
       AppMain.DA.CreateDefault() : AppMain.HMIndex = 0
       IO.File.Delete(file)
     End Try
+  End Sub
+
+  ' A new project from the start, its item on "Nhập tay": its labour and materials sheets, once shown, have the columns
+  ' that a click on another method and back on "Nhập tay" gives them, and showing leaves the project unchanged.
+  <Fact>
+  Public Sub ANewProjectsSheetsShowTheColumnsOfTheirManualEntryMethod()
+    Using t As New ToolBarBookTests
+      t.ChooseBook()
+      Dim ed As RenreDex.uHMEditor = t.Main.UMainContents1.UHMEditor1
+      Dim nc As RenreDex.GridGiaNCQT = ed.UNhanCong1.GridGiaNC1, vl As RenreDex.GridGiaVLQT = ed.UVatLieu1.GridGiaVL1
+      Dim Shown() As Integer = Nothing
+      Assert.Equal("", BoxesShownBy(Sub()
+                                      t.TypeWork(5, "AF.11111", "2")
+                                      AppMain.DA.Changed = False
+                                      ed.TabControl_Content.SelectedIndex = 2
+                                      ed.TabControl_Content.SelectedIndex = 1
+                                      ed.UVatLieu1.SelectedTabChanged("GiaVL")
+                                      Assert.False(AppMain.DA.Changed)
+                                      Shown = nc.ColWidths.Concat(vl.ColWidths).ToArray()
+                                      ed.TabControl_Content.SelectedIndex = 2
+                                      nc.opt_TrucTiep.PerformClick() : nc.opt_NhapTay.PerformClick()
+                                      ed.TabControl_Content.SelectedIndex = 1
+                                      vl.opt_NhanHeSo.PerformClick() : vl.opt_NhapTay.PerformClick()
+                                    End Sub, True))
+      Assert.Equal(nc.ColWidths.Concat(vl.ColWidths).ToArray(), Shown)
+    End Using
   End Sub
 
 End Class

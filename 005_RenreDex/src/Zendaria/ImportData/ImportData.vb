@@ -55,7 +55,7 @@ Namespace Zendaria.ImportData
                 If AppMain.DA.Changed Then
                     Select Case MsgBox("Dữ liệu công trình đã có sự thay đổi. Bạn có muốn lưu lại hay không?", MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question, AppMain.AppName)
                         Case MsgBoxResult.Cancel : Return False
-                        Case MsgBoxResult.Yes : If AppMain.DA.Save() <> DialogResult.OK Then Return False
+                        Case MsgBoxResult.Yes : If Not Zendaria.IO.mIO.SaveDA(False) Then Return False
                     End Select
                 End If
 
