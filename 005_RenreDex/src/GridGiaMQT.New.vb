@@ -24,7 +24,6 @@ Partial Public Class GridGiaMQT
         TaoMangTieuDeCot()
         ColWidths = New Integer() {0, 35, 70, 0, 280, 50, 90, 90, 0, 0, 0, 0, 0, 0, 90, 0, 0, 0, 0, 0, 0, 0, 0}
         RowHeights = New Integer() {26, 20, 20, 24}
-        StartDataRow = 4
         StartRow = StartDataRow
         RowHeaderWidth = 27
         ColumnHeaderHeight = 20
@@ -37,9 +36,9 @@ Partial Public Class GridGiaMQT
         GridPen = New Pen(Color.Silver)
         EnableCellBrush = New SolidBrush(Color.White)
         ErrorCellBrush = New SolidBrush(Color.FromArgb(255, 200, 200))
-        GiaGoc_Brush = New SolidBrush(Color.FromArgb(240, 240, 240))
-        GiaTB_Brush = New SolidBrush(Color.FromArgb(255, 255, 230))
-        GiaHT_Brush = New SolidBrush(Color.FromArgb(230, 255, 230))
+        GiaGoc_Brush = CType(Brushes.Black, SolidBrush)
+        GiaTB_Brush = CType(Brushes.Blue, SolidBrush)
+        GiaHT_Brush = CType(Brushes.Green, SolidBrush)
         txt_TieuDeBang = "BẢNG GIÁ CA MÁY VÀ THIẾT BỊ THI CÔNG"
         txt_DVTinhTien = "Đơn vị tính: đồng"
         RangeSelected = New Range(StartDataRow, ColIndex_STT, 1, 1)

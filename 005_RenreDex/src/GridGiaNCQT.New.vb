@@ -35,9 +35,9 @@ Partial Public Class GridGiaNCQT
         GridPen = New Pen(Color.Silver)
         EnableCellBrush = New SolidBrush(Color.White)
         ErrorCellBrush = New SolidBrush(Color.FromArgb(255, 200, 200))
-        GiaGoc_Brush = New SolidBrush(Color.FromArgb(240, 240, 240))
-        GiaTB_Brush = New SolidBrush(Color.FromArgb(255, 255, 230))
-        GiaHT_Brush = New SolidBrush(Color.FromArgb(230, 255, 230))
+        GiaGoc_Brush = CType(Brushes.Black, SolidBrush)
+        GiaTB_Brush = CType(Brushes.Blue, SolidBrush)
+        GiaHT_Brush = CType(Brushes.Green, SolidBrush)
         txt_TieuDeBang = "BẢNG GIÁ NHÂN CÔNG"
         txt_DVTinhTien = "Đơn vị tính: đồng"
         ReDim txt_ColHeaders(ColIndex_MoreInfo)

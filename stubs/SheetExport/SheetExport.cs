@@ -4,9 +4,10 @@
 // sheet's table as mDataTable.WriteTempForSave writes it, compressed by CompressFuns.CompressByte with Form1's key), the
 // sheet's column widths joined by commas, and the sheet's info (a StringHash.ToStrX compressed by CompressString): the
 // project and item names and the price methods. It writes the project and item names, then the table's column names and
-// cells (a packed cell's value) of the sheet's columns (the table's first ones, one a width), into one worksheet named
-// after the class, with the sheet's widths, as .xls or .xlsx by the output's extension; for .pdf the same on landscape A4
-// pages through PDFsharp, the columns the sheet shows (width above 0) as wide as there, scaled to the page.
+// cells (a packed cell's value), by RowIndex where the table has one, of the sheet's columns (the table's first ones,
+// one a width), into one worksheet named after the class, with the sheet's widths, as .xls or .xlsx by the output's
+// extension; for .pdf the same on landscape A4 pages through PDFsharp, the columns the sheet shows (width above 0) as
+// wide as there, scaled to the page.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -45,6 +46,15 @@ static class SheetExport
         ws.Cells[0, 0].Value = hash["TenCongTrinh", "", false];
         ws.Cells[1, 0].Value = hash["TenHangMuc", "", false];
         string[] rows = text == "" ? new string[0] : text.Split(new[] { ConstDefinition.sp_oDataRow }, StringSplitOptions.None);
+        // The table stores rows in the order they were added; a table with a RowIndex column is put in the sheet's
+        // order by it, as the program's own exporters take a sheet (Select("", "RowIndex")).
+        int ri = rows.Length < 2 ? -1 : Array.FindIndex(rows[0].Split(new[] { ConstDefinition.sp_iDataRow }, StringSplitOptions.None), h => h.Split(';')[0] == "RowIndex");
+        if (ri >= 0) rows = rows.Take(1).Concat(rows.Skip(1).OrderBy(x =>
+        {
+            string[] cells = x.Split(new[] { ConstDefinition.sp_iDataRow }, StringSplitOptions.None);
+            double d;
+            return cells.Length > ri && double.TryParse(cells[ri], NumberStyles.Any, CultureInfo.InvariantCulture, out d) ? d : double.MaxValue;
+        })).ToArray();
         Type[] types = new Type[0];
         for (int r = 0; r < rows.Length; r++)
         {

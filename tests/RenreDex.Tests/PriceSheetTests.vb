@@ -293,6 +293,9 @@ Public Class PriceSheetTests
   ' An item's materials tab on screen (the item editor shown, as the main window hosts it), for item HMIndex.
   Private Shared Function MaterialsOnScreen(ByVal Frm As Windows.Forms.Form) As RenreDex.uVatLieuQT
     Dim ed As New RenreDex.uHMEditor With {.Dock = Windows.Forms.DockStyle.Fill}
+    ' The quantities sheet draws through the main window, made before the start is over as in the program (a test on
+    ' the main window may have closed it).
+    RenreDex.My.MyProject.Forms.Form1.Hide()
     AppMain.StartUpOK = True
     Frm.Controls.Add(ed)
     Frm.Show()
@@ -964,6 +967,30 @@ Public Class PriceSheetTests
                                       vl.opt_NhanHeSo.PerformClick() : vl.opt_NhapTay.PerformClick()
                                     End Sub, True))
       Assert.Equal(nc.ColWidths.Concat(vl.ColWidths).ToArray(), Shown)
+    End Using
+  End Sub
+
+  ' The machine price sheet as the item's screen fills it (book HaNoi_2024, AF.11111 typed): Delete on the first
+  ' machine's average price clears that price, and no other row of the sheet changes.
+  <Fact>
+  Public Sub DeleteOnAMachinesAveragePriceClearsThatPriceAndNoOtherRow()
+    Using t As New ToolBarBookTests
+      t.ChooseBook()
+      Dim ed As RenreDex.uHMEditor = t.Main.UMainContents1.UHMEditor1
+      Dim g As RenreDex.GridGiaMQT = ed.UMay1.GridGiaM1
+      Dim Prices = Function() g.Data.Select("", "RowIndex").Select(Function(r) r(g.ColIndex_GiaTB)).ToArray()
+      Dim Before() As Object = Nothing, Machine As DataRow = Nothing
+      Assert.Equal("", BoxesShownBy(Sub()
+                                      t.TypeWork(5, "AF.11111", "3.5")
+                                      ed.TabControl_Content.SelectedIndex = 3
+                                      Machine = g.Data.Select("Nhom='VT'", "RowIndex")(0)
+                                      Before = Prices()
+                                      g.GotoCell(CInt(Machine("RowIndex")), g.ColIndex_GiaTB)
+                                      GetType(Windows.Forms.Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g.txt_Focus, {New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.Delete)})
+                                    End Sub, True))
+      Assert.NotEqual(0.0, CDbl(Before(CInt(Machine("RowIndex")))))
+      Before(CInt(Machine("RowIndex"))) = 0.0
+      Assert.Equal(Before.Select(Function(v) CStr(v)), Prices().Select(Function(v) CStr(v)))
     End Using
   End Sub
 
