@@ -124,6 +124,7 @@ Partial Public Class GridGiaNCQT
                 ' Reached only when an edit was active and nothing threw, so ending a non-edit
                 ' adds no undo step.
                 _UnRedo.Store(UnReDoItem, EtaDataTable.mDataTable.Clone(_Data, ""))
+                AppMain.DA.Changed = True
                 Return True
             End If
         Catch ex As Exception

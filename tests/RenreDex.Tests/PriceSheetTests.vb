@@ -733,6 +733,8 @@ Public Class PriceSheetTests
       r("VTs") = "§¿§¿§¿" & New ElriNia.cHP("", "M1201", "", "Máy trộn bê tông - dung tích 250 lít", "ca", 0.095, 305000, 305000, 305000, "M", "", "", "").ToStrX
       AppMain.CurentHM.CTVT = Nothing
       Dim g As New RenreDex.GridTinhGiaMQT With {.Dock = Windows.Forms.DockStyle.Fill}
+      ' An edit ends through the main window's Save (made before the start is over, as MaterialsOnScreen's).
+      RenreDex.My.MyProject.Forms.Form1.Hide()
       AppMain.StartUpOK = True
       Frm.Controls.Add(g)
       Frm.Show()
@@ -991,6 +993,28 @@ Public Class PriceSheetTests
       Assert.NotEqual(0.0, CDbl(Before(CInt(Machine("RowIndex")))))
       Before(CInt(Machine("RowIndex"))) = 0.0
       Assert.Equal(Before.Select(Function(v) CStr(v)), Prices().Select(Function(v) CStr(v)))
+    End Using
+  End Sub
+
+  ' The labour price sheet as the item's screen fills it (book HaNoi_2024, AF.11111 typed): a price typed into a worker's
+  ' average price, ended by Return, prices the work and marks the project changed (File > Exit asks to save).
+  <Fact>
+  Public Sub ALabourPriceTypedPricesTheWorkAndChangesTheProject()
+    Using t As New ToolBarBookTests
+      t.ChooseBook()
+      Dim ed As RenreDex.uHMEditor = t.Main.UMainContents1.UHMEditor1, g As RenreDex.GridGiaNCQT = ed.UNhanCong1.GridGiaNC1
+      Dim Key = Sub(k As Windows.Forms.Keys) GetType(Windows.Forms.Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g.txt_Focus, {New Windows.Forms.KeyEventArgs(k)})
+      Assert.Equal("", BoxesShownBy(Sub()
+                                      t.TypeWork(5, "AF.11111", "2")
+                                      ed.TabControl_Content.SelectedIndex = 2
+                                      AppMain.DA.Changed = False
+                                      g.GotoCell(CInt(g.Data.Select("MSVT='N1307'")(0)("RowIndex")), g.ColIndex_GiaTB)
+                                      Key(Windows.Forms.Keys.D2)
+                                      g.txt_Focus.Text = "215000"
+                                      Key(Windows.Forms.Keys.Enter)
+                                    End Sub, True))
+      Assert.Equal(215000.0, New cHPCV(CStr(AppMain.CurentHM.TLData(5)("VTs"))).NhanCongs.First(Function(h) h.MSVT = "N1307").GiaTB)
+      Assert.True(AppMain.DA.Changed)
     End Using
   End Sub
 
