@@ -67,9 +67,8 @@ namespace ZenriRen
                 toWS.WindowInfo.ScrollRow = fromWS.WindowInfo.ScrollRow;
                 toWS.WindowInfo.Zoom = fromWS.WindowInfo.Zoom;
 
-                // UsedRange lands at A1, so a source whose used area starts below or to the right
-                // of A1 is shifted up and left on the target.
-                fromWS.UsedRange.Copy(toWS.Range["A1"]);
+                // UsedRange lands at its own address, so the target keeps the source's positions.
+                fromWS.UsedRange.Copy(toWS.Range[fromWS.UsedRange.Address]);
                 // Last used column and row as 0-based indexes. For example, UsedRange C5 with 4
                 // columns and 10 rows gives maxCol 5 and maxRow 13.
                 int maxCol = fromWS.UsedRange.Column + fromWS.UsedRange.ColumnCount - 1; //from
@@ -183,6 +182,7 @@ namespace ZenriRen
             maxRow = fromWS.UsedRange.Row + fromWS.UsedRange.RowCount - 1;  //from
             // For example, rowIndex 1 with a source used through 0-based row 29 gives 30 for the
             // next append.
+            int rowOffset = rowIndex - 1 - fromWS.UsedRange.Row;
             rowIndex = rowIndex + maxRow;
 
             #region ColWidth and RowHeight
@@ -193,25 +193,24 @@ namespace ZenriRen
                 col.ColumnWidth = fromWS.Range[col.Address].EntireColumn.ColumnWidth;
             }
 
-            // Row heights are copied to target rows 0..maxRow, not to the rows offset by rowIndex
-            // where the content was pasted.
-            for (int i = 0; i <= maxRow; i++)//tu 0 la do cod gan usedrange
+            // Row heights are copied to the rows offset by rowIndex where the content was pasted.
+            for (int i = fromWS.UsedRange.Row; i <= maxRow; i++)//tu dong dau usedrange
             {
-                IRange row = toWS.Cells[i, 0].EntireRow;
-                row.Hidden = fromWS.Range[row.Address].EntireRow.Hidden;
-                row.RowHeight = fromWS.Range[row.Address].EntireRow.RowHeight;
+                IRange row = toWS.Cells[i + rowOffset, 0].EntireRow;
+                row.Hidden = fromWS.Cells[i, 0].EntireRow.Hidden;
+                row.RowHeight = fromWS.Cells[i, 0].EntireRow.RowHeight;
             }
             #endregion
             #region AddFormullarRange
             try
             {
                 ToWB.WorkbookSet.GetLock();
-                // Formulas go to their source addresses, not offset by rowIndex.
+                // Formulas go to the pasted rows, offset by rowIndex.
                 foreach (string addr in CuocOto_VTMap.Keys)
                 {
                     try
                     {
-                        toWS.Cells[addr].Formula = CuocOto_VTMap[addr]?.ToString() ?? "";
+                        toWS.Cells[addr].Offset(rowOffset, 0).Formula = CuocOto_VTMap[addr]?.ToString() ?? "";
                     }
                     catch (Exception e)
                     {
@@ -365,6 +364,8 @@ namespace ZenriRen
                 }
             }
 
+            int firstRow = fromWS.UsedRange.Row + rowFromNhanCong - 1;
+            int rowOffset = rowIndex - 1 - firstRow;
             rowIndex = rowIndex + maxRow;
             #endregion
             #region ColWidth and RowHeight
@@ -375,11 +376,11 @@ namespace ZenriRen
                 col.ColumnWidth = fromWS.Range[col.Address].EntireColumn.ColumnWidth;
             }
 
-            for (int i = 0; i <= maxRow; i++)//tu 0 la do cod gan usedrange
+            for (int i = firstRow; i <= maxRow; i++)//tu dong dau usedrange
             {
-                IRange row = toWS.Cells[i, 0].EntireRow;
-                row.Hidden = fromWS.Range[row.Address].EntireRow.Hidden;
-                row.RowHeight = fromWS.Range[row.Address].EntireRow.RowHeight;
+                IRange row = toWS.Cells[i + rowOffset, 0].EntireRow;
+                row.Hidden = fromWS.Cells[i, 0].EntireRow.Hidden;
+                row.RowHeight = fromWS.Cells[i, 0].EntireRow.RowHeight;
             }
             #endregion
             #region AddFormullarRange
@@ -388,9 +389,11 @@ namespace ZenriRen
                 ToWB.WorkbookSet.GetLock();
                 foreach (string addr in CuocOto_VTMap.Keys)
                 {
+                    if (toWS.Cells[addr].Row < firstRow)
+                        continue;
                     try
                     {
-                        toWS.Cells[addr].Formula = CuocOto_VTMap[addr]?.ToString() ?? "";
+                        toWS.Cells[addr].Offset(rowOffset, 0).Formula = CuocOto_VTMap[addr]?.ToString() ?? "";
                     }
                     catch (Exception e)
                     {
@@ -525,6 +528,8 @@ namespace ZenriRen
                 }
             }
 
+            int firstRow = fromWS.UsedRange.Row + rowFromNhanCong - 1;
+            int rowOffset = rowIndex - 1 - firstRow;
             rowIndex = rowIndex + maxRow;
             #endregion
             #region ColWidth and RowHeight
@@ -535,11 +540,11 @@ namespace ZenriRen
                 col.ColumnWidth = fromWS.Range[col.Address].EntireColumn.ColumnWidth;
             }
 
-            for (int i = 0; i <= maxRow; i++)//tu 0 la do cod gan usedrange
+            for (int i = firstRow; i <= maxRow; i++)//tu dong dau usedrange
             {
-                IRange row = toWS.Cells[i, 0].EntireRow;
-                row.Hidden = fromWS.Range[row.Address].EntireRow.Hidden;
-                row.RowHeight = fromWS.Range[row.Address].EntireRow.RowHeight;
+                IRange row = toWS.Cells[i + rowOffset, 0].EntireRow;
+                row.Hidden = fromWS.Cells[i, 0].EntireRow.Hidden;
+                row.RowHeight = fromWS.Cells[i, 0].EntireRow.RowHeight;
             }
             #endregion
             #region AddFormullarRange
@@ -548,9 +553,11 @@ namespace ZenriRen
                 ToWB.WorkbookSet.GetLock();
                 foreach (string addr in Cuoc_addrFormulaMap.Keys)
                 {
+                    if (toWS.Cells[addr].Row < firstRow)
+                        continue;
                     try
                     {
-                        toWS.Cells[addr].Formula = Cuoc_addrFormulaMap[addr]?.ToString() ?? "";
+                        toWS.Cells[addr].Offset(rowOffset, 0).Formula = Cuoc_addrFormulaMap[addr]?.ToString() ?? "";
                     }
                     catch (Exception e)
                     {

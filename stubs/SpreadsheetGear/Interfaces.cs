@@ -95,6 +95,7 @@ namespace SpreadsheetGear
         IRange EntireColumn { get; }
         IRange MergeArea { get; }
         IRange EndUp { get; }
+        IRange Offset(int rowOffset, int columnOffset);
         IWorksheet Worksheet { get; }
         int Row { get; }
         int Column { get; }

@@ -127,6 +127,7 @@ namespace SpreadsheetGear
             return new Rng(WS, r, c, r, c);
         }
         public IRange EndUp => End(-1, 0);
+        public IRange Offset(int rowOffset, int columnOffset) => new Rng(WS, R1 + rowOffset, C1 + columnOffset, R2 + rowOffset, C2 + columnOffset);
         public IWorksheet Worksheet => WS;
         public int Row => R1;
         public int Column => C1;

@@ -40,6 +40,27 @@ Public Class SGFuncsTests
     End Sub
 
     <Fact>
+    Public Sub AppendSheet2WB_ALaterBlockGetsItsCrossSheetFormulasAndRowHeightsOnItsOwnRows()
+        Dim src = Factory.GetWorkbook()
+        Dim ws = src.Worksheets(0)
+        ws.Name = "Tổng hợp VT"
+        src.Worksheets.Add().Name = "TH"
+        ws.Cells("A1").Value = "Vật liệu"
+        ws.Cells("B2").Formula = "=TH!A1*2"
+        ws.Cells("A2").RowHeight = 30
+        ws.Cells("A3").Value = "Cộng"
+        Dim dst As IWorkbook = Factory.GetWorkbook()
+        dst.Worksheets(0).Name = "TH"
+        dst.Worksheets("TH").Cells("A1").Value = 100
+        Dim rowIndex = 1
+        Assert.True(ZenriRen.SGFuncs.AppendSheet2WB(0, ws, "Tổng hợp VT", dst, rowIndex))
+        Assert.True(ZenriRen.SGFuncs.AppendSheet2WB(1, ws, "Tổng hợp VT", dst, rowIndex))
+        Dim t = dst.Worksheets("Tổng hợp VT")
+        Assert.Equal("=TH!A1*2", t.Cells("B4").Formula)
+        Assert.Equal(30.0, t.Cells("A4").RowHeight)
+    End Sub
+
+    <Fact>
     Public Sub CopySheet_FileToFileReplacesOrSuffixesAndSaves()
         Dim d = NewDir()
         Dim srcFile = IO.Path.Combine(d, "src.xlsx"), dstFile = IO.Path.Combine(d, "dst.xlsx")
