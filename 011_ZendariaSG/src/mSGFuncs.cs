@@ -221,10 +221,10 @@ namespace Zendaria.SG
                 toWS.WindowInfo.ScrollColumn = fromWS.WindowInfo.ScrollColumn;
                 toWS.WindowInfo.ScrollRow = fromWS.WindowInfo.ScrollRow;
                 toWS.WindowInfo.Zoom = fromWS.WindowInfo.Zoom;
-                // Pastes the used range at A1, not at its original position. A used range starting
-                // at C5 therefore lands at A1 in the target, while the width and height loops
-                // below work on the original column and row numbers.
-                fromWS.UsedRange.Copy(toWS.Range["A1"]);
+                // Pastes the used range at its original position. A used range starting at C5
+                // therefore lands at C5 in the target, matching the width and height loops
+                // below, which work on the original column and row numbers.
+                fromWS.UsedRange.Copy(toWS.Cells[fromWS.UsedRange.Row, fromWS.UsedRange.Column]);
 
                 // set columns and rows propreties
 
@@ -306,7 +306,7 @@ namespace Zendaria.SG
                 toWS.WindowInfo.ScrollColumn = fromWS.WindowInfo.ScrollColumn;
                 toWS.WindowInfo.ScrollRow = fromWS.WindowInfo.ScrollRow;
                 toWS.WindowInfo.Zoom = fromWS.WindowInfo.Zoom;
-                fromWS.UsedRange.Copy(toWS.Range["A1"]);
+                fromWS.UsedRange.Copy(toWS.Cells[fromWS.UsedRange.Row, fromWS.UsedRange.Column]);
 
                 // set columns and rows propreties
 
