@@ -79,7 +79,16 @@ namespace FenveVia.Compression
 						int num = BitConverter.ToInt32(array2, 0);
 						memoryStream.Position = 0L;
 						array = new byte[num - 1 + 1];
-						gzipStream.Read(array, 0, num);
+						int num2 = 0;
+						while (num2 < num)
+						{
+							int num3 = gzipStream.Read(array, num2, num - num2);
+							if (num3 == 0)
+							{
+								break;
+							}
+							num2 += num3;
+						}
 						gzipStream.Dispose();
 						memoryStream.Dispose();
 						result = array;
