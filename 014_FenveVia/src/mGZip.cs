@@ -75,7 +75,12 @@ namespace FenveVia
                         {
                             memoryStream.Position = 0L;
                             var array2 = new byte[num - 1 + 1];
-                            gzipStream.Read(array2, 0, num);
+                            var offset = 0;
+                            int read;
+                            while (offset < num && (read = gzipStream.Read(array2, offset, num - offset)) > 0)
+                            {
+                                offset += read;
+                            }
                             gzipStream.Dispose();
                             memoryStream.Dispose();
                             memoryStream = null;
