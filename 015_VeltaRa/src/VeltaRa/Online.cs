@@ -1,6 +1,7 @@
 using System;
 using System.Collections;
 using System.Data;
+using System.Globalization;
 using System.Runtime.CompilerServices;
 using Microsoft.VisualBasic.CompilerServices;
 using mshtml;
@@ -142,9 +143,9 @@ namespace VeltaRa
 					{
 						// Converts a quantity such as "1.234,5" to 1234.5 by dropping dot
 						// separators and turning the decimal comma into a dot. The result is
-						// parsed with the current culture, which is assumed to use a dot as the
-						// decimal point.
-						double value = double.Parse(Conversions.ToString(NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {3}, null, null, null), null, "outerText", new object[0], null, null, null)).Replace(".", "").Replace(",", "."));
+						// parsed with the invariant culture, which uses a dot as the decimal
+						// point.
+						double value = double.Parse(Conversions.ToString(NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {3}, null, null, null), null, "outerText", new object[0], null, null, null)).Replace(".", "").Replace(",", "."), CultureInfo.InvariantCulture);
 						DataRowCollection rows2 = dt.Rows;
 						object[] values2 = new object[]
 						{
@@ -303,12 +304,12 @@ namespace VeltaRa
                     object row = RuntimeHelpers.GetObjectValue(e.Current);
                     if (Operators.ConditionalCompareObjectEqual(NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "ParentElement", new object[0], null, null, null),
                         null, "ClassName", new object[0], null, null, null), "table-th-center", false) ||
-                        NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] { 0 }, null, null, null), null, "outerText", new object[0], null, null, null).ToString().Contains("Tổng hợp giá dự thầu "))
+                        (NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] { 0 }, null, null, null), null, "outerText", new object[0], null, null, null) != null && NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] { 0 }, null, null, null), null, "outerText", new object[0], null, null, null).ToString().Contains("Tổng hợp giá dự thầu ")))
                     { continue; }
 
                     if (NewLateBinding.LateGet(row, null, "Cells", new object[] { 4 }, null, null, null) != null)
                     {
-                        amount = double.Parse(Conversions.ToString(NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {3}, null, null, null), null, "outerText", new object[0], null, null, null)).Replace(".", "").Replace(",", "."));
+                        amount = double.Parse(Conversions.ToString(NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {3}, null, null, null), null, "outerText", new object[0], null, null, null)).Replace(".", "").Replace(",", "."), CultureInfo.InvariantCulture);
                         unit = Conversions.ToString(NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {4}, null, null, null), null, "outerText", new object[0], null, null, null));
 
                         // Only rows that have a fifth cell are checked against dt's row count.
