@@ -265,7 +265,7 @@ Module mExport_CuocOto
                 .WindowInfo.ScrollRow = FromSheet.WindowInfo.ScrollRow
                 .WindowInfo.Zoom = FromSheet.WindowInfo.Zoom
 
-                FromSheet.UsedRange.Copy(.Range("A1"))
+                FromSheet.UsedRange.Copy(.Cells(FromSheet.UsedRange.Row, FromSheet.UsedRange.Column))
                 ' These are 0-based last indexes: first column plus count minus 1.
                 Dim iEndCol As Integer = FromSheet.UsedRange.Column + FromSheet.UsedRange.ColumnCount - 1
                 Dim iEndRow As Integer = FromSheet.UsedRange.Row + FromSheet.UsedRange.RowCount - 1
