@@ -30,14 +30,14 @@ namespace FenveVia.Compression
 				gzipStream.Write(byteSource, 0, byteSource.Length);
 				gzipStream.Dispose();
 				memoryStream.Position = 0L;
-				byte[] array = new byte[checked((int)(memoryStream.Length + 1L))];
-				memoryStream.Read(array, 0, array.Length);
+				byte[] compressed = new byte[checked((int)(memoryStream.Length + 1L))];
+				memoryStream.Read(compressed, 0, compressed.Length);
 				memoryStream.Dispose();
 				if (Operators.CompareString(Password, "", false) != 0)
 				{
-					array = EnCryptFunctions.EtaEncrypt(array, Password);
+					compressed = EnCryptFunctions.EtaEncrypt(compressed, Password);
 				}
-				result = array;
+				result = compressed;
 			}
 			catch (Exception ex)
 			{
@@ -64,34 +64,34 @@ namespace FenveVia.Compression
 				}
 				else
 				{
-					byte[] array = byteCompressed;
+					byte[] bytes = byteCompressed;
 					if (Operators.CompareString(Password, "", false) != 0)
 					{
-						array = EnCryptFunctions.EtaDecrypt(array, Password);
+						bytes = EnCryptFunctions.EtaDecrypt(bytes, Password);
 					}
-					MemoryStream memoryStream = new MemoryStream(array);
+					MemoryStream memoryStream = new MemoryStream(bytes);
 					checked
 					{
 						GZipStream gzipStream = new GZipStream(memoryStream, CompressionMode.Decompress, true);
-						byte[] array2 = new byte[4];
+						byte[] lengthBytes = new byte[4];
 						memoryStream.Position = memoryStream.Length - 5L;
-						memoryStream.Read(array2, 0, 4);
-						int num = BitConverter.ToInt32(array2, 0);
+						memoryStream.Read(lengthBytes, 0, 4);
+						int length = BitConverter.ToInt32(lengthBytes, 0);
 						memoryStream.Position = 0L;
-						array = new byte[num - 1 + 1];
-						int num2 = 0;
-						while (num2 < num)
+						bytes = new byte[length - 1 + 1];
+						int offset = 0;
+						while (offset < length)
 						{
-							int num3 = gzipStream.Read(array, num2, num - num2);
-							if (num3 == 0)
+							int read = gzipStream.Read(bytes, offset, length - offset);
+							if (read == 0)
 							{
 								break;
 							}
-							num2 += num3;
+							offset += read;
 						}
 						gzipStream.Dispose();
 						memoryStream.Dispose();
-						result = array;
+						result = bytes;
 					}
 				}
 			}
@@ -115,19 +115,19 @@ namespace FenveVia.Compression
 			{
 				try
 				{
-					byte[] array = TextEncoding.GetBytes(str);
-					if (array == null)
+					byte[] bytes = TextEncoding.GetBytes(str);
+					if (bytes == null)
 					{
 						result = null;
 					}
 					else
 					{
-						array = CompressFuns.CompressByte(array, "");
+						bytes = CompressFuns.CompressByte(bytes, "");
 						if (Operators.CompareString(Password, "", false) != 0)
 						{
-							array = EnCryptFunctions.EtaEncrypt(array, Password);
+							bytes = EnCryptFunctions.EtaEncrypt(bytes, Password);
 						}
-						result = array;
+						result = bytes;
 					}
 				}
 				catch (Exception ex)
@@ -152,13 +152,13 @@ namespace FenveVia.Compression
 			{
 				try
 				{
-					byte[] array = compBytes;
+					byte[] bytes = compBytes;
 					if (Operators.CompareString(Password, "", false) != 0)
 					{
-						array = EnCryptFunctions.EtaDecrypt(array, Password);
+						bytes = EnCryptFunctions.EtaDecrypt(bytes, Password);
 					}
-					array = CompressFuns.DecompressByte(array, "");
-					result = TextEncoding.GetString(array);
+					bytes = CompressFuns.DecompressByte(bytes, "");
+					result = TextEncoding.GetString(bytes);
 				}
 				catch (Exception ex)
 				{
@@ -253,11 +253,11 @@ namespace FenveVia.Compression
 				}
 				else
 				{
-					byte[] array = File.ReadAllBytes(Source);
-					array = CompressFuns.CompressByte(array, Password);
+					byte[] bytes = File.ReadAllBytes(Source);
+					bytes = CompressFuns.CompressByte(bytes, Password);
 					ZentaLio.CreateFolderIfNotExists(Destination, true);
-					File.WriteAllBytes(Destination, array);
-					array = null;
+					File.WriteAllBytes(Destination, bytes);
+					bytes = null;
 					result = true;
 				}
 			}
@@ -287,9 +287,9 @@ namespace FenveVia.Compression
 				}
 				else
 				{
-					byte[] array = File.ReadAllBytes(Source);
-					array = CompressFuns.DecompressByte(array, Password);
-					File.WriteAllBytes(Destination, array);
+					byte[] bytes = File.ReadAllBytes(Source);
+					bytes = CompressFuns.DecompressByte(bytes, Password);
+					File.WriteAllBytes(Destination, bytes);
 					result = true;
 				}
 			}
