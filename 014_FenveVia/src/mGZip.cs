@@ -27,11 +27,11 @@ namespace FenveVia
                 memoryStream.Position = 0;
                 checked
                 {
-                    var array = new byte[(int)(memoryStream.Length + 1L)];
-                    memoryStream.Read(array, 0, array.Length);
+                    var zipped = new byte[(int)(memoryStream.Length + 1L)];
+                    memoryStream.Read(zipped, 0, zipped.Length);
                     memoryStream.Dispose();
                     memoryStream = null;
-                    result = array;
+                    result = zipped;
                 }
             }
             catch (Exception ex)
@@ -61,23 +61,23 @@ namespace FenveVia
                 {
                     var memoryStream = new MemoryStream(b);
                     var gzipStream = new GZipStream(memoryStream, CompressionMode.Decompress, true);
-                    var array = new byte[4];
+                    var lengthBytes = new byte[4];
                     checked
                     {
                         memoryStream.Position = memoryStream.Length - 5L;
-                        memoryStream.Read(array, 0, 4);
-                        var num = BitConverter.ToInt32(array, 0);
-                        if (num <= 0)
+                        memoryStream.Read(lengthBytes, 0, 4);
+                        var length = BitConverter.ToInt32(lengthBytes, 0);
+                        if (length <= 0)
                         {
                             result = null;
                         }
                         else
                         {
                             memoryStream.Position = 0L;
-                            var array2 = new byte[num - 1 + 1];
+                            var unzipped = new byte[length - 1 + 1];
                             var offset = 0;
                             int read;
-                            while (offset < num && (read = gzipStream.Read(array2, offset, num - offset)) > 0)
+                            while (offset < length && (read = gzipStream.Read(unzipped, offset, length - offset)) > 0)
                             {
                                 offset += read;
                             }
@@ -85,7 +85,7 @@ namespace FenveVia
                             memoryStream.Dispose();
                             memoryStream = null;
                             gzipStream = null;
-                            result = array2;
+                            result = unzipped;
                         }
                     }
                 }
@@ -109,9 +109,9 @@ namespace FenveVia
             else
             {
                 var bytes = Encoding.UTF8.GetBytes(str);
-                var array = _ZIP(bytes);
-                str = Convert.ToBase64String(array);
-                GC.SuppressFinalize(array);
+                var zipped = _ZIP(bytes);
+                str = Convert.ToBase64String(zipped);
+                GC.SuppressFinalize(zipped);
                 result = str;
             }
             return result;
@@ -126,11 +126,11 @@ namespace FenveVia
             }
             else
             {
-                var array = Convert.FromBase64String(str);
-                array = _UnZIP(array);
-                str = Encoding.UTF8.GetString(array);
-                GC.SuppressFinalize(array);
-                array = null;
+                var bytes = Convert.FromBase64String(str);
+                bytes = _UnZIP(bytes);
+                str = Encoding.UTF8.GetString(bytes);
+                GC.SuppressFinalize(bytes);
+                bytes = null;
                 result = str;
             }
             return result;
