@@ -74,7 +74,7 @@ namespace FenveVia
                         else
                         {
                             memoryStream.Position = 0L;
-                            var unzipped = new byte[length - 1 + 1];
+                            var unzipped = new byte[length];
                             var offset = 0;
                             int read;
                             while (offset < length && (read = gzipStream.Read(unzipped, offset, length - offset)) > 0)

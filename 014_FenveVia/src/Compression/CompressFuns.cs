@@ -78,7 +78,7 @@ namespace FenveVia.Compression
 						memoryStream.Read(lengthBytes, 0, 4);
 						int length = BitConverter.ToInt32(lengthBytes, 0);
 						memoryStream.Position = 0L;
-						bytes = new byte[length - 1 + 1];
+						bytes = new byte[length];
 						int offset = 0;
 						while (offset < length)
 						{
