@@ -17,7 +17,7 @@ namespace FenveVia.Compression
 	{
 		public static byte[] CompressByte(byte[] byteSource, string Password = "")
 		{
-			return CompressFuns._CompressByte(byteSource, Password);
+			return _CompressByte(byteSource, Password);
 		}
 
 		private static byte[] _CompressByte(byte[] byteSource, string Password = "")
@@ -50,7 +50,7 @@ namespace FenveVia.Compression
 
 		public static byte[] DecompressByte(byte[] byteCompressed, string Password = "")
 		{
-			return CompressFuns._DecompressByte(byteCompressed, Password);
+			return _DecompressByte(byteCompressed, Password);
 		}
 
 		private static byte[] _DecompressByte(byte[] byteCompressed, string Password = "")
@@ -122,7 +122,7 @@ namespace FenveVia.Compression
 					}
 					else
 					{
-						bytes = CompressFuns.CompressByte(bytes, "");
+						bytes = CompressByte(bytes, "");
 						if (Operators.CompareString(Password, "", false) != 0)
 						{
 							bytes = EnCryptFunctions.EtaEncrypt(bytes, Password);
@@ -157,7 +157,7 @@ namespace FenveVia.Compression
 					{
 						bytes = EnCryptFunctions.EtaDecrypt(bytes, Password);
 					}
-					bytes = CompressFuns.DecompressByte(bytes, "");
+					bytes = DecompressByte(bytes, "");
 					result = TextEncoding.GetString(bytes);
 				}
 				catch (Exception ex)
@@ -172,7 +172,7 @@ namespace FenveVia.Compression
 
 		public static string CompressString(string str, string Password, Encoding TextEncoding)
 		{
-			return CompressFuns._CompressString(str, Password, TextEncoding);
+			return _CompressString(str, Password, TextEncoding);
 		}
 
 		private static string _CompressString(string str, string Password, Encoding TextEncoding)
@@ -186,7 +186,7 @@ namespace FenveVia.Compression
 			{
 				try
 				{
-					result = Convert.ToBase64String(CompressFuns._CompressString2Bytes(str, Password, TextEncoding));
+					result = Convert.ToBase64String(_CompressString2Bytes(str, Password, TextEncoding));
 				}
 				catch (Exception ex)
 				{
@@ -201,7 +201,7 @@ namespace FenveVia.Compression
 
 		public static string DeCompressString(string str, string Password, Encoding TextEncoding)
 		{
-			return CompressFuns._DeCompressString(str, Password, TextEncoding);
+			return _DeCompressString(str, Password, TextEncoding);
 		}
 
 		private static string _DeCompressString(string str, string Password, Encoding TextEncoding)
@@ -215,7 +215,7 @@ namespace FenveVia.Compression
 			{
 				try
 				{
-					result = CompressFuns._DeCompressString2Bytes(Convert.FromBase64String(str), Password, TextEncoding);
+					result = _DeCompressString2Bytes(Convert.FromBase64String(str), Password, TextEncoding);
 				}
 				catch (Exception ex)
 				{
@@ -229,17 +229,17 @@ namespace FenveVia.Compression
 
 		public static string CompressString(string str, string Password = "")
 		{
-			return CompressFuns._CompressString(str, Password, Encoding.UTF8);
+			return _CompressString(str, Password, Encoding.UTF8);
 		}
 
 		public static string DeCompressString(string str, string Password = "")
 		{
-			return CompressFuns._DeCompressString(str, Password, Encoding.UTF8);
+			return _DeCompressString(str, Password, Encoding.UTF8);
 		}
 
 		public static bool CompressFile(string Source, string Destination, string Password = "")
 		{
-			return CompressFuns._CompressFile(Source, Destination, Password);
+			return _CompressFile(Source, Destination, Password);
 		}
 
 		private static bool _CompressFile(string Source, string Destination, string Password = "")
@@ -254,7 +254,7 @@ namespace FenveVia.Compression
 				else
 				{
 					byte[] bytes = File.ReadAllBytes(Source);
-					bytes = CompressFuns.CompressByte(bytes, Password);
+					bytes = CompressByte(bytes, Password);
 					ZentaLio.CreateFolderIfNotExists(Destination, true);
 					File.WriteAllBytes(Destination, bytes);
 					bytes = null;
@@ -273,7 +273,7 @@ namespace FenveVia.Compression
 
 		public static bool DeCompressFile(string Source, string Destination, string Password = "")
 		{
-			return CompressFuns._DeCompressFile(Source, Destination, Password);
+			return _DeCompressFile(Source, Destination, Password);
 		}
 
 		private static bool _DeCompressFile(string Source, string Destination, string Password = "")
@@ -288,7 +288,7 @@ namespace FenveVia.Compression
 				else
 				{
 					byte[] bytes = File.ReadAllBytes(Source);
-					bytes = CompressFuns.DecompressByte(bytes, Password);
+					bytes = DecompressByte(bytes, Password);
 					File.WriteAllBytes(Destination, bytes);
 					result = true;
 				}
