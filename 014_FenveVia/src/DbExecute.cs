@@ -113,9 +113,9 @@ namespace FenveVia;
 			{
 				this.open();
 				DataSet dataSet = new DataSet();
-				using (SQLiteDataAdapter sQLiteDataAdapter = new SQLiteDataAdapter(query, this.conn))
+				using (SQLiteDataAdapter adapter = new SQLiteDataAdapter(query, this.conn))
 				{
-					sQLiteDataAdapter.Fill(dataSet);
+					adapter.Fill(dataSet);
 				}
 				result = dataSet.Tables[0];
 			}
@@ -143,9 +143,9 @@ namespace FenveVia;
 				using (SQLiteCommand command = new SQLiteCommand(query, this.conn))
 				{
 					command.Parameters.Add(parameter);
-					using (SQLiteDataAdapter sQLiteDataAdapter = new SQLiteDataAdapter(command))
+					using (SQLiteDataAdapter adapter = new SQLiteDataAdapter(command))
 					{
-						sQLiteDataAdapter.Fill(dataSet);
+						adapter.Fill(dataSet);
 					}
 				}
 				result = dataSet.Tables[0];
@@ -166,16 +166,16 @@ namespace FenveVia;
 
 		public DataTable GetDataTables(string tableName, int selectTop = 0, string orderbyQuery = null)
 		{
-			string text = string.Format("Select * From {0}", tableName);
+			string query = string.Format("Select * From {0}", tableName);
 			if (selectTop > 0)
 			{
-				text += " " + string.Format("LIMIT {0}", selectTop);
+				query += " " + string.Format("LIMIT {0}", selectTop);
 			}
 			if (!string.IsNullOrEmpty(orderbyQuery))
 			{
-				text += " " + orderbyQuery;
+				query += " " + orderbyQuery;
 			}
-			return this.Select(text);
+			return this.Select(query);
 		}
 
 		public DataTable GetItem(string tableName, string fieldName, string value)
@@ -209,19 +209,19 @@ namespace FenveVia;
 				else
 				{
 					this.open();
-					string text = string.Format("Select * From {0}", tableName);
+					string query = string.Format("Select * From {0}", tableName);
 					if (selectTop > 0)
 					{
-						text = string.Format("Select * From {0} LIMIT {1}", tableName, selectTop);
+						query = string.Format("Select * From {0} LIMIT {1}", tableName, selectTop);
 					}
 					if (!string.IsNullOrEmpty(customQuery))
 					{
-						text = customQuery;
+						query = customQuery;
 					}
 					DataSet dataSet = new DataSet();
-					using (SQLiteDataAdapter sQLiteDataAdapter = new SQLiteDataAdapter(text, this.conn))
+					using (SQLiteDataAdapter adapter = new SQLiteDataAdapter(query, this.conn))
 					{
-						sQLiteDataAdapter.Fill(dataSet);
+						adapter.Fill(dataSet);
 					}
 					dataTable = dataSet.Tables[0];
 					result = dataTable;
