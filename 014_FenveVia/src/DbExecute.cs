@@ -201,7 +201,6 @@ namespace FenveVia;
 			DataTable result;
 			try
 			{
-				DataTable dataTable = new DataTable();
 				if (this.conn == null)
 				{
 					result = null;
@@ -223,8 +222,7 @@ namespace FenveVia;
 					{
 						adapter.Fill(dataSet);
 					}
-					dataTable = dataSet.Tables[0];
-					result = dataTable;
+					result = dataSet.Tables[0];
 				}
 			}
 			catch (Exception ex)
