@@ -10,8 +10,8 @@ namespace FenveVia.IOExcel;
 	{
 		public static MemoryStream Read(string PathNFile)
 		{
-			byte[] array = File.ReadAllBytes(PathNFile);
-			array = CompressFuns.DecompressByte(array, DbContextObject.DbInfopass);
-			return new MemoryStream(array);
+			byte[] bytes = File.ReadAllBytes(PathNFile);
+			bytes = CompressFuns.DecompressByte(bytes, DbContextObject.DbInfopass);
+			return new MemoryStream(bytes);
 		}
 	}
