@@ -7,34 +7,34 @@ namespace FenveVia
     {
         public override Type BindToType(string assemblyName, string typeName)
         {
-            string EnumStr = "RenreDex.Enums.mEnums";
-            if (typeName.Contains(EnumStr))
+            string oldName = "RenreDex.Enums.mEnums";
+            if (typeName.Contains(oldName))
             {
                 assemblyName = "BrameNix, Version=1.0.0.0, Culture=neutral, PublicKeyToken=null";
-                typeName = typeName.Replace(EnumStr, "BrameNix.mEnums");
+                typeName = typeName.Replace(oldName, "BrameNix.mEnums");
             }
 
-            EnumStr = "RenreDex.Eta.EtaData.cHP";
-            if (typeName.Contains(EnumStr))
+            oldName = "RenreDex.Eta.EtaData.cHP";
+            if (typeName.Contains(oldName))
             {
                 assemblyName = "ElriNia, Version=1.0.0.0, Culture=neutral, PublicKeyToken=null";
-                typeName = typeName.Replace(EnumStr, "ElriNia.cHP");
+                typeName = typeName.Replace(oldName, "ElriNia.cHP");
             }
 
-            EnumStr = "RenreDex.Cuoc588";
-            if (typeName.Contains(EnumStr))
+            oldName = "RenreDex.Cuoc588";
+            if (typeName.Contains(oldName))
             {
-                typeName = typeName.Replace(EnumStr, "RenreDex.CuocUser");
+                typeName = typeName.Replace(oldName, "RenreDex.CuocUser");
             }
 
-            EnumStr = "FenveVia";
-            if (assemblyName.Contains(EnumStr))
+            oldName = "FenveVia";
+            if (assemblyName.Contains(oldName))
             {
                 // FenveVia's serializable classes (SaveObj) are built in this C# half, FenveVia.CSharp.
                 assemblyName = "FenveVia.CSharp, Version=1.0.0.0, Culture=neutral, PublicKeyToken=null";
             }
-            EnumStr = "MiraLio";
-            if (assemblyName.Contains(EnumStr))
+            oldName = "MiraLio";
+            if (assemblyName.Contains(oldName))
             {
                 assemblyName = "MiraLio, Version = 1.0.0.2, Culture = neutral, PublicKeyToken = null";
             }
