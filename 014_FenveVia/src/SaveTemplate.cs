@@ -113,14 +113,14 @@ namespace FenveVia
         {
             DataTable data = new DataTable();
 
-            string[] pByteArr = Strings.Split(Str, "Æ");
+            string[] rows = Strings.Split(Str, "Æ");
 
-            for (int i = 0; i <= pByteArr.Length - 1; i++)
+            for (int i = 0; i <= rows.Length - 1; i++)
             {
-                var pArr = Strings.Split(pByteArr[i], "Ç");
+                var cells = Strings.Split(rows[i], "Ç");
                 if (data.Columns.Count == 0)
                 {
-                    for (int k = 0, loopTo = pArr.Length - 1; k <= loopTo; k++)
+                    for (int k = 0, loopTo = cells.Length - 1; k <= loopTo; k++)
                     {
                         switch (k)
                         {
@@ -154,32 +154,32 @@ namespace FenveVia
 
                 DataRow newR = data.NewRow();
 
-                for (int j = 0, loopTo1 = pArr.Length - 1; j <= loopTo1; j++)
+                for (int j = 0, loopTo1 = cells.Length - 1; j <= loopTo1; j++)
                 {
 
                     switch (j)
                     {
                         case 0:
                             {
-                                newR["RowIndex"] = pArr[j];
+                                newR["RowIndex"] = cells[j];
                                 break;
                             }
 
                         case 1:
                             {
-                                newR["Height"] = pArr[j];
+                                newR["Height"] = cells[j];
                                 break;
                             }
 
                         case 2:
                             {
-                                newR["MoreInfo"] = pArr[j];
+                                newR["MoreInfo"] = cells[j];
                                 break;
                             }
 
                         default:
                             {
-                                newR[ZentaLio.ABCHex(j)] = pArr[j];
+                                newR[ZentaLio.ABCHex(j)] = cells[j];
                                 break;
                             }
                     }
