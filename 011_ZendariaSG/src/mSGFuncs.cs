@@ -196,7 +196,7 @@ namespace Zendaria.SG
                     // With OverWriteSheet false and the name taken, tries "name(1)" up to
                     // "name(99)" and stops at the first free one. If all 99 are taken, toSheetName
                     // stays "name(99)" and the existing sheet of that name is deleted below.
-                    for (int i = 1, loopTo = 99; i <= loopTo; i++)
+                    for (int i = 1; i <= 99; i++)
                     {
                         toSheetName = sheetName + "(" + Conversions.ToString(i) + ")";
                         if (ToWB.Worksheets[toSheetName] is null)
@@ -232,7 +232,7 @@ namespace Zendaria.SG
                 int UR_lastRow = fromWS.UsedRange.Row + fromWS.UsedRange.RowCount - 1;
 
                 // copy columns and rows width, visibility, hidden
-                for (int Col = 0, loopTo1 = UR_lastCol; Col <= loopTo1; Col++)
+                for (int Col = 0; Col <= UR_lastCol; Col++)
                 {
                     IRange entireCol = toWS.Cells[0, Col].EntireColumn;
                     entireCol.Hidden = fromWS.Range[entireCol.Address].EntireColumn.Hidden;
@@ -241,7 +241,7 @@ namespace Zendaria.SG
                 }
                 // Row counterpart of the column loop: rows 0 through UR_lastRow take the source's
                 // hidden state and height.
-                for (int Row = 0, loopTo2 = UR_lastRow; Row <= loopTo2; Row++)
+                for (int Row = 0; Row <= UR_lastRow; Row++)
                 {
                     IRange entireRow = toWS.Cells[Row, 0].EntireRow;
                     entireRow.Hidden = fromWS.Range[entireRow.Address].EntireRow.Hidden;
@@ -283,7 +283,7 @@ namespace Zendaria.SG
 
                 if (!OverWriteSheet && ToWB.Worksheets[toSheetName] is object)
                 {
-                    for (int i = 1, loopTo = 99; i <= loopTo; i++)
+                    for (int i = 1; i <= 99; i++)
                     {
                         toSheetName = sheetName + "(" + Conversions.ToString(i) + ")";
                         if (ToWB.Worksheets[toSheetName] is null)
@@ -314,14 +314,14 @@ namespace Zendaria.SG
                 int UR_lastRow = fromWS.UsedRange.Row + fromWS.UsedRange.RowCount - 1;
 
                 // copy columns and rows width, visibility, hidden
-                for (int Col = 0, loopTo1 = UR_lastCol; Col <= loopTo1; Col++)
+                for (int Col = 0; Col <= UR_lastCol; Col++)
                 {
                     IRange entireCol = toWS.Cells[0, Col].EntireColumn;
                     entireCol.Hidden = fromWS.Range[entireCol.Address].EntireColumn.Hidden;
                     entireCol.ColumnWidth = fromWS.Range[entireCol.Address].EntireColumn.ColumnWidth;
                     entireCol = null;
                 }
-                for (int Row = 0, loopTo2 = UR_lastRow; Row <= loopTo2; Row++)
+                for (int Row = 0; Row <= UR_lastRow; Row++)
                 {
                     IRange entireRow = toWS.Cells[Row, 0].EntireRow;
                     entireRow.Hidden = fromWS.Range[entireRow.Address].EntireRow.Hidden;
