@@ -209,8 +209,7 @@ namespace Zendaria.SG
                 if (ToWB.Worksheets[toSheetName] is object)
                     ToWB.Worksheets[toSheetName].Delete();
 
-                IWorksheet toWS = default;
-                toWS = ToWB.Worksheets.Add();
+                IWorksheet toWS = ToWB.Worksheets.Add();
                 toWS.Name = toSheetName;
                 toWS.Tab.Color = fromWS.Tab.Color;
                 toWS.Tab.ColorIndex = fromWS.Tab.ColorIndex;
@@ -294,8 +293,7 @@ namespace Zendaria.SG
                 if (ToWB.Worksheets[toSheetName] is object)
                     ToWB.Worksheets[toSheetName].Delete();
 
-                IWorksheet toWS = default;
-                toWS = ToWB.Worksheets.Add();
+                IWorksheet toWS = ToWB.Worksheets.Add();
                 toWS.Name = toSheetName;
                 toWS.Tab.Color = fromWS.Tab.Color;
                 toWS.Tab.ColorIndex = fromWS.Tab.ColorIndex;
