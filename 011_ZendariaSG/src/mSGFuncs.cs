@@ -236,7 +236,6 @@ namespace Zendaria.SG
                     IRange entireCol = toWS.Cells[0, Col].EntireColumn;
                     entireCol.Hidden = fromWS.Range[entireCol.Address].EntireColumn.Hidden;
                     entireCol.ColumnWidth = fromWS.Range[entireCol.Address].EntireColumn.ColumnWidth;
-                    entireCol = null;
                 }
                 // Row counterpart of the column loop: rows 0 through UR_lastRow take the source's
                 // hidden state and height.
@@ -245,10 +244,8 @@ namespace Zendaria.SG
                     IRange entireRow = toWS.Cells[Row, 0].EntireRow;
                     entireRow.Hidden = fromWS.Range[entireRow.Address].EntireRow.Hidden;
                     entireRow.RowHeight = fromWS.Range[entireRow.Address].EntireRow.RowHeight;
-                    entireRow = null;
                 }
 
-                toWS = null;
                 // Saves the target workbook to its own file on every successful copy, including
                 // when it was passed in already open.
                 ToWB.Save();
@@ -317,17 +314,14 @@ namespace Zendaria.SG
                     IRange entireCol = toWS.Cells[0, Col].EntireColumn;
                     entireCol.Hidden = fromWS.Range[entireCol.Address].EntireColumn.Hidden;
                     entireCol.ColumnWidth = fromWS.Range[entireCol.Address].EntireColumn.ColumnWidth;
-                    entireCol = null;
                 }
                 for (int Row = 0; Row <= UR_lastRow; Row++)
                 {
                     IRange entireRow = toWS.Cells[Row, 0].EntireRow;
                     entireRow.Hidden = fromWS.Range[entireRow.Address].EntireRow.Hidden;
                     entireRow.RowHeight = fromWS.Range[entireRow.Address].EntireRow.RowHeight;
-                    entireRow = null;
                 }
 
-                toWS = null;
                 ToWB.Save();
                 return true;
             }
