@@ -1,7 +1,6 @@
 using System;
 using System.Runtime.CompilerServices;
 using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 using SpreadsheetGear;
 using SpreadsheetGear.Windows.Forms;
 
@@ -198,7 +197,7 @@ namespace Zendaria.SG
                     // stays "name(99)" and the existing sheet of that name is deleted below.
                     for (int i = 1; i <= 99; i++)
                     {
-                        toSheetName = sheetName + "(" + Conversions.ToString(i) + ")";
+                        toSheetName = sheetName + "(" + i.ToString() + ")";
                         if (ToWB.Worksheets[toSheetName] is null)
                             break;
                     }
@@ -281,7 +280,7 @@ namespace Zendaria.SG
                 {
                     for (int i = 1; i <= 99; i++)
                     {
-                        toSheetName = sheetName + "(" + Conversions.ToString(i) + ")";
+                        toSheetName = sheetName + "(" + i.ToString() + ")";
                         if (ToWB.Worksheets[toSheetName] is null)
                             break;
                     }
