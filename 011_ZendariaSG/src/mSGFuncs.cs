@@ -1,5 +1,4 @@
 using System;
-using System.Runtime.CompilerServices;
 using Microsoft.VisualBasic;
 using SpreadsheetGear;
 using SpreadsheetGear.Windows.Forms;
@@ -54,7 +53,7 @@ namespace Zendaria.SG
         /// </summary>
         internal static string ToStr(object obj, string DefaultValue = "")
         {
-            return _ToStr(RuntimeHelpers.GetObjectValue(obj), DefaultValue);
+            return _ToStr(obj, DefaultValue);
         }
 
         // English : To get a string convert from a object
