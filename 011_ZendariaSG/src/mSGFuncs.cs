@@ -127,12 +127,11 @@ namespace Zendaria.SG
                 if (DoGetLock)
                     ToWBV.GetLock();
 
-                WorkbookView view = ToWBV;
-                IWorkbook toWB = view.ActiveWorkbook;
+                IWorkbook toWB = ToWBV.ActiveWorkbook;
                 bool func = CopySheet(sheetName, fromFile, ref toWB, OverWriteSheet);
                 // Writes the workbook reference back to the view, since the callee takes it by
                 // ref.
-                view.ActiveWorkbook = toWB;
+                ToWBV.ActiveWorkbook = toWB;
                 return func;
             }
             catch (Exception ex)
