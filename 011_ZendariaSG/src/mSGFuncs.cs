@@ -60,29 +60,29 @@ namespace Zendaria.SG
         private static string _ToStr(object obj, string DefaultValue = "")
         {
 
-            string _ToStr = default;
+            string result = default;
 
             if (obj is null)
             {
-                _ToStr = DefaultValue;
+                result = DefaultValue;
             }
             else if (obj == DBNull.Value)
             {
-                _ToStr = DefaultValue;
+                result = DefaultValue;
             }
             else
             {
                 try
                 {
-                    _ToStr = obj.ToString();
+                    result = obj.ToString();
                 }
                 catch (Exception ex)
                 {
-                    _ToStr = DefaultValue;
+                    result = DefaultValue;
                 }
             }
 
-            return _ToStr;
+            return result;
         }
 
         // English : To copy a sheet in a spreadsheetgear file to another spreadsheetgear file
@@ -98,11 +98,11 @@ namespace Zendaria.SG
                 InitCultureInfo();
                 ToWBV.ActiveWorkbook = Factory.GetWorkbook(ToFile, CultureInfo);
 
-                bool func = CopySheet(sheetName, fromFile, ref ToWBV, false, OverWriteSheet);
+                bool copied = CopySheet(sheetName, fromFile, ref ToWBV, false, OverWriteSheet);
                 // Closes the target after the inner copy has already saved it. When an exception
                 // occurs, Close is skipped and only the view is disposed.
                 ToWBV.ActiveWorkbook.Close();
-                return func;
+                return copied;
             }
             catch (Exception ex)
             {
@@ -128,11 +128,11 @@ namespace Zendaria.SG
                     ToWBV.GetLock();
 
                 IWorkbook toWB = ToWBV.ActiveWorkbook;
-                bool func = CopySheet(sheetName, fromFile, ref toWB, OverWriteSheet);
+                bool copied = CopySheet(sheetName, fromFile, ref toWB, OverWriteSheet);
                 // Writes the workbook reference back to the view, since the callee takes it by
                 // ref.
                 ToWBV.ActiveWorkbook = toWB;
-                return func;
+                return copied;
             }
             catch (Exception ex)
             {
