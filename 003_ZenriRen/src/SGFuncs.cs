@@ -47,7 +47,7 @@ namespace ZenriRen
 
                 // Cross-sheet formulas are read before anything is written to the target, so the
                 // map holds the source's own formula text.
-                Hashtable CuocOto_VTMap = getListFormula(fromWS);
+                Hashtable formulaByAddress = getListFormula(fromWS);
 
                 // An existing sheet with this name is reused and written over in place. Only a
                 // missing name gets a new sheet.
@@ -95,14 +95,14 @@ namespace ZenriRen
                     // The workbook set lock is taken for the formula rewrites, and the finally
                     // block releases it even when a failed cell makes the method return early.
                     ToWB.WorkbookSet.GetLock();
-                    foreach (string addr in CuocOto_VTMap.Keys)
+                    foreach (string addr in formulaByAddress.Keys)
                     {
                         try
                         {
                             // Each formula is written back at its source address, so the target
                             // ends up with the source's formula text exactly, whatever the copy
                             // did to it.
-                            toWS.Cells[addr].Formula = CuocOto_VTMap[addr]?.ToString() ?? "";
+                            toWS.Cells[addr].Formula = formulaByAddress[addr]?.ToString() ?? "";
                         }
                         catch (Exception e)
                         {
@@ -155,7 +155,7 @@ namespace ZenriRen
 
             int maxRow = fromWS.UsedRange.Row + fromWS.UsedRange.RowCount - 1;//from
 
-            Hashtable CuocOto_VTMap = getListFormula(fromWS);
+            Hashtable formulaByAddress = getListFormula(fromWS);
 
 
             var toWS = ToWB.Worksheets[toSheetName];
@@ -206,11 +206,11 @@ namespace ZenriRen
             {
                 ToWB.WorkbookSet.GetLock();
                 // Formulas go to the pasted rows, offset by rowIndex.
-                foreach (string addr in CuocOto_VTMap.Keys)
+                foreach (string addr in formulaByAddress.Keys)
                 {
                     try
                     {
-                        toWS.Cells[addr].Offset(rowOffset, 0).Formula = CuocOto_VTMap[addr]?.ToString() ?? "";
+                        toWS.Cells[addr].Offset(rowOffset, 0).Formula = formulaByAddress[addr]?.ToString() ?? "";
                     }
                     catch (Exception e)
                     {
@@ -302,7 +302,7 @@ namespace ZenriRen
             }
             #endregion
 
-            Hashtable CuocOto_VTMap = getListFormula(fromWS);
+            Hashtable formulaByAddress = getListFormula(fromWS);
 
             var toWS = ToWB.Worksheets[toSheetName];
             if (toWS == null)
@@ -387,13 +387,13 @@ namespace ZenriRen
             try
             {
                 ToWB.WorkbookSet.GetLock();
-                foreach (string addr in CuocOto_VTMap.Keys)
+                foreach (string addr in formulaByAddress.Keys)
                 {
                     if (toWS.Cells[addr].Row < firstRow)
                         continue;
                     try
                     {
-                        toWS.Cells[addr].Offset(rowOffset, 0).Formula = CuocOto_VTMap[addr]?.ToString() ?? "";
+                        toWS.Cells[addr].Offset(rowOffset, 0).Formula = formulaByAddress[addr]?.ToString() ?? "";
                     }
                     catch (Exception e)
                     {
@@ -468,7 +468,7 @@ namespace ZenriRen
             }
             #endregion
 
-            Hashtable Cuoc_addrFormulaMap = getListFormula(fromWS);
+            Hashtable formulaByAddress = getListFormula(fromWS);
 
             var toWS = ToWB.Worksheets[toSheetName];
             if (toWS == null)
@@ -551,13 +551,13 @@ namespace ZenriRen
             try
             {
                 ToWB.WorkbookSet.GetLock();
-                foreach (string addr in Cuoc_addrFormulaMap.Keys)
+                foreach (string addr in formulaByAddress.Keys)
                 {
                     if (toWS.Cells[addr].Row < firstRow)
                         continue;
                     try
                     {
-                        toWS.Cells[addr].Offset(rowOffset, 0).Formula = Cuoc_addrFormulaMap[addr]?.ToString() ?? "";
+                        toWS.Cells[addr].Offset(rowOffset, 0).Formula = formulaByAddress[addr]?.ToString() ?? "";
                     }
                     catch (Exception e)
                     {
@@ -592,7 +592,7 @@ namespace ZenriRen
         {
             int maxCol = fromWS.UsedRange.Column + fromWS.UsedRange.ColumnCount - 1; //from
             int maxRow = fromWS.UsedRange.Row + fromWS.UsedRange.RowCount - 1;  //from
-            System.Collections.Hashtable CuocOto_VTMap = new System.Collections.Hashtable();
+            System.Collections.Hashtable formulaByAddress = new System.Collections.Hashtable();
             for (int row = 0; row <= maxRow; row++)
             {
                 for (int col = 0; col <= maxCol; col++)//Range xay ra tren cac cot AB then quet theo cot
@@ -600,11 +600,11 @@ namespace ZenriRen
                     IRange cell = fromWS.Cells[row, col];
                     if (cell.HasFormula == true && cell.Formula.Contains("!") == true)
                     {
-                        CuocOto_VTMap.Add(cell.Address, cell.Formula);
+                        formulaByAddress.Add(cell.Address, cell.Formula);
                     }
                 }
             }
-            return CuocOto_VTMap;
+            return formulaByAddress;
         }
 
         public static byte[] Workbook_To_Bytes(SpreadsheetGear.IWorkbook wb)
