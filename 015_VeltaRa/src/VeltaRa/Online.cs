@@ -2,7 +2,6 @@ using System;
 using System.Collections;
 using System.Data;
 using System.Globalization;
-using System.Runtime.CompilerServices;
 using Microsoft.VisualBasic.CompilerServices;
 using mshtml;
 using SHDocVw;
@@ -62,7 +61,7 @@ namespace VeltaRa
 			IHTMLElement nextBackTable = hTMLDocument.getElementById("nextBackTable");
 			if (nextBackTable != null)
 			{
-				object obj = RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null, null, null));
+				object obj = NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null, null, null);
 				IEnumerator enumerator2 = null;
 				try
 				{
@@ -120,7 +119,7 @@ namespace VeltaRa
 				enumerator = ((IEnumerable) NewLateBinding.LateGet(ieDoc.getElementById("egp_table_works"), null, "Rows", new object[0], null, null, null)).GetEnumerator();
 				while (enumerator.MoveNext())
 				{
-					object current = RuntimeHelpers.GetObjectValue(enumerator.Current);
+					object current = enumerator.Current;
 					// Skips header rows (parent class "table-th-center") and the caption row whose
 					// first cell starts with the summary title text.
 					if (Operators.ConditionalCompareObjectEqual(NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "ParentElement", new object[0], null, null, null), null, "ClassName", new object[0], null, null, null), "table-th-center", false) || (NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null) != null && NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null).ToString().Contains("Tổng hợp giá dự thầu ")))
@@ -169,7 +168,7 @@ namespace VeltaRa
 			IHTMLElement iHTMLElement = ieDoc.getElementById("nextBackTable");
 			if (iHTMLElement != null)
 			{
-				object obj = RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(iHTMLElement, null, "getElementsByTagName", new object[] {"a"}, null, null, null));
+				object obj = NewLateBinding.LateGet(iHTMLElement, null, "getElementsByTagName", new object[] {"a"}, null, null, null);
 				IEnumerator enumerator2 = null;
 				try
 				{
@@ -248,7 +247,7 @@ namespace VeltaRa
 			IHTMLElement nextBackTable = hTMLDocument.getElementById("nextBackTable");
 			if (nextBackTable != null)
 			{
-				object obj = RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null, null, null));
+				object obj = NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null, null, null);
 				IEnumerator enumerator2 = null;
 				try
 				{
@@ -301,7 +300,7 @@ namespace VeltaRa
                 e = ((IEnumerable) NewLateBinding.LateGet(ieDoc.getElementById("egp_table_works"), null, "Rows", new object[0], null, null, null)).GetEnumerator();
                 while (e.MoveNext())
                 {
-                    object row = RuntimeHelpers.GetObjectValue(e.Current);
+                    object row = e.Current;
                     if (Operators.ConditionalCompareObjectEqual(NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "ParentElement", new object[0], null, null, null),
                         null, "ClassName", new object[0], null, null, null), "table-th-center", false) ||
                         (NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] { 0 }, null, null, null), null, "outerText", new object[0], null, null, null) != null && NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] { 0 }, null, null, null), null, "outerText", new object[0], null, null, null).ToString().Contains("Tổng hợp giá dự thầu ")))
@@ -368,8 +367,8 @@ namespace VeltaRa
             // Moves to the next page only while dt still has unmatched rows.
             if (rowIdx < dt.Rows.Count && nextBackTable != null)
             {
-	            var obj = RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null,
-		            null, null));
+	            var obj = NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null,
+		            null, null);
 	            IEnumerator enumerator2 = null;
 	            try
 	            {
