@@ -24,30 +24,16 @@ namespace VeltaRa
 			InternetExplorer internetExplorer = null;
 			string text = "muasamcong.mpi.gov.vn:8081/";
 			string text2 = "/bang_gia_xl";
-			IEnumerator enumerator = null;
-			try
+			// ShellWindows is the shell's collection of open windows. Only the first window
+			// whose URL holds both the host and the path fragment is used.
+			foreach (InternetExplorer candidate in new ShellWindows())
 			{
-				// ShellWindows is the shell's collection of open windows. Only the first window
-				// whose URL holds both the host and the path fragment is used.
-				enumerator = new ShellWindows().GetEnumerator();
-				while (enumerator.MoveNext())
+				// Both substrings must match. A window on the portal but on another form is
+				// skipped.
+				if (candidate.LocationURL.Contains(text) && candidate.LocationURL.Contains(text2))
 				{
-					InternetExplorer candidate = (InternetExplorer) enumerator.Current;
-					// Both substrings must match. A window on the portal but on another form is
-					// skipped.
-					if (candidate.LocationURL.Contains(text) && candidate.LocationURL.Contains(text2))
-					{
-						internetExplorer = candidate;
-						break;
-					}
-				}
-			}
-			finally
-			{
-				IDisposable disposable = enumerator as IDisposable;
-				if (disposable != null)
-				{
-					disposable.Dispose();
+					internetExplorer = candidate;
+					break;
 				}
 			}
 			if (internetExplorer == null)
@@ -62,39 +48,25 @@ namespace VeltaRa
 			if (nextBackTable != null)
 			{
 				object obj = NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null, null, null);
-				IEnumerator enumerator2 = null;
-				try
+				foreach (IHTMLElement iHTMLElement in (IEnumerable) obj)
 				{
-					enumerator2 = ((IEnumerable) obj).GetEnumerator();
-					while (enumerator2.MoveNext())
+					string text3 = Conversions.ToString(iHTMLElement.getAttribute("href", 0));
+					if (!string.IsNullOrEmpty(text3))
 					{
-						IHTMLElement iHTMLElement = (IHTMLElement) enumerator2.Current;
-						string text3 = Conversions.ToString(iHTMLElement.getAttribute("href", 0));
-						if (!string.IsNullOrEmpty(text3))
+						string[] array = text3.Split(new char[] {','});
+						// Pager hrefs are taken to have exactly four comma-separated parts,
+						// the third being the page number. Other links are ignored, but a
+						// non-numeric third part makes int.Parse throw.
+						if (array.Length == 4)
 						{
-							string[] array = text3.Split(new char[] {','});
-							// Pager hrefs are taken to have exactly four comma-separated parts,
-							// the third being the page number. Other links are ignored, but a
-							// non-numeric third part makes int.Parse throw.
-							if (array.Length == 4)
+							int num2 = int.Parse(array[2]);
+							if (num2 == 1)
 							{
-								int num2 = int.Parse(array[2]);
-								if (num2 == 1)
-								{
-									iHTMLElement.click();
-									num = num2;
-									break;
-								}
+								iHTMLElement.click();
+								num = num2;
+								break;
 							}
 						}
-					}
-				}
-				finally
-				{
-					IDisposable disposable2 = enumerator2 as IDisposable;
-					if (disposable2 != null)
-					{
-						disposable2.Dispose();
 					}
 				}
 			}
@@ -113,95 +85,67 @@ namespace VeltaRa
         /// </summary>
         private static void getTable(HTMLDocument ieDoc, int pageNo, ref DataTable dt)
         {
-			IEnumerator enumerator = null;
-			try
+			foreach (object current in (IEnumerable) NewLateBinding.LateGet(ieDoc.getElementById("egp_table_works"), null, "Rows", new object[0], null, null, null))
 			{
-				enumerator = ((IEnumerable) NewLateBinding.LateGet(ieDoc.getElementById("egp_table_works"), null, "Rows", new object[0], null, null, null)).GetEnumerator();
-				while (enumerator.MoveNext())
+				// Skips header rows (parent class "table-th-center") and the caption row whose
+				// first cell starts with the summary title text.
+				if (Operators.ConditionalCompareObjectEqual(NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "ParentElement", new object[0], null, null, null), null, "ClassName", new object[0], null, null, null), "table-th-center", false) || (NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null) != null && NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null).ToString().Contains("Tổng hợp giá dự thầu ")))
 				{
-					object current = enumerator.Current;
-					// Skips header rows (parent class "table-th-center") and the caption row whose
-					// first cell starts with the summary title text.
-					if (Operators.ConditionalCompareObjectEqual(NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "ParentElement", new object[0], null, null, null), null, "ClassName", new object[0], null, null, null), "table-th-center", false) || (NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null) != null && NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null).ToString().Contains("Tổng hợp giá dự thầu ")))
-					{
-						continue;
-					}
-					else if (NewLateBinding.LateGet(current, null, "Cells", new object[] {4}, null, null, null) == null)
-					{
-						DataRowCollection rows = dt.Rows;
-						object[] values = new object[]
-						{
-							NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null),
-							NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {1}, null, null, null), null, "outerText", new object[0], null, null, null),
-							null,
-							null
-						};
-						rows.Add(values);
-					}
-					else
-					{
-						// Converts a quantity such as "1.234,5" to 1234.5 by dropping dot
-						// separators and turning the decimal comma into a dot. The result is
-						// parsed with the invariant culture, which uses a dot as the decimal
-						// point.
-						double value = double.Parse(Conversions.ToString(NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {3}, null, null, null), null, "outerText", new object[0], null, null, null)).Replace(".", "").Replace(",", "."), CultureInfo.InvariantCulture);
-						DataRowCollection rows2 = dt.Rows;
-						object[] values2 = new object[]
-						{
-							NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null),
-							NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {1}, null, null, null), null, "outerText", new object[0], null, null, null),
-							value,
-							NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {4}, null, null, null), null, "outerText", new object[0], null, null, null)
-						};
-						rows2.Add(values2);
-					}
+					continue;
 				}
-			}
-			finally
-			{
-				IDisposable disposable = enumerator as IDisposable;
-				if (disposable != null)
+				else if (NewLateBinding.LateGet(current, null, "Cells", new object[] {4}, null, null, null) == null)
 				{
-					disposable.Dispose();
+					DataRowCollection rows = dt.Rows;
+					object[] values = new object[]
+					{
+						NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null),
+						NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {1}, null, null, null), null, "outerText", new object[0], null, null, null),
+						null,
+						null
+					};
+					rows.Add(values);
+				}
+				else
+				{
+					// Converts a quantity such as "1.234,5" to 1234.5 by dropping dot
+					// separators and turning the decimal comma into a dot. The result is
+					// parsed with the invariant culture, which uses a dot as the decimal
+					// point.
+					double value = double.Parse(Conversions.ToString(NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {3}, null, null, null), null, "outerText", new object[0], null, null, null)).Replace(".", "").Replace(",", "."), CultureInfo.InvariantCulture);
+					DataRowCollection rows2 = dt.Rows;
+					object[] values2 = new object[]
+					{
+						NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null),
+						NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {1}, null, null, null), null, "outerText", new object[0], null, null, null),
+						value,
+						NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {4}, null, null, null), null, "outerText", new object[0], null, null, null)
+					};
+					rows2.Add(values2);
 				}
 			}
 			IHTMLElement iHTMLElement = ieDoc.getElementById("nextBackTable");
 			if (iHTMLElement != null)
 			{
 				object obj = NewLateBinding.LateGet(iHTMLElement, null, "getElementsByTagName", new object[] {"a"}, null, null, null);
-				IEnumerator enumerator2 = null;
-				try
+				foreach (IHTMLElement iHTMLElement2 in (IEnumerable) obj)
 				{
-					enumerator2 = ((IEnumerable) obj).GetEnumerator();
-					while (enumerator2.MoveNext())
+					string text = Conversions.ToString(iHTMLElement2.getAttribute("href", 0));
+					if (!string.IsNullOrEmpty(text))
 					{
-						IHTMLElement iHTMLElement2 = (IHTMLElement) enumerator2.Current;
-						string text = Conversions.ToString(iHTMLElement2.getAttribute("href", 0));
-						if (!string.IsNullOrEmpty(text))
+						string[] array = text.Split(new char[] {','});
+						if (array.Length == 4)
 						{
-							string[] array = text.Split(new char[] {','});
-							if (array.Length == 4)
+							int num = int.Parse(array[2]);
+							if (pageNo < num)
 							{
-								int num = int.Parse(array[2]);
-								if (pageNo < num)
-								{
-									iHTMLElement2.click();
-									// The new page is read within the same document object.
-									// Whether the click has finished loading before reading begins
-									// is not checked here.
-									getTable(ieDoc, num, ref dt);
-									break;
-								}
+								iHTMLElement2.click();
+								// The new page is read within the same document object.
+								// Whether the click has finished loading before reading begins
+								// is not checked here.
+								getTable(ieDoc, num, ref dt);
+								break;
 							}
 						}
-					}
-				}
-				finally
-				{
-					IDisposable disposable2 = enumerator2 as IDisposable;
-					if (disposable2 != null)
-					{
-						disposable2.Dispose();
 					}
 				}
 			}
@@ -216,26 +160,12 @@ namespace VeltaRa
 			InternetExplorer internetExplorer = null;
 			string text = "muasamcong.mpi.gov.vn:8081/";
 			string text2 = "/bang_gia_xl";
-			IEnumerator enumerator = null;
-			try
+			foreach (InternetExplorer candidate in new ShellWindows())
 			{
-				enumerator = new ShellWindows().GetEnumerator();
-				while (enumerator.MoveNext())
+				if (candidate.LocationURL.Contains(text) && candidate.LocationURL.Contains(text2))
 				{
-					InternetExplorer candidate = (InternetExplorer) enumerator.Current;
-					if (candidate.LocationURL.Contains(text) && candidate.LocationURL.Contains(text2))
-					{
-						internetExplorer = candidate;
-						break;
-					}
-				}
-			}
-			finally
-			{
-				IDisposable disposable = enumerator as IDisposable;
-				if (disposable != null)
-				{
-					disposable.Dispose();
+					internetExplorer = candidate;
+					break;
 				}
 			}
 			if (internetExplorer == null)
@@ -248,36 +178,22 @@ namespace VeltaRa
 			if (nextBackTable != null)
 			{
 				object obj = NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null, null, null);
-				IEnumerator enumerator2 = null;
-				try
+				foreach (IHTMLElement iHTMLElement in (IEnumerable) obj)
 				{
-					enumerator2 = ((IEnumerable) obj).GetEnumerator();
-					while (enumerator2.MoveNext())
+					string text3 = Conversions.ToString(iHTMLElement.getAttribute("href", 0));
+					if (!string.IsNullOrEmpty(text3))
 					{
-						IHTMLElement iHTMLElement = (IHTMLElement) enumerator2.Current;
-						string text3 = Conversions.ToString(iHTMLElement.getAttribute("href", 0));
-						if (!string.IsNullOrEmpty(text3))
+						string[] array = text3.Split(new char[] {','});
+						if (array.Length == 4)
 						{
-							string[] array = text3.Split(new char[] {','});
-							if (array.Length == 4)
+							int num2 = int.Parse(array[2]);
+							if (num2 == 1)
 							{
-								int num2 = int.Parse(array[2]);
-								if (num2 == 1)
-								{
-									iHTMLElement.click();
-									num = num2;
-									break;
-								}
+								iHTMLElement.click();
+								num = num2;
+								break;
 							}
 						}
-					}
-				}
-				finally
-				{
-					IDisposable disposable2 = enumerator2 as IDisposable;
-					if (disposable2 != null)
-					{
-						disposable2.Dispose();
 					}
 				}
 			}
@@ -294,74 +210,60 @@ namespace VeltaRa
 		{
             double amount = 0.0;
             string unit = "";
-            IEnumerator e = null;
-            try
+            foreach (object row in (IEnumerable) NewLateBinding.LateGet(ieDoc.getElementById("egp_table_works"), null, "Rows", new object[0], null, null, null))
             {
-                e = ((IEnumerable) NewLateBinding.LateGet(ieDoc.getElementById("egp_table_works"), null, "Rows", new object[0], null, null, null)).GetEnumerator();
-                while (e.MoveNext())
+                if (Operators.ConditionalCompareObjectEqual(NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "ParentElement", new object[0], null, null, null),
+                    null, "ClassName", new object[0], null, null, null), "table-th-center", false) ||
+                    (NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] { 0 }, null, null, null), null, "outerText", new object[0], null, null, null) != null && NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] { 0 }, null, null, null), null, "outerText", new object[0], null, null, null).ToString().Contains("Tổng hợp giá dự thầu ")))
+                { continue; }
+
+                if (NewLateBinding.LateGet(row, null, "Cells", new object[] { 4 }, null, null, null) != null)
                 {
-                    object row = e.Current;
-                    if (Operators.ConditionalCompareObjectEqual(NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "ParentElement", new object[0], null, null, null),
-                        null, "ClassName", new object[0], null, null, null), "table-th-center", false) ||
-                        (NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] { 0 }, null, null, null), null, "outerText", new object[0], null, null, null) != null && NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] { 0 }, null, null, null), null, "outerText", new object[0], null, null, null).ToString().Contains("Tổng hợp giá dự thầu ")))
-                    { continue; }
+                    amount = double.Parse(Conversions.ToString(NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {3}, null, null, null), null, "outerText", new object[0], null, null, null)).Replace(".", "").Replace(",", "."), CultureInfo.InvariantCulture);
+                    unit = Conversions.ToString(NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {4}, null, null, null), null, "outerText", new object[0], null, null, null));
 
-                    if (NewLateBinding.LateGet(row, null, "Cells", new object[] { 4 }, null, null, null) != null)
-                    {
-                        amount = double.Parse(Conversions.ToString(NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {3}, null, null, null), null, "outerText", new object[0], null, null, null)).Replace(".", "").Replace(",", "."), CultureInfo.InvariantCulture);
-                        unit = Conversions.ToString(NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {4}, null, null, null), null, "outerText", new object[0], null, null, null));
-
-                        // Only rows that have a fifth cell are checked against dt's row count.
-                        // Running out of dt rows stops the whole run with a row-count mismatch
-                        // error.
-                        if (dt.Rows.Count <= rowIdx)
-						{ 
-							throw new Exception(
-								"Số dòng ở 'Bảng đơn giá' với số dòng ở 'BẢNG TỔNG HỢP GIÁ DỰ THẦU' trên website không trùng nhau"); 
-						}
-
-						double amount2 = Conversions.ToDouble(dt.Rows[rowIdx]["Amount"]);
-						string unit2 = Conversions.ToString(dt.Rows[rowIdx]["Unit"]);
-                        // The doubles are compared exactly. 1234.5 parsed from "1.234,5" matches a
-                        // stored 1234.5, but any rounding difference skips the row without an
-                        // error.
-                        if (amount2 == amount && Operators.CompareString(unit2, unit, false) == 0)
-                        {
-                            int childCount = Conversions.ToInteger(NewLateBinding.LateGet(
-                                NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {5},
-                                    null, null, null), null, "Children", new object[0], null, null, null), null,
-                                "Length", new object[0], null, null, null));
-                            for (int childIdx = 0; childIdx < childCount; childIdx++)
-                            {
-                                object child = NewLateBinding.LateGet(
-                                    NewLateBinding.LateGet(row, null, "Cells", new object[] {5}, null, null, null), null,
-                                    "Children", new object[] {childIdx}, null, null, null);
-
-                                // Every text input in the sixth cell receives the price. Other
-                                // children, such as hidden fields, are left as they are.
-                                if (Operators.ConditionalCompareObjectEqual(NewLateBinding.LateGet(child, null, "Type",
-                                    new object[0], null, null, null), "text", false))
-                                {
-                                    NewLateBinding.LateSetComplex(child, null, "Value",
-                                        new object[] { dt.Rows[rowIdx]["DonGia"] }, null, null, false, true);
-                                }
-                            }
-                        }
+                    // Only rows that have a fifth cell are checked against dt's row count.
+                    // Running out of dt rows stops the whole run with a row-count mismatch
+                    // error.
+                    if (dt.Rows.Count <= rowIdx)
+					{ 
+						throw new Exception(
+							"Số dòng ở 'Bảng đơn giá' với số dòng ở 'BẢNG TỔNG HỢP GIÁ DỰ THẦU' trên website không trùng nhau"); 
 					}
 
-                    // Incremented for every non-skipped web row, including rows without a fifth
-                    // cell, so it stays aligned with the order GetCVmoiThau produced. checked
-                    // throws on overflow.
-                    rowIdx = checked(rowIdx + 1);
-                }
-            }
-            finally
-            {
-                var tempVar = e as IDisposable;
-                if (tempVar != null)
-                {
-                    tempVar.Dispose();
-                }
+					double amount2 = Conversions.ToDouble(dt.Rows[rowIdx]["Amount"]);
+					string unit2 = Conversions.ToString(dt.Rows[rowIdx]["Unit"]);
+                    // The doubles are compared exactly. 1234.5 parsed from "1.234,5" matches a
+                    // stored 1234.5, but any rounding difference skips the row without an
+                    // error.
+                    if (amount2 == amount && Operators.CompareString(unit2, unit, false) == 0)
+                    {
+                        int childCount = Conversions.ToInteger(NewLateBinding.LateGet(
+                            NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {5},
+                                null, null, null), null, "Children", new object[0], null, null, null), null,
+                            "Length", new object[0], null, null, null));
+                        for (int childIdx = 0; childIdx < childCount; childIdx++)
+                        {
+                            object child = NewLateBinding.LateGet(
+                                NewLateBinding.LateGet(row, null, "Cells", new object[] {5}, null, null, null), null,
+                                "Children", new object[] {childIdx}, null, null, null);
+
+                            // Every text input in the sixth cell receives the price. Other
+                            // children, such as hidden fields, are left as they are.
+                            if (Operators.ConditionalCompareObjectEqual(NewLateBinding.LateGet(child, null, "Type",
+                                new object[0], null, null, null), "text", false))
+                            {
+                                NewLateBinding.LateSetComplex(child, null, "Value",
+                                    new object[] { dt.Rows[rowIdx]["DonGia"] }, null, null, false, true);
+                            }
+                        }
+                    }
+				}
+
+                // Incremented for every non-skipped web row, including rows without a fifth
+                // cell, so it stays aligned with the order GetCVmoiThau produced. checked
+                // throws on overflow.
+                rowIdx = checked(rowIdx + 1);
             }
             var nextBackTable = ieDoc.getElementById("nextBackTable");
             // Moves to the next page only while dt still has unmatched rows.
@@ -369,32 +271,17 @@ namespace VeltaRa
             {
 	            var obj = NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null,
 		            null, null);
-	            IEnumerator enumerator2 = null;
-	            try
+	            foreach (IHTMLElement iHtmlElement2 in (IEnumerable) obj)
 	            {
-		            enumerator2 = ((IEnumerable) obj).GetEnumerator();
-		            while (enumerator2.MoveNext())
-		            {
-			            var iHtmlElement2 = (IHTMLElement) enumerator2.Current;
-
-			            var text = Conversions.ToString(iHtmlElement2.getAttribute("href", 0));
-			            if (string.IsNullOrEmpty(text)) continue;
-			            var array = text.Split(',');
-			            if (array.Length != 4) continue;
-			            var num = int.Parse(array[2]);
-			            if (pageNo >= num) continue;
-			            iHtmlElement2.click();
-			            setTable(ieDoc, num, dt, rowIdx);
-			            break;
-		            }
-	            }
-	            finally
-	            {
-		            var tempVar2 = enumerator2 as IDisposable;
-		            if (tempVar2 != null)
-		            {
-			            tempVar2.Dispose();
-		            }
+		            var text = Conversions.ToString(iHtmlElement2.getAttribute("href", 0));
+		            if (string.IsNullOrEmpty(text)) continue;
+		            var array = text.Split(',');
+		            if (array.Length != 4) continue;
+		            var num = int.Parse(array[2]);
+		            if (pageNo >= num) continue;
+		            iHtmlElement2.click();
+		            setTable(ieDoc, num, dt, rowIdx);
+		            break;
 	            }
             }
         }
