@@ -95,15 +95,13 @@ namespace VeltaRa
 				}
 				else if (NewLateBinding.LateGet(current, null, "Cells", new object[] {4}, null, null, null) == null)
 				{
-					DataRowCollection rows = dt.Rows;
-					object[] values = new object[]
+					dt.Rows.Add(new object[]
 					{
 						NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null),
 						NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {1}, null, null, null), null, "outerText", new object[0], null, null, null),
 						null,
 						null
-					};
-					rows.Add(values);
+					});
 				}
 				else
 				{
@@ -112,15 +110,13 @@ namespace VeltaRa
 					// parsed with the invariant culture, which uses a dot as the decimal
 					// point.
 					double value = double.Parse(Conversions.ToString(NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {3}, null, null, null), null, "outerText", new object[0], null, null, null)).Replace(".", "").Replace(",", "."), CultureInfo.InvariantCulture);
-					DataRowCollection rows2 = dt.Rows;
-					object[] values2 = new object[]
+					dt.Rows.Add(new object[]
 					{
 						NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null),
 						NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {1}, null, null, null), null, "outerText", new object[0], null, null, null),
 						value,
 						NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {4}, null, null, null), null, "outerText", new object[0], null, null, null)
-					};
-					rows2.Add(values2);
+					});
 				}
 			}
 			IHTMLElement iHTMLElement = ieDoc.getElementById("nextBackTable");
