@@ -22,15 +22,15 @@ namespace VeltaRa
         public static DataTable GetCVmoiThau()
         {
 			InternetExplorer internetExplorer = null;
-			string text = "muasamcong.mpi.gov.vn:8081/";
-			string text2 = "/bang_gia_xl";
+			string host = "muasamcong.mpi.gov.vn:8081/";
+			string pathFragment = "/bang_gia_xl";
 			// ShellWindows is the shell's collection of open windows. Only the first window
 			// whose URL holds both the host and the path fragment is used.
 			foreach (InternetExplorer candidate in new ShellWindows())
 			{
 				// Both substrings must match. A window on the portal but on another form is
 				// skipped.
-				if (candidate.LocationURL.Contains(text) && candidate.LocationURL.Contains(text2))
+				if (candidate.LocationURL.Contains(host) && candidate.LocationURL.Contains(pathFragment))
 				{
 					internetExplorer = candidate;
 					break;
@@ -40,43 +40,43 @@ namespace VeltaRa
 			{
 				throw new Exception("Xin hãy mở trang web 'Mẫu số 18. BẢNG TỔNG HỢP GIÁ DỰ THẦU'");
 			}
-			HTMLDocument hTMLDocument = (HTMLDocument) internetExplorer.Document;
+			HTMLDocument ieDoc = (HTMLDocument) internetExplorer.Document;
 			// Reading always starts from page 1. When the pager link for page 1 exists it is
 			// clicked first, so a table left on a later page is reread from its start.
-			int num = 1;
-			IHTMLElement nextBackTable = hTMLDocument.getElementById("nextBackTable");
+			int pageNo = 1;
+			IHTMLElement nextBackTable = ieDoc.getElementById("nextBackTable");
 			if (nextBackTable != null)
 			{
-				object obj = NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null, null, null);
-				foreach (IHTMLElement iHTMLElement in (IEnumerable) obj)
+				object links = NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null, null, null);
+				foreach (IHTMLElement link in (IEnumerable) links)
 				{
-					string text3 = Conversions.ToString(iHTMLElement.getAttribute("href", 0));
-					if (!string.IsNullOrEmpty(text3))
+					string href = Conversions.ToString(link.getAttribute("href", 0));
+					if (!string.IsNullOrEmpty(href))
 					{
-						string[] array = text3.Split(new char[] {','});
+						string[] hrefParts = href.Split(new char[] {','});
 						// Pager hrefs are taken to have exactly four comma-separated parts,
 						// the third being the page number. Other links are ignored, but a
 						// non-numeric third part makes int.Parse throw.
-						if (array.Length == 4)
+						if (hrefParts.Length == 4)
 						{
-							int num2 = int.Parse(array[2]);
-							if (num2 == 1)
+							int linkPageNo = int.Parse(hrefParts[2]);
+							if (linkPageNo == 1)
 							{
-								iHTMLElement.click();
-								num = num2;
+								link.click();
+								pageNo = linkPageNo;
 								break;
 							}
 						}
 					}
 				}
 			}
-			DataTable dataTable2 = new DataTable();
-			dataTable2.Columns.Add("Stt");
-			dataTable2.Columns.Add("Name");
-			dataTable2.Columns.Add("Amount");
-			dataTable2.Columns.Add("Unit");
-			getTable(hTMLDocument, num, ref dataTable2);
-			return dataTable2;
+			DataTable dt = new DataTable();
+			dt.Columns.Add("Stt");
+			dt.Columns.Add("Name");
+			dt.Columns.Add("Amount");
+			dt.Columns.Add("Unit");
+			getTable(ieDoc, pageNo, ref dt);
+			return dt;
         }
         /// <summary>
         /// Appends the rows of the current page, then clicks the first pager link whose page number
@@ -85,20 +85,20 @@ namespace VeltaRa
         /// </summary>
         private static void getTable(HTMLDocument ieDoc, int pageNo, ref DataTable dt)
         {
-			foreach (object current in (IEnumerable) NewLateBinding.LateGet(ieDoc.getElementById("egp_table_works"), null, "Rows", new object[0], null, null, null))
+			foreach (object row in (IEnumerable) NewLateBinding.LateGet(ieDoc.getElementById("egp_table_works"), null, "Rows", new object[0], null, null, null))
 			{
 				// Skips header rows (parent class "table-th-center") and the caption row whose
 				// first cell starts with the summary title text.
-				if (Operators.ConditionalCompareObjectEqual(NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "ParentElement", new object[0], null, null, null), null, "ClassName", new object[0], null, null, null), "table-th-center", false) || (NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null) != null && NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null).ToString().Contains("Tổng hợp giá dự thầu ")))
+				if (Operators.ConditionalCompareObjectEqual(NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "ParentElement", new object[0], null, null, null), null, "ClassName", new object[0], null, null, null), "table-th-center", false) || (NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null) != null && NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null).ToString().Contains("Tổng hợp giá dự thầu ")))
 				{
 					continue;
 				}
-				else if (NewLateBinding.LateGet(current, null, "Cells", new object[] {4}, null, null, null) == null)
+				else if (NewLateBinding.LateGet(row, null, "Cells", new object[] {4}, null, null, null) == null)
 				{
 					dt.Rows.Add(new object[]
 					{
-						NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null),
-						NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {1}, null, null, null), null, "outerText", new object[0], null, null, null),
+						NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null),
+						NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {1}, null, null, null), null, "outerText", new object[0], null, null, null),
 						null,
 						null
 					});
@@ -109,36 +109,36 @@ namespace VeltaRa
 					// separators and turning the decimal comma into a dot. The result is
 					// parsed with the invariant culture, which uses a dot as the decimal
 					// point.
-					double value = double.Parse(Conversions.ToString(NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {3}, null, null, null), null, "outerText", new object[0], null, null, null)).Replace(".", "").Replace(",", "."), CultureInfo.InvariantCulture);
+					double amount = double.Parse(Conversions.ToString(NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {3}, null, null, null), null, "outerText", new object[0], null, null, null)).Replace(".", "").Replace(",", "."), CultureInfo.InvariantCulture);
 					dt.Rows.Add(new object[]
 					{
-						NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null),
-						NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {1}, null, null, null), null, "outerText", new object[0], null, null, null),
-						value,
-						NewLateBinding.LateGet(NewLateBinding.LateGet(current, null, "Cells", new object[] {4}, null, null, null), null, "outerText", new object[0], null, null, null)
+						NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {0}, null, null, null), null, "outerText", new object[0], null, null, null),
+						NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {1}, null, null, null), null, "outerText", new object[0], null, null, null),
+						amount,
+						NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {4}, null, null, null), null, "outerText", new object[0], null, null, null)
 					});
 				}
 			}
-			IHTMLElement iHTMLElement = ieDoc.getElementById("nextBackTable");
-			if (iHTMLElement != null)
+			IHTMLElement nextBackTable = ieDoc.getElementById("nextBackTable");
+			if (nextBackTable != null)
 			{
-				object obj = NewLateBinding.LateGet(iHTMLElement, null, "getElementsByTagName", new object[] {"a"}, null, null, null);
-				foreach (IHTMLElement iHTMLElement2 in (IEnumerable) obj)
+				object links = NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null, null, null);
+				foreach (IHTMLElement link in (IEnumerable) links)
 				{
-					string text = Conversions.ToString(iHTMLElement2.getAttribute("href", 0));
-					if (!string.IsNullOrEmpty(text))
+					string href = Conversions.ToString(link.getAttribute("href", 0));
+					if (!string.IsNullOrEmpty(href))
 					{
-						string[] array = text.Split(new char[] {','});
-						if (array.Length == 4)
+						string[] hrefParts = href.Split(new char[] {','});
+						if (hrefParts.Length == 4)
 						{
-							int num = int.Parse(array[2]);
-							if (pageNo < num)
+							int linkPageNo = int.Parse(hrefParts[2]);
+							if (pageNo < linkPageNo)
 							{
-								iHTMLElement2.click();
+								link.click();
 								// The new page is read within the same document object.
 								// Whether the click has finished loading before reading begins
 								// is not checked here.
-								getTable(ieDoc, num, ref dt);
+								getTable(ieDoc, linkPageNo, ref dt);
 								break;
 							}
 						}
@@ -154,11 +154,11 @@ namespace VeltaRa
         public static void SetGiaThau(DataTable dt)
         {
 			InternetExplorer internetExplorer = null;
-			string text = "muasamcong.mpi.gov.vn:8081/";
-			string text2 = "/bang_gia_xl";
+			string host = "muasamcong.mpi.gov.vn:8081/";
+			string pathFragment = "/bang_gia_xl";
 			foreach (InternetExplorer candidate in new ShellWindows())
 			{
-				if (candidate.LocationURL.Contains(text) && candidate.LocationURL.Contains(text2))
+				if (candidate.LocationURL.Contains(host) && candidate.LocationURL.Contains(pathFragment))
 				{
 					internetExplorer = candidate;
 					break;
@@ -168,25 +168,25 @@ namespace VeltaRa
 			{
 				throw new Exception("Xin hãy mở trang web 'Mẫu số 18. BẢNG TỔNG HỢP GIÁ DỰ THẦU'");
 			}
-			HTMLDocument hTMLDocument = (HTMLDocument) internetExplorer.Document;
-			int num = 1;
-			IHTMLElement nextBackTable = hTMLDocument.getElementById("nextBackTable");
+			HTMLDocument ieDoc = (HTMLDocument) internetExplorer.Document;
+			int pageNo = 1;
+			IHTMLElement nextBackTable = ieDoc.getElementById("nextBackTable");
 			if (nextBackTable != null)
 			{
-				object obj = NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null, null, null);
-				foreach (IHTMLElement iHTMLElement in (IEnumerable) obj)
+				object links = NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null, null, null);
+				foreach (IHTMLElement link in (IEnumerable) links)
 				{
-					string text3 = Conversions.ToString(iHTMLElement.getAttribute("href", 0));
-					if (!string.IsNullOrEmpty(text3))
+					string href = Conversions.ToString(link.getAttribute("href", 0));
+					if (!string.IsNullOrEmpty(href))
 					{
-						string[] array = text3.Split(new char[] {','});
-						if (array.Length == 4)
+						string[] hrefParts = href.Split(new char[] {','});
+						if (hrefParts.Length == 4)
 						{
-							int num2 = int.Parse(array[2]);
-							if (num2 == 1)
+							int linkPageNo = int.Parse(hrefParts[2]);
+							if (linkPageNo == 1)
 							{
-								iHTMLElement.click();
-								num = num2;
+								link.click();
+								pageNo = linkPageNo;
 								break;
 							}
 						}
@@ -195,8 +195,8 @@ namespace VeltaRa
 			}
 			// rowIdx is the position in dt that matches the next web row, and it carries across
 			// pages.
-			int num3 = 0;
-			setTable(hTMLDocument, num, dt, num3);
+			int rowIdx = 0;
+			setTable(ieDoc, pageNo, dt, rowIdx);
         }
 		/// <summary>
 		/// Walks the web rows in step with dt rows. A price is written only where the web quantity
@@ -227,12 +227,12 @@ namespace VeltaRa
 							"Số dòng ở 'Bảng đơn giá' với số dòng ở 'BẢNG TỔNG HỢP GIÁ DỰ THẦU' trên website không trùng nhau"); 
 					}
 
-					double amount2 = Conversions.ToDouble(dt.Rows[rowIdx]["Amount"]);
-					string unit2 = Conversions.ToString(dt.Rows[rowIdx]["Unit"]);
+					double storedAmount = Conversions.ToDouble(dt.Rows[rowIdx]["Amount"]);
+					string storedUnit = Conversions.ToString(dt.Rows[rowIdx]["Unit"]);
                     // The doubles are compared exactly. 1234.5 parsed from "1.234,5" matches a
                     // stored 1234.5, but any rounding difference skips the row without an
                     // error.
-                    if (amount2 == amount && Operators.CompareString(unit2, unit, false) == 0)
+                    if (storedAmount == amount && Operators.CompareString(storedUnit, unit, false) == 0)
                     {
                         int childCount = Conversions.ToInteger(NewLateBinding.LateGet(
                             NewLateBinding.LateGet(NewLateBinding.LateGet(row, null, "Cells", new object[] {5},
@@ -265,18 +265,18 @@ namespace VeltaRa
             // Moves to the next page only while dt still has unmatched rows.
             if (rowIdx < dt.Rows.Count && nextBackTable != null)
             {
-	            var obj = NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null,
+	            var links = NewLateBinding.LateGet(nextBackTable, null, "getElementsByTagName", new object[] {"a"}, null,
 		            null, null);
-	            foreach (IHTMLElement iHtmlElement2 in (IEnumerable) obj)
+	            foreach (IHTMLElement link in (IEnumerable) links)
 	            {
-		            var text = Conversions.ToString(iHtmlElement2.getAttribute("href", 0));
-		            if (string.IsNullOrEmpty(text)) continue;
-		            var array = text.Split(',');
-		            if (array.Length != 4) continue;
-		            var num = int.Parse(array[2]);
-		            if (pageNo >= num) continue;
-		            iHtmlElement2.click();
-		            setTable(ieDoc, num, dt, rowIdx);
+		            var href = Conversions.ToString(link.getAttribute("href", 0));
+		            if (string.IsNullOrEmpty(href)) continue;
+		            var hrefParts = href.Split(',');
+		            if (hrefParts.Length != 4) continue;
+		            var linkPageNo = int.Parse(hrefParts[2]);
+		            if (pageNo >= linkPageNo) continue;
+		            link.click();
+		            setTable(ieDoc, linkPageNo, dt, rowIdx);
 		            break;
 	            }
             }
