@@ -211,7 +211,7 @@ namespace MivaTix
         });
       if ((sp_Rows != null) && (sp_Rows.Count > 0))
       {
-        for (int i = 0, loopTo = sp_Rows.Count - 1; i <= loopTo; i++)
+        for (int i = 0; i < sp_Rows.Count; i++)
         {
           itmDr = Strings.Split(sp_Rows[i], ";");
           if ((itmDr[1].Trim().ToUpper() == MSNL))
@@ -263,7 +263,7 @@ namespace MivaTix
       }
       int index = -1;
       string[] strRow;
-      for (int i = 0, loopTo = this.NhienLieus.Count - 1; i <= loopTo; i++)
+      for (int i = 0; i < this.NhienLieus.Count; i++)
       {
         strRow = Strings.Split(this.NhienLieus[i], ";");
         // Only the first entry whose code matches is removed.
@@ -318,8 +318,7 @@ namespace MivaTix
         itmCols = Strings.Split(itmRows[1], "\\\\\\");
         string[] _dr;
         string str_sLoai;
-        int loopTo = itmCols.Length - 1;
-        for (int i = 0; i <= loopTo; i++)
+        for (int i = 0; i < itmCols.Length; i++)
         {
           _dr = Strings.Split(itmCols[i], ";");
           // Entries with fewer than seven fields are dropped silently. A well-formed entry
