@@ -200,12 +200,11 @@ namespace MivaTix
         this.NhienLieus = new List<string>();
       }
       bool blnDaCo = false;
-      var itmDr = default(string[]);
+      string[] itmDr = null;
 
-      List<string> sp_Rows;
       // Contains is only a coarse filter. The exact field-1 compare below decides whether the code
       // is a duplicate.
-      sp_Rows = this.NhienLieus.FindAll(delegate (string c)
+      List<string> sp_Rows = this.NhienLieus.FindAll(delegate (string c)
         {
           return c.ToUpper().Contains(";" + MSNL + ";");
         });
