@@ -213,7 +213,7 @@ namespace MivaTix
         for (int i = 0; i < sp_Rows.Count; i++)
         {
           itmDr = Strings.Split(sp_Rows[i], ";");
-          if ((itmDr[1].Trim().ToUpper() == MSNL))
+          if (itmDr[1].Trim().ToUpper() == MSNL)
           {
             blnDaCo = true;
             break;
@@ -233,7 +233,7 @@ namespace MivaTix
         itmDr = null;
       }
 
-      if ((blnDaCo == true))
+      if (blnDaCo == true)
       {
         return false;
       }
@@ -248,7 +248,7 @@ namespace MivaTix
     private bool _NhienLieus_Remove(string MSNL)
     {
       MSNL = MSNL.Trim().ToUpper();
-      if ((MSNL == ""))
+      if (MSNL == "")
       {
         return false;
       }
@@ -256,7 +256,7 @@ namespace MivaTix
       {
         return false;
       }
-      if ((this.NhienLieus.Count == 0))
+      if (this.NhienLieus.Count == 0)
       {
         return false;
       }
@@ -266,13 +266,13 @@ namespace MivaTix
       {
         strRow = Strings.Split(this.NhienLieus[i], ";");
         // Only the first entry whose code matches is removed.
-        if ((strRow[1].Trim().ToUpper() == MSNL))
+        if (strRow[1].Trim().ToUpper() == MSNL)
         {
           index = i;
           break;
         }
       }
-      if ((index >= 0))
+      if (index >= 0)
       {
         this.NhienLieus.RemoveAt(index);
         return true;
@@ -285,7 +285,7 @@ namespace MivaTix
       // Clear runs first, so a rejected string still leaves an empty norm with HSThuHoi = 1 and
       // both lists non-null.
       this.Clear();
-      if ((ChuoiDMMay == ""))
+      if (ChuoiDMMay == "")
       {
         return false;
       }
@@ -293,26 +293,26 @@ namespace MivaTix
       // Input without "///" yields one piece and is rejected. Everything after a second "///" is
       // ignored.
       string[] itmRows = Strings.Split(ChuoiDMMay, "///");
-      if ((itmRows.Length == 1))
+      if (itmRows.Length == 1)
       {
         return false;
       }
 
       string[] itmCols = Strings.Split(itmRows[0], ";");
       // With fewer than six header fields, the values Clear set are kept, including HSThuHoi = 1.
-      if ((itmCols.Length >= 6))
+      if (itmCols.Length >= 6)
       {
         this.NguyenGia = Conversions.ToDouble(itmCols[0]);
         // The shift count is stored as a double in text. It is rounded here, and a value too large
         // for int throws OverflowException.
-        this.SoCaTrenNam = checked((int)(Math.Round(Conversions.ToDouble(itmCols[1]))));
+        this.SoCaTrenNam = checked((int)Math.Round(Conversions.ToDouble(itmCols[1])));
         this.HSThuHoi = Conversions.ToDouble(itmCols[2]);
         this.CPKhauHao = Conversions.ToDouble(itmCols[3]);
         this.CPSuaChua = Conversions.ToDouble(itmCols[4]);
         this.CPKhac = Conversions.ToDouble(itmCols[5]);
       }
 
-      if ((itmRows[1] != ""))
+      if (itmRows[1] != "")
       {
         itmCols = Strings.Split(itmRows[1], "\\\\\\");
         string[] _dr;
@@ -322,12 +322,12 @@ namespace MivaTix
           _dr = Strings.Split(itmCols[i], ";");
           // Entries with fewer than seven fields are dropped silently. A well-formed entry
           // ";MS;KL;C;NC;;" splits into seven fields, and field 1 is the code.
-          if ((_dr.Length >= 7))
+          if (_dr.Length >= 7)
           {
             str_sLoai = _dr[4].Trim().ToUpper();
             // Entries with no NC/NL type in field 4 are sorted by their code. The listed codes go
             // to fuel, and everything else goes to operators.
-            if ((str_sLoai != "NC" & str_sLoai != "NL"))
+            if (str_sLoai != "NC" & str_sLoai != "NL")
             {
               if (";Đ;D;M;X;NLP999;".Contains(";" + _dr[1].Trim().ToUpper() + ";"))
               {
@@ -339,7 +339,7 @@ namespace MivaTix
               }
             }
 
-            if ((str_sLoai == "NL"))
+            if (str_sLoai == "NL")
             {
               this.NhienLieus.Add(itmCols[i]);
             }
