@@ -5,7 +5,7 @@ Imports RenreDex
 Imports RenreDex.Zendaria.ZendariaData
 Imports BrameNix.mEnums
 
-' Form1's export to Excel of a settlement (issues 15/16): the phases' saved sheet tables become the export data
+' Form1's export to Excel of a settlement: the phases' saved sheet tables become the export data
 ' (AllHM2Str), the export's progress form fills a copy of the shipped template (Data\Export.xls) with it, and the workbook,
 ' opened again, holds each phase's works under its name with its total, and the project's details.
 Public Class SettlementExportTests

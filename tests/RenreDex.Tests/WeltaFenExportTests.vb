@@ -2,7 +2,7 @@ Imports Xunit
 Imports BrameNix
 Imports SpreadsheetGear
 
-' The estimate export's sheet writers (005 WeltaFen / ExportExcel_QT, issue 16): each writes its sheet into the
+' The estimate export's sheet writers (005 WeltaFen / ExportExcel_QT): each writes its sheet into the
 ' export workbook, the workbook is saved as .xlsx and opened again, and its cells are checked.
 Public Class WeltaFenExportTests
 

@@ -2,7 +2,7 @@ Imports Xunit
 Imports BrameNix
 Imports SpreadsheetGear
 
-' Sheets of the estimate export (issue 16) written from a project of two items: the workbook is saved as .xlsx,
+' Sheets of the estimate export written from a project of two items: the workbook is saved as .xlsx,
 ' opened again and its cells checked.
 Public Class WeltaFenSheetTests
 
