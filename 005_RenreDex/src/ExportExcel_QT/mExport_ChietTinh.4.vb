@@ -13,7 +13,7 @@ Partial Module mExport_ChietTinh
     Private Function Write_ChietTinh_HM_ChietTinhDoc_Chuan(ByVal HMData As cHMData, ByVal iHMIndex As Integer,
                                                                  ByVal WBV As WorkbookView, ByVal WS As IWorksheet,
                                                                  ByRef RowIndex As Integer) As Boolean
-        Dim ncvfdxrwds As Integer
+        Dim TLRowIndex As Integer
         Try
             With WS
                 Dim dtGrid As DataTable = HMData.Datas("GridChietTinh")
@@ -39,7 +39,7 @@ Partial Module mExport_ChietTinh
                 Dim csplit() As String
                 ' Rows are written in source RowIndex order. The relative-row rewrites below
                 ' depend on sheet rows following the source rows one to one.
-                Dim dtrwzz() As System.Data.DataRow = dtGrid.Select("", "RowIndex")
+                Dim SortedRows() As System.Data.DataRow = dtGrid.Select("", "RowIndex")
                 Dim irowbatdau As Integer = RowIndex
                 Dim irowbatdautlcv, rowindex_ As Integer
                 irowbatdautlcv = -1
@@ -53,7 +53,7 @@ Partial Module mExport_ChietTinh
                 Dim ichdgeipdc As Integer = -1
                 Dim ichdnhancong As Integer = -1
                 Dim ichdmtc As Integer = -1
-                Dim irwtttilelkkcvc As Integer = -1
+                Dim irwTTPK As Integer = -1
                 Dim mscvx As String
                 Dim rwnuoc As Integer = -1
                 Dim _keynuoc As Integer = -1
@@ -66,15 +66,15 @@ Partial Module mExport_ChietTinh
                 Dim irwhstkvc As Integer = -1
                 ' nbgrinx marks the current NhomBuGia row. -1 means none.
                 nbgrinx = -1
-                For imaxrw As Integer = 0 To dtrwzz.Length() - 1
+                For imaxrw As Integer = 0 To SortedRows.Length() - 1
                     nhomtruoc = nhomhientai
-                    nhomhientai = dtrwzz(imaxrw)("Nhom")
-                    rowindex_ = dtrwzz(imaxrw)("RowIndex")
+                    nhomhientai = SortedRows(imaxrw)("Nhom")
+                    rowindex_ = SortedRows(imaxrw)("RowIndex")
 
-                    mscvx = dtrwzz(imaxrw)("MSVT")
+                    mscvx = SortedRows(imaxrw)("MSVT")
 
                     For jMaxCol As Integer = 0 To 8
-                        Value1 = dtrwzz(imaxrw)(jMaxCol)
+                        Value1 = SortedRows(imaxrw)(jMaxCol)
                         rc.FromStr(1, 1, Value1)
                         .Cells(RowIndex, jMaxCol).Value = rc.Value
                     Next
@@ -87,13 +87,13 @@ Partial Module mExport_ChietTinh
                     End If
                     ' CV rows repeat column 2's value in column D.
                     If nhomhientai = "CV" Then
-                        Value1 = dtrwzz(imaxrw)(2)
+                        Value1 = SortedRows(imaxrw)(2)
                         rc.FromStr(1, 1, Value1)
                         .Cells(RowIndex, 3).Value = rc.Value
                     End If
 
 
-                    Value1 = dtrwzz(imaxrw)(9)
+                    Value1 = SortedRows(imaxrw)(9)
                     rc.FromStr(1, 1, Value1)
                     Value1 = rc.Formula
                     Dim frmlafpicnh As String = Value1.ToUpper
@@ -135,7 +135,7 @@ Partial Module mExport_ChietTinh
                         Value1 = "=SUM(J" & RowIndex + Converts.ToInt(csplit(0), 0) - rowindex_ & ":J" & RowIndex + Converts.ToInt(csplit(1), 0) - rowindex_ & ")"
                         .Cells(RowIndex, 9).Formula = Value1
                     Else
-                        .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(Value1, CInt(dtrwzz(imaxrw)("RowIndex")), RowIndex)
+                        .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(Value1, CInt(SortedRows(imaxrw)("RowIndex")), RowIndex)
                     End If
 
                     Select Case nhomhientai
@@ -165,13 +165,13 @@ Partial Module mExport_ChietTinh
                         Case "CV"
                             ' The previous item's value is passed in. The result is the row used
                             ' on the TienLuong sheet (wsTL) and, 1-based, on the KLQT sheet.
-                            ncvfdxrwds = Findextlrinxd(dtrwzz(imaxrw), iHMIndex, mscvtim, ncvfdxrwds, False)
+                            TLRowIndex = Findextlrinxd(SortedRows(imaxrw), iHMIndex, mscvtim, TLRowIndex, False)
 
                             irowbatdauvt = -1
                             ' The stored value has the form "a>b". The part after ">" becomes
                             ' irowbatdauvt, which forms part of the THM lookup key.
-                            If mExport_TienLuong.TienLuong_RowIndexConversionInv.ContainsKey(ncvfdxrwds) Then
-                                Value1 = mExport_TienLuong.TienLuong_RowIndexConversionInv(ncvfdxrwds)
+                            If mExport_TienLuong.TienLuong_RowIndexConversionInv.ContainsKey(TLRowIndex) Then
+                                Value1 = mExport_TienLuong.TienLuong_RowIndexConversionInv(TLRowIndex)
                                 csplit = Split(Value1, ">")
                                 irowbatdauvt = Converts.ToInt(csplit(1), 0)
                             End If
@@ -182,7 +182,7 @@ Partial Module mExport_ChietTinh
                                 .Range(irowbatdautlcv, 0, RowIndex - 1, 9).VerticalAlignment = VAlign.Top
                             End If
                             irowbatdautlcv = RowIndex
-                            With dtrwzz(imaxrw)
+                            With SortedRows(imaxrw)
 
                                 mscv = .Item("MSCV")
                                 rc.FromStr(1, 1, mscv)
@@ -234,23 +234,23 @@ Partial Module mExport_ChietTinh
                                     ' Links the item's row on the TienLuong sheet back to this
                                     ' group total. Columns 13 to 16 hold VL, VLP, NC and M, and
                                     ' all are gated by amcalrdg_VL.
-                                    If amcalrdg_VL Then wsTL.Cells(ncvfdxrwds, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    If amcalrdg_VL Then wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomVLC"
                                     ichdvlphu = RowIndex
                                     _rwnhomhientai = "NhomVLC"
-                                    If amcalrdg_VL Then wsTL.Cells(ncvfdxrwds, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    If amcalrdg_VL Then wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomVLP"
                                     ichdgeipdc = RowIndex
                                     _rwnhomhientai = "NhomVLP"
-                                    If amcalrdg_VL Then wsTL.Cells(ncvfdxrwds, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    If amcalrdg_VL Then wsTL.Cells(TLRowIndex, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomNC"
                                     ichdnhancong = RowIndex
                                     _rwnhomhientai = "NhomNC"
-                                    If amcalrdg_VL Then wsTL.Cells(ncvfdxrwds, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    If amcalrdg_VL Then wsTL.Cells(TLRowIndex, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomM"
                                     ichdmtc = RowIndex
                                     _rwnhomhientai = "NhomM"
-                                    If amcalrdg_VL Then wsTL.Cells(ncvfdxrwds, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    If amcalrdg_VL Then wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     nbgrinx = -1
 
                                     geimaytrongcv = ""
@@ -266,7 +266,7 @@ Partial Module mExport_ChietTinh
 
                         Case "VT"
                             rwnuoc = -1
-                            _keynuoc = fndpvtrn(dtrwzz(imaxrw), iHMIndex, ncvfdxrwds)
+                            _keynuoc = fndpvtrn(SortedRows(imaxrw), iHMIndex, TLRowIndex)
                             If _keynuoc > 0 Then
                                 .Cells(RowIndex, 6).Formula = "=PTVT!G" & _keynuoc + 1
                             End If
@@ -286,14 +286,14 @@ Partial Module mExport_ChietTinh
                                 End If
 
                                 irwttskhma = RowIndex
-                                .Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(_rwnhomhientai = "NhomM", "X", IIf(_rwnhomhientai = "NhomNC", "W", "V")) & (ncvfdxrwds + 1)
+                                .Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(_rwnhomhientai = "NhomM", "X", IIf(_rwnhomhientai = "NhomNC", "W", "V")) & (TLRowIndex + 1)
                             Else
                                 ' Collects this row's G*H for a later Z...999 row. The collection
                                 ' is reset at each group header, so only the current group is
                                 ' summed.
                                 rwchtinhhshh += "+Gz*Hz".Replace("z", RowIndex + 1)
                                 If _rwnhomhientai = "NhomM" Then
-                                    rwnuoc = fndmyrn(dtrwzz(imaxrw), iHMIndex)
+                                    rwnuoc = fndmyrn(SortedRows(imaxrw), iHMIndex)
                                     If rwnuoc > 0 Then
                                         ' Column E shows " - " followed by the name from the price
                                         ' sheet's column E.
@@ -302,48 +302,48 @@ Partial Module mExport_ChietTinh
                                         ' CoBuGiaCM chooses which 'Giá Máy' price column feeds G.
                                         .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & rwnuoc + 1
                                     ElseIf mscvx = "" Then
-                                        Value1 = dtrwzz(imaxrw)("ThanhPhanHP")
+                                        Value1 = SortedRows(imaxrw)("ThanhPhanHP")
                                         rc.FromStr(1, 1, Value1)
                                         Value1 = Converts.ToStr(rc.Value, "").Substring(3)
                                         ' Rows without a code priced "theo đơn giá" take their
                                         ' price from the item's KLQT row. Here that is column Q
                                         ' for machines.
                                         If Value1.ToLower.Contains("theo đơn giá") Then
-                                            .Cells(RowIndex, 7).Formula = "='" & mExportExcFile.WSName_KLQT & "'!Q" & CStr(ncvfdxrwds + 1)
+                                            .Cells(RowIndex, 7).Formula = "='" & mExportExcFile.WSName_KLQT & "'!Q" & CStr(TLRowIndex + 1)
                                         End If
                                     End If
                                 ElseIf _rwnhomhientai = "NhomNC" Then
-                                    rwnuoc = FindNCRow(dtrwzz(imaxrw), iHMIndex)
+                                    rwnuoc = FindNCRow(SortedRows(imaxrw), iHMIndex)
                                     If rwnuoc > 0 Then
                                         .Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá NC'!E" & rwnuoc + 1
                                         .Cells(RowIndex, 5).Formula = "='Giá NC'!F" & rwnuoc + 1
 
                                         .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & rwnuoc + 1
                                     ElseIf mscvx = "" Then
-                                        Value1 = dtrwzz(imaxrw)("ThanhPhanHP")
+                                        Value1 = SortedRows(imaxrw)("ThanhPhanHP")
                                         rc.FromStr(1, 1, Value1)
                                         Value1 = Converts.ToStr(rc.Value, "").Substring(3)
                                         If Value1.ToLower.Contains("theo đơn giá") Then
-                                            .Cells(RowIndex, 7).Formula = "='" & mExportExcFile.WSName_KLQT & "'!P" & CStr(ncvfdxrwds + 1)
+                                            .Cells(RowIndex, 7).Formula = "='" & mExportExcFile.WSName_KLQT & "'!P" & CStr(TLRowIndex + 1)
                                         End If
                                     End If
                                 ElseIf _rwnhomhientai.StartsWith("NhomVL") Then
-                                    rwnuoc = FindVLRow(dtrwzz(imaxrw), iHMIndex)
+                                    rwnuoc = FindVLRow(SortedRows(imaxrw), iHMIndex)
                                     If rwnuoc > 0 Then
                                         .Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá VL'!E" & rwnuoc + 1
                                         .Cells(RowIndex, 5).Formula = "='Giá VL'!F" & rwnuoc + 1
                                         .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & rwnuoc + 1
                                     ElseIf mscvx = "" Then
-                                        Value1 = dtrwzz(imaxrw)("ThanhPhanHP")
+                                        Value1 = SortedRows(imaxrw)("ThanhPhanHP")
                                         rc.FromStr(1, 1, Value1)
                                         Value1 = Converts.ToStr(rc.Value, "").Substring(3)
                                         If Value1.ToLower.Contains("theo đơn giá") Then
                                             ' For materials, "phụ" in the label selects KLQT
                                             ' column O, and otherwise column N.
                                             If Value1.ToLower.Contains("phụ") Then
-                                                .Cells(RowIndex, 7).Formula = "='" & mExportExcFile.WSName_KLQT & "'!O" & CStr(ncvfdxrwds + 1)
+                                                .Cells(RowIndex, 7).Formula = "='" & mExportExcFile.WSName_KLQT & "'!O" & CStr(TLRowIndex + 1)
                                             Else
-                                                .Cells(RowIndex, 7).Formula = "='" & mExportExcFile.WSName_KLQT & "'!N" & CStr(ncvfdxrwds + 1)
+                                                .Cells(RowIndex, 7).Formula = "='" & mExportExcFile.WSName_KLQT & "'!N" & CStr(TLRowIndex + 1)
                                             End If
 
 
@@ -353,7 +353,7 @@ Partial Module mExport_ChietTinh
 
                             End If
 
-                            .Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(_rwnhomhientai = "NhomM", "X", IIf(_rwnhomhientai = "NhomNC", "W", "V")) & (ncvfdxrwds + 1)
+                            .Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(_rwnhomhientai = "NhomM", "X", IIf(_rwnhomhientai = "NhomNC", "W", "V")) & (TLRowIndex + 1)
                             .Cells(RowIndex, 9).Formula = "=PRODUCT(Gz;Hz;Iz)".Replace("z", RowIndex + 1)
                             If _rwnhomhientai = "NhomM" AndAlso rwnuoc > 0 Then
                                 geimaytrongcv += ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & rwnuoc + 1 & ")").Replace("z", RowIndex + 1)
@@ -511,7 +511,7 @@ Partial Module mExport_ChietTinh
                             ' base is 0.
                             Value1 = "=(" & Value1 & ")*G" & RowIndex + 1
                             .Range(RowIndex, 9).Formula = Value1
-                            irwtttilelkkcvc = RowIndex
+                            irwTTPK = RowIndex
 
                         Case "HSCP:hsTLTTT"
                             .Range(RowIndex, 0, RowIndex, 9).Font.Size = 10
@@ -556,8 +556,8 @@ Partial Module mExport_ChietTinh
 
                             ' Direct cost is the group header totals plus the hsTTPK row, when one
                             ' was written in this item.
-                            If irwtttilelkkcvc > 0 Then
-                                Value1 = Value1 & "+J" & irwtttilelkkcvc + 1
+                            If irwTTPK > 0 Then
+                                Value1 = Value1 & "+J" & irwTTPK + 1
                             End If
 
                             If Value1 = "" Then Value1 = "0"
@@ -617,7 +617,7 @@ Partial Module mExport_ChietTinh
                                 v = Nothing
 
                             End If
-                            rc = New MiraLio.WelroVan.Range(Converts.ToStr(dtrwzz(imaxrw)(9), ""))
+                            rc = New MiraLio.WelroVan.Range(Converts.ToStr(SortedRows(imaxrw)(9), ""))
                             If nhomhientai = "CPTruocThue" Or nhomhientai = "CPSauThue" Then
                                 With .Range(RowIndex, 0, RowIndex, 9).Font
                                     .Bold = True
@@ -637,7 +637,7 @@ Partial Module mExport_ChietTinh
                     ' A "#" row closes the current item: it applies that item's borders, copies C
                     ' into D and sets the bold style. Clearing irowbatdautlcv stops the item from
                     ' being bordered again.
-                    If Converts.ToStr(dtrwzz(imaxrw)("MSCV"), "") = "#" Then
+                    If Converts.ToStr(SortedRows(imaxrw)("MSCV"), "") = "#" Then
                         If irowbatdautlcv > 0 Then
                             mSGFunctions.SetBorders(.Range(irowbatdautlcv, 0, RowIndex - 1, 9), BorderWeight.Hairline, LineStyle.Continuous)
                             .Range(irowbatdautlcv, 0, RowIndex - 1, 9).VerticalAlignment = VAlign.Top

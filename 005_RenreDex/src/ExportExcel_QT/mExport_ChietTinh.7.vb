@@ -58,7 +58,7 @@ Namespace ExportExcel_QT
 
                     Dim HSKH_rowindex As Integer = -1
                     Dim TLRows As String = ""
-                    Dim gmrrs As Integer = -1
+                    Dim PriceRow As Integer = -1
                     Dim ptvtdx As Integer = -1
                     Dim TLRowIndex As Integer = -1
                     Dim HSKH_key As String = ""
@@ -369,7 +369,7 @@ Namespace ExportExcel_QT
 
                                 .Cells(RowIndex, 9).Formula = "=Gz*Hz".Replace("z", RowIndex + 1)
                             Case "VT"
-                                gmrrs = -1
+                                PriceRow = -1
 
                                 ptvtdx = fndpvtrn(rZ(i), iHMIndex, TLRowIndex)
                                 If ptvtdx > 0 Then
@@ -410,31 +410,31 @@ Namespace ExportExcel_QT
                                         End If
                                     Else
                                         If NhomM = "NhomM" Then
-                                            gmrrs = fndmyrn(rZ(i), iHMIndex)
+                                            PriceRow = fndmyrn(rZ(i), iHMIndex)
                                             ' A value above 0 means the item was found; otherwise
                                             ' E, F and H keep the values copied from the grid.
-                                            If gmrrs > 0 Then
-                                                .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá Máy'!E" & gmrrs + 1
-                                                .Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & gmrrs + 1
+                                            If PriceRow > 0 Then
+                                                .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá Máy'!E" & PriceRow + 1
+                                                .Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & PriceRow + 1
                                                 ' The machine price comes from column J when
                                                 ' CoBuGiaCM is set, otherwise from column O.
-                                                .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & gmrrs + 1
+                                                .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & PriceRow + 1
                                             End If
                                         ElseIf NhomM = "NhomNC" Then
 
-                                            gmrrs = FindNCRow(rZ(i), iHMIndex)
-                                            If gmrrs > 0 Then
-                                                .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá NC'!E" & gmrrs + 1
-                                                .Cells(RowIndex, 5).Formula = "='Giá NC'!F" & gmrrs + 1
-                                                .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & gmrrs + 1
+                                            PriceRow = FindNCRow(rZ(i), iHMIndex)
+                                            If PriceRow > 0 Then
+                                                .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá NC'!E" & PriceRow + 1
+                                                .Cells(RowIndex, 5).Formula = "='Giá NC'!F" & PriceRow + 1
+                                                .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & PriceRow + 1
                                             End If
                                         ElseIf NhomM.StartsWith("NhomVL") Then
 
-                                            gmrrs = FindVLRow(rZ(i), iHMIndex)
-                                            If gmrrs > 0 Then
-                                                .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá VL'!E" & gmrrs + 1
-                                                .Cells(RowIndex, 5).Formula = "='Giá VL'!F" & gmrrs + 1
-                                                .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & gmrrs + 1
+                                            PriceRow = FindVLRow(rZ(i), iHMIndex)
+                                            If PriceRow > 0 Then
+                                                .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá VL'!E" & PriceRow + 1
+                                                .Cells(RowIndex, 5).Formula = "='Giá VL'!F" & PriceRow + 1
+                                                .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & PriceRow + 1
                                             End If
                                         End If
                                         .Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(NhomM = "NhomM", "X", IIf(NhomM = "NhomNC", "W", "V")) & TLRowIndex + 1
@@ -443,10 +443,10 @@ Namespace ExportExcel_QT
 
                                 End If
 
-                                If NhomM = "NhomM" AndAlso gmrrs > 0 Then
-                                    NhomM_GTxr &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & gmrrs + 1 & ")").Replace("z", RowIndex + 1)
-                                    NhomM_Lairxr &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & gmrrs + 1 & ")").Replace("z", RowIndex + 1)
-                                    NhomM_NLxr &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & gmrrs + 1 & ")").Replace("z", RowIndex + 1)
+                                If NhomM = "NhomM" AndAlso PriceRow > 0 Then
+                                    NhomM_GTxr &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & PriceRow + 1 & ")").Replace("z", RowIndex + 1)
+                                    NhomM_Lairxr &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & PriceRow + 1 & ")").Replace("z", RowIndex + 1)
+                                    NhomM_NLxr &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & PriceRow + 1 & ")").Replace("z", RowIndex + 1)
                                 End If
                                 ' nbgrinx is cleared after every VT row, so it stays set only when
                                 ' bù giá rows follow the group's last item.

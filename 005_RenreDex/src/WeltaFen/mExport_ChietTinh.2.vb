@@ -31,7 +31,7 @@ Partial Module mExport_ChietTinh
                 Dim mv() As String
                 ' Rows are taken in RowIndex order. The formula shifts below rely on each row's
                 ' rdx matching its source position.
-                Dim awrd() As DataRow = Data.Select("", "RowIndex")
+                Dim SortedRows() As DataRow = Data.Select("", "RowIndex")
 
                 ' The first row of the item gets the 14pt title, and the closing formats start
                 ' five rows below it.
@@ -57,27 +57,27 @@ Partial Module mExport_ChietTinh
                 Dim thmach As String = ""
                 Dim rxd As Integer = -1
                 Dim rdgm As Integer = -1
-                Dim rthm As Integer
-                Dim sphnx As String = ""
+                Dim TLRowIndex As Integer
+                Dim TLRows As String = ""
                 Dim nmthm As Integer = -1
                 nbgrinx = -1
-                For i As Integer = 0 To awrd.Length - 1
+                For i As Integer = 0 To SortedRows.Length - 1
                     ' mgd keeps the previous row's group code, which the coefficient rows test.
                     mgd = ma
-                    ma = awrd(i)("Nhom")
-                    rdx = awrd(i)("RowIndex")
-                    rscv = awrd(i)("MSVT")
+                    ma = SortedRows(i)("Nhom")
+                    rdx = SortedRows(i)("RowIndex")
+                    rscv = SortedRows(i)("MSVT")
                     For j As Integer = 0 To 8
-                        sCellValue = awrd(i)(j)
+                        sCellValue = SortedRows(i)(j)
                         R.FromStr(1, 1, sCellValue)
                         .Cells(RowIndex, j).Value = R.Value
                     Next
                     If ma = "CV" Then
-                        sCellValue = awrd(i)(2)
+                        sCellValue = SortedRows(i)(2)
                         R.FromStr(1, 1, sCellValue)
                         .Cells(RowIndex, 3).Value = R.Value
                     End If
-                    sCellValue = awrd(i)(9)
+                    sCellValue = SortedRows(i)(9)
                     R.FromStr(1, 1, sCellValue)
                     ' Column J carries the stored formula, written for the source layout. Each
                     ' pattern below rebuilds it for the new row, using rdx as the source position.
@@ -123,7 +123,7 @@ Partial Module mExport_ChietTinh
                             sCellValue = "=SUM(J" & RowIndex + BrameNix.Converts.ToInt(xi(0), 0) - rdx & ":J" & RowIndex + BrameNix.Converts.ToInt(xi(1), 0) - rdx & ")"
                             .Cells(RowIndex, 9).Formula = sCellValue
                         Else
-                            .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(sCellValue, awrd(i)("RowIndex"), RowIndex)
+                            .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(sCellValue, SortedRows(i)("RowIndex"), RowIndex)
                         End If
 
                     End If
@@ -149,10 +149,10 @@ Partial Module mExport_ChietTinh
 
                         Case "CV"
 
-                            rthm = Findextlrinxd(awrd(i), iHMIndex, sphnx, rthm, False)
+                            TLRowIndex = Findextlrinxd(SortedRows(i), iHMIndex, TLRows, TLRowIndex, False)
                             nmthm = -1
-                            If TienLuong_RowIndexConversionInv.ContainsKey(rthm) Then
-                                sCellValue = TienLuong_RowIndexConversionInv(rthm)
+                            If TienLuong_RowIndexConversionInv.ContainsKey(TLRowIndex) Then
+                                sCellValue = TienLuong_RowIndexConversionInv(TLRowIndex)
                                 mv = Split(sCellValue, ">")
                                 nmthm = BrameNix.Converts.ToInt(mv(1), 0)
                             End If
@@ -164,7 +164,7 @@ Partial Module mExport_ChietTinh
                                 .Range(nbgr, 0, RowIndex - 1, 9).VerticalAlignment = VAlign.Top
                             End If
                             nbgr = RowIndex
-                            With awrd(i)
+                            With SortedRows(i)
                                 ' Code, description and unit feed the ctmpfdst key at TongCP.
                                 mach = .Item("MSCV") : R.FromStr(1, 1, mach) : mach = R.Value
                                 ma1 = .Item("ThanhPhanHP") : R.FromStr(1, 1, ma1) : ma1 = R.Value
@@ -209,7 +209,7 @@ Partial Module mExport_ChietTinh
                                         ' WS only when WS carries that name. Columns 13 to 16 are
                                         ' N to Q, the same columns the VT rows read back under
                                         ' "theo đơn giá".
-                                        wsTL.Cells(rthm, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                        wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
 
                                 Case "NhomVLC"
@@ -217,28 +217,28 @@ Partial Module mExport_ChietTinh
                                     rch = RowIndex
                                     thmach = "NhomVLC"
                                     If amcalrdg_VL = True Then
-                                        wsTL.Cells(rthm, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                        wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
 
                                 Case "NhomVLP"
                                     rct = RowIndex
                                     thmach = "NhomVLP"
                                     If amcalrdg_VL = True Then
-                                        wsTL.Cells(rthm, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                        wsTL.Cells(TLRowIndex, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
 
                                 Case "NhomNC"
                                     rdg = RowIndex
                                     thmach = "NhomNC"
                                     If amcalrdg_VL = True Then
-                                        wsTL.Cells(rthm, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                        wsTL.Cells(TLRowIndex, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
 
                                 Case "NhomM"
                                     rdo = RowIndex
                                     thmach = "NhomM"
                                     If amcalrdg_VL = True Then
-                                        wsTL.Cells(rthm, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                        wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
                                     nbgrinx = -1
                                     gnm1 = ""
@@ -255,7 +255,7 @@ Partial Module mExport_ChietTinh
                             madvt = -1
                             ' G is linked to PTVT only when a row is found; otherwise the copied
                             ' value stays.
-                            rdgm = fndpvtrn(awrd(i), iHMIndex, rthm)
+                            rdgm = fndpvtrn(SortedRows(i), iHMIndex, TLRowIndex)
                             If rdgm > 0 Then
                                 .Cells(RowIndex, 6).Formula = "=PTVT!G" & rdgm + 1
                             End If
@@ -270,49 +270,49 @@ Partial Module mExport_ChietTinh
                                 .Cells(RowIndex, 7).Formula = "=(0)/100"
                                 If thstt.Length >= 2 Then .Cells(RowIndex, 7).Formula = "=(" & thstt.Substring(1) & ")/100"
                                 rcr6v = RowIndex
-                                .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(thmach = "NhomM", "X", IIf(thmach = "NhomNC", "W", "V")) & (rthm + 1)
+                                .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(thmach = "NhomM", "X", IIf(thmach = "NhomNC", "W", "V")) & (TLRowIndex + 1)
                             Else
                                 thstt &= ("+Gz*Hz").Replace("z", RowIndex + 1)
                                 If thmach = "NhomM" Then
-                                    madvt = fndmyrn(awrd(i), iHMIndex)
+                                    madvt = fndmyrn(SortedRows(i), iHMIndex)
                                     If madvt > 0 Then
                                         .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá Máy'!E" & madvt + 1
                                         .Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & madvt + 1
                                         ' CoBuGiaCM picks the machine price column, J or O.
                                         .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & madvt + 1
                                     ElseIf rscv = "" Then
-                                        sCellValue = awrd(i)("ThanhPhanHP") : R.FromStr(1, 1, sCellValue) : sCellValue = BrameNix.Converts.ToStr(R.Value, "")
+                                        sCellValue = SortedRows(i)("ThanhPhanHP") : R.FromStr(1, 1, sCellValue) : sCellValue = BrameNix.Converts.ToStr(R.Value, "")
                                         ' The first three characters are skipped before the text
                                         ' is checked. A row priced "theo đơn giá" takes its price
                                         ' from the quantity sheet.
-                                        sCellValue = sCellValue.Substring(3) : If sCellValue.ToLower.Contains("theo đơn giá") = True Then .Cells(RowIndex, 7).Formula = "='Tiên lượng'!Q" & (rthm + 1)
+                                        sCellValue = sCellValue.Substring(3) : If sCellValue.ToLower.Contains("theo đơn giá") = True Then .Cells(RowIndex, 7).Formula = "='Tiên lượng'!Q" & (TLRowIndex + 1)
                                     End If
 
                                 ElseIf thmach = "NhomNC" Then
-                                    madvt = FindNCRow(awrd(i), iHMIndex)
+                                    madvt = FindNCRow(SortedRows(i), iHMIndex)
                                     If madvt > 0 Then
                                         .Cells(RowIndex, 4).Formula = "=""" & " - " & """ & 'Giá NC'!E" & madvt + 1
                                         .Cells(RowIndex, 5).Formula = "='Giá NC'!F" & madvt + 1
                                         .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & madvt + 1
                                     ElseIf rscv = "" Then
-                                        sCellValue = awrd(i)("ThanhPhanHP") : R.FromStr(1, 1, sCellValue) : sCellValue = BrameNix.Converts.ToStr(R.Value, "")
-                                        sCellValue = sCellValue.Substring(3) : If sCellValue.ToLower.Contains("theo đơn giá") = True Then .Cells(RowIndex, 7).Formula = "='Tiên lượng'!P" & (rthm + 1)
+                                        sCellValue = SortedRows(i)("ThanhPhanHP") : R.FromStr(1, 1, sCellValue) : sCellValue = BrameNix.Converts.ToStr(R.Value, "")
+                                        sCellValue = sCellValue.Substring(3) : If sCellValue.ToLower.Contains("theo đơn giá") = True Then .Cells(RowIndex, 7).Formula = "='Tiên lượng'!P" & (TLRowIndex + 1)
                                     End If
 
                                 ElseIf thmach.StartsWith("NhomVL") Then
-                                    madvt = FindVLRow(awrd(i), iHMIndex)
+                                    madvt = FindVLRow(SortedRows(i), iHMIndex)
                                     If madvt > 0 Then
                                         .Cells(RowIndex, 4).Formula = "=""" & " - " & """ & 'Giá VL'!E" & madvt + 1
                                         .Cells(RowIndex, 5).Formula = "='Giá VL'!F" & madvt + 1
                                         .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & madvt + 1
                                     ElseIf rscv = "" Then
-                                        sCellValue = awrd(i)("ThanhPhanHP") : R.FromStr(1, 1, sCellValue) : sCellValue = BrameNix.Converts.ToStr(R.Value, "")
+                                        sCellValue = SortedRows(i)("ThanhPhanHP") : R.FromStr(1, 1, sCellValue) : sCellValue = BrameNix.Converts.ToStr(R.Value, "")
                                         sCellValue = sCellValue.Substring(3)
                                         If sCellValue.ToLower.Contains("theo đơn giá") = True Then
                                             If sCellValue.ToLower.Contains("phụ") = True Then
-                                                .Cells(RowIndex, 7).Formula = "='Tiên lượng'!O" & (rthm + 1)
+                                                .Cells(RowIndex, 7).Formula = "='Tiên lượng'!O" & (TLRowIndex + 1)
                                             Else
-                                                .Cells(RowIndex, 7).Formula = "='Tiên lượng'!N" & (rthm + 1)
+                                                .Cells(RowIndex, 7).Formula = "='Tiên lượng'!N" & (TLRowIndex + 1)
                                             End If
                                         End If
                                     End If
@@ -321,7 +321,7 @@ Partial Module mExport_ChietTinh
                             End If
                             ' Quantity comes from V, W or X by group. This runs for Z...999 rows
                             ' too and rewrites the same formula.
-                            .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(thmach = "NhomM", "X", IIf(thmach = "NhomNC", "W", "V")) & (rthm + 1)
+                            .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(thmach = "NhomM", "X", IIf(thmach = "NhomNC", "W", "V")) & (TLRowIndex + 1)
                             .Cells(RowIndex, 9).Formula = "=PRODUCT(Gz;Hz;Iz)".Replace("z", RowIndex + 1)
 
                             If thmach = "NhomM" AndAlso madvt > 0 Then
@@ -534,7 +534,7 @@ Partial Module mExport_ChietTinh
 
                             End If
 
-                            R = New Range(BrameNix.Converts.ToStr(awrd(i)(9), ""))
+                            R = New Range(BrameNix.Converts.ToStr(SortedRows(i)(9), ""))
                             If (ma = "CPTruocThue") Or (ma = "CPSauThue") Then
                                 With .Range(RowIndex, 0, RowIndex, 9).Font
                                     .Bold = True
@@ -550,7 +550,7 @@ Partial Module mExport_ChietTinh
 
                     ' A "#" code marks the closing row of a work item. It shuts the open border
                     ' block, and nbgr = -1 keeps the next CV from bordering it again.
-                    If BrameNix.Converts.ToStr(awrd(i)("MSCV"), "") = "#" Then
+                    If BrameNix.Converts.ToStr(SortedRows(i)("MSCV"), "") = "#" Then
                         If nbgr > 0 Then
                             SetBorders(.Range(nbgr, 0, RowIndex - 1, 9), BorderWeight.Hairline, LineStyle.Continuous)
                             .Range(nbgr, 0, RowIndex - 1, 9).VerticalAlignment = VAlign.Top
