@@ -195,7 +195,7 @@ Partial Public Class GridGiaNCQT
 
             ' Tag holds the stage index as set when the submenu is built. A tag that is not a
             ' number gives -1 and ends here.
-            Dim GiaTBs As Hashtable = DA.QuyetToans.GiaiDoans(GDIndex).gtxgbsfmn()
+            Dim GiaTBs As Hashtable = DA.QuyetToans.GiaiDoans(GDIndex).GetGiaTBs()
 
             ' Rows are matched on MSVT, TenVT, DVTinh and GiaGoc together, and the matched price
             ' goes into GiaTB.

@@ -1,5 +1,5 @@
 ' Written for the build: the keys of a cost item that the program (005) reads (cGiaiDoan, cTLData, the material
-' price sheets), fields joined by sp_iDataRow. Key4 is the key of the average prices (cGiaiDoan.gtxgbsfmn), which the
+' price sheets), fields joined by sp_iDataRow. Key4 is the key of the average prices (cGiaiDoan.GetGiaTBs), which the
 ' price sheets match on "MSVT,TenVT,DVTinh,GiaGoc" (mGiaTBIO.FillGiaTris: the base price rounded to 1 decimal).
 ' Key5/Key6 hold IsSame's fields: code, name and unit first (the program splits Key6 into fields and reads code,
 ' name, unit from 0..2 and the average price from 5), then the kind and the norm code; no price in Key5, so it keeps

@@ -1448,7 +1448,7 @@ Namespace Zendaria.ZendariaData
                     If s.Length >= 2 Then SetGridTLInfos(s(1))
                 End If
                 ' From here on _TLData is set, unless an earlier step threw. CTVT, _VTs_FromTLData
-                ' and gtxgbsfmn read it.
+                ' and GetGiaTBs read it.
                 If _TLData Is Nothing Then _TLData = New RenreDex.Zendaria.WelroVan.cTLData(10)
                 If shi.ContainsKey("GetGridTLInfos") Then
                     ' Only the column widths are taken from this entry, into the tender grid
@@ -2240,7 +2240,7 @@ Namespace Zendaria.ZendariaData
             ks = Nothing
         End Sub
 
-        Friend Sub adxgbsfmn(ByVal VT() As ElriNia.cHP, ByRef RE As Hashtable)
+        Friend Sub AddGiaTBs(ByVal VT() As ElriNia.cHP, ByRef RE As Hashtable)
             _AddGiaTBsFromHPs(VT, RE)
         End Sub
         Private Sub _AddGiaTBsFromHPs(ByVal VT() As ElriNia.cHP, ByRef RE As Hashtable)
@@ -2263,7 +2263,7 @@ Namespace Zendaria.ZendariaData
         ''' </summary>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Friend Function gtxgbsfmn() As Hashtable
+        Friend Function GetGiaTBs() As Hashtable
             Try
                 Dim ra As New Hashtable
                 ' Rows are read in RowIndex order, so the earliest row decides the price for each
@@ -2279,10 +2279,10 @@ Namespace Zendaria.ZendariaData
                             ' Main materials are added before secondary ones, then labour and
                             ' machines. A key present in several groups keeps the price from the
                             ' first group.
-                            adxgbsfmn(.VatLieuCs, ra)
-                            adxgbsfmn(.VatLieuPs, ra)
-                            adxgbsfmn(.NhanCongs, ra)
-                            adxgbsfmn(.Mays, ra)
+                            AddGiaTBs(.VatLieuCs, ra)
+                            AddGiaTBs(.VatLieuPs, ra)
+                            AddGiaTBs(.NhanCongs, ra)
+                            AddGiaTBs(.Mays, ra)
                         End With
                     End If
                 Next
@@ -2290,7 +2290,7 @@ Namespace Zendaria.ZendariaData
                 VTs = Nothing
                 Return ra
             Catch ex As Exception
-                mEEr.Report(ex, "cGiaiDoan.gtxgbsfmn", "", Nothing)
+                mEEr.Report(ex, "cGiaiDoan.GetGiaTBs", "", Nothing)
                 Return New Hashtable
             End Try
         End Function
