@@ -209,11 +209,11 @@ Module mExportExcFile
             Prog.Value = 12
             lb_Status.Text = "Xuất sheet Bù giá ca máy..."
             lb_Status.Refresh()
-            wbgcm(dHMDatas, dWBV)
+            Write_BGCM(dHMDatas, dWBV)
             '-
-            WeltaFen.mExport_THNL.wthnsxfm(dHMDatas, dWBV)
+            WeltaFen.mExport_THNL.Write_THNL(dHMDatas, dWBV)
             '-
-            WeltaFen.methtklcx.wthtklcx(dHMDatas, dWBV)
+            WeltaFen.methtklcx.Write_THTL(dHMDatas, dWBV)
             '-
             Prog.Value = 13
             lb_Status.Text = "Xuất sheet Giá máy..."

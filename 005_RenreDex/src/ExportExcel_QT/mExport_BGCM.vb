@@ -33,7 +33,7 @@ Module mExport_BGCM
 	''' Writes one work item's adjustment table at RowIndex (zero-based) and advances RowIndex past
 	''' it. Returns False on skip or error.
 	''' </summary>
-	Private Function wbgcm_HM(ByVal HMData As cHMData, ByVal iHMIndex As Integer, _
+	Private Function Write_BGCM_HM(ByVal HMData As cHMData, ByVal iHMIndex As Integer, _
 	 ByVal WS As IWorksheet, ByRef RowIndex As Integer) As Boolean
 		Try
 			' This is reset per item, so a coefficient row is never shared between items.
@@ -428,7 +428,7 @@ Module mExport_BGCM
 									CellGiaHT = Nothing
 
 									' These names point at absolute cells on 'Bù giá CM', so they
-									' rely on the sheet name used in wbgcm.
+									' rely on the sheet name used in Write_BGCM.
 									WS.Workbook.Names.Add("BGCM_GiaGoc_" & MaHieuNCNL & "_" & iHMIndex + 1, "='Bù giá CM'!$Q$" & TongHopMayLastIndex + TongHopMay_Count + 1, ReferenceStyle.A1)
 									WS.Workbook.Names.Add("BGCM_GiaHT_" & MaHieuNCNL & "_" & iHMIndex + 1, "='Bù giá CM'!$R$" & TongHopMayLastIndex + TongHopMay_Count + 1, ReferenceStyle.A1)
 
@@ -601,7 +601,7 @@ Module mExport_BGCM
 			RowIndex += 1
 			Return True
 		Catch ex As Exception
-			mEEr.Report(ex, "wbgcm_HM", "", Nothing)
+			mEEr.Report(ex, "Write_BGCM_HM", "", Nothing)
 			Return False
 		End Try
 	End Function
@@ -610,7 +610,7 @@ Module mExport_BGCM
 	''' Writes all work items onto 'Bù giá CM' one after another, sharing one running row. A failing
 	''' item is skipped without stopping the rest.
 	''' </summary>
-	Friend Function wbgcm(ByVal HMDatas() As cHMData, ByRef WBV As SpreadsheetGear.Windows.Forms.WorkbookView) As Boolean
+	Friend Function Write_BGCM(ByVal HMDatas() As cHMData, ByRef WBV As SpreadsheetGear.Windows.Forms.WorkbookView) As Boolean
 		Try
 			Dim WS As IWorksheet = WBV.ActiveWorkbook.Worksheets("Bù giá CM")
 			If WS Is Nothing Then Return False
@@ -623,7 +623,7 @@ Module mExport_BGCM
 			BGCM_Map.Clear()
 
 			For iHM = 0 To HMDatas.Length - 1
-				wbgcm_HM(HMDatas(iHM), iHM, WS, RowIndex)
+				Write_BGCM_HM(HMDatas(iHM), iHM, WS, RowIndex)
 			Next
 			With WS
 				.Range("B12:M12").EntireColumn.AutoFit()
@@ -639,7 +639,7 @@ Module mExport_BGCM
 			End With
 
 		Catch ex As Exception
-			mEEr.Report(ex, "mExport_GiaVL.wbgcm", "", Nothing)
+			mEEr.Report(ex, "mExport_GiaVL.Write_BGCM", "", Nothing)
 			Return False
 		End Try
 	End Function

@@ -23,7 +23,7 @@ Module mHangMuc2Str
       Dim HMs As New List(Of String)
       AppMain.ExportExcel_TempFile_Time = CStr(Now.Ticks)
       For Each GD As Zendaria.ZendariaData.cGiaiDoan In AppMain.DA.QuyetToans.GiaiDoans
-        ' The fuel and operators' wage sheets (WeltaFen wthnsxfm, wthtklcx) read the phase's saved tables from temp files.
+        ' The fuel and operators' wage sheets (WeltaFen Write_THNL, Write_THTL) read the phase's saved tables from temp files.
         WriteTempTable("THNL", HMs.Count, GD.GridData_THNL, "has$7a6ysgyu")
         WriteTempTable("THTL", HMs.Count, GD.GridData_THTL, "<COMPRESSION_KEY>")
         HMs.Add(HM2Str(GD))

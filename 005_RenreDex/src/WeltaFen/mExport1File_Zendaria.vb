@@ -218,10 +218,10 @@ Module mExport1File_Zendaria
 
             Prog.Value = 12
             lb_Status.Text = "Xuất sheet Bù giá ca máy..." : lb_Status.Refresh()
-            wbgcm(HM, v)
+            Write_BGCM(HM, v)
 
-            WeltaFen.mExport_THNL.wthnsxfm(HM, v)
-            WeltaFen.methtklcx.wthtklcx(HM, v)
+            WeltaFen.mExport_THNL.Write_THNL(HM, v)
+            WeltaFen.methtklcx.Write_THTL(HM, v)
 
             Prog.Value = 13
             lb_Status.Text = "Xuất sheet Giá máy..." : lb_Status.Refresh()

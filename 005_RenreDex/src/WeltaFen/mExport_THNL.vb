@@ -9,7 +9,7 @@ Imports System.IO
 Namespace WeltaFen
 Module mExport_THNL
     Friend THNL_Map As New Hashtable
-    Friend Function wthnsxfm(ByVal HMDatas() As cHMData, ByRef WBV As SpreadsheetGear.Windows.Forms.WorkbookView) As Boolean
+    Friend Function Write_THNL(ByVal HMDatas() As cHMData, ByRef WBV As SpreadsheetGear.Windows.Forms.WorkbookView) As Boolean
         Try
             Dim WS As SpreadsheetGear.IWorksheet = WBV.ActiveWorkbook.Worksheets("THNL")
             If WS Is Nothing Then Return False
@@ -19,7 +19,7 @@ Module mExport_THNL
             ' The return value of each work item is ignored, so one failed item does not stop the
             ' rest. RowIndex is passed ByRef, so every item continues below the previous one.
             For iHM As Integer = 0 To HMDatas.Length - 1
-                wthnsxfm_HM(HMDatas(iHM), iHM, WS, RowIndex)
+                Write_THNL_HM(HMDatas(iHM), iHM, WS, RowIndex)
             Next
 
             With WS
@@ -36,11 +36,11 @@ Module mExport_THNL
             End With
 
         Catch ex As Exception
-            mEEr.Report(ex, "wthnsxfm", "", Nothing)
+            mEEr.Report(ex, "Write_THNL", "", Nothing)
             Return False
         End Try
     End Function
-    Private Function wthnsxfm_HM(ByVal HMData As cHMData, ByVal iHMIndex As Integer, ByVal WS As SpreadsheetGear.IWorksheet, ByRef RowIndex As Integer) As Boolean
+    Private Function Write_THNL_HM(ByVal HMData As cHMData, ByVal iHMIndex As Integer, ByVal WS As SpreadsheetGear.IWorksheet, ByRef RowIndex As Integer) As Boolean
         Try
             With WS
                 ' Items with May_CachTinhGiaMay = 0 get no rows and no blank separator, and their
@@ -286,7 +286,7 @@ Module mExport_THNL
 
             End With
         Catch ex As Exception
-            mEEr.Report(ex, "wthnsxfm_HM", "", Nothing)
+            mEEr.Report(ex, "Write_THNL_HM", "", Nothing)
             Return False
         End Try
     End Function

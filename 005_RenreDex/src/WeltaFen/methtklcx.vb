@@ -11,7 +11,7 @@ Friend Module methtklcx
 
 #Region "Thong tin tong hop lap cac hang muc cua Du an"
     '**Muc dich:    Xuat Bang thong tin tong hop lap cac hang muc cua Du an qua Excel
-    Friend Function wthtklcx(ByVal HMDatas() As cHMData, ByRef WBV As WorkbookView) As Boolean
+    Friend Function Write_THTL(ByVal HMDatas() As cHMData, ByRef WBV As WorkbookView) As Boolean
 
         Try
 
@@ -22,7 +22,7 @@ Friend Module methtklcx
             Dim RowIndex As Integer = 0
             For iHMIndex As Integer = 0 To HMDatas.Length - 1
                 ' RowIndex carries on across items, so they stack one below another.
-                wthtklcx_HM(HMDatas(iHMIndex), iHMIndex, WS, RowIndex)
+                Write_THTL_HM(HMDatas(iHMIndex), iHMIndex, WS, RowIndex)
             Next
             With WS
                 .Range("A6:A7").EntireColumn.Hidden = True
@@ -35,11 +35,11 @@ Friend Module methtklcx
 
         Catch ex As Exception
             ' Any failure is reported and the export returns False.
-            BrameNix.mEEr.Report(ex, "wthtklcx", "", Nothing) : Return False
+            BrameNix.mEEr.Report(ex, "Write_THTL", "", Nothing) : Return False
         End Try
     End Function
     '**Muc dich:    Xuat Bang thong tin tong hop lap cac hang muc cua Du an qua Excel
-    Private Function wthtklcx_HM(ByVal HMData As cHMData, ByVal iHMIndex As Integer, ByVal WS As IWorksheet, ByRef RowIndex As Integer) As Boolean
+    Private Function Write_THTL_HM(ByVal HMData As cHMData, ByVal iHMIndex As Integer, ByVal WS As IWorksheet, ByRef RowIndex As Integer) As Boolean
         Try
             With WS
                 Dim bytes() As Byte = Nothing
@@ -179,7 +179,7 @@ Friend Module methtklcx
 
             End With
         Catch ex As Exception
-            BrameNix.mEEr.Report(ex, "wthtklcx_HM", "", Nothing) : Return False
+            BrameNix.mEEr.Report(ex, "Write_THTL_HM", "", Nothing) : Return False
         End Try
     End Function
 #End Region
