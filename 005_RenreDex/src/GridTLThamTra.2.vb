@@ -498,8 +498,7 @@ Partial Class GridTLThamTra
         Return True
     End Function
     Private Function GetCellValueFromText(ByVal txt As String, ByVal ColumnIndex As Integer) As Object
-        Dim vValue As Object = txt
-        Return vValue
+        Return txt
     End Function
     ''' <summary>
     ''' Returns True when no edit is in progress.

@@ -81,8 +81,7 @@ Module TT152019VL
             If DataLines Is Nothing Then Return Nothing
             ' Find returns the first match, so for duplicate codes the earliest row wins. It
             ' returns Nothing when no row matches.
-            Dim t = DataLines.Find(Function(x) x.MaHieu.Equals(MSVT))
-            Return t
+            Return DataLines.Find(Function(x) x.MaHieu.Equals(MSVT))
         Catch ex As Exception
             mEEr.Report(ex, "TT152019VL._GetDMMay")
             Return Nothing

@@ -66,8 +66,7 @@ Module TT152019CM
         Try
             ' Returns Nothing until a table is loaded; there is no lazy loading here.
             If DataLines Is Nothing Then Return Nothing
-            Dim t = DataLines.Find(Function(x) x.MaHieu.Equals(MSVT))
-            Return t
+            Return DataLines.Find(Function(x) x.MaHieu.Equals(MSVT))
         Catch ex As Exception
             mEEr.Report(ex, "TT152019CM._GetDMMay")
             Return Nothing

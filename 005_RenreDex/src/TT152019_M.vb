@@ -66,8 +66,7 @@ Module TT152019M
             ' Returns Nothing until LoadData has succeeded. Codes must be trimmed and upper-case
             ' to match.
             If DataLines Is Nothing Then Return Nothing
-            Dim t = DataLines.Find(Function(x) x.MaHieu.Equals(MSVT))
-            Return t
+            Return DataLines.Find(Function(x) x.MaHieu.Equals(MSVT))
         Catch ex As Exception
             mEEr.Report(ex, "TT152019M._GetDMMay")
             Return Nothing

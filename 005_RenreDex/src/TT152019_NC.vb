@@ -99,8 +99,7 @@ Module TT152019NC
     Friend Function GetNC(MSVT As String) As cNhanCong
         Try
             ' The first lookup loads the default table through getListNC.
-            Dim t = getListNC().Find(Function(x) x.MaHieu.Equals(MSVT))
-            Return t
+            Return getListNC().Find(Function(x) x.MaHieu.Equals(MSVT))
         Catch ex As Exception
             mEEr.Report(ex, "TT152019NC._GetDMMay")
             Return Nothing

@@ -75,8 +75,7 @@ Public Class cInfoLine
     Public Function ToArr(Optional ByVal iRowIndex As Integer = 0) As Object()
         ' Nhom, STT and InfoValueType are left out, and the row index goes in the sixth slot.
         ' Callers that read this array by position depend on that order.
-        Dim tArr As Object() = {State, InfoID, InfoText, InfoValue, GhiChu, iRowIndex, LastTime, MoreInfo}
-        Return tArr
+        Return {State, InfoID, InfoText, InfoValue, GhiChu, iRowIndex, LastTime, MoreInfo}
     End Function
 End Class
 Public Class cInfoTable
@@ -89,8 +88,7 @@ Public Class cInfoTable
         Get
             If Me._Infos Is Nothing Then Return Nothing
             If Me._Infos.ContainsKey(InfoID) = False Then Return Nothing
-            Dim tmp As Object = Me._Infos(InfoID)
-            Return tmp
+            Return Me._Infos(InfoID)
         End Get
         Set(ByVal value As cInfoLine)
             ' The stored line's InfoID is not checked against the key, so Add may later file the

@@ -268,8 +268,7 @@ NormalWrite:
         OutOfMemory = False
         Try
             TB.AcceptChanges()
-            Dim TBResult As DataTable = TB.Copy
-            Return TBResult
+            Return TB.Copy
 
         Catch ex As Exception
             ' Out-of-memory is detected from the message text only.

@@ -687,8 +687,7 @@ Namespace Zendaria.EtaData
 
                 Dim Str As String = Me.VTs(MSVT)
 
-                Dim VT As cVatTu = New cVatTu(Str)
-                Return VT
+                Return New cVatTu(Str)
             End Get
 
             Set(ByVal value As cVatTu)

@@ -117,8 +117,7 @@ NextStep:
             Dim dmtl As String = _GetDMMay_ConvertDMTL(arr(10))
             ' Field 14 is optional and is appended after the converted field 10 as its own field.
             If arr.Length > 14 Then dmtl &= sp_iDataRow & arr(14)
-            Dim val As String = maVT & sp_iDataRow & tt0 & sp_iDataRow & tt1 & sp_iDataRow & tt2 & sp_iDataRow & tt3 & sp_iDataRow & dmnl & sp_iDataRow & dmtl
-            Return val
+            Return maVT & sp_iDataRow & tt0 & sp_iDataRow & tt1 & sp_iDataRow & tt2 & sp_iDataRow & tt3 & sp_iDataRow & dmnl & sp_iDataRow & dmtl
         Catch ex As Exception
             mEEr.Report(ex, "mQD1134._GetDMMay")
             Return ""
