@@ -150,7 +150,7 @@ Partial Public Class GridPTVTQT
             End If
             _Data.Rows.Add(NewRowArr("", iSTT, MSCV, CStr(MiraLio.Converts.GetCellValue(TLRow, "TenCV", "")), CStr(MiraLio.Converts.GetCellValue(TLRow, "DVTinh", "")), _
                                      IIf(IsCV, KL & sp_iCell & "='Tiên lượng'!M" & (TLRowIndex + 1), ""), "", "", "", _
-                                     "", "", "", "", "", "", "", "", "", "", "CV", CVRowIndex, 0, CInt(-1), "", ""))
+                                     "", "", "", "", "", "", "", "", "", "", "CV", CVRowIndex, 0, -1, "", ""))
             If Not IsCV Then Return True
             ' The work's row here and its row of the quantities, by item, as the export's analysis sheet links them.
             mRowIndexs.PTVT_TienLuong.Item(AppMain.GDIndex & sp_iDataRow & CVRowIndex) = CStr(TLRowIndex)

@@ -25,21 +25,21 @@ Partial Public Class GridPTVTQT
         ' RI. The last field links the heading to the work row CVRowIndex.
         Select Case LoaiHP
             Case "VL"
-                _Data.Rows.Add(NewRowArr("", CInt(0), "VL", "Vật liệu", "", CInt(0), CInt(0), "", CInt(0), CInt(0), _
-                                        CInt(0), CInt(0), CInt(0), CInt(0), CInt(0), CInt(0), CInt(0), CInt(0), _
-                                        CInt(0), LoaiHP, r, 0, CInt(-1), "0|TRUE|" & CVRowIndex, ""))
+                _Data.Rows.Add(NewRowArr("", 0, "VL", "Vật liệu", "", 0, 0, "", 0, 0, _
+                                        0, 0, 0, 0, 0, 0, 0, 0, _
+                                        0, LoaiHP, r, 0, -1, "0|TRUE|" & CVRowIndex, ""))
             Case "VLP"
-                _Data.Rows.Add(NewRowArr("", CInt(0), "VL", "Vật liệu phụ", "", CInt(0), CInt(0), "", CInt(0), CInt(0), _
-                                       CInt(0), CInt(0), CInt(0), CInt(0), CInt(0), CInt(0), CInt(0), CInt(0), _
-                                       CInt(0), LoaiHP, r, 0, CInt(-1), "0|TRUE|" & CVRowIndex, ""))
+                _Data.Rows.Add(NewRowArr("", 0, "VL", "Vật liệu phụ", "", 0, 0, "", 0, 0, _
+                                       0, 0, 0, 0, 0, 0, 0, 0, _
+                                       0, LoaiHP, r, 0, -1, "0|TRUE|" & CVRowIndex, ""))
             Case "NC"
-                _Data.Rows.Add(NewRowArr("", CInt(0), "NC", "Nhân công", "", CInt(0), CInt(0), "", CInt(0), CInt(0), _
-                                      CInt(0), CInt(0), CInt(0), CInt(0), CInt(0), CInt(0), CInt(0), CInt(0), _
-                                      CInt(0), LoaiHP, r, 0, CInt(-1), "0|TRUE|" & CVRowIndex, ""))
+                _Data.Rows.Add(NewRowArr("", 0, "NC", "Nhân công", "", 0, 0, "", 0, 0, _
+                                      0, 0, 0, 0, 0, 0, 0, 0, _
+                                      0, LoaiHP, r, 0, -1, "0|TRUE|" & CVRowIndex, ""))
             Case "M"
-                _Data.Rows.Add(NewRowArr("", CInt(0), "M", "Máy thi công", "", CInt(0), CInt(0), "", CInt(0), CInt(0), _
-                                     CInt(0), CInt(0), CInt(0), CInt(0), CInt(0), CInt(0), CInt(0), CInt(0), _
-                                     CInt(0), LoaiHP, r, 0, CInt(-1), "0|TRUE|" & CVRowIndex, ""))
+                _Data.Rows.Add(NewRowArr("", 0, "M", "Máy thi công", "", 0, 0, "", 0, 0, _
+                                     0, 0, 0, 0, 0, 0, 0, 0, _
+                                     0, LoaiHP, r, 0, -1, "0|TRUE|" & CVRowIndex, ""))
         End Select
         r += 1
         Dim KhoiLuong As Double
@@ -75,12 +75,12 @@ Partial Public Class GridPTVTQT
                     _GiaHT += KhoiLuong * HeSo * vt.HP(j).GiaHT
                     ' Each cell holds a value and its formula joined by sp_iCell. The last-but-one
                     ' field links the row to heading RI.
-                    _Data.Rows.Add(NewRowArr("", CInt(0), vt.HP(j).MSVT, vt.HP(j).TenVT, vt.HP(j).DVTinh, CInt(0), CDbl(KhoiLuong), _
+                    _Data.Rows.Add(NewRowArr("", 0, vt.HP(j).MSVT, vt.HP(j).TenVT, vt.HP(j).DVTinh, 0, KhoiLuong, _
                                (HeSo & sp_iCell & "='Tiên lượng'!" & KLCol & (TLRowIndex + 1)), _
                                (KhoiLuongHT & sp_iCell & "=PRODUCT(F" & (CVRowIndex + 1) & "; G" & (r + 1) & "; H" & (r + 1) & ")"), _
                                vt.HP(j).GiaGoc, (KhoiLuong * HeSo * vt.HP(j).GiaGoc & sp_iCell & VlF.Replace("[Row]", r + 1).Replace("[Col]", "J")), _
                                vt.HP(j).GiaTB, (KhoiLuong * HeSo * vt.HP(j).GiaTB & sp_iCell & VlF.Replace("[Row]", r + 1).Replace("[Col]", "L")), _
-                               CInt(0), CInt(0), vt.HP(j).GiaHT, (KhoiLuong * HeSo * vt.HP(j).GiaHT & sp_iCell & VlF.Replace("[Row]", r + 1).Replace("[Col]", "P")), CInt(0), CInt(0), LoaiHP, r, 0, CInt(-1), "0|TRUE|" & RI, ""))
+                               0, 0, vt.HP(j).GiaHT, (KhoiLuong * HeSo * vt.HP(j).GiaHT & sp_iCell & VlF.Replace("[Row]", r + 1).Replace("[Col]", "P")), 0, 0, LoaiHP, r, 0, -1, "0|TRUE|" & RI, ""))
                     r += 1
                 Next
             ElseIf vt.MSVT = "ZV999" AndAlso CoPhanTich_VLKhac = False Then
@@ -93,12 +93,12 @@ Partial Public Class GridPTVTQT
                 _GiaGoc += KhoiLuong * HeSo * vt.GiaGoc
                 TTGiaTB += KhoiLuong * HeSo * vt.GiaTB
                 _GiaHT += KhoiLuong * HeSo * vt.GiaHT
-                _Data.Rows.Add(NewRowArr("", CInt(0), vt.MSVT, vt.TenVT, vt.DVTinh, CInt(0), CDbl(KhoiLuong), _
+                _Data.Rows.Add(NewRowArr("", 0, vt.MSVT, vt.TenVT, vt.DVTinh, 0, KhoiLuong, _
                                (HeSo & sp_iCell & "='Tiên lượng'!" & KLCol & (TLRowIndex + 1)), _
                                (KhoiLuongHT & sp_iCell & "=PRODUCT(F" & (CVRowIndex + 1) & "; G" & (r + 1) & "; H" & (r + 1) & ")"), _
                                vt.GiaGoc, (KhoiLuong * HeSo * vt.GiaGoc & sp_iCell & VlF.Replace("[Row]", r + 1).Replace("[Col]", "J")), _
                                vt.GiaTB, (KhoiLuong * HeSo * vt.GiaTB & sp_iCell & VlF.Replace("[Row]", r + 1).Replace("[Col]", "L")), _
-                               CInt(0), CInt(0), vt.GiaHT, (KhoiLuong * HeSo * vt.GiaHT & sp_iCell & VlF.Replace("[Row]", r + 1).Replace("[Col]", "P")), CInt(0), CInt(0), LoaiHP, r, 0, CInt(-1), "0|TRUE|" & RI, ""))
+                               0, 0, vt.GiaHT, (KhoiLuong * HeSo * vt.GiaHT & sp_iCell & VlF.Replace("[Row]", r + 1).Replace("[Col]", "P")), 0, 0, LoaiHP, r, 0, -1, "0|TRUE|" & RI, ""))
                 r += 1
             End If
             vt = Nothing

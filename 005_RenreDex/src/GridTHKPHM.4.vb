@@ -368,9 +368,9 @@ Partial Public Class GridTHKPHM
         ' The stored text must keep the "CoDinh:" or "NoiSuyDA:" prefix, because
         ' pnPPTinh_hsCPC_VisibleChanged parses it back by those prefixes.
         If rbPPTinh_hsCPC_CoDinh.Checked = True Then
-            AppMain.MyCT.PPTinh_hsCPC = "CoDinh:" & CDbl(Converts.ToDbl(txthsCPC.Text.Trim().Replace(",", "."), 0))
+            AppMain.MyCT.PPTinh_hsCPC = "CoDinh:" & Converts.ToDbl(txthsCPC.Text.Trim().Replace(",", "."), 0)
         ElseIf rbPPTinh_hsCPC_NoiSuyDA.Checked = True Then
-            AppMain.MyCT.PPTinh_hsCPC = "NoiSuyDA:" & CDbl(Converts.ToDbl(txtCPXDTTInput.Text.Trim().Replace(".", ""), 0))
+            AppMain.MyCT.PPTinh_hsCPC = "NoiSuyDA:" & Converts.ToDbl(txtCPXDTTInput.Text.Trim().Replace(".", ""), 0)
         Else
             AppMain.MyCT.PPTinh_hsCPC = "NoiSuyCT"
         End If
@@ -389,7 +389,7 @@ Partial Public Class GridTHKPHM
                 rbPPTinh_hsCPC_CoDinh.Checked = True
                 ' The fixed rate is stored as a fraction and shown as a percent with a decimal
                 ' comma, e.g. "CoDinh:0.065" shows as "6,5%".
-                Dim value As String = CDbl(Converts.ToDbl(PPTinh_hsCPC.Substring("CoDinh:".Length).Trim(), 0)) * 100 & "%"
+                Dim value As String = Converts.ToDbl(PPTinh_hsCPC.Substring("CoDinh:".Length).Trim(), 0) * 100 & "%"
                 txthsCPC.Text = value.Replace(".", ",")
             ElseIf PPTinh_hsCPC.StartsWith("NoiSuyDA:") = True Then
                 rbPPTinh_hsCPC_NoiSuyDA.Checked = True

@@ -309,9 +309,9 @@ Namespace CuocTC
 			Dim vhash As New Hashtable
 			For i As Integer = 0 To drs.Length - 1
 				With drs(i)
-					VTKey = CStr(BrameNix.Converts.ToStr(.Item("MSVT"), "")).Trim.ToUpper
-					VTKey &= ConstDefinition.sp_iDataRow & CStr(BrameNix.Converts.ToStr(.Item("TenVT"), "")).Trim
-					VTKey &= ConstDefinition.sp_iDataRow & CStr(BrameNix.Converts.ToStr(.Item("DVTinh"), "")).Trim
+					VTKey = BrameNix.Converts.ToStr(.Item("MSVT"), "").Trim.ToUpper
+					VTKey &= ConstDefinition.sp_iDataRow & BrameNix.Converts.ToStr(.Item("TenVT"), "").Trim
+					VTKey &= ConstDefinition.sp_iDataRow & BrameNix.Converts.ToStr(.Item("DVTinh"), "").Trim
 					' Only the first row of each material is recorded. The result is also cached
 					' in _DSVLs. Nothing is returned, rather than an empty table, when no material
 					' rows exist.
