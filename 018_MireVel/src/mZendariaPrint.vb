@@ -93,7 +93,7 @@ Public Class cPrintBase
             If WS IsNot Nothing Then
                 Dim w = (WS.Cells(15, col).EntireColumn.Width / WS.Cells(15, col).EntireColumn.ColumnWidth)
                 ' The sheet column is sized at value / 7.9. For example, 79 becomes 10.
-                WS.Cells(15, col).EntireColumn.ColumnWidth = value / 7.9
+                WS.Cells(15, col).EntireColumn.ColumnWidth = value / ColumnWidthEpsilon
             End If
         Catch ex As Exception
             mEEr.Report(ex, "cPrintBase.SetColWidths", "", Nothing)

@@ -95,7 +95,7 @@ Public Class prSGWorkSheet
                     For c As Integer = PrintRange.Column To LastColumn
                         ' Column width is per column, so any row gives it. Example: width 10 gives
                         ' 79 before dividing by ScaleFactor.
-                        ColWidths(c) = .Cells(15, c).EntireColumn.ColumnWidth * 7.9 / ScaleFactor
+                        ColWidths(c) = .Cells(15, c).EntireColumn.ColumnWidth * ColumnWidthEpsilon / ScaleFactor
                     Next
 
                     BlackAndWhite = .PageSetup.BlackAndWhite
@@ -217,7 +217,7 @@ Public Class prSGWorkSheet
         ' Row indices are zero-based, so "A" plus row+1 gives the sheet row. Example: 15 pt times
         ' 1.33 is 19.95. A zero height means a hidden row, which takes no space when paging and is
         ' skipped when drawing.
-        Dim H As Double = WS.Cells("A" & row + 1).EntireRow.RowHeight * 1.33
+        Dim H As Double = WS.Cells("A" & row + 1).EntireRow.RowHeight * RowHeightEpsilon
 
         If H <= 0 Then
             Return 0
@@ -376,7 +376,7 @@ Public Class prSGWorkSheet
             Dim RangeWidth As Double = 0
             For c As Integer = PrintRange.Column To LastColumn
                 With WS.Range(ZentaLio.ABCHex(c) & "16").EntireColumn
-                    RangeWidth += .ColumnWidth * 7.9
+                    RangeWidth += .ColumnWidth * ColumnWidthEpsilon
                 End With
             Next
 
