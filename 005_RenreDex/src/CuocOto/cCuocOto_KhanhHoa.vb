@@ -106,9 +106,9 @@ Partial Public Class cCuocOto_KhanhHoa
         ' Landscape is read with True as the fallback given to ToBool. Both orientations use the
         ' same two sizes, with width and height swapped.
         If BrameNix.ToBool(Me.Infos("Landscape"), True) Then
-            bm = New Bitmap(1169, 827)
+            bm = New Bitmap(A4Height, A4Width)
         Else
-            bm = New Bitmap(827, 1169)
+            bm = New Bitmap(A4Width, A4Height)
         End If
         Dim gr As Graphics = Graphics.FromImage(bm)
         ' The second argument is True only here, so preview rendering differs from the on-screen

@@ -225,15 +225,15 @@ Partial Public Class cCuocOto_QuangBinh
         ' Sizes match A4 paper at 100 pixels per inch (8.27 × 11.69 in). Landscape gives 1169 ×
         ' 827 and portrait gives 827 × 1169.
         If Converts.ToBool(Infos("Landscape", basePrinter), True) = True Then
-            ImgWidth = 1169
+            ImgWidth = A4Height
         Else
-            ImgWidth = 827
+            ImgWidth = A4Width
         End If
 
         Dim ImgHeight As Integer
         ' Height is taken from the chosen width so the two sides always swap together. Changing
         ' one size without the other would distort the page.
-        If ImgWidth = 1169 Then ImgHeight = 827 Else ImgHeight = 1169
+        If ImgWidth = A4Height Then ImgHeight = A4Width Else ImgHeight = A4Height
         Dim PreviewBm As Bitmap = New System.Drawing.Bitmap(ImgWidth, ImgHeight)
 
         Dim PreviewGr As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(PreviewBm)

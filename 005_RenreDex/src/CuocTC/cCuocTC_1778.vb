@@ -204,9 +204,9 @@ Partial Public Class cCuocTC_1778
         ' The page sizes match A4 at 100 pixels per inch: 297 mm / 25.4 × 100 ≈ 1169 and 210 mm /
         ' 25.4 × 100 ≈ 827. Width and height swap with the orientation.
         If BrameNix.Converts.ToBool(Infos.Item("Landscape", "", True), True) Then
-            bm = New Bitmap(1169, 827)
+            bm = New Bitmap(A4Height, A4Width)
         Else
-            bm = New Bitmap(827, 1169)
+            bm = New Bitmap(A4Width, A4Height)
         End If
         Dim gr As System.Drawing.Graphics = Graphics.FromImage(bm)
         ' True selects the page rendering, while Draw passes False for the on-screen grid.

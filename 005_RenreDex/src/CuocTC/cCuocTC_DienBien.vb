@@ -120,9 +120,9 @@ Partial Public Class cCuocTC_DienBien
         ' The page orientation comes from the Landscape entry in Infos. Both sizes are A4 (8.27 by
         ' 11.69 inches) at 100 pixels per inch, swapped for landscape.
         If BrameNix.Converts.ToBool(Infos.Item("Landscape", "", True), True) Then
-            bmp = New Bitmap(1169, 827)
+            bmp = New Bitmap(A4Height, A4Width)
         Else
-            bmp = New Bitmap(827, 1169)
+            bmp = New Bitmap(A4Width, A4Height)
         End If
         ' The caller owns the returned bitmap. The Graphics here only draws onto it.
         Dim gr As Graphics = Graphics.FromImage(bmp)

@@ -200,9 +200,9 @@ Namespace CuocTC
             ' The page size follows the sheet's "Landscape" setting. 1169 x 827 has the A4
             ' proportion (297 x 210 mm), so portrait swaps the same two numbers.
             If Converts.ToBool(Me.Infos("Landscape", , True), True) Then
-                bm = New Bitmap(1169, 827)
+                bm = New Bitmap(A4Height, A4Width)
             Else
-                bm = New Bitmap(827, 1169)
+                bm = New Bitmap(A4Width, A4Height)
             End If
             gr = Graphics.FromImage(bm)
             ' The second argument asks _Draw to render for preview onto this bitmap. The caller
