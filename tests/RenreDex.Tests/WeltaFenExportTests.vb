@@ -98,7 +98,7 @@ Public Class WeltaFenExportTests
         Assert.Equal("='Tiên lượng'!M7", ws.Cells("G8").Formula)
         Assert.Equal("CỘNG HẠNG MỤC", CStr(ws.Cells("E9").Value))
         Assert.Equal(8, CInt(RenreDex.mExport_THM.THM_Map("THM0")))
-        Assert.Equal(6, CInt(RenreDex.mExport_THM.txmcmckchdx8("0>M101>0")))
+        Assert.Equal(6, CInt(RenreDex.mExport_THM.THM_CVMap("0>M101>0")))
     End Sub
 
     ' The equipment cost summary (THCPTB) lists the equipment rows (group TB) from row 12, totals columns I..K of

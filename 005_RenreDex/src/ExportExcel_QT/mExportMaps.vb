@@ -17,7 +17,7 @@ End Module
 ''' <summary>Rows of the machine summary sheet ("THM").</summary>
 Friend Module mExport_THM
     ''' <summary>"item>work code>quantities row" -> sheet row of the machine.</summary>
-    Friend txmcmckchdx8 As New Hashtable
+    Friend THM_CVMap As New Hashtable
     ''' <summary>"THM" &amp; item index -> first sheet row of the item.</summary>
     Friend THM_Map As New Hashtable
     ''' <summary>Group name ("NhomT", "NhomQ") -> sheet row of the group total.</summary>

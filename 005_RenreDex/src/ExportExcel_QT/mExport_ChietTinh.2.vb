@@ -91,14 +91,14 @@ Partial Module mExport_ChietTinh
     End Function
     Private Function FindCLGiaMayKhacRowFromTHM(ByVal iHMIndex As Integer, ByVal MSCV As String) As Integer
         ' A missing or empty map gives -1 rather than an error.
-        If mExport_THM.txmcmckchdx8 Is Nothing Then
+        If mExport_THM.THM_CVMap Is Nothing Then
             Return -1
         End If
-        If mExport_THM.txmcmckchdx8.Count = 0 Then
+        If mExport_THM.THM_CVMap.Count = 0 Then
             Return -1
         End If
-        Dim KeyArr(mExport_THM.txmcmckchdx8.Count - 1) As String
-        mExport_THM.txmcmckchdx8.Keys.CopyTo(KeyArr, 0)
+        Dim KeyArr(mExport_THM.THM_CVMap.Count - 1) As String
+        mExport_THM.THM_CVMap.Keys.CopyTo(KeyArr, 0)
         ' Filter keeps every key that contains the text anywhere in it. ks(0) is whichever match
         ' Hashtable enumeration lists first.
         Dim ks() As String = Filter(KeyArr, iHMIndex & ">" & MSCV)
@@ -109,7 +109,7 @@ Partial Module mExport_ChietTinh
             Return -1
         End If
         Dim ksLen As Integer = ks.Length
-        Return Converts.ToInt(mExport_THM.txmcmckchdx8(ks(0)), 0)
+        Return Converts.ToInt(mExport_THM.THM_CVMap(ks(0)), 0)
     End Function
     Friend Sub EndNhomVT(ByRef WS As SpreadsheetGear.IWorksheet, ByVal OldNhom As String, ByVal ngvtrindx As Integer, ByVal RowIndex As Integer)
         Try

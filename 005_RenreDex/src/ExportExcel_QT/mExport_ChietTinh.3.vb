@@ -393,8 +393,8 @@ Partial Module mExport_ChietTinh
               ' A percentage row seen earlier in the item adds G*I*(THM!X-THM!R) from the matching
               ' THM row. The THM lookup key is "item>MSCV>quantity row".
               If iTimeRow > 0 Then
-                If mExport_THM.txmcmckchdx8.ContainsKey(iHMIndex & ">" & MSCV & ">" & iGiaRow) Then 'Kiểm tra và drag tới
-                  Dim iTHMRow As Integer = mExport_THM.txmcmckchdx8(iHMIndex & ">" & MSCV & ">" & iGiaRow)
+                If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV & ">" & iGiaRow) Then 'Kiểm tra và drag tới
+                  Dim iTHMRow As Integer = mExport_THM.THM_CVMap(iHMIndex & ">" & MSCV & ">" & iGiaRow)
                   If iTHMRow > 0 Then RmxSub = "+PRODUCT(G" & CStr(iTimeRow + 1) & ";I" & CStr(iTimeRow + 1) & ";THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
                 End If
               End If
@@ -410,8 +410,8 @@ Partial Module mExport_ChietTinh
             Else
               Dim RmxSub As String = ""
               If iTimeRow > 0 Then
-                If mExport_THM.txmcmckchdx8.ContainsKey(iHMIndex & ">" & MSCV & ">" & iGiaRow) Then 'Kiểm tra và drag tới
-                  Dim iTHMRow As Integer = mExport_THM.txmcmckchdx8(iHMIndex & ">" & MSCV & ">" & iGiaRow)
+                If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV & ">" & iGiaRow) Then 'Kiểm tra và drag tới
+                  Dim iTHMRow As Integer = mExport_THM.THM_CVMap(iHMIndex & ">" & MSCV & ">" & iGiaRow)
                   If iTHMRow > 0 Then RmxSub = "+PRODUCT(G" & CStr(iTimeRow + 1) & ";I" & CStr(iTimeRow + 1) & ";THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
                 End If
               End If

@@ -429,8 +429,8 @@ Partial Module mExport_ChietTinh
 
                             Dim irccttyc As Integer
                             If irwttskhma > 0 Then
-                                If mExport_THM.txmcmckchdx8.ContainsKey(CStr(iHMIndex) & ">" & mscv & ">" & irowbatdauvt) Then
-                                    irccttyc = mExport_THM.txmcmckchdx8(CStr(iHMIndex) & ">" & mscv & ">" & irowbatdauvt)
+                                If mExport_THM.THM_CVMap.ContainsKey(CStr(iHMIndex) & ">" & mscv & ">" & irowbatdauvt) Then
+                                    irccttyc = mExport_THM.THM_CVMap(CStr(iHMIndex) & ">" & mscv & ">" & irowbatdauvt)
                                     If irccttyc > 0 Then
                                         rndx3Z = "+PRODUCT(G" & irwttskhma + 1 & ";I" & irwttskhma + 1 & ";THM!Xz-THM!Rz".Replace("z", CStr(irccttyc + 1)) & ")"
                                     End If
@@ -452,8 +452,8 @@ Partial Module mExport_ChietTinh
 
                             Dim irccttyc As Integer
                             If irwttskhma > 0 Then
-                                If mExport_THM.txmcmckchdx8.ContainsKey(CStr(iHMIndex) & ">" & mscv & ">" & irowbatdauvt) Then
-                                    irccttyc = mExport_THM.txmcmckchdx8(CStr(iHMIndex) & ">" & mscv & ">" & irowbatdauvt)
+                                If mExport_THM.THM_CVMap.ContainsKey(CStr(iHMIndex) & ">" & mscv & ">" & irowbatdauvt) Then
+                                    irccttyc = mExport_THM.THM_CVMap(CStr(iHMIndex) & ">" & mscv & ">" & irowbatdauvt)
                                     If irccttyc > 0 Then
                                         rndx3Z = "+PRODUCT(G" & irwttskhma + 1 & ";I" & irwttskhma + 1 & ";THM!Xz-THM!Rz".Replace("z", CStr(irccttyc + 1)) & ")"
                                     End If

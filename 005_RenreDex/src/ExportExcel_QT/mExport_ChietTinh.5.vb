@@ -391,8 +391,8 @@ Namespace ExportExcel_QT
                                 If Formula.Contains("THM") Then
                                     Dim _Formula2 As String = ""
                                     If RowIndex_HM_TH_AbsNganCachID > 0 Then
-                                        If txmcmckchdx8.ContainsKey(iHMIndex & ">" & KLQTstrRowIndex & ">" & RowIndex_TL) Then
-                                            Dim _RowIndex_THM_r As Integer = txmcmckchdx8(iHMIndex & ">" & KLQTstrRowIndex & ">" & RowIndex_TL)
+                                        If THM_CVMap.ContainsKey(iHMIndex & ">" & KLQTstrRowIndex & ">" & RowIndex_TL) Then
+                                            Dim _RowIndex_THM_r As Integer = THM_CVMap(iHMIndex & ">" & KLQTstrRowIndex & ">" & RowIndex_TL)
                                             If _RowIndex_THM_r > 0 Then
                                                 _Formula2 = "+PRODUCT(G" & (RowIndex_HM_TH_AbsNganCachID + 1) & ";I" & (RowIndex_HM_TH_AbsNganCachID + 1) & ";THM!Xz-THM!Rz".Replace("z", _RowIndex_THM_r + 1) & ")"
                                             End If

@@ -260,7 +260,7 @@ Namespace ExportExcel_QT
                                 End If
 
                                 ' The part after ">" in the conversion entry is the key index used
-                                ' with txmcmckchdx8. It stays -1 when the quantity row has no
+                                ' with THM_CVMap. It stays -1 when the quantity row has no
                                 ' entry.
                                 cvtlkeyindex = -1
                                 If mExport_TienLuong.TienLuong_RowIndexConversionInv.ContainsKey(TLRowIndex) Then
@@ -476,8 +476,8 @@ Namespace ExportExcel_QT
 
                                 If nbgrinx > 0 Then
                                     Dim addcrystx As String = ""
-                                    If cvtlkeyindexofbccv > 0 AndAlso txmcmckchdx8.ContainsKey(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex) Then
-                                        Dim crxyp As Integer = txmcmckchdx8(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex)
+                                    If cvtlkeyindexofbccv > 0 AndAlso THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex) Then
+                                        Dim crxyp As Integer = THM_CVMap(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex)
 
                                         If crxyp > 0 Then addcrystx = "+PRODUCT(G" & cvtlkeyindexofbccv + 1 & ";I" & cvtlkeyindexofbccv + 1 & ";THM!Xz-THM!Rz".Replace("z", crxyp + 1) & ")"
                                     End If
@@ -492,8 +492,8 @@ Namespace ExportExcel_QT
                                 If s = "" Then Exit Select
 
                                 Dim addcrystx As String = ""
-                                If cvtlkeyindexofbccv > 0 AndAlso txmcmckchdx8.ContainsKey(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex) Then
-                                    Dim crxyp As Integer = txmcmckchdx8(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex)
+                                If cvtlkeyindexofbccv > 0 AndAlso THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex) Then
+                                    Dim crxyp As Integer = THM_CVMap(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex)
 
                                     If crxyp > 0 Then addcrystx = "+PRODUCT(G" & cvtlkeyindexofbccv + 1 & ";I" & cvtlkeyindexofbccv + 1 & ";THM!Xz-THM!Rz".Replace("z", crxyp + 1) & ")"
                                 End If

@@ -688,8 +688,8 @@ Partial Module mExport_ChietTinh
                             Dim NC14 As Integer
 
                             If LineK_NC_Insert > 0 Then
-                                If mExport_THM.txmcmckchdx8.ContainsKey(iHMIndex & ">" & sCVKey & ">" & CurrentTLInx) Then
-                                    NC14 = mExport_THM.txmcmckchdx8(iHMIndex & ">" & sCVKey & ">" & CurrentTLInx)
+                                If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sCVKey & ">" & CurrentTLInx) Then
+                                    NC14 = mExport_THM.THM_CVMap(iHMIndex & ">" & sCVKey & ">" & CurrentTLInx)
                                     If NC14 > 0 Then
                                         ChiTiet_NC14_TLinx_Mult = "+PRODUCT(G" & (LineK_NC_Insert + 1).ToString & ";I" & (LineK_NC_Insert + 1).ToString & ";THM!Xz-THM!Rz".Replace("z", NC14 + 1) & ")"
                                     End If
@@ -711,8 +711,8 @@ Partial Module mExport_ChietTinh
                             Dim NC14 As Integer
 
                             If LineK_NC_Insert > 0 Then
-                                If mExport_THM.txmcmckchdx8.ContainsKey(iHMIndex & ">" & sCVKey & ">" & CurrentTLInx) Then
-                                    NC14 = mExport_THM.txmcmckchdx8(iHMIndex & ">" & sCVKey & ">" & CurrentTLInx)
+                                If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sCVKey & ">" & CurrentTLInx) Then
+                                    NC14 = mExport_THM.THM_CVMap(iHMIndex & ">" & sCVKey & ">" & CurrentTLInx)
                                     If NC14 > 0 Then
                                         ChiTiet_NC14_TLinx_Mult = "+PRODUCT(G" & (LineK_NC_Insert + 1).ToString & ";I" & (LineK_NC_Insert + 1).ToString & ";THM!Xz-THM!Rz".Replace("z", NC14 + 1) & ")"
                                     End If

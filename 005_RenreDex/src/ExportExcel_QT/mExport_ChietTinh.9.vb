@@ -468,9 +468,9 @@ Namespace ExportExcel_QT
                                     If ThietBiIndex_foThueVAT > 0 Then
                                         Dim mTBiIdx = 0
 
-                                        If txmcmckchdx8.ContainsKey(iHMIndex & ">" & MSCV & ">" & iGrand) Then
+                                        If THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV & ">" & iGrand) Then
 
-                                            mTBiIdx = txmcmckchdx8.Item(iHMIndex & ">" & MSCV & ">" & iGrand)
+                                            mTBiIdx = THM_CVMap.Item(iHMIndex & ">" & MSCV & ">" & iGrand)
 
                                             If mTBiIdx > 0 Then
 
@@ -514,9 +514,9 @@ Namespace ExportExcel_QT
                                 If ThietBiIndex_foThueVAT > 0 Then
                                     Dim mTBiIdx = 0
 
-                                    If txmcmckchdx8.ContainsKey(iHMIndex & ">" & MSCV & ">" & iGrand) Then
+                                    If THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV & ">" & iGrand) Then
 
-                                        mTBiIdx = txmcmckchdx8.Item(iHMIndex & ">" & MSCV & ">" & iGrand)
+                                        mTBiIdx = THM_CVMap.Item(iHMIndex & ">" & MSCV & ">" & iGrand)
 
                                         If mTBiIdx > 0 Then
 
@@ -576,9 +576,9 @@ Namespace ExportExcel_QT
                                 If ThietBiIndex_foThueVAT > 0 Then
                                     Dim mTBiIdx = 0
 
-                                    If txmcmckchdx8.ContainsKey(iHMIndex & ">" & MSCV & ">" & iGrand) Then
+                                    If THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV & ">" & iGrand) Then
 
-                                        mTBiIdx = txmcmckchdx8.Item(iHMIndex & ">" & MSCV & ">" & iGrand)
+                                        mTBiIdx = THM_CVMap.Item(iHMIndex & ">" & MSCV & ">" & iGrand)
 
                                         If mTBiIdx > 0 Then
 

@@ -22,7 +22,7 @@ Partial Friend Module mExport_THVL
             Dim WS As SpreadsheetGear.IWorksheet = WBV.ActiveWorkbook.Worksheets(SheetName)
             If WS Is Nothing Then Return False
             If IsMay Then
-                mExport_THM.THM_Map.Clear() : mExport_THM.THM_RowsMap.Clear() : mExport_THM.txmcmckchdx8.Clear()
+                mExport_THM.THM_Map.Clear() : mExport_THM.THM_RowsMap.Clear() : mExport_THM.THM_CVMap.Clear()
             Else
                 THVL_Map.Clear()
             End If
@@ -101,8 +101,8 @@ Partial Friend Module mExport_THVL
                         End If
                         WS.Cells(RowIndex, 9).Formula = "=PRODUCT(G" & r & ";H" & r & ";I" & r & ")"
                         If SumRow >= 0 Then WS.Cells(RowIndex, 26).Formula = "=J" & r & "*Z" & SumRow + 1
-                        If IsMay AndAlso MSVT <> "" AndAlso Not mExport_THM.txmcmckchdx8.ContainsKey(iHM & ">" & MSVT & ">" & TLRow) Then
-                            mExport_THM.txmcmckchdx8.Add(iHM & ">" & MSVT & ">" & TLRow, SumRow)
+                        If IsMay AndAlso MSVT <> "" AndAlso Not mExport_THM.THM_CVMap.ContainsKey(iHM & ">" & MSVT & ">" & TLRow) Then
+                            mExport_THM.THM_CVMap.Add(iHM & ">" & MSVT & ">" & TLRow, SumRow)
                         End If
                         With WS.Cells(RowIndex, 0).EntireRow
                             .Font.Color = System.Drawing.Color.Gray

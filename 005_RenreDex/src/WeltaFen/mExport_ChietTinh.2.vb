@@ -387,8 +387,8 @@ Partial Module mExport_ChietTinh
                             Dim xu As String = ""
                             Dim cr6t As Integer
                             If rcr6v > 0 Then
-                                If txmcmckchdx8.ContainsKey(iHMIndex & ">" & mach & ">" & nmthm) Then
-                                    cr6t = txmcmckchdx8(iHMIndex & ">" & mach & ">" & nmthm)
+                                If THM_CVMap.ContainsKey(iHMIndex & ">" & mach & ">" & nmthm) Then
+                                    cr6t = THM_CVMap(iHMIndex & ">" & mach & ">" & nmthm)
                                     If cr6t > 0 Then
                                         ' Adds the Z...999 row's quantity times the difference of
                                         ' THM X and R at the row found for this item, group and
@@ -412,8 +412,8 @@ Partial Module mExport_ChietTinh
                             Dim xu As String = ""
                             Dim cr6t As Integer
                             If rcr6v > 0 Then
-                                If txmcmckchdx8.ContainsKey(iHMIndex & ">" & mach & ">" & nmthm) Then
-                                    cr6t = txmcmckchdx8(iHMIndex & ">" & mach & ">" & nmthm)
+                                If THM_CVMap.ContainsKey(iHMIndex & ">" & mach & ">" & nmthm) Then
+                                    cr6t = THM_CVMap(iHMIndex & ">" & mach & ">" & nmthm)
                                     If cr6t > 0 Then
                                         xu = "+PRODUCT(G" & rcr6v + 1 & ";I" & rcr6v + 1 & ";THM!Xz-THM!Rz".Replace("z", cr6t + 1) & ")"
                                     End If

@@ -526,8 +526,8 @@ Partial Module mExport_ChietTinh
                                         If tlTT_seqhm > 0 Then
                                             Dim THMRowIndex As Integer = 0
 
-                                            If txmcmckchdx8.ContainsKey(iHMIndex & ">" & SortedHeader & ">" & SoThuTuTL) Then
-                                                THMRowIndex = txmcmckchdx8(iHMIndex & ">" & SortedHeader & ">" & SoThuTuTL)
+                                            If THM_CVMap.ContainsKey(iHMIndex & ">" & SortedHeader & ">" & SoThuTuTL) Then
+                                                THMRowIndex = THM_CVMap(iHMIndex & ">" & SortedHeader & ">" & SoThuTuTL)
                                                 If THMRowIndex > 0 Then
                                                     DataSumThuMay = "+PRODUCT(" & "G" & tlTT_seqhm + 1 & ";I" & tlTT_seqhm + 1 & ";" & "THM!X" & THMRowIndex + 1 & "-THM!R" & THMRowIndex + 1 & ")"
                                                 End If

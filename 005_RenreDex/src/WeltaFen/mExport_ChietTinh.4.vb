@@ -540,8 +540,8 @@ Partial Module mExport_ChietTinh
                             Dim sFMMore As String = ""
                             Dim iTHMRow As Integer
                             If iVLTHTB > 0 Then
-                                If mExport_THM.txmcmckchdx8.ContainsKey(iHMIndex & ">" & sMSCongViec & ">" & itlrdt) Then
-                                    iTHMRow = mExport_THM.txmcmckchdx8(iHMIndex & ">" & sMSCongViec & ">" & itlrdt)
+                                If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sMSCongViec & ">" & itlrdt) Then
+                                    iTHMRow = mExport_THM.THM_CVMap(iHMIndex & ">" & sMSCongViec & ">" & itlrdt)
                                     If iTHMRow > 0 Then
                                         sFMMore = "+PRODUCT(" & "G" & (iVLTHTB + 1).ToString & ";" & "I" & (iVLTHTB + 1).ToString & ";" & "THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
                                     End If
@@ -565,8 +565,8 @@ Partial Module mExport_ChietTinh
 
                         Dim sFMMore As String = ""
                         If iVLTHTB > 0 Then
-                            If mExport_THM.txmcmckchdx8.ContainsKey(iHMIndex & ">" & sMSCongViec & ">" & itlrdt) Then
-                                Dim iTHMRow As Integer = mExport_THM.txmcmckchdx8(iHMIndex & ">" & sMSCongViec & ">" & itlrdt)
+                            If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sMSCongViec & ">" & itlrdt) Then
+                                Dim iTHMRow As Integer = mExport_THM.THM_CVMap(iHMIndex & ">" & sMSCongViec & ">" & itlrdt)
                                 If iTHMRow > 0 Then
                                     sFMMore = "+PRODUCT(" & "G" & (iVLTHTB + 1).ToString & ";" & "I" & (iVLTHTB + 1).ToString & ";" & "THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
                                 End If

@@ -660,8 +660,8 @@ Namespace WeltaFen
                                 Dim vt_giatri As String = ""
                                 Dim ixn As Integer
 
-                                If GridChietTinh_Nguyenlieu_RowIndex > 0 AndAlso mExport_THM.txmcmckchdx8.ContainsKey(iHMIndex & ">" & MaCongViec & ">" & TienLuong_TLinhRowIndex) Then
-                                    ixn = mExport_THM.txmcmckchdx8(iHMIndex & ">" & MaCongViec & ">" & TienLuong_TLinhRowIndex)
+                                If GridChietTinh_Nguyenlieu_RowIndex > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & MaCongViec & ">" & TienLuong_TLinhRowIndex) Then
+                                    ixn = mExport_THM.THM_CVMap(iHMIndex & ">" & MaCongViec & ">" & TienLuong_TLinhRowIndex)
                                     If ixn > 0 Then
                                         vt_giatri = "+PRODUCT(G" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";I" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";THM!Xz-THM!Rz".Replace("z", ixn + 1) & ")"
                                     End If
@@ -675,8 +675,8 @@ Namespace WeltaFen
                             If sHgia <> "" Then
                                 Dim vt_giatri As String = ""
                                 Dim ixn As Integer
-                                If GridChietTinh_Nguyenlieu_RowIndex > 0 AndAlso mExport_THM.txmcmckchdx8.ContainsKey(iHMIndex & ">" & MaCongViec & ">" & TienLuong_TLinhRowIndex) Then
-                                    ixn = mExport_THM.txmcmckchdx8(iHMIndex & ">" & MaCongViec & ">" & TienLuong_TLinhRowIndex)
+                                If GridChietTinh_Nguyenlieu_RowIndex > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & MaCongViec & ">" & TienLuong_TLinhRowIndex) Then
+                                    ixn = mExport_THM.THM_CVMap(iHMIndex & ">" & MaCongViec & ">" & TienLuong_TLinhRowIndex)
                                     If ixn > 0 Then
                                         vt_giatri = "+PRODUCT(G" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";I" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";THM!Xz-THM!Rz".Replace("z", ixn + 1) & ")"
                                     End If

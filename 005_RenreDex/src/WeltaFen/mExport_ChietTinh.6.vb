@@ -294,8 +294,8 @@ Namespace WeltaFen
 
                                     Dim sCCTH As String = ""
                                     Dim iB0RowIndex As Integer
-                                    If TLRows_MayDan > 0 AndAlso mExport_THM.txmcmckchdx8.ContainsKey(iHMIndex & ">" & sbMSVT & ">" & ptlr_RowIndex) Then
-                                        iB0RowIndex = mExport_THM.txmcmckchdx8(iHMIndex & ">" & sbMSVT & ">" & ptlr_RowIndex)
+                                    If TLRows_MayDan > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sbMSVT & ">" & ptlr_RowIndex) Then
+                                        iB0RowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & sbMSVT & ">" & ptlr_RowIndex)
                                         If iB0RowIndex > 0 Then
                                             sCCTH = "+PRODUCT(G" & TLRows_MayDan + 1 & ";I" & TLRows_MayDan + 1 & ";THM!Xz-THM!Rz".Replace("z", iB0RowIndex + 1) & ")"
                                         End If
@@ -312,8 +312,8 @@ Namespace WeltaFen
                                 If sCurPart <> "" Then
                                     Dim sCCTH As String = ""
                                     Dim iB0RowIndex As Integer
-                                    If TLRows_MayDan > 0 AndAlso mExport_THM.txmcmckchdx8.ContainsKey(iHMIndex & ">" & sbMSVT & ">" & ptlr_RowIndex) Then
-                                        iB0RowIndex = mExport_THM.txmcmckchdx8(iHMIndex & ">" & sbMSVT & ">" & ptlr_RowIndex)
+                                    If TLRows_MayDan > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sbMSVT & ">" & ptlr_RowIndex) Then
+                                        iB0RowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & sbMSVT & ">" & ptlr_RowIndex)
                                         If iB0RowIndex > 0 Then
                                             sCCTH = "+PRODUCT(G" & TLRows_MayDan + 1 & ";I" & TLRows_MayDan + 1 & ";THM!Xz-THM!Rz".Replace("z", iB0RowIndex + 1) & ")"
                                         End If
@@ -342,8 +342,8 @@ Namespace WeltaFen
 
                                     Dim sCCTH As String = ""
                                     Dim iB0RowIndex As Integer
-                                    If TLRows_MayDan > 0 AndAlso mExport_THM.txmcmckchdx8.ContainsKey(iHMIndex & ">" & sbMSVT & ">" & ptlr_RowIndex) Then
-                                        iB0RowIndex = mExport_THM.txmcmckchdx8(iHMIndex & ">" & sbMSVT & ">" & ptlr_RowIndex)
+                                    If TLRows_MayDan > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sbMSVT & ">" & ptlr_RowIndex) Then
+                                        iB0RowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & sbMSVT & ">" & ptlr_RowIndex)
                                         If iB0RowIndex > 0 Then
                                             sCCTH = "+PRODUCT(G" & TLRows_MayDan + 1 & ";I" & TLRows_MayDan + 1 & ";THM!Xz-THM!Rz".Replace("z", iB0RowIndex + 1) & ")"
                                         End If

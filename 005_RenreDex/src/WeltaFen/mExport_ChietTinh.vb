@@ -380,9 +380,9 @@ Partial Module mExport_ChietTinh
 
                                 If iDGRow > 0 Then
                                     Dim sTHMKey As String = iHMIndex & ">" & sMSCV_Key & ">" & InvTLRow
-                                    If mExport_THM.txmcmckchdx8.ContainsKey(sTHMKey) Then
+                                    If mExport_THM.THM_CVMap.ContainsKey(sTHMKey) Then
 
-                                        Dim iTHMRow As Int32 = mExport_THM.txmcmckchdx8(sTHMKey)
+                                        Dim iTHMRow As Int32 = mExport_THM.THM_CVMap(sTHMKey)
                                         If iTHMRow > 0 Then
                                             sTHM = "+PRODUCT(G" & iDGRow + 1 & ";I" & iDGRow + 1 & ";" & ("THM!Xz-THM!Rz").Replace("z", iTHMRow + 1) & ")"
                                         End If
@@ -408,9 +408,9 @@ Partial Module mExport_ChietTinh
 
                             If iDGRow > 0 Then
                                 Dim sTHMKey As String = iHMIndex & ">" & sMSCV_Key & ">" & InvTLRow
-                                If mExport_THM.txmcmckchdx8.ContainsKey(sTHMKey) Then
+                                If mExport_THM.THM_CVMap.ContainsKey(sTHMKey) Then
 
-                                    Dim iTHMRow As Int32 = mExport_THM.txmcmckchdx8(sTHMKey)
+                                    Dim iTHMRow As Int32 = mExport_THM.THM_CVMap(sTHMKey)
                                     If iTHMRow > 0 Then
                                         sTHM = "+PRODUCT(G" & iDGRow + 1 & ";I" & iDGRow + 1 & ";" & ("THM!Xz-THM!Rz").Replace("z", iTHMRow + 1) & ")"
                                     End If
