@@ -1,6 +1,6 @@
 ' Where the sheet writers of the Excel exports (settlement ExportExcel_QT and WeltaFen) put the rows they wrote,
 ' for the sheets written later to link to by formula. Root namespace: both exports read them. Each writer clears
-' and fills its own maps (Write_TienLuong, Write_THM, Write_THVL: not written yet, see NAMES-exportqt.md).
+' and fills its own maps (Write_TienLuong, Write_THM, Write_THVL).
 
 ''' <summary>Rows of the quantities sheet ("Tiên lượng").</summary>
 Friend Module mExport_TienLuong
