@@ -300,7 +300,7 @@ retry:
                             Dim a = jd.ShowDialog(Me)
                             If a = Windows.Forms.DialogResult.OK Then
                                 If File.Exists(ZentaLio.PathDataTinhTP + "temp_" + nameEngDVF + ".rar") Then
-                                    Zendaria.ZendariaData.UpdateDonGia.mUpdateDonGia.udddgfrr((ZentaLio.PathDataTinhTP + "temp_" + nameEngDVF + ".rar"), True)
+                                    Zendaria.ZendariaData.UpdateDonGia.mUpdateDonGia.UpdateDonGia((ZentaLio.PathDataTinhTP + "temp_" + nameEngDVF + ".rar"), True)
                                 End If
                                 Call AppMain.Refresh_cb_TinhTP()
                                 GoTo retry

@@ -113,7 +113,7 @@ Friend Module mForm1
         jd.SavePath = ZentaLio.PathDataTinhTP + "temp_" + nameEngDVF + ".rar"
         jd.StartDownloadWhenFormLoad = True
         If jd.ShowDialog(Form1) = DialogResult.OK AndAlso File.Exists(jd.SavePath) Then
-            Zendaria.ZendariaData.UpdateDonGia.mUpdateDonGia.udddgfrr(jd.SavePath, True)
+            Zendaria.ZendariaData.UpdateDonGia.mUpdateDonGia.UpdateDonGia(jd.SavePath, True)
             Call AppMain.Refresh_cb_TinhTP()
         End If
     End Sub

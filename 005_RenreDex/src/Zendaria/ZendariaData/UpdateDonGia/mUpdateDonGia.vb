@@ -6,12 +6,12 @@ Imports Zendaria.Zendaria.Compression
 Namespace Zendaria.ZendariaData.UpdateDonGia
     Module mUpdateDonGia
         ''' <summary>
-        ''' Wrapper only; the work and all error handling are in _udddgfrr.
+        ''' Wrapper only; the work and all error handling are in _UpdateDonGia.
         ''' </summary>
-        Friend Function udddgfrr(ByVal RARFile As String, Optional ByVal KillRARFile As Boolean = True) As Boolean
-            Return _udddgfrr(RARFile, KillRARFile)
+        Friend Function UpdateDonGia(ByVal RARFile As String, Optional ByVal KillRARFile As Boolean = True) As Boolean
+            Return _UpdateDonGia(RARFile, KillRARFile)
         End Function
-        Private Function _udddgfrr(ByVal RARFile As String, Optional ByVal KillRARFile As Boolean = True) As Boolean
+        Private Function _UpdateDonGia(ByVal RARFile As String, Optional ByVal KillRARFile As Boolean = True) As Boolean
             Try
                 Dim PathMain As String = ZentaLio.PathDataTinhTP
                 Dim PathTemp As String = ZentaLio.PathTemp
@@ -72,7 +72,7 @@ Namespace Zendaria.ZendariaData.UpdateDonGia
                     End If
                 End If
             Catch ex As Exception
-                mEEr.Report(ex, "_udddgfrr", "", Nothing)
+                mEEr.Report(ex, "_UpdateDonGia", "", Nothing)
             Finally
                 ' This runs on every path, including exceptions and the early Exit Function.
                 If KillRARFile Then
@@ -150,7 +150,7 @@ Namespace Zendaria.ZendariaData.UpdateDonGia
                     End If
                 End If
             Catch ex As Exception
-                mEEr.Report(ex, "_udddgfrr", "", Nothing)
+                mEEr.Report(ex, "_UpdateDonGia", "", Nothing)
             Finally
                 If KillRARFile Then
                     If System.IO.File.Exists(RARFile) Then
@@ -182,7 +182,7 @@ Namespace Zendaria.ZendariaData.UpdateDonGia
                     End If
                 End If
             Catch ex As Exception
-                mEEr.Report(ex, "_udddgfrr", "", Nothing)
+                mEEr.Report(ex, "_UpdateDonGia", "", Nothing)
             End Try
             Return True
         End Function
