@@ -400,7 +400,7 @@ Namespace Zendaria.ZendariaData
             fstrfm(Str)
         End Sub
 
-        Private Sub ghmfst(ByVal HMsStr As String)
+        Private Sub GiaiDoansFromStr(ByVal HMsStr As String)
             Try
                 _GiaiDoans = Nothing
                 ' An empty string leaves GiaiDoans as Nothing, not as an empty list.
@@ -529,7 +529,7 @@ Namespace Zendaria.ZendariaData
                     NewProject.TLData = New cTLData(10)
                     GiaiDoans.Add(NewProject)
                 Else
-                    ghmfst(Postsxx(1))
+                    GiaiDoansFromStr(Postsxx(1))
                 End If
 
                 If Postsxx.Length >= 3 Then
@@ -546,7 +546,7 @@ Namespace Zendaria.ZendariaData
             End Try
         End Function
 
-        Private Function hmstsg() As String           'Chuoi day du (Day Du)
+        Private Function GiaiDoansToStr() As String           'Chuoi day du (Day Du)
             Try
                 If _GiaiDoans Is Nothing Then Return ""
                 ' If any stage serializes to "" the whole stage string becomes "". An empty list
@@ -562,7 +562,7 @@ Namespace Zendaria.ZendariaData
                 End If
                 Return OutStr
             Catch ex As Exception
-                BrameNix.mEEr.Report(ex, "cQuyetToan.hmstsg")
+                BrameNix.mEEr.Report(ex, "cQuyetToan.GiaiDoansToStr")
                 Return ""
             End Try
         End Function
