@@ -268,7 +268,7 @@ Partial Public Class Form1
 
 
                     ' The sheet data is rebuilt in this order before the grid is re-laid out:
-                    ' numbering, surplus rows, group last rows, the quantity column, ttctt619ef,
+                    ' numbering, surplus rows, group last rows, the quantity column, TinhLaiGT,
                     ' then the full sheet calculation. Header ranges and the scroll bar are set up
                     ' afterwards because the row set may have changed.
                     Dim tldata = CurentHM.TLData
@@ -276,7 +276,7 @@ Partial Public Class Form1
                     tldata.XoaDuLieuThua()
                     tldata.ResetGroupsLastRow()
                     tldata.updateColKLuong()
-                    tldata.ttctt619ef(BrameNix.mEnums.LoaiDGEnum.All, -1)
+                    tldata.TinhLaiGT(BrameNix.mEnums.LoaiDGEnum.All, -1)
                     tldata.CalcSheet(-1)
                     .InitHeaderRanges()
                     .InitScrollBar(-1)
@@ -590,7 +590,7 @@ Partial Public Class Form1
             Dim mData = CurentHM.TLData
             mData.updateColKLuong()
             mData.dlctxhsyhcx5tcAll()
-            mData.ttctt619ef(BrameNix.mEnums.LoaiDGEnum.All, -1)
+            mData.TinhLaiGT(BrameNix.mEnums.LoaiDGEnum.All, -1)
             mData.CalcSheet(-1)
             UMainContents1.UHMEditor1.UTienLuong1.GridTL1.Draw()
         Catch ex As Exception

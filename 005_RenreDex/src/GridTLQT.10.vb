@@ -76,7 +76,7 @@ Partial Public Class GridTLQT
                         ' GetPrevCVIndex. The selection then moves on without the usual Enter
                         ' handling below.
                         If ToStr(TLData(RangeSelected.RowIndex)("MSCV"), "") = "" Then
-                            TLData.ttctt619ef(LoaiDGEnum.All, TLData.GetPrevCVIndex(RangeSelected.RowIndex))
+                            TLData.TinhLaiGT(LoaiDGEnum.All, TLData.GetPrevCVIndex(RangeSelected.RowIndex))
                             MoveSelection(DirectionEnum.Auto, True)
                             Me.Draw()
 

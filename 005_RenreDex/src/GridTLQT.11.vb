@@ -183,7 +183,7 @@ Partial Public Class GridTLQT
             End If
 
             With AppMain.MyGD
-                ' Prices are restored before norms, and ttctt619ef runs with LoaiDGEnum.All only
+                ' Prices are restored before norms, and TinhLaiGT runs with LoaiDGEnum.All only
                 ' after both. The recalculation therefore sees the restored values.
                 ' ThayTenCVKhiTraLaiCV is passed for both of its two parameters.
                 .TLData.TraLaiDG(Me.RangeSelected.RowIndex, _
@@ -195,7 +195,7 @@ Partial Public Class GridTLQT
                                  BrameNix.PCVuaEnum.TheoMacDinh, _
                                  AppMain.MyGD.GiaTBs)
 
-                .TLData.ttctt619ef(BrameNix.LoaiDGEnum.All, -1)
+                .TLData.TinhLaiGT(BrameNix.LoaiDGEnum.All, -1)
 
                 Me.DanhDauSaiLechDG(False, 0)
                 Me.Draw()
@@ -290,7 +290,7 @@ Partial Public Class GridTLQT
                     End If
                 End If
 
-                .TLData.ttctt619ef(BrameNix.LoaiDGEnum.All, -1)
+                .TLData.TinhLaiGT(BrameNix.LoaiDGEnum.All, -1)
 
             End With
 
@@ -327,7 +327,7 @@ Partial Public Class GridTLQT
                                   Me.ThayTenCVKhiTraLaiCV, _
                                   Me.ThayTenCVKhiTraLaiCV, True, True, True, True) Then
 
-                Me.TLData.ttctt619ef(BrameNix.LoaiDGEnum.All, -1)
+                Me.TLData.TinhLaiGT(BrameNix.LoaiDGEnum.All, -1)
 
                 Me.DanhDauSaiLechDG(False, 0)
                 Me.Draw()
@@ -348,7 +348,7 @@ Partial Public Class GridTLQT
         ' undo item.
         If Me.TLData.TraLaiDG_All(False, False, True) = True Then
             AppMain.MyGD.VL_CuocOto588_HasLoaded = False
-            Me.TLData.ttctt619ef(BrameNix.LoaiDGEnum.All, -1)
+            Me.TLData.TinhLaiGT(BrameNix.LoaiDGEnum.All, -1)
             AppMain.DA.Changed = True
             Me.Draw()
         End If
@@ -483,13 +483,13 @@ Partial Public Class GridTLQT
                 ' item.
                 Try
                     With Me.TLData
-                        ' For the whole sheet, one ttctt619ef call with LoaiDGEnum.All follows.
+                        ' For the whole sheet, one TinhLaiGT call with LoaiDGEnum.All follows.
                         ' For a range, each row listed in M is recomputed only for the price kinds
                         ' ticked in the dialog.
                         If F.isTinhLaiDGAll = True Then
 
                             If .TinhLaiDG_All(AppMain.DA.CongTrinh, DG, F.chk_DGVL.Checked, F.chk_DGVLp.Checked, F.chk_DGNC.Checked, F.chk_DGM.Checked) = True Then
-                                .ttctt619ef(BrameNix.LoaiDGEnum.All, -1)
+                                .TinhLaiGT(BrameNix.LoaiDGEnum.All, -1)
 
                                 TinhLai_OK = True
                             End If
@@ -502,16 +502,16 @@ Partial Public Class GridTLQT
                                 If M.Count > 0 Then
                                     For Each RowIndex As Integer In M
                                         If F.chk_DGVL.Checked = True Then
-                                            .ttctt619ef(BrameNix.LoaiDGEnum.DGVL, RowIndex)
+                                            .TinhLaiGT(BrameNix.LoaiDGEnum.DGVL, RowIndex)
                                         End If
                                         If F.chk_DGVLp.Checked = True Then
-                                            .ttctt619ef(BrameNix.LoaiDGEnum.DGVLP, RowIndex)
+                                            .TinhLaiGT(BrameNix.LoaiDGEnum.DGVLP, RowIndex)
                                         End If
                                         If F.chk_DGNC.Checked = True Then
-                                            .ttctt619ef(BrameNix.LoaiDGEnum.DGNC, RowIndex)
+                                            .TinhLaiGT(BrameNix.LoaiDGEnum.DGNC, RowIndex)
                                         End If
                                         If F.chk_DGM.Checked = True Then
-                                            .ttctt619ef(BrameNix.LoaiDGEnum.DGM, RowIndex)
+                                            .TinhLaiGT(BrameNix.LoaiDGEnum.DGM, RowIndex)
                                         End If
                                     Next
                                 End If

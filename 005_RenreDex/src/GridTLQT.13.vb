@@ -186,7 +186,7 @@ Partial Public Class GridTLQT
             If _RefreshNNCGroups.Count > 0 Then
                 For Each iR As Integer In _RefreshNNCGroups
                     TLData.DatLaiCongThucSUMKhoiLuong(iR, False, False)    ''' bo sung 22.07.2016
-                    TLData.ttctt619ef(BrameNix.mEnums.LoaiDGEnum.DGNC, iR)
+                    TLData.TinhLaiGT(BrameNix.mEnums.LoaiDGEnum.DGNC, iR)
                 Next
             End If
             '=====================================================================

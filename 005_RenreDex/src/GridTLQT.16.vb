@@ -336,7 +336,7 @@ Partial Public Class GridTLQT
                 .XoaDuLieuThua()
                 .ResetGroupsLastRow()
                 .updateColKLuong()
-                .ttctt619ef(BrameNix.mEnums.LoaiDGEnum.All, -1)
+                .TinhLaiGT(BrameNix.mEnums.LoaiDGEnum.All, -1)
                 ' CalcSheet runs last, after cleanup, group last rows, the quantity column and
                 ' prices have been updated.
                 .CalcSheet(-1)

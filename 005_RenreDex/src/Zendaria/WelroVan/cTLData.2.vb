@@ -173,22 +173,22 @@ KO_CHAP_NHAN_COMMA_DOT:
     ''' <remarks>- Đối với cột {17,18,19,20} thì gọi hàm chuyên biệt.
     ''' - Làm xong thì refresh Cells sang _Data liền.</remarks>
     Private Sub cacoclsv(ByVal ColumnIndex As Integer)
-        ' Columns 17 to 20 go to ttctt619ef with the matching price type and -1. None of the
+        ' Columns 17 to 20 go to TinhLaiGT with the matching price type and -1. None of the
         ' generic evaluation below runs for them.
         Select Case ColumnIndex
             Case 17
-                ttctt619ef(LoaiDGEnum.DGVL, -1)
+                TinhLaiGT(LoaiDGEnum.DGVL, -1)
                 Exit Sub
             Case 18
-                ttctt619ef(LoaiDGEnum.DGNC, -1)
+                TinhLaiGT(LoaiDGEnum.DGNC, -1)
                 Exit Sub
 
             Case 19
-                ttctt619ef(LoaiDGEnum.DGM, -1)
+                TinhLaiGT(LoaiDGEnum.DGM, -1)
                 Exit Sub
 
             Case 20
-                ttctt619ef(LoaiDGEnum.DGVLp, -1)
+                TinhLaiGT(LoaiDGEnum.DGVLp, -1)
                 Exit Sub
         End Select
 

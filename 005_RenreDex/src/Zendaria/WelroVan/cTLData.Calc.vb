@@ -45,7 +45,7 @@ Partial Public Class cTLData
     ''' Works out the amounts (GT = KL x unit price) of the work row RowIndex (-1: every work row): the one of LoaiDG
     ''' (DGVL -> GTVL, DGVLp -> GTVLp, DGNC -> GTNC, DGM -> GTM) or, for All and any other kind, all four.
     ''' </summary>
-    Friend Sub ttctt619ef(ByVal LoaiDG As LoaiDGEnum, ByVal RowIndex As Integer)
+    Friend Sub TinhLaiGT(ByVal LoaiDG As LoaiDGEnum, ByVal RowIndex As Integer)
         Dim cols() As Integer
         Select Case LoaiDG
             Case LoaiDGEnum.DGVL : cols = {13}
