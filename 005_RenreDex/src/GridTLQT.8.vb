@@ -575,7 +575,7 @@ Partial Public Class GridTLQT
                     ' value<sp_iCell>formula", the same layout the cells are stored in. A plain
                     ' value returns only the part before sp_iCell, converted to Double. Empty text
                     ' gives 0.
-                    txt = TLData.cflasuchc8s(txt) & ConstDefinition.sp_iCell & txt
+                    txt = TLData.TinhGiaTriCongThuc(txt) & ConstDefinition.sp_iCell & txt
                 Else
                     If txt = "" Then
                         Return 0

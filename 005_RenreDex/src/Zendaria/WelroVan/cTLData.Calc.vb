@@ -232,7 +232,7 @@ Partial Public Class cTLData
     ''' of this table (A = column 0, row = RowIndex + 1); 0 when it can't be worked out. CalcSheet works it out
     ''' again with the other cells' formulas.
     ''' </summary>
-    Friend Function cflasuchc8s(ByVal Formula As String) As Double
+    Friend Function TinhGiaTriCongThuc(ByVal Formula As String) As Double
         Try
             If Formula Is Nothing OrElse Formula.Trim = "" Then Return 0
             PrepareCalcSheet()

@@ -294,7 +294,7 @@ Namespace Zendaria.WelroVan
                 Exit Property
             End If
             value = value.Trim
-            Dim v As Double = cflasuchc8s(value)
+            Dim v As Double = TinhGiaTriCongThuc(value)
             Dim s As String = BrameNix.Converts.ToStr(dr(ColumnIndex), "")
             If Split(s, sp_iCell).Length >= 8 Then
                 Dim rg As New MiraLio.WelroVan.Range(RowIndex, ColumnIndex, s)
