@@ -405,7 +405,7 @@ Partial Public Class Form1
                 ' is taken once the change and redraw are done, and Store receives both.
                 UnReDo = New MiraLio.EtaUnReDo.cEtaUnReDoItem("", "DataTable", , , MiraLio.EtaDataTable.mDataTable.Clone(CurentHM.TLData.Data))
 
-                CurentHM.TLData.tntuhydasd34df(CurentHM, SoKyTuNhom)
+                CurentHM.TLData.TaoNhomTheoDauMucCV(CurentHM, SoKyTuNhom)
 
                 .Draw()
 

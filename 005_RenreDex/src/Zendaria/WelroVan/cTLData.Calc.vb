@@ -202,7 +202,7 @@ Partial Public Class cTLData
     ''' heading) goes before each run of works (with their detail rows) that share it, then the groups' last rows
     ''' and the numbering of hm are set again.
     ''' </summary>
-    Friend Sub tntuhydasd34df(ByVal hm As cBasicHMuc, ByVal SoKyTuNhom As Integer)
+    Friend Sub TaoNhomTheoDauMucCV(ByVal hm As cBasicHMuc, ByVal SoKyTuNhom As Integer)
         If _Data Is Nothing Then Exit Sub
         If SoKyTuNhom < 1 Then SoKyTuNhom = 1
         Dim heads As New List(Of KeyValuePair(Of Integer, String))
