@@ -45,7 +45,7 @@ Partial Public Class Form1
                     Exit Sub
                 End If
                 Dim G As GridTLQT = UMainContents1.UHMEditor1.UTienLuong1.GridTL1
-                AppMain.CurentHM.TLData.remHgasncaudhas(.chk_VL.Checked, .chk_VL.Checked, .chk_NC.Checked, .chk_M.Checked)
+                AppMain.CurentHM.TLData.XoaToanBoDMCongTac(.chk_VL.Checked, .chk_VL.Checked, .chk_NC.Checked, .chk_M.Checked)
                 ' Re-marks unit-price differences in the quantity grid after the items are
                 ' removed.
                 G.DanhDauSaiLechDG(True, 0)

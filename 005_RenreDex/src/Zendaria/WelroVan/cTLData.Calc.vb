@@ -184,7 +184,7 @@ Partial Public Class cTLData
     End Function
 
     ''' <summary>Removes the norm items of every work: its materials (CoVL), extra materials (CoVLp), labour (CoNC), machines (CoM).</summary>
-    Friend Sub remHgasncaudhas(ByVal CoVL As Boolean, ByVal CoVLp As Boolean, ByVal CoNC As Boolean, ByVal CoM As Boolean)
+    Friend Sub XoaToanBoDMCongTac(ByVal CoVL As Boolean, ByVal CoVLp As Boolean, ByVal CoNC As Boolean, ByVal CoM As Boolean)
         For Each r As DataRow In WorkRows(-1)
             Dim vts As String = Converts.ToStr(r("VTs"), "")
             If vts = "" Then Continue For
