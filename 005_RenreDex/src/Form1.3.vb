@@ -377,7 +377,7 @@ Partial Public Class Form1
             mnu_CoPhanTichMayKhac.Checked = CurentHM.CoPhanTich_MayKhac
             ' Enabled only when the active sheet's type name is exactly "GridTL". If there is no
             ' active sheet, the previous state is kept.
-            If CurentHM.ActiveSheet IsNot Nothing Then mnu_remHgasncaudhas.Enabled = CurentHM.ActiveSheet.GetType.Name = "GridTLQT"
+            If CurentHM.ActiveSheet IsNot Nothing Then mnu_XoaToanBoDMCongTac.Enabled = CurentHM.ActiveSheet.GetType.Name = "GridTLQT"
         Catch
         Finally
             ' The flag is reset in Finally so a failed sync cannot leave every CheckedChanged
@@ -538,5 +538,5 @@ Partial Public Class Form1
     Friend WithEvents mnuTL_SapThuTuLaiTuDauNhom As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnu_CoPhanTichVLKhac As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnu_CoPhanTichMayKhac As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents mnu_remHgasncaudhas As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnu_XoaToanBoDMCongTac As System.Windows.Forms.ToolStripMenuItem
 End Class

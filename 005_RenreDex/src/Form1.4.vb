@@ -38,7 +38,7 @@ Partial Public Class Form1
         End Try
     End Sub
 
-    Private Sub mnu_remHgasncaudhas_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu_remHgasncaudhas.Click
+    Private Sub mnu_XoaToanBoDMCongTac_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu_XoaToanBoDMCongTac.Click
         Try
             With New frmXoaToanBoDMCongTac
                 If .ShowDialog(Me) <> Windows.Forms.DialogResult.OK Then
@@ -53,7 +53,7 @@ Partial Public Class Form1
                 MsgBox("Đã xóa thành công.", MsgBoxStyle.Information)
             End With
         Catch ex As Exception
-            mEEr.Report(ex, "Form1.mnu_remHgasncaudhas_Click")
+            mEEr.Report(ex, "Form1.mnu_XoaToanBoDMCongTac_Click")
         End Try
     End Sub
 

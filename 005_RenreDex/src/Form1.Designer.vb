@@ -89,7 +89,7 @@ Partial Class Form1
         Me.mnu_XoaCacDongTLTrong = New System.Windows.Forms.ToolStripMenuItem()
         Me.ToolStripSeparator26 = New System.Windows.Forms.ToolStripSeparator()
         Me.mnu_VLVanChuyenLenCao = New System.Windows.Forms.ToolStripMenuItem()
-        Me.mnu_remHgasncaudhas = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnu_XoaToanBoDMCongTac = New System.Windows.Forms.ToolStripMenuItem()
         Me.ToolStripSeparator27 = New System.Windows.Forms.ToolStripSeparator()
         Me.mnu_CoPhanTichVLKhac = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnu_CoPhanTichMayKhac = New System.Windows.Forms.ToolStripMenuItem()
@@ -656,7 +656,7 @@ Partial Class Form1
         '
         'mnu_HangMuc
         '
-        Me.mnu_HangMuc.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnu_PhanTichAll_HangMuc, Me.ToolStripSeparatorZ, Me.mnu_TienLuong, Me.ToolStripSeparator26, Me.mnu_VLVanChuyenLenCao, Me.mnu_remHgasncaudhas, Me.ToolStripSeparator27, Me.mnu_CoPhanTichVLKhac, Me.mnu_CoPhanTichMayKhac})
+        Me.mnu_HangMuc.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnu_PhanTichAll_HangMuc, Me.ToolStripSeparatorZ, Me.mnu_TienLuong, Me.ToolStripSeparator26, Me.mnu_VLVanChuyenLenCao, Me.mnu_XoaToanBoDMCongTac, Me.ToolStripSeparator27, Me.mnu_CoPhanTichVLKhac, Me.mnu_CoPhanTichMayKhac})
         Me.mnu_HangMuc.Name = "mnu_HangMuc"
         Me.mnu_HangMuc.Size = New System.Drawing.Size(85, 21)
         Me.mnu_HangMuc.Text = "&Hạng mục"
@@ -759,11 +759,11 @@ Partial Class Form1
         Me.mnu_VLVanChuyenLenCao.Size = New System.Drawing.Size(383, 26)
         Me.mnu_VLVanChuyenLenCao.Text = "Phân tích, tổng hợp vật liệu vận chuyển lên cao"
         '
-        'mnu_remHgasncaudhas
+        'mnu_XoaToanBoDMCongTac
         '
-        Me.mnu_remHgasncaudhas.Name = "mnu_remHgasncaudhas"
-        Me.mnu_remHgasncaudhas.Size = New System.Drawing.Size(383, 26)
-        Me.mnu_remHgasncaudhas.Text = "Xóa toàn bộ định mức của công tác"
+        Me.mnu_XoaToanBoDMCongTac.Name = "mnu_XoaToanBoDMCongTac"
+        Me.mnu_XoaToanBoDMCongTac.Size = New System.Drawing.Size(383, 26)
+        Me.mnu_XoaToanBoDMCongTac.Text = "Xóa toàn bộ định mức của công tác"
         '
         'ToolStripSeparator27
         '
