@@ -319,14 +319,14 @@ Partial Public Class GridTLQT
                                 .RefreshRow(RangeSelected.RowIndex + Row, True)
                                 _Calc = True
                             Case 21
-                                .calcocelasda(RangeSelected.RowIndex + Row, 13)
-                                .calcocelasda(RangeSelected.RowIndex + Row, 14)
+                                .DatLaiCongThucDonGiaNhanHeSo(RangeSelected.RowIndex + Row, 13)
+                                .DatLaiCongThucDonGiaNhanHeSo(RangeSelected.RowIndex + Row, 14)
                                 _Calc = True
                             Case 22
-                                .calcocelasda(RangeSelected.RowIndex + Row, 15)
+                                .DatLaiCongThucDonGiaNhanHeSo(RangeSelected.RowIndex + Row, 15)
                                 _Calc = True
                             Case 23
-                                .calcocelasda(RangeSelected.RowIndex + Row, 16)
+                                .DatLaiCongThucDonGiaNhanHeSo(RangeSelected.RowIndex + Row, 16)
                                 _Calc = True
                         End Select
                     Next

@@ -67,7 +67,7 @@ Partial Public Class cTLData
     ''' coefficient (after the coefficient changed). The base price is the number of the cell's formula
     ''' "=base*V&lt;row&gt;", else the row's catalogue price (DG_Goc, "DGVL;DGVLp;DGNC;DGM"), else the value shown.
     ''' </summary>
-    Friend Sub calcocelasda(ByVal RowIndex As Integer, ByVal Col As Integer)
+    Friend Sub DatLaiCongThucDonGiaNhanHeSo(ByVal RowIndex As Integer, ByVal Col As Integer)
         If Col < 13 OrElse Col > 16 Then Exit Sub
         Dim r As DataRow = Me(RowIndex)
         If r Is Nothing Then Exit Sub
@@ -97,11 +97,11 @@ Partial Public Class cTLData
         ResetCongThucDonGiaNhanHeSo()
     End Sub
 
-    ''' <summary>Sets the unit-price formulas (base x coefficient) of every work row again (calcocelasda on DGVL..DGM).</summary>
+    ''' <summary>Sets the unit-price formulas (base x coefficient) of every work row again (DatLaiCongThucDonGiaNhanHeSo on DGVL..DGM).</summary>
     Friend Sub ResetCongThucDonGiaNhanHeSo()
         For Each r As DataRow In WorkRows(-1)
             For c As Integer = 13 To 16
-                If Converts.ToStr(r(c), "") <> "" Then calcocelasda(CInt(r("RowIndex")), c)
+                If Converts.ToStr(r(c), "") <> "" Then DatLaiCongThucDonGiaNhanHeSo(CInt(r("RowIndex")), c)
             Next
         Next
     End Sub
