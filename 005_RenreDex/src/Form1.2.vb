@@ -589,7 +589,7 @@ Partial Public Class Form1
             fSettings.ShowDialog()
             Dim mData = CurentHM.TLData
             mData.updateColKLuong()
-            mData.dlctxhsyhcx5tcAll()
+            mData.DatLaiCongThucDonGiaNhanHeSo_All()
             mData.TinhLaiGT(BrameNix.mEnums.LoaiDGEnum.All, -1)
             mData.CalcSheet(-1)
             UMainContents1.UHMEditor1.UTienLuong1.GridTL1.Draw()

@@ -93,7 +93,7 @@ Partial Public Class cTLData
     End Sub
 
     ''' <summary>Sets the unit-price formulas (base x coefficient) of every work row again, e.g. after the rounding settings changed.</summary>
-    Friend Sub dlctxhsyhcx5tcAll()
+    Friend Sub DatLaiCongThucDonGiaNhanHeSo_All()
         ResetCongThucDonGiaNhanHeSo()
     End Sub
 
