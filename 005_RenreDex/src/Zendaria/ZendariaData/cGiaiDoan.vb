@@ -1677,7 +1677,7 @@ Namespace Zendaria.ZendariaData
             End Try
         End Function
 
-        Friend Function udgtbstotldt(ByVal VTLines() As String) As Integer
+        Friend Function UpdateGiaTBsToTLData(ByVal VTLines() As String) As Integer
             Return _UpdateGiaTBsToTLData(VTLines)
         End Function
 

@@ -879,21 +879,21 @@ Namespace Zendaria.ZendariaData
             OutValue.Sort()
             Return OutValue
         End Function
-        Friend Function udgtbstotldt(ByVal VTLines As List(Of String)) As Integer
+        Friend Function UpdateGiaTBsToTLData(ByVal VTLines As List(Of String)) As Integer
             If VTLines Is Nothing Then Return 0
             If VTLines.Count = 0 Then Return 0
-            Return udgtbstotldt(VTLines.ToArray())
+            Return UpdateGiaTBsToTLData(VTLines.ToArray())
         End Function
 
-        Friend Function udgtbstotldt(ByVal VTLines() As String) As Integer
-            Return _udgtbstotldt(VTLines)
+        Friend Function UpdateGiaTBsToTLData(ByVal VTLines() As String) As Integer
+            Return _UpdateGiaTBsToTLData(VTLines)
         End Function
-        Private Function _udgtbstotldt(ByVal VTLines() As String) As Integer
+        Private Function _UpdateGiaTBsToTLData(ByVal VTLines() As String) As Integer
             Dim CountOf_IBind_Error As Integer = 0
             ' The per-stage counts are added, so the result is the total over all stages.
             ' GiaiDoans must not be Nothing.
             For Each GD In _GiaiDoans
-                CountOf_IBind_Error += GD.udgtbstotldt(VTLines)
+                CountOf_IBind_Error += GD.UpdateGiaTBsToTLData(VTLines)
             Next
             Return CountOf_IBind_Error
         End Function
