@@ -642,7 +642,7 @@ Partial Public Class GridGiaMQT
                 BangGiaNhapTay = ""
             End If
             _Data.AcceptChanges()
-            MyGD.updttodbss(_Data, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
+            MyGD.UpdateGiaTBsFromDataTable(_Data, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
             RefreshMe()
 
         Catch ex As Exception
@@ -667,7 +667,7 @@ Partial Public Class GridGiaMQT
                     RefreshRow(RowIndex, mCachTinh)
                 End If
             Next
-            MyGD.updttodbss(_Data, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
+            MyGD.UpdateGiaTBsFromDataTable(_Data, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
             UpdateData(-1)
             RefreshMe()
             Return True

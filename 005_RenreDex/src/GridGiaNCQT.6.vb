@@ -313,7 +313,7 @@ Partial Public Class GridGiaNCQT
             ' The reset is committed in the table before it is written with the same key columns
             ' used by ApplyGiaTBs.
             _Data.AcceptChanges()
-            MyGD.updttodbss(_Data, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
+            MyGD.UpdateGiaTBsFromDataTable(_Data, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
             RefreshMe()
         Catch ex As Exception
             mEEr.Report(ex, "mnu_ResetGiaTB_Click", "", Nothing)
@@ -338,7 +338,7 @@ Partial Public Class GridGiaNCQT
                     RefreshRow(rIndex, CachTinh)
                 End If
             Next
-            MyGD.updttodbss(_Data, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
+            MyGD.UpdateGiaTBsFromDataTable(_Data, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
             UpdateData(-1)
             RefreshMe()
             Return True

@@ -250,7 +250,7 @@ Partial Public Class GridGiaVLQT
 
             ' Rows are recalculated first, then the prices are pushed to the stage data. Only
             ' after that is the grid refreshed.
-            AppMain.MyGD.updttodbss(_Data, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
+            AppMain.MyGD.UpdateGiaTBsFromDataTable(_Data, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
 
             UpdateData()
 
@@ -371,7 +371,7 @@ Valid1:
                     RefreshRow(r, cachtinhgia)
                 Next
 
-                AppMain.MyGD.updttodbss(_Data, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
+                AppMain.MyGD.UpdateGiaTBsFromDataTable(_Data, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
 
                 UpdateData()
 

@@ -157,7 +157,7 @@ Partial Public Class GridGiaVLQT
     ''' the project is marked changed by the edits, not here, as the labour and machine sheets do.</summary>
     Friend Sub UpdateData(Optional ByVal RowIndex As Integer = -1)
         If _Data Is Nothing OrElse AppMain.MyGD Is Nothing Then Exit Sub
-        AppMain.MyGD.updttodbss(_Data, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
+        AppMain.MyGD.UpdateGiaTBsFromDataTable(_Data, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
         Update2TLData(RowIndex)
     End Sub
 

@@ -2295,7 +2295,7 @@ Namespace Zendaria.ZendariaData
             End Try
         End Function
 
-        Friend Function updttodbss(ByVal _Data As DataTable _
+        Friend Function UpdateGiaTBsFromDataTable(ByVal _Data As DataTable _
                            , ByVal MSVTCol As String _
                            , ByVal TenVTCol As String _
                            , ByVal DVTinhCol As String _
@@ -2318,7 +2318,7 @@ Namespace Zendaria.ZendariaData
                 ' True means the rows were read, not that any price was stored.
                 Return True
             Catch ex As Exception
-                mEEr.Report(ex, "cGiaiDoan.updttodbss", "", Nothing)
+                mEEr.Report(ex, "cGiaiDoan.UpdateGiaTBsFromDataTable", "", Nothing)
                 Return False
             End Try
         End Function
