@@ -633,7 +633,7 @@ Partial Public Class GridGiaMQT
                             ' AcceptChanges commits pending changes for every row in the table,
                             ' not only this one.
                             _Data.AcceptChanges()
-                            AppMain.MyGD.uddtrtogbss(row, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
+                            AppMain.MyGD.UpdateGiaTBsFromDataRow(row, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
                         End If
                         msvt = BrameNix.Converts.ToStr(.Item(ColIndex_MSVT), "")
                     End With

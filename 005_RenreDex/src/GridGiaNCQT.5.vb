@@ -93,7 +93,7 @@ Partial Public Class GridGiaNCQT
                                     ' Commits every pending change in _Data, so all rows become
                                     ' Unchanged before this row is passed on.
                                     _Data.AcceptChanges()
-                                    MyGD.uddtrtogbss(DR, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
+                                    MyGD.UpdateGiaTBsFromDataRow(DR, "MSVT", "TenVT", "DVTinh", "GiaGoc", "GiaTB")
                                 Case ColIndex_GiaHT ' Nếu sua GiaHT thì cũng sửa luôn GiáTB nếu nhóm NCQ
                                     If AppMain.QuanDoiMode Then
                                         If BrameNix.Converts.ToStr(.Item("Nhom"), "") = "NCQ" Then

@@ -2176,7 +2176,7 @@ Namespace Zendaria.ZendariaData
 #Region "Giá trung bình dự toán và quyết toán"
         ''' <summary>
         ''' Keys are either a bare upper-case code or code, name, unit and rounded base price joined
-        ''' by sp_iDataRow; values are Doubles. uddtrtogbss fills it.
+        ''' by sp_iDataRow; values are Doubles. UpdateGiaTBsFromDataRow fills it.
         ''' </summary>
         Friend GiaTBs As Hashtable = New Hashtable
 
@@ -2312,7 +2312,7 @@ Namespace Zendaria.ZendariaData
                 If drs Is Nothing Then Return False
                 If drs.Length = 0 Then Return False
                 For i As Integer = 0 To drs.Length - 1
-                    uddtrtogbss(drs(i), MSVTCol, TenVTCol, DVTinhCol, GiaGocCol, GiaTBCol)
+                    UpdateGiaTBsFromDataRow(drs(i), MSVTCol, TenVTCol, DVTinhCol, GiaGocCol, GiaTBCol)
                 Next
                 drs = Nothing
                 ' True means the rows were read, not that any price was stored.
@@ -2323,7 +2323,7 @@ Namespace Zendaria.ZendariaData
             End Try
         End Function
 
-        Friend Function uddtrtogbss(ByVal DR As DataRow _
+        Friend Function UpdateGiaTBsFromDataRow(ByVal DR As DataRow _
                            , ByVal MSVTCol As String _
                            , ByVal TenVTCol As String _
                            , ByVal DVTinhCol As String _
@@ -2387,7 +2387,7 @@ Namespace Zendaria.ZendariaData
                 gtbs = Nothing
                 Return False
             Catch ex As Exception
-                mEEr.Report(ex, "cGiaiDoan.uddtrtogbss", "", Nothing)
+                mEEr.Report(ex, "cGiaiDoan.UpdateGiaTBsFromDataRow", "", Nothing)
                 Return False
             End Try
         End Function
