@@ -303,7 +303,7 @@ Partial Public Class GridBGCMQT
 
                                     'Lấy giá thu dung bình quân
                                     Dim GiaTB_Celling As Double = 0
-                                    MSNC_HL = AppMain.MyGD.gbsxjFindByMSVT(MSNC_HT)
+                                    MSNC_HL = AppMain.MyGD.GiaTBs_FindByMSVT(MSNC_HT)
                                     ' Only the first match is used, whatever the match count. Its
                                     ' last sp_iDataRow field is the average price.
                                     If MSNC_HL.Count = 1 Then
@@ -332,7 +332,7 @@ Partial Public Class GridBGCMQT
                                 ElseIf CachTinhGiaHTNCLaiMay.StartsWith("TheoGiaTBNC:") Then
                                     GiaHT = GiaGocThoLai_TT
                                     'Lấy giá thu dung bình quân
-                                    MSNC_HL = AppMain.MyGD.gbsxjFindByMSVT(MSNC_HT)
+                                    MSNC_HL = AppMain.MyGD.GiaTBs_FindByMSVT(MSNC_HT)
                                     ' Unlike the branch above, a match whose price reads as 0 is
                                     ' used as 0.
                                     If MSNC_HL.Count = 1 Then

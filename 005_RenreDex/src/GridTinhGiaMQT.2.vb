@@ -381,7 +381,7 @@ Partial Public Class GridTinhGiaMQT
                         ElseIf _CachTinhGiaHTNCLaiMay.Contains("GiaTB x ") Then
                             Dim arrStr = _CachTinhGiaHTNCLaiMay
                             dblm = 0
-                            Dim gbs As List(Of String) = AppMain.MyGD.gbsxjFindByMSVT(IVTH)
+                            Dim gbs As List(Of String) = AppMain.MyGD.GiaTBs_FindByMSVT(IVTH)
                             ' When several records match, the first one is used. Its last field is
                             ' read as the average price.
                             If gbs.Count = 1 Then
@@ -403,7 +403,7 @@ Partial Public Class GridTinhGiaMQT
                             gt = BrameNix.Converts.ToDbl(MiraLio.EtaMath.mMath.TinhBieuThuc(arrStr), 0)
                         ElseIf _CachTinhGiaHTNCLaiMay.StartsWith("TheoGiaTBNC:") Then
                             gt = 0
-                            Dim gbs As List(Of String) = AppMain.MyGD.gbsxjFindByMSVT(IVTH)
+                            Dim gbs As List(Of String) = AppMain.MyGD.GiaTBs_FindByMSVT(IVTH)
                             If gbs.Count = 1 Then
                                 arr = Split(gbs(0), sp_iDataRow)
                                 gt = BrameNix.Converts.ToDbl(arr(arr.Length - 1), 0)

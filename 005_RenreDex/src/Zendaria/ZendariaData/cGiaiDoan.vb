@@ -2180,7 +2180,7 @@ Namespace Zendaria.ZendariaData
         ''' </summary>
         Friend GiaTBs As Hashtable = New Hashtable
 
-        Friend Function gbsxjFindByMSVT(ByVal MSVT As String) As List(Of String)
+        Friend Function GiaTBs_FindByMSVT(ByVal MSVT As String) As List(Of String)
             Dim ra As New List(Of String)
             ' An empty code or an empty price table gives an empty list.
             If MSVT = "" Then Return ra
