@@ -213,7 +213,7 @@ Partial Public Class GridGiaNCQT
                     With MyGD
                         ' Labor entries are cleared first, so announced prices from an earlier
                         ' source do not linger.
-                        .gbsxjRemoveAllNC()
+                        .GiaTBs_RemoveAllNC()
                         For Each msvt As Object In GiaTBNCTiems.Keys
                             ' A key still present after the removal keeps its existing value, and
                             ' the new value for that key is dropped.
@@ -238,7 +238,7 @@ Partial Public Class GridGiaNCQT
             With MyGD
                 ' This follows the same replace-then-add rule as loading from a file, with the
                 ' regulation table as the source.
-                .gbsxjRemoveAllNC()
+                .GiaTBs_RemoveAllNC()
                 For Each msvt As Object In xGiaTBs.Keys
                     If Not (.GiaTBs.ContainsKey(msvt)) Then
                         .GiaTBs.Add(msvt, xGiaTBs(msvt))

@@ -110,7 +110,7 @@ Partial Public Class GridTinhGiaMQT
                 Exit Sub
             End If
             With AppMain.MyGD
-                .gbsxjRemoveAllNC()
+                .GiaTBs_RemoveAllNC()
                 For Each k As Object In ht.Keys
                     .GiaTBs(k) = ht(k)
                 Next

@@ -2210,7 +2210,7 @@ Namespace Zendaria.ZendariaData
             Return ra
         End Function
 
-        Friend Sub gbsxjRemoveAllNC()
+        Friend Sub GiaTBs_RemoveAllNC()
             If GiaTBs Is Nothing Then Exit Sub
             If GiaTBs.Count = 0 Then Exit Sub
             Dim ks(GiaTBs.Count - 1) As String
