@@ -343,7 +343,7 @@ Partial Public Class GridGiaNCQT
             RefreshMe()
             Return True
         Catch ex As Exception
-            mEEr.Report(ex, "ffaudgbsnn", "", Nothing)
+            mEEr.Report(ex, "FillAndUpdateGiaTris", "", Nothing)
             Return False
         End Try
     End Function

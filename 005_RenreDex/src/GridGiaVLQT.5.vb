@@ -108,7 +108,7 @@ Partial Public Class GridGiaVLQT
             Dim ColName As String = _Data.Columns(RangeSelected.ColumnIndex).ColumnName
 
             'Gọi hàm để tùy chọn cập nhật giá trị.
-            ffaudgbsnn(giaTris, KieuDuLieu, ColName)
+            FillAndUpdateGiaTris(giaTris, KieuDuLieu, ColName)
 
         Catch ex As Exception
             mEEr.Report(ex, "GridGiaVL.LoadGiaTriFromExcel")

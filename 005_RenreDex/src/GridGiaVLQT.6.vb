@@ -221,7 +221,7 @@ Partial Public Class GridGiaVLQT
             Dim GiaTBs As Hashtable = GiaTBIO.mGiaTBIO.OpenFromFile(file, KeyColumnName, DaChuyen)
             ' When the reader reports DaChuyen, the prices are not applied here.
             If Not DaChuyen Then
-                ffaudgbsnn(GiaTBs, KeyColumnName, "GiaTB")
+                FillAndUpdateGiaTris(GiaTBs, KeyColumnName, "GiaTB")
             End If
         End If
     End Sub
@@ -229,7 +229,7 @@ Partial Public Class GridGiaVLQT
     ''' FillGiaTris returns the filled row indexes as a comma list. An empty result means nothing
     ''' was filled, and nothing is recalculated or stored.
     ''' </summary>
-    Private Function ffaudgbsnn(ByVal GiaTBs As Hashtable, ByVal KeyColumnName As String, col_GiaTB As String) As Boolean
+    Private Function FillAndUpdateGiaTris(ByVal GiaTBs As Hashtable, ByVal KeyColumnName As String, col_GiaTB As String) As Boolean
         Try
             Dim sRowIndexes As String = GiaTBIO.mGiaTBIO.FillGiaTris(_Data, GiaTBs, KeyColumnName, col_GiaTB)
             If sRowIndexes = "" Then
@@ -258,7 +258,7 @@ Partial Public Class GridGiaVLQT
 
             Return True
         Catch ex As Exception
-            Report(ex, "ffaudgbsnn")
+            Report(ex, "FillAndUpdateGiaTris")
             Return False
         End Try
     End Function
@@ -461,7 +461,7 @@ Valid1:
                     GiaTBs.Add(msvt, ToDbl(GiaTB.GiaTB, 0))
                 End If
             Next
-            ffaudgbsnn(GiaTBs, MSVTColName, "GiaTB")
+            FillAndUpdateGiaTris(GiaTBs, MSVTColName, "GiaTB")
         End If
     End Sub
 
@@ -477,12 +477,12 @@ Valid1:
                     GiaTBs.Add(msvt, ToDbl(GiaTB.GiaTB, 0))
                 End If
             Next
-            ffaudgbsnn(GiaTBs, MSVTColName, "GiaTB")
+            FillAndUpdateGiaTris(GiaTBs, MSVTColName, "GiaTB")
         End If
     End Sub
 
     Private Sub UApGiaTBList_ApGiaSelectedEvent(htGiaTBs As Hashtable) Handles UApGiaTBList.ApGiaSelectedEvent
-        ffaudgbsnn(htGiaTBs, "MSVT", "GiaTB")
+        FillAndUpdateGiaTris(htGiaTBs, "MSVT", "GiaTB")
     End Sub
 
     Private Sub UGiaTBSuggest1_GiaTBSelected(GiaTB As Double, VanBan As String)

@@ -184,7 +184,7 @@ Partial Public Class GridGiaVLQT
         Next
         If tHT.Count = 0 Then Return False
         ' The prices go into the rows here, as the labour and machine sheets take theirs; the fill that calls this
-        ' hands them on at its end (ffaudgbsnn's RefreshMe would fill the sheet again, and come back here).
+        ' hands them on at its end (FillAndUpdateGiaTris's RefreshMe would fill the sheet again, and come back here).
         Dim Rows As String = GiaTBIO.mGiaTBIO.FillGiaTris(_Data, tHT, "MSVT", "GiaTB")
         For Each s As String In Split(Rows, ",")
             If BrameNix.Converts.ToInt(s, -1) >= StartDataRow Then RefreshRow(CInt(s), AppMain.MyGD.VL_CachTinhGiaVL)
@@ -472,7 +472,7 @@ Partial Public Class GridGiaVLQT
             Dim ht As Hashtable = GiaTBIO.mGiaTBIO.OpenFromFile(Op.FileName, KeyColumnNames, Cancelled)
             If Cancelled OrElse ht Is Nothing Then Exit Sub
             If KeyColumnNames = "" Then KeyColumnNames = "MSVT"
-            ffaudgbsnn(ht, KeyColumnNames, "GiaTB")
+            FillAndUpdateGiaTris(ht, KeyColumnNames, "GiaTB")
         End Using
     End Sub
 
@@ -516,7 +516,7 @@ Partial Public Class GridGiaVLQT
         Dim i As Integer = BrameNix.Converts.ToInt(e.ClickedItem.Tag, -1)
         If i < 0 Then Exit Sub
         Dim ht As Hashtable = DA.QuyetToans.GiaiDoans(i).GiaTBs
-        If ht IsNot Nothing Then ffaudgbsnn(ht, "MSVT", "GiaTB")
+        If ht IsNot Nothing Then FillAndUpdateGiaTris(ht, "MSVT", "GiaTB")
     End Sub
 
     Private Sub mnu_LoadGiaFromExcel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_LoadGiaFromExcel.Click
