@@ -83,7 +83,7 @@ Partial Public Class GridBGCMQT
 
 
                 ' The sort puts rows of the same machine next to each other. Only the NC items
-                ' found through vttpqxporzm are checked.
+                ' found through GetVTThanhPhanMay are checked.
                 Dim rows() As DataRow = .CTVT.Data.Select("(LoaiHP='M')AND(MSVT<>'ZM999')AND(VTGroup<>'TT')", "MSVT, TenVT, DVTinh, GiaGoc")
                 If rows Is Nothing Then Return True
                 If rows.Length = 0 Then Return True
@@ -95,7 +95,7 @@ Partial Public Class GridBGCMQT
                 For i = 0 To rows.Length - 1
                     sKeyMay = Converts.ToStr(rows(i).Item("MSVT"), "")
                     If sKeyMay = "" Then Continue For
-                    arrHP = DGCollection.DGCollect.vttpqxporzm(sKeyMay, "")   'Lưu ý sử dụng VTTPZM, phải xét đến trường hợp máy ko có MSVT
+                    arrHP = DGCollection.DGCollect.GetVTThanhPhanMay(sKeyMay, "")   'Lưu ý sử dụng VTTPZM, phải xét đến trường hợp máy ko có MSVT
                     If arrHP Is Nothing Then Continue For
                     If arrHP.Length = 0 Then Continue For
                     For j = 0 To arrHP.Length - 1
@@ -120,7 +120,7 @@ NextStep:
                 For i = 0 To rows.Length - 1
                     sKeyMay = Converts.ToStr(rows(i).Item("MSVT"), "")
                     If sKeyMay = "" Then Continue For
-                    arrHP = DGCollection.DGCollect.vttpqxporzm(sKeyMay, "")   'Lưu ý sử dụng VTTPZM, phải xét đến trường hợp máy ko có MSVT
+                    arrHP = DGCollection.DGCollect.GetVTThanhPhanMay(sKeyMay, "")   'Lưu ý sử dụng VTTPZM, phải xét đến trường hợp máy ko có MSVT
                     If arrHP Is Nothing Then Continue For
                     If arrHP.Length = 0 Then Continue For
                     For j = 0 To arrHP.Length - 1

@@ -201,7 +201,7 @@ Partial Friend Class cDonGiaCollection
         Return GetVT(MSVT, KL, TenDG)
     End Function
     ''' <summary>The components of a norm (machine, mortar) as cost lines (GetVTThanhPhan).</summary>
-    Public Function vttpqxporzm(ByVal MSDM As String, Optional ByVal TenDG As String = "") As cHP()
+    Public Function GetVTThanhPhanMay(ByVal MSDM As String, Optional ByVal TenDG As String = "") As cHP()
         Return GetVTThanhPhan(MSDM, TenDG)
     End Function
     ''' <summary>The components of a mortar norm as cost lines (GetVTThanhPhan).</summary>
