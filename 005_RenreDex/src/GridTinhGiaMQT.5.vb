@@ -249,7 +249,7 @@ Partial Public Class GridTinhGiaMQT
                     .Add(MSVT & sp_iDataRow & TenVT & sp_iDataRow & DVTinh, dm & ";" & ABCHex(ColIndex_ThanhTien) & (RI + 1))
                 End If
             End With
-            AppMain.MyGD.CTVT.uctctasj(MSVT, "GiaHT", dm)
+            AppMain.MyGD.CTVT.UpdateColumnByMSVT(MSVT, "GiaHT", dm)
             If CapNhatHeSoVaoTDVT Then
                 DGCollect.Changed = True
             End If

@@ -139,7 +139,7 @@ Friend Class cCTVT
     End Property
 
     ''' <summary>Sets column ColumnName of every row of item MSVT to Value (e.g. a machine's worked-out GiaHT).</summary>
-    Friend Sub uctctasj(ByVal MSVT As String, ByVal ColumnName As String, ByVal Value As Object)
+    Friend Sub UpdateColumnByMSVT(ByVal MSVT As String, ByVal ColumnName As String, ByVal Value As Object)
         If _Data Is Nothing OrElse Not _Data.Columns.Contains(ColumnName) Then Exit Sub
         For Each r As DataRow In _Data.Select("MSVT='" & MSVT.Replace("'", "''") & "'")
             r(ColumnName) = Value
