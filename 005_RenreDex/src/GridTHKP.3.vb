@@ -252,7 +252,7 @@ Partial Public Class GridTHKP
                             ' it keeps the value 0.
                             If Not Formula.StartsWith("0*") Then
                                 Formula = FormulaRepair(Formula)
-                                Formula = tbnnhe1(Formula)
+                                Formula = ThayThamChieuCT(Formula)
 
                                 Value = mMath.TinhBieuThuc(Formula, False)
 
@@ -318,7 +318,7 @@ Partial Public Class GridTHKP
                         If Formula.StartsWith("=0*") Then
                             Formula = 0
                         Else
-                            Formula = tbnnhe1(Formula)
+                            Formula = ThayThamChieuCT(Formula)
                         End If
 
                         If Formula <> "" Then

@@ -168,7 +168,7 @@ Namespace Zendaria.CalcFormula
         ''' works, #CPHMChungTruocThue general items, #CPTBTruocThue / #CPTBThue equipment before tax / its tax.
         ''' Other # names (survey costs, contingency) stay as they are, so their line stays unresolved.
         ''' </summary>
-        Friend Function tbnnhe1(ByVal Formula As String) As String
+        Friend Function ThayThamChieuCT(ByVal Formula As String) As String
             If String.IsNullOrEmpty(Formula) OrElse Not Formula.Contains("#") OrElse MyCT Is Nothing Then Return Formula
             Dim sb As New StringBuilder
             Dim i As Integer = 0
