@@ -51,7 +51,7 @@ Partial Class GridTHKPHM
         Set(ByVal Value As cMauTHKPHM)
             ' Replacing the template reloads the grid from it.
             AppMain.CurentHM.MauTHKPHM(True) = Value
-            appmtpll()
+            FillDataFromMau()
         End Set
     End Property
 
@@ -185,7 +185,7 @@ Partial Class GridTHKPHM
     ''' Nếu chưa có mẫu thì chọn mẫu mặc định.
     ''' </summary>
     ''' <remarks></remarks>
-    Friend Function appmtpll() As Boolean
+    Friend Function FillDataFromMau() As Boolean
         Try
             Me.DataClear()
 
@@ -290,7 +290,7 @@ Partial Class GridTHKPHM
                     Return True
                 End If
             End If
-        Catch ex As Exception : mEEr.Report(ex, "GridTHKPHM.appmtpll")
+        Catch ex As Exception : mEEr.Report(ex, "GridTHKPHM.FillDataFromMau")
             Return False
         End Try
         Return False

@@ -216,7 +216,7 @@ Partial Public Class GridTHKPHM
             End If
 
 
-            appmtpll()
+            FillDataFromMau()
             _Draw()
 
         Catch ex As Exception
@@ -273,7 +273,7 @@ Partial Public Class GridTHKPHM
             MauHeSo.ParentHM = AppMain.CurentHM
             MauHeSo.SetHeSosToParentHangMuc()
             '-------------------------------------------------------------------------------------------------------------------------------------------------------
-            appmtpll()
+            FillDataFromMau()
             _Draw()
         Catch ex As Exception
             mEEr.Report(ex, "mnu_OpenHSCP_Click", "", Nothing)

@@ -59,7 +59,7 @@ Partial Public Class GridTHKPHM
     ''' <summary>Works the lines out again (see TinhToan), then redraws the sheet.</summary>
     Friend Sub RefreshMe()
         If AppMain.CurentHM Is Nothing Then Exit Sub
-        If _Data Is Nothing OrElse _Data.Rows.Count = 0 Then appmtpll()
+        If _Data Is Nothing OrElse _Data.Rows.Count = 0 Then FillDataFromMau()
         If _Data Is Nothing Then Exit Sub
         TinhToan()
         RefreshScrollMap()
@@ -79,7 +79,7 @@ Partial Public Class GridTHKPHM
 
     ''' <summary>
     ''' An item's cost summary worked out off screen (the project's summaries read every item's): its template's lines
-    ''' laid in from row 5, as appmtpll lays them, then worked out as the sheet works them out, over the item's
+    ''' laid in from row 5, as FillDataFromMau lays them, then worked out as the sheet works them out, over the item's
     ''' materials, labour and machines as its quantities give them now (CTVT built again, as AppMain.TaoCTVT does).
     ''' </summary>
     Friend Shared Sub TinhToan(ByVal HM As Zendaria.ZendariaData.cGiaiDoan)
