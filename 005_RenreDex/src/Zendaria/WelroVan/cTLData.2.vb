@@ -363,7 +363,7 @@ KO_CHAP_NHAN_COMMA_DOT:
             For lv = max_lv To -1 Step -1
                 For i = 0 To drs.Length - 1
                     If ToDbl(drs(i)("STT"), 0) = lv Then
-                        ccgHjks(drs(i))
+                        DatLaiCongThucTongNhom(drs(i))
                     End If
                 Next
 
@@ -381,7 +381,7 @@ KO_CHAP_NHAN_COMMA_DOT:
     ''' <summary>
     ''' For one group row, builds its formulas and sums over its direct children only.
     ''' </summary>
-    Private Function ccgHjks(ByVal Drn As DataRow) As Boolean
+    Private Function DatLaiCongThucTongNhom(ByVal Drn As DataRow) As Boolean
         Try
             Dim lv% = ToDbl(Drn("STT"), -1)
             If lv < 0 Then Return False
@@ -477,7 +477,7 @@ KO_CHAP_NHAN_COMMA_DOT:
             Drn(20) = s20
 
         Catch ex As Exception
-            mEEr.Report(ex, "ccgHjks", "", Nothing)
+            mEEr.Report(ex, "DatLaiCongThucTongNhom", "", Nothing)
         End Try
     End Function
 

@@ -9,7 +9,7 @@ Namespace Zendaria.WelroVan
 ''' KL (12, M) is the work's quantity; the unit prices DGVL, DGVLp, DGNC, DGM (13-16, N-Q) are the base price times
 ''' the work's coefficient HSVL (21, V; for DGVL and DGVLp), HSNC (22, W) or HSM (23, X), kept as
 ''' "value" &amp; sp_iCell &amp; "=base*V&lt;row&gt;"; the amounts GTVL, GTVLp, GTNC, GTM (17-20, R-U) are KL times the unit
-''' price, kept as plain numbers (ccgHjks adds them up per group). Rounded to MyCT's Round_DonGia / Round_ThanhTien
+''' price, kept as plain numbers (DatLaiCongThucTongNhom adds them up per group). Rounded to MyCT's Round_DonGia / Round_ThanhTien
 ''' when MyCT.IsRound. Work rows are the rows with a code (MSCV), except group rows "Ñ", "#..." rows and "@".
 ''' </summary>
 Partial Public Class cTLData
