@@ -344,7 +344,7 @@ KO_CHAP_NHAN_COMMA_DOT:
     ''' <returns>Trả về false nếu:
     ''' - KO còn tác vụ nào
     ''' - Xãy ra ngoại lệ.</returns>
-    Private Function ccTnhs() As Boolean
+    Private Function DatLaiCongThucTongNhom_All() As Boolean
         Try
             Dim drs() As DataRow _
                 = _Data.Select("(MSCV='Ñ')", "RowIndex")
@@ -374,7 +374,7 @@ KO_CHAP_NHAN_COMMA_DOT:
             Return True
 
         Catch ex As Exception
-            mEEr.Report(ex, "ccTnhs", "", Nothing)
+            mEEr.Report(ex, "DatLaiCongThucTongNhom_All", "", Nothing)
         End Try
     End Function
 

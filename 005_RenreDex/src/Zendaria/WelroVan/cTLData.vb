@@ -589,7 +589,7 @@ NotDienGiai:
         Me.TinhLaiCongThucDGKL(s, chk)
         TienLuong_To_WS(Me._Data)
         TienLuong_From_WS(Me._Data)
-        Me.ccTnhs()
+        Me.DatLaiCongThucTongNhom_All()
         Me._Data.AcceptChanges()
     End Sub
 
