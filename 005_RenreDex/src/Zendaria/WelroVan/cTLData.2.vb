@@ -172,7 +172,7 @@ KO_CHAP_NHAN_COMMA_DOT:
     ''' <param name="ColumnIndex">Cột tính theo excel bắt đầu = 1</param>
     ''' <remarks>- Đối với cột {17,18,19,20} thì gọi hàm chuyên biệt.
     ''' - Làm xong thì refresh Cells sang _Data liền.</remarks>
-    Private Sub cacoclsv(ByVal ColumnIndex As Integer)
+    Private Sub CalcColumn(ByVal ColumnIndex As Integer)
         ' Columns 17 to 20 go to TinhLaiGT with the matching price type and -1. None of the
         ' generic evaluation below runs for them.
         Select Case ColumnIndex
