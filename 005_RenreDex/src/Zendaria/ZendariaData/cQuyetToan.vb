@@ -366,7 +366,7 @@ Namespace Zendaria.ZendariaData
 
         ''' <summary>
         ''' Resets the record to no stages and the first design type. Every constructor runs it,
-        ''' directly or through fstrfm.
+        ''' directly or through FromStr.
         ''' </summary>
         Private Sub Clear()
             Infos.Clear()
@@ -397,7 +397,7 @@ Namespace Zendaria.ZendariaData
 
         End Sub
         Friend Sub New(ByVal Str As String)
-            fstrfm(Str)
+            FromStr(Str)
         End Sub
 
         Private Sub GiaiDoansFromStr(ByVal HMsStr As String)
@@ -418,11 +418,11 @@ Namespace Zendaria.ZendariaData
             End Try
         End Sub
 
-        Friend Function fstrfm(ByVal str As String) As Boolean
-            Return _fstrfm(str)
+        Friend Function FromStr(ByVal str As String) As Boolean
+            Return _FromStr(str)
         End Function
 
-        Private Function _fstrfm(ByVal str As String) As Boolean
+        Private Function _FromStr(ByVal str As String) As Boolean
             Try
                 Clear()
 
