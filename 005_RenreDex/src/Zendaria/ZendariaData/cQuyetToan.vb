@@ -426,16 +426,16 @@ Namespace Zendaria.ZendariaData
             Try
                 Clear()
 
-                Dim Postsxx() As String = Nothing
+                Dim Parts() As String = Nothing
 
                 If str = "" Then Return False
 
                 Dim xlen As Integer = str.Length
                 Try
                     ' Part 0 is the info string, part 1 the stages and part 2 the equipment cost
-                    ' table. If the split fails for a reason other than OutOfMemory, Postsxx stays
+                    ' table. If the split fails for a reason other than OutOfMemory, Parts stays
                     ' Nothing and the outer Catch reports the error and returns False.
-                    Postsxx = Split(str, sp_iQuyetToan)
+                    Parts = Split(str, sp_iQuyetToan)
                     str = Nothing
                 Catch ex As Exception
                     If ex.Message.Contains("OutOfMemory") Then
@@ -453,7 +453,7 @@ Namespace Zendaria.ZendariaData
 
                         List_Index.Add(str.Length)
                         If Cnt > 0 Then
-                            ReDim Postsxx(Cnt - 1)
+                            ReDim Parts(Cnt - 1)
                             index = 0
                             Dim nextIndex As Integer
                             ' This fallback walks the separator positions by hand and cuts out at
@@ -461,7 +461,7 @@ Namespace Zendaria.ZendariaData
                             ' building a full split array.
                             For idx As Integer = 0 To Math.Min(List_Index.Count - 1, 2)
                                 nextIndex = List_Index(idx)
-                                Postsxx(idx) = str.Substring(index, nextIndex - index)
+                                Parts(idx) = str.Substring(index, nextIndex - index)
                                 index = nextIndex + sp_iQuyetToan.Length
                             Next
                         End If
@@ -471,21 +471,21 @@ Namespace Zendaria.ZendariaData
                 End Try
 
                 'debug :: 21/10/2024
-                If Postsxx.Length = 1 Then
+                If Parts.Length = 1 Then
                     ' When no sp_iQuyetToan separator is present, the record is cut at the
                     ' "GetHMInfos" marker instead. The last two characters before the marker are
                     ' dropped from the info part, and the marker is put back at the start of the
                     ' stage part.
-                    Postsxx = Split(Postsxx(0), "GetHMInfos")
-                    If Postsxx.Length = 2 Then
-                        Postsxx(0) = Postsxx(0).Substring(0, Postsxx(0).Length - 2)
-                        Postsxx(1) = "GetHMInfos" + Postsxx(1)
+                    Parts = Split(Parts(0), "GetHMInfos")
+                    If Parts.Length = 2 Then
+                        Parts(0) = Parts(0).Substring(0, Parts(0).Length - 2)
+                        Parts(1) = "GetHMInfos" + Parts(1)
                     End If
                 End If
 
                 ' Infos is replaced as a whole, so the LoaiThietKe default added by Clear survives
                 ' only if the stored string carries that key.
-                Infos = New StringHash(Postsxx(0))
+                Infos = New StringHash(Parts(0))
 
                 ' The second argument is the fallback when a key is missing: 4 digits for
                 ' quantities, coefficients and norm quantities, 0 for unit prices and amounts.
@@ -523,19 +523,19 @@ Namespace Zendaria.ZendariaData
 
                 ' A record with only an info part gets one empty stage, so code using
                 ' ActiveGiaiDoan still finds index 0.
-                If Postsxx.Length = 1 Then
+                If Parts.Length = 1 Then
                     GiaiDoans = New List(Of cGiaiDoan)
                     Dim NewProject As New cGiaiDoan("")
                     NewProject.TLData = New cTLData(10)
                     GiaiDoans.Add(NewProject)
                 Else
-                    GiaiDoansFromStr(Postsxx(1))
+                    GiaiDoansFromStr(Parts(1))
                 End If
 
-                If Postsxx.Length >= 3 Then
+                If Parts.Length >= 3 Then
                     ' The third part is optional. Without it THCPTBDataTable keeps whatever value
                     ' it already had.
-                    THCPTBDataTable = DataTableFromStr(Postsxx(2))
+                    THCPTBDataTable = DataTableFromStr(Parts(2))
                 End If
 
                 Return True
