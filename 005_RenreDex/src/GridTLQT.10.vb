@@ -295,7 +295,7 @@ Partial Public Class GridTLQT
 
                     TLData.Refresh(AppMain.MyGD)
                     DanhDauSaiLechDG(True, 0)
-                    aucws(gr, True)
+                    AutoColWidths(gr, True)
 
                     Me.InitScrollBar(-1)
                     Me.Draw()

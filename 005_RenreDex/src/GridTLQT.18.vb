@@ -243,7 +243,7 @@ Partial Public Class GridTLQT
     ''' 11pt font, right-aligned. Columns only grow, never shrink, and a column whose ColWidths
     ''' entry is 0 is left alone.
     ''' </summary>
-    Private Sub aucws(ByVal gr As Graphics, Optional ByVal TuDongHienCot_VLp_NeuCo_VLp As Boolean = False)
+    Private Sub AutoColWidths(ByVal gr As Graphics, Optional ByVal TuDongHienCot_VLp_NeuCo_VLp As Boolean = False)
         Try
             Dim rows() As DataRow = TLData.Data.Select("(MSCV<>'')")
             If rows Is Nothing Then Return
