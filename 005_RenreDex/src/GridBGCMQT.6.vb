@@ -439,7 +439,7 @@ Partial Public Class GridBGCMQT
 
 
             Dim ctdulieu As String = AppMain.MyGD.VanBanTinhGiaCM
-            Dim ctdmmay As String = mMays.Getcdmmylgtlj(MSVT, ctdulieu, True, True, True, True, "", "", "")
+            Dim ctdmmay As String = mMays.GetChuoiDinhMucMay(MSVT, ctdulieu, True, True, True, True, "", "", "")
             Dim DinhMuc As New cDMMay(ctdmmay)
 
             With New frmTraVT
@@ -487,7 +487,7 @@ Partial Public Class GridBGCMQT
 
             If MSVT_LastMay = "" Or MSVT = "" Then Exit Sub
 
-            Dim ctdmmay As String = mMays.Getcdmmylgtlj(MSVT_LastMay, GiaiDoan_CTGoc, True, True, True, True, "", "", "")
+            Dim ctdmmay As String = mMays.GetChuoiDinhMucMay(MSVT_LastMay, GiaiDoan_CTGoc, True, True, True, True, "", "", "")
             Dim DinhMuc As New cDMMay(ctdmmay)
             Dim ResultRemove As Boolean = False
 
@@ -534,7 +534,7 @@ Partial Public Class GridBGCMQT
 
 
             Dim ctdulieu As String = AppMain.MyGD.VanBanTinhGiaCM
-            Dim ctdmmay As String = mMays.Getcdmmylgtlj(MSVT, ctdulieu, True, True, True, True, "", "", "")
+            Dim ctdmmay As String = mMays.GetChuoiDinhMucMay(MSVT, ctdulieu, True, True, True, True, "", "", "")
             Dim DinhMuc As New cDMMay(ctdmmay)
 
             With New frmTraVT

@@ -96,7 +96,7 @@ Partial Public Class GridBGCMQT
             Dim _TrongLuongCuoc_TTPT As String = AppMain.MyGD.VanBanTinhGiaNCLaiMay
             Dim _Err_MaCongVT As String = ""
 
-            MayInfo = mMays.Getcdmmylgtlj(MSVT, vbtg_HT, _NhanCong_VT, _NhanCong_PT, _
+            MayInfo = mMays.GetChuoiDinhMucMay(MSVT, vbtg_HT, _NhanCong_VT, _NhanCong_PT, _
             _NhienLieu_VT, _NhienLieu_PT, _ErrorCodeInfo, _TrongLuongCuoc_TTPT, _Err_MaCongVT)
 
             mMays.InitDinhMucMayInfo(MayInfo, NguyenGiaGoc_Goc, SoCaTrenNam_HT, HSThuHoi_HT, CPKhauHao_HT, CPSuaChua_HT, CPKhac_HT, arrNC_GiaTrucTieps, arrNL_GiaTrucTieps)

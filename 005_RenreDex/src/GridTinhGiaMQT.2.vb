@@ -146,7 +146,7 @@ Partial Public Class GridTinhGiaMQT
             Dim GhiChuDM As String = ""
             Dim VanBanApDung As String = ""
             Dim SDTinhGia As String
-            SDTinhGia = mMays.Getcdmmylgtlj(MSVT, _VanBanTinhGiaCM,
+            SDTinhGia = mMays.GetChuoiDinhMucMay(MSVT, _VanBanTinhGiaCM,
                                       True, True, True, True,
                                       GhiChuDM, AppMain.MyGD.VanBanTinhGiaNCLaiMay,
                                       VanBanApDung)

@@ -576,7 +576,7 @@ Partial Public Class GridTinhGiaMQT
 
                 ' The machine's cdmmylgtlj list is rewritten on every edit, before the
                 ' group-specific handling.
-                Zendaria.Mays.mMays.cdmmylgtlj(AppMain.MyCT, MSVTm, DonViTinh_VBTCM) = Getcdmmylgtlj(RangeSelected.RowIndex, txt)
+                Zendaria.Mays.mMays.cdmmylgtlj(AppMain.MyCT, MSVTm, DonViTinh_VBTCM) = GetChuoiDinhMucMay(RangeSelected.RowIndex, txt)
 
             End If
 

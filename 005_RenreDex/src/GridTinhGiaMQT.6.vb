@@ -20,7 +20,7 @@ Partial Public Class GridTinhGiaMQT
             If MayRow Is Nothing Then Exit Sub
             Dim vMSVT As String = MayRow("MSVT")
             If vMSVT = "" Then Exit Sub
-            Dim ChuoiDinhMucMay As String = Getcdmmylgtlj(MayRow)
+            Dim ChuoiDinhMucMay As String = GetChuoiDinhMucMay(MayRow)
             Dim DMMay As New cDMMay(ChuoiDinhMucMay)
 
             'Chọn vt
@@ -57,7 +57,7 @@ Partial Public Class GridTinhGiaMQT
             If MayRow Is Nothing Then Exit Sub
             Dim vMSVT As String = MayRow("MSVT")
             If vMSVT = "" Then Exit Sub
-            Dim ChuoiDinhMucMay As String = Getcdmmylgtlj(MayRow)
+            Dim ChuoiDinhMucMay As String = GetChuoiDinhMucMay(MayRow)
             Dim DMMay As New cDMMay(ChuoiDinhMucMay)
 
             'Chọn vt
@@ -98,7 +98,7 @@ Partial Public Class GridTinhGiaMQT
                 Dim vMSVT As String = Converts.ToStr(RowVT("MSVT"), "")
                 If vMaMay <> "" And vMSVT <> "" Then
 
-                    Dim ChuoiDinhMucMay As String = Getcdmmylgtlj(MayRow)
+                    Dim ChuoiDinhMucMay As String = GetChuoiDinhMucMay(MayRow)
                     Dim DMMay As New cDMMay(ChuoiDinhMucMay)
 
                     'Tìm NC/NL
@@ -247,10 +247,10 @@ Partial Public Class GridTinhGiaMQT
     ''' Same as the DataRow overload, but also returns the machine code through MSVT. The code is ""
     ''' when the row has no machine above it.
     ''' </summary>
-    Private Function Getcdmmylgtlj(ByVal row As Integer, ByRef MSVT As String) As String
+    Private Function GetChuoiDinhMucMay(ByVal row As Integer, ByRef MSVT As String) As String
         Dim MayRow = PrevMayRow(row)
         MSVT = "" : If MayRow Is Nothing = False Then MSVT = MiraLio.Converts.GetCellValue(MayRow, Me.ColIndex_MSVT, "", False)
-        Getcdmmylgtlj = Getcdmmylgtlj(MayRow)
+        GetChuoiDinhMucMay = GetChuoiDinhMucMay(MayRow)
         MayRow = Nothing
     End Function
 
@@ -258,7 +258,7 @@ Partial Public Class GridTinhGiaMQT
     ''' Builds the norm string for a machine row from the grid. Returns "" for a null row, an empty
     ''' code, an incomplete fixed block or any exception.
     ''' </summary>
-    Private Function Getcdmmylgtlj(ByVal MayDR As DataRow) As String
+    Private Function GetChuoiDinhMucMay(ByVal MayDR As DataRow) As String
         Try
             If MayDR Is Nothing Then Return ""
 
@@ -329,10 +329,10 @@ Partial Public Class GridTinhGiaMQT
 
             Next
 
-            Getcdmmylgtlj = lichs
+            GetChuoiDinhMucMay = lichs
         Catch ex As Exception
             mEEr.Report(ex, "GridTinhGiaM.GetChuoiDinhMucMay", "", Nothing)
-            Getcdmmylgtlj = ""
+            GetChuoiDinhMucMay = ""
         End Try
     End Function
 

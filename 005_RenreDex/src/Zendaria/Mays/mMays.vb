@@ -86,7 +86,7 @@ Module mMays
     ''' <summary>
     ''' Lấy chuỗi định mức máy: từ công trình, từ đơn giá; hoán chuyển QM -> M
     ''' </summary>
-    Friend Function Getcdmmylgtlj(MSVT As String, VanBan As String, FromMyCT As Boolean,
+    Friend Function GetChuoiDinhMucMay(MSVT As String, VanBan As String, FromMyCT As Boolean,
                                   FromDonGia As Boolean, FromTDVT As Boolean,
                                   FromInternet As Boolean,
                                   Optional ByRef _VanBanTinhGiaCMDuocApDung As String = "",
@@ -420,7 +420,7 @@ Module mMays
             DMNLs = Nothing
 
             ' Outputs are reset before any exit, so a caller reusing the same variables never
-            ' keeps values from an earlier string. Getcdmmylgtlj does this on its second pass.
+            ' keeps values from an earlier string. GetChuoiDinhMucMay does this on its second pass.
             ' DMTLs and DMNLs stay Nothing when there are no rows of that kind.
             If ChuoiDMMay = "" Then Exit Sub
             Dim arrDM_Main() As String
@@ -762,7 +762,7 @@ Module mMays
             End If
 
             ' Reads price books only, never the project, with no document.
-            Dim cdmmylgtlj As String = Getcdmmylgtlj(MaMay, "", False, True, True, True)
+            Dim cdmmylgtlj As String = GetChuoiDinhMucMay(MaMay, "", False, True, True, True)
 
             If cdmmylgtlj = "" Then Return ""
             InitDinhMucMayInfo(cdmmylgtlj, NguyenGia, SoCaTrenNam, HSThuHoi, CPKhauHao,
