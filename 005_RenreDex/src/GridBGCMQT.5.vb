@@ -361,7 +361,7 @@ Partial Public Class GridBGCMQT
                     If DGCollection.DGCollect.DinhMucVT_Update(MSVT_Cha & VBGiaCM, MSVT, NewValue, "KL") Then
                         DGCollection.DGCollect.Save("", True)
                     End If
-                    Zendaria.Mays.mMays.cdmmylgtlj(AppMain.MyCT, MSVT_Cha, MyGD.VanBanTinhGiaCM) = ""
+                    Zendaria.Mays.mMays.ChuoiDinhMucMay(AppMain.MyCT, MSVT_Cha, MyGD.VanBanTinhGiaCM) = ""
                     FillData()
                 Case ColIndex_NLPhu
                     If LoaiHP = "NL" Then

@@ -460,8 +460,8 @@ Partial Public Class GridBGCMQT
 
                     ' The same norm string goes to both the AppMain.MyCT store and the shared
                     ' store before Save. FillData then rebuilds the rows from it.
-                    mMays.cdmmylgtlj(AppMain.MyCT, MSVT, ctdulieu) = DinhMuc.ToChuoiDinhMucMay
-                    mMays.cdmmylgtlj(MSVT, ctdulieu) = DinhMuc.ToChuoiDinhMucMay
+                    mMays.ChuoiDinhMucMay(AppMain.MyCT, MSVT, ctdulieu) = DinhMuc.ToChuoiDinhMucMay
+                    mMays.ChuoiDinhMucMay(MSVT, ctdulieu) = DinhMuc.ToChuoiDinhMucMay
 
                     DGCollection.DGCollect.Save("", True)
                     FillData()
@@ -507,8 +507,8 @@ Partial Public Class GridBGCMQT
             End If
 
             If ResultRemove Then
-                mMays.cdmmylgtlj(AppMain.MyCT, MSVT_LastMay, GiaiDoan_CTGoc) = DinhMuc.ToChuoiDinhMucMay
-                mMays.cdmmylgtlj(MSVT_LastMay, GiaiDoan_CTGoc) = DinhMuc.ToChuoiDinhMucMay
+                mMays.ChuoiDinhMucMay(AppMain.MyCT, MSVT_LastMay, GiaiDoan_CTGoc) = DinhMuc.ToChuoiDinhMucMay
+                mMays.ChuoiDinhMucMay(MSVT_LastMay, GiaiDoan_CTGoc) = DinhMuc.ToChuoiDinhMucMay
                 DGCollection.DGCollect.Save("", True)
                 FillData()
                 Draw()
@@ -550,8 +550,8 @@ Partial Public Class GridBGCMQT
                 End If
                 DinhMuc.NhienLieus_Add(VT.MSVT, 0D)
 
-                mMays.cdmmylgtlj(AppMain.MyCT, MSVT, ctdulieu) = DinhMuc.ToChuoiDinhMucMay
-                mMays.cdmmylgtlj(MSVT, ctdulieu) = DinhMuc.ToChuoiDinhMucMay
+                mMays.ChuoiDinhMucMay(AppMain.MyCT, MSVT, ctdulieu) = DinhMuc.ToChuoiDinhMucMay
+                mMays.ChuoiDinhMucMay(MSVT, ctdulieu) = DinhMuc.ToChuoiDinhMucMay
                 DGCollection.DGCollect.Save("", True)
                 FillData()
                 Draw()

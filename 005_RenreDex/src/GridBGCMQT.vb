@@ -101,7 +101,7 @@ Partial Public Class GridBGCMQT
 
             mMays.InitDinhMucMayInfo(MayInfo, NguyenGiaGoc_Goc, SoCaTrenNam_HT, HSThuHoi_HT, CPKhauHao_HT, CPSuaChua_HT, CPKhac_HT, arrNC_GiaTrucTieps, arrNL_GiaTrucTieps)
             If MayInfo <> "" Then
-                mMays.cdmmylgtlj(AppMain.MyCT, MSVT, _VanBanTinhGiaCM_HT) = MayInfo
+                mMays.ChuoiDinhMucMay(AppMain.MyCT, MSVT, _VanBanTinhGiaCM_HT) = MayInfo
             End If
 
 

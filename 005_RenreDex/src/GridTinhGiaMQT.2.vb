@@ -207,7 +207,7 @@ Partial Public Class GridTinhGiaMQT
             ' The resolved pricing string is saved into the project under the machine code and
             ' document.
             If SDTinhGia <> "" Then
-                mMays.cdmmylgtlj(AppMain.MyCT, MSVT, _VanBanTinhGiaCM) = SDTinhGia
+                mMays.ChuoiDinhMucMay(AppMain.MyCT, MSVT, _VanBanTinhGiaCM) = SDTinhGia
             End If
 
             Dim NCTT_Count As Integer = 0

@@ -541,7 +541,7 @@ Partial Public Class GridTinhGiaMQT
 
         Dim Value As Object
         Dim MSVT, MSVTm As String
-        Dim cdmmylgtlj As String
+        Dim ChuoiDinhMucMay As String
         Dim NeedRecalcMay As Boolean
 
 
@@ -574,9 +574,9 @@ Partial Public Class GridTinhGiaMQT
         With DR
             If MSVTm <> "" Then
 
-                ' The machine's cdmmylgtlj list is rewritten on every edit, before the
+                ' The machine's ChuoiDinhMucMay list is rewritten on every edit, before the
                 ' group-specific handling.
-                Zendaria.Mays.mMays.cdmmylgtlj(AppMain.MyCT, MSVTm, DonViTinh_VBTCM) = GetChuoiDinhMucMay(RangeSelected.RowIndex, txt)
+                Zendaria.Mays.mMays.ChuoiDinhMucMay(AppMain.MyCT, MSVTm, DonViTinh_VBTCM) = GetChuoiDinhMucMay(RangeSelected.RowIndex, txt)
 
             End If
 
@@ -626,16 +626,16 @@ Partial Public Class GridTinhGiaMQT
 
                             ElseIf _CachTinhGiaHTNCLaiMay = "" Then
                                 If MSVTm.StartsWith("QM") Then
-                                    cdmmylgtlj = Zendaria.Mays.mMays.cdmmylgtlj(AppMain.MyCT, MSVTm,
+                                    ChuoiDinhMucMay = Zendaria.Mays.mMays.ChuoiDinhMucMay(AppMain.MyCT, MSVTm,
                                                                            _VanBanTinhGiaCM)
-                                    cdmmylgtlj = cdmmylgtlj
+                                    ChuoiDinhMucMay = ChuoiDinhMucMay
 
                                     ' This runs only when the code appears between semicolons in
                                     ' the machine's list. The code is then renamed, with N1
                                     ' becoming NQL1 and N2 becoming NQL2. Replace changes every
                                     ' occurrence of N1 or N2 in the code, not only the leading
                                     ' one.
-                                    If cdmmylgtlj.Contains(";" & MSVT & ";") Then
+                                    If ChuoiDinhMucMay.Contains(";" & MSVT & ";") Then
                                         Dim MSVTM1 As String = MSVT
                                         If MSVTM1.StartsWith("N1") Then
                                             MSVTM1 = MSVTM1.Replace("N1", "NQL1")
@@ -643,8 +643,8 @@ Partial Public Class GridTinhGiaMQT
                                             MSVTM1 = MSVTM1.Replace("N2", "NQL2")
                                         End If
 
-                                        cdmmylgtlj = cdmmylgtlj.Replace(";" & MSVT & ";", ";" & MSVTM1 & ";")
-                                        Zendaria.Mays.mMays.cdmmylgtlj(AppMain.MyCT, MSVTm, _VanBanTinhGiaCM) = cdmmylgtlj
+                                        ChuoiDinhMucMay = ChuoiDinhMucMay.Replace(";" & MSVT & ";", ";" & MSVTM1 & ";")
+                                        Zendaria.Mays.mMays.ChuoiDinhMucMay(AppMain.MyCT, MSVTm, _VanBanTinhGiaCM) = ChuoiDinhMucMay
 
                                         Dim TenVT As String = BrameNix.Converts.ToStr(DR.Item("TenVT"), "").Trim
                                         If TenVT.StartsWith("+") Or TenVT.StartsWith("-") Then

@@ -36,8 +36,8 @@ Partial Public Class GridTinhGiaMQT
             'Thêm thợ lái vào định mức
             If DMMay.ThoLais_Add(ChuoiVTChon.MSVT, 1) Then
                 'Ghi DMMay vào nguồn dữ liệu
-                mMays.cdmmylgtlj(MyCT, vMSVT, _VanBanTinhGiaCM) = DMMay.ToChuoiDinhMucMay
-                mMays.cdmmylgtlj(vMSVT, _VanBanTinhGiaCM) = DMMay.ToChuoiDinhMucMay
+                mMays.ChuoiDinhMucMay(MyCT, vMSVT, _VanBanTinhGiaCM) = DMMay.ToChuoiDinhMucMay
+                mMays.ChuoiDinhMucMay(vMSVT, _VanBanTinhGiaCM) = DMMay.ToChuoiDinhMucMay
                 DGCollect.Save("", True)
 
                 'Tính toán lại
@@ -74,8 +74,8 @@ Partial Public Class GridTinhGiaMQT
             DMMay.NhienLieus_Add(ChuoiVTChon.MSVT, 0)
 
             'Ghi DMMay vào nguồn dữ liệu
-            mMays.cdmmylgtlj(MyCT, vMSVT, _VanBanTinhGiaCM) = DMMay.ToChuoiDinhMucMay
-            mMays.cdmmylgtlj(vMSVT, _VanBanTinhGiaCM) = DMMay.ToChuoiDinhMucMay
+            mMays.ChuoiDinhMucMay(MyCT, vMSVT, _VanBanTinhGiaCM) = DMMay.ToChuoiDinhMucMay
+            mMays.ChuoiDinhMucMay(vMSVT, _VanBanTinhGiaCM) = DMMay.ToChuoiDinhMucMay
             DGCollect.Save("", True)
 
             'Tính toán lại
@@ -120,8 +120,8 @@ Partial Public Class GridTinhGiaMQT
 
                     'Ghi DMMay vào nguồn dữ liệu
                     If Res Then
-                        mMays.cdmmylgtlj(MyCT, vMaMay, _VanBanTinhGiaCM) = DMMay.ToChuoiDinhMucMay
-                        mMays.cdmmylgtlj(vMaMay, _VanBanTinhGiaCM) = DMMay.ToChuoiDinhMucMay
+                        mMays.ChuoiDinhMucMay(MyCT, vMaMay, _VanBanTinhGiaCM) = DMMay.ToChuoiDinhMucMay
+                        mMays.ChuoiDinhMucMay(vMaMay, _VanBanTinhGiaCM) = DMMay.ToChuoiDinhMucMay
                         DGCollect.Save("", True)
 
                         'Tính toán lại
@@ -467,7 +467,7 @@ Partial Public Class GridTinhGiaMQT
             If ss <> "" Then
                 ' The pasted string is also stored under the MyCT key, so the norm read back for
                 ' this machine matches what was pasted.
-                mMays.cdmmylgtlj(MyCT, MSVTMay, _VanBanTinhGiaCM) = ss
+                mMays.ChuoiDinhMucMay(MyCT, MSVTMay, _VanBanTinhGiaCM) = ss
             End If
 
             'Tính toán lại

@@ -70,7 +70,7 @@ Partial Friend Class cDonGia
         DMs(MSDM) = DMDetail
     End Sub
     ''' <summary>The machine's norm under the regulation (kept as the code followed by the regulation, as SetDM stores it), or "".</summary>
-    Public Property cdmmylgtlj(ByVal MSVT As String, ByVal VanBan As String) As String
+    Public Property ChuoiDinhMucMay(ByVal MSVT As String, ByVal VanBan As String) As String
         Get
             If MSVT = "" Then Return ""
             Return BrameNix.Converts.ToStr(DMs(MSVT & VanBan), "")

@@ -135,7 +135,7 @@ Module mMays
 
                 'TH1. Từ CT
                 If FromMyCT Then
-                    cdmmylgtljMyCT = cdmmylgtlj(MyCT, MSVT, VanBan)
+                    cdmmylgtljMyCT = ChuoiDinhMucMay(MyCT, MSVT, VanBan)
                     InitDinhMucMayInfo(cdmmylgtljMyCT, NguyenGiaMyCT, SoCaTrenNamMyCT, HSThuHoiMyCT, CPKhauHaoMyCT,
                                    CPSuaChuaMyCT, CPKhacMyCT, DMTLsMyCT, DMNLsMyCT)
                     ' MSVT is checked here rather than isQM. On the second pass the stripped M
@@ -159,7 +159,7 @@ Module mMays
 
                 'TH2. Từ Đơn giá
                 If FromDonGia And QuyDoi1ChieuLanh_OK Then
-                    cdmmylgtljDongia = cdmmylgtlj(MSVT, VanBan)
+                    cdmmylgtljDongia = ChuoiDinhMucMay(MSVT, VanBan)
                     InitDinhMucMayInfo(cdmmylgtljDongia, NguyenGiaDongia, SoCaTrenNamDongia, HSThuHoiDongia, CPKhauHaoDongia,
                                    CPSuaChuaDongia, CPKhacDongia, DMTLsDongia, DMNLsDongia)
 
@@ -335,22 +335,22 @@ Module mMays
         Return ""
     End Function
 
-    Friend Property cdmmylgtlj(CT As cCongTrinh, MSVT As String, VanBan As String) As String
+    Friend Property ChuoiDinhMucMay(CT As cCongTrinh, MSVT As String, VanBan As String) As String
         Get
             If MSVT = "" Then Return ""
             If CT Is Nothing Then Return ""
             ' The key is the code and document joined with no separator. With an empty document it
             ' is the code alone.
-            Return CT.cdmmylgtlj(MSVT & VanBan)
+            Return CT.ChuoiDinhMucMay(MSVT & VanBan)
         End Get
         Set(value As String)
             If MSVT = "" Then Exit Property
             If CT Is Nothing Then Exit Property
-            CT.cdmmylgtlj(MSVT & VanBan) = value
+            CT.ChuoiDinhMucMay(MSVT & VanBan) = value
         End Set
     End Property
 
-    Friend Property cdmmylgtlj(MSVT As String, VanBan As String) As String
+    Friend Property ChuoiDinhMucMay(MSVT As String, VanBan As String) As String
         Get
             If MSVT = "" Then Return ""
 
@@ -359,14 +359,14 @@ Module mMays
             ' book with a non-empty norm, then the first book returning any norm for the code.
             If DGCollection.DGCollect("") IsNot Nothing Then
                 If DGCollection.DGCollect("").ContainsVT(MSVT) Then
-                    DM = DGCollection.DGCollect("").cdmmylgtlj(MSVT, VanBan)
+                    DM = DGCollection.DGCollect("").ChuoiDinhMucMay(MSVT, VanBan)
                 End If
             End If
             If DM = "" Then
                 For Each gi In DGCollection.DGCollect.getDonGias
                     If gi IsNot Nothing Then
                         If gi.ContainsVT(MSVT) Then
-                            DM = gi.cdmmylgtlj(MSVT, VanBan)
+                            DM = gi.ChuoiDinhMucMay(MSVT, VanBan)
                             If DM <> "" Then
                                 Exit For
                             End If
@@ -377,7 +377,7 @@ Module mMays
             If DM = "" Then
                 For Each gi In DGCollection.DGCollect.getDonGias
                     If gi IsNot Nothing Then
-                        DM = gi.cdmmylgtlj(MSVT, VanBan)
+                        DM = gi.ChuoiDinhMucMay(MSVT, VanBan)
                         If DM <> "" Then
                             Exit For
                         End If
@@ -394,7 +394,7 @@ Module mMays
             ' written when none lists it.
             For Each dg In DGCollection.DGCollect.getDonGias
                 If dg IsNot Nothing AndAlso dg.ContainsVT(MSVT) Then
-                    dg.cdmmylgtlj(MSVT, VanBan) = value
+                    dg.ChuoiDinhMucMay(MSVT, VanBan) = value
                 End If
             Next
         End Set
@@ -538,14 +538,14 @@ Module mMays
 
     Friend Function DinhMucMay(MSVT As String, LoaiHP As String) As List(Of cHP)
         Try
-            Dim cdmmylgtlj As String = MyCT.cdmmylgtlj(MSVT)
+            Dim ChuoiDinhMucMay As String = MyCT.ChuoiDinhMucMay(MSVT)
 
-            If cdmmylgtlj = "" Then Return Nothing
+            If ChuoiDinhMucMay = "" Then Return Nothing
 
             Dim NguyenGia, SoCaTrenNam, HSThuHoi, CPKhauHao, CPSuaChua, CPKhac As Double
             Dim DMTLs() As String = Nothing
             Dim DMNLs() As String = Nothing
-            InitDinhMucMayInfo(cdmmylgtlj, NguyenGia, SoCaTrenNam, HSThuHoi, CPKhauHao,
+            InitDinhMucMayInfo(ChuoiDinhMucMay, NguyenGia, SoCaTrenNam, HSThuHoi, CPKhauHao,
                                    CPSuaChua, CPKhac, DMTLs, DMNLs)
 
             ' Nothing is returned when there is no norm, the kind is neither NL nor NC, or there
@@ -762,10 +762,10 @@ Module mMays
             End If
 
             ' Reads price books only, never the project, with no document.
-            Dim cdmmylgtlj As String = GetChuoiDinhMucMay(MaMay, "", False, True, True, True)
+            Dim ChuoiDinhMucMay As String = GetChuoiDinhMucMay(MaMay, "", False, True, True, True)
 
-            If cdmmylgtlj = "" Then Return ""
-            InitDinhMucMayInfo(cdmmylgtlj, NguyenGia, SoCaTrenNam, HSThuHoi, CPKhauHao,
+            If ChuoiDinhMucMay = "" Then Return ""
+            InitDinhMucMayInfo(ChuoiDinhMucMay, NguyenGia, SoCaTrenNam, HSThuHoi, CPKhauHao,
                                    CPSuaChua, CPKhac, DMTLs, DMNLs)
 
 

@@ -820,7 +820,7 @@ Namespace Zendaria.ZendariaData
             _GiaiDoans.Insert(index + 1, ConstA)
         End Sub
 
-        Friend Property cdmmylgtlj(ByVal MSDM As String) As String
+        Friend Property ChuoiDinhMucMay(ByVal MSDM As String) As String
             Get
                 ' Each norm string is kept under the key "ChuoiDinhMucMay_" & MSDM, and a missing
                 ' key reads as "".
