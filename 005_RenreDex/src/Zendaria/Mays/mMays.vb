@@ -98,7 +98,7 @@ Module mMays
             Dim DMKq As String = ""
             Dim isQM = MSVT.StartsWith("QM")
             Dim DM1134 As String
-            Dim cdmmylgtljMyCT As String = ""
+            Dim ChuoiDinhMucMayMyCT As String = ""
 
             Dim NguyenGiaMyCT As Double = 0
             Dim SoCaTrenNamMyCT As Double = 0
@@ -116,7 +116,7 @@ Module mMays
                 QuyDoi1ChieuLanh_OK = False
             End If
 
-            Dim cdmmylgtljDongia As String = ""
+            Dim ChuoiDinhMucMayDongia As String = ""
             Dim NguyenGiaDongia As Double = 0
             Dim SoCaTrenNamDongia As Double = 0
             Dim HSThuHoiDongia As Double = 0
@@ -135,38 +135,38 @@ Module mMays
 
                 'TH1. Từ CT
                 If FromMyCT Then
-                    cdmmylgtljMyCT = ChuoiDinhMucMay(MyCT, MSVT, VanBan)
-                    InitDinhMucMayInfo(cdmmylgtljMyCT, NguyenGiaMyCT, SoCaTrenNamMyCT, HSThuHoiMyCT, CPKhauHaoMyCT,
+                    ChuoiDinhMucMayMyCT = ChuoiDinhMucMay(MyCT, MSVT, VanBan)
+                    InitDinhMucMayInfo(ChuoiDinhMucMayMyCT, NguyenGiaMyCT, SoCaTrenNamMyCT, HSThuHoiMyCT, CPKhauHaoMyCT,
                                    CPSuaChuaMyCT, CPKhacMyCT, DMTLsMyCT, DMNLsMyCT)
                     ' MSVT is checked here rather than isQM. On the second pass the stripped M
                     ' code must therefore have both a purchase price and depreciation.
                     If MSVT.StartsWith("QM") Then
                         If CPSuaChuaMyCT > 0 Then
-                            DMKq = cdmmylgtljMyCT
+                            DMKq = ChuoiDinhMucMayMyCT
                             Exit Do 'Dừng lại ngay lập tức
                         End If
                     Else
                         If NguyenGiaMyCT > 0 And CPKhauHaoMyCT > 0 Then
-                            DMKq = cdmmylgtljMyCT
+                            DMKq = ChuoiDinhMucMayMyCT
                             Exit Do 'Dừng lại ngay lập tức
                         End If
                     End If
 
                     ' A rejected project string is kept only as a fallback. If it is non-empty, it
                     ' wins over a rejected price-book string.
-                    If DMKq = "" Then DMKq = cdmmylgtljMyCT
+                    If DMKq = "" Then DMKq = ChuoiDinhMucMayMyCT
                 End If
 
                 'TH2. Từ Đơn giá
                 If FromDonGia And QuyDoi1ChieuLanh_OK Then
-                    cdmmylgtljDongia = ChuoiDinhMucMay(MSVT, VanBan)
-                    InitDinhMucMayInfo(cdmmylgtljDongia, NguyenGiaDongia, SoCaTrenNamDongia, HSThuHoiDongia, CPKhauHaoDongia,
+                    ChuoiDinhMucMayDongia = ChuoiDinhMucMay(MSVT, VanBan)
+                    InitDinhMucMayInfo(ChuoiDinhMucMayDongia, NguyenGiaDongia, SoCaTrenNamDongia, HSThuHoiDongia, CPKhauHaoDongia,
                                    CPSuaChuaDongia, CPKhacDongia, DMTLsDongia, DMNLsDongia)
 
                     ' isQM stays true on the second pass, so the stripped M code is accepted from
                     ' a price book on repair cost alone.
                     If isQM And CPSuaChuaDongia > 0 Then
-                        DMKq = cdmmylgtljDongia
+                        DMKq = ChuoiDinhMucMayDongia
                         Exit Do
                     End If
 
@@ -174,7 +174,7 @@ Module mMays
                     ' Nghệ An where rows may be missing.
                     If NguyenGiaDongia > 0 And CPKhauHaoDongia > 0 AndAlso ((DMTLsDongia IsNot Nothing And DMNLsDongia IsNot Nothing) Or
                         TinhTP_UniName.Contains("Nghệ An")) Then
-                        DMKq = cdmmylgtljDongia
+                        DMKq = ChuoiDinhMucMayDongia
                         ' The reported document depends on the province: TT062005 for BacNinh,
                         ' QD11342015 for Nghệ An, TT062010 elsewhere. A transform below may
                         ' overwrite it.
@@ -195,7 +195,7 @@ Module mMays
                         End If
                     End If
 
-                    If DMKq = "" Then DMKq = cdmmylgtljDongia
+                    If DMKq = "" Then DMKq = ChuoiDinhMucMayDongia
                 End If
 
                 'TH3. Máy phụ trợ
@@ -212,7 +212,7 @@ Module mMays
                 End If
             Loop
             ' If neither source gave anything, the last price-book string is the last resort.
-            If DMKq = "" Then DMKq = cdmmylgtljDongia
+            If DMKq = "" Then DMKq = ChuoiDinhMucMayDongia
             If DMKq = "" Then Return DMKq
 
             Select Case MSVT
