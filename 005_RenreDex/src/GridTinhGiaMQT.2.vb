@@ -186,7 +186,7 @@ Partial Public Class GridTinhGiaMQT
             Dim RowIndexTinhGia As Integer
 
             Dim SDTinhGiaNCLaiMay_Arr() As String = Nothing
-            Dim SDTinhGiaNLMTLj_Arr() As String = Nothing
+            Dim SDTinhGiaNhienLieu_Arr() As String = Nothing
             Dim GiaToiasCT As String = ""
 
             Dim CPNLTT_CT As String = ""
@@ -197,7 +197,7 @@ Partial Public Class GridTinhGiaMQT
             Dim gt As Double
             Dim ZT As Double
 
-            mMays.InitDinhMucMayInfo(SDTinhGia, gia, GiaNangSuatDinhMucCT, CPKhauHao, DinhMucKhauHao, DinhMucSuaChua, DinhMucKHac, SDTinhGiaNCLaiMay_Arr, SDTinhGiaNLMTLj_Arr)
+            mMays.InitDinhMucMayInfo(SDTinhGia, gia, GiaNangSuatDinhMucCT, CPKhauHao, DinhMucKhauHao, DinhMucSuaChua, DinhMucKHac, SDTinhGiaNCLaiMay_Arr, SDTinhGiaNhienLieu_Arr)
             ' The original price and shifts a year typed on this sheet for the machine under its document (EndEdit keeps
             ' them in the machine's infos) stand over those of the norm, which a machine table of the document sets.
             Dim GiaNhap As Double = BrameNix.Converts.ToDbl(DGCollection.DGCollect.VTInfos(MSVT, "NguyenGia" & _VanBanTinhGiaCM), 0)
@@ -218,9 +218,9 @@ Partial Public Class GridTinhGiaMQT
                 gt = 0
                 ' Pre-pass for QM machines: their price is the fuel cost, which must be known
                 ' before the machine row is written.
-                If SDTinhGiaNLMTLj_Arr IsNot Nothing AndAlso SDTinhGiaNLMTLj_Arr.Length > 0 Then
-                    For i = 0 To SDTinhGiaNLMTLj_Arr.Length - 1
-                        arr = Split(SDTinhGiaNLMTLj_Arr(i), ";")
+                If SDTinhGiaNhienLieu_Arr IsNot Nothing AndAlso SDTinhGiaNhienLieu_Arr.Length > 0 Then
+                    For i = 0 To SDTinhGiaNhienLieu_Arr.Length - 1
+                        arr = Split(SDTinhGiaNhienLieu_Arr(i), ";")
                         DVTinhs = arr(1).Trim.ToUpper
                         dblth = BrameNix.Converts.ToDbl(arr(2), 0)
                         KConvert = BrameNix.Converts.ToDbl(DGCollection.DGCollect.VTInfos(DVTinhs, "HSPhu"), 1) 'Hệ số quy đổi
@@ -469,9 +469,9 @@ Partial Public Class GridTinhGiaMQT
             TongTien_VL = 0
 
             KConvert = 1
-            If SDTinhGiaNLMTLj_Arr IsNot Nothing AndAlso SDTinhGiaNLMTLj_Arr.Length > 0 Then
-                For i = 0 To SDTinhGiaNLMTLj_Arr.Length - 1
-                    arr = Split(SDTinhGiaNLMTLj_Arr(i), ";")
+            If SDTinhGiaNhienLieu_Arr IsNot Nothing AndAlso SDTinhGiaNhienLieu_Arr.Length > 0 Then
+                For i = 0 To SDTinhGiaNhienLieu_Arr.Length - 1
+                    arr = Split(SDTinhGiaNhienLieu_Arr(i), ";")
                     DVTinhs = arr(1).Trim.ToUpper
                     DGCollection.DGCollect.Get_TenVT_DVTinh(DVTinhs, gTenVT, IDVTH)
 
