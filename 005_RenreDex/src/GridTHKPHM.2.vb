@@ -267,18 +267,18 @@ Partial Class GridTHKPHM
                         If IsGGT = False Then
                             IsGGT = Converts.ToStr(ky.Value, "").ToUpper = "GGT"
                         End If
-                        Dim cachkh As New Range(-1, -1, Nothing, Nothing)
-                        cachkh.FromStr(1, 1, mLine.ThanhTien)
-                        Dim CongThuc As String = cachkh.Formula
-                        Dim cachkhTemp As New Range(-1, -1, Nothing, Nothing)
-                        cachkhTemp.FromStr(1, 1, mLine.KMCP)
-                        Dim OldValue As String = cachkhTemp.Value
+                        Dim ThanhTienRange As New Range(-1, -1, Nothing, Nothing)
+                        ThanhTienRange.FromStr(1, 1, mLine.ThanhTien)
+                        Dim CongThuc As String = ThanhTienRange.Formula
+                        Dim KMCPRange As New Range(-1, -1, Nothing, Nothing)
+                        KMCPRange.FromStr(1, 1, mLine.KMCP)
+                        Dim OldValue As String = KMCPRange.Value
                         ' The cost-item label is recomputed from the amount formula and stored
                         ' back on the template line only when it differs.
                         Dim Value As String = AutoKMCP(CongThuc, OldValue)
                         If Value = OldValue = False Then
-                            cachkhTemp.Value = Value
-                            mLine.KMCP = cachkhTemp.ToStrX
+                            KMCPRange.Value = Value
+                            mLine.KMCP = KMCPRange.ToStrX
                         End If
                         ' Grid indices follow template order, starting at StartDataRow.
                         mLine.RowIndex = StartDataRow + iLine
