@@ -127,7 +127,7 @@ Partial Module mExport_ChietTinh
             TLRowsStr = Rows(cni)("TLRows")
             '--Định vị dòng cần ghi giá và dòng cần fill
             'XD tương ứng dòng
-            KLQTRow = Findextlrinxd(Rows(cni), iHMIndex, TLRowsStr, KLQTRow, False) '-Tìm dòng tương ứng
+            KLQTRow = FindTLRow(Rows(cni), iHMIndex, TLRowsStr, KLQTRow, False) '-Tìm dòng tương ứng
             '=>Xác định lại dòng tương ứng ở bảng tính lương (Cho xử lý thêm vào các dòng VL có "Theo đơn giá")
             iGiaRow = -1
             ' The stored value is split on ">" and the part after it is the row. If that part is

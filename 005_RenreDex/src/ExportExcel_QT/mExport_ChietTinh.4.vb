@@ -165,7 +165,7 @@ Partial Module mExport_ChietTinh
                         Case "CV"
                             ' The previous item's value is passed in. The result is the row used
                             ' on the TienLuong sheet (wsTL) and, 1-based, on the KLQT sheet.
-                            TLRowIndex = Findextlrinxd(SortedRows(imaxrw), iHMIndex, mscvtim, TLRowIndex, False)
+                            TLRowIndex = FindTLRow(SortedRows(imaxrw), iHMIndex, mscvtim, TLRowIndex, False)
 
                             irowbatdauvt = -1
                             ' The stored value has the form "a>b". The part after ">" becomes

@@ -132,7 +132,7 @@ Namespace ExportExcel_QT
                             Case "CV"
                                 khrii1cx.Clear()
                                 MoTaCV = r0("TLRows")
-                                RowIndex_HM = Findextlrinxd(r0, iHMIndex, MoTaCV, RowIndex_HM, True)
+                                RowIndex_HM = FindTLRow(r0, iHMIndex, MoTaCV, RowIndex_HM, True)
                                 RowIndex_TL = -1
                                 ' The stored value is split on ">" and its second field is the
                                 ' quantity-sheet row. For example, "3>57" gives RowIndex_TL = 57.
@@ -215,7 +215,7 @@ Namespace ExportExcel_QT
                                 ThanhTien_NhomVT = kRi("ThanhTien")
                                 kX.FromStr(1, 1, ThanhTien_NhomVT)
                                 ThanhTien_NhomVT = kX.Value
-                                Findextlrinxd(iHMIndex, KLQTstrRowIndex, KLQTMoTaCV, ThanhTien_NhomVT)
+                                FindTLRow(iHMIndex, KLQTstrRowIndex, KLQTMoTaCV, ThanhTien_NhomVT)
                             Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
                                 ' Starting a new group first closes the previous one with its own
                                 ' start row.

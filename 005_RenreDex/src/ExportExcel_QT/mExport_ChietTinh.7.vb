@@ -248,7 +248,7 @@ Namespace ExportExcel_QT
                                 bcvrow = RowIndex
 
                                 TLRows = rZ(i)("TLRows")
-                                TLRowIndex = Findextlrinxd(rZ(i), iHMIndex, TLRows, TLRowIndex, False)
+                                TLRowIndex = FindTLRow(rZ(i), iHMIndex, TLRows, TLRowIndex, False)
 
                                 ' D, E and F link to columns C, D and E of the work item's row on
                                 ' the quantity sheet.

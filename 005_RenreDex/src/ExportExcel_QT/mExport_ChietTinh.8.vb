@@ -196,7 +196,7 @@ Partial Module mExport_ChietTinh
                         khrii1cx.Clear()
                         lIsTH = False
                         CurrentTLRows = SortedRows(sI)("TLRows")
-                        INXLR_VT = Findextlrinxd(SortedRows(sI), iHMIndex, CurrentTLRows, INXLR_VT, False)
+                        INXLR_VT = FindTLRow(SortedRows(sI), iHMIndex, CurrentTLRows, INXLR_VT, False)
                         CurrentTLInx = -1 '---Reset trường hiện thời vào lưới tiền lương
                         ' The stored value is split on ">" and the part after the first ">"
                         ' becomes the current index. A value that does not parse gives 0.
@@ -256,7 +256,7 @@ Partial Module mExport_ChietTinh
                             End With
                         End If
                         CurrentTLRows = SortedRows(sI)("TLRows")
-                        INXLR_VT = Findextlrinxd(SortedRows(sI), iHMIndex, CurrentTLRows, INXLR_VT, False)
+                        INXLR_VT = FindTLRow(SortedRows(sI), iHMIndex, CurrentTLRows, INXLR_VT, False)
                         CurrentTLInx = -1
                         If mExport_TienLuong.TienLuong_RowIndexConversionInv.ContainsKey(INXLR_VT) Then
                             sKey = mExport_TienLuong.TienLuong_RowIndexConversionInv(INXLR_VT)

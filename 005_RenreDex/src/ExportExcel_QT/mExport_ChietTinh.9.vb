@@ -186,7 +186,7 @@ Namespace ExportExcel_QT
 
                                 sTL = RS(iR)("TLRows")
 
-                                sTLrowid = Findextlrinxd(RS(iR), iHMIndex, sTL, sTLrowid, False)
+                                sTLrowid = FindTLRow(RS(iR), iHMIndex, sTL, sTLrowid, False)
 
                                 iGrand = -1
 

@@ -292,7 +292,7 @@ Namespace ExportExcel_QT
             Next
             Return KyHieu
         End Function
-        Public Function Findextlrinxd(ByVal DR As DataRow, ByVal iHMIndex As Integer, ByVal TLRows As String, ByVal GreatThanextlrinxd As Integer, Optional ByVal MauTachTieuDe As Boolean = False) As Integer
+        Public Function FindTLRow(ByVal DR As DataRow, ByVal iHMIndex As Integer, ByVal TLRows As String, ByVal GreatThanextlrinxd As Integer, Optional ByVal MauTachTieuDe As Boolean = False) As Integer
             Try
                 If DR Is Nothing Then Return -1
                 Dim mCaption As String
@@ -398,7 +398,7 @@ Namespace ExportExcel_QT
         End Function
 
 
-        Friend Function Findextlrinxd(ByVal iHMIndex As Integer, ByVal MSCV As String, ByVal TenCV As String, ByVal DVTinh As String) As Integer
+        Friend Function FindTLRow(ByVal iHMIndex As Integer, ByVal MSCV As String, ByVal TenCV As String, ByVal DVTinh As String) As Integer
             Try
                 Dim ioSRC As New MiraLio.WelroVan.Range(-1, -1, 0, 0)
 

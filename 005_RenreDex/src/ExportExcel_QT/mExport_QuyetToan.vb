@@ -171,7 +171,7 @@ Namespace ExportExcel_QT
 
         ''' <summary>
         ''' Column_Name is the last column of the table, used for borders and the total-row style.
-        ''' HMtextlrindex carries over between rows and phases, because each call to Findextlrinxd
+        ''' HMtextlrindex carries over between rows and phases, because each call to FindTLRow
         ''' receives the previous result.
         ''' </summary>
         Private Function Write_QuyetToan_PL03a(ByVal gridName As String, ByVal HMDatas() As cHMData, ByRef WBV As SpreadsheetGear.Windows.Forms.WorkbookView) As Boolean
@@ -257,7 +257,7 @@ Namespace ExportExcel_QT
                                                     ' Strips the trailing row digits from the formula;
                                                     ' for example, "…!E12" gives a base of "…!E" and
                                                     ' numformula "12". That row is then replaced by the
-                                                    ' one Findextlrinxd returns. A formula with no
+                                                    ' one FindTLRow returns. A formula with no
                                                     ' trailing digit passes an empty numformula.
                                                     Do
                                                         onechar = Strings.Right(exfomula, 1)
@@ -268,7 +268,7 @@ Namespace ExportExcel_QT
                                                             Exit Do
                                                         End If
                                                     Loop
-                                                    HMtextlrindex = Findextlrinxd(drv, i, numformula, HMtextlrindex, False)
+                                                    HMtextlrindex = FindTLRow(drv, i, numformula, HMtextlrindex, False)
                                                     cell.Formula = exfomula + HMtextlrindex.ToString
                                                 End If
                                                 If cell.Formula.Contains(WSName_ChietT) Then

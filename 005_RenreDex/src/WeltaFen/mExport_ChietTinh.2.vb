@@ -149,7 +149,7 @@ Partial Module mExport_ChietTinh
 
                         Case "CV"
 
-                            TLRowIndex = Findextlrinxd(SortedRows(i), iHMIndex, TLRows, TLRowIndex, False)
+                            TLRowIndex = FindTLRow(SortedRows(i), iHMIndex, TLRows, TLRowIndex, False)
                             nmthm = -1
                             If TienLuong_RowIndexConversionInv.ContainsKey(TLRowIndex) Then
                                 sCellValue = TienLuong_RowIndexConversionInv(TLRowIndex)

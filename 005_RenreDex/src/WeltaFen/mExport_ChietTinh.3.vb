@@ -192,7 +192,7 @@ Partial Module mExport_ChietTinh
                                 khrii1cx.Clear()
 
                                 tlTT_TLRows = rNhomMVL(i).Item("TLRows")
-                                tlTT_StartChietTinhRow = Findextlrinxd(rNhomMVL(i), iHMIndex, tlTT_TLRows, tlTT_StartChietTinhRow, True)
+                                tlTT_StartChietTinhRow = FindTLRow(rNhomMVL(i), iHMIndex, tlTT_TLRows, tlTT_StartChietTinhRow, True)
                                 SoThuTuTL = -1
 
                                 ' Map values have the form "…>n", where n is the item's sequence
@@ -319,7 +319,7 @@ Partial Module mExport_ChietTinh
                                     cell.FromStr(1, 1, CheckData)
                                     CheckData = cell.Value
 
-                                    Dim tlTT_KhoiLuongQ As String = Findextlrinxd(iHMIndex, SortedHeader, TenHeader, CheckData)
+                                    Dim tlTT_KhoiLuongQ As String = FindTLRow(iHMIndex, SortedHeader, TenHeader, CheckData)
 
                                 End With
 

@@ -287,7 +287,7 @@ Partial Module mExport_ChietTinh
 
                         ' The previous itlr is passed back in. When no quantity row is found, itlr
                         ' is 0 or below, and columns D, E and F keep the values written above.
-                        itlr = Findextlrinxd(VTRows(i), iHMIndex, sTLRows, itlr, False)
+                        itlr = FindTLRow(VTRows(i), iHMIndex, sTLRows, itlr, False)
                         If itlr > 0 Then
 
                             WSt.Cells("D" & RowIndex + 1).Formula = "='Tiên lượng'!C" & itlr + 1

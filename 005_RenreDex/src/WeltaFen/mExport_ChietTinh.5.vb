@@ -209,7 +209,7 @@ Namespace WeltaFen
                             TLRows = arrRows(iRowIndex)("TLRows")
                             ' Row of this item in the 'Tiên lượng' sheet, 0-based; +1 turns it
                             ' into an A1 row. Only values above 0 are treated as linked.
-                            GridChietTinh_CVTongHop_Parent_RowIndex = Findextlrinxd(arrRows(iRowIndex), iHMIndex, TLRows, GridChietTinh_CVTongHop_Parent_RowIndex, False)
+                            GridChietTinh_CVTongHop_Parent_RowIndex = FindTLRow(arrRows(iRowIndex), iHMIndex, TLRows, GridChietTinh_CVTongHop_Parent_RowIndex, False)
                             TienLuong_TLinhRowIndex = -1
                             ' Map entries have the form "a>b". The part after ">" becomes
                             ' TienLuong_TLinhRowIndex, which is used in the THM lookup key. It
@@ -268,7 +268,7 @@ Namespace WeltaFen
                             End If
                             'Lưu adress công việc
                             TLRows = arrRows(iRowIndex)("TLRows")
-                            GridChietTinh_CVTongHop_Parent_RowIndex = Findextlrinxd(arrRows(iRowIndex), iHMIndex, TLRows, GridChietTinh_CVTongHop_Parent_RowIndex, False)
+                            GridChietTinh_CVTongHop_Parent_RowIndex = FindTLRow(arrRows(iRowIndex), iHMIndex, TLRows, GridChietTinh_CVTongHop_Parent_RowIndex, False)
                             TienLuong_TLinhRowIndex = -1
                             If mExport_TienLuong.TienLuong_RowIndexConversionInv.ContainsKey(GridChietTinh_CVTongHop_Parent_RowIndex) Then
                                 value = mExport_TienLuong.TienLuong_RowIndexConversionInv(GridChietTinh_CVTongHop_Parent_RowIndex)

@@ -121,7 +121,7 @@ Namespace WeltaFen
                                 sCV = ir(i).Item("TLRows")
                                 ' tlrn is the 0-based row on 'Tiên lượng'. Formulas add 1 to it,
                                 ' so tlrn 4 gives 'Tiên lượng'!C5.
-                                tlrn = Findextlrinxd(ir(i), iHMIndex, sCV, tlrn, False)
+                                tlrn = FindTLRow(ir(i), iHMIndex, sCV, tlrn, False)
                                 ptlr_RowIndex = -1
                                 If TienLuong_RowIndexConversionInv.ContainsKey(tlrn) Then
                                     sVal = TienLuong_RowIndexConversionInv(tlrn)

@@ -119,7 +119,7 @@ Partial Module mExport_ChietTinh
                             'Nhóm chi phí VL, VLP, NC, M, vv
                             sTLRows = aNC(RowIndexInTableData)("TLRows")
 
-                            TienLuongRow = Findextlrinxd(aNC(RowIndexInTableData), iHMIndex, sTLRows, TienLuongRow, False)
+                            TienLuongRow = FindTLRow(aNC(RowIndexInTableData), iHMIndex, sTLRows, TienLuongRow, False)
 
                             InvTLRow = -1
                             ' The stored value has the form "x>y". The part after the first ">"

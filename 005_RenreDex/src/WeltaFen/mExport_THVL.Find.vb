@@ -35,7 +35,7 @@ Partial Friend Module mExport_THVL
             If mExport_TienLuong.TienLuong_RowIndexConversion.ContainsKey(iHMIndex & ">" & TLRow) Then
                 Return Converts.ToInt(mExport_TienLuong.TienLuong_RowIndexConversion(iHMIndex & ">" & TLRow), -1)
             End If
-            Return ExportExcel_QT.mExport_ChietTinh.Findextlrinxd(iHMIndex, THVT_CellText(DR, "MSVT"), THVT_CellText(DR, "TenVT"), THVT_CellText(DR, "DVTinh"))
+            Return ExportExcel_QT.mExport_ChietTinh.FindTLRow(iHMIndex, THVT_CellText(DR, "MSVT"), THVT_CellText(DR, "TenVT"), THVT_CellText(DR, "DVTinh"))
         Catch ex As Exception
             mEEr.Report(ex, "THVT_FindTLRow", "", Nothing)
             Return -1
