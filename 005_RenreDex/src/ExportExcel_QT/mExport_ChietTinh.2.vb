@@ -8,7 +8,7 @@ Partial Module mExport_ChietTinh
     ''' <summary>
     ''' Each cell's text is parsed through a Range before its value is used.
     ''' </summary>
-    Friend Function fndmyrn(ByVal DR As DataRow, ByVal iHMIndex As Integer) As Integer
+    Friend Function FindMRow(ByVal DR As DataRow, ByVal iHMIndex As Integer) As Integer
         Try
             If DR Is Nothing Then
                 Return -1
@@ -48,19 +48,19 @@ Partial Module mExport_ChietTinh
             ' With CoBuGiaCM set, DG is first passed in the sixth value slot and then, only if
             ' that finds nothing, in the eighth. Otherwise it is passed only in the last slot.
             If CoBuGiaCM Then
-                fndmyrn = GiaM_Map_Find(iHMIndex, MSVT, oXH, DV, -1, DG, -1, -1, -1, -1, -1, -1, -1)
-                If fndmyrn = -1 Then
-                    fndmyrn = GiaM_Map_Find(iHMIndex, MSVT, oXH, DV, -1, -1, -1, DG, -1, -1, -1, -1, -1)
+                FindMRow = GiaM_Map_Find(iHMIndex, MSVT, oXH, DV, -1, DG, -1, -1, -1, -1, -1, -1, -1)
+                If FindMRow = -1 Then
+                    FindMRow = GiaM_Map_Find(iHMIndex, MSVT, oXH, DV, -1, -1, -1, DG, -1, -1, -1, -1, -1)
                 End If
             Else
-                fndmyrn = GiaM_Map_Find(iHMIndex, MSVT, oXH, DV, -1, -1, -1, -1, -1, -1, -1, -1, DG)
+                FindMRow = GiaM_Map_Find(iHMIndex, MSVT, oXH, DV, -1, -1, -1, -1, -1, -1, -1, -1, DG)
             End If
             ' Every result, -1 included, is written back and replaces any older entry under the
             ' same key.
             If LogVTRows.ContainsKey(OldKey) Then
-                LogVTRows(OldKey) = fndmyrn
+                LogVTRows(OldKey) = FindMRow
             Else
-                LogVTRows.Add(OldKey, fndmyrn)
+                LogVTRows.Add(OldKey, FindMRow)
             End If
         Catch ex As Exception
             mEEr.Report(ex, "mExport_ChietTinh.FindVLRow", "", Nothing)
@@ -68,7 +68,7 @@ Partial Module mExport_ChietTinh
         End Try
     End Function
     ''' <summary>
-    ''' Unlike fndmyrn, this lookup is not cached.
+    ''' Unlike FindMRow, this lookup is not cached.
     ''' </summary>
     Friend Function fndpvtrn(ByVal DR As DataRow, ByVal iHMIndex As Integer, ByVal iextlrinxd As Integer) As Integer
         Try

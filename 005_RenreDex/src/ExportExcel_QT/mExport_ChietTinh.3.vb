@@ -310,7 +310,7 @@ Partial Module mExport_ChietTinh
               rcform &= "+Gz*Hz".Replace("z", RowIndex + 1)
 
               If NhomType = "NhomM" Then
-                eRow1 = fndmyrn(Rows(cni), iHMIndex)
+                eRow1 = FindMRow(Rows(cni), iHMIndex)
                 If eRow1 > 0 Then
                   WSCT.Cells(RowIndex, 4).Formula = "="" - "" & 'Giá Máy'!E" & eRow1 + 1
                   WSCT.Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & eRow1 + 1

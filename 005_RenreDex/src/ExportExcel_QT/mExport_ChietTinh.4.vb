@@ -293,7 +293,7 @@ Partial Module mExport_ChietTinh
                                 ' summed.
                                 rwchtinhhshh += "+Gz*Hz".Replace("z", RowIndex + 1)
                                 If _rwnhomhientai = "NhomM" Then
-                                    rwnuoc = fndmyrn(SortedRows(imaxrw), iHMIndex)
+                                    rwnuoc = FindMRow(SortedRows(imaxrw), iHMIndex)
                                     If rwnuoc > 0 Then
                                         ' Column E shows " - " followed by the name from the price
                                         ' sheet's column E.

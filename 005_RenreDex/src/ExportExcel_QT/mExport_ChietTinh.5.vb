@@ -304,7 +304,7 @@ Namespace ExportExcel_QT
                                     '------------------------------------------------------------------------
                                     FormulaVT &= "+Gz*Hz".Replace("z", RowIndex + 1)
                                     If cVTh_NhomVTMode = "NhomM" Then
-                                        RowIndex_HM_BT3 = fndmyrn(r0, iHMIndex)
+                                        RowIndex_HM_BT3 = FindMRow(r0, iHMIndex)
                                         If RowIndex_HM_BT3 > 0 Then
                                             ' When a price row is found, E shows " - " plus the
                                             ' name from the price sheet, F takes the unit and H

@@ -410,7 +410,7 @@ Namespace ExportExcel_QT
                                         End If
                                     Else
                                         If NhomM = "NhomM" Then
-                                            PriceRow = fndmyrn(rZ(i), iHMIndex)
+                                            PriceRow = FindMRow(rZ(i), iHMIndex)
                                             ' A value above 0 means the item was found; otherwise
                                             ' E, F and H keep the values copied from the grid.
                                             If PriceRow > 0 Then

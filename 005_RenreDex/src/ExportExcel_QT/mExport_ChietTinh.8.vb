@@ -550,7 +550,7 @@ Partial Module mExport_ChietTinh
                                 End If
                             Else
                                 If CurrentNhomKey = "NhomM" Then
-                                    GiaRowInx = fndmyrn(SortedRows(sI), iHMIndex)
+                                    GiaRowInx = FindMRow(SortedRows(sI), iHMIndex)
                                     If GiaRowInx > 0 Then
                                         ' Column E shows " - " followed by the name from the price
                                         ' sheet, and F takes its unit.

@@ -373,7 +373,7 @@ Namespace ExportExcel_QT
 
                                     If loaiphi = "NhomM" Then
 
-                                        VT1RowIndex = fndmyrn(RS(iR), iHMIndex)
+                                        VT1RowIndex = FindMRow(RS(iR), iHMIndex)
 
                                         If VT1RowIndex > 0 Then
 

@@ -274,7 +274,7 @@ Partial Module mExport_ChietTinh
                             Else
                                 thstt &= ("+Gz*Hz").Replace("z", RowIndex + 1)
                                 If thmach = "NhomM" Then
-                                    madvt = fndmyrn(SortedRows(i), iHMIndex)
+                                    madvt = FindMRow(SortedRows(i), iHMIndex)
                                     If madvt > 0 Then
                                         .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá Máy'!E" & madvt + 1
                                         .Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & madvt + 1

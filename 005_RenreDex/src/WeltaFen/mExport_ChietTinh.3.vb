@@ -410,7 +410,7 @@ Partial Module mExport_ChietTinh
                                     TLTT_DinhMucVT += "+G" & RowIndex + 1 & "*H" & RowIndex + 1
 
                                     If tlTT_Nhom = "NhomM" Then
-                                        fVTRowIndex = fndmyrn(rNhomMVL(i), iHMIndex)
+                                        fVTRowIndex = FindMRow(rNhomMVL(i), iHMIndex)
                                         If fVTRowIndex > 0 Then
 
                                             ' The price sheet used depends on the group. Machine

@@ -470,7 +470,7 @@ Partial Module mExport_ChietTinh
                             Else
                                 If sCHCinh = "NhomM" Then
 
-                                    dgvlrn = fndmyrn(VTRows(i), iHMIndex)
+                                    dgvlrn = FindMRow(VTRows(i), iHMIndex)
 
                                     If dgvlrn > 0 Then
                                         WSt.Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá Máy'!E" & dgvlrn + 1

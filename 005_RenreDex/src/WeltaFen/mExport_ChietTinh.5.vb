@@ -530,7 +530,7 @@ Namespace WeltaFen
                                     End If
                                 Else
                                     If GridChietTinh_NhomPreviousTPHP = "NhomM" Then
-                                        iBangGiaRow = fndmyrn(arrRows(iRowIndex), iHMIndex)
+                                        iBangGiaRow = FindMRow(arrRows(iRowIndex), iHMIndex)
                                         If iBangGiaRow > 0 Then
                                             WSfr.Cells(RowIndex, 4).Formula = "="" - "" & 'Giá Máy'!E" & (iBangGiaRow + 1)
                                             WSfr.Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & (iBangGiaRow + 1)

@@ -236,7 +236,7 @@ Namespace WeltaFen
                                     ' must contain no other lowercase z.
                                     iCT_ &= ("+Gz*Hz").Replace("z", RowIndex + 1)
                                     If CongThucMayVeVatLieu = "NhomM" Then
-                                        ihxrn = fndmyrn(ir(i), iHMIndex)
+                                        ihxrn = FindMRow(ir(i), iHMIndex)
                                         If ihxrn > 0 Then
                                             ' The machine price comes from column J when CoBuGiaCM
                                             ' is set, otherwise from column O.

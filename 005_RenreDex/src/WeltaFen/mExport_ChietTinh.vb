@@ -299,7 +299,7 @@ Partial Module mExport_ChietTinh
                                 'Đơn giá, hệ số điều chỉnh, thành tiền
                                 gr = gr & "+Gz*Hz".Replace("z", RowIndex + 1)
                                 If MucDich = "NhomM" Then
-                                    iVTRowTemp = fndmyrn(aNC(RowIndexInTableData), iHMIndex)
+                                    iVTRowTemp = FindMRow(aNC(RowIndexInTableData), iHMIndex)
                                     If iVTRowTemp > 0 Then
                                         .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá Máy'!E" & iVTRowTemp + 1
                                         .Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & iVTRowTemp + 1
