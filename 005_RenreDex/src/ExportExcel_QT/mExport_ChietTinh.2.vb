@@ -70,7 +70,7 @@ Partial Module mExport_ChietTinh
     ''' <summary>
     ''' Unlike FindMRow, this lookup is not cached.
     ''' </summary>
-    Friend Function fndpvtrn(ByVal DR As DataRow, ByVal iHMIndex As Integer, ByVal iextlrinxd As Integer) As Integer
+    Friend Function FindPTVTRow(ByVal DR As DataRow, ByVal iHMIndex As Integer, ByVal iExcelTLRowIndex As Integer) As Integer
         Try
             If DR Is Nothing Then
                 Return -1
@@ -83,7 +83,7 @@ Partial Module mExport_ChietTinh
             If MSVT = "07679" Then
                 MSVT = MSVT
             End If
-            Return PTVT_Map_Find("VT", iHMIndex, iextlrinxd, MSVT, oXH, DV, -1, DG, -1, "", 0, "")
+            Return PTVT_Map_Find("VT", iHMIndex, iExcelTLRowIndex, MSVT, oXH, DV, -1, DG, -1, "", 0, "")
         Catch ex As Exception
             mEEr.Report(ex, "mExport_ChietTinh.FindVLRow", "", Nothing)
             Return -1

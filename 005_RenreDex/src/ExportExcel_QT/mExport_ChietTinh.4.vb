@@ -266,7 +266,7 @@ Partial Module mExport_ChietTinh
 
                         Case "VT"
                             rwnuoc = -1
-                            _keynuoc = fndpvtrn(SortedRows(imaxrw), iHMIndex, TLRowIndex)
+                            _keynuoc = FindPTVTRow(SortedRows(imaxrw), iHMIndex, TLRowIndex)
                             If _keynuoc > 0 Then
                                 .Cells(RowIndex, 6).Formula = "=PTVT!G" & _keynuoc + 1
                             End If

@@ -273,7 +273,7 @@ Namespace ExportExcel_QT
                                 RowIndex_HM_TH_AbsNganCachID = -1
                             Case "VT"
                                 RowIndex_HM_BT3 = -1
-                                RowIndex_RN = fndpvtrn(r0, iHMIndex, RowIndex_HM)
+                                RowIndex_RN = FindPTVTRow(r0, iHMIndex, RowIndex_HM)
                                 If RowIndex_RN > 0 Then
                                     ' The norm in G is linked to PTVT column G when a matching row
                                     ' is found. Otherwise G keeps the copied value.

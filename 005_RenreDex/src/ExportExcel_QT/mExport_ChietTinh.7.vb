@@ -371,7 +371,7 @@ Namespace ExportExcel_QT
                             Case "VT"
                                 PriceRow = -1
 
-                                ptvtdx = fndpvtrn(rZ(i), iHMIndex, TLRowIndex)
+                                ptvtdx = FindPTVTRow(rZ(i), iHMIndex, TLRowIndex)
                                 If ptvtdx > 0 Then
                                     .Cells(RowIndex, 6).Formula = "=PTVT!G" & ptvtdx + 1
                                 End If

@@ -479,7 +479,7 @@ Partial Module mExport_ChietTinh
 
                     Case "VT"
                         GiaRowInx = -1
-                        INXLR_M = fndpvtrn(SortedRows(sI), iHMIndex, INXLR_VT)
+                        INXLR_M = FindPTVTRow(SortedRows(sI), iHMIndex, INXLR_VT)
                         ' Item rows link G to the PTVT row. If none is found, G is coloured as an
                         ' error, unless the item is under a TH work item or priced "theo đơn giá".
                         If INXLR_M > 0 Then

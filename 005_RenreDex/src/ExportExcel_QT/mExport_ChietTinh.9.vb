@@ -333,7 +333,7 @@ Namespace ExportExcel_QT
 
                                 VT1RowIndex = -1
 
-                                PTVT_RowIndex = fndpvtrn(RS(iR), iHMIndex, sTLrowid)
+                                PTVT_RowIndex = FindPTVTRow(RS(iR), iHMIndex, sTLrowid)
                                 If PTVT_RowIndex > 0 Then
 
                                     ' Quantity links to PTVT column G. It stays as copied when no

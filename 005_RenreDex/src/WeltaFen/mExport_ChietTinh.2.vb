@@ -255,7 +255,7 @@ Partial Module mExport_ChietTinh
                             madvt = -1
                             ' G is linked to PTVT only when a row is found; otherwise the copied
                             ' value stays.
-                            rdgm = fndpvtrn(SortedRows(i), iHMIndex, TLRowIndex)
+                            rdgm = FindPTVTRow(SortedRows(i), iHMIndex, TLRowIndex)
                             If rdgm > 0 Then
                                 .Cells(RowIndex, 6).Formula = "=PTVT!G" & rdgm + 1
                             End If

@@ -383,7 +383,7 @@ Partial Module mExport_ChietTinh
 
                             Case "VT"
                                 Dim fVTRowIndex As Integer = -1
-                                Dim PTVTRowIndex As Integer = fndpvtrn(rNhomMVL(i), iHMIndex, tlTT_StartChietTinhRow)
+                                Dim PTVTRowIndex As Integer = FindPTVTRow(rNhomMVL(i), iHMIndex, tlTT_StartChietTinhRow)
                                 If PTVTRowIndex > 0 Then
                                     .Cells(RowIndex, 6).Formula = "=PTVT!G" & (PTVTRowIndex + 1)
                                 End If

@@ -421,7 +421,7 @@ Partial Module mExport_ChietTinh
 
                     Case "VT"
                         dgvlrn = -1
-                        dgncrn = fndpvtrn(VTRows(i), iHMIndex, itlr)
+                        dgncrn = FindPTVTRow(VTRows(i), iHMIndex, itlr)
                         If dgncrn > 0 Then
                             WSt.Cells(RowIndex, 6).Formula = "=PTVT!G" & dgncrn + 1
                         End If

@@ -471,7 +471,7 @@ Namespace WeltaFen
                             ' Quantity links to PTVT column G. Without a PTVT row, the cell is
                             ' flagged unless the item is a total item or the row is priced "theo
                             ' đơn giá".
-                            iPTVTRow = fndpvtrn(arrRows(iRowIndex), iHMIndex, GridChietTinh_CVTongHop_Parent_RowIndex)
+                            iPTVTRow = FindPTVTRow(arrRows(iRowIndex), iHMIndex, GridChietTinh_CVTongHop_Parent_RowIndex)
                             If iPTVTRow > 0 Then
                                 WSfr.Cells(RowIndex, 6).Formula = "=PTVT!G" & (iPTVTRow + 1)
                             ElseIf Not CVLaTongHop AndAlso Not Converts.ToStr(arrRows(iRowIndex).Item("ThanhPhanHP"), "").Contains("theo đơn giá") Then

@@ -210,7 +210,7 @@ Namespace WeltaFen
                                 TLRows_MayDan = -1
                             Case "VT"
                                 ihxrn = -1
-                                ptvtrn = fndpvtrn(ir(i), iHMIndex, tlrn)
+                                ptvtrn = FindPTVTRow(ir(i), iHMIndex, tlrn)
                                 If ptvtrn > 0 Then
                                     .Cells(RowIndex, 6).Formula = "=PTVT!G" & ptvtrn + 1
                                 End If

@@ -273,7 +273,7 @@ Partial Module mExport_ChietTinh
                             'Vật tư
                             iVTRowTemp = -1
 
-                            GCMRow = fndpvtrn(aNC(RowIndexInTableData), iHMIndex, TienLuongRow)
+                            GCMRow = FindPTVTRow(aNC(RowIndexInTableData), iHMIndex, TienLuongRow)
                             If GCMRow > 0 Then
                                 .Cells(RowIndex, 6).Formula = "=PTVT!G" & GCMRow + 1
                             End If
