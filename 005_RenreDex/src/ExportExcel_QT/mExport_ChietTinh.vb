@@ -292,7 +292,7 @@ Namespace ExportExcel_QT
             Next
             Return KyHieu
         End Function
-        Public Function FindTLRow(ByVal DR As DataRow, ByVal iHMIndex As Integer, ByVal TLRows As String, ByVal GreatThanextlrinxd As Integer, Optional ByVal MauTachTieuDe As Boolean = False) As Integer
+        Public Function FindTLRow(ByVal DR As DataRow, ByVal iHMIndex As Integer, ByVal TLRows As String, ByVal GreatThanExcelTLRowIndex As Integer, Optional ByVal MauTachTieuDe As Boolean = False) As Integer
             Try
                 If DR Is Nothing Then Return -1
                 Dim mCaption As String
@@ -350,20 +350,20 @@ Namespace ExportExcel_QT
 
                     Dim fKey As String = mNewKeys(0)
                     Dim mSpSplx() As String
-                    Dim currExtlrinxd, MaxLtExtlrinxd As Integer
+                    Dim currExcelTLRowIndex, MaxLtExcelTLRowIndex As Integer
 
-                    MaxLtExtlrinxd = 999999
+                    MaxLtExcelTLRowIndex = 999999
 
                     ' Picks the key whose last field is the smallest value above
-                    ' GreatThanextlrinxd. For trailing values 5, 12 and 20 with a limit of 10, 12
+                    ' GreatThanExcelTLRowIndex. For trailing values 5, 12 and 20 with a limit of 10, 12
                     ' is chosen. If none exceed the limit, the first sorted key is used.
                     For mi As Integer = 0 To mNewKeys.Length - 1
                         mSpSplx = Split(mNewKeys(mi), sp_iDataRow)
                         If mSpSplx.Length > 1 Then
-                            currExtlrinxd = Converts.ToInt(mSpSplx(mSpSplx.Length - 1), 0)
-                            If currExtlrinxd > GreatThanextlrinxd Then
-                                If currExtlrinxd < MaxLtExtlrinxd Then
-                                    MaxLtExtlrinxd = currExtlrinxd
+                            currExcelTLRowIndex = Converts.ToInt(mSpSplx(mSpSplx.Length - 1), 0)
+                            If currExcelTLRowIndex > GreatThanExcelTLRowIndex Then
+                                If currExcelTLRowIndex < MaxLtExcelTLRowIndex Then
+                                    MaxLtExcelTLRowIndex = currExcelTLRowIndex
                                     fKey = mNewKeys(mi)
                                     mResult = mExport_TienLuong.TienLuong_CVMap(fKey)
                                 End If
@@ -382,7 +382,7 @@ Namespace ExportExcel_QT
                         If Converts.ToInt(TLRowsX(mlop), 0) > 0 Then
                             If mExport_TienLuong.TienLuong_RowIndexConversion.ContainsKey(iHMIndex & ">" & Converts.ToInt(TLRowsX(mlop), 0)) Then
                                 mResult = mExport_TienLuong.TienLuong_RowIndexConversion(iHMIndex & ">" & Converts.ToInt(TLRowsX(mlop), 0))
-                                If mResult > GreatThanextlrinxd Then
+                                If mResult > GreatThanExcelTLRowIndex Then
                                     Exit For
                                 End If
                             End If
