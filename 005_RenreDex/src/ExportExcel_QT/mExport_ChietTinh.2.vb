@@ -151,7 +151,7 @@ Partial Module mExport_ChietTinh
     ''' Rewrites a formula written for OldRowIndex so that its row numbers point relative to
     ''' NewRowIndex. A1 rows are the zero-based index plus one.
     ''' </summary>
-    Friend Function dcardcthjx(ByVal OldFormula As String, ByVal OldRowIndex As Integer, ByVal NewRowIndex As Integer) As String
+    Friend Function RelocateFormula(ByVal OldFormula As String, ByVal OldRowIndex As Integer, ByVal NewRowIndex As Integer) As String
         Try
             If OldFormula = "" Then
                 Return OldFormula
@@ -184,14 +184,14 @@ Partial Module mExport_ChietTinh
             End If
             If OldFormula.StartsWith("=(") Then
                 If OldFormula.EndsWith(")") Then
-                    OldFormula = "=(" & dcardcthjx(OldFormula.Substring(2, OldFormula.Length - 3), OldRowIndex, NewRowIndex) & ")"
+                    OldFormula = "=(" & RelocateFormula(OldFormula.Substring(2, OldFormula.Length - 3), OldRowIndex, NewRowIndex) & ")"
                     Return OldFormula
                 ElseIf OldFormula.Contains(")*") Then
                     Dim arr() As String = Split(OldFormula, ")*")
-                    Return "(" & dcardcthjx(arr(0).Substring(2), OldRowIndex, NewRowIndex) & ")*" & dcardcthjx(arr(1), OldRowIndex, NewRowIndex)
+                    Return "(" & RelocateFormula(arr(0).Substring(2), OldRowIndex, NewRowIndex) & ")*" & RelocateFormula(arr(1), OldRowIndex, NewRowIndex)
                 End If
             ElseIf OldFormula.EndsWith(")") AndAlso Not OldFormula.Contains("(") Then
-                Return dcardcthjx(OldFormula.Substring(0, OldFormula.Length - 1), OldRowIndex, NewRowIndex) & ")"
+                Return RelocateFormula(OldFormula.Substring(0, OldFormula.Length - 1), OldRowIndex, NewRowIndex) & ")"
             End If
             Dim iSim As Integer
             If OldFormula.ToUpper.StartsWith("=ROUND(") Then
@@ -201,7 +201,7 @@ Partial Module mExport_ChietTinh
                     ' argument is rewritten.
                     GiaoDat = OldFormula.Substring(iSim)
                     OldFormula = "=" & OldFormula.Substring(7, iSim - 7)
-                    OldFormula = dcardcthjx(OldFormula, OldRowIndex, NewRowIndex)
+                    OldFormula = RelocateFormula(OldFormula, OldRowIndex, NewRowIndex)
                     If OldFormula.StartsWith("=") Then
                         OldFormula = OldFormula.Substring(1)
                     End If
@@ -262,7 +262,7 @@ Partial Module mExport_ChietTinh
                     Return OldFormula
                 ElseIf arr.Length = 3 Then
                     For i = 0 To 2
-                        arr(i) = dcardcthjx(arr(i), OldRowIndex, NewRowIndex)
+                        arr(i) = RelocateFormula(arr(i), OldRowIndex, NewRowIndex)
                         If arr(i).StartsWith("=") Then
                             arr(i) = arr(i).Substring(1)
                         End If
@@ -311,9 +311,9 @@ Partial Module mExport_ChietTinh
             ElseIf OldFormula.EndsWith("%") And OldFormula.Contains("*") Then
                 OldFormula = OldFormula.Replace(" ", "")
                 Dim arr() As String = Split(OldFormula, "*")
-                OldFormula = dcardcthjx(arr(0), OldRowIndex, NewRowIndex)
+                OldFormula = RelocateFormula(arr(0), OldRowIndex, NewRowIndex)
                 For i = 1 To arr.Length - 1
-                    OldFormula = OldFormula & "*" & dcardcthjx(arr(i), OldRowIndex, NewRowIndex)
+                    OldFormula = OldFormula & "*" & RelocateFormula(arr(i), OldRowIndex, NewRowIndex)
                 Next
                 Return OldFormula.Replace(",", ".")
             ElseIf OldFormula(0) >= "A" And OldFormula(0) <= "Z" And IsInt(OldFormula.Substring(1)) Then
@@ -330,7 +330,7 @@ Partial Module mExport_ChietTinh
                     If OldFormula.Length > iSim + 1 Then
                         Dim o1 As String = OldFormula.Substring(6, iSim - 5 - 1)
                         Dim arr() As String = Split(o1, ";")
-                        arr(0) = dcardcthjx(arr(0), OldRowIndex, NewRowIndex)
+                        arr(0) = RelocateFormula(arr(0), OldRowIndex, NewRowIndex)
                         ' A ROUND with one argument gets ";0" appended, so the rewritten call
                         ' always has two arguments.
                         If arr.Length = 1 Then
@@ -340,12 +340,12 @@ Partial Module mExport_ChietTinh
                         End If
                         Dim o2 As String = OldFormula(iSim + 1)
                         Dim o3 As String = OldFormula.Substring(iSim + 2)
-                        o3 = dcardcthjx(o3, OldRowIndex, NewRowIndex)
+                        o3 = RelocateFormula(o3, OldRowIndex, NewRowIndex)
                         OldFormula = "ROUND(" & o1 & ")" & o2 & o3
                     Else
                         Dim o1 As String = OldFormula.Substring(6, iSim - 5 - 1)
                         Dim arr() As String = Split(o1, ";")
-                        arr(0) = dcardcthjx(arr(0), OldRowIndex, NewRowIndex)
+                        arr(0) = RelocateFormula(arr(0), OldRowIndex, NewRowIndex)
                         If arr.Length = 1 Then
                             o1 = arr(0) & ";0"
                         Else
@@ -358,8 +358,8 @@ Partial Module mExport_ChietTinh
             ElseIf OldFormula.Contains("%*(J") And OldFormula.EndsWith(")") Then
                 Dim arr() As String = Split(OldFormula, "%*(J")
                 If arr.Length = 2 Then
-                    OldFormula = dcardcthjx(arr(0) & "%", OldRowIndex, NewRowIndex)
-                    OldFormula = OldFormula & "*" & dcardcthjx("(J" & arr(1), OldRowIndex, NewRowIndex)
+                    OldFormula = RelocateFormula(arr(0) & "%", OldRowIndex, NewRowIndex)
+                    OldFormula = OldFormula & "*" & RelocateFormula("(J" & arr(1), OldRowIndex, NewRowIndex)
                     Return OldFormula
                 End If
                 Return "0"
@@ -373,15 +373,15 @@ Partial Module mExport_ChietTinh
                 Dim arr() As String = Split(OldFormula, sp(i))
                 Dim o2 As String
                 If arr.Length > 1 Then
-                    o2 = dcardcthjx(arr(0), OldRowIndex, NewRowIndex)
+                    o2 = RelocateFormula(arr(0), OldRowIndex, NewRowIndex)
                     For j = 1 To arr.Length - 1
-                        o2 = o2 & sp(i) & dcardcthjx(arr(j), OldRowIndex, NewRowIndex)
+                        o2 = o2 & sp(i) & RelocateFormula(arr(j), OldRowIndex, NewRowIndex)
                     Next
                     Return o2
                 End If
             Next
         Catch ex As Exception
-            mEEr.Report(ex, "dcardcthjx", "", Nothing)
+            mEEr.Report(ex, "RelocateFormula", "", Nothing)
             Return OldFormula
         End Try
         ' A token that matches no pattern and contains no separator becomes "0".

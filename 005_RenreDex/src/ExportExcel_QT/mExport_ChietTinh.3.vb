@@ -155,7 +155,7 @@ Partial Module mExport_ChietTinh
             'B2.Thực hiện cộng dồn công thức bắt đầu từ hàng thứ 2 (của ptử đầu)
             If CellPos.Formula <> "" Then
               With WSCT.Cells(RowIndex, 9)
-                .Formula = "=" & dcardcthjx(CellPos.Formula, Rows(cni)("RowIndex"), RowIndex)
+                .Formula = "=" & RelocateFormula(CellPos.Formula, Rows(cni)("RowIndex"), RowIndex)
                 .Font.Bold = True
                 .Font.Color = Color.Blue
                 .Font.Size = 10
@@ -462,7 +462,7 @@ Partial Module mExport_ChietTinh
             End With
             '-------------------------------------------------------------------------------------------
             CellPos = New MiraLio.WelroVan.Range(Converts.ToStr(Rows(cni).Item(9), ""))
-            WSCT.Cells(RowIndex, 9).Formula = "=" & dcardcthjx(CellPos.Formula, Rows(cni)("RowIndex"), RowIndex)
+            WSCT.Cells(RowIndex, 9).Formula = "=" & RelocateFormula(CellPos.Formula, Rows(cni)("RowIndex"), RowIndex)
           Case "HSCP:hsRVL", "HSCP:hsRNC", "HSCP:hsKVNC", "HSCP:hsBGNC", "HSCP:hsRM", "HSCP:hsKVM", "HSCP:hsBGM", _
            "TichCacHeSo:VL", "TichCacHeSo:VLC", "TichCacHeSo:VLp", "TichCacHeSo:VLP", "TichCacHeSo:NC", "TichCacHeSo:M" 'Tích các hệ số
             '----------------------------
@@ -503,7 +503,7 @@ Partial Module mExport_ChietTinh
             '-------Ghi dữ liệu cho tổng và mprows
 
             CellPos = New MiraLio.WelroVan.Range(Converts.ToStr(Rows(cni).Item(9), ""))
-            WSCT.Cells(RowIndex, 9).Formula = "=" & dcardcthjx(CellPos.Formula, Rows(cni)("RowIndex"), RowIndex)
+            WSCT.Cells(RowIndex, 9).Formula = "=" & RelocateFormula(CellPos.Formula, Rows(cni)("RowIndex"), RowIndex)
             '
             iGia = ctmpfdst_GetKey(iHMIndex, STTNum, MSCV, sThanhPhan, sDVTinhfst, Converts.ToDbl(WSCT.Cells(RowIndex, 9).Value, 0), -1)
             If Not ctmpfdst.ContainsKey(iGia) Then
@@ -515,7 +515,7 @@ Partial Module mExport_ChietTinh
             '---Chi phí trực tiếp: ghi và tính tổng....
             If NhomStrP = "VT" Then EndNhomVT(WS, NhomStrP, RowIndex_NhomVT, RowIndex)
             CellPos = New MiraLio.WelroVan.Range(Converts.ToStr(Rows(cni).Item(9), ""))
-            WSCT.Cells(RowIndex, 9).Formula = "=" & dcardcthjx(CellPos.Formula, Rows(cni)("RowIndex"), RowIndex)
+            WSCT.Cells(RowIndex, 9).Formula = "=" & RelocateFormula(CellPos.Formula, Rows(cni)("RowIndex"), RowIndex)
 
           Case "HSCP:hsCPC" 'Chi phí chung
             With WSCT.Cells(RowIndex, 6)
@@ -525,7 +525,7 @@ Partial Module mExport_ChietTinh
             End With
             '-------------------------------------------------------------------------------------------
             CellPos = New MiraLio.WelroVan.Range(Converts.ToStr(Rows(cni).Item(9), ""))
-            WSCT.Cells(RowIndex, 9).Formula = "=" & dcardcthjx(CellPos.Formula, Rows(cni)("RowIndex"), RowIndex)
+            WSCT.Cells(RowIndex, 9).Formula = "=" & RelocateFormula(CellPos.Formula, Rows(cni)("RowIndex"), RowIndex)
           Case Else
             If NhomStr.StartsWith("HSCP:") Then
               With WSCT.Cells(RowIndex, 6)
@@ -536,7 +536,7 @@ Partial Module mExport_ChietTinh
             End If
             '---Dat cong thuc cho dong nay cung cong thuc nhu thue VAT ma......
             CellPos = New MiraLio.WelroVan.Range(Converts.ToStr(Rows(cni).Item(9), ""))
-            WSCT.Cells(RowIndex, 9).Formula = "=" & dcardcthjx(CellPos.Formula, Rows(cni)("RowIndex"), RowIndex)
+            WSCT.Cells(RowIndex, 9).Formula = "=" & RelocateFormula(CellPos.Formula, Rows(cni)("RowIndex"), RowIndex)
             If NhomStr = "CPTruocThue" Or NhomStr = "CPSauThue" Then
               With WSCT.Range(RowIndex, 0, RowIndex, 9).Font
                 .Bold = True

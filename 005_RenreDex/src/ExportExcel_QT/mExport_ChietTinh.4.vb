@@ -135,7 +135,7 @@ Partial Module mExport_ChietTinh
                         Value1 = "=SUM(J" & RowIndex + Converts.ToInt(csplit(0), 0) - rowindex_ & ":J" & RowIndex + Converts.ToInt(csplit(1), 0) - rowindex_ & ")"
                         .Cells(RowIndex, 9).Formula = Value1
                     Else
-                        .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(Value1, CInt(SortedRows(imaxrw)("RowIndex")), RowIndex)
+                        .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(Value1, CInt(SortedRows(imaxrw)("RowIndex")), RowIndex)
                     End If
 
                     Select Case nhomhientai

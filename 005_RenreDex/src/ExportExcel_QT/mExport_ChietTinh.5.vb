@@ -600,10 +600,10 @@ Namespace ExportExcel_QT
                                     ' The source J formula is rewritten using the source row and
                                     ' this sheet's row. A failure is reported, and the cell keeps
                                     ' the value copied earlier.
-                                    Formula = "=" & dcardcthjx(kX.Formula, CInt(r0("RowIndex")), RowIndex)
+                                    Formula = "=" & RelocateFormula(kX.Formula, CInt(r0("RowIndex")), RowIndex)
                                     .Cells(RowIndex, 9).Formula = Formula
                                 Catch ex As Exception
-                                    mEEr.Report(ex, "dcardcthjx ZZZ", "", Nothing)
+                                    mEEr.Report(ex, "RelocateFormula ZZZ", "", Nothing)
                                 End Try
 
                                 If Nhom = "CPTruocThue" Or Nhom = "CPSauThue" Then

@@ -117,7 +117,7 @@ Partial Module mExport_ChietTinh
                         ' rewritten formula and an entry in ChietTAdressMap. Every other cell
                         ' receives the plain value.
                         If ColIndex = 9 AndAlso (Not String.IsNullOrEmpty(eC.Formula) AndAlso _tichthongso = "NC") Then
-                            sKey = dcardcthjx(eC.Formula, SortedRows(sI)("RowIndex"), RowIndex)
+                            sKey = RelocateFormula(eC.Formula, SortedRows(sI)("RowIndex"), RowIndex)
                             If Not sKey.StartsWith("=") Then sKey = "=" & sKey
                             .Formula = sKey
                             ' The key is the item index followed by J and the one-based grid row.
@@ -278,7 +278,7 @@ Partial Module mExport_ChietTinh
                         eC = New WelroVan.Range(1, 1, BrameNix.Converts.ToStr(SortedRows(sI)("DonGia"), ""))
                         sKey = eC.Formula
                         If sKey <> "" Then
-                            sKey = dcardcthjx(sKey, SortedRows(sI)("RowIndex"), RowIndex)
+                            sKey = RelocateFormula(sKey, SortedRows(sI)("RowIndex"), RowIndex)
                         Else
                             sKey = "=" & eC.Value
                         End If
@@ -754,7 +754,7 @@ Partial Module mExport_ChietTinh
                         eC = New WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(sI)(9), ""))
                         ' The helper's result may already start with "=", so the extra "=" is
                         ' removed when it is doubled.
-                        sKey = "=" & dcardcthjx(eC.Formula, SortedRows(sI)("RowIndex"), RowIndex)
+                        sKey = "=" & RelocateFormula(eC.Formula, SortedRows(sI)("RowIndex"), RowIndex)
                         If Not sKey.StartsWith("=") Then
                             sKey = "=" & sKey
                         ElseIf sKey.StartsWith("==") Then
@@ -804,7 +804,7 @@ Partial Module mExport_ChietTinh
                         eC.FromStr(1, 1, sKey)
                         dThanhTien = BrameNix.Converts.ToDbl(eC.Value, 0)
                         eC = New WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(sI)(9), ""))
-                        sKey = dcardcthjx(eC.Formula, SortedRows(sI)("RowIndex"), RowIndex)
+                        sKey = RelocateFormula(eC.Formula, SortedRows(sI)("RowIndex"), RowIndex)
                         If Not sKey.StartsWith("=") Then
                             sKey = "=" & sKey
                         ElseIf sKey.StartsWith("==") Then
@@ -823,7 +823,7 @@ Partial Module mExport_ChietTinh
                         End If
                         eC = New WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(sI)(9), ""))
                         Try
-                            sKey = dcardcthjx(eC.Formula, SortedRows(sI)("RowIndex"), RowIndex)
+                            sKey = RelocateFormula(eC.Formula, SortedRows(sI)("RowIndex"), RowIndex)
                             If Not sKey.StartsWith("=") Then
                                 sKey = "=" & sKey
                             End If
@@ -845,7 +845,7 @@ Partial Module mExport_ChietTinh
                         If Not PercentageRows.Contains(RowIndex) Then PercentageRows.Add(RowIndex)
 
                         eC = New WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(sI)(9), ""))
-                        sKey = dcardcthjx(eC.Formula, SortedRows(sI)("RowIndex"), RowIndex)
+                        sKey = RelocateFormula(eC.Formula, SortedRows(sI)("RowIndex"), RowIndex)
                         If Not sKey.StartsWith("=") Then
                             sKey = "=" & sKey
                         End If
@@ -867,7 +867,7 @@ Partial Module mExport_ChietTinh
 
                         eC = New WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(sI)(9), ""))
                         Try
-                            sKey = "=" & dcardcthjx(eC.Formula, SortedRows(sI)("RowIndex"), RowIndex)
+                            sKey = "=" & RelocateFormula(eC.Formula, SortedRows(sI)("RowIndex"), RowIndex)
                             ' A "ghmc" row whose formula came out as =0+0 is pointed at the two
                             ' rows written right after it. Example: zero-based row 70 gives
                             ' =J72+J73.

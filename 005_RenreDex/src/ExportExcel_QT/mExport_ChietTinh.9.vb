@@ -717,7 +717,7 @@ Namespace ExportExcel_QT
                                 ' The stored formula is rebuilt for this position from its source
                                 ' row and target row. If setting it throws, the copied value
                                 ' stays.
-                                sATbl = "=" & dcardcthjx(ranValue.Formula, RS(iR).Item("RowIndex"), RowIndex)
+                                sATbl = "=" & RelocateFormula(ranValue.Formula, RS(iR).Item("RowIndex"), RowIndex)
                                 Try
 
                                     .Cells(RowIndex, 9).Formula = sATbl
@@ -767,7 +767,7 @@ Namespace ExportExcel_QT
 
                                 ranValue = New Range(Converts.ToStr(RS(iR).Item(9), ""))
 
-                                .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(ranValue.Formula, RS(iR).Item("RowIndex"), RowIndex)
+                                .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(ranValue.Formula, RS(iR).Item("RowIndex"), RowIndex)
 
                                 ' The key combines item index, code, description, unit and total.
                                 ' The first J address for a key is kept.
@@ -793,7 +793,7 @@ Namespace ExportExcel_QT
                                 End If
 
                                 ranValue = New Range(Converts.ToStr(RS(iR).Item(9), ""))
-                                .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(ranValue.Formula, RS(iR).Item("RowIndex"), RowIndex)
+                                .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(ranValue.Formula, RS(iR).Item("RowIndex"), RowIndex)
 
 
                             Case "HSCP:hsCPC" 'Chi phí khác
@@ -815,7 +815,7 @@ Namespace ExportExcel_QT
                                 End With
 
                                 ranValue = New Range(Converts.ToStr(RS(iR).Item(9), ""))
-                                .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(ranValue.Formula, RS(iR).Item("RowIndex"), RowIndex)
+                                .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(ranValue.Formula, RS(iR).Item("RowIndex"), RowIndex)
 
                             Case Else
 
@@ -841,7 +841,7 @@ Namespace ExportExcel_QT
                                 End If
 
                                 ranValue = New Range(Converts.ToStr(RS(iR).Item(9), ""))
-                                .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(ranValue.Formula, RS(iR).Item("RowIndex"), RowIndex)
+                                .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(ranValue.Formula, RS(iR).Item("RowIndex"), RowIndex)
 
                                 If sPre2_NHOM = "CPTruocThue" Or sPre2_NHOM = "CPSauThue" Then
                                     With .Range(RowIndex, 0, RowIndex, 9).Font

@@ -123,7 +123,7 @@ Partial Module mExport_ChietTinh
                             sCellValue = "=SUM(J" & RowIndex + BrameNix.Converts.ToInt(xi(0), 0) - rdx & ":J" & RowIndex + BrameNix.Converts.ToInt(xi(1), 0) - rdx & ")"
                             .Cells(RowIndex, 9).Formula = sCellValue
                         Else
-                            .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(sCellValue, SortedRows(i)("RowIndex"), RowIndex)
+                            .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(sCellValue, SortedRows(i)("RowIndex"), RowIndex)
                         End If
 
                     End If

@@ -788,10 +788,10 @@ Partial Module mExport_ChietTinh
                                 cell = New MiraLio.WelroVan.Range(ToStr(rNhomMVL(i).Item(9)))
 
                                 Try
-                                    sItemCode = "=" & dcardcthjx(cell.Formula, rNhomMVL(i).Item("RowIndex"), RowIndex)
+                                    sItemCode = "=" & RelocateFormula(cell.Formula, rNhomMVL(i).Item("RowIndex"), RowIndex)
                                     .Cells(RowIndex, 9).Formula = sItemCode
                                 Catch ex As Exception
-                                    Report(ex, "dcardcthjx ZZZ", "", Nothing)
+                                    Report(ex, "RelocateFormula ZZZ", "", Nothing)
                                 End Try
 
                                 If NhomVT = "CPTruocThue" Or NhomVT = "CPSauThue" Then

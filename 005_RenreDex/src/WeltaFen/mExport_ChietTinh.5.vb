@@ -132,7 +132,7 @@ Namespace WeltaFen
                         eRange.FromStr(1, 1, value)
                         With WSfr.Cells(RowIndex, Cot)
                             If Cot = 9 AndAlso Not String.IsNullOrEmpty(eRange.Formula) AndAlso (.Cells(RowIndex, 5).Value & "" = "NC") Then
-                                value = dcardcthjx(eRange.Formula, x, RowIndex)
+                                value = RelocateFormula(eRange.Formula, x, RowIndex)
                                 If Not value.StartsWith("=") Then value = "=" & value
                                 .Formula = value
                             Else
@@ -293,7 +293,7 @@ Namespace WeltaFen
                             Dim ppHangMuc_ThanhPhanHP As String
                             ppHangMuc_ThanhPhanHP = eRange.Formula
                             If ppHangMuc_ThanhPhanHP <> "" Then
-                                ppHangMuc_ThanhPhanHP = dcardcthjx(ppHangMuc_ThanhPhanHP, x, RowIndex)
+                                ppHangMuc_ThanhPhanHP = RelocateFormula(ppHangMuc_ThanhPhanHP, x, RowIndex)
                             Else
                                 ppHangMuc_ThanhPhanHP = "=" & eRange.Value
                             End If
@@ -720,7 +720,7 @@ Namespace WeltaFen
                             ' "=" is always prefixed, and a doubled "==" from a result that
                             ' already had one is collapsed. Example: "=J40*G41" becomes
                             ' "==J40*G41", then "=J40*G41".
-                            value = "=" & dcardcthjx(eRange.Formula, x, RowIndex)
+                            value = "=" & RelocateFormula(eRange.Formula, x, RowIndex)
                             If Not value.StartsWith("=") Then
                                 value = "=" & value
                             ElseIf value.StartsWith("==") Then
@@ -765,7 +765,7 @@ Namespace WeltaFen
                             eRange.FromStr(1, 1, value)
                             KL = Converts.ToDbl(eRange.Value, 0)
                             eRange = New WelroVan.Range(Converts.ToStr(arrRows(iRowIndex).Item(9), ""))
-                            value = dcardcthjx(eRange.Formula, x, RowIndex)
+                            value = RelocateFormula(eRange.Formula, x, RowIndex)
                             If Not value.StartsWith("=") Then
                                 value = "=" & value
                             ElseIf value.StartsWith("==") Then
@@ -780,7 +780,7 @@ Namespace WeltaFen
                             End If
                             eRange = New WelroVan.Range(Converts.ToStr(arrRows(iRowIndex).Item(9), ""))
                             Try
-                                value = dcardcthjx(eRange.Formula, x, RowIndex)
+                                value = RelocateFormula(eRange.Formula, x, RowIndex)
                                 If Not value.StartsWith("=") Then
                                     value = "=" & value
                                 End If
@@ -802,7 +802,7 @@ Namespace WeltaFen
                                 PercentageRows.Add(RowIndex)
                             End If
                             eRange = New WelroVan.Range(Converts.ToStr(arrRows(iRowIndex).Item(9), ""))
-                            value = dcardcthjx(eRange.Formula, x, RowIndex)
+                            value = RelocateFormula(eRange.Formula, x, RowIndex)
                             If Not value.StartsWith("=") Then
                                 value = "=" & value
                             End If
@@ -820,7 +820,7 @@ Namespace WeltaFen
                             If sKyHieu <> "" AndAlso Not khrii1cx.ContainsKey(sKyHieu) Then khrii1cx.Add(sKyHieu, RowIndex)
                             eRange = New WelroVan.Range(Converts.ToStr(arrRows(iRowIndex).Item(9), ""))
                             Try
-                                value = "=" & dcardcthjx(eRange.Formula, x, RowIndex)
+                                value = "=" & RelocateFormula(eRange.Formula, x, RowIndex)
                                 ' A "ghmc" row whose formula is "=0+0" is replaced by the sum of
                                 ' the next two sheet rows. Example: RowIndex 50 gives "=J52+J53".
                                 If sKyHieu.ToLower() = "ghmc" AndAlso value = "=0+0" Then

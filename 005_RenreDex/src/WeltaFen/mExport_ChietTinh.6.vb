@@ -421,9 +421,9 @@ Namespace WeltaFen
                                     .NumberFormat = "##0.000%"
                                 End With
                                 r = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(ir(i).Item(9), ""))
-                                ' The stored J formula is passed to dcardcthjx with the source and
+                                ' The stored J formula is passed to RelocateFormula with the source and
                                 ' sheet row numbers before it is written.
-                                sVal = "=" & dcardcthjx(r.Formula, ir(i).Item("RowIndex"), RowIndex)
+                                sVal = "=" & RelocateFormula(r.Formula, ir(i).Item("RowIndex"), RowIndex)
                                 ' If the formula is rejected, the value copied at the top of the
                                 ' loop stays.
                                 Try
@@ -462,7 +462,7 @@ Namespace WeltaFen
 
 
                                 ' This replaces the J formula written a few lines above.
-                                .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(r.Formula, ir(i).Item("RowIndex"), RowIndex)
+                                .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(r.Formula, ir(i).Item("RowIndex"), RowIndex)
                                 sVal = ctmpfdst_GetKey(iHMIndex, "", sbMSVT, sbTenVT, sbDVT, iThanhTien, -1)
                                 ' The address of this work item's total is kept under the key, and
                                 ' the first row stored for a key is kept.
@@ -476,13 +476,13 @@ Namespace WeltaFen
                                     EndNhomVT(WS, sVal_lastNhom, ncrn, RowIndex)
                                 End If
                                 r = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(ir(i).Item(9), ""))
-                                .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(r.Formula, ir(i).Item("RowIndex"), RowIndex)
+                                .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(r.Formula, ir(i).Item("RowIndex"), RowIndex)
 
                             Case "HSCP:hsCPC"
                                 .Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, sVal_CurNhom.Substring(5), iHMIndex)
                                 If Not PercentageRows.Contains(RowIndex) Then PercentageRows.Add(RowIndex)
                                 r = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(ir(i).Item(9), ""))
-                                .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(r.Formula, ir(i).Item("RowIndex"), RowIndex)
+                                .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(r.Formula, ir(i).Item("RowIndex"), RowIndex)
 
                             Case Else 'Cvc_MayThiCong, CPNgoaiDinhMuc, CPTruocThue, CPSauThue
 
@@ -491,7 +491,7 @@ Namespace WeltaFen
                                     If Not PercentageRows.Contains(RowIndex) Then PercentageRows.Add(RowIndex)
                                 End If
                                 r = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(ir(i).Item(9), ""))
-                                .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(r.Formula, ir(i).Item("RowIndex"), RowIndex)
+                                .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(r.Formula, ir(i).Item("RowIndex"), RowIndex)
                                 If sVal_CurNhom = "CPTruocThue" Or sVal_CurNhom = "CPSauThue" Then
                                     With .Range(RowIndex, 0, RowIndex, 9).Font
                                         .Bold = True

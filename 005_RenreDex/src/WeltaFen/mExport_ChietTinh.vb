@@ -148,7 +148,7 @@ Partial Module mExport_ChietTinh
                             R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(aNC(RowIndexInTableData)(9), ""))
                             If R.Formula <> "" Then
                                 With .Cells(RowIndex, 9)
-                                    .Formula = "=" & dcardcthjx(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
+                                    .Formula = "=" & RelocateFormula(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
                                     .Font.Bold = True
                                     .Font.Color = System.Drawing.Color.Blue
                                     .Font.Size = 10
@@ -448,7 +448,7 @@ Partial Module mExport_ChietTinh
                             End With
                             If Not PercentageRows.Contains(RowIndex) Then PercentageRows.Add(RowIndex)
                             R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(aNC(RowIndexInTableData)(9), ""))
-                            .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
+                            .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
                         Case "HSCP:hsRVL", "HSCP:hsRNC", "HSCP:hsKVNC",
                             "HSCP:hsBGNC",
                             "HSCP:hsRM", "HSCP:hsKVM", "HSCP:hsBGM",
@@ -502,7 +502,7 @@ Partial Module mExport_ChietTinh
                             Dim ThanhTien As Double = Converts.ToDbl(R.Value, 0)
 
                             R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(aNC(RowIndexInTableData)(9), ""))
-                            .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
+                            .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
 
                             sLuongKey = ctmpfdst_GetKey(iHMIndex, Stt, sMSCV_Key, sCP_ThanhPhan_Loai, sCP_ThanhPhan_Nhom, Converts.ToDbl(.Cells(RowIndex, 9).Value, 0), -1)
                             ' Only the first J address per key is kept, unlike the group-start
@@ -515,14 +515,14 @@ Partial Module mExport_ChietTinh
                                 EndNhomVT(WS, sNhomPrev, NhomVTBeginRow, RowIndex)
                             End If
                             R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(aNC(RowIndexInTableData)(9), ""))
-                            .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
+                            .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
                         Case "HSCP:hsCPC"
                             With .Cells(RowIndex, 6)
                                 .Formula = "=" & fndhxparx(WBV.ActiveWorkbook, sNhomcp.Substring(5), iHMIndex)
                             End With
                             If Not PercentageRows.Contains(RowIndex) Then PercentageRows.Add(RowIndex)
                             R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(aNC(RowIndexInTableData)(9), ""))
-                            .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
+                            .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
 
                         Case Else
                             If sNhomcp.StartsWith("HSCP:") Then
@@ -533,7 +533,7 @@ Partial Module mExport_ChietTinh
                             End If
 
                             R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(aNC(RowIndexInTableData)(9), ""))
-                            .Cells(RowIndex, 9).Formula = "=" & dcardcthjx(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
+                            .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
 
                             If sNhomcp = "CPTruocThue" Or sNhomcp = "CPSauThue" Then
                                 With .Range(RowIndex, 0, RowIndex, 9).Font
