@@ -149,7 +149,7 @@ Partial Module mExport_ChietTinh
     Friend Function Write_ChietTinh(ByVal HMDatas() As cHMData, ByRef WBV As SpreadsheetGear.Windows.Forms.WorkbookView) As Boolean
         Try
             ' Cleared so data from a previous export does not carry into this one.
-            ctmpfdst.Clear()
+            ChietTinh_CVMap.Clear()
             LogVTRows.Clear()
 
             Dim ws As SpreadsheetGear.IWorksheet = WBV.ActiveWorkbook.Worksheets.Item("Chiết tính")

@@ -269,10 +269,10 @@ Partial Module mExport_ChietTinh
             If ctcpvtzasd Then
               '------------------------------------------------------------------------------
               iGia = ctmpfdst_GetKey(iHMIndex, STTNum, MSCV, sThanhPhan, sDVTinhfst, Converts.ToDbl(WSCT.Cells(Start_STTRowS, 9).Value, 0), -1)
-              If Not ctmpfdst.ContainsKey(iGia) Then
-                ctmpfdst.Add(iGia, RowIndex_NhomVLC & ";" & RowIndex_NhomVLP & ";" & RowIndex_NhomNC & ";" & RowIndex_NhomM)
+              If Not ChietTinh_CVMap.ContainsKey(iGia) Then
+                ChietTinh_CVMap.Add(iGia, RowIndex_NhomVLC & ";" & RowIndex_NhomVLP & ";" & RowIndex_NhomNC & ";" & RowIndex_NhomM)
               Else
-                ctmpfdst(iGia) = RowIndex_NhomVLC & ";" & RowIndex_NhomVLP & ";" & RowIndex_NhomNC & ";" & RowIndex_NhomM
+                ChietTinh_CVMap(iGia) = RowIndex_NhomVLC & ";" & RowIndex_NhomVLP & ";" & RowIndex_NhomNC & ";" & RowIndex_NhomM
               End If
 
             End If
@@ -506,8 +506,8 @@ Partial Module mExport_ChietTinh
             WSCT.Cells(RowIndex, 9).Formula = "=" & RelocateFormula(CellPos.Formula, Rows(cni)("RowIndex"), RowIndex)
             '
             iGia = ctmpfdst_GetKey(iHMIndex, STTNum, MSCV, sThanhPhan, sDVTinhfst, Converts.ToDbl(WSCT.Cells(RowIndex, 9).Value, 0), -1)
-            If Not ctmpfdst.ContainsKey(iGia) Then
-              ctmpfdst.Add(iGia, "J" & RowIndex + 1)
+            If Not ChietTinh_CVMap.ContainsKey(iGia) Then
+              ChietTinh_CVMap.Add(iGia, "J" & RowIndex + 1)
             End If
             '----------------------------------------------------------------------
 

@@ -598,8 +598,8 @@ Partial Module mExport_ChietTinh
                             ' is kept.
                             Value1 = ctmpfdst_GetKey(iHMIndex, "", mscv, mave, dvt, Converts.ToDbl(.Cells(RowIndex, 9).Value, 0), -1)
 
-                            If Not ctmpfdst.ContainsKey(Value1) Then
-                                ctmpfdst.Add(Value1, "J" & RowIndex + 1)
+                            If Not ChietTinh_CVMap.ContainsKey(Value1) Then
+                                ChietTinh_CVMap.Add(Value1, "J" & RowIndex + 1)
                             End If
 
 

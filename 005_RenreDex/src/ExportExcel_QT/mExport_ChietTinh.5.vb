@@ -574,10 +574,10 @@ Namespace ExportExcel_QT
                                 ' Maps the item's price key to this row's J cell. Only the first
                                 ' row stored for a key is kept.
                                 MoTaCV_KVL = ctmpfdst_GetKey(iHMIndex, "", KLQTstrRowIndex, KLQTMoTaCV, ThanhTien_NhomVT, PriceF, -1)
-                                If ctmpfdst.ContainsKey(MoTaCV_KVL) Then
+                                If ChietTinh_CVMap.ContainsKey(MoTaCV_KVL) Then
                                     GoTo Lap_k
                                 End If
-                                ctmpfdst.Add(MoTaCV_KVL, "J" & (RowIndex + 1))
+                                ChietTinh_CVMap.Add(MoTaCV_KVL, "J" & (RowIndex + 1))
                             Case Else
                                 If Nhom.StartsWith("HSCP:") Then
                                     With .Cells(RowIndex, 6)

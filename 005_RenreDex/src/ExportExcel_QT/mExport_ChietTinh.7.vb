@@ -282,8 +282,8 @@ Namespace ExportExcel_QT
 
                                 ' Only the first row with a given key is recorded, so later
                                 ' duplicates keep pointing at the first row's column S.
-                                If ctmpfdst.ContainsKey(s) = False Then
-                                    ctmpfdst.Add(s, "S" & RowIndex + 1)
+                                If ChietTinh_CVMap.ContainsKey(s) = False Then
+                                    ChietTinh_CVMap.Add(s, "S" & RowIndex + 1)
                                 End If
 
                                 ' Resetting each group row index to -1 marks that group as absent

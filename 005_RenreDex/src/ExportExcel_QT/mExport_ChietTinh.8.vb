@@ -7,7 +7,7 @@ Partial Module mExport_ChietTinh
 
     ''' <summary>
     ''' This writes one work item's unit price breakdown, starting at RowIndex. On return, RowIndex
-    ''' is past the block plus one spare row. It also fills ctmpfdst, ChietTAdressMap,
+    ''' is past the block plus one spare row. It also fills ChietTinh_CVMap, ChietTAdressMap,
     ''' PercentageRows and khrii1cx, and writes group totals into wsTL.
     ''' </summary>
     Private Function Write_ChietTinh_HM_ChietTinhTheoTHKPHM(ByVal HMData As cHMData, ByVal iHMIndex As Integer, ByVal WBV As SpreadsheetGear.Windows.Forms.WorkbookView, _
@@ -100,8 +100,8 @@ Partial Module mExport_ChietTinh
                         Else
                             sKey = ctmpfdst_GetKey(iHMIndex, iCL_STT, sCVKey, sCVKey_Pre, sDVT, dThanhTien, -1)
                         End If
-                        If Not ctmpfdst.ContainsKey(sKey) Then
-                            ctmpfdst.Add(sKey, "J" & RowIndex)
+                        If Not ChietTinh_CVMap.ContainsKey(sKey) Then
+                            ChietTinh_CVMap.Add(sKey, "J" & RowIndex)
                         End If
                     End If
                 End If
@@ -886,8 +886,8 @@ Partial Module mExport_ChietTinh
                             eC.FromStr(1, 1, sKey)
                             dThanhTien = BrameNix.Converts.ToDbl(eC.Value, 0)
                             sKey = ctmpfdst_GetKey(iHMIndex, "", sCVKey, sCVKey_Pre, sDVT, dThanhTien, -1)
-                            If Not ctmpfdst.ContainsKey(sKey) Then
-                                ctmpfdst.Add(sKey, "J" & RowIndex + 1)
+                            If Not ChietTinh_CVMap.ContainsKey(sKey) Then
+                                ChietTinh_CVMap.Add(sKey, "J" & RowIndex + 1)
                             End If
                         End If
                 End Select
@@ -923,8 +923,8 @@ Partial Module mExport_ChietTinh
                 Else
                     sKey = ctmpfdst_GetKey(iHMIndex, iCL_STT, sCVKey, sCVKey_Pre, sDVT, dThanhTien, -1)
                 End If
-                If Not ctmpfdst.ContainsKey(sKey) Then
-                    ctmpfdst.Add(sKey, "J" & RowIndex)
+                If Not ChietTinh_CVMap.ContainsKey(sKey) Then
+                    ChietTinh_CVMap.Add(sKey, "J" & RowIndex)
                 End If
             End If
             If LineK_CVInx > 0 Then

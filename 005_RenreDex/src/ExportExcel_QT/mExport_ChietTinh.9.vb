@@ -773,11 +773,11 @@ Namespace ExportExcel_QT
                                 ' The first J address for a key is kept.
                                 sATbl = ctmpfdst_GetKey(iHMIndex, "", MSCV, ThanhPhanHP, DVTinh, ThanhTien_D, -1)
 
-                                If ctmpfdst.ContainsKey(sATbl) Then
+                                If ChietTinh_CVMap.ContainsKey(sATbl) Then
 
                                 Else
 
-                                    ctmpfdst.Add(sATbl, "J" & (RowIndex + 1))
+                                    ChietTinh_CVMap.Add(sATbl, "J" & (RowIndex + 1))
 
                                 End If
 

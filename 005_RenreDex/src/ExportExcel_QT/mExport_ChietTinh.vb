@@ -5,7 +5,7 @@ Imports MivaTix
 Namespace ExportExcel_QT
     Partial Module mExport_ChietTinh
         Friend nbgrinx As Integer
-        Private ctmpfdst As New Hashtable
+        Private ChietTinh_CVMap As New Hashtable
         Private KieuChietTinh As String = ""
         Friend CoBuGiaCM As Boolean = False
         Friend ctcpvtzasd As Boolean = False
@@ -61,15 +61,15 @@ Namespace ExportExcel_QT
         ''' for a criterion skips it.
         ''' </summary>
         Friend Function ctmpfnd(ByVal iHMIndex As Integer, ByVal STT As String, ByVal MSCV As String, ByVal TenCV As String, ByVal DVTinh As String, Optional ByVal DonGia As Double = -1, Optional ByVal EtaTLRowIndex As Integer = -1) As String
-            If ctmpfdst Is Nothing Then
+            If ChietTinh_CVMap Is Nothing Then
                 Return ""
             End If
-            If ctmpfdst.Count = 0 Then
+            If ChietTinh_CVMap.Count = 0 Then
                 Return ""
             End If
-            Dim NewKeys(ctmpfdst.Count - 1) As String
+            Dim NewKeys(ChietTinh_CVMap.Count - 1) As String
             Dim spSplit() As String
-            ctmpfdst.Keys.CopyTo(NewKeys, 0)
+            ChietTinh_CVMap.Keys.CopyTo(NewKeys, 0)
 
             ' Filter keeps every key containing the text anywhere, case-insensitively, so a code
             ' that appears as another field still passes; the later split checks pin each value to
@@ -82,7 +82,7 @@ Namespace ExportExcel_QT
                 If NewKeys.Length = 0 Then
                     Return ""
                 ElseIf NewKeys.Length = 1 Then
-                    Return ctmpfdst(NewKeys(0))
+                    Return ChietTinh_CVMap(NewKeys(0))
                 Else
                     For mi As Integer = 0 To NewKeys.Length - 1
                         spSplit = Split(NewKeys(mi), sp_iDataRow)
@@ -104,7 +104,7 @@ Namespace ExportExcel_QT
                 If NewKeys.Length = 0 Then
                     Return ""
                 ElseIf NewKeys.Length = 1 Then
-                    Return ctmpfdst(NewKeys(0))
+                    Return ChietTinh_CVMap(NewKeys(0))
                 Else
                     For mi As Integer = 0 To NewKeys.Length - 1
                         If Not NewKeys(mi).StartsWith(iHMIndex & sp_iDataRow) Then
@@ -119,7 +119,7 @@ Namespace ExportExcel_QT
                 If NewKeys.Length = 0 Then
                     Return ""
                 ElseIf NewKeys.Length = 1 Then
-                    Return ctmpfdst(NewKeys(0))
+                    Return ChietTinh_CVMap(NewKeys(0))
                 Else
                     For mi As Integer = 0 To NewKeys.Length - 1
                         spSplit = Split(NewKeys(mi), sp_iDataRow)
@@ -149,7 +149,7 @@ Namespace ExportExcel_QT
                 If NewKeys.Length = 0 Then
                     Return ""
                 ElseIf NewKeys.Length = 1 Then
-                    Return ctmpfdst(NewKeys(0))
+                    Return ChietTinh_CVMap(NewKeys(0))
                 End If
             End If
 
@@ -161,9 +161,9 @@ Namespace ExportExcel_QT
                 fKey = NewKeys(0)
                 NewKeys = Filter(NewKeys, sp_iDataRow & STT & sp_iDataRow, True, CompareMethod.Text)
                 If NewKeys.Length = 0 Then
-                    Return ctmpfdst(fKey)
+                    Return ChietTinh_CVMap(fKey)
                 ElseIf NewKeys.Length = 1 Then
-                    Return ctmpfdst(NewKeys(0))
+                    Return ChietTinh_CVMap(NewKeys(0))
                 Else
                     For mi As Integer = 0 To NewKeys.Length - 1
                         spSplit = Split(NewKeys(mi), sp_iDataRow)
@@ -180,9 +180,9 @@ Namespace ExportExcel_QT
                 fKey = NewKeys(0)
                 NewKeys = Filter(NewKeys, sp_iDataRow & TenCV & sp_iDataRow, True, CompareMethod.Text)
                 If NewKeys.Length = 0 Then
-                    Return ctmpfdst(fKey)
+                    Return ChietTinh_CVMap(fKey)
                 ElseIf NewKeys.Length = 1 Then
-                    Return ctmpfdst(NewKeys(0))
+                    Return ChietTinh_CVMap(NewKeys(0))
                 Else
                     For mi As Integer = 0 To NewKeys.Length - 1
                         spSplit = Split(NewKeys(mi), sp_iDataRow)
@@ -226,7 +226,7 @@ Namespace ExportExcel_QT
                     End If
                 Next
 
-                Return ctmpfdst(fKey)
+                Return ChietTinh_CVMap(fKey)
 
             End If
         End Function
@@ -468,7 +468,7 @@ Namespace ExportExcel_QT
                 ioSRC.FromStr(1, 1, mCaption)
                 Dim DonGia As Double = Converts.ToDbl(ioSRC.Value, 0)
                 ' The cache key uses "|||" and two-decimal rounding, independent of sp_iDataRow,
-                ' so it never collides with ctmpfdst keys.
+                ' so it never collides with ChietTinh_CVMap keys.
                 Dim fKey As String = iHMIndex & "|||" & MSCV & "|||" & TenCV & "|||" & DVTinh & "|||" & EtaMath.Round(DonGia, 2)
 
                 If LogVTRows.ContainsKey(fKey) Then
