@@ -268,7 +268,7 @@ Partial Module mExport_ChietTinh
             ' wins.
             If ctcpvtzasd Then
               '------------------------------------------------------------------------------
-              iGia = ctmpfdst_GetKey(iHMIndex, STTNum, MSCV, sThanhPhan, sDVTinhfst, Converts.ToDbl(WSCT.Cells(Start_STTRowS, 9).Value, 0), -1)
+              iGia = ChietTinh_CVMap_GetKey(iHMIndex, STTNum, MSCV, sThanhPhan, sDVTinhfst, Converts.ToDbl(WSCT.Cells(Start_STTRowS, 9).Value, 0), -1)
               If Not ChietTinh_CVMap.ContainsKey(iGia) Then
                 ChietTinh_CVMap.Add(iGia, RowIndex_NhomVLC & ";" & RowIndex_NhomVLP & ";" & RowIndex_NhomNC & ";" & RowIndex_NhomM)
               Else
@@ -505,7 +505,7 @@ Partial Module mExport_ChietTinh
             CellPos = New MiraLio.WelroVan.Range(Converts.ToStr(Rows(cni).Item(9), ""))
             WSCT.Cells(RowIndex, 9).Formula = "=" & RelocateFormula(CellPos.Formula, Rows(cni)("RowIndex"), RowIndex)
             '
-            iGia = ctmpfdst_GetKey(iHMIndex, STTNum, MSCV, sThanhPhan, sDVTinhfst, Converts.ToDbl(WSCT.Cells(RowIndex, 9).Value, 0), -1)
+            iGia = ChietTinh_CVMap_GetKey(iHMIndex, STTNum, MSCV, sThanhPhan, sDVTinhfst, Converts.ToDbl(WSCT.Cells(RowIndex, 9).Value, 0), -1)
             If Not ChietTinh_CVMap.ContainsKey(iGia) Then
               ChietTinh_CVMap.Add(iGia, "J" & RowIndex + 1)
             End If

@@ -596,7 +596,7 @@ Partial Module mExport_ChietTinh
                             ' The key uses the value read back from J at this moment, together
                             ' with item code, component and unit. Only the first address per key
                             ' is kept.
-                            Value1 = ctmpfdst_GetKey(iHMIndex, "", mscv, mave, dvt, Converts.ToDbl(.Cells(RowIndex, 9).Value, 0), -1)
+                            Value1 = ChietTinh_CVMap_GetKey(iHMIndex, "", mscv, mave, dvt, Converts.ToDbl(.Cells(RowIndex, 9).Value, 0), -1)
 
                             If Not ChietTinh_CVMap.ContainsKey(Value1) Then
                                 ChietTinh_CVMap.Add(Value1, "J" & RowIndex + 1)

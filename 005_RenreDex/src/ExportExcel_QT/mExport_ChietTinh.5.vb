@@ -573,7 +573,7 @@ Namespace ExportExcel_QT
                                 PriceF = Converts.ToDbl(kX.Value, 0)
                                 ' Maps the item's price key to this row's J cell. Only the first
                                 ' row stored for a key is kept.
-                                MoTaCV_KVL = ctmpfdst_GetKey(iHMIndex, "", KLQTstrRowIndex, KLQTMoTaCV, ThanhTien_NhomVT, PriceF, -1)
+                                MoTaCV_KVL = ChietTinh_CVMap_GetKey(iHMIndex, "", KLQTstrRowIndex, KLQTMoTaCV, ThanhTien_NhomVT, PriceF, -1)
                                 If ChietTinh_CVMap.ContainsKey(MoTaCV_KVL) Then
                                     GoTo Lap_k
                                 End If

@@ -278,7 +278,7 @@ Namespace ExportExcel_QT
                                 r = New MiraLio.WelroVan.Range(1, 1, ToStr(rZ(i)("DGTongHop"), ""))
                                 DGTongHop_CV = ToDbl(r.Value, 0)
 
-                                s = ctmpfdst_GetKey(iHMIndex, "", MSCV_CV, ThanhPhanHP_CV, DVTinh_CV, DGTongHop_CV, -1)
+                                s = ChietTinh_CVMap_GetKey(iHMIndex, "", MSCV_CV, ThanhPhanHP_CV, DVTinh_CV, DGTongHop_CV, -1)
 
                                 ' Only the first row with a given key is recorded, so later
                                 ' duplicates keep pointing at the first row's column S.

@@ -96,9 +96,9 @@ Partial Module mExport_ChietTinh
                         ' the same code, description, unit and amount share one entry. Only the
                         ' first address added is kept.
                         If ggctsamtt1 Then
-                            sKey = ctmpfdst_GetKey(iHMIndex, "", sCVKey, sCVKey_Pre, sDVT, dThanhTien, -1)
+                            sKey = ChietTinh_CVMap_GetKey(iHMIndex, "", sCVKey, sCVKey_Pre, sDVT, dThanhTien, -1)
                         Else
-                            sKey = ctmpfdst_GetKey(iHMIndex, iCL_STT, sCVKey, sCVKey_Pre, sDVT, dThanhTien, -1)
+                            sKey = ChietTinh_CVMap_GetKey(iHMIndex, iCL_STT, sCVKey, sCVKey_Pre, sDVT, dThanhTien, -1)
                         End If
                         If Not ChietTinh_CVMap.ContainsKey(sKey) Then
                             ChietTinh_CVMap.Add(sKey, "J" & RowIndex)
@@ -885,7 +885,7 @@ Partial Module mExport_ChietTinh
                             sKey = SortedRows(sI)("ThanhTien")
                             eC.FromStr(1, 1, sKey)
                             dThanhTien = BrameNix.Converts.ToDbl(eC.Value, 0)
-                            sKey = ctmpfdst_GetKey(iHMIndex, "", sCVKey, sCVKey_Pre, sDVT, dThanhTien, -1)
+                            sKey = ChietTinh_CVMap_GetKey(iHMIndex, "", sCVKey, sCVKey_Pre, sDVT, dThanhTien, -1)
                             If Not ChietTinh_CVMap.ContainsKey(sKey) Then
                                 ChietTinh_CVMap.Add(sKey, "J" & RowIndex + 1)
                             End If
@@ -919,9 +919,9 @@ Partial Module mExport_ChietTinh
                 eC = New WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(SortedRows.Length - 1)(9), ""))
                 dThanhTien = BrameNix.Converts.ToDbl(eC.Value, 0)
                 If ggctsamtt1 Then
-                    sKey = ctmpfdst_GetKey(iHMIndex, "", sCVKey, sCVKey_Pre, sDVT, dThanhTien, -1)
+                    sKey = ChietTinh_CVMap_GetKey(iHMIndex, "", sCVKey, sCVKey_Pre, sDVT, dThanhTien, -1)
                 Else
-                    sKey = ctmpfdst_GetKey(iHMIndex, iCL_STT, sCVKey, sCVKey_Pre, sDVT, dThanhTien, -1)
+                    sKey = ChietTinh_CVMap_GetKey(iHMIndex, iCL_STT, sCVKey, sCVKey_Pre, sDVT, dThanhTien, -1)
                 End If
                 If Not ChietTinh_CVMap.ContainsKey(sKey) Then
                     ChietTinh_CVMap.Add(sKey, "J" & RowIndex)

@@ -771,7 +771,7 @@ Namespace ExportExcel_QT
 
                                 ' The key combines item index, code, description, unit and total.
                                 ' The first J address for a key is kept.
-                                sATbl = ctmpfdst_GetKey(iHMIndex, "", MSCV, ThanhPhanHP, DVTinh, ThanhTien_D, -1)
+                                sATbl = ChietTinh_CVMap_GetKey(iHMIndex, "", MSCV, ThanhPhanHP, DVTinh, ThanhTien_D, -1)
 
                                 If ChietTinh_CVMap.ContainsKey(sATbl) Then
 

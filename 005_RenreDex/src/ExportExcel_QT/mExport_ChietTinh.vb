@@ -45,7 +45,7 @@ Namespace ExportExcel_QT
         ''' 3 TenCV, 4 DVTinh, 5 rounded DonGia, optionally 6 the row index. ctmpfnd splits on these
         ''' positions, so the order must not change.
         ''' </summary>
-        Friend Function ctmpfdst_GetKey(ByVal iHMIndex As Integer, ByVal STT As String, ByVal MSCV As String, ByVal TenCV As String, ByVal DVTinh As String, ByVal DonGia As Double, Optional ByVal EtaTLRowIndex As Integer = -1) As String
+        Friend Function ChietTinh_CVMap_GetKey(ByVal iHMIndex As Integer, ByVal STT As String, ByVal MSCV As String, ByVal TenCV As String, ByVal DVTinh As String, ByVal DonGia As Double, Optional ByVal EtaTLRowIndex As Integer = -1) As String
             ' The row index is appended only when positive, so keys with and without it share the
             ' same first six fields.
             If EtaTLRowIndex > 0 Then

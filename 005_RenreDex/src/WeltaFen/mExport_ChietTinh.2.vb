@@ -518,7 +518,7 @@ Partial Module mExport_ChietTinh
 
                             ' The key includes J's current value, read right after the formula is
                             ' set. If the key is already present, the first row's address is kept.
-                            sCellValue = ctmpfdst_GetKey(iHMIndex, "", mach, ma1, dvt, BrameNix.Converts.ToDbl(.Cells(RowIndex, 9).Value, 0), -1)
+                            sCellValue = ChietTinh_CVMap_GetKey(iHMIndex, "", mach, ma1, dvt, BrameNix.Converts.ToDbl(.Cells(RowIndex, 9).Value, 0), -1)
                             If Not ctmpfdst.ContainsKey(sCellValue) Then
                                 ctmpfdst.Add(sCellValue, "J" & RowIndex + 1)
                             End If

@@ -770,7 +770,7 @@ Partial Module mExport_ChietTinh
                                 cell.FromStr(1, 1, sItemCode)
                                 Dim tlTT_ThanhTienQ As Double = ToDbl(cell.Value)
 
-                                sItemCode = ctmpfdst_GetKey(iHMIndex, "", SortedHeader, TenHeader, CheckData, tlTT_ThanhTienQ, -1)
+                                sItemCode = ChietTinh_CVMap_GetKey(iHMIndex, "", SortedHeader, TenHeader, CheckData, tlTT_ThanhTienQ, -1)
                                 If ctmpfdst.ContainsKey(sItemCode) = False Then
                                     ctmpfdst.Add(sItemCode, "J" & RowIndex + 1)
                                 End If

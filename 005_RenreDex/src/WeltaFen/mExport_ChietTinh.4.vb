@@ -325,7 +325,7 @@ Partial Module mExport_ChietTinh
 
                         ' Records the column S address of the first work row with this key. A
                         ' later work with an equal key does not overwrite it.
-                        sValue = ctmpfdst_GetKey(iHMIndex, "", sMSCongViec, sThanhPhanHP, sDVTinh, dDonGiaTH, -1)
+                        sValue = ChietTinh_CVMap_GetKey(iHMIndex, "", sMSCongViec, sThanhPhanHP, sDVTinh, dDonGiaTH, -1)
 
                         If Not ctmpfdst.ContainsKey(sValue) Then
                             ctmpfdst.Add(sValue, "S" & RowIndex + 1)

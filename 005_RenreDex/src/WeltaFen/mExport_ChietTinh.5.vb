@@ -105,9 +105,9 @@ Namespace WeltaFen
                             ' When ggctsamtt1 is set, the key leaves out the category type.
                             ' Otherwise the last positive STT seen goes into the key.
                             If ggctsamtt1 Then
-                                value = ctmpfdst_GetKey(iHMIndex, "", MaCongViec, TenCongViec, DonViTinh, KL, -1)
+                                value = ChietTinh_CVMap_GetKey(iHMIndex, "", MaCongViec, TenCongViec, DonViTinh, KL, -1)
                             Else
-                                value = ctmpfdst_GetKey(iHMIndex, CStr(GridChietTinh_CategoryType), MaCongViec, TenCongViec, DonViTinh, KL, -1)
+                                value = ChietTinh_CVMap_GetKey(iHMIndex, CStr(GridChietTinh_CategoryType), MaCongViec, TenCongViec, DonViTinh, KL, -1)
                             End If
                             If Not ctmpfdst.ContainsKey(value) Then
                                 ctmpfdst.Add(value, "J" & RowIndex)
@@ -835,7 +835,7 @@ Namespace WeltaFen
                                 value = arrRows(iRowIndex)("ThanhTien")
                                 eRange.FromStr(1, 1, value)
                                 KL = Converts.ToDbl(eRange.Value, 0)
-                                value = ctmpfdst_GetKey(iHMIndex, "", MaCongViec, TenCongViec, DonViTinh, KL, -1)
+                                value = ChietTinh_CVMap_GetKey(iHMIndex, "", MaCongViec, TenCongViec, DonViTinh, KL, -1)
                                 If Not ctmpfdst.ContainsKey(value) Then
                                     ctmpfdst.Add(value, "J" & (RowIndex + 1))
                                 End If
@@ -868,9 +868,9 @@ Namespace WeltaFen
                     eRange = New WelroVan.Range(Converts.ToStr(arrRows(arrRows.Length - 1).Item(9), ""))
                     KL = Converts.ToDbl(eRange.Value, 0)
                     If ggctsamtt1 Then
-                        value = ctmpfdst_GetKey(iHMIndex, "", MaCongViec, TenCongViec, DonViTinh, KL, -1)
+                        value = ChietTinh_CVMap_GetKey(iHMIndex, "", MaCongViec, TenCongViec, DonViTinh, KL, -1)
                     Else
-                        value = ctmpfdst_GetKey(iHMIndex, CStr(GridChietTinh_CategoryType), MaCongViec, TenCongViec, DonViTinh, KL, -1)
+                        value = ChietTinh_CVMap_GetKey(iHMIndex, CStr(GridChietTinh_CategoryType), MaCongViec, TenCongViec, DonViTinh, KL, -1)
                     End If
                     If Not ctmpfdst.ContainsKey(value) Then
                         ctmpfdst.Add(value, "J" & RowIndex)

@@ -463,7 +463,7 @@ Namespace WeltaFen
 
                                 ' This replaces the J formula written a few lines above.
                                 .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(r.Formula, ir(i).Item("RowIndex"), RowIndex)
-                                sVal = ctmpfdst_GetKey(iHMIndex, "", sbMSVT, sbTenVT, sbDVT, iThanhTien, -1)
+                                sVal = ChietTinh_CVMap_GetKey(iHMIndex, "", sbMSVT, sbTenVT, sbDVT, iThanhTien, -1)
                                 ' The address of this work item's total is kept under the key, and
                                 ' the first row stored for a key is kept.
                                 If ctmpfdst.ContainsKey(sVal) = False Then

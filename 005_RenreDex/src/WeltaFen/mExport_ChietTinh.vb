@@ -260,7 +260,7 @@ Partial Module mExport_ChietTinh
                             ' item, so after the item's last header it holds every start known for
                             ' that item.
                             If ctcpvtzasd Then
-                                sLuongKey = ctmpfdst_GetKey(iHMIndex, Stt, sMSCV_Key, sCP_ThanhPhan_Loai, sCP_ThanhPhan_Nhom, Converts.ToDbl(.Cells(NhomBegin, 9).Value, 0), -1)
+                                sLuongKey = ChietTinh_CVMap_GetKey(iHMIndex, Stt, sMSCV_Key, sCP_ThanhPhan_Loai, sCP_ThanhPhan_Nhom, Converts.ToDbl(.Cells(NhomBegin, 9).Value, 0), -1)
                                 If Not ctmpfdst.ContainsKey(sLuongKey) Then
                                     ctmpfdst.Add(sLuongKey, NhomVLBeginRow & ";" & NhomVLPBeginRow & ";" & NhomNCBeginRow & ";" & NhomMBeginRow)
                                 Else
@@ -504,7 +504,7 @@ Partial Module mExport_ChietTinh
                             R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(aNC(RowIndexInTableData)(9), ""))
                             .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
 
-                            sLuongKey = ctmpfdst_GetKey(iHMIndex, Stt, sMSCV_Key, sCP_ThanhPhan_Loai, sCP_ThanhPhan_Nhom, Converts.ToDbl(.Cells(RowIndex, 9).Value, 0), -1)
+                            sLuongKey = ChietTinh_CVMap_GetKey(iHMIndex, Stt, sMSCV_Key, sCP_ThanhPhan_Loai, sCP_ThanhPhan_Nhom, Converts.ToDbl(.Cells(RowIndex, 9).Value, 0), -1)
                             ' Only the first J address per key is kept, unlike the group-start
                             ' entry, which is replaced.
                             If Not ctmpfdst.ContainsKey(sLuongKey) Then ctmpfdst.Add(sLuongKey, "J" & RowIndex + 1)
