@@ -42,7 +42,7 @@ Namespace ExportExcel_QT
         Private LogVTRows As New Hashtable
         ''' <summary>
         ''' Key fields are joined by sp_iDataRow in a fixed order: 0 hạng mục index, 1 STT, 2 MSCV,
-        ''' 3 TenCV, 4 DVTinh, 5 rounded DonGia, optionally 6 the row index. ctmpfnd splits on these
+        ''' 3 TenCV, 4 DVTinh, 5 rounded DonGia, optionally 6 the row index. ChietTinh_CVMap_Find splits on these
         ''' positions, so the order must not change.
         ''' </summary>
         Friend Function ChietTinh_CVMap_GetKey(ByVal iHMIndex As Integer, ByVal STT As String, ByVal MSCV As String, ByVal TenCV As String, ByVal DVTinh As String, ByVal DonGia As Double, Optional ByVal EtaTLRowIndex As Integer = -1) As String
@@ -60,7 +60,7 @@ Namespace ExportExcel_QT
         ''' empty or a hard filter (code, hạng mục, unit, price) leaves nothing. Passing "" or -1
         ''' for a criterion skips it.
         ''' </summary>
-        Friend Function ctmpfnd(ByVal iHMIndex As Integer, ByVal STT As String, ByVal MSCV As String, ByVal TenCV As String, ByVal DVTinh As String, Optional ByVal DonGia As Double = -1, Optional ByVal EtaTLRowIndex As Integer = -1) As String
+        Friend Function ChietTinh_CVMap_Find(ByVal iHMIndex As Integer, ByVal STT As String, ByVal MSCV As String, ByVal TenCV As String, ByVal DVTinh As String, Optional ByVal DonGia As Double = -1, Optional ByVal EtaTLRowIndex As Integer = -1) As String
             If ChietTinh_CVMap Is Nothing Then
                 Return ""
             End If

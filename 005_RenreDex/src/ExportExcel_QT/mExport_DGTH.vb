@@ -64,7 +64,7 @@ Module mExport_DGTH
             Dim DVTinh As String = Converts.ToStr(New MiraLio.WelroVan.Range(1, 1, sValue).Value, "")
             sValue = CStr(DR("DonGia"))
             Dim DonGia As Double = Converts.ToDbl(New MiraLio.WelroVan.Range(1, 1, sValue).Value, 0)
-            Return mExport_ChietTinh.ctmpfnd(iHMIndex, STT, MSCV, TenCV, DVTinh, DonGia, -1)
+            Return mExport_ChietTinh.ChietTinh_CVMap_Find(iHMIndex, STT, MSCV, TenCV, DVTinh, DonGia, -1)
         End If
     End Function
 
