@@ -231,7 +231,7 @@ Namespace ExportExcel_QT
             End If
         End Function
 
-        Private Function dtrtovxsr(ByVal DR As DataRow) As String
+        Private Function DataRow2VLStr(ByVal DR As DataRow) As String
             Try
                 With DR
                     Dim KQ As String = Converts.ToStr(.Item(0), "")
