@@ -253,7 +253,7 @@ Module mExportExcFile
             lb_Status.Text = "Xuất sheet Đơn giá tổng hợp..."
             lb_Status.Refresh()
 
-            wdthboB(dHMDatas, dWBV)
+            Write_DGTH(dHMDatas, dWBV)
             '-
             Prog.Value = 26
             lb_Status.Text = "Xuất sheet Quyết toán PL03a..."

@@ -7,7 +7,7 @@ Namespace ExportExcel_QT
 Partial Module mExport_DGTH
 
     ''' <summary>
-    ''' The short unit price summary "ĐGTH rút gọn": every row of the "ĐGTH" sheet (written by wdthboB) linked
+    ''' The short unit price summary "ĐGTH rút gọn": every row of the "ĐGTH" sheet (written by Write_DGTH) linked
     ''' back to it with only A STT, B code, C name, D unit, E quantity, F unit price and G amount. A row of the
     ''' wide layout (materials/labour/machines apart, total in P) takes its unit price from K and its amount
     ''' from P; a row of the plain layout from G and H. Returns False when there is no "ĐGTH" sheet.

@@ -455,7 +455,7 @@ Module mExport_DGTH
     ''' Writes every category onto the "ĐGTH" sheet, then applies sheet-wide column, header and
     ''' print settings. Returns False when the sheet is missing or any step throws.
     ''' </summary>
-    Friend Function wdthboB(ByVal HMDatas() As cHMData, ByRef WBV As SpreadsheetGear.Windows.Forms.WorkbookView) As Boolean
+    Friend Function Write_DGTH(ByVal HMDatas() As cHMData, ByRef WBV As SpreadsheetGear.Windows.Forms.WorkbookView) As Boolean
         Try
             ' Cleared first so the Add calls in the export don't collide with keys from an earlier
             ' run.
@@ -515,7 +515,7 @@ Module mExport_DGTH
             WS.UsedRange.Font.Name = AppMain.DefaultFontName
             Return True
         Catch ex As Exception
-            mEEr.Report(ex, "mExport_DGTH.wdthboB", "", Nothing)
+            mEEr.Report(ex, "mExport_DGTH.Write_DGTH", "", Nothing)
             Return False
         End Try
     End Function

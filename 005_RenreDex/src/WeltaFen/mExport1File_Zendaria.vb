@@ -261,7 +261,7 @@ Module mExport1File_Zendaria
 
             Prog.Value = 21
             lb_Status.Text = "Xuất sheet Đơn giá tổng hợp..." : lb_Status.Refresh()
-            wdthboB(HM, v)
+            Write_DGTH(HM, v)
 
             Prog.Value = 22
             lb_Status.Text = "Xuất chiết tính rút gọn..." : lb_Status.Refresh()
