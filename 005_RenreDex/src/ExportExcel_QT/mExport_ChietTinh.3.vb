@@ -479,13 +479,13 @@ Partial Module mExport_ChietTinh
               ' M multiply the hsBG, hsR and hsKV coefficients.
               If HSType.ToUpper = "VLC" Or HSType.ToUpper = "VLP" Then HSType = "VL"
               If HSType = "VL" Then
-                WSCT.Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsR" & HSType, iHMIndex)
+                WSCT.Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & HSType, iHMIndex)
               Else
-                WSCT.Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsBG" & HSType, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsR" & HSType, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsKV" & HSType, iHMIndex)
+                WSCT.Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsBG" & HSType, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & HSType, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsKV" & HSType, iHMIndex)
               End If
             Else
               ' Substring(5) strips "HSCP:", e.g. "HSCP:hsRNC" becomes "hsRNC".
-              WSCT.Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, NhomStr.Substring(5), iHMIndex)
+              WSCT.Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, NhomStr.Substring(5), iHMIndex)
             End If
             WSCT.Cells(RowIndex, 9).Formula = "=Hz*Iz".Replace("z", RowIndex + 1)
 

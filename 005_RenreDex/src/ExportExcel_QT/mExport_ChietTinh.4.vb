@@ -387,15 +387,15 @@ Partial Module mExport_ChietTinh
                                     Value1 = "VL"
                                 End If
                                 If Value1 = "VL" Then
-                                    .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsR" & Value1, iHMIndex)
+                                    .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & Value1, iHMIndex)
                                 Else
-                                    .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsBG" & Value1, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsR" & Value1, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsKV" & Value1, iHMIndex)
+                                    .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsBG" & Value1, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & Value1, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsKV" & Value1, iHMIndex)
                                 End If
 
                             Else
                                 ' Substring(5) strips "HSCP:", leaving the coefficient name, for
                                 ' example "hsRVL".
-                                .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, nhomhientai.Substring(5), iHMIndex)
+                                .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, nhomhientai.Substring(5), iHMIndex)
                             End If
 
                             .Cells(RowIndex, 9).Formula = "=Hz*Iz".Replace("z", RowIndex + 1)

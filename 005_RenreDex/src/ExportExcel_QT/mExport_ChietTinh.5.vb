@@ -465,14 +465,14 @@ Namespace ExportExcel_QT
                                         NhomHS = "VL"
                                     End If
                                     If NhomHS = "VL" Then
-                                        .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsR" & NhomHS, iHMIndex)
+                                        .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & NhomHS, iHMIndex)
                                     Else
-                                        .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsBG" & NhomHS, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsR" & NhomHS, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsKV" & NhomHS, iHMIndex)
+                                        .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsBG" & NhomHS, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & NhomHS, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsKV" & NhomHS, iHMIndex)
                                     End If
                                 Else
                                     ' Substring(5) drops the "HSCP:" prefix to get the coefficient
                                     ' name.
-                                    .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, Nhom.Substring(5), iHMIndex)
+                                    .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, Nhom.Substring(5), iHMIndex)
                                 End If
                                 .Cells(RowIndex, 9).Formula = "=Hz*Iz".Replace("z", RowIndex + 1)
                             Case "HSCP:hsTTPK"
@@ -618,7 +618,7 @@ Lap_k:
                         If Nhom.StartsWith("HSCP:") Then
                             If Nhom.StartsWith("HSCP:hsR") Or Nhom.StartsWith("HSCP:hsBG") Or Nhom.StartsWith("HSCP:hsKV") Then
                                 .Cells(RowIndex, 6).Value = ""
-                                .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, Nhom.Substring(5), iHMIndex)
+                                .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, Nhom.Substring(5), iHMIndex)
                             Else
                                 MoTaCV_KVL = .Cells(RowIndex, 6).Value
                                 If MoTaCV_KVL IsNot Nothing Then

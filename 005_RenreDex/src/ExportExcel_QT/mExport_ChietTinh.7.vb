@@ -203,19 +203,19 @@ Namespace ExportExcel_QT
                                     rMerge.VerticalAlignment = VAlign.Center
 
 
-                                    .Cells(RowIndex, 10).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsTTPK", iHMIndex)
+                                    .Cells(RowIndex, 10).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsTTPK", iHMIndex)
                                     AutoPercentageCellFormat(.Cells(RowIndex, 10), EnableCellColor)
 
-                                    .Cells(RowIndex, 12).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsCPC", iHMIndex)
+                                    .Cells(RowIndex, 12).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsCPC", iHMIndex)
                                     AutoPercentageCellFormat(.Cells(RowIndex, 12), EnableCellColor)
 
-                                    .Cells(RowIndex, 13).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsTLTTT", iHMIndex)
+                                    .Cells(RowIndex, 13).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsTLTTT", iHMIndex)
                                     AutoPercentageCellFormat(.Cells(RowIndex, 13), EnableCellColor)
 
-                                    .Cells(RowIndex, 15).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsVAT", iHMIndex)
+                                    .Cells(RowIndex, 15).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsVAT", iHMIndex)
                                     AutoPercentageCellFormat(.Cells(RowIndex, 15), EnableCellColor)
 
-                                    .Cells(RowIndex, 17).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsLTNT", iHMIndex)
+                                    .Cells(RowIndex, 17).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsLTNT", iHMIndex)
                                     AutoPercentageCellFormat(.Cells(RowIndex, 17), EnableCellColor)
 
                                     rMerge = .Range(RowIndex, 0, RowIndex, 18)
@@ -353,9 +353,9 @@ Namespace ExportExcel_QT
                                     ' while labour and machines use the product hsBG*hsR*hsKV.
                                     If s.ToUpper = "VLC" Or s.ToUpper = "VLP" Then s = "VL"
                                     If s = "VL" Then
-                                        .Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsR" & s, iHMIndex)
+                                        .Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & s, iHMIndex)
                                     Else
-                                        .Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsBG" & s, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsR" & s, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsKV" & s, iHMIndex)
+                                        .Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsBG" & s, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & s, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsKV" & s, iHMIndex)
                                     End If
                                 Else
                                     s = .Cells(RowIndex, 6).Value

@@ -787,14 +787,14 @@ Partial Module mExport_ChietTinh
                                 sHeSoKey = "VL"
                             End If
                             If sHeSoKey = "VL" Then
-                                sSheet.Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsR" & sHeSoKey, iHMIndex)
+                                sSheet.Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & sHeSoKey, iHMIndex)
                             Else
-                                sSheet.Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsBG" & sHeSoKey, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsR" & sHeSoKey, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsKV" & sHeSoKey, iHMIndex)
+                                sSheet.Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsBG" & sHeSoKey, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & sHeSoKey, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsKV" & sHeSoKey, iHMIndex)
                             End If
                         Else
                             ' Substring(5) strips the "HSCP:" prefix, so "HSCP:hsRNC" looks up
                             ' "hsRNC".
-                            sSheet.Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, sNhomKey.Substring(5), iHMIndex)
+                            sSheet.Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sNhomKey.Substring(5), iHMIndex)
                         End If
                         sSheet.Cells(RowIndex, 9).Formula = ("=Hz*Iz").Replace("z", RowIndex + 1)
 

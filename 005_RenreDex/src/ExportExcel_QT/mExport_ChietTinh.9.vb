@@ -658,18 +658,18 @@ Namespace ExportExcel_QT
 
                                     If loaihs = "VL" Then
 
-                                        .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsR" & loaihs, iHMIndex)
+                                        .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & loaihs, iHMIndex)
 
 
                                     Else
 
-                                        .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsBG" & loaihs, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsR" & loaihs, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsKV" & loaihs, iHMIndex)
+                                        .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsBG" & loaihs, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & loaihs, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsKV" & loaihs, iHMIndex)
 
                                     End If
 
                                 Else
 
-                                    .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, sPre2_NHOM.Substring(5), iHMIndex)
+                                    .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sPre2_NHOM.Substring(5), iHMIndex)
 
                                 End If
 
@@ -744,7 +744,7 @@ Namespace ExportExcel_QT
 
                                 ' Substring(5) strips the "HSCP:" prefix, so "HSCP:hsRVL" looks up
                                 ' "hsRVL".
-                                .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, sPre2_NHOM.Substring(5), iHMIndex)
+                                .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sPre2_NHOM.Substring(5), iHMIndex)
 
                                 .Cells(RowIndex, 9).Formula = "=Hz*Iz".Replace("z", RowIndex + 1)
 

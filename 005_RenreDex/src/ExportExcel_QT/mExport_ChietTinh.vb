@@ -248,7 +248,7 @@ Namespace ExportExcel_QT
             End Try
         End Function
 
-        Friend Function fndhxparx(ByRef WB As SpreadsheetGear.IWorkbook, ByVal KyHieu As String, ByVal iHMIndex As Integer) As String
+        Friend Function FindHeSoAddress(ByRef WB As SpreadsheetGear.IWorkbook, ByVal KyHieu As String, ByVal iHMIndex As Integer) As String
             Dim wsKQKT As SpreadsheetGear.IWorksheet = WB.Worksheets("Thông tin")
             If wsKQKT Is Nothing Then
                 Return KyHieu

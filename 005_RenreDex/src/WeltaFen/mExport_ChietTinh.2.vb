@@ -352,15 +352,15 @@ Partial Module mExport_ChietTinh
                                 ' hsKV.
                                 If (sTCHS.ToUpper = "VLC" Or sTCHS.ToUpper = "VLP") Then sTCHS = ("VL")
                                 If sTCHS = "VL" Then
-                                    .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, ("hsR" & sTCHS), iHMIndex)
+                                    .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, ("hsR" & sTCHS), iHMIndex)
                                 Else
-                                    .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, ("hsBG" & sTCHS), iHMIndex) &
-                                             "*" & fndhxparx(WBV.ActiveWorkbook, ("hsR" & sTCHS), iHMIndex) &
-                                             "*" & fndhxparx(WBV.ActiveWorkbook, ("hsKV" & sTCHS), iHMIndex)
+                                    .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, ("hsBG" & sTCHS), iHMIndex) &
+                                             "*" & FindHeSoAddress(WBV.ActiveWorkbook, ("hsR" & sTCHS), iHMIndex) &
+                                             "*" & FindHeSoAddress(WBV.ActiveWorkbook, ("hsKV" & sTCHS), iHMIndex)
 
                                 End If
                             Else
-                                .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, ma.Substring(5), iHMIndex)
+                                .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, ma.Substring(5), iHMIndex)
 
                             End If
                             .Cells(RowIndex, 9).Formula = "=Hz*Iz".Replace("z", RowIndex + 1)
@@ -529,7 +529,7 @@ Partial Module mExport_ChietTinh
 
                             If ma.StartsWith("HSCP:") Then
 
-                                .Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, ma.Substring(5), iHMIndex)
+                                .Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, ma.Substring(5), iHMIndex)
                                 If PercentageRows.Contains(RowIndex) = False Then PercentageRows.Add(RowIndex)
 
                             End If
@@ -546,7 +546,7 @@ Partial Module mExport_ChietTinh
 
                     ' Every HSCP row gets its coefficient in G after the Select. The TTPK, TLTTT
                     ' and LTNT formulas multiply by that G.
-                    If ma.StartsWith("HSCP:") Then .Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, ma.Substring(5), iHMIndex)
+                    If ma.StartsWith("HSCP:") Then .Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, ma.Substring(5), iHMIndex)
 
                     ' A "#" code marks the closing row of a work item. It shuts the open border
                     ' block, and nbgr = -1 keeps the next CV from bordering it again.

@@ -672,14 +672,14 @@ Partial Module mExport_ChietTinh
                                     End If
 
                                     If HeSoCode = "VL" Then
-                                        .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsR" & HeSoCode, iHMIndex)
+                                        .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & HeSoCode, iHMIndex)
                                     Else
-                                        .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsBG" & HeSoCode, iHMIndex) & "*" & _
-                                                     fndhxparx(WBV.ActiveWorkbook, "hsR" & HeSoCode, iHMIndex) & "*" & _
-                                                     fndhxparx(WBV.ActiveWorkbook, "hsKV" & HeSoCode, iHMIndex)
+                                        .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsBG" & HeSoCode, iHMIndex) & "*" & _
+                                                     FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & HeSoCode, iHMIndex) & "*" & _
+                                                     FindHeSoAddress(WBV.ActiveWorkbook, "hsKV" & HeSoCode, iHMIndex)
                                     End If
                                 Else
-                                    .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, NhomVT.Substring(5), iHMIndex)
+                                    .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, NhomVT.Substring(5), iHMIndex)
                                 End If
                                 .Cells(RowIndex, 9).Formula = "=H" & RowIndex + 1 & "*I" & RowIndex + 1
 
@@ -776,7 +776,7 @@ Partial Module mExport_ChietTinh
                                 End If
                             Case Else
                                 If NhomVT.StartsWith("HSCP:") Then
-                                    .Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, NhomVT.Substring(5), iHMIndex)
+                                    .Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, NhomVT.Substring(5), iHMIndex)
                                     If PercentageRows.Contains(RowIndex) = False Then
                                         PercentageRows.Add(RowIndex)
                                     End If
@@ -805,9 +805,9 @@ Partial Module mExport_ChietTinh
                         If NhomVT.StartsWith("HSCP:") Then
                             If NhomVT.StartsWith("HSCP:hsR") Or NhomVT.StartsWith("HSCP:hsBG") Or NhomVT.StartsWith("HSCP:hsKV") Then
                                 .Cells(RowIndex, 6).Value = ""
-                                .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, NhomVT.Substring(5), iHMIndex)
+                                .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, NhomVT.Substring(5), iHMIndex)
                             Else
-                                .Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, NhomVT.Substring(5), iHMIndex)
+                                .Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, NhomVT.Substring(5), iHMIndex)
                             End If
                         End If
 

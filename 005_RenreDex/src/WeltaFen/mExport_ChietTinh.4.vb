@@ -243,24 +243,24 @@ Partial Module mExport_ChietTinh
 
                         ' On later CH rows, the cost coefficients of columns K, M, N, P and R are
                         ' linked to this item's coefficient cells.
-                        WSt.Cells(RowIndex, 10).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsTTPK", iHMIndex)
+                        WSt.Cells(RowIndex, 10).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsTTPK", iHMIndex)
 
                         mSGFunctions.AutoPercentageCellFormat(WSt.Cells(RowIndex, 10), AppMain.EnableCellColor)
 
-                        WSt.Cells(RowIndex, 12).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsCPC", iHMIndex)
+                        WSt.Cells(RowIndex, 12).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsCPC", iHMIndex)
 
                         mSGFunctions.AutoPercentageCellFormat(WSt.Cells(RowIndex, 12), AppMain.EnableCellColor)
 
-                        WSt.Cells(RowIndex, 13).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsTLTTT", iHMIndex)
+                        WSt.Cells(RowIndex, 13).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsTLTTT", iHMIndex)
 
                         mSGFunctions.AutoPercentageCellFormat(WSt.Cells(RowIndex, 13), AppMain.EnableCellColor)
 
 
-                        WSt.Cells(RowIndex, 15).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsVAT", iHMIndex)
+                        WSt.Cells(RowIndex, 15).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsVAT", iHMIndex)
 
                         mSGFunctions.AutoPercentageCellFormat(WSt.Cells(RowIndex, 15), AppMain.EnableCellColor)
 
-                        WSt.Cells(RowIndex, 17).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsLTNT", iHMIndex)
+                        WSt.Cells(RowIndex, 17).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsLTNT", iHMIndex)
 
                         mSGFunctions.AutoPercentageCellFormat(WSt.Cells(RowIndex, 17), AppMain.EnableCellColor)
 
@@ -402,17 +402,17 @@ Partial Module mExport_ChietTinh
                             End If
 
                             If sTMPF = "VL" Then
-                                WSt.Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsR" & sTMPF, iHMIndex)
+                                WSt.Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & sTMPF, iHMIndex)
                             Else
-                                WSt.Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsBG" & sTMPF, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsR" & sTMPF, iHMIndex) &
-                                    "*" & fndhxparx(WBV.ActiveWorkbook, "hsKV" & sTMPF, iHMIndex)
+                                WSt.Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsBG" & sTMPF, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & sTMPF, iHMIndex) &
+                                    "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsKV" & sTMPF, iHMIndex)
                             End If
 
                         Else
 
                             ' Substring(5) drops the "HSCP:" prefix and leaves the coefficient
                             ' name.
-                            WSt.Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, cSTTi.Substring(5), iHMIndex)
+                            WSt.Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, cSTTi.Substring(5), iHMIndex)
 
                         End If
 

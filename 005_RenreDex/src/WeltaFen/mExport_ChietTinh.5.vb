@@ -712,7 +712,7 @@ Namespace WeltaFen
                             GCTCongThucChoTP_May = ""
                             GCTCongThucChoTP_Nhienlieu = ""
                             ' Substring(5) drops "HSCP:", so "HSCP:hsTTPK" looks up "hsTTPK".
-                            WSfr.Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, ThanhPhanHP.Substring(5), iHMIndex)
+                            WSfr.Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, ThanhPhanHP.Substring(5), iHMIndex)
                             If Not PercentageRows.Contains(RowIndex) Then
                                 PercentageRows.Add(RowIndex)
                             End If
@@ -750,12 +750,12 @@ Namespace WeltaFen
                                     sNhom = "VL"
                                 End If
                                 If sNhom = "VL" Then
-                                    WSfr.Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsR" & sNhom, iHMIndex)
+                                    WSfr.Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & sNhom, iHMIndex)
                                 Else
-                                    WSfr.Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsBG" & sNhom, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsR" & sNhom, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsKV" & sNhom, iHMIndex)
+                                    WSfr.Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsBG" & sNhom, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & sNhom, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsKV" & sNhom, iHMIndex)
                                 End If
                             Else
-                                WSfr.Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, ThanhPhanHP.Substring(5), iHMIndex)
+                                WSfr.Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, ThanhPhanHP.Substring(5), iHMIndex)
                             End If
                             ' The coefficient row's total is base (H) times coefficient (I).
                             WSfr.Cells(RowIndex, 9).Formula = "=Hz*Iz".Replace("z", RowIndex + 1)
@@ -797,7 +797,7 @@ Namespace WeltaFen
                             Dim sKyHieu As String = Converts.ToStr(WSfr.Cells(RowIndex, 5).Value, "")
                             If sKyHieu <> "" AndAlso Not khrii1cx.ContainsKey(sKyHieu) Then khrii1cx.Add(sKyHieu, RowIndex)
                         Case "HSCP:hsCPC"
-                            WSfr.Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, ThanhPhanHP.Substring(5), iHMIndex)
+                            WSfr.Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, ThanhPhanHP.Substring(5), iHMIndex)
                             If Not PercentageRows.Contains(RowIndex) Then
                                 PercentageRows.Add(RowIndex)
                             End If
@@ -811,7 +811,7 @@ Namespace WeltaFen
                             If sKyHieu <> "" AndAlso Not khrii1cx.ContainsKey(sKyHieu) Then khrii1cx.Add(sKyHieu, RowIndex)
                         Case Else
                             If ThanhPhanHP.StartsWith("HSCP:") Then
-                                WSfr.Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, ThanhPhanHP.Substring(5), iHMIndex)
+                                WSfr.Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, ThanhPhanHP.Substring(5), iHMIndex)
                                 If Not PercentageRows.Contains(RowIndex) Then
                                     PercentageRows.Add(RowIndex)
                                 End If

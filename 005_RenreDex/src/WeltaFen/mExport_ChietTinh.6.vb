@@ -392,12 +392,12 @@ Namespace WeltaFen
                                         sHeSo = "VL"
                                     End If
                                     If sHeSo = "VL" Then
-                                        .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsR" & sHeSo, iHMIndex)
+                                        .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & sHeSo, iHMIndex)
                                     Else
-                                        .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsBG" & sHeSo, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsR" & sHeSo, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsKV" & sHeSo, iHMIndex)
+                                        .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsBG" & sHeSo, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & sHeSo, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsKV" & sHeSo, iHMIndex)
                                     End If
                                 Else
-                                    .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, sVal_CurNhom.Substring(5), iHMIndex)
+                                    .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sVal_CurNhom.Substring(5), iHMIndex)
                                 End If
                                 .Cells(RowIndex, 9).Formula = ("=Hz*Iz").Replace("z", RowIndex + 1)
                             Case "HSCP:hsTTPK"
@@ -417,7 +417,7 @@ Namespace WeltaFen
                                 With .Cells(RowIndex, 6)
                                     ' Substring(5) strips "HSCP:", so "HSCP:hsTTPK" looks up
                                     ' "hsTTPK".
-                                    .Formula = "=" & fndhxparx(WBV.ActiveWorkbook, sVal_CurNhom.Substring(5), iHMIndex)
+                                    .Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sVal_CurNhom.Substring(5), iHMIndex)
                                     .NumberFormat = "##0.000%"
                                 End With
                                 r = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(ir(i).Item(9), ""))
@@ -446,7 +446,7 @@ Namespace WeltaFen
                                         .Cells(RowIndex, 7).Formula = "=SUM(J" & ncrn + 2 & ":J" & RowIndex & ")"
                                     End If
                                 End If
-                                .Cells(RowIndex, 8).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, sVal_CurNhom.Substring(5), iHMIndex)
+                                .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sVal_CurNhom.Substring(5), iHMIndex)
                                 .Cells(RowIndex, 9).Formula = ("=Hz*Iz").Replace("z", RowIndex + 1)
 
                             Case "TongCP"
@@ -479,7 +479,7 @@ Namespace WeltaFen
                                 .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(r.Formula, ir(i).Item("RowIndex"), RowIndex)
 
                             Case "HSCP:hsCPC"
-                                .Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, sVal_CurNhom.Substring(5), iHMIndex)
+                                .Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sVal_CurNhom.Substring(5), iHMIndex)
                                 If Not PercentageRows.Contains(RowIndex) Then PercentageRows.Add(RowIndex)
                                 r = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(ir(i).Item(9), ""))
                                 .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(r.Formula, ir(i).Item("RowIndex"), RowIndex)
@@ -487,7 +487,7 @@ Namespace WeltaFen
                             Case Else 'Cvc_MayThiCong, CPNgoaiDinhMuc, CPTruocThue, CPSauThue
 
                                 If sVal_CurNhom.StartsWith("HSCP:") Then
-                                    .Cells(RowIndex, 6).Formula = "=" & fndhxparx(WBV.ActiveWorkbook, sVal_CurNhom.Substring(5), iHMIndex)
+                                    .Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sVal_CurNhom.Substring(5), iHMIndex)
                                     If Not PercentageRows.Contains(RowIndex) Then PercentageRows.Add(RowIndex)
                                 End If
                                 r = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(ir(i).Item(9), ""))

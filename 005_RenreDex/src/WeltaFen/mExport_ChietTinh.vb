@@ -444,7 +444,7 @@ Partial Module mExport_ChietTinh
                             sCP1sc = ""
 
                             With .Cells(RowIndex, 6)
-                                .Formula = "=" & fndhxparx(WBV.ActiveWorkbook, sNhomcp.Substring(5), iHMIndex)
+                                .Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sNhomcp.Substring(5), iHMIndex)
                             End With
                             If Not PercentageRows.Contains(RowIndex) Then PercentageRows.Add(RowIndex)
                             R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(aNC(RowIndexInTableData)(9), ""))
@@ -480,12 +480,12 @@ Partial Module mExport_ChietTinh
                                     ' by hsR only; the other groups multiply by hsBG*hsR*hsKV.
                                     If sTenHeSoTMP.ToUpper = "VLC" Or sTenHeSoTMP.ToUpper = "VLP" Then sTenHeSoTMP = "VL"
                                     If sTenHeSoTMP = "VL" Then
-                                        .Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsR" & sTenHeSoTMP, iHMIndex)
+                                        .Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & sTenHeSoTMP, iHMIndex)
                                     Else
-                                        .Formula = "=" & fndhxparx(WBV.ActiveWorkbook, "hsBG" & sTenHeSoTMP, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsR" & sTenHeSoTMP, iHMIndex) & "*" & fndhxparx(WBV.ActiveWorkbook, "hsKV" & sTenHeSoTMP, iHMIndex)
+                                        .Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsBG" & sTenHeSoTMP, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & sTenHeSoTMP, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsKV" & sTenHeSoTMP, iHMIndex)
                                     End If
                                 Else
-                                    .Formula = "=" & fndhxparx(WBV.ActiveWorkbook, sNhomcp.Substring(5), iHMIndex)
+                                    .Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sNhomcp.Substring(5), iHMIndex)
                                 End If
 
                             End With
@@ -518,7 +518,7 @@ Partial Module mExport_ChietTinh
                             .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
                         Case "HSCP:hsCPC"
                             With .Cells(RowIndex, 6)
-                                .Formula = "=" & fndhxparx(WBV.ActiveWorkbook, sNhomcp.Substring(5), iHMIndex)
+                                .Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sNhomcp.Substring(5), iHMIndex)
                             End With
                             If Not PercentageRows.Contains(RowIndex) Then PercentageRows.Add(RowIndex)
                             R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(aNC(RowIndexInTableData)(9), ""))
@@ -527,7 +527,7 @@ Partial Module mExport_ChietTinh
                         Case Else
                             If sNhomcp.StartsWith("HSCP:") Then
                                 With .Cells(RowIndex, 6)
-                                    .Formula = "=" & fndhxparx(WBV.ActiveWorkbook, sNhomcp.Substring(5), iHMIndex)
+                                    .Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sNhomcp.Substring(5), iHMIndex)
                                 End With
                                 If Not PercentageRows.Contains(RowIndex) Then PercentageRows.Add(RowIndex)
                             End If
