@@ -39,7 +39,7 @@ Partial Module mExport_ChietTinh
                 ctcpvtzasd = Converts.ToBool(splits(3), False)
             End If
             If splits.Length >= 5 Then
-                vismsxtf = Converts.ToBool(splits(4), True)
+                GridChietTinh_HienMSVT = Converts.ToBool(splits(4), True)
             End If
             If splits.Length >= 6 Then
                 GridChietTinh_GiaVTTheo = splits(5).Trim()
@@ -138,7 +138,7 @@ Partial Module mExport_ChietTinh
         End If
 
 
-        If Not vismsxtf Then
+        If Not GridChietTinh_HienMSVT Then
             If HM = "RenreDex.cChietTinhDoc_Chuan" Then
                 ' Column D is hidden only for this layout.
                 WS.Cells("D10").EntireColumn.Hidden = True

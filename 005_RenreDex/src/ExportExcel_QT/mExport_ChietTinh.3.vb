@@ -27,7 +27,7 @@ Partial Module mExport_ChietTinh
         yesptbghz = Converts.ToBool(Info_SplitS(1), True)
         nxhsbefhsok = Converts.ToBool(Info_SplitS(2), False)
         ctcpvtzasd = Converts.ToBool(Info_SplitS(3), False)
-        vismsxtf = Converts.ToBool(Info_SplitS(4), True)
+        GridChietTinh_HienMSVT = Converts.ToBool(Info_SplitS(4), True)
       End If
 
       ' An empty or missing table still consumes one row, so the next block does not start on this
@@ -86,9 +86,9 @@ Partial Module mExport_ChietTinh
           If i = 1 Then
             LineJRowStr = CellPos.Value
           ElseIf i = 3 Then
-            ' With vismsxtf off, column D is hidden by a white font on rows whose column B is
+            ' With GridChietTinh_HienMSVT off, column D is hidden by a white font on rows whose column B is
             ' empty.
-            If (Not vismsxtf) And LineJRowStr = "" Then
+            If (Not GridChietTinh_HienMSVT) And LineJRowStr = "" Then
               WSCT.Cells(RowIndex, i).Font.Color = Color.White
             End If
           ElseIf i = 9 Then

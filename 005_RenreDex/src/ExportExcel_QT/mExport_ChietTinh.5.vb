@@ -84,9 +84,9 @@ Namespace ExportExcel_QT
                             If Nhom_1i = 1 Then
                                 TenDV_ChuyenDoi = kX.Value
                             ElseIf Nhom_1i = 3 Then
-                                ' When column B is empty and vismsxtf is off, column D is written
+                                ' When column B is empty and GridChietTinh_HienMSVT is off, column D is written
                                 ' in white so it does not show.
-                                If vismsxtf = False And TenDV_ChuyenDoi = "" Then
+                                If GridChietTinh_HienMSVT = False And TenDV_ChuyenDoi = "" Then
                                     .Cells(RowIndex, Nhom_1i).Font.Color = System.Drawing.Color.White
                                 End If
                             ElseIf Nhom_1i = 9 Then

@@ -23,7 +23,7 @@ Partial Module mExport_ChietTinh
                 yesptbghz = BrameNix.Converts.ToBool(Arr(1), True)
                 nxhsbefhsok = BrameNix.Converts.ToBool(Arr(2), False)
                 ctcpvtzasd = BrameNix.Converts.ToBool(Arr(3), False)
-                vismsxtf = BrameNix.Converts.ToBool(Arr(4), True)
+                GridChietTinh_HienMSVT = BrameNix.Converts.ToBool(Arr(4), True)
                 If Arr.Length >= 6 Then
                     GridChietTinh_GiaVTTheo = Arr(5)
                 End If
@@ -146,10 +146,10 @@ Partial Module mExport_ChietTinh
                             .Underline = eC.FontUnderline
                             .Color = eC.ForeColor
 
-                            ' When vismsxtf is off, the code in column D is hidden by a white font
+                            ' When GridChietTinh_HienMSVT is off, the code in column D is hidden by a white font
                             ' on rows that have no ordinal. Column B is processed before D, so sL
                             ' holds this row's ordinal.
-                            If ColIndex = 3 AndAlso (vismsxtf = False And sL = "") Then
+                            If ColIndex = 3 AndAlso (GridChietTinh_HienMSVT = False And sL = "") Then
                                 .Color = System.Drawing.Color.White
                             End If
                         End With

@@ -42,7 +42,7 @@ Namespace ExportExcel_QT
                         nxhsbefhsok = BrameNix.Converts.ToBool(sSels(2), False)
                         ctcpvtzasd = BrameNix.Converts.ToBool(sSels(3), False)
 
-                        vismsxtf = BrameNix.Converts.ToBool(sSels(4), True)
+                        GridChietTinh_HienMSVT = BrameNix.Converts.ToBool(sSels(4), True)
 
                     End If
 

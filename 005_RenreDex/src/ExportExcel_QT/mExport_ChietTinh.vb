@@ -11,7 +11,7 @@ Namespace ExportExcel_QT
         Friend ctcpvtzasd As Boolean = False
         Friend ChietTAdressMap As New Hashtable
         Friend ctmkrsf0 As New Hashtable
-        Private vismsxtf As Boolean = False '' Visible MayThiCongnhieu
+        Private GridChietTinh_HienMSVT As Boolean = False '' Visible MayThiCongnhieu
 
         Private yesptbghz As Boolean = True '' CoDungPhuongPhapTinhNoiSuy
         Private nxhsbefhsok As Boolean = False '' Không Cho Phép Tự Động Gán Giá VL, NC, Máy/1000V
