@@ -30,7 +30,7 @@ Partial Module mExport_ChietTinh
             ' Only the first field is required. A shorter string leaves the remaining flags and
             ' price columns as they were.
             If splits.Length >= 2 Then
-                yesptbghz = Converts.ToBool(splits(1), True)
+                GridChietTinh_CoPhanTichBuGia = Converts.ToBool(splits(1), True)
             End If
             If splits.Length >= 3 Then
                 nxhsbefhsok = Converts.ToBool(splits(2), False)
@@ -62,8 +62,8 @@ Partial Module mExport_ChietTinh
             End If
         End If
 
-        ' CoBuGiaCM was reset at the start of this item, so it stays False unless yesptbghz is on.
-        If yesptbghz Then
+        ' CoBuGiaCM was reset at the start of this item, so it stays False unless GridChietTinh_CoPhanTichBuGia is on.
+        If GridChietTinh_CoPhanTichBuGia Then
             Infos = CStr(HMData.DatasInfos.Item("GridGiaM"))
             If Infos = "" Then
                 CoBuGiaCM = False

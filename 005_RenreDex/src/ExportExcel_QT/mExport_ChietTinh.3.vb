@@ -24,7 +24,7 @@ Partial Module mExport_ChietTinh
       ' fewer parts the four flags keep whatever values they already had.
       Dim Info_SplitS() As String = Split(HMData.DatasInfos("GridChietTinh"), ";")
       If Info_SplitS.Length >= 5 Then
-        yesptbghz = Converts.ToBool(Info_SplitS(1), True)
+        GridChietTinh_CoPhanTichBuGia = Converts.ToBool(Info_SplitS(1), True)
         nxhsbefhsok = Converts.ToBool(Info_SplitS(2), False)
         ctcpvtzasd = Converts.ToBool(Info_SplitS(3), False)
         GridChietTinh_HienMSVT = Converts.ToBool(Info_SplitS(4), True)

@@ -20,7 +20,7 @@ Partial Module mExport_ChietTinh
             ' when present. A value that does not parse falls back to the default given.
             Dim Arr = Split(strInfos, ";")
             If Arr.Length >= 5 Then
-                yesptbghz = BrameNix.Converts.ToBool(Arr(1), True)
+                GridChietTinh_CoPhanTichBuGia = BrameNix.Converts.ToBool(Arr(1), True)
                 nxhsbefhsok = BrameNix.Converts.ToBool(Arr(2), False)
                 ctcpvtzasd = BrameNix.Converts.ToBool(Arr(3), False)
                 GridChietTinh_HienMSVT = BrameNix.Converts.ToBool(Arr(4), True)

@@ -38,7 +38,7 @@ Namespace ExportExcel_QT
                     ' otherwise the earlier values stay. Part 0 is not read.
                     If sSels.Length = 5 Then
 
-                        yesptbghz = BrameNix.Converts.ToBool(sSels(1), True)
+                        GridChietTinh_CoPhanTichBuGia = BrameNix.Converts.ToBool(sSels(1), True)
                         nxhsbefhsok = BrameNix.Converts.ToBool(sSels(2), False)
                         ctcpvtzasd = BrameNix.Converts.ToBool(sSels(3), False)
 

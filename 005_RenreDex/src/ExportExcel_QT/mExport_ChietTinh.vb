@@ -13,7 +13,7 @@ Namespace ExportExcel_QT
         Friend ctmkrsf0 As New Hashtable
         Private GridChietTinh_HienMSVT As Boolean = False '' Visible MayThiCongnhieu
 
-        Private yesptbghz As Boolean = True '' CoDungPhuongPhapTinhNoiSuy
+        Private GridChietTinh_CoPhanTichBuGia As Boolean = True '' CoDungPhuongPhapTinhNoiSuy
         Private nxhsbefhsok As Boolean = False '' Không Cho Phép Tự Động Gán Giá VL, NC, Máy/1000V
 
         Friend ggctsamtt1 As Boolean = True '' Giống ChietTinh
