@@ -74,12 +74,12 @@ Partial Module mExport_ChietTinh
         End If
 
         'Lấy thông tin tự động tính lại giá
-        amcalrdg_VL = False
+        TuDongTinhLaiDonGia_VL = False
         ' Reset before reading so an item without this setting never inherits recalculation from
         ' the previous item.
-        amcalrdg_VLp = False
-        amcalrdg_NC = False
-        amcalrdg_May = False
+        TuDongTinhLaiDonGia_VLp = False
+        TuDongTinhLaiDonGia_NC = False
+        TuDongTinhLaiDonGia_May = False
 
         CoTuDongTinhLaiDonGia = False
 
@@ -90,11 +90,11 @@ Partial Module mExport_ChietTinh
                 Dim splits() As String = Split(Infos, ";")
                 ' Anything other than exactly four fields leaves all four flags False.
                 If splits.Length = 4 Then
-                    amcalrdg_VL = Converts.ToBool(splits(0), False)
-                    amcalrdg_VLp = Converts.ToBool(splits(1), False)
-                    amcalrdg_NC = Converts.ToBool(splits(2), False)
-                    amcalrdg_May = Converts.ToBool(splits(3), False)
-                    CoTuDongTinhLaiDonGia = amcalrdg_VL Or amcalrdg_VLp Or amcalrdg_NC Or amcalrdg_May
+                    TuDongTinhLaiDonGia_VL = Converts.ToBool(splits(0), False)
+                    TuDongTinhLaiDonGia_VLp = Converts.ToBool(splits(1), False)
+                    TuDongTinhLaiDonGia_NC = Converts.ToBool(splits(2), False)
+                    TuDongTinhLaiDonGia_May = Converts.ToBool(splits(3), False)
+                    CoTuDongTinhLaiDonGia = TuDongTinhLaiDonGia_VL Or TuDongTinhLaiDonGia_VLp Or TuDongTinhLaiDonGia_NC Or TuDongTinhLaiDonGia_May
                 End If
             End If
         End If

@@ -233,24 +233,24 @@ Partial Module mExport_ChietTinh
                                     _rwnhomhientai = "NhomVL"
                                     ' Links the item's row on the TienLuong sheet back to this
                                     ' group total. Columns 13 to 16 hold VL, VLP, NC and M, and
-                                    ' all are gated by amcalrdg_VL.
-                                    If amcalrdg_VL Then wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    ' all are gated by TuDongTinhLaiDonGia_VL.
+                                    If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomVLC"
                                     ichdvlphu = RowIndex
                                     _rwnhomhientai = "NhomVLC"
-                                    If amcalrdg_VL Then wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomVLP"
                                     ichdgeipdc = RowIndex
                                     _rwnhomhientai = "NhomVLP"
-                                    If amcalrdg_VL Then wsTL.Cells(TLRowIndex, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomNC"
                                     ichdnhancong = RowIndex
                                     _rwnhomhientai = "NhomNC"
-                                    If amcalrdg_VL Then wsTL.Cells(TLRowIndex, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomM"
                                     ichdmtc = RowIndex
                                     _rwnhomhientai = "NhomM"
-                                    If amcalrdg_VL Then wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     nbgrinx = -1
 
                                     geimaytrongcv = ""

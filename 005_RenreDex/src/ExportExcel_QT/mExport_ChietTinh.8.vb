@@ -342,7 +342,7 @@ Partial Module mExport_ChietTinh
                                 ' used for the other groups. This is skipped when the next row's
                                 ' component text ends with "theo đơn giá". The lookup of sI + 1
                                 ' expects a row after every group header.
-                                If amcalrdg_VL Then
+                                If TuDongTinhLaiDonGia_VL Then
                                     sKey = SortedRows(sI + 1)("ThanhPhanHP")
                                     eC = New WelroVan.Range(1, 1, sKey)
                                     sKey = BrameNix.Converts.ToStr(eC.Value, "")
@@ -373,7 +373,7 @@ Partial Module mExport_ChietTinh
                                         End If
                                     End If
                                 End If
-                                If amcalrdg_VL Then
+                                If TuDongTinhLaiDonGia_VL Then
                                     sKey = SortedRows(sI + 1)("ThanhPhanHP")
                                     eC = New WelroVan.Range(1, 1, sKey)
                                     sKey = BrameNix.Converts.ToStr(eC.Value, "")
@@ -384,7 +384,7 @@ Partial Module mExport_ChietTinh
 
                             Case "NhomVLP"
                                 CurrentNhomKey = "NhomVLP"
-                                If amcalrdg_VLp Then
+                                If TuDongTinhLaiDonGia_VLp Then
                                     sKey = SortedRows(sI + 1)("ThanhPhanHP")
                                     eC = New WelroVan.Range(1, 1, sKey)
                                     sKey = BrameNix.Converts.ToStr(eC.Value, "")
@@ -415,7 +415,7 @@ Partial Module mExport_ChietTinh
                                         End If
                                     End If
                                 End If
-                                If amcalrdg_NC Then
+                                If TuDongTinhLaiDonGia_NC Then
                                     sKey = SortedRows(sI + 1)("ThanhPhanHP")
                                     eC = New WelroVan.Range(1, 1, sKey)
                                     sKey = BrameNix.Converts.ToStr(eC.Value, "")
@@ -459,7 +459,7 @@ Partial Module mExport_ChietTinh
                                         WS.Cells("J" & (RowIndex + 1).ToString).Formula = sKey
                                     End If
                                 End If
-                                If amcalrdg_May Then
+                                If TuDongTinhLaiDonGia_May Then
                                     sKey = SortedRows(sI + 1)("ThanhPhanHP")
                                     eC = New WelroVan.Range(1, 1, sKey)
                                     sKey = BrameNix.Converts.ToStr(eC.Value, "")

@@ -273,8 +273,8 @@ Namespace ExportExcel_QT
 
                                         loaiphi = "NhomVL"
 
-                                        If amcalrdg_VL Then
-                                            ' When amcalrdg_VL is set, the work row on wsTL links
+                                        If TuDongTinhLaiDonGia_VL Then
+                                            ' When TuDongTinhLaiDonGia_VL is set, the work row on wsTL links
                                             ' back to this group's J total. NhomVL and NhomVLC
                                             ' both use column 13, NhomVLP uses 14, NhomNC 15 and
                                             ' NhomM 16.
@@ -285,7 +285,7 @@ Namespace ExportExcel_QT
 
                                         loaiphi = "NhomVLC"
 
-                                        If amcalrdg_VL Then
+                                        If TuDongTinhLaiDonGia_VL Then
                                             wsTL.Cells(sTLrowid, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
 
@@ -293,13 +293,13 @@ Namespace ExportExcel_QT
 
                                         loaiphi = "NhomVLP"
 
-                                        If amcalrdg_VL Then
+                                        If TuDongTinhLaiDonGia_VL Then
                                             wsTL.Cells(sTLrowid, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
 
                                     Case "NhomNC"
                                         loaiphi = "NhomNC"
-                                        If amcalrdg_VL Then
+                                        If TuDongTinhLaiDonGia_VL Then
                                             wsTL.Cells(sTLrowid, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
 
                                         End If
@@ -308,7 +308,7 @@ Namespace ExportExcel_QT
                                     Case "NhomM"
                                         loaiphi = "NhomM"
 
-                                        If amcalrdg_VL Then
+                                        If TuDongTinhLaiDonGia_VL Then
                                             wsTL.Cells(sTLrowid, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
 

@@ -27,10 +27,10 @@ Namespace ExportExcel_QT
 
         Friend khrii1cx As New Hashtable
 
-        Private amcalrdg_VL As Boolean = False
-        Private amcalrdg_VLp As Boolean = False
-        Private amcalrdg_NC As Boolean = False
-        Private amcalrdg_May As Boolean = False
+        Private TuDongTinhLaiDonGia_VL As Boolean = False
+        Private TuDongTinhLaiDonGia_VLp As Boolean = False
+        Private TuDongTinhLaiDonGia_NC As Boolean = False
+        Private TuDongTinhLaiDonGia_May As Boolean = False
         Private CoTuDongTinhLaiDonGia As Boolean = False
 
         Private wsTL As SpreadsheetGear.IWorksheet = Nothing
