@@ -129,15 +129,15 @@ Partial Module mExport_ChietTinh
             ElseIf OldNhom.StartsWith("HSCP:") Then
                 WS.Cells(ngvtrindx, 9).Formula = "=J" & RowIndex
             ElseIf OldNhom = "BuGia" Then
-                ' The subtotal is written only when nbgrinx lies strictly inside the group.
-                If nbgrinx > ngvtrindx And nbgrinx < RowIndex Then
-                    Dim fml As String = "=SUM(J" & ngvtrindx + 2 & ":J" & nbgrinx + 1 & ")"
-                    Dim ofml As String = WS.Cells(nbgrinx - 1, 9).Formula
+                ' The subtotal is written only when RowIndex_NhomBuGia lies strictly inside the group.
+                If RowIndex_NhomBuGia > ngvtrindx And RowIndex_NhomBuGia < RowIndex Then
+                    Dim fml As String = "=SUM(J" & ngvtrindx + 2 & ":J" & RowIndex_NhomBuGia + 1 & ")"
+                    Dim ofml As String = WS.Cells(RowIndex_NhomBuGia - 1, 9).Formula
                     If ofml <> "" Then
-                        ' If the J cell above nbgrinx holds a formula starting "=H", only the two
-                        ' J rows nbgrinx and nbgrinx+1 are added.
+                        ' If the J cell above RowIndex_NhomBuGia holds a formula starting "=H", only the two
+                        ' J rows RowIndex_NhomBuGia and RowIndex_NhomBuGia+1 are added.
                         If ofml.StartsWith("=H") Then
-                            fml = "=J" & nbgrinx & "+J" & nbgrinx + 1
+                            fml = "=J" & RowIndex_NhomBuGia & "+J" & RowIndex_NhomBuGia + 1
                         End If
                     End If
                     WS.Cells(ngvtrindx, 9).Formula = fml

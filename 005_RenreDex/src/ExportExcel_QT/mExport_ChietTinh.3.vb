@@ -58,7 +58,7 @@ Partial Module mExport_ChietTinh
       Dim TLRowsStr As String = "", KLQTRow As Integer = -1 'Dòng ở bảng tiên lượng, dòng ở bảng khối lượng
       Dim iTimeRow As Integer = -1
       Dim rcform As String = "", iGiaCell As String = "", iGiaCellS As String = "", iGiaCellP As String = ""
-      nbgrinx = -1
+      RowIndex_NhomBuGia = -1
       Dim iGiaRow As Integer = -1 'Dòng tương ứng ở bảng tiên lượng
       Dim bMSCVCompare As Boolean = False
 
@@ -201,7 +201,7 @@ Partial Module mExport_ChietTinh
               RowIndex_NhomVLP = -1
               RowIndex_NhomNC = -1
               RowIndex_NhomM = -1
-              nbgrinx = -1
+              RowIndex_NhomBuGia = -1
             End With
           Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
             '-----------Nhóm vật liệu-------------------
@@ -250,7 +250,7 @@ Partial Module mExport_ChietTinh
                 If TuDongTinhLaiDonGia_VL Then
                   wsTL.Cells(KLQTRow, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                 End If
-                nbgrinx = -1
+                RowIndex_NhomBuGia = -1
 
 
                 ' Machine sub-cost formulas accumulate only within one machine group.
@@ -278,7 +278,7 @@ Partial Module mExport_ChietTinh
             End If
             '-----------------------------------------------
 
-            nbgrinx = -1
+            RowIndex_NhomBuGia = -1
           Case "VT"
             '------Ghi định mức và đơn giá---------------------------------
 
@@ -371,7 +371,7 @@ Partial Module mExport_ChietTinh
                 iGiaCellP &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & eRow1 + 1 & ")").Replace("z", RowIndex + 1)
               End If
             End If
-            nbgrinx = -1
+            RowIndex_NhomBuGia = -1
           ' The text in column E picks which machine sub-cost sum goes into J. The checks run in
           ' order and the first match wins.
           Case "BuGia"
@@ -388,7 +388,7 @@ Partial Module mExport_ChietTinh
               End If
             End If
             '--Bổ sung thêm nhóm VT và đang ghi bổ sung giá....
-            If nbgrinx > 0 Then
+            If RowIndex_NhomBuGia > 0 Then
               Dim RmxSub As String = ""
               ' A percentage row seen earlier in the item adds G*I*(THM!X-THM!R) from the matching
               ' THM row. The THM lookup key is "item>MSCV>quantity row".
@@ -398,11 +398,11 @@ Partial Module mExport_ChietTinh
                   If iTHMRow > 0 Then RmxSub = "+PRODUCT(G" & CStr(iTimeRow + 1) & ";I" & CStr(iTimeRow + 1) & ";THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
                 End If
               End If
-              WSCT.Cells(nbgrinx, 9).Formula = "=SUM(J" & nbgrinx + 2 & ":J" & RowIndex + 1 & ")" & RmxSub
+              WSCT.Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & RowIndex_NhomBuGia + 2 & ":J" & RowIndex + 1 & ")" & RmxSub
             End If
           Case "NhomBuGia1"
             '-----------Nhóm vật liệu-------------------
-            nbgrinx = RowIndex
+            RowIndex_NhomBuGia = RowIndex
             '--Cập nhật công thức ở vật liệu cho dòng này...-------
             DataStr = Converts.ToStr(WSCT.Cells(RowIndex, 4).Value, "")
             ' With an empty column E, the header keeps the J value written from the data.
@@ -438,7 +438,7 @@ Partial Module mExport_ChietTinh
 
             End If
           Case "NhomBuGia"
-            nbgrinx = RowIndex
+            RowIndex_NhomBuGia = RowIndex
 
           Case "HSCP:hsTTPK"
             EndNhomVT(WS, NhomStrP, RowIndex_NhomVT, RowIndex)
@@ -446,7 +446,7 @@ Partial Module mExport_ChietTinh
             ' close it again.
             RowIndex_NhomVT = -1
 
-            nbgrinx = -1
+            RowIndex_NhomBuGia = -1
             NhomType = ""
 
             iGiaCell = ""
@@ -468,8 +468,8 @@ Partial Module mExport_ChietTinh
             '----------------------------
             If NhomStrP.StartsWith("HSCP:") Then
               WSCT.Cells(RowIndex, 7).Formula = "=J" & RowIndex
-            ElseIf nbgrinx > 0 Then
-              WSCT.Cells(RowIndex, 7).Formula = "=SUM(J" & RowIndex_NhomVT + 2 & ":J" & nbgrinx + 1 & ")"
+            ElseIf RowIndex_NhomBuGia > 0 Then
+              WSCT.Cells(RowIndex, 7).Formula = "=SUM(J" & RowIndex_NhomVT + 2 & ":J" & RowIndex_NhomBuGia + 1 & ")"
             Else
               WSCT.Cells(RowIndex, 7).Formula = "=SUM(J" & RowIndex_NhomVT + 2 & ":J" & RowIndex & ")"
             End If

@@ -64,8 +64,8 @@ Partial Module mExport_ChietTinh
                 Dim laimaytrongcv As String = ""
                 Dim nhieulieutrongcv As String = ""
                 Dim irwhstkvc As Integer = -1
-                ' nbgrinx marks the current NhomBuGia row. -1 means none.
-                nbgrinx = -1
+                ' RowIndex_NhomBuGia marks the current NhomBuGia row. -1 means none.
+                RowIndex_NhomBuGia = -1
                 For imaxrw As Integer = 0 To SortedRows.Length() - 1
                     nhomtruoc = nhomhientai
                     nhomhientai = SortedRows(imaxrw)("Nhom")
@@ -207,7 +207,7 @@ Partial Module mExport_ChietTinh
                                 ichdgeipdc = -1
                                 ichdnhancong = -1
                                 ichdmtc = -1
-                                nbgrinx = -1
+                                RowIndex_NhomBuGia = -1
 
                                 geimaytrongcv = ""
                                 laimaytrongcv = ""
@@ -223,7 +223,7 @@ Partial Module mExport_ChietTinh
                             _rwnhomhientai = nhomhientai
 
                             irwhstkvc = RowIndex
-                            nbgrinx = -1
+                            RowIndex_NhomBuGia = -1
                             .Range(RowIndex, 0, RowIndex, 9).Font.Color = System.Drawing.Color.Blue
                             Select Case nhomhientai
                                 Case "NhomVL"
@@ -251,7 +251,7 @@ Partial Module mExport_ChietTinh
                                     ichdmtc = RowIndex
                                     _rwnhomhientai = "NhomM"
                                     If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
-                                    nbgrinx = -1
+                                    RowIndex_NhomBuGia = -1
 
                                     geimaytrongcv = ""
                                     laimaytrongcv = ""
@@ -262,7 +262,7 @@ Partial Module mExport_ChietTinh
                             ' A new group starts its own percentage sum and Z...999 row.
                             rwchtinhhshh = ""
                             irwttskhma = -1
-                            nbgrinx = -1
+                            RowIndex_NhomBuGia = -1
 
                         Case "VT"
                             rwnuoc = -1
@@ -360,7 +360,7 @@ Partial Module mExport_ChietTinh
                                 laimaytrongcv += ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & rwnuoc + 1 & ")").Replace("z", RowIndex + 1)
                                 nhieulieutrongcv += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & rwnuoc + 1 & ")").Replace("z", RowIndex + 1)
                             End If
-                            nbgrinx = -1
+                            RowIndex_NhomBuGia = -1
                         Case "HSCP:hsRVL", "HSCP:hsRNC", "HSCP:hsKVNC", "HSCP:hsBGNC", "HSCP:hsRM", "HSCP:hsKVM", "HSCP:hsBGM", "TichCacHeSo:VL", "TichCacHeSo:VLC", "TichCacHeSo:VLp", "TichCacHeSo:VLP", "TichCacHeSo:NC", "TichCacHeSo:M"
 
                             ' Consecutive coefficient rows chain. Each one takes the previous
@@ -369,11 +369,11 @@ Partial Module mExport_ChietTinh
 
                                 .Cells(RowIndex, 7).Formula = "=J" & RowIndex
 
-                            ElseIf nbgrinx > 0 Then
+                            ElseIf RowIndex_NhomBuGia > 0 Then
                                 ' Sums from the row after the group header. When a NhomBuGia row
                                 ' exists, the sum stops at that row, because the BuGia detail
                                 ' below it is already counted in its J.
-                                .Cells(RowIndex, 7).Formula = "=SUM(J" & irwhstkvc + 2 & ":J" & nbgrinx + 1 & ")"
+                                .Cells(RowIndex, 7).Formula = "=SUM(J" & irwhstkvc + 2 & ":J" & RowIndex_NhomBuGia + 1 & ")"
                             Else
                                 ' Here RowIndex used as a 1-based row is the row just above, so
                                 ' the sum ends there.
@@ -421,7 +421,7 @@ Partial Module mExport_ChietTinh
                             End If
                             ' Every BuGia row rewrites the NhomBuGia header's J, so the last one
                             ' in the group leaves a sum that reaches it.
-                            If nbgrinx <= 0 Then
+                            If RowIndex_NhomBuGia <= 0 Then
                                 Exit Select
                             End If
                             Dim rndx3Z As String = ""
@@ -437,12 +437,12 @@ Partial Module mExport_ChietTinh
                                 End If
                             End If
 
-                            .Cells(nbgrinx, 9).Formula = "=SUM(J" & nbgrinx + 2 & ":J" & RowIndex + 1 & ")" & rndx3Z
+                            .Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & RowIndex_NhomBuGia + 2 & ":J" & RowIndex + 1 & ")" & rndx3Z
 
                         Case "NhomBuGia1"
                             ' Set before the label check, so coefficient rows below end their sum
                             ' here even when the label is empty.
-                            nbgrinx = RowIndex
+                            RowIndex_NhomBuGia = RowIndex
 
                             Dim mahieux As String = Converts.ToStr(.Cells(RowIndex, 4).Value, "")
                             If mahieux = "" Then Exit Select
@@ -473,7 +473,7 @@ Partial Module mExport_ChietTinh
                             End If
 
                         Case "NhomBuGia"
-                            nbgrinx = RowIndex
+                            RowIndex_NhomBuGia = RowIndex
 
                         Case "HSCP:hsCPC"
                             ' Each percentage row is added to PercentageRows only once.

@@ -316,7 +316,7 @@ Namespace ExportExcel_QT
                                     Case "NhomM"
                                         nhomm_rowindex = RowIndex
                                         NhomM = "NhomM"
-                                        nbgrinx = -1
+                                        RowIndex_NhomBuGia = -1
                                         NhomM_GTxr = ""
                                         NhomM_Lairxr = ""
                                         NhomM_NLxr = ""
@@ -340,8 +340,8 @@ Namespace ExportExcel_QT
                                     ' bù giá header came after the group's last VT row, the sum
                                     ' stops at and includes that header, whose J already totals
                                     ' the rows under it.
-                                    If (nbgrinx > 0) Then
-                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & nhnvlrw1 + 2 & ":J" & nbgrinx + 1 & ")"
+                                    If (RowIndex_NhomBuGia > 0) Then
+                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & nhnvlrw1 + 2 & ":J" & RowIndex_NhomBuGia + 1 & ")"
                                     Else
                                         .Cells(RowIndex, 7).Formula = "=SUM(J" & nhnvlrw1 + 2 & ":J" & RowIndex & ")"
                                     End If
@@ -448,9 +448,9 @@ Namespace ExportExcel_QT
                                     NhomM_Lairxr &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & PriceRow + 1 & ")").Replace("z", RowIndex + 1)
                                     NhomM_NLxr &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & PriceRow + 1 & ")").Replace("z", RowIndex + 1)
                                 End If
-                                ' nbgrinx is cleared after every VT row, so it stays set only when
+                                ' RowIndex_NhomBuGia is cleared after every VT row, so it stays set only when
                                 ' bù giá rows follow the group's last item.
-                                nbgrinx = -1
+                                RowIndex_NhomBuGia = -1
                             Case "BuGia"
                                 s = ToStr(.Cells(RowIndex, 4).Value, "")
                                 If s <> "" Then
@@ -474,7 +474,7 @@ Namespace ExportExcel_QT
 
                                 End If
 
-                                If nbgrinx > 0 Then
+                                If RowIndex_NhomBuGia > 0 Then
                                     Dim addcrystx As String = ""
                                     If cvtlkeyindexofbccv > 0 AndAlso THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex) Then
                                         Dim crxyp As Integer = THM_CVMap(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex)
@@ -482,12 +482,12 @@ Namespace ExportExcel_QT
                                         If crxyp > 0 Then addcrystx = "+PRODUCT(G" & cvtlkeyindexofbccv + 1 & ";I" & cvtlkeyindexofbccv + 1 & ";THM!Xz-THM!Rz".Replace("z", crxyp + 1) & ")"
                                     End If
 
-                                    .Cells(nbgrinx, 9).Formula = "=SUM(J" & nbgrinx + 2 & ":J" & RowIndex + 1 & ")" & addcrystx
+                                    .Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & RowIndex_NhomBuGia + 2 & ":J" & RowIndex + 1 & ")" & addcrystx
                                 End If
                             Case "NhomBuGia1"
-                                ' nbgrinx is set before the empty-label exit so that later BuGia
+                                ' RowIndex_NhomBuGia is set before the empty-label exit so that later BuGia
                                 ' rows still total into this header.
-                                nbgrinx = RowIndex
+                                RowIndex_NhomBuGia = RowIndex
                                 s = ToStr(.Cells(RowIndex, 4).Value, "")
                                 If s = "" Then Exit Select
 
@@ -511,7 +511,7 @@ Namespace ExportExcel_QT
                                 End If
 
                             Case "NhomBuGia"
-                                nbgrinx = RowIndex
+                                RowIndex_NhomBuGia = RowIndex
                         End Select
 
                         ' Exactly one output row is written per grid row, and the offset rebasing

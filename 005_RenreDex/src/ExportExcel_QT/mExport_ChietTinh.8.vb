@@ -68,7 +68,7 @@ Partial Module mExport_ChietTinh
             Dim sKeyTL As String = ""
             Dim ChiTit_ALC_CtsInx As String = "", ChiTit_ALC_TLInx As String = "", ChiTit_ALC_NLInx As String = ""
             ' A value of -1 means no bonus group header is open.
-            nbgrinx = -1
+            RowIndex_NhomBuGia = -1
             Dim CurrentTLInx As Integer = -1
             Dim iCL_STT As Integer = 1
             Dim sL As String = ""
@@ -243,7 +243,7 @@ Partial Module mExport_ChietTinh
                         sDVT = SortedRows(sI)("DVTinh")
                         eC.FromStr(1, 1, sDVT)
                         sDVT = eC.Value
-                        nbgrinx = -1
+                        RowIndex_NhomBuGia = -1
 
                     Case "CVChild"
                         If INXLR_VT > 0 Then
@@ -427,7 +427,7 @@ Partial Module mExport_ChietTinh
                             Case "NhomM"
                                 CurrentNhomKey = "NhomM"
                                 ' Machine component sums start over for each machine group.
-                                nbgrinx = -1
+                                RowIndex_NhomBuGia = -1
                                 ChiTit_ALC_CtsInx = ""
                                 ChiTit_ALC_TLInx = ""
                                 ChiTit_ALC_NLInx = ""
@@ -475,7 +475,7 @@ Partial Module mExport_ChietTinh
                         ' at the start and at each work item, so a name repeated within one item
                         ' keeps its first row.
                         If sNhomTen <> "" AndAlso Not khrii1cx.ContainsKey(sNhomTen) Then khrii1cx.Add(sNhomTen, RowIndex)
-                        nbgrinx = -1
+                        RowIndex_NhomBuGia = -1
 
                     Case "VT"
                         GiaRowInx = -1
@@ -660,7 +660,7 @@ Partial Module mExport_ChietTinh
                             ChiTit_ALC_TLInx += ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & (GiaRowInx + 1).ToString & ")").Replace("z", RowIndex + 1)
                             ChiTit_ALC_NLInx += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & (GiaRowInx + 1).ToString & ")").Replace("z", RowIndex + 1)
                         End If
-                        nbgrinx = -1
+                        RowIndex_NhomBuGia = -1
 
                     Case "BuGia"
                         sKey = BrameNix.Converts.ToStr(sSheet.Cells(RowIndex, 4).Value, "")
@@ -683,7 +683,7 @@ Partial Module mExport_ChietTinh
                             End If
                         End If
 
-                        If nbgrinx > 0 Then
+                        If RowIndex_NhomBuGia > 0 Then
                             Dim ChiTiet_NC14_TLinx_Mult As String = ""
                             Dim NC14 As Integer
 
@@ -700,11 +700,11 @@ Partial Module mExport_ChietTinh
                             ' current row. Example: header at zero-based 60 and current row 63
                             ' gives =SUM(J62:J64). The extra THM term is added only when a Z…999
                             ' row was seen in this group.
-                            sSheet.Cells(nbgrinx, 9).Formula = "=SUM(J" & (nbgrinx + 2).ToString & ":J" & (RowIndex + 1).ToString & ")" & ChiTiet_NC14_TLinx_Mult
+                            sSheet.Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & (RowIndex_NhomBuGia + 2).ToString & ":J" & (RowIndex + 1).ToString & ")" & ChiTiet_NC14_TLinx_Mult
                         End If
 
                     Case "NhomBuGia1"
-                        nbgrinx = RowIndex
+                        RowIndex_NhomBuGia = RowIndex
                         sKey = BrameNix.Converts.ToStr(sSheet.Cells(RowIndex, 4).Value, "")
                         If sKey <> "" Then
                             Dim ChiTiet_NC14_TLinx_Mult As String = ""
@@ -733,7 +733,7 @@ Partial Module mExport_ChietTinh
                         End If
 
                     Case "NhomBuGia"
-                        nbgrinx = RowIndex
+                        RowIndex_NhomBuGia = RowIndex
 
                     ' The open group is closed only when the previous row was an item or an hsBG
                     ' or hsPCKV coefficient. Then all group and machine accumulators are reset.
@@ -742,7 +742,7 @@ Partial Module mExport_ChietTinh
                             EndNhomVT(WS, sNhomKey_Pre, CurrentNhomVTBeginRow, RowIndex)
                         End If
                         CurrentNhomVTBeginRow = -1
-                        nbgrinx = -1
+                        RowIndex_NhomBuGia = -1
                         CurrentNhomKey = ""
                         ChiTit_ALC_CtsInx = "" : ChiTit_ALC_TLInx = "" : ChiTit_ALC_NLInx = ""
                         sKey = sSheet.Cells(RowIndex, 6).Value
@@ -774,8 +774,8 @@ Partial Module mExport_ChietTinh
                             ' at the bonus header if one is open. Example: group at zero-based 40
                             ' and this row at 48 gives =SUM(J42:J48).
                             sSheet.Cells(RowIndex, 7).Formula = "=J" & RowIndex.ToString
-                        ElseIf nbgrinx > 0 Then
-                            sSheet.Cells(RowIndex, 7).Formula = "=SUM(J" & (CurrentNhomVTBeginRow + 2).ToString & ":J" & (nbgrinx + 1).ToString & ")"
+                        ElseIf RowIndex_NhomBuGia > 0 Then
+                            sSheet.Cells(RowIndex, 7).Formula = "=SUM(J" & (CurrentNhomVTBeginRow + 2).ToString & ":J" & (RowIndex_NhomBuGia + 1).ToString & ")"
                         Else
                             sSheet.Cells(RowIndex, 7).Formula = "=SUM(J" & (CurrentNhomVTBeginRow + 2).ToString & ":J" & RowIndex.ToString & ")"
                         End If

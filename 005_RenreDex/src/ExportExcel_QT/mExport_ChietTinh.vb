@@ -4,7 +4,7 @@ Imports MivaTix
 
 Namespace ExportExcel_QT
     Partial Module mExport_ChietTinh
-        Friend nbgrinx As Integer
+        Friend RowIndex_NhomBuGia As Integer
         Private ChietTinh_CVMap As New Hashtable
         Private KieuChietTinh As String = ""
         Friend CoBuGiaCM As Boolean = False

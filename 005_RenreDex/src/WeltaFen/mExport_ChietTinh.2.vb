@@ -60,7 +60,7 @@ Partial Module mExport_ChietTinh
                 Dim TLRowIndex As Integer
                 Dim TLRows As String = ""
                 Dim nmthm As Integer = -1
-                nbgrinx = -1
+                RowIndex_NhomBuGia = -1
                 For i As Integer = 0 To SortedRows.Length - 1
                     ' mgd keeps the previous row's group code, which the coefficient rows test.
                     mgd = ma
@@ -177,7 +177,7 @@ Partial Module mExport_ChietTinh
                                 rct = -1
                                 rdg = -1
                                 rdo = -1
-                                nbgrinx = -1
+                                RowIndex_NhomBuGia = -1
                                 gnm1 = ""
                                 gnm2 = ""
                                 gxdnt = ""
@@ -196,7 +196,7 @@ Partial Module mExport_ChietTinh
                             ' Coefficient rows sum J from rxd + 2, the sheet row just below this
                             ' header.
                             rxd = RowIndex
-                            nbgrinx = -1
+                            RowIndex_NhomBuGia = -1
                             .Range(RowIndex, 0, RowIndex, 9).Font.Color = Color.Blue
                             Select Case ma
                                 Case "NhomVL"
@@ -240,7 +240,7 @@ Partial Module mExport_ChietTinh
                                     If amcalrdg_VL = True Then
                                         wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
-                                    nbgrinx = -1
+                                    RowIndex_NhomBuGia = -1
                                     gnm1 = ""
                                     gnm2 = ""
                                     gxdnt = ""
@@ -248,7 +248,7 @@ Partial Module mExport_ChietTinh
                             ' thstt collects only the current group's items for its Z...999 row.
                             thstt = ""
                             rcr6v = -1
-                            nbgrinx = -1
+                            RowIndex_NhomBuGia = -1
 
                         Case "VT"
 
@@ -330,7 +330,7 @@ Partial Module mExport_ChietTinh
                                 gxdnt &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & madvt + 1 & ")").Replace("z", RowIndex + 1)
                             End If
 
-                            nbgrinx = -1
+                            RowIndex_NhomBuGia = -1
 
                         Case "HSCP:hsRVL", "HSCP:hsRNC", "HSCP:hsKVNC", "HSCP:hsBGNC", "HSCP:hsRM", "HSCP:hsKVM", "HSCP:hsBGM", _
                             "TichCacHeSo:VL", "TichCacHeSo:VLC", "TichCacHeSo:VLp", "TichCacHeSo:VLP", "TichCacHeSo:NC", "TichCacHeSo:M"
@@ -340,8 +340,8 @@ Partial Module mExport_ChietTinh
                             ' open, else up to the row above.
                             If mgd.StartsWith("HSCP:") Then
                                 .Cells(RowIndex, 7).Formula = "=J" & RowIndex
-                            ElseIf nbgrinx > 0 Then
-                                .Cells(RowIndex, 7).Formula = "=SUM(J" & rxd + 2 & ":J" & nbgrinx + 1 & ")"
+                            ElseIf RowIndex_NhomBuGia > 0 Then
+                                .Cells(RowIndex, 7).Formula = "=SUM(J" & rxd + 2 & ":J" & RowIndex_NhomBuGia + 1 & ")"
                             Else
                                 .Cells(RowIndex, 7).Formula = "=SUM(J" & rxd + 2 & ":J" & RowIndex & ")"
                             End If
@@ -382,7 +382,7 @@ Partial Module mExport_ChietTinh
                             ' Only while a BuGia header is open. Its J is rewritten as the sum
                             ' from below it through this row, so the last BuGia row leaves the
                             ' header covering all of them.
-                            If nbgrinx <= 0 Then Exit Select
+                            If RowIndex_NhomBuGia <= 0 Then Exit Select
 
                             Dim xu As String = ""
                             Dim cr6t As Integer
@@ -399,12 +399,12 @@ Partial Module mExport_ChietTinh
                             End If
 
                             ' xu is empty unless a Z...999 row and a THM row were found.
-                            .Cells(nbgrinx, 9).Formula = "=SUM(J" & nbgrinx + 2 & ":J" & RowIndex + 1 & ")" & xu
+                            .Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & RowIndex_NhomBuGia + 2 & ":J" & RowIndex + 1 & ")" & xu
 
                         Case "NhomBuGia1"
-                            ' This header holds the BuGia total itself, and nbgrinx marks it for
+                            ' This header holds the BuGia total itself, and RowIndex_NhomBuGia marks it for
                             ' the coefficient sum that follows.
-                            nbgrinx = RowIndex
+                            RowIndex_NhomBuGia = RowIndex
                             Dim x1 As String = BrameNix.Converts.ToStr(.Cells(RowIndex, 4).Value, "")
                             If x1 = "" Then
                                 Exit Select
@@ -433,7 +433,7 @@ Partial Module mExport_ChietTinh
 
                         Case "NhomBuGia"
 
-                            nbgrinx = RowIndex
+                            RowIndex_NhomBuGia = RowIndex
 
                         Case "HSCP:hsCPC"
 

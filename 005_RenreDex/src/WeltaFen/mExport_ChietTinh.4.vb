@@ -366,7 +366,7 @@ Partial Module mExport_ChietTinh
                                 ' A machine group also clears the price-adjustment state. It
                                 ' starts with no open adjustment group and with empty K, L and M
                                 ' accumulators.
-                                nbgrinx = -1
+                                RowIndex_NhomBuGia = -1
                                 scDMBG = ""
                                 scLRM = ""
                                 scLVLPhu = ""
@@ -384,8 +384,8 @@ Partial Module mExport_ChietTinh
                         If cSTTiM1.StartsWith("HSCP:") Then
                             WSt.Cells(RowIndex, 7).Formula = "=J" & RowIndex
                         Else
-                            If nbgrinx > 0 Then
-                                WSt.Cells(RowIndex, 7).Formula = "=SUM(J" & icsb + 2 & ":J" & nbgrinx + 1 & ")"
+                            If RowIndex_NhomBuGia > 0 Then
+                                WSt.Cells(RowIndex, 7).Formula = "=SUM(J" & icsb + 2 & ":J" & RowIndex_NhomBuGia + 1 & ")"
                             Else
                                 WSt.Cells(RowIndex, 7).Formula = "=SUM(J" & icsb + 2 & ":J" & RowIndex & ")"
                             End If
@@ -510,7 +510,7 @@ Partial Module mExport_ChietTinh
                             scLVLPhu += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & dgvlrn + 1 & ")").Replace("z", RowIndex + 1)
                         End If
                         ' Any material row closes an open adjustment group.
-                        nbgrinx = -1
+                        RowIndex_NhomBuGia = -1
 
                     Case "BuGia"
                         ' The text in column E picks the accumulator. The checks run in order, so
@@ -536,7 +536,7 @@ Partial Module mExport_ChietTinh
                         ' Each adjustment row rewrites the total on the adjustment header row. The
                         ' last row of the group therefore leaves the sum over all of its rows,
                         ' plus the THM term when there is a percentage row.
-                        If nbgrinx > 0 Then
+                        If RowIndex_NhomBuGia > 0 Then
                             Dim sFMMore As String = ""
                             Dim iTHMRow As Integer
                             If iVLTHTB > 0 Then
@@ -548,7 +548,7 @@ Partial Module mExport_ChietTinh
                                 End If
                             End If
 
-                            WSt.Cells(nbgrinx, 9).Formula = "=SUM(J" & (nbgrinx + 2).ToString & ":J" & (RowIndex + 1).ToString & ")" & sFMMore
+                            WSt.Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & (RowIndex_NhomBuGia + 2).ToString & ":J" & (RowIndex + 1).ToString & ")" & sFMMore
 
                         End If
 
@@ -556,7 +556,7 @@ Partial Module mExport_ChietTinh
                     ' when its text or the matching accumulator is empty.
                     Case "NhomBuGia1"
 
-                        nbgrinx = RowIndex
+                        RowIndex_NhomBuGia = RowIndex
 
                         Dim sBGText As String = BrameNix.Converts.ToStr(WSt.Cells(RowIndex, 4).Value, "")
                         If sBGText = "" Then
@@ -588,7 +588,7 @@ Partial Module mExport_ChietTinh
 
 
                     Case "NhomBuGia"
-                        nbgrinx = RowIndex
+                        RowIndex_NhomBuGia = RowIndex
 
                 End Select
 

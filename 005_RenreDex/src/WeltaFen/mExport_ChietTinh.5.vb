@@ -85,7 +85,7 @@ Namespace WeltaFen
                 Dim GCTCongThucChoTP_Nguyengia As String = ""
                 Dim GCTCongThucChoTP_May As String = ""
                 Dim GCTCongThucChoTP_Nhienlieu As String = ""
-                nbgrinx = -1
+                RowIndex_NhomBuGia = -1
                 Dim TienLuong_TLinhRowIndex As Integer = -1
                 Dim GridChietTinh_CategoryType As Integer = 1
                 Dim TLSTT As String = ""
@@ -257,7 +257,7 @@ Namespace WeltaFen
                             DonViTinh = arrRowData("DVTinh")
                             eRange.FromStr(1, 1, DonViTinh)
                             DonViTinh = eRange.Value
-                            nbgrinx = -1
+                            RowIndex_NhomBuGia = -1
                         Case "CVChild"
                             If GridChietTinh_CVTongHop_Parent_RowIndex > 0 Then
                                 WSfr.Cells(RowIndex - 1, 6).Formula = "='Tiên lượng'!M" & (GridChietTinh_CVTongHop_Parent_RowIndex + 1)
@@ -419,7 +419,7 @@ Namespace WeltaFen
                                     GridChietTinh_NhomPreviousTPHP = "NhomM"
                                     ' Clears the machine component sums so they cover only this
                                     ' machine group.
-                                    nbgrinx = -1
+                                    RowIndex_NhomBuGia = -1
                                     GCTCongThucChoTP_Nguyengia = ""
                                     GCTCongThucChoTP_May = ""
                                     GCTCongThucChoTP_Nhienlieu = ""
@@ -465,7 +465,7 @@ Namespace WeltaFen
                             GridChietTinh_Nguyenlieu_RowIndex = -1
                             Dim _tp1 As String = Converts.ToStr(WSfr.Cells(RowIndex, 5).Value, "")
                             If _tp1 <> "" AndAlso Not khrii1cx.ContainsKey(_tp1) Then khrii1cx.Add(_tp1, RowIndex)
-                            nbgrinx = -1
+                            RowIndex_NhomBuGia = -1
                         Case "VT"
                             iBangGiaRow = -1
                             ' Quantity links to PTVT column G. Without a PTVT row, the cell is
@@ -630,7 +630,7 @@ Namespace WeltaFen
                                 GCTCongThucChoTP_May &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & (iBangGiaRow + 1) & ")").Replace("z", RowIndex + 1)
                                 GCTCongThucChoTP_Nhienlieu &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & (iBangGiaRow + 1) & ")").Replace("z", RowIndex + 1)
                             End If
-                            nbgrinx = -1
+                            RowIndex_NhomBuGia = -1
                         Case "BuGia"
                             ' The lower-cased label in column E picks which machine component sum
                             ' goes into J. The checks run in order "nguyên giá", "lái", "nhiên
@@ -655,8 +655,8 @@ Namespace WeltaFen
                             End If
                             ' The header of the open NhomBuGia block is rewritten on every BuGia
                             ' row, so the last one leaves it summing the whole block. Example:
-                            ' nbgrinx=40, RowIndex=43 gives "=SUM(J42:J44)".
-                            If nbgrinx > 0 Then
+                            ' RowIndex_NhomBuGia=40, RowIndex=43 gives "=SUM(J42:J44)".
+                            If RowIndex_NhomBuGia > 0 Then
                                 Dim vt_giatri As String = ""
                                 Dim ixn As Integer
 
@@ -667,10 +667,10 @@ Namespace WeltaFen
                                     End If
                                 End If
 
-                                WSfr.Cells(nbgrinx, 9).Formula = "=SUM(J" & (nbgrinx + 2) & ":J" & (RowIndex + 1) & ")" & vt_giatri
+                                WSfr.Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & (RowIndex_NhomBuGia + 2) & ":J" & (RowIndex + 1) & ")" & vt_giatri
                             End If
                         Case "NhomBuGia1"
-                            nbgrinx = RowIndex
+                            RowIndex_NhomBuGia = RowIndex
                             Dim sHgia As String = Converts.ToStr(WSfr.Cells(RowIndex, 4).Value, "")
                             If sHgia <> "" Then
                                 Dim vt_giatri As String = ""
@@ -697,7 +697,7 @@ Namespace WeltaFen
                                 End If
                             End If
                         Case "NhomBuGia"
-                            nbgrinx = RowIndex
+                            RowIndex_NhomBuGia = RowIndex
                         Case "HSCP:hsTTPK"
                             ' The open group is closed only when the previous row was a VT row or
                             ' an hsBG or hsPCKV coefficient. After this, group state is cleared so
@@ -706,7 +706,7 @@ Namespace WeltaFen
                                 EndNhomVT(WS, PreviousThanhPhanHP, GridChietTinh_ThhpStartRowIndex, RowIndex)
                             End If
                             GridChietTinh_ThhpStartRowIndex = -1
-                            nbgrinx = -1
+                            RowIndex_NhomBuGia = -1
                             GridChietTinh_NhomPreviousTPHP = ""
                             GCTCongThucChoTP_Nguyengia = ""
                             GCTCongThucChoTP_May = ""
@@ -737,8 +737,8 @@ Namespace WeltaFen
                             ' Example: group at 20, this row at 30 gives "=SUM(J22:J30)".
                             If PreviousThanhPhanHP.StartsWith("HSCP:") Then
                                 WSfr.Cells(RowIndex, 7).Formula = "=J" & RowIndex
-                            ElseIf nbgrinx > 0 Then
-                                WSfr.Cells(RowIndex, 7).Formula = "=SUM(J" & (GridChietTinh_ThhpStartRowIndex + 2) & ":J" & (nbgrinx + 1) & ")"
+                            ElseIf RowIndex_NhomBuGia > 0 Then
+                                WSfr.Cells(RowIndex, 7).Formula = "=SUM(J" & (GridChietTinh_ThhpStartRowIndex + 2) & ":J" & (RowIndex_NhomBuGia + 1) & ")"
                             Else
                                 WSfr.Cells(RowIndex, 7).Formula = "=SUM(J" & (GridChietTinh_ThhpStartRowIndex + 2) & ":J" & RowIndex & ")"
                             End If

@@ -58,7 +58,7 @@ Partial Module mExport_ChietTinh
                 Dim sCP2hs As String = ""
                 Dim sCP1sc As String = ""
 
-                NBGRINX = -1
+                RowIndex_NhomBuGia = -1
                 Dim InvTLRow As Int32 = -1
                 Dim C6Inx_BeforeWrite As Boolean = False
 
@@ -197,7 +197,7 @@ Partial Module mExport_ChietTinh
                             NhomVLPBeginRow = -1
                             NhomNCBeginRow = -1
                             NhomMBeginRow = -1
-                            NBGRINX = -1
+                            RowIndex_NhomBuGia = -1
                         Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
                             EndNhomVT(WS, sNhomPrev, NhomVTBeginRow, RowIndex)
                             NhomVTBeginRow = RowIndex
@@ -243,7 +243,7 @@ Partial Module mExport_ChietTinh
                                         wsTL.Cells(TienLuongRow, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
 
-                                    NBGRINX = -1
+                                    RowIndex_NhomBuGia = -1
 
                                     sCP1hs = ""
                                     sCP2hs = ""
@@ -268,7 +268,7 @@ Partial Module mExport_ChietTinh
                                 End If
                             End If
 
-                            NBGRINX = -1
+                            RowIndex_NhomBuGia = -1
                         Case "VT"
                             'Vật tư
                             iVTRowTemp = -1
@@ -353,7 +353,7 @@ Partial Module mExport_ChietTinh
                                 sCP1sc = sCP1sc & ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iVTRowTemp + 1 & ")").Replace("z", RowIndex + 1)
                             End If
 
-                            NBGRINX = -1
+                            RowIndex_NhomBuGia = -1
                         Case "BuGia"
                             Dim sMSHH As String = Converts.ToStr(.Cells(RowIndex, 4).Value, "")
                             If sMSHH <> "" Then
@@ -375,7 +375,7 @@ Partial Module mExport_ChietTinh
                                     End If
                                 End If
                             End If
-                            If NBGRINX > 0 Then
+                            If RowIndex_NhomBuGia > 0 Then
                                 Dim sTHM As String = ""
 
                                 If iDGRow > 0 Then
@@ -393,13 +393,13 @@ Partial Module mExport_ChietTinh
                                 ' the last one it sums every J from the row below the header to
                                 ' this row. With the header at index 20 and this row at index 23,
                                 ' it is SUM(J22:J24), plus the THM term when one was built.
-                                .Cells(NBGRINX, 9).Formula = "=SUM(J" & NBGRINX + 2 & ":J" & RowIndex + 1 & ")" & sTHM
+                                .Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & RowIndex_NhomBuGia + 2 & ":J" & RowIndex + 1 & ")" & sTHM
                             End If
 
-                        ' A NhomBuGia1 header carries its own adjustment formula. NBGRINX now
+                        ' A NhomBuGia1 header carries its own adjustment formula. RowIndex_NhomBuGia now
                         ' points at it, so a BuGia row that follows replaces its J with the SUM.
                         Case "NhomBuGia1"
-                            NBGRINX = RowIndex
+                            RowIndex_NhomBuGia = RowIndex
                             Dim sMSHH As String = Converts.ToStr(.Cells(RowIndex, 4).Value, "")
                             ' Exit Select leaves the formula copied from the data row in J.
                             If sMSHH = "" Then Exit Select
@@ -431,12 +431,12 @@ Partial Module mExport_ChietTinh
                             End If
 
                         Case "NhomBuGia"
-                            NBGRINX = RowIndex
+                            RowIndex_NhomBuGia = RowIndex
 
                         Case "HSCP:hsTTPK"
                             EndNhomVT(WS, sNhomPrev, NhomVTBeginRow, RowIndex)
                             NhomVTBeginRow = -1
-                            NBGRINX = -1
+                            RowIndex_NhomBuGia = -1
                             MucDich = ""
 
                             sCP1hs = ""
@@ -458,13 +458,13 @@ Partial Module mExport_ChietTinh
                             ' instead of summing the group again.
                             If sNhomPrev.StartsWith("HSCP:") Then
                                 .Cells(RowIndex, 7).Formula = "=J" & RowIndex
-                            ElseIf NBGRINX > 0 Then
+                            ElseIf RowIndex_NhomBuGia > 0 Then
                                 ' Sums J from the row below the group header down to the bù giá
                                 ' header row itself. That header already totals its BuGia rows, so
                                 ' stopping at it counts each adjustment once. With the group
                                 ' header at index 10 and the bù giá header at index 14, this gives
                                 ' SUM(J12:J15).
-                                .Cells(RowIndex, 7).Formula = "=SUM(J" & NhomVTBeginRow + 2 & ":J" & NBGRINX + 1 & ")"
+                                .Cells(RowIndex, 7).Formula = "=SUM(J" & NhomVTBeginRow + 2 & ":J" & RowIndex_NhomBuGia + 1 & ")"
                             Else
                                 ' With no bù giá header, the sum runs to the row just above. With
                                 ' the group header at index 10 and this row at index 15, it is
