@@ -322,8 +322,8 @@ Partial Module mExport_ChietTinh
                 OldFormula = OldFormula.Replace(ck, "")
                 iSim = NewRowIndex + (Converts.ToInt(OldFormula, 0) - OldRowIndex)
                 Return ck & iSim
-            ElseIf khrii1cx.ContainsKey(OldFormula) Then
-                Return "J" & khrii1cx(OldFormula) + 1
+            ElseIf KyHieu_RowIndexMap.ContainsKey(OldFormula) Then
+                Return "J" & KyHieu_RowIndexMap(OldFormula) + 1
             ElseIf OldFormula.ToUpper.StartsWith("ROUND(") Then
                 iSim = EtaMath.TimNgoacDong(OldFormula, 5)
                 If iSim > 5 Then

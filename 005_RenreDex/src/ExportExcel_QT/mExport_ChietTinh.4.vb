@@ -570,8 +570,8 @@ Partial Module mExport_ChietTinh
                             .Range(RowIndex, 9).Formula = "=J" & RowIndex & "*G" & RowIndex + 1
                             ' Only the first hsLTNT row is recorded. TongCP tests only whether any
                             ' entry exists, not which row it was.
-                            If Not khrii1cx.ContainsKey("Gxdnt") Then
-                                khrii1cx.Add("Gxdnt", RowIndex)
+                            If Not KyHieu_RowIndexMap.ContainsKey("Gxdnt") Then
+                                KyHieu_RowIndexMap.Add("Gxdnt", RowIndex)
                             End If
 
                             If PercentageRows.Contains(RowIndex) Then
@@ -581,7 +581,7 @@ Partial Module mExport_ChietTinh
                         Case "TongCP"
                             ' With an hsLTNT row the total adds the two J cells above, and
                             ' otherwise it takes only the one directly above.
-                            If khrii1cx.ContainsKey("Gxdnt") Then
+                            If KyHieu_RowIndexMap.ContainsKey("Gxdnt") Then
                                 .Range(RowIndex, 9).Formula = "=J" & RowIndex - 1 & "+J" & RowIndex
                             Else
                                 .Range(RowIndex, 9).Formula = "=J" & RowIndex

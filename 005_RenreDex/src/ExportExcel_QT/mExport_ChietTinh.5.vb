@@ -130,7 +130,7 @@ Namespace ExportExcel_QT
                                 RowIndex_HM_NhomVT = -1
                                 GoTo Lap_Next
                             Case "CV"
-                                khrii1cx.Clear()
+                                KyHieu_RowIndexMap.Clear()
                                 MoTaCV = r0("TLRows")
                                 RowIndex_HM = FindTLRow(r0, iHMIndex, MoTaCV, RowIndex_HM, True)
                                 RowIndex_TL = -1

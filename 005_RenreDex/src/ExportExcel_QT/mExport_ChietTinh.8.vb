@@ -8,7 +8,7 @@ Partial Module mExport_ChietTinh
     ''' <summary>
     ''' This writes one work item's unit price breakdown, starting at RowIndex. On return, RowIndex
     ''' is past the block plus one spare row. It also fills ChietTinh_CVMap, ChietTAdressMap,
-    ''' PercentageRows and khrii1cx, and writes group totals into wsTL.
+    ''' PercentageRows and KyHieu_RowIndexMap, and writes group totals into wsTL.
     ''' </summary>
     Private Function Write_ChietTinh_HM_ChietTinhTheoTHKPHM(ByVal HMData As cHMData, ByVal iHMIndex As Integer, ByVal WBV As SpreadsheetGear.Windows.Forms.WorkbookView, _
                                              ByVal WS As IWorksheet, ByRef RowIndex As Integer) As Boolean
@@ -75,7 +75,7 @@ Partial Module mExport_ChietTinh
             Dim _lUseDMNV As Boolean
             Dim lIsTH As Boolean = False
 
-            khrii1cx.Clear()
+            KyHieu_RowIndexMap.Clear()
             For sI = 0 To SortedRows.Length - 1
                 sNhomKey_Pre = sNhomKey
                 sNhomKey = SortedRows(sI)("Nhom")
@@ -193,7 +193,7 @@ Partial Module mExport_ChietTinh
                         sSheet.Cells("D5").Value = "Mã hiệu"
 
                     Case "CV"
-                        khrii1cx.Clear()
+                        KyHieu_RowIndexMap.Clear()
                         lIsTH = False
                         CurrentTLRows = SortedRows(sI)("TLRows")
                         INXLR_VT = FindTLRow(SortedRows(sI), iHMIndex, CurrentTLRows, INXLR_VT, False)
@@ -474,7 +474,7 @@ Partial Module mExport_ChietTinh
                         ' Column F names are mapped to their first sheet row. The map is cleared
                         ' at the start and at each work item, so a name repeated within one item
                         ' keeps its first row.
-                        If sNhomTen <> "" AndAlso Not khrii1cx.ContainsKey(sNhomTen) Then khrii1cx.Add(sNhomTen, RowIndex)
+                        If sNhomTen <> "" AndAlso Not KyHieu_RowIndexMap.ContainsKey(sNhomTen) Then KyHieu_RowIndexMap.Add(sNhomTen, RowIndex)
                         RowIndex_NhomBuGia = -1
 
                     Case "VT"
@@ -763,7 +763,7 @@ Partial Module mExport_ChietTinh
                         sSheet.Cells(RowIndex, 9).Formula = sKey
 
                         sKey = BrameNix.Converts.ToStr(sSheet.Cells(RowIndex, 5).Value, "")
-                        If sKey <> "" AndAlso Not khrii1cx.ContainsKey(sKey) Then khrii1cx.Add(sKey, RowIndex)
+                        If sKey <> "" AndAlso Not KyHieu_RowIndexMap.ContainsKey(sKey) Then KyHieu_RowIndexMap.Add(sKey, RowIndex)
 
                     Case "HSCP:hsRVL", "HSCP:hsRNC", "HSCP:hsKVNC", "HSCP:hsBGNC", "HSCP:hsRM", "HSCP:hsKVM", "HSCP:hsBGM", _
                          "TichCacHeSo:VL", "TichCacHeSo:VLC", "TichCacHeSo:VLp", "TichCacHeSo:VLP", "TichCacHeSo:NC", "TichCacHeSo:M"
@@ -813,7 +813,7 @@ Partial Module mExport_ChietTinh
                         sSheet.Cells(RowIndex, 9).Formula = sKey
 
                         sKey = BrameNix.Converts.ToStr(sSheet.Cells(RowIndex, 5).Value, "")
-                        If sKey <> "" AndAlso Not khrii1cx.ContainsKey(sKey) Then khrii1cx.Add(sKey, RowIndex)
+                        If sKey <> "" AndAlso Not KyHieu_RowIndexMap.ContainsKey(sKey) Then KyHieu_RowIndexMap.Add(sKey, RowIndex)
 
                     ' A formula the sheet rejects shows a message with the text and the loop goes
                     ' on. Column J then keeps the copied value.
@@ -835,7 +835,7 @@ Partial Module mExport_ChietTinh
                             MsgBox("Lỗi công thức CPTrucTiep: " & sKey)
                         End Try
                         sKey = BrameNix.Converts.ToStr(sSheet.Cells(RowIndex, 5).Value, "")
-                        If sKey <> "" AndAlso Not khrii1cx.ContainsKey(sKey) Then khrii1cx.Add(sKey, RowIndex)
+                        If sKey <> "" AndAlso Not KyHieu_RowIndexMap.ContainsKey(sKey) Then KyHieu_RowIndexMap.Add(sKey, RowIndex)
 
                     Case "HSCP:hsCPC"
                         sKey = sSheet.Cells(RowIndex, 6).Value
@@ -852,7 +852,7 @@ Partial Module mExport_ChietTinh
                         sSheet.Cells(RowIndex, 9).Formula = sKey
 
                         sKey = BrameNix.Converts.ToStr(sSheet.Cells(RowIndex, 5).Value, "")
-                        If sKey <> "" AndAlso Not khrii1cx.ContainsKey(sKey) Then khrii1cx.Add(sKey, RowIndex)
+                        If sKey <> "" AndAlso Not KyHieu_RowIndexMap.ContainsKey(sKey) Then KyHieu_RowIndexMap.Add(sKey, RowIndex)
 
                     Case Else
                         If sNhomKey.StartsWith("HSCP:") Then
@@ -863,7 +863,7 @@ Partial Module mExport_ChietTinh
                             If Not PercentageRows.Contains(RowIndex) Then PercentageRows.Add(RowIndex)
                         End If
                         Dim sTen As String = BrameNix.Converts.ToStr(sSheet.Cells(RowIndex, 5).Value, "")
-                        If sTen <> "" AndAlso Not khrii1cx.ContainsKey(sTen) Then khrii1cx.Add(sTen, RowIndex)
+                        If sTen <> "" AndAlso Not KyHieu_RowIndexMap.ContainsKey(sTen) Then KyHieu_RowIndexMap.Add(sTen, RowIndex)
 
                         eC = New WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(sI)(9), ""))
                         Try

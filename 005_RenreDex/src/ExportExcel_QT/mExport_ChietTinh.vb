@@ -25,7 +25,7 @@ Namespace ExportExcel_QT
         Private CotGiaNC As String = "K"
         Private CotGiaM As String = "O"
 
-        Friend khrii1cx As New Hashtable
+        Friend KyHieu_RowIndexMap As New Hashtable
 
         Private TuDongTinhLaiDonGia_VL As Boolean = False
         Private TuDongTinhLaiDonGia_VLp As Boolean = False

@@ -496,8 +496,8 @@ Partial Module mExport_ChietTinh
                             .Range(RowIndex, 9).Formula = "=J" & RowIndex & "*G" & RowIndex + 1
                             ' Only the first hsLTNT row is recorded. This method never removes the
                             ' key, so from then on every TongCP row also adds the row above it.
-                            If khrii1cx.ContainsKey("Gxdnt") = False Then
-                                khrii1cx.Add("Gxdnt", RowIndex)
+                            If KyHieu_RowIndexMap.ContainsKey("Gxdnt") = False Then
+                                KyHieu_RowIndexMap.Add("Gxdnt", RowIndex)
                             End If
 
                             If PercentageRows.Contains(RowIndex) Then Exit Select
@@ -505,7 +505,7 @@ Partial Module mExport_ChietTinh
                             PercentageRows.Add(RowIndex)
 
                         Case "TongCP"
-                            If khrii1cx.ContainsKey("Gxdnt") Then
+                            If KyHieu_RowIndexMap.ContainsKey("Gxdnt") Then
                                 .Range(RowIndex, 9).Formula = "=J" & RowIndex - 1 & "+J" & RowIndex
                             Else
                                 .Range(RowIndex, 9).Formula = "=J" & RowIndex

@@ -189,7 +189,7 @@ Partial Module mExport_ChietTinh
                                 Continue For
 
                             Case "CV"
-                                khrii1cx.Clear()
+                                KyHieu_RowIndexMap.Clear()
 
                                 tlTT_TLRows = rNhomMVL(i).Item("TLRows")
                                 tlTT_StartChietTinhRow = FindTLRow(rNhomMVL(i), iHMIndex, tlTT_TLRows, tlTT_StartChietTinhRow, True)

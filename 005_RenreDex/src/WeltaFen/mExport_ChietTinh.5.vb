@@ -90,7 +90,7 @@ Namespace WeltaFen
                 Dim GridChietTinh_CategoryType As Integer = 1
                 Dim TLSTT As String = ""
                 Dim CVLaTongHop As Boolean = False
-                khrii1cx.Clear()
+                KyHieu_RowIndexMap.Clear()
                 For iRowIndex As Integer = 0 To arrRows.Length - 1
                     PreviousThanhPhanHP = ThanhPhanHP
                     ThanhPhanHP = arrRows(iRowIndex)("Nhom")
@@ -204,7 +204,7 @@ Namespace WeltaFen
                             WS.Cells("D5").Value = "Mã hiệu"
                         Case "CV"
                             'Lưu adress công việc
-                            khrii1cx.Clear()
+                            KyHieu_RowIndexMap.Clear()
                             CVLaTongHop = False
                             TLRows = arrRows(iRowIndex)("TLRows")
                             ' Row of this item in the 'Tiên lượng' sheet, 0-based; +1 turns it
@@ -464,7 +464,7 @@ Namespace WeltaFen
                             CongThucPhanTramCP = ""
                             GridChietTinh_Nguyenlieu_RowIndex = -1
                             Dim _tp1 As String = Converts.ToStr(WSfr.Cells(RowIndex, 5).Value, "")
-                            If _tp1 <> "" AndAlso Not khrii1cx.ContainsKey(_tp1) Then khrii1cx.Add(_tp1, RowIndex)
+                            If _tp1 <> "" AndAlso Not KyHieu_RowIndexMap.ContainsKey(_tp1) Then KyHieu_RowIndexMap.Add(_tp1, RowIndex)
                             RowIndex_NhomBuGia = -1
                         Case "VT"
                             iBangGiaRow = -1
@@ -728,7 +728,7 @@ Namespace WeltaFen
                             End If
                             WSfr.Cells(RowIndex, 9).Formula = value
                             Dim sKyHieu As String = Converts.ToStr(WSfr.Cells(RowIndex, 5).Value, "")
-                            If sKyHieu <> "" AndAlso Not khrii1cx.ContainsKey(sKyHieu) Then khrii1cx.Add(sKyHieu, RowIndex)
+                            If sKyHieu <> "" AndAlso Not KyHieu_RowIndexMap.ContainsKey(sKyHieu) Then KyHieu_RowIndexMap.Add(sKyHieu, RowIndex)
                         Case "HSCP:hsRVL", "HSCP:hsRNC", "HSCP:hsKVNC", "HSCP:hsBGNC", "HSCP:hsRM", "HSCP:hsKVM", "HSCP:hsBGM",
                              "TichCacHeSo:VL", "TichCacHeSo:VLC", "TichCacHeSo:VLp", "TichCacHeSo:VLP", "TichCacHeSo:NC", "TichCacHeSo:M"
                             ' Base for a coefficient row. Directly after another HSCP row it
@@ -773,7 +773,7 @@ Namespace WeltaFen
                             End If
                             WSfr.Cells(RowIndex, 9).Formula = value
                             Dim sKyHieu As String = Converts.ToStr(WSfr.Cells(RowIndex, 5).Value, "")
-                            If sKyHieu <> "" AndAlso Not khrii1cx.ContainsKey(sKyHieu) Then khrii1cx.Add(sKyHieu, RowIndex)
+                            If sKyHieu <> "" AndAlso Not KyHieu_RowIndexMap.ContainsKey(sKyHieu) Then KyHieu_RowIndexMap.Add(sKyHieu, RowIndex)
                         Case "CPTrucTiep"
                             If PreviousThanhPhanHP = "VT" Then
                                 EndNhomVT(WS, PreviousThanhPhanHP, GridChietTinh_ThhpStartRowIndex, RowIndex)
@@ -795,7 +795,7 @@ Namespace WeltaFen
                                 MsgBox("Lỗi công thức CPTrucTiep: " & value)
                             End Try
                             Dim sKyHieu As String = Converts.ToStr(WSfr.Cells(RowIndex, 5).Value, "")
-                            If sKyHieu <> "" AndAlso Not khrii1cx.ContainsKey(sKyHieu) Then khrii1cx.Add(sKyHieu, RowIndex)
+                            If sKyHieu <> "" AndAlso Not KyHieu_RowIndexMap.ContainsKey(sKyHieu) Then KyHieu_RowIndexMap.Add(sKyHieu, RowIndex)
                         Case "HSCP:hsCPC"
                             WSfr.Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, ThanhPhanHP.Substring(5), iHMIndex)
                             If Not PercentageRows.Contains(RowIndex) Then
@@ -808,7 +808,7 @@ Namespace WeltaFen
                             End If
                             WSfr.Cells(RowIndex, 9).Formula = value
                             Dim sKyHieu As String = Converts.ToStr(WSfr.Cells(RowIndex, 5).Value, "")
-                            If sKyHieu <> "" AndAlso Not khrii1cx.ContainsKey(sKyHieu) Then khrii1cx.Add(sKyHieu, RowIndex)
+                            If sKyHieu <> "" AndAlso Not KyHieu_RowIndexMap.ContainsKey(sKyHieu) Then KyHieu_RowIndexMap.Add(sKyHieu, RowIndex)
                         Case Else
                             If ThanhPhanHP.StartsWith("HSCP:") Then
                                 WSfr.Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, ThanhPhanHP.Substring(5), iHMIndex)
@@ -817,7 +817,7 @@ Namespace WeltaFen
                                 End If
                             End If
                             Dim sKyHieu As String = Converts.ToStr(WSfr.Cells(RowIndex, 5).Value, "")
-                            If sKyHieu <> "" AndAlso Not khrii1cx.ContainsKey(sKyHieu) Then khrii1cx.Add(sKyHieu, RowIndex)
+                            If sKyHieu <> "" AndAlso Not KyHieu_RowIndexMap.ContainsKey(sKyHieu) Then KyHieu_RowIndexMap.Add(sKyHieu, RowIndex)
                             eRange = New WelroVan.Range(Converts.ToStr(arrRows(iRowIndex).Item(9), ""))
                             Try
                                 value = "=" & RelocateFormula(eRange.Formula, x, RowIndex)
