@@ -171,12 +171,12 @@ Namespace ExportExcel_QT
 
         ''' <summary>
         ''' Column_Name is the last column of the table, used for borders and the total-row style.
-        ''' HMtextlrindex carries over between rows and phases, because each call to FindTLRow
+        ''' TLRowIndex carries over between rows and phases, because each call to FindTLRow
         ''' receives the previous result.
         ''' </summary>
         Private Function Write_QuyetToan_PL03a(ByVal gridName As String, ByVal HMDatas() As cHMData, ByRef WBV As SpreadsheetGear.Windows.Forms.WorkbookView) As Boolean
             Dim Column_Name As String
-            Dim HMtextlrindex As Integer = 0
+            Dim TLRowIndex As Integer = 0
             ' An exception anywhere in the loop stops the remaining phases of this grid only. The
             ' other grid is written by a separate call.
             Try
@@ -251,7 +251,7 @@ Namespace ExportExcel_QT
 
                                             If cell.Formula IsNot Nothing AndAlso cell.Formula <> "" Then
                                                 If cell.Formula.Contains(WSName_KLQT) Then
-                                                    Dim exfomula As String = cell.Formula
+                                                    Dim KLQTFormula As String = cell.Formula
                                                     Dim numformula As String = ""
                                                     Dim onechar As String
                                                     ' Strips the trailing row digits from the formula;
@@ -260,19 +260,19 @@ Namespace ExportExcel_QT
                                                     ' one FindTLRow returns. A formula with no
                                                     ' trailing digit passes an empty numformula.
                                                     Do
-                                                        onechar = Strings.Right(exfomula, 1)
+                                                        onechar = Strings.Right(KLQTFormula, 1)
                                                         If IsNumeric(onechar) Then
                                                             numformula = onechar & numformula
-                                                            exfomula = exfomula.Substring(0, exfomula.Length - 1)
+                                                            KLQTFormula = KLQTFormula.Substring(0, KLQTFormula.Length - 1)
                                                         Else
                                                             Exit Do
                                                         End If
                                                     Loop
-                                                    HMtextlrindex = FindTLRow(drv, i, numformula, HMtextlrindex, False)
-                                                    cell.Formula = exfomula + HMtextlrindex.ToString
+                                                    TLRowIndex = FindTLRow(drv, i, numformula, TLRowIndex, False)
+                                                    cell.Formula = KLQTFormula + TLRowIndex.ToString
                                                 End If
                                                 If cell.Formula.Contains(WSName_ChietT) Then
-                                                    Dim excity As String = cell.Formula
+                                                    Dim OldChietTAddress As String = cell.Formula
                                                     ' The address before the first "-" is keyed with the
                                                     ' phase index; for example, phase 1 and "J5" give
                                                     ' "1J5". When the key is found, the mapped address
@@ -280,13 +280,13 @@ Namespace ExportExcel_QT
                                                     ' becomes the new formula. stt + 1 is the one-based
                                                     ' Excel row. Otherwise the formula is kept
                                                     ' unchanged.
-                                                    excity = excity.Replace("= 'Chiết tính'!", "")
-                                                    excity = excity.Split("-"c)(0)
-                                                    Dim keyfindrange As String = CStr(i) + excity
+                                                    OldChietTAddress = OldChietTAddress.Replace("= 'Chiết tính'!", "")
+                                                    OldChietTAddress = OldChietTAddress.Split("-"c)(0)
+                                                    Dim keyfindrange As String = CStr(i) + OldChietTAddress
                                                     If ChietTAdressMap.ContainsKey(keyfindrange) Then
-                                                        Dim CHIETTexcity As String = CStr(ChietTAdressMap(keyfindrange))
-                                                        CHIETTexcity = CHIETTexcity.Replace("$", "")
-                                                        cell.Formula = "= 'Chiết tính'!" + CHIETTexcity + "-J" + CStr(stt + 1)
+                                                        Dim NewChietTAddress As String = CStr(ChietTAdressMap(keyfindrange))
+                                                        NewChietTAddress = NewChietTAddress.Replace("$", "")
+                                                        cell.Formula = "= 'Chiết tính'!" + NewChietTAddress + "-J" + CStr(stt + 1)
                                                     End If
                                                 End If
                                                 .Cells(stt, iCol).Formula = cell.Formula
