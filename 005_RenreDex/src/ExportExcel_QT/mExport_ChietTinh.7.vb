@@ -16,7 +16,7 @@ Namespace ExportExcel_QT
 #Region "Giao Thong"
 
         Private Function Write_ChietTinh_HM_ChietTinhNgang_HSDCDoc(ByVal HMData As cHMData, ByVal iHMIndex As Integer, ByVal WBV As SpreadsheetGear.Windows.Forms.WorkbookView, ByVal WS As IWorksheet, ByRef RowIndex As Integer) As Boolean
-            Dim ldtrtinx As Integer
+            Dim HSCPRow As Integer
             Dim cvtlkeyindex As Integer
             Try
                 With WS
@@ -42,11 +42,11 @@ Namespace ExportExcel_QT
                     Dim AS_START As String()
 
                     ' Rows are ordered by the RowIndex column, which is the same numbering
-                    ' ldrowindex uses for rebasing.
+                    ' GridRowIndex uses for rebasing.
                     Dim rZ As DataRow() = GridChietTinh.Select("", "RowIndex")
                     Dim iHMStartRowIndex As Integer = RowIndex
                     Dim bcvrow As Integer = -1
-                    Dim ldrowindex As Integer = -1
+                    Dim GridRowIndex As Integer = -1
                     Dim bcvend As Integer = 0
                     Dim rCV As DataRow = Nothing
 
@@ -59,12 +59,12 @@ Namespace ExportExcel_QT
                     Dim HSKH_rowindex As Integer = -1
                     Dim TLRows As String = ""
                     Dim PriceRow As Integer = -1
-                    Dim ptvtdx As Integer = -1
+                    Dim PTVTRowIndex As Integer = -1
                     Dim TLRowIndex As Integer = -1
                     Dim HSKH_key As String = ""
                     Dim cvtlkeyindexofbccv As Integer = -1
                     Dim NhomM As String = ""
-                    Dim nhnvlrw1 As Integer = -1
+                    Dim RowIndex_Nhom As Integer = -1
                     Dim NhomM_GTxr As String = ""
                     Dim NhomM_Lairxr As String = ""
                     Dim NhomM_NLxr As String = ""
@@ -77,7 +77,7 @@ Namespace ExportExcel_QT
                         PR_Nhom = CR_Nhom
                         CR_Nhom = rZ(i)("Nhom")
 
-                        ldrowindex = rZ(i)("RowIndex")
+                        GridRowIndex = rZ(i)("RowIndex")
 
                         MSVT_Row = rZ(i)("MSVT")
 
@@ -120,15 +120,15 @@ Namespace ExportExcel_QT
                         ElseIf s.ToUpper.StartsWith("=J") And s.ToUpper.Contains("*G") Then
                             s = s.Substring(2, s.IndexOf("*") - 2)
                             ' A "=J5*G21" pattern keeps the referenced J row at the same distance
-                            ' from this row as in the grid. With ldrowindex 20 the distance is 15,
+                            ' from this row as in the grid. With GridRowIndex 20 the distance is 15,
                             ' so at RowIndex 50 the formula becomes =J35*G51.
-                            s = ldrowindex - ToInt(s, 0)
+                            s = GridRowIndex - ToInt(s, 0)
 
                             .Cells(RowIndex, 9).Formula = "=J" & RowIndex - s & "*G" & RowIndex + 1
                         ElseIf s.ToUpper.StartsWith("=J") And IsInt(s.Substring(2)) Then
-                            ' A bare J reference is shifted by RowIndex - ldrowindex. With =J12,
-                            ' ldrowindex 15 and RowIndex 40, the result is =J37.
-                            s = ToInt(s.Substring(2), 0) - ldrowindex
+                            ' A bare J reference is shifted by RowIndex - GridRowIndex. With =J12,
+                            ' GridRowIndex 15 and RowIndex 40, the result is =J37.
+                            s = ToInt(s.Substring(2), 0) - GridRowIndex
                             s = "=J" & RowIndex + s
                             .Cells(RowIndex, 9).Formula = s
                         ElseIf s.ToUpper.StartsWith("=SUM(J") Then
@@ -137,8 +137,8 @@ Namespace ExportExcel_QT
                             s = s.Replace("J", "")
                             AS_START = Split(s, ":")
                             ' Both ends of the SUM shift by the same amount. =SUM(J3:J7) with
-                            ' ldrowindex 10 at RowIndex 30 becomes =SUM(J23:J27).
-                            s = "=SUM(J" & RowIndex + ToInt(AS_START(0), 0) - ldrowindex & ":J" & RowIndex + ToInt(AS_START(1), 0) - ldrowindex & ")"
+                            ' GridRowIndex 10 at RowIndex 30 becomes =SUM(J23:J27).
+                            s = "=SUM(J" & RowIndex + ToInt(AS_START(0), 0) - GridRowIndex & ":J" & RowIndex + ToInt(AS_START(1), 0) - GridRowIndex & ")"
 
                             .Cells(RowIndex, 9).Formula = s
                         Else
@@ -194,7 +194,7 @@ Namespace ExportExcel_QT
                                     ' into K, M, N, P and R.
                                     Dim rMerge As IRange
 
-                                    ldtrtinx = RowIndex
+                                    HSCPRow = RowIndex
                                     rMerge = .Range(RowIndex, 0, RowIndex, 18)
                                     rMerge.HorizontalAlignment = HAlign.Center
                                     rMerge.WrapText = True
@@ -239,7 +239,7 @@ Namespace ExportExcel_QT
                                 End If
 
                                 Call EndCV_Of_ChietTinhNgang_HSDCDoc(WS, rCV,
-                                                                    bcvrow, ldtrtinx,
+                                                                    bcvrow, HSCPRow,
                                                                     nhomvl_rowindex,
                                                                     nhomvlp_rowindex,
                                                                     nhomnc_rowindex,
@@ -297,7 +297,7 @@ Namespace ExportExcel_QT
                             Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
                                 .Range(RowIndex, 0, RowIndex, 9).Font.Color = System.Drawing.Color.Blue
 
-                                nhnvlrw1 = RowIndex
+                                RowIndex_Nhom = RowIndex
                                 .Range(RowIndex, 0, RowIndex, 9).Font.Color = System.Drawing.Color.Blue
 
                                 Select Case CR_Nhom
@@ -341,9 +341,9 @@ Namespace ExportExcel_QT
                                     ' stops at and includes that header, whose J already totals
                                     ' the rows under it.
                                     If (RowIndex_NhomBuGia > 0) Then
-                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & nhnvlrw1 + 2 & ":J" & RowIndex_NhomBuGia + 1 & ")"
+                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & RowIndex_Nhom + 2 & ":J" & RowIndex_NhomBuGia + 1 & ")"
                                     Else
-                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & nhnvlrw1 + 2 & ":J" & RowIndex & ")"
+                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & RowIndex_Nhom + 2 & ":J" & RowIndex & ")"
                                     End If
                                 End If
 
@@ -371,9 +371,9 @@ Namespace ExportExcel_QT
                             Case "VT"
                                 PriceRow = -1
 
-                                ptvtdx = FindPTVTRow(rZ(i), iHMIndex, TLRowIndex)
-                                If ptvtdx > 0 Then
-                                    .Cells(RowIndex, 6).Formula = "=PTVT!G" & ptvtdx + 1
+                                PTVTRowIndex = FindPTVTRow(rZ(i), iHMIndex, TLRowIndex)
+                                If PTVTRowIndex > 0 Then
+                                    .Cells(RowIndex, 6).Formula = "=PTVT!G" & PTVTRowIndex + 1
                                 End If
                                 .Cells(RowIndex, 6).NumberFormat = "###,##0.0000"
                                 ' A material code that starts with Z and ends in 999 is priced as
@@ -475,14 +475,14 @@ Namespace ExportExcel_QT
                                 End If
 
                                 If RowIndex_NhomBuGia > 0 Then
-                                    Dim addcrystx As String = ""
+                                    Dim ChenhLechTHMFormula As String = ""
                                     If cvtlkeyindexofbccv > 0 AndAlso THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex) Then
-                                        Dim crxyp As Integer = THM_CVMap(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex)
+                                        Dim THMRowIndex As Integer = THM_CVMap(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex)
 
-                                        If crxyp > 0 Then addcrystx = "+PRODUCT(G" & cvtlkeyindexofbccv + 1 & ";I" & cvtlkeyindexofbccv + 1 & ";THM!Xz-THM!Rz".Replace("z", crxyp + 1) & ")"
+                                        If THMRowIndex > 0 Then ChenhLechTHMFormula = "+PRODUCT(G" & cvtlkeyindexofbccv + 1 & ";I" & cvtlkeyindexofbccv + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                     End If
 
-                                    .Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & RowIndex_NhomBuGia + 2 & ":J" & RowIndex + 1 & ")" & addcrystx
+                                    .Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & RowIndex_NhomBuGia + 2 & ":J" & RowIndex + 1 & ")" & ChenhLechTHMFormula
                                 End If
                             Case "NhomBuGia1"
                                 ' RowIndex_NhomBuGia is set before the empty-label exit so that later BuGia
@@ -491,23 +491,23 @@ Namespace ExportExcel_QT
                                 s = ToStr(.Cells(RowIndex, 4).Value, "")
                                 If s = "" Then Exit Select
 
-                                Dim addcrystx As String = ""
+                                Dim ChenhLechTHMFormula As String = ""
                                 If cvtlkeyindexofbccv > 0 AndAlso THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex) Then
-                                    Dim crxyp As Integer = THM_CVMap(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex)
+                                    Dim THMRowIndex As Integer = THM_CVMap(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex)
 
-                                    If crxyp > 0 Then addcrystx = "+PRODUCT(G" & cvtlkeyindexofbccv + 1 & ";I" & cvtlkeyindexofbccv + 1 & ";THM!Xz-THM!Rz".Replace("z", crxyp + 1) & ")"
+                                    If THMRowIndex > 0 Then ChenhLechTHMFormula = "+PRODUCT(G" & cvtlkeyindexofbccv + 1 & ";I" & cvtlkeyindexofbccv + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                 End If
 
                                 s = s.ToLower
                                 If s.Contains("nguyên giá") Then
                                     If NhomM_GTxr = "" Then Exit Select
-                                    .Cells(RowIndex, 9).Formula = "=" & NhomM_GTxr.Substring(1) & addcrystx
+                                    .Cells(RowIndex, 9).Formula = "=" & NhomM_GTxr.Substring(1) & ChenhLechTHMFormula
                                 ElseIf s.Contains("lái") Then
                                     If NhomM_Lairxr = "" Then Exit Select
-                                    .Cells(RowIndex, 9).Formula = "=" & NhomM_Lairxr.Substring(1) & addcrystx
+                                    .Cells(RowIndex, 9).Formula = "=" & NhomM_Lairxr.Substring(1) & ChenhLechTHMFormula
                                 ElseIf (s.Contains("nhiên liệu")) Then
                                     If NhomM_NLxr = "" Then Exit Select
-                                    .Cells(RowIndex, 9).Formula = "=" & NhomM_NLxr.Substring(1) & addcrystx
+                                    .Cells(RowIndex, 9).Formula = "=" & NhomM_NLxr.Substring(1) & ChenhLechTHMFormula
                                 End If
 
                             Case "NhomBuGia"
@@ -528,7 +528,7 @@ Namespace ExportExcel_QT
                     End If
 
                     Call EndCV_Of_ChietTinhNgang_HSDCDoc(WS, rCV,
-                                                                    bcvrow, ldtrtinx,
+                                                                    bcvrow, HSCPRow,
                                                                     nhomvl_rowindex,
                                                                     nhomvlp_rowindex,
                                                                     nhomnc_rowindex,
