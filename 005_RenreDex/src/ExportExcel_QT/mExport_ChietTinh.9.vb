@@ -91,7 +91,7 @@ Namespace ExportExcel_QT
                     Dim ThanhTien_D As Double
 
                     Dim VL_startRowIndex As Integer = -1
-                    Dim gM2cpRi As Integer = -1
+                    Dim BuGiaRowIndex As Integer = -1
 
                     Dim loaiphi As String = "VL" '"NhomVL"
 
@@ -104,7 +104,7 @@ Namespace ExportExcel_QT
 
                     Dim sGiaVT As String = ""
 
-                    Dim gM2cotT As String = ""
+                    Dim ChiTietNguyenGia As String = ""
                     Dim ChiTietGiaNC As String = ""
                     Dim hsTM As String = ""
 
@@ -314,9 +314,9 @@ Namespace ExportExcel_QT
 
                                         ' Machine sums restart with each machine group, so
                                         ' adjustment rows see only their own group's lines.
-                                        gM2cpRi = -1
+                                        BuGiaRowIndex = -1
 
-                                        gM2cotT = ""
+                                        ChiTietNguyenGia = ""
                                         ChiTietGiaNC = ""
                                         hsTM = ""
 
@@ -412,7 +412,7 @@ Namespace ExportExcel_QT
                                 If loaiphi = "NhomM" Then
                                     If VT1RowIndex > 0 Then
 
-                                        gM2cotT += ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & VT1RowIndex + 1 & ")").Replace("z", RowIndex + 1)
+                                        ChiTietNguyenGia += ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & VT1RowIndex + 1 & ")").Replace("z", RowIndex + 1)
                                         ChiTietGiaNC += ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & VT1RowIndex + 1 & ")").Replace("z", RowIndex + 1)
                                         hsTM += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & VT1RowIndex + 1 & ")").Replace("z", RowIndex + 1)
 
@@ -437,9 +437,9 @@ Namespace ExportExcel_QT
                                     ' empty sum leaves J as copied.
                                     If sNoiDung.Contains("nguyên giá") Then
 
-                                        If gM2cotT <> "" Then
+                                        If ChiTietNguyenGia <> "" Then
 
-                                            .Cells(RowIndex, 9).Formula = "=" & gM2cotT.Substring(1)
+                                            .Cells(RowIndex, 9).Formula = "=" & ChiTietNguyenGia.Substring(1)
                                         End If
 
                                     ElseIf sNoiDung.Contains("lái") Then
@@ -460,7 +460,7 @@ Namespace ExportExcel_QT
 
                                 End If
 
-                                If gM2cpRi > 0 Then
+                                If BuGiaRowIndex > 0 Then
                                     'thiet bi thue VAT
 
                                     Dim sFormul_thuebao As String = ""
@@ -490,7 +490,7 @@ Namespace ExportExcel_QT
                                     ' rows below it. Each BuGia row rewrites this formula, so the
                                     ' last row of the block sets the final range. Example: header
                                     ' at RowIndex 20, current row 23 gives "=SUM(J22:J24)".
-                                    .Cells(gM2cpRi, 9).Formula = "=SUM(J" & gM2cpRi + 2 & ":J" & RowIndex + 1 & ")" & sFormul_thuebao
+                                    .Cells(BuGiaRowIndex, 9).Formula = "=SUM(J" & BuGiaRowIndex + 2 & ":J" & RowIndex + 1 & ")" & sFormul_thuebao
 
                                 End If
 
@@ -498,7 +498,7 @@ Namespace ExportExcel_QT
 
                                 ' The header row is recorded before the empty-text check, so a
                                 ' header without text still bounds later sums.
-                                gM2cpRi = RowIndex
+                                BuGiaRowIndex = RowIndex
 
                                 Dim sNoiDung As String = Converts.ToStr(.Cells(RowIndex, 4).Value, "")
 
@@ -537,9 +537,9 @@ Namespace ExportExcel_QT
                                 ' appended.
                                 If sNoiDung.Contains("nguyên giá") Then
 
-                                    If gM2cotT = "" Then Exit Select
+                                    If ChiTietNguyenGia = "" Then Exit Select
 
-                                    .Cells(RowIndex, 9).Formula = "=" & gM2cotT.Substring(1) & sFormul_thuebao
+                                    .Cells(RowIndex, 9).Formula = "=" & ChiTietNguyenGia.Substring(1) & sFormul_thuebao
 
 
                                 ElseIf sNoiDung.Contains("lái") Then
@@ -560,7 +560,7 @@ Namespace ExportExcel_QT
 
                             Case "NhomBuGia"
 
-                                gM2cpRi = RowIndex
+                                BuGiaRowIndex = RowIndex
 
                                 Dim sNoiDung As String = Converts.ToStr(.Cells(RowIndex, 4).Value, "")
 
@@ -598,9 +598,9 @@ Namespace ExportExcel_QT
 
                                 If sNoiDung.Contains("nguyên giá") Then
 
-                                    If gM2cotT = "" Then Exit Select
+                                    If ChiTietNguyenGia = "" Then Exit Select
 
-                                    .Cells(RowIndex, 9).Formula = "=" & gM2cotT.Substring(1) & sFormul_thuebao
+                                    .Cells(RowIndex, 9).Formula = "=" & ChiTietNguyenGia.Substring(1) & sFormul_thuebao
 
 
                                 ElseIf sNoiDung.Contains("lái") Then
@@ -627,13 +627,13 @@ Namespace ExportExcel_QT
                                     'M2: Tinh Thanh tien = DonGiaSauThue
                                     .Cells(RowIndex, 7).Formula = "=J" & RowIndex
 
-                                ElseIf gM2cpRi > 0 Then
+                                ElseIf BuGiaRowIndex > 0 Then
 
                                     ' When an adjustment block exists, the sum stops at its header
                                     ' row, which already holds the block total, so adjustment rows
                                     ' are not counted twice. Example: group row at RowIndex 10 and
                                     ' header at 15 gives "=SUM(J12:J16)".
-                                    .Cells(RowIndex, 7).Formula = "=SUM(J" & VL_startRowIndex + 2 & ":J" & gM2cpRi + 1 & ")"
+                                    .Cells(RowIndex, 7).Formula = "=SUM(J" & VL_startRowIndex + 2 & ":J" & BuGiaRowIndex + 1 & ")"
 
                                 Else
 
@@ -689,11 +689,11 @@ Namespace ExportExcel_QT
                                 EndNhomVT(WS, sPre_NHOM, VL_startRowIndex, RowIndex)
 
                                 VL_startRowIndex = -1
-                                gM2cpRi = -1
+                                BuGiaRowIndex = -1
 
                                 loaiphi = ""
 
-                                gM2cotT = ""
+                                ChiTietNguyenGia = ""
                                 ChiTietGiaNC = ""
                                 hsTM = ""
 
@@ -734,9 +734,9 @@ Namespace ExportExcel_QT
                                     'M2: Tinh Thanh tien = DonGiaSauThue
                                     .Cells(RowIndex, 7).Formula = "=J" & RowIndex
 
-                                ElseIf gM2cpRi > 0 Then
+                                ElseIf BuGiaRowIndex > 0 Then
 
-                                    .Cells(RowIndex, 7).Formula = "=SUM(J" & VL_startRowIndex + 2 & ":J" & gM2cpRi + 1 & ")"
+                                    .Cells(RowIndex, 7).Formula = "=SUM(J" & VL_startRowIndex + 2 & ":J" & BuGiaRowIndex + 1 & ")"
                                 Else
 
                                     .Cells(RowIndex, 7).Formula = "=SUM(J" & VL_startRowIndex + 2 & ":J" & RowIndex & ")"
