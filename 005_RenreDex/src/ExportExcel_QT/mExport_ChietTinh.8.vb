@@ -66,7 +66,7 @@ Partial Module mExport_ChietTinh
             Dim INXLR_VT As Integer = -1
             Dim LineK_NC_Insert As Integer = -1
             Dim sKeyTL As String = ""
-            Dim ChiTit_ALC_CtsInx As String = "", ChiTit_ALC_TLInx As String = "", ChiTit_ALC_NLInx As String = ""
+            Dim ChiTietNguyenGia As String = "", ChiTietGiaNC As String = "", ChiTietNhienLieu As String = ""
             ' A value of -1 means no bonus group header is open.
             RowIndex_NhomBuGia = -1
             Dim CurrentTLInx As Integer = -1
@@ -428,9 +428,9 @@ Partial Module mExport_ChietTinh
                                 CurrentNhomKey = "NhomM"
                                 ' Machine component sums start over for each machine group.
                                 RowIndex_NhomBuGia = -1
-                                ChiTit_ALC_CtsInx = ""
-                                ChiTit_ALC_TLInx = ""
-                                ChiTit_ALC_NLInx = ""
+                                ChiTietNguyenGia = ""
+                                ChiTietGiaNC = ""
+                                ChiTietNhienLieu = ""
                                 eC = New WelroVan.Range(1, 1, BrameNix.Converts.ToStr(SortedRows(sI)("ThanhTien"), ""))
                                 sKey = eC.Formula
                                 If sKey.StartsWith("=SUM(J") Then
@@ -656,9 +656,9 @@ Partial Module mExport_ChietTinh
                         End If
 
                         If CurrentNhomKey = "NhomM" AndAlso GiaRowInx > 0 Then
-                            ChiTit_ALC_CtsInx += ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & (GiaRowInx + 1).ToString & ")").Replace("z", RowIndex + 1)
-                            ChiTit_ALC_TLInx += ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & (GiaRowInx + 1).ToString & ")").Replace("z", RowIndex + 1)
-                            ChiTit_ALC_NLInx += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & (GiaRowInx + 1).ToString & ")").Replace("z", RowIndex + 1)
+                            ChiTietNguyenGia += ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & (GiaRowInx + 1).ToString & ")").Replace("z", RowIndex + 1)
+                            ChiTietGiaNC += ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & (GiaRowInx + 1).ToString & ")").Replace("z", RowIndex + 1)
+                            ChiTietNhienLieu += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & (GiaRowInx + 1).ToString & ")").Replace("z", RowIndex + 1)
                         End If
                         RowIndex_NhomBuGia = -1
 
@@ -671,15 +671,15 @@ Partial Module mExport_ChietTinh
                             ' whose collected string is empty, keeps the J value copied from the
                             ' grid.
                             If sKey.Contains("nguyên giá") Then
-                                If ChiTit_ALC_CtsInx <> "" Then
-                                    sSheet.Cells(RowIndex, 9).Formula = "=" & ChiTit_ALC_CtsInx.Substring(1)
+                                If ChiTietNguyenGia <> "" Then
+                                    sSheet.Cells(RowIndex, 9).Formula = "=" & ChiTietNguyenGia.Substring(1)
                                 End If
                             ElseIf sKey.Contains("lái") Then
-                                If ChiTit_ALC_TLInx <> "" Then
-                                    sSheet.Cells(RowIndex, 9).Formula = "=" & ChiTit_ALC_TLInx.Substring(1)
+                                If ChiTietGiaNC <> "" Then
+                                    sSheet.Cells(RowIndex, 9).Formula = "=" & ChiTietGiaNC.Substring(1)
                                 End If
-                            ElseIf sKey.Contains("nhiên liệu") AndAlso ChiTit_ALC_NLInx <> "" Then
-                                sSheet.Cells(RowIndex, 9).Formula = "=" & ChiTit_ALC_NLInx.Substring(1)
+                            ElseIf sKey.Contains("nhiên liệu") AndAlso ChiTietNhienLieu <> "" Then
+                                sSheet.Cells(RowIndex, 9).Formula = "=" & ChiTietNhienLieu.Substring(1)
                             End If
                         End If
 
@@ -720,15 +720,15 @@ Partial Module mExport_ChietTinh
                             End If
                             sKey = sKey.ToLower
                             If sKey.Contains("nguyên giá") Then
-                                If ChiTit_ALC_CtsInx <> "" Then
-                                    sSheet.Cells(RowIndex, 9).Formula = "=" & ChiTit_ALC_CtsInx.Substring(1) & ChiTiet_NC14_TLinx_Mult
+                                If ChiTietNguyenGia <> "" Then
+                                    sSheet.Cells(RowIndex, 9).Formula = "=" & ChiTietNguyenGia.Substring(1) & ChiTiet_NC14_TLinx_Mult
                                 End If
                             ElseIf sKey.Contains("lái") Then
-                                If ChiTit_ALC_TLInx <> "" Then
-                                    sSheet.Cells(RowIndex, 9).Formula = "=" & ChiTit_ALC_TLInx.Substring(1) & ChiTiet_NC14_TLinx_Mult
+                                If ChiTietGiaNC <> "" Then
+                                    sSheet.Cells(RowIndex, 9).Formula = "=" & ChiTietGiaNC.Substring(1) & ChiTiet_NC14_TLinx_Mult
                                 End If
-                            ElseIf sKey.Contains("nhiên liệu") AndAlso ChiTit_ALC_NLInx <> "" Then
-                                sSheet.Cells(RowIndex, 9).Formula = "=" & ChiTit_ALC_NLInx.Substring(1) & ChiTiet_NC14_TLinx_Mult
+                            ElseIf sKey.Contains("nhiên liệu") AndAlso ChiTietNhienLieu <> "" Then
+                                sSheet.Cells(RowIndex, 9).Formula = "=" & ChiTietNhienLieu.Substring(1) & ChiTiet_NC14_TLinx_Mult
                             End If
                         End If
 
@@ -744,7 +744,7 @@ Partial Module mExport_ChietTinh
                         CurrentNhomVTBeginRow = -1
                         RowIndex_NhomBuGia = -1
                         CurrentNhomKey = ""
-                        ChiTit_ALC_CtsInx = "" : ChiTit_ALC_TLInx = "" : ChiTit_ALC_NLInx = ""
+                        ChiTietNguyenGia = "" : ChiTietGiaNC = "" : ChiTietNhienLieu = ""
                         sKey = sSheet.Cells(RowIndex, 6).Value
                         ' A percentage text has its comma replaced by a dot.
                         If sKey IsNot Nothing AndAlso (sKey.Contains("%")) Then
