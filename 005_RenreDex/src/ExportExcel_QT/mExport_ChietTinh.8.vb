@@ -944,8 +944,8 @@ Partial Module mExport_ChietTinh
             sSheet.Range("C5").EntireColumn.Hidden = True
 
             '---Tìm những ô trống ở cột hệ số
-            For irw1x1 As Integer = TH_BeginROwIndex To RowIndex
-                With sSheet.Cells("H" & (irw1x1 + 1).ToString)
+            For iRow As Integer = TH_BeginROwIndex To RowIndex
+                With sSheet.Cells("H" & (iRow + 1).ToString)
                     If BrameNix.Converts.ToDbl(.Value, 0) > 0 Then
                         sKey = BrameNix.Converts.ToStr(.Formula, "")
                         If sKey = "" Then
@@ -955,7 +955,7 @@ Partial Module mExport_ChietTinh
                         End If
                     End If
                 End With
-                With sSheet.Cells("J" & (irw1x1 + 1).ToString)
+                With sSheet.Cells("J" & (iRow + 1).ToString)
                     If BrameNix.Converts.ToDbl(.Value, 0) > 0 Then
                         sKey = BrameNix.Converts.ToStr(.Formula, "")
                         If sKey = "" Then
