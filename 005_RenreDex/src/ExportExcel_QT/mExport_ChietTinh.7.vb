@@ -65,9 +65,9 @@ Namespace ExportExcel_QT
                     Dim cvtlkeyindexofbccv As Integer = -1
                     Dim NhomM As String = ""
                     Dim RowIndex_Nhom As Integer = -1
-                    Dim NhomM_GTxr As String = ""
-                    Dim NhomM_Lairxr As String = ""
-                    Dim NhomM_NLxr As String = ""
+                    Dim ChiTietNguyenGia As String = ""
+                    Dim ChiTietGiaNC As String = ""
+                    Dim ChiTietNhienLieu As String = ""
                     Dim nhomvl_rowindex As Integer = -1
                     Dim nhomvlp_rowindex As Integer = -1
                     Dim nhomnc_rowindex As Integer = -1
@@ -317,9 +317,9 @@ Namespace ExportExcel_QT
                                         nhomm_rowindex = RowIndex
                                         NhomM = "NhomM"
                                         RowIndex_NhomBuGia = -1
-                                        NhomM_GTxr = ""
-                                        NhomM_Lairxr = ""
-                                        NhomM_NLxr = ""
+                                        ChiTietNguyenGia = ""
+                                        ChiTietGiaNC = ""
+                                        ChiTietNhienLieu = ""
 
                                 End Select
                                 HSKH_key = ""
@@ -444,9 +444,9 @@ Namespace ExportExcel_QT
                                 End If
 
                                 If NhomM = "NhomM" AndAlso PriceRow > 0 Then
-                                    NhomM_GTxr &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & PriceRow + 1 & ")").Replace("z", RowIndex + 1)
-                                    NhomM_Lairxr &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & PriceRow + 1 & ")").Replace("z", RowIndex + 1)
-                                    NhomM_NLxr &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & PriceRow + 1 & ")").Replace("z", RowIndex + 1)
+                                    ChiTietNguyenGia &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & PriceRow + 1 & ")").Replace("z", RowIndex + 1)
+                                    ChiTietGiaNC &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & PriceRow + 1 & ")").Replace("z", RowIndex + 1)
+                                    ChiTietNhienLieu &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & PriceRow + 1 & ")").Replace("z", RowIndex + 1)
                                 End If
                                 ' RowIndex_NhomBuGia is cleared after every VT row, so it stays set only when
                                 ' bù giá rows follow the group's last item.
@@ -456,19 +456,19 @@ Namespace ExportExcel_QT
                                 If s <> "" Then
                                     s = s.ToLower
                                     If s.Contains("nguyên giá") Then
-                                        If NhomM_GTxr <> "" Then
+                                        If ChiTietNguyenGia <> "" Then
                                             ' Substring(1) drops the leading plus of the
                                             ' accumulated sum. If no machine was found, the column
                                             ' J value written earlier is left unchanged.
-                                            .Cells(RowIndex, 9).Formula = "=" & NhomM_GTxr.Substring(1)
+                                            .Cells(RowIndex, 9).Formula = "=" & ChiTietNguyenGia.Substring(1)
                                         End If
                                     ElseIf s.Contains("lái") Then
-                                        If NhomM_Lairxr <> "" Then
-                                            .Cells(RowIndex, 9).Formula = "=" & NhomM_Lairxr.Substring(1)
+                                        If ChiTietGiaNC <> "" Then
+                                            .Cells(RowIndex, 9).Formula = "=" & ChiTietGiaNC.Substring(1)
                                         End If
                                     ElseIf (s.Contains("nhiên liệu")) Then
-                                        If NhomM_NLxr <> "" Then
-                                            .Cells(RowIndex, 9).Formula = "=" & NhomM_NLxr.Substring(1)
+                                        If ChiTietNhienLieu <> "" Then
+                                            .Cells(RowIndex, 9).Formula = "=" & ChiTietNhienLieu.Substring(1)
                                         End If
                                     End If
 
@@ -500,14 +500,14 @@ Namespace ExportExcel_QT
 
                                 s = s.ToLower
                                 If s.Contains("nguyên giá") Then
-                                    If NhomM_GTxr = "" Then Exit Select
-                                    .Cells(RowIndex, 9).Formula = "=" & NhomM_GTxr.Substring(1) & ChenhLechTHMFormula
+                                    If ChiTietNguyenGia = "" Then Exit Select
+                                    .Cells(RowIndex, 9).Formula = "=" & ChiTietNguyenGia.Substring(1) & ChenhLechTHMFormula
                                 ElseIf s.Contains("lái") Then
-                                    If NhomM_Lairxr = "" Then Exit Select
-                                    .Cells(RowIndex, 9).Formula = "=" & NhomM_Lairxr.Substring(1) & ChenhLechTHMFormula
+                                    If ChiTietGiaNC = "" Then Exit Select
+                                    .Cells(RowIndex, 9).Formula = "=" & ChiTietGiaNC.Substring(1) & ChenhLechTHMFormula
                                 ElseIf (s.Contains("nhiên liệu")) Then
-                                    If NhomM_NLxr = "" Then Exit Select
-                                    .Cells(RowIndex, 9).Formula = "=" & NhomM_NLxr.Substring(1) & ChenhLechTHMFormula
+                                    If ChiTietNhienLieu = "" Then Exit Select
+                                    .Cells(RowIndex, 9).Formula = "=" & ChiTietNhienLieu.Substring(1) & ChenhLechTHMFormula
                                 End If
 
                             Case "NhomBuGia"
