@@ -49,10 +49,10 @@ Partial Module mExport_ChietTinh
                 Dim mscv As String = ""
                 Dim mave As String = ""
                 Dim dvt As String = ""
-                Dim ichdvlphu As Integer = -1
-                Dim ichdgeipdc As Integer = -1
-                Dim ichdnhancong As Integer = -1
-                Dim ichdmtc As Integer = -1
+                Dim RowIndex_NhomVL As Integer = -1
+                Dim RowIndex_NhomVLP As Integer = -1
+                Dim RowIndex_NhomNC As Integer = -1
+                Dim RowIndex_NhomM As Integer = -1
                 Dim irwTTPK As Integer = -1
                 Dim mscvx As String
                 Dim rwnuoc As Integer = -1
@@ -63,7 +63,7 @@ Partial Module mExport_ChietTinh
                 Dim geimaytrongcv As String = ""
                 Dim laimaytrongcv As String = ""
                 Dim nhieulieutrongcv As String = ""
-                Dim irwhstkvc As Integer = -1
+                Dim RowIndex_NhomVT As Integer = -1
                 ' RowIndex_NhomBuGia marks the current NhomBuGia row. -1 means none.
                 RowIndex_NhomBuGia = -1
                 For imaxrw As Integer = 0 To SortedRows.Length() - 1
@@ -202,11 +202,11 @@ Partial Module mExport_ChietTinh
                                 ' All per-item state is cleared here, so group headers,
                                 ' coefficient sums and machine totals never carry over between
                                 ' items.
-                                irwhstkvc = -1
-                                ichdvlphu = -1
-                                ichdgeipdc = -1
-                                ichdnhancong = -1
-                                ichdmtc = -1
+                                RowIndex_NhomVT = -1
+                                RowIndex_NhomVL = -1
+                                RowIndex_NhomVLP = -1
+                                RowIndex_NhomNC = -1
+                                RowIndex_NhomM = -1
                                 RowIndex_NhomBuGia = -1
 
                                 geimaytrongcv = ""
@@ -219,36 +219,36 @@ Partial Module mExport_ChietTinh
                         Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
                             ' Closes the previous group before the header row and the group state
                             ' move to this row.
-                            EndNhomVT(WS, nhomtruoc, irwhstkvc, RowIndex)
+                            EndNhomVT(WS, nhomtruoc, RowIndex_NhomVT, RowIndex)
                             _rwnhomhientai = nhomhientai
 
-                            irwhstkvc = RowIndex
+                            RowIndex_NhomVT = RowIndex
                             RowIndex_NhomBuGia = -1
                             .Range(RowIndex, 0, RowIndex, 9).Font.Color = System.Drawing.Color.Blue
                             Select Case nhomhientai
                                 Case "NhomVL"
                                     ' NhomVL and NhomVLC share one header slot, so a later one of
                                     ' the two replaces the earlier.
-                                    ichdvlphu = RowIndex
+                                    RowIndex_NhomVL = RowIndex
                                     _rwnhomhientai = "NhomVL"
                                     ' Links the item's row on the TienLuong sheet back to this
                                     ' group total. Columns 13 to 16 hold VL, VLP, NC and M, and
                                     ' all are gated by TuDongTinhLaiDonGia_VL.
                                     If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomVLC"
-                                    ichdvlphu = RowIndex
+                                    RowIndex_NhomVL = RowIndex
                                     _rwnhomhientai = "NhomVLC"
                                     If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomVLP"
-                                    ichdgeipdc = RowIndex
+                                    RowIndex_NhomVLP = RowIndex
                                     _rwnhomhientai = "NhomVLP"
                                     If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomNC"
-                                    ichdnhancong = RowIndex
+                                    RowIndex_NhomNC = RowIndex
                                     _rwnhomhientai = "NhomNC"
                                     If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomM"
-                                    ichdmtc = RowIndex
+                                    RowIndex_NhomM = RowIndex
                                     _rwnhomhientai = "NhomM"
                                     If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     RowIndex_NhomBuGia = -1
@@ -373,11 +373,11 @@ Partial Module mExport_ChietTinh
                                 ' Sums from the row after the group header. When a NhomBuGia row
                                 ' exists, the sum stops at that row, because the BuGia detail
                                 ' below it is already counted in its J.
-                                .Cells(RowIndex, 7).Formula = "=SUM(J" & irwhstkvc + 2 & ":J" & RowIndex_NhomBuGia + 1 & ")"
+                                .Cells(RowIndex, 7).Formula = "=SUM(J" & RowIndex_NhomVT + 2 & ":J" & RowIndex_NhomBuGia + 1 & ")"
                             Else
                                 ' Here RowIndex used as a 1-based row is the row just above, so
                                 ' the sum ends there.
-                                .Cells(RowIndex, 7).Formula = "=SUM(J" & irwhstkvc + 2 & ":J" & RowIndex & ")"
+                                .Cells(RowIndex, 7).Formula = "=SUM(J" & RowIndex_NhomVT + 2 & ":J" & RowIndex & ")"
                             End If
                             If nhomhientai.StartsWith("TichCacHeSo:") Then
                                 Value1 = nhomhientai.Replace("TichCacHeSo:", "")
@@ -489,19 +489,19 @@ Partial Module mExport_ChietTinh
                             End If
                             .Range(RowIndex, 0, RowIndex, 9).Font.Color = System.Drawing.Color.Blue
                             Value1 = ""
-                            If ichdvlphu > 0 Then
-                                Value1 = "J" & ichdvlphu + 1
+                            If RowIndex_NhomVL > 0 Then
+                                Value1 = "J" & RowIndex_NhomVL + 1
                             End If
-                            If ichdgeipdc > 0 Then
-                                Value1 = Value1 & "+J" & ichdgeipdc + 1
-                            End If
-
-                            If ichdnhancong > 0 Then
-                                Value1 = Value1 & "+J" & ichdnhancong + 1
+                            If RowIndex_NhomVLP > 0 Then
+                                Value1 = Value1 & "+J" & RowIndex_NhomVLP + 1
                             End If
 
-                            If ichdmtc > 0 Then
-                                Value1 = Value1 & "+J" & ichdmtc + 1
+                            If RowIndex_NhomNC > 0 Then
+                                Value1 = Value1 & "+J" & RowIndex_NhomNC + 1
+                            End If
+
+                            If RowIndex_NhomM > 0 Then
+                                Value1 = Value1 & "+J" & RowIndex_NhomM + 1
                             End If
 
                             If Value1 = "" Then Value1 = "0"
@@ -539,19 +539,19 @@ Partial Module mExport_ChietTinh
 
                         Case "CPTrucTiep"
                             Value1 = ""
-                            If ichdvlphu > 0 Then
-                                Value1 = "J" & ichdvlphu + 1
+                            If RowIndex_NhomVL > 0 Then
+                                Value1 = "J" & RowIndex_NhomVL + 1
                             End If
-                            If ichdgeipdc > 0 Then
-                                Value1 = Value1 & "+J" & ichdgeipdc + 1
-                            End If
-
-                            If ichdnhancong > 0 Then
-                                Value1 = Value1 & "+J" & ichdnhancong + 1
+                            If RowIndex_NhomVLP > 0 Then
+                                Value1 = Value1 & "+J" & RowIndex_NhomVLP + 1
                             End If
 
-                            If ichdmtc > 0 Then
-                                Value1 = Value1 & "+J" & ichdmtc + 1
+                            If RowIndex_NhomNC > 0 Then
+                                Value1 = Value1 & "+J" & RowIndex_NhomNC + 1
+                            End If
+
+                            If RowIndex_NhomM > 0 Then
+                                Value1 = Value1 & "+J" & RowIndex_NhomM + 1
                             End If
 
                             ' Direct cost is the group header totals plus the hsTTPK row, when one
