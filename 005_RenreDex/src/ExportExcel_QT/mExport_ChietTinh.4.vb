@@ -402,18 +402,18 @@ Partial Module mExport_ChietTinh
 
                         Case "BuGia"
 
-                            Dim mahieux As String = Converts.ToStr(.Cells(RowIndex, 4).Value, "")
-                            If mahieux <> "" Then
-                                mahieux = mahieux.ToLower
-                                If mahieux.Contains("nguyên giá") Then
+                            Dim sNoiDung As String = Converts.ToStr(.Cells(RowIndex, 4).Value, "")
+                            If sNoiDung <> "" Then
+                                sNoiDung = sNoiDung.ToLower
+                                If sNoiDung.Contains("nguyên giá") Then
                                     If geimaytrongcv <> "" Then
                                         .Cells(RowIndex, 9).Formula = "=" & geimaytrongcv.Substring(1)
                                     End If
-                                ElseIf mahieux.Contains("lái") Then
+                                ElseIf sNoiDung.Contains("lái") Then
                                     If laimaytrongcv <> "" Then
                                         .Cells(RowIndex, 9).Formula = "=" & laimaytrongcv.Substring(1)
                                     End If
-                                ElseIf mahieux.Contains("nhiên liệu") Then
+                                ElseIf sNoiDung.Contains("nhiên liệu") Then
                                     If nhieulieutrongcv <> "" Then
                                         .Cells(RowIndex, 9).Formula = "=" & nhieulieutrongcv.Substring(1)
                                     End If
@@ -424,52 +424,52 @@ Partial Module mExport_ChietTinh
                             If RowIndex_NhomBuGia <= 0 Then
                                 Exit Select
                             End If
-                            Dim rndx3Z As String = ""
+                            Dim ChenhLechTHMFormula As String = ""
 
 
-                            Dim irccttyc As Integer
+                            Dim THMRowIndex As Integer
                             If irwttskhma > 0 Then
                                 If mExport_THM.THM_CVMap.ContainsKey(CStr(iHMIndex) & ">" & mscv & ">" & irowbatdauvt) Then
-                                    irccttyc = mExport_THM.THM_CVMap(CStr(iHMIndex) & ">" & mscv & ">" & irowbatdauvt)
-                                    If irccttyc > 0 Then
-                                        rndx3Z = "+PRODUCT(G" & irwttskhma + 1 & ";I" & irwttskhma + 1 & ";THM!Xz-THM!Rz".Replace("z", CStr(irccttyc + 1)) & ")"
+                                    THMRowIndex = mExport_THM.THM_CVMap(CStr(iHMIndex) & ">" & mscv & ">" & irowbatdauvt)
+                                    If THMRowIndex > 0 Then
+                                        ChenhLechTHMFormula = "+PRODUCT(G" & irwttskhma + 1 & ";I" & irwttskhma + 1 & ";THM!Xz-THM!Rz".Replace("z", CStr(THMRowIndex + 1)) & ")"
                                     End If
                                 End If
                             End If
 
-                            .Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & RowIndex_NhomBuGia + 2 & ":J" & RowIndex + 1 & ")" & rndx3Z
+                            .Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & RowIndex_NhomBuGia + 2 & ":J" & RowIndex + 1 & ")" & ChenhLechTHMFormula
 
                         Case "NhomBuGia1"
                             ' Set before the label check, so coefficient rows below end their sum
                             ' here even when the label is empty.
                             RowIndex_NhomBuGia = RowIndex
 
-                            Dim mahieux As String = Converts.ToStr(.Cells(RowIndex, 4).Value, "")
-                            If mahieux = "" Then Exit Select
+                            Dim sNoiDung As String = Converts.ToStr(.Cells(RowIndex, 4).Value, "")
+                            If sNoiDung = "" Then Exit Select
 
 
-                            Dim rndx3Z As String = ""
+                            Dim ChenhLechTHMFormula As String = ""
 
-                            Dim irccttyc As Integer
+                            Dim THMRowIndex As Integer
                             If irwttskhma > 0 Then
                                 If mExport_THM.THM_CVMap.ContainsKey(CStr(iHMIndex) & ">" & mscv & ">" & irowbatdauvt) Then
-                                    irccttyc = mExport_THM.THM_CVMap(CStr(iHMIndex) & ">" & mscv & ">" & irowbatdauvt)
-                                    If irccttyc > 0 Then
-                                        rndx3Z = "+PRODUCT(G" & irwttskhma + 1 & ";I" & irwttskhma + 1 & ";THM!Xz-THM!Rz".Replace("z", CStr(irccttyc + 1)) & ")"
+                                    THMRowIndex = mExport_THM.THM_CVMap(CStr(iHMIndex) & ">" & mscv & ">" & irowbatdauvt)
+                                    If THMRowIndex > 0 Then
+                                        ChenhLechTHMFormula = "+PRODUCT(G" & irwttskhma + 1 & ";I" & irwttskhma + 1 & ";THM!Xz-THM!Rz".Replace("z", CStr(THMRowIndex + 1)) & ")"
                                     End If
                                 End If
                             End If
 
-                            mahieux = mahieux.ToLower
-                            If mahieux.Contains("nguyên giá") Then
+                            sNoiDung = sNoiDung.ToLower
+                            If sNoiDung.Contains("nguyên giá") Then
                                 If geimaytrongcv = "" Then Exit Select
-                                .Cells(RowIndex, 9).Formula = "=" & geimaytrongcv.Substring(1) & rndx3Z
-                            ElseIf mahieux.Contains("lái") Then
+                                .Cells(RowIndex, 9).Formula = "=" & geimaytrongcv.Substring(1) & ChenhLechTHMFormula
+                            ElseIf sNoiDung.Contains("lái") Then
                                 If laimaytrongcv = "" Then Exit Select
-                                .Cells(RowIndex, 9).Formula = "=" & laimaytrongcv.Substring(1) & rndx3Z
-                            ElseIf mahieux.Contains("nhiên liệu") Then
+                                .Cells(RowIndex, 9).Formula = "=" & laimaytrongcv.Substring(1) & ChenhLechTHMFormula
+                            ElseIf sNoiDung.Contains("nhiên liệu") Then
                                 If nhieulieutrongcv = "" Then Exit Select
-                                .Cells(RowIndex, 9).Formula = "=" & nhieulieutrongcv.Substring(1) & rndx3Z
+                                .Cells(RowIndex, 9).Formula = "=" & nhieulieutrongcv.Substring(1) & ChenhLechTHMFormula
                             End If
 
                         Case "NhomBuGia"
