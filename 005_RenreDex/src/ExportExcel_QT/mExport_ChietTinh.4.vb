@@ -54,11 +54,11 @@ Partial Module mExport_ChietTinh
                 Dim RowIndex_NhomNC As Integer = -1
                 Dim RowIndex_NhomM As Integer = -1
                 Dim irwTTPK As Integer = -1
-                Dim mscvx As String
+                Dim MSVT_Row As String
                 Dim rwnuoc As Integer = -1
                 Dim _keynuoc As Integer = -1
                 Dim _rwnhomhientai As String = ""
-                Dim rwchtinhhshh As String = ""
+                Dim HSKH_key As String = ""
                 Dim irwttskhma As Integer = -1
                 Dim geimaytrongcv As String = ""
                 Dim laimaytrongcv As String = ""
@@ -71,7 +71,7 @@ Partial Module mExport_ChietTinh
                     nhomhientai = SortedRows(imaxrw)("Nhom")
                     rowindex_ = SortedRows(imaxrw)("RowIndex")
 
-                    mscvx = SortedRows(imaxrw)("MSVT")
+                    MSVT_Row = SortedRows(imaxrw)("MSVT")
 
                     For jMaxCol As Integer = 0 To 8
                         Value1 = SortedRows(imaxrw)(jMaxCol)
@@ -96,27 +96,27 @@ Partial Module mExport_ChietTinh
                     Value1 = SortedRows(imaxrw)(9)
                     rc.FromStr(1, 1, Value1)
                     Value1 = rc.Formula
-                    Dim frmlafpicnh As String = Value1.ToUpper
+                    Dim sFormulaUpper As String = Value1.ToUpper
                     If Value1 = "" Then
                         .Cells(RowIndex, 9).Value = rc.Value
 
-                    ElseIf StringFunctions.StartsWith(frmlafpicnh, "=PRODUCT(G") Then
+                    ElseIf StringFunctions.StartsWith(sFormulaUpper, "=PRODUCT(G") Then
                         If Value1.Contains("'Giá ca máy'") Then
                             .Cells(RowIndex, 9).Value = rc.Value
                         Else
                             .Cells(RowIndex, 9).Formula = "=PRODUCT(G" & RowIndex + 1 & ";" & "H" & RowIndex + 1 & ";" & "I" & RowIndex + 1 & ")"
                         End If
 
-                    ElseIf StringFunctions.StartsWith(frmlafpicnh, "=G") And frmlafpicnh.Contains("*H") Then
+                    ElseIf StringFunctions.StartsWith(sFormulaUpper, "=G") And sFormulaUpper.Contains("*H") Then
                         .Cells(RowIndex, 9).Formula = "=G" & RowIndex + 1 & "*H" & RowIndex + 1
-                    ElseIf StringFunctions.StartsWith(frmlafpicnh, "=J") And frmlafpicnh.Contains("*G") Then
+                    ElseIf StringFunctions.StartsWith(sFormulaUpper, "=J") And sFormulaUpper.Contains("*G") Then
                         ' Rebuilds "=J<a>*G<b>" at the same distance above. Example: source row 13
                         ' (rowindex_ 12) with "=J12*G13" gives offset 0, so on sheet RowIndex 40
                         ' it becomes "=J40*G41". The G reference always points at the current row.
                         Value1 = Value1.Substring(2, Value1.IndexOf("*") - 2)
                         Value1 = CStr(rowindex_ - Converts.ToInt(Value1, 0))
                         .Cells(RowIndex, 9).Formula = "=J" & RowIndex - Value1 & "*G" & RowIndex + 1
-                    ElseIf StringFunctions.StartsWith(frmlafpicnh, "=J") And Checks.IsInt(Value1.Substring(2)) Then
+                    ElseIf StringFunctions.StartsWith(sFormulaUpper, "=J") And Checks.IsInt(Value1.Substring(2)) Then
                         ' Keeps the source distance for a plain "=J<n>". Example: source rowindex_
                         ' 20 with "=J15" gives -5, and on sheet RowIndex 40 it becomes "=J35". VB
                         ' evaluates + before &, so the row number is computed first.
@@ -124,7 +124,7 @@ Partial Module mExport_ChietTinh
                         Value1 = "=J" & RowIndex + Value1
                         .Cells(RowIndex, 9).Formula = Value1
 
-                    ElseIf StringFunctions.StartsWith(frmlafpicnh, "=SUM(J") Then
+                    ElseIf StringFunctions.StartsWith(sFormulaUpper, "=SUM(J") Then
                         ' Both SUM bounds shift by the same amount as the row. Example:
                         ' "=SUM(J5:J9)" from rowindex_ 10, written at RowIndex 40, becomes
                         ' "=SUM(J35:J39)".
@@ -213,7 +213,7 @@ Partial Module mExport_ChietTinh
                                 laimaytrongcv = ""
                                 nhieulieutrongcv = ""
 
-                                rwchtinhhshh = ""
+                                HSKH_key = ""
                                 _rwnhomhientai = ""
                             End With
                         Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
@@ -260,7 +260,7 @@ Partial Module mExport_ChietTinh
 
                             End Select
                             ' A new group starts its own percentage sum and Z...999 row.
-                            rwchtinhhshh = ""
+                            HSKH_key = ""
                             irwttskhma = -1
                             RowIndex_NhomBuGia = -1
 
@@ -278,11 +278,11 @@ Partial Module mExport_ChietTinh
                             ' is the summed G*H of the group's earlier rows divided by 100.
                             ' Example: rows 41 and 42 give "=(G41*H41+G42*H42)/100". Substring(1)
                             ' drops the leading "+".
-                            If mscvx.StartsWith("Z") And mscvx.EndsWith("999") Then
+                            If MSVT_Row.StartsWith("Z") And MSVT_Row.EndsWith("999") Then
                                 .Cells(RowIndex, 7).Formula = "=(0)/100"
 
-                                If rwchtinhhshh.Length >= 2 Then
-                                    .Cells(RowIndex, 7).Formula = "=(" & rwchtinhhshh.Substring(1) & ")/100"
+                                If HSKH_key.Length >= 2 Then
+                                    .Cells(RowIndex, 7).Formula = "=(" & HSKH_key.Substring(1) & ")/100"
                                 End If
 
                                 irwttskhma = RowIndex
@@ -291,7 +291,7 @@ Partial Module mExport_ChietTinh
                                 ' Collects this row's G*H for a later Z...999 row. The collection
                                 ' is reset at each group header, so only the current group is
                                 ' summed.
-                                rwchtinhhshh += "+Gz*Hz".Replace("z", RowIndex + 1)
+                                HSKH_key += "+Gz*Hz".Replace("z", RowIndex + 1)
                                 If _rwnhomhientai = "NhomM" Then
                                     rwnuoc = FindMRow(SortedRows(imaxrw), iHMIndex)
                                     If rwnuoc > 0 Then
@@ -301,7 +301,7 @@ Partial Module mExport_ChietTinh
                                         .Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & rwnuoc + 1
                                         ' CoBuGiaCM chooses which 'Giá Máy' price column feeds G.
                                         .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & rwnuoc + 1
-                                    ElseIf mscvx = "" Then
+                                    ElseIf MSVT_Row = "" Then
                                         Value1 = SortedRows(imaxrw)("ThanhPhanHP")
                                         rc.FromStr(1, 1, Value1)
                                         Value1 = Converts.ToStr(rc.Value, "").Substring(3)
@@ -319,7 +319,7 @@ Partial Module mExport_ChietTinh
                                         .Cells(RowIndex, 5).Formula = "='Giá NC'!F" & rwnuoc + 1
 
                                         .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & rwnuoc + 1
-                                    ElseIf mscvx = "" Then
+                                    ElseIf MSVT_Row = "" Then
                                         Value1 = SortedRows(imaxrw)("ThanhPhanHP")
                                         rc.FromStr(1, 1, Value1)
                                         Value1 = Converts.ToStr(rc.Value, "").Substring(3)
@@ -333,7 +333,7 @@ Partial Module mExport_ChietTinh
                                         .Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá VL'!E" & rwnuoc + 1
                                         .Cells(RowIndex, 5).Formula = "='Giá VL'!F" & rwnuoc + 1
                                         .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & rwnuoc + 1
-                                    ElseIf mscvx = "" Then
+                                    ElseIf MSVT_Row = "" Then
                                         Value1 = SortedRows(imaxrw)("ThanhPhanHP")
                                         rc.FromStr(1, 1, Value1)
                                         Value1 = Converts.ToStr(rc.Value, "").Substring(3)
