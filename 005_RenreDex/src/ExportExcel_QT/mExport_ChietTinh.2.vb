@@ -111,27 +111,27 @@ Partial Module mExport_ChietTinh
         Dim ksLen As Integer = ks.Length
         Return Converts.ToInt(mExport_THM.THM_CVMap(ks(0)), 0)
     End Function
-    Friend Sub EndNhomVT(ByRef WS As SpreadsheetGear.IWorksheet, ByVal OldNhom As String, ByVal ngvtrindx As Integer, ByVal RowIndex As Integer)
+    Friend Sub EndNhomVT(ByRef WS As SpreadsheetGear.IWorksheet, ByVal OldNhom As String, ByVal RowIndex_NhomVT As Integer, ByVal RowIndex As Integer)
         Try
             ' A header row of zero or below means no group is open, so nothing is written.
-            If ngvtrindx <= 0 Then
-                ngvtrindx = ngvtrindx
+            If RowIndex_NhomVT <= 0 Then
+                RowIndex_NhomVT = RowIndex_NhomVT
                 Exit Sub
             End If
             If OldNhom = "VT" Then
-                ' Cells is zero-based, so this writes J(ngvtrindx+1). With ngvtrindx 10 and
+                ' Cells is zero-based, so this writes J(RowIndex_NhomVT+1). With RowIndex_NhomVT 10 and
                 ' RowIndex 15 the header gets "=SUM(J12:J15)", which is zero-based rows 11 to 14.
                 ' RowIndex is therefore the row after the group's last item.
-                WS.Cells(ngvtrindx, 9).Formula = "=SUM(J" & ngvtrindx + 2 & ":J" & RowIndex & ")"
+                WS.Cells(RowIndex_NhomVT, 9).Formula = "=SUM(J" & RowIndex_NhomVT + 2 & ":J" & RowIndex & ")"
             ElseIf OldNhom.StartsWith("HSCP:") Then
                 ' J(RowIndex) is the group's last row, zero-based RowIndex-1.
-                WS.Cells(ngvtrindx, 9).Formula = "=J" & RowIndex
+                WS.Cells(RowIndex_NhomVT, 9).Formula = "=J" & RowIndex
             ElseIf OldNhom.StartsWith("HSCP:") Then
-                WS.Cells(ngvtrindx, 9).Formula = "=J" & RowIndex
+                WS.Cells(RowIndex_NhomVT, 9).Formula = "=J" & RowIndex
             ElseIf OldNhom = "BuGia" Then
                 ' The subtotal is written only when RowIndex_NhomBuGia lies strictly inside the group.
-                If RowIndex_NhomBuGia > ngvtrindx And RowIndex_NhomBuGia < RowIndex Then
-                    Dim fml As String = "=SUM(J" & ngvtrindx + 2 & ":J" & RowIndex_NhomBuGia + 1 & ")"
+                If RowIndex_NhomBuGia > RowIndex_NhomVT And RowIndex_NhomBuGia < RowIndex Then
+                    Dim fml As String = "=SUM(J" & RowIndex_NhomVT + 2 & ":J" & RowIndex_NhomBuGia + 1 & ")"
                     Dim ofml As String = WS.Cells(RowIndex_NhomBuGia - 1, 9).Formula
                     If ofml <> "" Then
                         ' If the J cell above RowIndex_NhomBuGia holds a formula starting "=H", only the two
@@ -140,7 +140,7 @@ Partial Module mExport_ChietTinh
                             fml = "=J" & RowIndex_NhomBuGia & "+J" & RowIndex_NhomBuGia + 1
                         End If
                     End If
-                    WS.Cells(ngvtrindx, 9).Formula = fml
+                    WS.Cells(RowIndex_NhomVT, 9).Formula = fml
                 End If
             End If
         Catch ex As Exception
