@@ -307,8 +307,8 @@ Namespace ExportExcel_QT
                         ' so "3) X1 - Part A - Part B" gives "X1" and "Part A - Part B". With
                         ' fewer than two pieces the index access throws and -1 is returned.
                         mCaption = DR(1)
-                        Dim ivcspSO As Integer = mCaption.IndexOf(") ")
-                        mCaption = mCaption.Substring(ivcspSO + 2)
+                        Dim ParenPos As Integer = mCaption.IndexOf(") ")
+                        mCaption = mCaption.Substring(ParenPos + 2)
                         mSplitString = Split(mCaption, " - ")
                         MSCV1 = mSplitString(0)
                         ThanhPhanHP1 = mSplitString(1)
