@@ -59,7 +59,7 @@ Partial Module mExport_ChietTinh
                 Dim _keynuoc As Integer = -1
                 Dim _rwnhomhientai As String = ""
                 Dim HSKH_key As String = ""
-                Dim irwttskhma As Integer = -1
+                Dim RowIndex_Z999 As Integer = -1
                 Dim geimaytrongcv As String = ""
                 Dim laimaytrongcv As String = ""
                 Dim nhieulieutrongcv As String = ""
@@ -261,7 +261,7 @@ Partial Module mExport_ChietTinh
                             End Select
                             ' A new group starts its own percentage sum and Z...999 row.
                             HSKH_key = ""
-                            irwttskhma = -1
+                            RowIndex_Z999 = -1
                             RowIndex_NhomBuGia = -1
 
                         Case "VT"
@@ -285,7 +285,7 @@ Partial Module mExport_ChietTinh
                                     .Cells(RowIndex, 7).Formula = "=(" & HSKH_key.Substring(1) & ")/100"
                                 End If
 
-                                irwttskhma = RowIndex
+                                RowIndex_Z999 = RowIndex
                                 .Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(_rwnhomhientai = "NhomM", "X", IIf(_rwnhomhientai = "NhomNC", "W", "V")) & (TLRowIndex + 1)
                             Else
                                 ' Collects this row's G*H for a later Z...999 row. The collection
@@ -428,11 +428,11 @@ Partial Module mExport_ChietTinh
 
 
                             Dim THMRowIndex As Integer
-                            If irwttskhma > 0 Then
+                            If RowIndex_Z999 > 0 Then
                                 If mExport_THM.THM_CVMap.ContainsKey(CStr(iHMIndex) & ">" & mscv & ">" & irowbatdauvt) Then
                                     THMRowIndex = mExport_THM.THM_CVMap(CStr(iHMIndex) & ">" & mscv & ">" & irowbatdauvt)
                                     If THMRowIndex > 0 Then
-                                        ChenhLechTHMFormula = "+PRODUCT(G" & irwttskhma + 1 & ";I" & irwttskhma + 1 & ";THM!Xz-THM!Rz".Replace("z", CStr(THMRowIndex + 1)) & ")"
+                                        ChenhLechTHMFormula = "+PRODUCT(G" & RowIndex_Z999 + 1 & ";I" & RowIndex_Z999 + 1 & ";THM!Xz-THM!Rz".Replace("z", CStr(THMRowIndex + 1)) & ")"
                                     End If
                                 End If
                             End If
@@ -451,11 +451,11 @@ Partial Module mExport_ChietTinh
                             Dim ChenhLechTHMFormula As String = ""
 
                             Dim THMRowIndex As Integer
-                            If irwttskhma > 0 Then
+                            If RowIndex_Z999 > 0 Then
                                 If mExport_THM.THM_CVMap.ContainsKey(CStr(iHMIndex) & ">" & mscv & ">" & irowbatdauvt) Then
                                     THMRowIndex = mExport_THM.THM_CVMap(CStr(iHMIndex) & ">" & mscv & ">" & irowbatdauvt)
                                     If THMRowIndex > 0 Then
-                                        ChenhLechTHMFormula = "+PRODUCT(G" & irwttskhma + 1 & ";I" & irwttskhma + 1 & ";THM!Xz-THM!Rz".Replace("z", CStr(THMRowIndex + 1)) & ")"
+                                        ChenhLechTHMFormula = "+PRODUCT(G" & RowIndex_Z999 + 1 & ";I" & RowIndex_Z999 + 1 & ";THM!Xz-THM!Rz".Replace("z", CStr(THMRowIndex + 1)) & ")"
                                     End If
                                 End If
                             End If
