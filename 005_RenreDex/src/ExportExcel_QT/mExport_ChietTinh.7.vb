@@ -62,7 +62,7 @@ Namespace ExportExcel_QT
                     Dim PTVTRowIndex As Integer = -1
                     Dim TLRowIndex As Integer = -1
                     Dim HSKH_key As String = ""
-                    Dim cvtlkeyindexofbccv As Integer = -1
+                    Dim RowIndex_Z999 As Integer = -1
                     Dim NhomM As String = ""
                     Dim RowIndex_Nhom As Integer = -1
                     Dim ChiTietNguyenGia As String = ""
@@ -324,7 +324,7 @@ Namespace ExportExcel_QT
                                 End Select
                                 HSKH_key = ""
 
-                                cvtlkeyindexofbccv = -1
+                                RowIndex_Z999 = -1
                             Case "HSCP:hsRVL", "HSCP:hsRNC", "HSCP:hsKVNC", "HSCP:hsBGNC", "HSCP:hsRM", "HSCP:hsKVM", "HSCP:hsBGM",
                                  "TichCacHeSo:VL", "TichCacHeSo:VLC", "TichCacHeSo:VLp", "TichCacHeSo:VLP", "TichCacHeSo:NC", "TichCacHeSo:M"
 
@@ -388,7 +388,7 @@ Namespace ExportExcel_QT
                                         .Cells(RowIndex, 7).Formula = "=(" & HSKH_key.Substring(1) & ")/100"
                                     End If
 
-                                    cvtlkeyindexofbccv = RowIndex
+                                    RowIndex_Z999 = RowIndex
                                     .Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(NhomM = "NhomM", "X", IIf(NhomM = "NhomNC", "W", "V")) & TLRowIndex + 1
                                 Else
                                     HSKH_key &= "+Gz*Hz".Replace("z", RowIndex + 1)
@@ -476,10 +476,10 @@ Namespace ExportExcel_QT
 
                                 If RowIndex_NhomBuGia > 0 Then
                                     Dim ChenhLechTHMFormula As String = ""
-                                    If cvtlkeyindexofbccv > 0 AndAlso THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex) Then
+                                    If RowIndex_Z999 > 0 AndAlso THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex) Then
                                         Dim THMRowIndex As Integer = THM_CVMap(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex)
 
-                                        If THMRowIndex > 0 Then ChenhLechTHMFormula = "+PRODUCT(G" & cvtlkeyindexofbccv + 1 & ";I" & cvtlkeyindexofbccv + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
+                                        If THMRowIndex > 0 Then ChenhLechTHMFormula = "+PRODUCT(G" & RowIndex_Z999 + 1 & ";I" & RowIndex_Z999 + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                     End If
 
                                     .Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & RowIndex_NhomBuGia + 2 & ":J" & RowIndex + 1 & ")" & ChenhLechTHMFormula
@@ -492,10 +492,10 @@ Namespace ExportExcel_QT
                                 If s = "" Then Exit Select
 
                                 Dim ChenhLechTHMFormula As String = ""
-                                If cvtlkeyindexofbccv > 0 AndAlso THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex) Then
+                                If RowIndex_Z999 > 0 AndAlso THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex) Then
                                     Dim THMRowIndex As Integer = THM_CVMap(iHMIndex & ">" & MSCV_CV & ">" & cvtlkeyindex)
 
-                                    If THMRowIndex > 0 Then ChenhLechTHMFormula = "+PRODUCT(G" & cvtlkeyindexofbccv + 1 & ";I" & cvtlkeyindexofbccv + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
+                                    If THMRowIndex > 0 Then ChenhLechTHMFormula = "+PRODUCT(G" & RowIndex_Z999 + 1 & ";I" & RowIndex_Z999 + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                 End If
 
                                 s = s.ToLower
