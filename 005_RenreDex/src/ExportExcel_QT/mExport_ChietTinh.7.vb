@@ -45,7 +45,7 @@ Namespace ExportExcel_QT
                     ' GridRowIndex uses for rebasing.
                     Dim rZ As DataRow() = GridChietTinh.Select("", "RowIndex")
                     Dim iHMStartRowIndex As Integer = RowIndex
-                    Dim bcvrow As Integer = -1
+                    Dim CVRow As Integer = -1
                     Dim GridRowIndex As Integer = -1
                     Dim bcvend As Integer = 0
                     Dim rCV As DataRow = Nothing
@@ -229,23 +229,23 @@ Namespace ExportExcel_QT
 
                             Case "CV"
                                 ' This closes the previous work item. Its rows get hairline
-                                ' borders, and EndCV runs while bcvrow and the group row indexes
+                                ' borders, and EndCV runs while CVRow and the group row indexes
                                 ' still hold that item's values, which are overwritten below.
-                                If bcvrow > 0 Then
+                                If CVRow > 0 Then
                                     'Them duong ke ke cho cac dong tren - du chua gap Het CV
                                     Dim rMerge As IRange
-                                    rMerge = .Range(bcvrow, 0, RowIndex - 1, 18)
+                                    rMerge = .Range(CVRow, 0, RowIndex - 1, 18)
                                     SetBorders(rMerge, BorderWeight.Hairline)
                                 End If
 
                                 Call EndCV_Of_ChietTinhNgang_HSDCDoc(WS, rCV,
-                                                                    bcvrow, HSCPRow,
+                                                                    CVRow, HSCPRow,
                                                                     nhomvl_rowindex,
                                                                     nhomvlp_rowindex,
                                                                     nhomnc_rowindex,
                                                                     nhomm_rowindex)
 
-                                bcvrow = RowIndex
+                                CVRow = RowIndex
 
                                 TLRows = rZ(i)("TLRows")
                                 TLRowIndex = FindTLRow(rZ(i), iHMIndex, TLRows, TLRowIndex, False)
@@ -521,14 +521,14 @@ Namespace ExportExcel_QT
                     Next
 
                     'Kẻ viền khung cho hạng mục tiếp theo - mà chưa gặp hạng mục tiếp
-                    If bcvrow > 0 Then
+                    If CVRow > 0 Then
                         Dim rMerge As IRange
-                        rMerge = .Range(bcvrow, 0, RowIndex - 1, 18)
+                        rMerge = .Range(CVRow, 0, RowIndex - 1, 18)
                         SetBorders(rMerge, BorderWeight.Hairline)
                     End If
 
                     Call EndCV_Of_ChietTinhNgang_HSDCDoc(WS, rCV,
-                                                                    bcvrow, HSCPRow,
+                                                                    CVRow, HSCPRow,
                                                                     nhomvl_rowindex,
                                                                     nhomvlp_rowindex,
                                                                     nhomnc_rowindex,
