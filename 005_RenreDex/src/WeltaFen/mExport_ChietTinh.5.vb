@@ -33,7 +33,7 @@ Namespace WeltaFen
                 If pDataInfos.Length >= 5 Then
                     yesptbghz = Converts.ToBool(pDataInfos(1), True)
                     nxhsbefhsok = Converts.ToBool(pDataInfos(2), False)
-                    ctcpvtzasd = Converts.ToBool(pDataInfos(3), False)
+                    ChiTinhCPVatTu = Converts.ToBool(pDataInfos(3), False)
                     vismsxtf = Converts.ToBool(pDataInfos(4), True)
                     If pDataInfos.Length >= 6 Then
                         GridChietTinh_GiaVTTheo = pDataInfos(5)

@@ -23,7 +23,7 @@ Namespace WeltaFen
                     If sinfothuyloi.Length = 5 Then
                         yesptbghz = BrameNix.Converts.ToBool(sinfothuyloi(1), True)
                         nxhsbefhsok = BrameNix.Converts.ToBool(sinfothuyloi(2), False)
-                        ctcpvtzasd = BrameNix.Converts.ToBool(sinfothuyloi(3), False)
+                        ChiTinhCPVatTu = BrameNix.Converts.ToBool(sinfothuyloi(3), False)
                         vismsxtf = BrameNix.Converts.ToBool(sinfothuyloi(4), True)
                     End If
 

@@ -18,7 +18,7 @@ Namespace WeltaFen
         Public adressMaps As New Hashtable
 
         Friend CoBuGiaCM As Boolean
-        Friend ctcpvtzasd As Boolean
+        Friend ChiTinhCPVatTu As Boolean
         Private vismsxtf As Boolean
         Private yesptbghz As Boolean
         Private nxhsbefhsok As Boolean
@@ -69,7 +69,7 @@ Namespace WeltaFen
                 End If
 
                 If s1.Length >= 4 Then
-                    ctcpvtzasd = ToBool(s1(3), False)
+                    ChiTinhCPVatTu = ToBool(s1(3), False)
                 End If
 
                 If s1.Length >= 5 Then
@@ -238,7 +238,7 @@ Namespace WeltaFen
             Try
                 ctmpfdst.Clear()
                 ' Set once for the whole short export.
-                ctcpvtzasd = True
+                ChiTinhCPVatTu = True
                 Dim WS As IWorksheet = WBV.ActiveWorkbook.Worksheets("Chiết tính rút gọn")
 
                 ' The short sheet is created on demand, with zeros hidden.

@@ -259,7 +259,7 @@ Partial Module mExport_ChietTinh
                             ' not reached yet. The entry is rewritten at every group header of the
                             ' item, so after the item's last header it holds every start known for
                             ' that item.
-                            If ctcpvtzasd Then
+                            If ChiTinhCPVatTu Then
                                 sLuongKey = ChietTinh_CVMap_GetKey(iHMIndex, Stt, sMSCV_Key, sCP_ThanhPhan_Loai, sCP_ThanhPhan_Nhom, Converts.ToDbl(.Cells(NhomBegin, 9).Value, 0), -1)
                                 If Not ctmpfdst.ContainsKey(sLuongKey) Then
                                     ctmpfdst.Add(sLuongKey, NhomVLBeginRow & ";" & NhomVLPBeginRow & ";" & NhomNCBeginRow & ";" & NhomMBeginRow)
