@@ -145,8 +145,8 @@ Partial Module mExport_ChietTinh
                                 Case 2
                                 Case 3
                                     ' Column D text is painted white when column B is empty and
-                                    ' vismsxtf is off.
-                                    If vismsxtf = False And TenH = "" Then
+                                    ' HienMSVT is off.
+                                    If HienMSVT = False And TenH = "" Then
                                         .Cells(RowIndex, ic).Font.Color = System.Drawing.Color.White
                                     End If
                                 Case Else

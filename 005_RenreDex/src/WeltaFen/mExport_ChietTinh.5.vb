@@ -34,7 +34,7 @@ Namespace WeltaFen
                     yesptbghz = Converts.ToBool(pDataInfos(1), True)
                     nxhsbefhsok = Converts.ToBool(pDataInfos(2), False)
                     ChiTinhCPVatTu = Converts.ToBool(pDataInfos(3), False)
-                    vismsxtf = Converts.ToBool(pDataInfos(4), True)
+                    HienMSVT = Converts.ToBool(pDataInfos(4), True)
                     If pDataInfos.Length >= 6 Then
                         GridChietTinh_GiaVTTheo = pDataInfos(5)
                     End If
@@ -156,9 +156,9 @@ Namespace WeltaFen
                                 .Color = eRange.ForeColor
 
                                 ' Column D text is hidden in white on rows with no STT when
-                                ' vismsxtf is off.
+                                ' HienMSVT is off.
                                 If Cot = 3 Then
-                                    If Not vismsxtf And TLSTT = "" Then
+                                    If Not HienMSVT And TLSTT = "" Then
                                         .Color = System.Drawing.Color.White
                                     End If
                                 End If

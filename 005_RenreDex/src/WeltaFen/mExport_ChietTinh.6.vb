@@ -24,7 +24,7 @@ Namespace WeltaFen
                         yesptbghz = BrameNix.Converts.ToBool(sinfothuyloi(1), True)
                         nxhsbefhsok = BrameNix.Converts.ToBool(sinfothuyloi(2), False)
                         ChiTinhCPVatTu = BrameNix.Converts.ToBool(sinfothuyloi(3), False)
-                        vismsxtf = BrameNix.Converts.ToBool(sinfothuyloi(4), True)
+                        HienMSVT = BrameNix.Converts.ToBool(sinfothuyloi(4), True)
                     End If
 
                     ' Even with nothing to write, one row is consumed, so the next block still

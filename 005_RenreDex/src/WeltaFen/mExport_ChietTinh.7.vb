@@ -19,7 +19,7 @@ Namespace WeltaFen
 
         Friend CoBuGiaCM As Boolean
         Friend ChiTinhCPVatTu As Boolean
-        Private vismsxtf As Boolean
+        Private HienMSVT As Boolean
         Private yesptbghz As Boolean
         Private nxhsbefhsok As Boolean
         Private PercentageRows As List(Of Integer)
@@ -73,7 +73,7 @@ Namespace WeltaFen
                 End If
 
                 If s1.Length >= 5 Then
-                    vismsxtf = ToBool(s1(4), True)
+                    HienMSVT = ToBool(s1(4), True)
                 End If
 
 
@@ -179,7 +179,7 @@ Namespace WeltaFen
             End If
 
             ' Column D is hidden only for the standard vertical layout.
-            If vismsxtf = False AndAlso s = "RenreDex.cChietTinhDoc_Chuan" Then
+            If HienMSVT = False AndAlso s = "RenreDex.cChietTinhDoc_Chuan" Then
                 WS.Cells("D10").EntireColumn.Hidden = True
             End If
         End Function

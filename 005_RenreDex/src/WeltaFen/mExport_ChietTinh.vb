@@ -78,7 +78,7 @@ Partial Module mExport_ChietTinh
 
                     Dim sCotLoai As String = ""
                     ' Columns 0 to 9 of the data row become sheet columns A to J, and later cases
-                    ' overwrite some of them with formulas. When vismsxtf is off and column B is
+                    ' overwrite some of them with formulas. When HienMSVT is off and column B is
                     ' empty, the D text is made white so it does not show.
                     For ColInx As Int32 = 0 To 9
                         sCP = aNC(RowIndexInTableData)(ColInx)
@@ -89,7 +89,7 @@ Partial Module mExport_ChietTinh
                         ElseIf ColInx = 2 Then
                             Continue For
                         ElseIf ColInx = 3 Then
-                            If Not vismsxtf And sCotLoai = "" Then .Cells(RowIndex, ColInx).Font.Color = System.Drawing.Color.White
+                            If Not HienMSVT And sCotLoai = "" Then .Cells(RowIndex, ColInx).Font.Color = System.Drawing.Color.White
                         End If
                     Next ColInx
 
