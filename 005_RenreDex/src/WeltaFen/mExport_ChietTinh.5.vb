@@ -31,7 +31,7 @@ Namespace WeltaFen
                 ' values.
                 Dim pDataInfos() As String = Split(CStr(HMData.DatasInfos("Data14")), ";")
                 If pDataInfos.Length >= 5 Then
-                    yesptbghz = Converts.ToBool(pDataInfos(1), True)
+                    CoPhanTichBuGia = Converts.ToBool(pDataInfos(1), True)
                     nxhsbefhsok = Converts.ToBool(pDataInfos(2), False)
                     ChiTinhCPVatTu = Converts.ToBool(pDataInfos(3), False)
                     HienMSVT = Converts.ToBool(pDataInfos(4), True)

@@ -21,7 +21,7 @@ Namespace WeltaFen
                     ' held.
                     Dim sinfothuyloi As String() = Split(HMData.DatasInfos("Data14"), ";")
                     If sinfothuyloi.Length = 5 Then
-                        yesptbghz = BrameNix.Converts.ToBool(sinfothuyloi(1), True)
+                        CoPhanTichBuGia = BrameNix.Converts.ToBool(sinfothuyloi(1), True)
                         nxhsbefhsok = BrameNix.Converts.ToBool(sinfothuyloi(2), False)
                         ChiTinhCPVatTu = BrameNix.Converts.ToBool(sinfothuyloi(3), False)
                         HienMSVT = BrameNix.Converts.ToBool(sinfothuyloi(4), True)

@@ -20,7 +20,7 @@ Namespace WeltaFen
         Friend CoBuGiaCM As Boolean
         Friend ChiTinhCPVatTu As Boolean
         Private HienMSVT As Boolean
-        Private yesptbghz As Boolean
+        Private CoPhanTichBuGia As Boolean
         Private nxhsbefhsok As Boolean
         Private PercentageRows As List(Of Integer)
 
@@ -61,7 +61,7 @@ Namespace WeltaFen
                 s1 = Split(sInfo, ";")
                 s = s1(0)
                 If s1.Length >= 2 Then
-                    yesptbghz = ToBool(s1(1), True)
+                    CoPhanTichBuGia = ToBool(s1(1), True)
                 End If
 
                 If s1.Length >= 3 Then
@@ -100,7 +100,7 @@ Namespace WeltaFen
                 End If
             End If
 
-            If yesptbghz Then
+            If CoPhanTichBuGia Then
                 Dim sBuGia As String = CStr(HMData.DatasInfos.Item("Data10"))
                 If sBuGia = "" Then
                     CoBuGiaCM = False
