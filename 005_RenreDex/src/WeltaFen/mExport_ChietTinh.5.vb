@@ -32,7 +32,7 @@ Namespace WeltaFen
                 Dim pDataInfos() As String = Split(CStr(HMData.DatasInfos("Data14")), ";")
                 If pDataInfos.Length >= 5 Then
                     CoPhanTichBuGia = Converts.ToBool(pDataInfos(1), True)
-                    nxhsbefhsok = Converts.ToBool(pDataInfos(2), False)
+                    NhanHeSoTruocBuGiaCM = Converts.ToBool(pDataInfos(2), False)
                     ChiTinhCPVatTu = Converts.ToBool(pDataInfos(3), False)
                     HienMSVT = Converts.ToBool(pDataInfos(4), True)
                     If pDataInfos.Length >= 6 Then

@@ -22,7 +22,7 @@ Namespace WeltaFen
                     Dim sinfothuyloi As String() = Split(HMData.DatasInfos("Data14"), ";")
                     If sinfothuyloi.Length = 5 Then
                         CoPhanTichBuGia = BrameNix.Converts.ToBool(sinfothuyloi(1), True)
-                        nxhsbefhsok = BrameNix.Converts.ToBool(sinfothuyloi(2), False)
+                        NhanHeSoTruocBuGiaCM = BrameNix.Converts.ToBool(sinfothuyloi(2), False)
                         ChiTinhCPVatTu = BrameNix.Converts.ToBool(sinfothuyloi(3), False)
                         HienMSVT = BrameNix.Converts.ToBool(sinfothuyloi(4), True)
                     End If

@@ -21,7 +21,7 @@ Namespace WeltaFen
         Friend ChiTinhCPVatTu As Boolean
         Private HienMSVT As Boolean
         Private CoPhanTichBuGia As Boolean
-        Private nxhsbefhsok As Boolean
+        Private NhanHeSoTruocBuGiaCM As Boolean
         Private PercentageRows As List(Of Integer)
 
         Private GridChietTinh_GiaVTTheo As String
@@ -65,7 +65,7 @@ Namespace WeltaFen
                 End If
 
                 If s1.Length >= 3 Then
-                    nxhsbefhsok = ToBool(s1(2), False)
+                    NhanHeSoTruocBuGiaCM = ToBool(s1(2), False)
                 End If
 
                 If s1.Length >= 4 Then
