@@ -204,7 +204,7 @@ Partial Module mExport_ChietTinh
                                     ' replaces an earlier VL one in the TTPK and direct-cost sums.
                                     rch = RowIndex
                                     thmach = "NhomVL"
-                                    If amcalrdg_VL = True Then
+                                    If TuDongTinhLaiDonGia_VL = True Then
                                         ' The link names the sheet 'Chiết tính', so it points into
                                         ' WS only when WS carries that name. Columns 13 to 16 are
                                         ' N to Q, the same columns the VT rows read back under
@@ -216,28 +216,28 @@ Partial Module mExport_ChietTinh
 
                                     rch = RowIndex
                                     thmach = "NhomVLC"
-                                    If amcalrdg_VL = True Then
+                                    If TuDongTinhLaiDonGia_VL = True Then
                                         wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
 
                                 Case "NhomVLP"
                                     rct = RowIndex
                                     thmach = "NhomVLP"
-                                    If amcalrdg_VL = True Then
+                                    If TuDongTinhLaiDonGia_VL = True Then
                                         wsTL.Cells(TLRowIndex, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
 
                                 Case "NhomNC"
                                     rdg = RowIndex
                                     thmach = "NhomNC"
-                                    If amcalrdg_VL = True Then
+                                    If TuDongTinhLaiDonGia_VL = True Then
                                         wsTL.Cells(TLRowIndex, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
 
                                 Case "NhomM"
                                     rdo = RowIndex
                                     thmach = "NhomM"
-                                    If amcalrdg_VL = True Then
+                                    If TuDongTinhLaiDonGia_VL = True Then
                                         wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
                                     RowIndex_NhomBuGia = -1

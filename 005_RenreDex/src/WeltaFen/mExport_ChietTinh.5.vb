@@ -342,7 +342,7 @@ Namespace WeltaFen
                                             End If
                                         End If
                                     End If
-                                    If amcalrdg_VL Then
+                                    If TuDongTinhLaiDonGia_VL Then
                                         ' Expects another row after the group row. On the last row
                                         ' this index is out of range, and the outer Catch ends the
                                         ' export.
@@ -371,7 +371,7 @@ Namespace WeltaFen
                                             End If
                                         End If
                                     End If
-                                    If amcalrdg_VL Then
+                                    If TuDongTinhLaiDonGia_VL Then
                                         Dim sTPHP1 As String = arrRows(iRowIndex + 1).Item("ThanhPhanHP")
                                         eRange = New WelroVan.Range(1, 1, sTPHP1)
                                         sTPHP1 = Converts.ToStr(eRange.Value, "")
@@ -381,7 +381,7 @@ Namespace WeltaFen
                                     End If
                                 Case "NhomVLP"
                                     GridChietTinh_NhomPreviousTPHP = "NhomVLP"
-                                    If amcalrdg_VLp Then
+                                    If TuDongTinhLaiDonGia_VLp Then
                                         Dim sTPHP1 As String = arrRows(iRowIndex + 1).Item("ThanhPhanHP")
                                         eRange = New WelroVan.Range(1, 1, sTPHP1)
                                         sTPHP1 = Converts.ToStr(eRange.Value, "")
@@ -407,7 +407,7 @@ Namespace WeltaFen
                                             End If
                                         End If
                                     End If
-                                    If amcalrdg_NC Then
+                                    If TuDongTinhLaiDonGia_NC Then
                                         Dim sTPHP1 As String = arrRows(iRowIndex + 1).Item("ThanhPhanHP")
                                         eRange = New WelroVan.Range(1, 1, sTPHP1)
                                         sTPHP1 = Converts.ToStr(eRange.Value, "")
@@ -450,7 +450,7 @@ Namespace WeltaFen
                                             WS.Cells("J" & (RowIndex + 1)).Formula = ppHangMuc_ThanhPhanHP1
                                         End If
                                     End If
-                                    If amcalrdg_May Then
+                                    If TuDongTinhLaiDonGia_May Then
                                         Dim sTPHP1 As String = arrRows(iRowIndex + 1).Item("ThanhPhanHP")
                                         eRange = New WelroVan.Range(1, 1, sTPHP1)
                                         sTPHP1 = Converts.ToStr(eRange.Value, "")

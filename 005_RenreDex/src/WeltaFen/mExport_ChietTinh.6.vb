@@ -168,7 +168,7 @@ Namespace WeltaFen
                                 Select Case sVal_CurNhom
                                     Case "NhomVL"
                                         CongThucMayVeVatLieu = "NhomVL"
-                                        If amcalrdg_VL Then
+                                        If TuDongTinhLaiDonGia_VL Then
                                             ' The header's J cell feeds the quantity sheet: column
                                             ' N for NhomVL and NhomVLC, O for NhomVLP, P for
                                             ' NhomNC, Q for NhomM. NhomVL and NhomVLC write the
@@ -178,22 +178,22 @@ Namespace WeltaFen
                                         End If
                                     Case "NhomVLC"
                                         CongThucMayVeVatLieu = "NhomVLC"
-                                        If amcalrdg_VL Then
+                                        If TuDongTinhLaiDonGia_VL Then
                                             wsTL.Cells(tlrn, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomVLP"
                                         CongThucMayVeVatLieu = "NhomVLP"
-                                        If amcalrdg_VL Then
+                                        If TuDongTinhLaiDonGia_VL Then
                                             wsTL.Cells(tlrn, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomNC"
                                         CongThucMayVeVatLieu = "NhomNC"
-                                        If amcalrdg_VL Then
+                                        If TuDongTinhLaiDonGia_VL Then
                                             wsTL.Cells(tlrn, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomM"
                                         CongThucMayVeVatLieu = "NhomM"
-                                        If amcalrdg_VL Then
+                                        If TuDongTinhLaiDonGia_VL Then
                                             wsTL.Cells(tlrn, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                         ' Only a machine group clears the three adjustment

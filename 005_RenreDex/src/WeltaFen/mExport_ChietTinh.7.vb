@@ -28,10 +28,10 @@ Namespace WeltaFen
         Private CotGiaVL As String
         Private CotGiaNC As String
         Private CotGiaM As String
-        Private amcalrdg_VL As Boolean
-        Private amcalrdg_VLp As Boolean
-        Private amcalrdg_NC As Boolean
-        Private amcalrdg_May As Boolean
+        Private TuDongTinhLaiDonGia_VL As Boolean
+        Private TuDongTinhLaiDonGia_VLp As Boolean
+        Private TuDongTinhLaiDonGia_NC As Boolean
+        Private TuDongTinhLaiDonGia_May As Boolean
         Private CoTuDongTinhLaiDonGia As Boolean
         Private wsTL As IWorksheet
         Private LogVTRows As New Hashtable
@@ -109,10 +109,10 @@ Namespace WeltaFen
                 End If
             End If
 
-            amcalrdg_VL = False
-            amcalrdg_VLp = False
-            amcalrdg_NC = False
-            amcalrdg_May = False
+            TuDongTinhLaiDonGia_VL = False
+            TuDongTinhLaiDonGia_VLp = False
+            TuDongTinhLaiDonGia_NC = False
+            TuDongTinhLaiDonGia_May = False
             CoTuDongTinhLaiDonGia = False
 
             ' The automatic unit-price recalculation flags are read only when unit prices are
@@ -126,12 +126,12 @@ Namespace WeltaFen
                     s1 = Split(sInfo, ";")
 
                     If s1.Length = 4 Then
-                        amcalrdg_VL = ToBool(s1(0), False)
-                        amcalrdg_VLp = ToBool(s1(1), False)
-                        amcalrdg_NC = ToBool(s1(2), False)
-                        amcalrdg_May = ToBool(s1(3), False)
+                        TuDongTinhLaiDonGia_VL = ToBool(s1(0), False)
+                        TuDongTinhLaiDonGia_VLp = ToBool(s1(1), False)
+                        TuDongTinhLaiDonGia_NC = ToBool(s1(2), False)
+                        TuDongTinhLaiDonGia_May = ToBool(s1(3), False)
 
-                        CoTuDongTinhLaiDonGia = amcalrdg_VL Or amcalrdg_VLp Or amcalrdg_NC Or amcalrdg_May
+                        CoTuDongTinhLaiDonGia = TuDongTinhLaiDonGia_VL Or TuDongTinhLaiDonGia_VLp Or TuDongTinhLaiDonGia_NC Or TuDongTinhLaiDonGia_May
 
                     End If
                 End If
@@ -232,7 +232,7 @@ Namespace WeltaFen
         ''' <summary>
         ''' Writes a short breakdown for every item in the project. To do this it borrows the
         ''' on-screen breakdown grid, so the grid's table, the current item index, the item's
-        ''' ChiTinhCPVatTu property and amcalrdg_VL are saved first and restored after the loop.
+        ''' ChiTinhCPVatTu property and TuDongTinhLaiDonGia_VL are saved first and restored after the loop.
         ''' </summary>
         Friend Function Write_ChietTinh_RutGon(ByRef WBV As WorkbookView) As Boolean
             Try
@@ -248,12 +248,12 @@ Namespace WeltaFen
                     WS.WindowInfo.DisplayZeros = False
                 End If
                 Dim RowIndex As Integer = 0
-                Dim oK_amcalrdg_VL As Boolean
+                Dim oK_TuDongTinhLaiDonGia_VL As Boolean
                 Dim oK_HMIndex As Integer
                 Dim oK_Bang As cBaseChietTinh
                 Dim oK_ChiTinhCPVatTu As String
                 Dim oK_CoPhanTichBuGia, oK_NhanHeSoTruocBuGiaCM, oK_HienMSVT As Object
-                oK_amcalrdg_VL = amcalrdg_VL
+                oK_TuDongTinhLaiDonGia_VL = TuDongTinhLaiDonGia_VL
                 oK_HMIndex = HMIndex
                 oK_Bang = Form1.UMainContents1.UHMEditor1.UDuThau1.GridChietTinh1.BangChietTinh
                 oK_ChiTinhCPVatTu = CurentHM.getProperties.Item("ChiTinhCPVatTu")
@@ -287,7 +287,7 @@ Namespace WeltaFen
                     Dim chtinh As DataTable = Form1.UMainContents1.UHMEditor1.UDuThau1.GridChietTinh1.BangChietTinh.Data
 
                     ' Cleared for each item before writing it.
-                    amcalrdg_VL = False
+                    TuDongTinhLaiDonGia_VL = False
 
                     Call Write_ChietTinh_HM_ChietTinhDoc(chtinh, i, WBV, WS, RowIndex)
 
@@ -297,7 +297,7 @@ Namespace WeltaFen
                 ' Di lai ten bang goc
                 Form1.UMainContents1.UHMEditor1.UDuThau1.GridChietTinh1.setBangChietTinh = oK_Bang
                 HMIndex = oK_HMIndex
-                amcalrdg_VL = oK_amcalrdg_VL
+                TuDongTinhLaiDonGia_VL = oK_TuDongTinhLaiDonGia_VL
 
                 mSGFunctions.AnHeSoBang1(WS, "I", -1, -1)
                 If WS.Cells("B5").EntireMergeArea.CellCount > 1 Then
