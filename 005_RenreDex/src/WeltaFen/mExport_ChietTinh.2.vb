@@ -28,7 +28,7 @@ Partial Module mExport_ChietTinh
                 Dim sCellValue, ma As String
                 ma = ""
                 Dim mgd As String ' group cu
-                Dim mv() As String
+                Dim arrStr() As String
                 ' Rows are taken in RowIndex order. The formula shifts below rely on each row's
                 ' rdx matching its source position.
                 Dim SortedRows() As DataRow = Data.Select("", "RowIndex")
@@ -43,7 +43,7 @@ Partial Module mExport_ChietTinh
                 Dim mach As String = ""
                 Dim ma1 As String = ""
                 Dim dvt As String = ""
-                Dim madvt As Integer = -1
+                Dim iBangGiaRow As Integer = -1
                 Dim rcr6v As Integer = -1
                 Dim rch As Integer = -1
                 Dim rct As Integer = -1
@@ -56,10 +56,10 @@ Partial Module mExport_ChietTinh
                 Dim thstt As String = ""
                 Dim thmach As String = ""
                 Dim rxd As Integer = -1
-                Dim rdgm As Integer = -1
+                Dim iPTVTRow As Integer = -1
                 Dim TLRowIndex As Integer
                 Dim TLRows As String = ""
-                Dim nmthm As Integer = -1
+                Dim SoThuTuTL As Integer = -1
                 RowIndex_NhomBuGia = -1
                 For i As Integer = 0 To SortedRows.Length - 1
                     ' mgd keeps the previous row's group code, which the coefficient rows test.
@@ -150,11 +150,11 @@ Partial Module mExport_ChietTinh
                         Case "CV"
 
                             TLRowIndex = FindTLRow(SortedRows(i), iHMIndex, TLRows, TLRowIndex, False)
-                            nmthm = -1
+                            SoThuTuTL = -1
                             If TienLuong_RowIndexConversionInv.ContainsKey(TLRowIndex) Then
                                 sCellValue = TienLuong_RowIndexConversionInv(TLRowIndex)
-                                mv = Split(sCellValue, ">")
-                                nmthm = BrameNix.Converts.ToInt(mv(1), 0)
+                                arrStr = Split(sCellValue, ">")
+                                SoThuTuTL = BrameNix.Converts.ToInt(arrStr(1), 0)
                             End If
 
                             ' Closes the hairline border of the previous work item's block before
@@ -252,16 +252,16 @@ Partial Module mExport_ChietTinh
 
                         Case "VT"
 
-                            madvt = -1
+                            iBangGiaRow = -1
                             ' G is linked to PTVT only when a row is found; otherwise the copied
                             ' value stays.
-                            rdgm = FindPTVTRow(SortedRows(i), iHMIndex, TLRowIndex)
-                            If rdgm > 0 Then
-                                .Cells(RowIndex, 6).Formula = "=PTVT!G" & rdgm + 1
+                            iPTVTRow = FindPTVTRow(SortedRows(i), iHMIndex, TLRowIndex)
+                            If iPTVTRow > 0 Then
+                                .Cells(RowIndex, 6).Formula = "=PTVT!G" & iPTVTRow + 1
                             End If
                             .Cells(RowIndex, 6).NumberFormat = "###,##0.0000"
 
-                            madvt = -1
+                            iBangGiaRow = -1
                             ' A Z...999 row prices a percentage of the group's earlier items.
                             ' Example: after rows 31 and 32, thstt is "+G31*H31+G32*H32" and H
                             ' becomes "=(G31*H31+G32*H32)/100". Items below it in the group are
@@ -274,12 +274,12 @@ Partial Module mExport_ChietTinh
                             Else
                                 thstt &= ("+Gz*Hz").Replace("z", RowIndex + 1)
                                 If thmach = "NhomM" Then
-                                    madvt = FindMRow(SortedRows(i), iHMIndex)
-                                    If madvt > 0 Then
-                                        .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá Máy'!E" & madvt + 1
-                                        .Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & madvt + 1
+                                    iBangGiaRow = FindMRow(SortedRows(i), iHMIndex)
+                                    If iBangGiaRow > 0 Then
+                                        .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá Máy'!E" & iBangGiaRow + 1
+                                        .Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & iBangGiaRow + 1
                                         ' CoBuGiaCM picks the machine price column, J or O.
-                                        .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & madvt + 1
+                                        .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & iBangGiaRow + 1
                                     ElseIf rscv = "" Then
                                         sCellValue = SortedRows(i)("ThanhPhanHP") : R.FromStr(1, 1, sCellValue) : sCellValue = BrameNix.Converts.ToStr(R.Value, "")
                                         ' The first three characters are skipped before the text
@@ -289,22 +289,22 @@ Partial Module mExport_ChietTinh
                                     End If
 
                                 ElseIf thmach = "NhomNC" Then
-                                    madvt = FindNCRow(SortedRows(i), iHMIndex)
-                                    If madvt > 0 Then
-                                        .Cells(RowIndex, 4).Formula = "=""" & " - " & """ & 'Giá NC'!E" & madvt + 1
-                                        .Cells(RowIndex, 5).Formula = "='Giá NC'!F" & madvt + 1
-                                        .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & madvt + 1
+                                    iBangGiaRow = FindNCRow(SortedRows(i), iHMIndex)
+                                    If iBangGiaRow > 0 Then
+                                        .Cells(RowIndex, 4).Formula = "=""" & " - " & """ & 'Giá NC'!E" & iBangGiaRow + 1
+                                        .Cells(RowIndex, 5).Formula = "='Giá NC'!F" & iBangGiaRow + 1
+                                        .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & iBangGiaRow + 1
                                     ElseIf rscv = "" Then
                                         sCellValue = SortedRows(i)("ThanhPhanHP") : R.FromStr(1, 1, sCellValue) : sCellValue = BrameNix.Converts.ToStr(R.Value, "")
                                         sCellValue = sCellValue.Substring(3) : If sCellValue.ToLower.Contains("theo đơn giá") = True Then .Cells(RowIndex, 7).Formula = "='Tiên lượng'!P" & (TLRowIndex + 1)
                                     End If
 
                                 ElseIf thmach.StartsWith("NhomVL") Then
-                                    madvt = FindVLRow(SortedRows(i), iHMIndex)
-                                    If madvt > 0 Then
-                                        .Cells(RowIndex, 4).Formula = "=""" & " - " & """ & 'Giá VL'!E" & madvt + 1
-                                        .Cells(RowIndex, 5).Formula = "='Giá VL'!F" & madvt + 1
-                                        .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & madvt + 1
+                                    iBangGiaRow = FindVLRow(SortedRows(i), iHMIndex)
+                                    If iBangGiaRow > 0 Then
+                                        .Cells(RowIndex, 4).Formula = "=""" & " - " & """ & 'Giá VL'!E" & iBangGiaRow + 1
+                                        .Cells(RowIndex, 5).Formula = "='Giá VL'!F" & iBangGiaRow + 1
+                                        .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & iBangGiaRow + 1
                                     ElseIf rscv = "" Then
                                         sCellValue = SortedRows(i)("ThanhPhanHP") : R.FromStr(1, 1, sCellValue) : sCellValue = BrameNix.Converts.ToStr(R.Value, "")
                                         sCellValue = sCellValue.Substring(3)
@@ -324,10 +324,10 @@ Partial Module mExport_ChietTinh
                             .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(thmach = "NhomM", "X", IIf(thmach = "NhomNC", "W", "V")) & (TLRowIndex + 1)
                             .Cells(RowIndex, 9).Formula = "=PRODUCT(Gz;Hz;Iz)".Replace("z", RowIndex + 1)
 
-                            If thmach = "NhomM" AndAlso madvt > 0 Then
-                                gnm1 &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & madvt + 1 & ")").Replace("z", RowIndex + 1)
-                                gnm2 &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & madvt + 1 & ")").Replace("z", RowIndex + 1)
-                                gxdnt &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & madvt + 1 & ")").Replace("z", RowIndex + 1)
+                            If thmach = "NhomM" AndAlso iBangGiaRow > 0 Then
+                                gnm1 &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                gnm2 &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                gxdnt &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
                             End If
 
                             RowIndex_NhomBuGia = -1
@@ -385,15 +385,15 @@ Partial Module mExport_ChietTinh
                             If RowIndex_NhomBuGia <= 0 Then Exit Select
 
                             Dim xu As String = ""
-                            Dim cr6t As Integer
+                            Dim THMRowIndex As Integer
                             If rcr6v > 0 Then
-                                If THM_CVMap.ContainsKey(iHMIndex & ">" & mach & ">" & nmthm) Then
-                                    cr6t = THM_CVMap(iHMIndex & ">" & mach & ">" & nmthm)
-                                    If cr6t > 0 Then
+                                If THM_CVMap.ContainsKey(iHMIndex & ">" & mach & ">" & SoThuTuTL) Then
+                                    THMRowIndex = THM_CVMap(iHMIndex & ">" & mach & ">" & SoThuTuTL)
+                                    If THMRowIndex > 0 Then
                                         ' Adds the Z...999 row's quantity times the difference of
                                         ' THM X and R at the row found for this item, group and
                                         ' quantity row.
-                                        xu = "+PRODUCT(G" & rcr6v + 1 & ";I" & rcr6v + 1 & ";THM!Xz-THM!Rz".Replace("z", cr6t + 1) & ")"
+                                        xu = "+PRODUCT(G" & rcr6v + 1 & ";I" & rcr6v + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                     End If
                                 End If
                             End If
@@ -410,12 +410,12 @@ Partial Module mExport_ChietTinh
                                 Exit Select
                             End If
                             Dim xu As String = ""
-                            Dim cr6t As Integer
+                            Dim THMRowIndex As Integer
                             If rcr6v > 0 Then
-                                If THM_CVMap.ContainsKey(iHMIndex & ">" & mach & ">" & nmthm) Then
-                                    cr6t = THM_CVMap(iHMIndex & ">" & mach & ">" & nmthm)
-                                    If cr6t > 0 Then
-                                        xu = "+PRODUCT(G" & rcr6v + 1 & ";I" & rcr6v + 1 & ";THM!Xz-THM!Rz".Replace("z", cr6t + 1) & ")"
+                                If THM_CVMap.ContainsKey(iHMIndex & ">" & mach & ">" & SoThuTuTL) Then
+                                    THMRowIndex = THM_CVMap(iHMIndex & ">" & mach & ">" & SoThuTuTL)
+                                    If THMRowIndex > 0 Then
+                                        xu = "+PRODUCT(G" & rcr6v + 1 & ";I" & rcr6v + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                     End If
                                 End If
                             End If
