@@ -50,9 +50,9 @@ Partial Module mExport_ChietTinh
                 Dim rdg As Integer = -1
                 Dim rdo As Integer = -1
                 Dim rcvlp As Integer = -1
-                Dim gnm1 As String = ""
-                Dim gnm2 As String = ""
-                Dim gxdnt As String = ""
+                Dim GCTCongThucChoTP_Nguyengia As String = ""
+                Dim GCTCongThucChoTP_May As String = ""
+                Dim GCTCongThucChoTP_Nhienlieu As String = ""
                 Dim thstt As String = ""
                 Dim thmach As String = ""
                 Dim rxd As Integer = -1
@@ -178,9 +178,9 @@ Partial Module mExport_ChietTinh
                                 rdg = -1
                                 rdo = -1
                                 RowIndex_NhomBuGia = -1
-                                gnm1 = ""
-                                gnm2 = ""
-                                gxdnt = ""
+                                GCTCongThucChoTP_Nguyengia = ""
+                                GCTCongThucChoTP_May = ""
+                                GCTCongThucChoTP_Nhienlieu = ""
                                 thstt = ""
                                 thmach = ""
                             End With
@@ -241,9 +241,9 @@ Partial Module mExport_ChietTinh
                                         wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
                                     RowIndex_NhomBuGia = -1
-                                    gnm1 = ""
-                                    gnm2 = ""
-                                    gxdnt = ""
+                                    GCTCongThucChoTP_Nguyengia = ""
+                                    GCTCongThucChoTP_May = ""
+                                    GCTCongThucChoTP_Nhienlieu = ""
                             End Select
                             ' thstt collects only the current group's items for its Z...999 row.
                             thstt = ""
@@ -325,9 +325,9 @@ Partial Module mExport_ChietTinh
                             .Cells(RowIndex, 9).Formula = "=PRODUCT(Gz;Hz;Iz)".Replace("z", RowIndex + 1)
 
                             If thmach = "NhomM" AndAlso iBangGiaRow > 0 Then
-                                gnm1 &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
-                                gnm2 &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
-                                gxdnt &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                GCTCongThucChoTP_Nguyengia &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                GCTCongThucChoTP_May &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                GCTCongThucChoTP_Nhienlieu &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
                             End If
 
                             RowIndex_NhomBuGia = -1
@@ -371,11 +371,11 @@ Partial Module mExport_ChietTinh
                             Else
                                 x1 = x1.ToLower
                                 If x1.Contains("nguyên giá") = True Then
-                                    If gnm1 <> "" Then .Cells(RowIndex, 9).Formula = "=" & gnm1.Substring(1)
+                                    If GCTCongThucChoTP_Nguyengia <> "" Then .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1)
                                 ElseIf x1.Contains("lái") = True Then
-                                    If gnm2 <> "" Then .Cells(RowIndex, 9).Formula = "=" & gnm2.Substring(1)
+                                    If GCTCongThucChoTP_May <> "" Then .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1)
                                 ElseIf x1.Contains("nhiên liệu") = True Then
-                                    If gxdnt <> "" Then .Cells(RowIndex, 9).Formula = "=" & gxdnt.Substring(1)
+                                    If GCTCongThucChoTP_Nhienlieu <> "" Then .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1)
                                 End If
                             End If
 
@@ -421,14 +421,14 @@ Partial Module mExport_ChietTinh
                             End If
                             x1 = x1.ToLower
                             If x1.Contains("nguyên giá") = True Then
-                                If gnm1 = "" Then Exit Select
-                                .Cells(RowIndex, 9).Formula = "=" & gnm1.Substring(1) & xu
+                                If GCTCongThucChoTP_Nguyengia = "" Then Exit Select
+                                .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & xu
                             ElseIf x1.Contains("lái") = True Then
-                                If gnm2 = "" Then Exit Select
-                                .Cells(RowIndex, 9).Formula = "=" & gnm2.Substring(1) & xu
+                                If GCTCongThucChoTP_May = "" Then Exit Select
+                                .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & xu
                             ElseIf x1.Contains("nhiên liệu") = True Then
-                                If gxdnt = "" Then Exit Select
-                                .Cells(RowIndex, 9).Formula = "=" & gxdnt.Substring(1) & xu
+                                If GCTCongThucChoTP_Nhienlieu = "" Then Exit Select
+                                .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & xu
                             End If
 
                         Case "NhomBuGia"
