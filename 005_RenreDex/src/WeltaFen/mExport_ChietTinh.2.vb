@@ -44,7 +44,7 @@ Partial Module mExport_ChietTinh
                 Dim ma1 As String = ""
                 Dim dvt As String = ""
                 Dim iBangGiaRow As Integer = -1
-                Dim rcr6v As Integer = -1
+                Dim GridChietTinh_Nguyenlieu_RowIndex As Integer = -1
                 Dim rch As Integer = -1
                 Dim rct As Integer = -1
                 Dim rdg As Integer = -1
@@ -53,8 +53,8 @@ Partial Module mExport_ChietTinh
                 Dim GCTCongThucChoTP_Nguyengia As String = ""
                 Dim GCTCongThucChoTP_May As String = ""
                 Dim GCTCongThucChoTP_Nhienlieu As String = ""
-                Dim thstt As String = ""
-                Dim thmach As String = ""
+                Dim CongThucPhanTramCP As String = ""
+                Dim GridChietTinh_NhomPreviousTPHP As String = ""
                 Dim rxd As Integer = -1
                 Dim iPTVTRow As Integer = -1
                 Dim TLRowIndex As Integer
@@ -181,18 +181,18 @@ Partial Module mExport_ChietTinh
                                 GCTCongThucChoTP_Nguyengia = ""
                                 GCTCongThucChoTP_May = ""
                                 GCTCongThucChoTP_Nhienlieu = ""
-                                thstt = ""
-                                thmach = ""
+                                CongThucPhanTramCP = ""
+                                GridChietTinh_NhomPreviousTPHP = ""
                             End With
 
 
                         Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
 
-                            ' This must run before rxd and thmach are overwritten, because it
+                            ' This must run before rxd and GridChietTinh_NhomPreviousTPHP are overwritten, because it
                             ' receives the previous group's code and start row.
                             EndNhomVT(WS, mgd, rxd, RowIndex)
 
-                            thmach = ma
+                            GridChietTinh_NhomPreviousTPHP = ma
                             ' Coefficient rows sum J from rxd + 2, the sheet row just below this
                             ' header.
                             rxd = RowIndex
@@ -203,7 +203,7 @@ Partial Module mExport_ChietTinh
                                     ' VL and VLC both record into rch, so a later VLC header
                                     ' replaces an earlier VL one in the TTPK and direct-cost sums.
                                     rch = RowIndex
-                                    thmach = "NhomVL"
+                                    GridChietTinh_NhomPreviousTPHP = "NhomVL"
                                     If TuDongTinhLaiDonGia_VL = True Then
                                         ' The link names the sheet 'Chiết tính', so it points into
                                         ' WS only when WS carries that name. Columns 13 to 16 are
@@ -215,28 +215,28 @@ Partial Module mExport_ChietTinh
                                 Case "NhomVLC"
 
                                     rch = RowIndex
-                                    thmach = "NhomVLC"
+                                    GridChietTinh_NhomPreviousTPHP = "NhomVLC"
                                     If TuDongTinhLaiDonGia_VL = True Then
                                         wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
 
                                 Case "NhomVLP"
                                     rct = RowIndex
-                                    thmach = "NhomVLP"
+                                    GridChietTinh_NhomPreviousTPHP = "NhomVLP"
                                     If TuDongTinhLaiDonGia_VL = True Then
                                         wsTL.Cells(TLRowIndex, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
 
                                 Case "NhomNC"
                                     rdg = RowIndex
-                                    thmach = "NhomNC"
+                                    GridChietTinh_NhomPreviousTPHP = "NhomNC"
                                     If TuDongTinhLaiDonGia_VL = True Then
                                         wsTL.Cells(TLRowIndex, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
 
                                 Case "NhomM"
                                     rdo = RowIndex
-                                    thmach = "NhomM"
+                                    GridChietTinh_NhomPreviousTPHP = "NhomM"
                                     If TuDongTinhLaiDonGia_VL = True Then
                                         wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
@@ -245,9 +245,9 @@ Partial Module mExport_ChietTinh
                                     GCTCongThucChoTP_May = ""
                                     GCTCongThucChoTP_Nhienlieu = ""
                             End Select
-                            ' thstt collects only the current group's items for its Z...999 row.
-                            thstt = ""
-                            rcr6v = -1
+                            ' CongThucPhanTramCP collects only the current group's items for its Z...999 row.
+                            CongThucPhanTramCP = ""
+                            GridChietTinh_Nguyenlieu_RowIndex = -1
                             RowIndex_NhomBuGia = -1
 
                         Case "VT"
@@ -263,17 +263,17 @@ Partial Module mExport_ChietTinh
 
                             iBangGiaRow = -1
                             ' A Z...999 row prices a percentage of the group's earlier items.
-                            ' Example: after rows 31 and 32, thstt is "+G31*H31+G32*H32" and H
+                            ' Example: after rows 31 and 32, CongThucPhanTramCP is "+G31*H31+G32*H32" and H
                             ' becomes "=(G31*H31+G32*H32)/100". Items below it in the group are
                             ' not included.
                             If (rscv.StartsWith("Z") And rscv.EndsWith("999")) Then
                                 .Cells(RowIndex, 7).Formula = "=(0)/100"
-                                If thstt.Length >= 2 Then .Cells(RowIndex, 7).Formula = "=(" & thstt.Substring(1) & ")/100"
-                                rcr6v = RowIndex
-                                .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(thmach = "NhomM", "X", IIf(thmach = "NhomNC", "W", "V")) & (TLRowIndex + 1)
+                                If CongThucPhanTramCP.Length >= 2 Then .Cells(RowIndex, 7).Formula = "=(" & CongThucPhanTramCP.Substring(1) & ")/100"
+                                GridChietTinh_Nguyenlieu_RowIndex = RowIndex
+                                .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(GridChietTinh_NhomPreviousTPHP = "NhomM", "X", IIf(GridChietTinh_NhomPreviousTPHP = "NhomNC", "W", "V")) & (TLRowIndex + 1)
                             Else
-                                thstt &= ("+Gz*Hz").Replace("z", RowIndex + 1)
-                                If thmach = "NhomM" Then
+                                CongThucPhanTramCP &= ("+Gz*Hz").Replace("z", RowIndex + 1)
+                                If GridChietTinh_NhomPreviousTPHP = "NhomM" Then
                                     iBangGiaRow = FindMRow(SortedRows(i), iHMIndex)
                                     If iBangGiaRow > 0 Then
                                         .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá Máy'!E" & iBangGiaRow + 1
@@ -288,7 +288,7 @@ Partial Module mExport_ChietTinh
                                         sCellValue = sCellValue.Substring(3) : If sCellValue.ToLower.Contains("theo đơn giá") = True Then .Cells(RowIndex, 7).Formula = "='Tiên lượng'!Q" & (TLRowIndex + 1)
                                     End If
 
-                                ElseIf thmach = "NhomNC" Then
+                                ElseIf GridChietTinh_NhomPreviousTPHP = "NhomNC" Then
                                     iBangGiaRow = FindNCRow(SortedRows(i), iHMIndex)
                                     If iBangGiaRow > 0 Then
                                         .Cells(RowIndex, 4).Formula = "=""" & " - " & """ & 'Giá NC'!E" & iBangGiaRow + 1
@@ -299,7 +299,7 @@ Partial Module mExport_ChietTinh
                                         sCellValue = sCellValue.Substring(3) : If sCellValue.ToLower.Contains("theo đơn giá") = True Then .Cells(RowIndex, 7).Formula = "='Tiên lượng'!P" & (TLRowIndex + 1)
                                     End If
 
-                                ElseIf thmach.StartsWith("NhomVL") Then
+                                ElseIf GridChietTinh_NhomPreviousTPHP.StartsWith("NhomVL") Then
                                     iBangGiaRow = FindVLRow(SortedRows(i), iHMIndex)
                                     If iBangGiaRow > 0 Then
                                         .Cells(RowIndex, 4).Formula = "=""" & " - " & """ & 'Giá VL'!E" & iBangGiaRow + 1
@@ -321,10 +321,10 @@ Partial Module mExport_ChietTinh
                             End If
                             ' Quantity comes from V, W or X by group. This runs for Z...999 rows
                             ' too and rewrites the same formula.
-                            .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(thmach = "NhomM", "X", IIf(thmach = "NhomNC", "W", "V")) & (TLRowIndex + 1)
+                            .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(GridChietTinh_NhomPreviousTPHP = "NhomM", "X", IIf(GridChietTinh_NhomPreviousTPHP = "NhomNC", "W", "V")) & (TLRowIndex + 1)
                             .Cells(RowIndex, 9).Formula = "=PRODUCT(Gz;Hz;Iz)".Replace("z", RowIndex + 1)
 
-                            If thmach = "NhomM" AndAlso iBangGiaRow > 0 Then
+                            If GridChietTinh_NhomPreviousTPHP = "NhomM" AndAlso iBangGiaRow > 0 Then
                                 GCTCongThucChoTP_Nguyengia &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
                                 GCTCongThucChoTP_May &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
                                 GCTCongThucChoTP_Nhienlieu &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
@@ -386,14 +386,14 @@ Partial Module mExport_ChietTinh
 
                             Dim xu As String = ""
                             Dim THMRowIndex As Integer
-                            If rcr6v > 0 Then
+                            If GridChietTinh_Nguyenlieu_RowIndex > 0 Then
                                 If THM_CVMap.ContainsKey(iHMIndex & ">" & mach & ">" & SoThuTuTL) Then
                                     THMRowIndex = THM_CVMap(iHMIndex & ">" & mach & ">" & SoThuTuTL)
                                     If THMRowIndex > 0 Then
                                         ' Adds the Z...999 row's quantity times the difference of
                                         ' THM X and R at the row found for this item, group and
                                         ' quantity row.
-                                        xu = "+PRODUCT(G" & rcr6v + 1 & ";I" & rcr6v + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
+                                        xu = "+PRODUCT(G" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";I" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                     End If
                                 End If
                             End If
@@ -411,11 +411,11 @@ Partial Module mExport_ChietTinh
                             End If
                             Dim xu As String = ""
                             Dim THMRowIndex As Integer
-                            If rcr6v > 0 Then
+                            If GridChietTinh_Nguyenlieu_RowIndex > 0 Then
                                 If THM_CVMap.ContainsKey(iHMIndex & ">" & mach & ">" & SoThuTuTL) Then
                                     THMRowIndex = THM_CVMap(iHMIndex & ">" & mach & ">" & SoThuTuTL)
                                     If THMRowIndex > 0 Then
-                                        xu = "+PRODUCT(G" & rcr6v + 1 & ";I" & rcr6v + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
+                                        xu = "+PRODUCT(G" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";I" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                     End If
                                 End If
                             End If
