@@ -25,9 +25,9 @@ Partial Module mExport_ChietTinh
                 .Range("C8:D8").EntireColumn.NumberFormat = "@"
                 ' R converts each stored cell string into a Value and a Formula through FromStr.
                 Dim R As New Range(-1, -1, 0, 0)
-                Dim sCellValue, ma As String
-                ma = ""
-                Dim mgd As String ' group cu
+                Dim sCellValue, sNhomcp As String
+                sNhomcp = ""
+                Dim sNhomPrev As String ' group cu
                 Dim arrStr() As String
                 ' Rows are taken in RowIndex order. The formula shifts below rely on each row's
                 ' rdx matching its source position.
@@ -62,9 +62,9 @@ Partial Module mExport_ChietTinh
                 Dim SoThuTuTL As Integer = -1
                 RowIndex_NhomBuGia = -1
                 For i As Integer = 0 To SortedRows.Length - 1
-                    ' mgd keeps the previous row's group code, which the coefficient rows test.
-                    mgd = ma
-                    ma = SortedRows(i)("Nhom")
+                    ' sNhomPrev keeps the previous row's group code, which the coefficient rows test.
+                    sNhomPrev = sNhomcp
+                    sNhomcp = SortedRows(i)("Nhom")
                     rdx = SortedRows(i)("RowIndex")
                     rscv = SortedRows(i)("MSVT")
                     For j As Integer = 0 To 8
@@ -72,7 +72,7 @@ Partial Module mExport_ChietTinh
                         R.FromStr(1, 1, sCellValue)
                         .Cells(RowIndex, j).Value = R.Value
                     Next
-                    If ma = "CV" Then
+                    If sNhomcp = "CV" Then
                         sCellValue = SortedRows(i)(2)
                         R.FromStr(1, 1, sCellValue)
                         .Cells(RowIndex, 3).Value = R.Value
@@ -128,7 +128,7 @@ Partial Module mExport_ChietTinh
 
                     End If
 
-                    Select Case ma
+                    Select Case sNhomcp
 
                         Case "TH"
                             Dim jr As IRange = .Range(RowIndex, 0, RowIndex, 9)
@@ -190,15 +190,15 @@ Partial Module mExport_ChietTinh
 
                             ' This must run before rxd and GridChietTinh_NhomPreviousTPHP are overwritten, because it
                             ' receives the previous group's code and start row.
-                            EndNhomVT(WS, mgd, rxd, RowIndex)
+                            EndNhomVT(WS, sNhomPrev, rxd, RowIndex)
 
-                            GridChietTinh_NhomPreviousTPHP = ma
+                            GridChietTinh_NhomPreviousTPHP = sNhomcp
                             ' Coefficient rows sum J from rxd + 2, the sheet row just below this
                             ' header.
                             rxd = RowIndex
                             RowIndex_NhomBuGia = -1
                             .Range(RowIndex, 0, RowIndex, 9).Font.Color = Color.Blue
-                            Select Case ma
+                            Select Case sNhomcp
                                 Case "NhomVL"
                                     ' VL and VLC both record into rch, so a later VLC header
                                     ' replaces an earlier VL one in the TTPK and direct-cost sums.
@@ -338,15 +338,15 @@ Partial Module mExport_ChietTinh
                             ' RowIndex is the row above in sheet numbering. Otherwise the base is
                             ' the group's rows. They run up to the BuGia header when one is still
                             ' open, else up to the row above.
-                            If mgd.StartsWith("HSCP:") Then
+                            If sNhomPrev.StartsWith("HSCP:") Then
                                 .Cells(RowIndex, 7).Formula = "=J" & RowIndex
                             ElseIf RowIndex_NhomBuGia > 0 Then
                                 .Cells(RowIndex, 7).Formula = "=SUM(J" & rxd + 2 & ":J" & RowIndex_NhomBuGia + 1 & ")"
                             Else
                                 .Cells(RowIndex, 7).Formula = "=SUM(J" & rxd + 2 & ":J" & RowIndex & ")"
                             End If
-                            If ma.StartsWith("TichCacHeSo:") Then
-                                Dim sTCHS As String = ma.Replace("TichCacHeSo:", "")
+                            If sNhomcp.StartsWith("TichCacHeSo:") Then
+                                Dim sTCHS As String = sNhomcp.Replace("TichCacHeSo:", "")
                                 ' VLC and VLP (and "VLp" through ToUpper) share the VL
                                 ' coefficients. VL uses hsR alone; NC and M multiply hsBG, hsR and
                                 ' hsKV.
@@ -360,7 +360,7 @@ Partial Module mExport_ChietTinh
 
                                 End If
                             Else
-                                .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, ma.Substring(5), iHMIndex)
+                                .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sNhomcp.Substring(5), iHMIndex)
 
                             End If
                             .Cells(RowIndex, 9).Formula = "=Hz*Iz".Replace("z", RowIndex + 1)
@@ -527,15 +527,15 @@ Partial Module mExport_ChietTinh
                         Case Else
 
 
-                            If ma.StartsWith("HSCP:") Then
+                            If sNhomcp.StartsWith("HSCP:") Then
 
-                                .Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, ma.Substring(5), iHMIndex)
+                                .Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sNhomcp.Substring(5), iHMIndex)
                                 If PercentageRows.Contains(RowIndex) = False Then PercentageRows.Add(RowIndex)
 
                             End If
 
                             R = New Range(BrameNix.Converts.ToStr(SortedRows(i)(9), ""))
-                            If (ma = "CPTruocThue") Or (ma = "CPSauThue") Then
+                            If (sNhomcp = "CPTruocThue") Or (sNhomcp = "CPSauThue") Then
                                 With .Range(RowIndex, 0, RowIndex, 9).Font
                                     .Bold = True
                                     .Size = 10.0
@@ -546,7 +546,7 @@ Partial Module mExport_ChietTinh
 
                     ' Every HSCP row gets its coefficient in G after the Select. The TTPK, TLTTT
                     ' and LTNT formulas multiply by that G.
-                    If ma.StartsWith("HSCP:") Then .Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, ma.Substring(5), iHMIndex)
+                    If sNhomcp.StartsWith("HSCP:") Then .Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sNhomcp.Substring(5), iHMIndex)
 
                     ' A "#" code marks the closing row of a work item. It shuts the open border
                     ' block, and nbgr = -1 keeps the next CV from bordering it again.
@@ -564,7 +564,7 @@ Partial Module mExport_ChietTinh
                             .Size = 10.0
                         End With
                         nbgr = -1
-                        mgd = ""
+                        sNhomPrev = ""
                     End If
                     RowIndex += 1
                 Next
