@@ -37,7 +37,7 @@ Partial Module mExport_ChietTinh
                 ' five rows below it.
                 Dim RowIndexOff As Integer = RowIndex
 
-                Dim nbgr As Integer = -1
+                Dim BMStartRowIndex As Integer = -1
                 Dim rdx As Integer = -1
                 Dim rscv As String = ""
                 Dim mach As String = ""
@@ -45,17 +45,17 @@ Partial Module mExport_ChietTinh
                 Dim dvt As String = ""
                 Dim iBangGiaRow As Integer = -1
                 Dim GridChietTinh_Nguyenlieu_RowIndex As Integer = -1
-                Dim rch As Integer = -1
-                Dim rct As Integer = -1
-                Dim rdg As Integer = -1
-                Dim rdo As Integer = -1
-                Dim rcvlp As Integer = -1
+                Dim NhomVLBeginRow As Integer = -1
+                Dim NhomVLPBeginRow As Integer = -1
+                Dim NhomNCBeginRow As Integer = -1
+                Dim NhomMBeginRow As Integer = -1
+                Dim TTPKRowIndex As Integer = -1
                 Dim GCTCongThucChoTP_Nguyengia As String = ""
                 Dim GCTCongThucChoTP_May As String = ""
                 Dim GCTCongThucChoTP_Nhienlieu As String = ""
                 Dim CongThucPhanTramCP As String = ""
                 Dim GridChietTinh_NhomPreviousTPHP As String = ""
-                Dim rxd As Integer = -1
+                Dim NhomVTBeginRow As Integer = -1
                 Dim iPTVTRow As Integer = -1
                 Dim TLRowIndex As Integer
                 Dim TLRows As String = ""
@@ -159,11 +159,11 @@ Partial Module mExport_ChietTinh
 
                             ' Closes the hairline border of the previous work item's block before
                             ' this one starts.
-                            If nbgr > 0 Then
-                                SetBorders(.Range(nbgr, 0, RowIndex - 1, 9), BorderWeight.Hairline, LineStyle.Continuous)
-                                .Range(nbgr, 0, RowIndex - 1, 9).VerticalAlignment = VAlign.Top
+                            If BMStartRowIndex > 0 Then
+                                SetBorders(.Range(BMStartRowIndex, 0, RowIndex - 1, 9), BorderWeight.Hairline, LineStyle.Continuous)
+                                .Range(BMStartRowIndex, 0, RowIndex - 1, 9).VerticalAlignment = VAlign.Top
                             End If
-                            nbgr = RowIndex
+                            BMStartRowIndex = RowIndex
                             With SortedRows(i)
                                 ' Code, description and unit feed the ctmpfdst key at TongCP.
                                 mach = .Item("MSCV") : R.FromStr(1, 1, mach) : mach = R.Value
@@ -172,11 +172,11 @@ Partial Module mExport_ChietTinh
 
                                 ' Group and subtotal rows are cleared so this work item's sums
                                 ' never reach rows of the previous one.
-                                rxd = -1
-                                rch = -1
-                                rct = -1
-                                rdg = -1
-                                rdo = -1
+                                NhomVTBeginRow = -1
+                                NhomVLBeginRow = -1
+                                NhomVLPBeginRow = -1
+                                NhomNCBeginRow = -1
+                                NhomMBeginRow = -1
                                 RowIndex_NhomBuGia = -1
                                 GCTCongThucChoTP_Nguyengia = ""
                                 GCTCongThucChoTP_May = ""
@@ -188,21 +188,21 @@ Partial Module mExport_ChietTinh
 
                         Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
 
-                            ' This must run before rxd and GridChietTinh_NhomPreviousTPHP are overwritten, because it
+                            ' This must run before NhomVTBeginRow and GridChietTinh_NhomPreviousTPHP are overwritten, because it
                             ' receives the previous group's code and start row.
-                            EndNhomVT(WS, sNhomPrev, rxd, RowIndex)
+                            EndNhomVT(WS, sNhomPrev, NhomVTBeginRow, RowIndex)
 
                             GridChietTinh_NhomPreviousTPHP = sNhomcp
-                            ' Coefficient rows sum J from rxd + 2, the sheet row just below this
+                            ' Coefficient rows sum J from NhomVTBeginRow + 2, the sheet row just below this
                             ' header.
-                            rxd = RowIndex
+                            NhomVTBeginRow = RowIndex
                             RowIndex_NhomBuGia = -1
                             .Range(RowIndex, 0, RowIndex, 9).Font.Color = Color.Blue
                             Select Case sNhomcp
                                 Case "NhomVL"
-                                    ' VL and VLC both record into rch, so a later VLC header
+                                    ' VL and VLC both record into NhomVLBeginRow, so a later VLC header
                                     ' replaces an earlier VL one in the TTPK and direct-cost sums.
-                                    rch = RowIndex
+                                    NhomVLBeginRow = RowIndex
                                     GridChietTinh_NhomPreviousTPHP = "NhomVL"
                                     If TuDongTinhLaiDonGia_VL = True Then
                                         ' The link names the sheet 'Chiết tính', so it points into
@@ -214,28 +214,28 @@ Partial Module mExport_ChietTinh
 
                                 Case "NhomVLC"
 
-                                    rch = RowIndex
+                                    NhomVLBeginRow = RowIndex
                                     GridChietTinh_NhomPreviousTPHP = "NhomVLC"
                                     If TuDongTinhLaiDonGia_VL = True Then
                                         wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
 
                                 Case "NhomVLP"
-                                    rct = RowIndex
+                                    NhomVLPBeginRow = RowIndex
                                     GridChietTinh_NhomPreviousTPHP = "NhomVLP"
                                     If TuDongTinhLaiDonGia_VL = True Then
                                         wsTL.Cells(TLRowIndex, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
 
                                 Case "NhomNC"
-                                    rdg = RowIndex
+                                    NhomNCBeginRow = RowIndex
                                     GridChietTinh_NhomPreviousTPHP = "NhomNC"
                                     If TuDongTinhLaiDonGia_VL = True Then
                                         wsTL.Cells(TLRowIndex, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
 
                                 Case "NhomM"
-                                    rdo = RowIndex
+                                    NhomMBeginRow = RowIndex
                                     GridChietTinh_NhomPreviousTPHP = "NhomM"
                                     If TuDongTinhLaiDonGia_VL = True Then
                                         wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
@@ -341,9 +341,9 @@ Partial Module mExport_ChietTinh
                             If sNhomPrev.StartsWith("HSCP:") Then
                                 .Cells(RowIndex, 7).Formula = "=J" & RowIndex
                             ElseIf RowIndex_NhomBuGia > 0 Then
-                                .Cells(RowIndex, 7).Formula = "=SUM(J" & rxd + 2 & ":J" & RowIndex_NhomBuGia + 1 & ")"
+                                .Cells(RowIndex, 7).Formula = "=SUM(J" & NhomVTBeginRow + 2 & ":J" & RowIndex_NhomBuGia + 1 & ")"
                             Else
-                                .Cells(RowIndex, 7).Formula = "=SUM(J" & rxd + 2 & ":J" & RowIndex & ")"
+                                .Cells(RowIndex, 7).Formula = "=SUM(J" & NhomVTBeginRow + 2 & ":J" & RowIndex & ")"
                             End If
                             If sNhomcp.StartsWith("TichCacHeSo:") Then
                                 Dim sTCHS As String = sNhomcp.Replace("TichCacHeSo:", "")
@@ -447,17 +447,17 @@ Partial Module mExport_ChietTinh
                             If PercentageRows.Contains(RowIndex) = False Then PercentageRows.Add(RowIndex)
                             .Range(RowIndex, 0, RowIndex, 9).Font.Color = Color.Blue
                             sCellValue = ""
-                            If rch > 0 Then sCellValue = "J" & rch + 1
-                            If rct > 0 Then sCellValue &= "+J" & rct + 1
-                            If rdg > 0 Then sCellValue &= "+J" & rdg + 1
-                            If rdo > 0 Then sCellValue &= "+J" & rdo + 1
+                            If NhomVLBeginRow > 0 Then sCellValue = "J" & NhomVLBeginRow + 1
+                            If NhomVLPBeginRow > 0 Then sCellValue &= "+J" & NhomVLPBeginRow + 1
+                            If NhomNCBeginRow > 0 Then sCellValue &= "+J" & NhomNCBeginRow + 1
+                            If NhomMBeginRow > 0 Then sCellValue &= "+J" & NhomMBeginRow + 1
                             ' Missing group rows drop out; a leading "+" is cut, and no group at
                             ' all gives 0.
                             If sCellValue = "" Then sCellValue = "0"
                             If sCellValue.StartsWith("+") Then sCellValue = sCellValue.Substring(1)
                             sCellValue = "=(" & sCellValue & ")*G" & RowIndex + 1
                             .Range(RowIndex, 9).Formula = sCellValue
-                            rcvlp = RowIndex
+                            TTPKRowIndex = RowIndex
 
                         Case "HSCP:hsTLTTT"
                             .Range(RowIndex, 0, RowIndex, 9).Font.Size = 10.0
@@ -480,12 +480,12 @@ Partial Module mExport_ChietTinh
                         Case "CPTrucTiep"
 
                             sCellValue = ""
-                            If rch > 0 Then sCellValue = "J" & rch + 1
-                            If rct > 0 Then sCellValue &= "+J" & rct + 1
-                            If rdg > 0 Then sCellValue &= "+J" & rdg + 1
-                            If rdo > 0 Then sCellValue &= "+J" & rdo + 1
+                            If NhomVLBeginRow > 0 Then sCellValue = "J" & NhomVLBeginRow + 1
+                            If NhomVLPBeginRow > 0 Then sCellValue &= "+J" & NhomVLPBeginRow + 1
+                            If NhomNCBeginRow > 0 Then sCellValue &= "+J" & NhomNCBeginRow + 1
+                            If NhomMBeginRow > 0 Then sCellValue &= "+J" & NhomMBeginRow + 1
                             ' Direct cost also adds the TTPK row, when one was written.
-                            If rcvlp > 0 Then sCellValue &= "+J" & rcvlp + 1
+                            If TTPKRowIndex > 0 Then sCellValue &= "+J" & TTPKRowIndex + 1
                             If sCellValue = "" Then sCellValue = "0"
                             If sCellValue.StartsWith("+") Then sCellValue = sCellValue.Substring(1)
                             .Range(RowIndex, 9).Formula = "=" & sCellValue
@@ -549,11 +549,11 @@ Partial Module mExport_ChietTinh
                     If sNhomcp.StartsWith("HSCP:") Then .Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sNhomcp.Substring(5), iHMIndex)
 
                     ' A "#" code marks the closing row of a work item. It shuts the open border
-                    ' block, and nbgr = -1 keeps the next CV from bordering it again.
+                    ' block, and BMStartRowIndex = -1 keeps the next CV from bordering it again.
                     If BrameNix.Converts.ToStr(SortedRows(i)("MSCV"), "") = "#" Then
-                        If nbgr > 0 Then
-                            SetBorders(.Range(nbgr, 0, RowIndex - 1, 9), BorderWeight.Hairline, LineStyle.Continuous)
-                            .Range(nbgr, 0, RowIndex - 1, 9).VerticalAlignment = VAlign.Top
+                        If BMStartRowIndex > 0 Then
+                            SetBorders(.Range(BMStartRowIndex, 0, RowIndex - 1, 9), BorderWeight.Hairline, LineStyle.Continuous)
+                            .Range(BMStartRowIndex, 0, RowIndex - 1, 9).VerticalAlignment = VAlign.Top
                         End If
 
                         .Cells(RowIndex, 3).Value = .Cells(RowIndex, 2).Value
@@ -563,14 +563,14 @@ Partial Module mExport_ChietTinh
                             .Bold = True
                             .Size = 10.0
                         End With
-                        nbgr = -1
+                        BMStartRowIndex = -1
                         sNhomPrev = ""
                     End If
                     RowIndex += 1
                 Next
-                If nbgr > 0 Then
-                    SetBorders(.Range(nbgr, 0, RowIndex - 1, 9), BorderWeight.Hairline, LineStyle.Continuous)
-                    .Range(nbgr, 0, RowIndex - 1, 9).VerticalAlignment = VAlign.Top
+                If BMStartRowIndex > 0 Then
+                    SetBorders(.Range(BMStartRowIndex, 0, RowIndex - 1, 9), BorderWeight.Hairline, LineStyle.Continuous)
+                    .Range(BMStartRowIndex, 0, RowIndex - 1, 9).VerticalAlignment = VAlign.Top
                 End If
 
 
