@@ -39,10 +39,10 @@ Partial Module mExport_ChietTinh
 
                 Dim BMStartRowIndex As Integer = -1
                 Dim rdx As Integer = -1
-                Dim rscv As String = ""
-                Dim mach As String = ""
-                Dim ma1 As String = ""
-                Dim dvt As String = ""
+                Dim MSVT As String = ""
+                Dim MaCongViec As String = ""
+                Dim TenCongViec As String = ""
+                Dim DonViTinh As String = ""
                 Dim iBangGiaRow As Integer = -1
                 Dim GridChietTinh_Nguyenlieu_RowIndex As Integer = -1
                 Dim NhomVLBeginRow As Integer = -1
@@ -66,7 +66,7 @@ Partial Module mExport_ChietTinh
                     sNhomPrev = sNhomcp
                     sNhomcp = SortedRows(i)("Nhom")
                     rdx = SortedRows(i)("RowIndex")
-                    rscv = SortedRows(i)("MSVT")
+                    MSVT = SortedRows(i)("MSVT")
                     For j As Integer = 0 To 8
                         sCellValue = SortedRows(i)(j)
                         R.FromStr(1, 1, sCellValue)
@@ -166,9 +166,9 @@ Partial Module mExport_ChietTinh
                             BMStartRowIndex = RowIndex
                             With SortedRows(i)
                                 ' Code, description and unit feed the ctmpfdst key at TongCP.
-                                mach = .Item("MSCV") : R.FromStr(1, 1, mach) : mach = R.Value
-                                ma1 = .Item("ThanhPhanHP") : R.FromStr(1, 1, ma1) : ma1 = R.Value
-                                dvt = .Item("DVTinh") : R.FromStr(1, 1, dvt) : dvt = R.Value
+                                MaCongViec = .Item("MSCV") : R.FromStr(1, 1, MaCongViec) : MaCongViec = R.Value
+                                TenCongViec = .Item("ThanhPhanHP") : R.FromStr(1, 1, TenCongViec) : TenCongViec = R.Value
+                                DonViTinh = .Item("DVTinh") : R.FromStr(1, 1, DonViTinh) : DonViTinh = R.Value
 
                                 ' Group and subtotal rows are cleared so this work item's sums
                                 ' never reach rows of the previous one.
@@ -266,7 +266,7 @@ Partial Module mExport_ChietTinh
                             ' Example: after rows 31 and 32, CongThucPhanTramCP is "+G31*H31+G32*H32" and H
                             ' becomes "=(G31*H31+G32*H32)/100". Items below it in the group are
                             ' not included.
-                            If (rscv.StartsWith("Z") And rscv.EndsWith("999")) Then
+                            If (MSVT.StartsWith("Z") And MSVT.EndsWith("999")) Then
                                 .Cells(RowIndex, 7).Formula = "=(0)/100"
                                 If CongThucPhanTramCP.Length >= 2 Then .Cells(RowIndex, 7).Formula = "=(" & CongThucPhanTramCP.Substring(1) & ")/100"
                                 GridChietTinh_Nguyenlieu_RowIndex = RowIndex
@@ -280,7 +280,7 @@ Partial Module mExport_ChietTinh
                                         .Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & iBangGiaRow + 1
                                         ' CoBuGiaCM picks the machine price column, J or O.
                                         .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & iBangGiaRow + 1
-                                    ElseIf rscv = "" Then
+                                    ElseIf MSVT = "" Then
                                         sCellValue = SortedRows(i)("ThanhPhanHP") : R.FromStr(1, 1, sCellValue) : sCellValue = BrameNix.Converts.ToStr(R.Value, "")
                                         ' The first three characters are skipped before the text
                                         ' is checked. A row priced "theo đơn giá" takes its price
@@ -294,7 +294,7 @@ Partial Module mExport_ChietTinh
                                         .Cells(RowIndex, 4).Formula = "=""" & " - " & """ & 'Giá NC'!E" & iBangGiaRow + 1
                                         .Cells(RowIndex, 5).Formula = "='Giá NC'!F" & iBangGiaRow + 1
                                         .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & iBangGiaRow + 1
-                                    ElseIf rscv = "" Then
+                                    ElseIf MSVT = "" Then
                                         sCellValue = SortedRows(i)("ThanhPhanHP") : R.FromStr(1, 1, sCellValue) : sCellValue = BrameNix.Converts.ToStr(R.Value, "")
                                         sCellValue = sCellValue.Substring(3) : If sCellValue.ToLower.Contains("theo đơn giá") = True Then .Cells(RowIndex, 7).Formula = "='Tiên lượng'!P" & (TLRowIndex + 1)
                                     End If
@@ -305,7 +305,7 @@ Partial Module mExport_ChietTinh
                                         .Cells(RowIndex, 4).Formula = "=""" & " - " & """ & 'Giá VL'!E" & iBangGiaRow + 1
                                         .Cells(RowIndex, 5).Formula = "='Giá VL'!F" & iBangGiaRow + 1
                                         .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & iBangGiaRow + 1
-                                    ElseIf rscv = "" Then
+                                    ElseIf MSVT = "" Then
                                         sCellValue = SortedRows(i)("ThanhPhanHP") : R.FromStr(1, 1, sCellValue) : sCellValue = BrameNix.Converts.ToStr(R.Value, "")
                                         sCellValue = sCellValue.Substring(3)
                                         If sCellValue.ToLower.Contains("theo đơn giá") = True Then
@@ -387,8 +387,8 @@ Partial Module mExport_ChietTinh
                             Dim xu As String = ""
                             Dim THMRowIndex As Integer
                             If GridChietTinh_Nguyenlieu_RowIndex > 0 Then
-                                If THM_CVMap.ContainsKey(iHMIndex & ">" & mach & ">" & SoThuTuTL) Then
-                                    THMRowIndex = THM_CVMap(iHMIndex & ">" & mach & ">" & SoThuTuTL)
+                                If THM_CVMap.ContainsKey(iHMIndex & ">" & MaCongViec & ">" & SoThuTuTL) Then
+                                    THMRowIndex = THM_CVMap(iHMIndex & ">" & MaCongViec & ">" & SoThuTuTL)
                                     If THMRowIndex > 0 Then
                                         ' Adds the Z...999 row's quantity times the difference of
                                         ' THM X and R at the row found for this item, group and
@@ -412,8 +412,8 @@ Partial Module mExport_ChietTinh
                             Dim xu As String = ""
                             Dim THMRowIndex As Integer
                             If GridChietTinh_Nguyenlieu_RowIndex > 0 Then
-                                If THM_CVMap.ContainsKey(iHMIndex & ">" & mach & ">" & SoThuTuTL) Then
-                                    THMRowIndex = THM_CVMap(iHMIndex & ">" & mach & ">" & SoThuTuTL)
+                                If THM_CVMap.ContainsKey(iHMIndex & ">" & MaCongViec & ">" & SoThuTuTL) Then
+                                    THMRowIndex = THM_CVMap(iHMIndex & ">" & MaCongViec & ">" & SoThuTuTL)
                                     If THMRowIndex > 0 Then
                                         xu = "+PRODUCT(G" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";I" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                     End If
@@ -518,7 +518,7 @@ Partial Module mExport_ChietTinh
 
                             ' The key includes J's current value, read right after the formula is
                             ' set. If the key is already present, the first row's address is kept.
-                            sCellValue = ChietTinh_CVMap_GetKey(iHMIndex, "", mach, ma1, dvt, BrameNix.Converts.ToDbl(.Cells(RowIndex, 9).Value, 0), -1)
+                            sCellValue = ChietTinh_CVMap_GetKey(iHMIndex, "", MaCongViec, TenCongViec, DonViTinh, BrameNix.Converts.ToDbl(.Cells(RowIndex, 9).Value, 0), -1)
                             If Not ctmpfdst.ContainsKey(sCellValue) Then
                                 ctmpfdst.Add(sCellValue, "J" & RowIndex + 1)
                             End If
