@@ -30,7 +30,7 @@ Partial Module mExport_ChietTinh
                 Dim sNhomPrev As String ' group cu
                 Dim arrStr() As String
                 ' Rows are taken in RowIndex order. The formula shifts below rely on each row's
-                ' rdx matching its source position.
+                ' OldRowIndex matching its source position.
                 Dim SortedRows() As DataRow = Data.Select("", "RowIndex")
 
                 ' The first row of the item gets the 14pt title, and the closing formats start
@@ -38,7 +38,7 @@ Partial Module mExport_ChietTinh
                 Dim RowIndexOff As Integer = RowIndex
 
                 Dim BMStartRowIndex As Integer = -1
-                Dim rdx As Integer = -1
+                Dim OldRowIndex As Integer = -1
                 Dim MSVT As String = ""
                 Dim MaCongViec As String = ""
                 Dim TenCongViec As String = ""
@@ -65,7 +65,7 @@ Partial Module mExport_ChietTinh
                     ' sNhomPrev keeps the previous row's group code, which the coefficient rows test.
                     sNhomPrev = sNhomcp
                     sNhomcp = SortedRows(i)("Nhom")
-                    rdx = SortedRows(i)("RowIndex")
+                    OldRowIndex = SortedRows(i)("RowIndex")
                     MSVT = SortedRows(i)("MSVT")
                     For j As Integer = 0 To 8
                         sCellValue = SortedRows(i)(j)
@@ -80,7 +80,7 @@ Partial Module mExport_ChietTinh
                     sCellValue = SortedRows(i)(9)
                     R.FromStr(1, 1, sCellValue)
                     ' Column J carries the stored formula, written for the source layout. Each
-                    ' pattern below rebuilds it for the new row, using rdx as the source position.
+                    ' pattern below rebuilds it for the new row, using OldRowIndex as the source position.
                     ' RowIndex is zero-based, so the sheet row is RowIndex + 1.
                     sCellValue = R.Formula
                     Dim sCellValueU As String = sCellValue.ToUpper
@@ -103,16 +103,16 @@ Partial Module mExport_ChietTinh
                             ' itself. Example: source row index 20 holding "=J18*G21", written at
                             ' index 50, becomes "=J48*G51".
                             sCellValue = sCellValue.Substring(2, sCellValue.IndexOf("*") - 2)
-                            sCellValue = rdx - BrameNix.Converts.ToInt(sCellValue, 0)
+                            sCellValue = OldRowIndex - BrameNix.Converts.ToInt(sCellValue, 0)
                             .Cells(RowIndex, 9).Formula = "=J" & RowIndex - sCellValue & "*G" & RowIndex + 1
                         ElseIf StringFunctions.StartsWith(sCellValueU, "=J") And MiraLio.Checks.IsInt(sCellValue.Substring(2)) Then
                             ' Same shift for a lone J reference. Example: "=J19" from source index
                             ' 20 written at index 50 becomes "=J49".
-                            sCellValue = BrameNix.Converts.ToInt(sCellValue.Substring(2), 0) - rdx
+                            sCellValue = BrameNix.Converts.ToInt(sCellValue.Substring(2), 0) - OldRowIndex
                             sCellValue = "=J" & RowIndex + sCellValue
                             .Cells(RowIndex, 9).Formula = sCellValue
                         ElseIf StringFunctions.StartsWith(sCellValueU, "=SUM(J") Then
-                            ' Both ends of the SUM range move by RowIndex - rdx. Example:
+                            ' Both ends of the SUM range move by RowIndex - OldRowIndex. Example:
                             ' "=SUM(J5:J9)" from index 10 written at index 40 becomes
                             ' "=SUM(J35:J39)". A range without ":" throws and ends up in the
                             ' handler below.
@@ -120,7 +120,7 @@ Partial Module mExport_ChietTinh
                             sCellValue = sCellValue.Replace(")", "")
                             sCellValue = sCellValue.Replace("J", "")
                             Dim xi() As String = Split(sCellValue, ":")
-                            sCellValue = "=SUM(J" & RowIndex + BrameNix.Converts.ToInt(xi(0), 0) - rdx & ":J" & RowIndex + BrameNix.Converts.ToInt(xi(1), 0) - rdx & ")"
+                            sCellValue = "=SUM(J" & RowIndex + BrameNix.Converts.ToInt(xi(0), 0) - OldRowIndex & ":J" & RowIndex + BrameNix.Converts.ToInt(xi(1), 0) - OldRowIndex & ")"
                             .Cells(RowIndex, 9).Formula = sCellValue
                         Else
                             .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(sCellValue, SortedRows(i)("RowIndex"), RowIndex)
