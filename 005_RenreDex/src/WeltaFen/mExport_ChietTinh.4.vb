@@ -48,9 +48,9 @@ Partial Module mExport_ChietTinh
         Dim CellFont As SpreadsheetGear.IFont
         Dim cSTTi As String = ""
         Dim cSTTiM1 As String = ""
-        Dim ibdrowtk As Integer = -1
+        Dim CVRow As Integer = -1
         Dim iCV As Integer = 0
-        Dim cvdtarw As DataRow = Nothing
+        Dim CVDataRow As DataRow = Nothing
         Dim sMSCongViec As String = ""
         Dim sThanhPhanHP As String = ""
         Dim sDVTinh As String
@@ -59,7 +59,7 @@ Partial Module mExport_ChietTinh
         Dim itlr As Integer = -1
         Dim sTLRows As String
         Dim itlrdt As Integer
-        Dim itlrbd As Integer
+        Dim HSCPRow As Integer
         Dim icsb As Integer
         Dim dgmrn As Integer = -1
         Dim dgncrn As Integer = -1
@@ -134,7 +134,7 @@ Partial Module mExport_ChietTinh
                 ' Work rows show the text from source column 2 in column D, replacing the value
                 ' written in the loop above.
                 If cSTTi = "CV" Then
-                    cvdtarw = VTRows(i)
+                    CVDataRow = VTRows(i)
                     sValue = VTRows(i)(2)
                     EtaR.FromStr(1, 1, sValue)
                     WSt.Cells(RowIndex, 3).Value = EtaR.Value
@@ -232,7 +232,7 @@ Partial Module mExport_ChietTinh
                             Exit Select
                         End If
 
-                        itlrbd = RowIndex
+                        HSCPRow = RowIndex
 
                         With WSt.Range(RowIndex, 0, RowIndex, 18)
                             .HorizontalAlignment = SpreadsheetGear.HAlign.Center
@@ -273,15 +273,15 @@ Partial Module mExport_ChietTinh
                     Case "CV"
 
                         ' A new work closes the previous one. Its rows are bordered, and EndCV
-                        ' runs while ibdrowtk and the group row indices still describe the
-                        ' previous work. On the first work ibdrowtk is still -1.
-                        If ibdrowtk > 0 Then
-                            mSGFunctions.SetBorders(WSt.Range(ibdrowtk, 0, RowIndex - 1, 18), SpreadsheetGear.BorderWeight.Hairline, SpreadsheetGear.LineStyle.Double)
+                        ' runs while CVRow and the group row indices still describe the
+                        ' previous work. On the first work CVRow is still -1.
+                        If CVRow > 0 Then
+                            mSGFunctions.SetBorders(WSt.Range(CVRow, 0, RowIndex - 1, 18), SpreadsheetGear.BorderWeight.Hairline, SpreadsheetGear.LineStyle.Double)
                         End If
 
-                        EndCV_Of_ChietTinhNgang_HSDCDoc(WS, cvdtarw, ibdrowtk, itlrbd, iVLCTB, iVLPTB, iNCTB, iMTB)
+                        EndCV_Of_ChietTinhNgang_HSDCDoc(WS, CVDataRow, CVRow, HSCPRow, iVLCTB, iVLPTB, iNCTB, iMTB)
 
-                        ibdrowtk = RowIndex
+                        CVRow = RowIndex
 
                         sTLRows = VTRows(i)("TLRows")
 
@@ -595,11 +595,11 @@ Partial Module mExport_ChietTinh
                 RowIndex += 1
             Next
 
-            If ibdrowtk > 0 Then
-                mSGFunctions.SetBorders(WSt.Range(ibdrowtk, 0, RowIndex - 1, 18), SpreadsheetGear.BorderWeight.Hairline, SpreadsheetGear.LineStyle.Double)
+            If CVRow > 0 Then
+                mSGFunctions.SetBorders(WSt.Range(CVRow, 0, RowIndex - 1, 18), SpreadsheetGear.BorderWeight.Hairline, SpreadsheetGear.LineStyle.Double)
             End If
             ' Closes the last work, which no following CV row will close.
-            EndCV_Of_ChietTinhNgang_HSDCDoc(WS, cvdtarw, ibdrowtk, itlrbd, iVLCTB, iVLPTB, iNCTB, iMTB)
+            EndCV_Of_ChietTinhNgang_HSDCDoc(WS, CVDataRow, CVRow, HSCPRow, iVLCTB, iVLPTB, iNCTB, iMTB)
 
             WSt.Range("C5").EntireColumn.Hidden = True
 
