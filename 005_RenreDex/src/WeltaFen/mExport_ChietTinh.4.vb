@@ -56,14 +56,14 @@ Partial Module mExport_ChietTinh
         Dim sDVTinh As String
         Dim sTMPF As String = ""
         Dim dDonGiaTH As Double
-        Dim itlr As Integer = -1
+        Dim TLRowIndex As Integer = -1
         Dim sTLRows As String
-        Dim itlrdt As Integer
+        Dim SoThuTuTL As Integer
         Dim HSCPRow As Integer
         Dim icsb As Integer
         Dim dgmrn As Integer = -1
-        Dim dgncrn As Integer = -1
-        Dim dgvlrn As Integer = -1
+        Dim iPTVTRow As Integer = -1
+        Dim iBangGiaRow As Integer = -1
         Dim sHSX As String = ""
         Dim iVLTHTB As Integer = -1
         Dim sDMBG As String = ""
@@ -285,24 +285,24 @@ Partial Module mExport_ChietTinh
 
                         sTLRows = VTRows(i)("TLRows")
 
-                        ' The previous itlr is passed back in. When no quantity row is found, itlr
+                        ' The previous TLRowIndex is passed back in. When no quantity row is found, TLRowIndex
                         ' is 0 or below, and columns D, E and F keep the values written above.
-                        itlr = FindTLRow(VTRows(i), iHMIndex, sTLRows, itlr, False)
-                        If itlr > 0 Then
+                        TLRowIndex = FindTLRow(VTRows(i), iHMIndex, sTLRows, TLRowIndex, False)
+                        If TLRowIndex > 0 Then
 
-                            WSt.Cells("D" & RowIndex + 1).Formula = "='Tiên lượng'!C" & itlr + 1
-                            WSt.Cells("E" & RowIndex + 1).Formula = "='Tiên lượng'!D" & itlr + 1
-                            WSt.Cells("F" & RowIndex + 1).Formula = "='Tiên lượng'!E" & itlr + 1
+                            WSt.Cells("D" & RowIndex + 1).Formula = "='Tiên lượng'!C" & TLRowIndex + 1
+                            WSt.Cells("E" & RowIndex + 1).Formula = "='Tiên lượng'!D" & TLRowIndex + 1
+                            WSt.Cells("F" & RowIndex + 1).Formula = "='Tiên lượng'!E" & TLRowIndex + 1
                         End If
 
-                        itlrdt = -1
-                        ' itlrdt is the part after ">" in the converted quantity row. It stays -1
-                        ' when itlr has no entry, so the THM key below is not found.
-                        If mExport_TienLuong.TienLuong_RowIndexConversionInv.ContainsKey(itlr) Then
-                            sValue = mExport_TienLuong.TienLuong_RowIndexConversionInv(itlr)
+                        SoThuTuTL = -1
+                        ' SoThuTuTL is the part after ">" in the converted quantity row. It stays -1
+                        ' when TLRowIndex has no entry, so the THM key below is not found.
+                        If mExport_TienLuong.TienLuong_RowIndexConversionInv.ContainsKey(TLRowIndex) Then
+                            sValue = mExport_TienLuong.TienLuong_RowIndexConversionInv(TLRowIndex)
 
                             sArr = Split(sValue, ">")
-                            itlrdt = BrameNix.Converts.ToInt(sArr(1), 0)
+                            SoThuTuTL = BrameNix.Converts.ToInt(sArr(1), 0)
 
                         End If
 
@@ -420,10 +420,10 @@ Partial Module mExport_ChietTinh
                         WSt.Cells(RowIndex, 9).Formula = "=Gz*Hz".Replace("z", RowIndex + 1)
 
                     Case "VT"
-                        dgvlrn = -1
-                        dgncrn = FindPTVTRow(VTRows(i), iHMIndex, itlr)
-                        If dgncrn > 0 Then
-                            WSt.Cells(RowIndex, 6).Formula = "=PTVT!G" & dgncrn + 1
+                        iBangGiaRow = -1
+                        iPTVTRow = FindPTVTRow(VTRows(i), iHMIndex, TLRowIndex)
+                        If iPTVTRow > 0 Then
+                            WSt.Cells(RowIndex, 6).Formula = "=PTVT!G" & iPTVTRow + 1
                         End If
 
                         WSt.Cells(RowIndex, 6).NumberFormat = "###,##0.0000"
@@ -441,7 +441,7 @@ Partial Module mExport_ChietTinh
 
                             ' Quantity comes from 'Tiên lượng' column X for machines, W for labour
                             ' and V for materials.
-                            WSt.Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(sCHCinh = "NhomM", "X", IIf(sCHCinh = "NhomNC", "W", "V")) & itlr + 1
+                            WSt.Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(sCHCinh = "NhomM", "X", IIf(sCHCinh = "NhomNC", "W", "V")) & TLRowIndex + 1
                         Else
 
                             ' Every other row is added to the running G*H sum. Substring(1) later
@@ -456,58 +456,58 @@ Partial Module mExport_ChietTinh
                             ' columns N, O, P or Q by group, and only when a quantity row was
                             ' found.
                             If BrameNix.Converts.ToStr(EtaR.Value, "").ToLower.Contains("theo đơn giá") Then
-                                If itlr > 0 Then
+                                If TLRowIndex > 0 Then
                                     If sCHCinh = "NhomM" Then
-                                        WSt.Cells(RowIndex, 7).Formula = "='Tiên lượng'!Q" & itlr + 1
+                                        WSt.Cells(RowIndex, 7).Formula = "='Tiên lượng'!Q" & TLRowIndex + 1
                                     ElseIf sCHCinh = "NhomNC" Then
-                                        WSt.Cells(RowIndex, 7).Formula = "='Tiên lượng'!P" & itlr + 1
+                                        WSt.Cells(RowIndex, 7).Formula = "='Tiên lượng'!P" & TLRowIndex + 1
                                     ElseIf sCHCinh = "NhomVLP" Then
-                                        WSt.Cells(RowIndex, 7).Formula = "='Tiên lượng'!O" & itlr + 1
+                                        WSt.Cells(RowIndex, 7).Formula = "='Tiên lượng'!O" & TLRowIndex + 1
                                     ElseIf sCHCinh = "NhomVL" Or sCHCinh = "NhomVLC" Then
-                                        WSt.Cells(RowIndex, 7).Formula = "='Tiên lượng'!N" & itlr + 1
+                                        WSt.Cells(RowIndex, 7).Formula = "='Tiên lượng'!N" & TLRowIndex + 1
                                     End If
                                 End If
                             Else
                                 If sCHCinh = "NhomM" Then
 
-                                    dgvlrn = FindMRow(VTRows(i), iHMIndex)
+                                    iBangGiaRow = FindMRow(VTRows(i), iHMIndex)
 
-                                    If dgvlrn > 0 Then
-                                        WSt.Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá Máy'!E" & dgvlrn + 1
-                                        WSt.Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & dgvlrn + 1
+                                    If iBangGiaRow > 0 Then
+                                        WSt.Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá Máy'!E" & iBangGiaRow + 1
+                                        WSt.Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & iBangGiaRow + 1
                                         ' The machine price is read from column J when CoBuGiaCM
                                         ' is set, and from column O otherwise.
-                                        WSt.Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & dgvlrn + 1
+                                        WSt.Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & iBangGiaRow + 1
                                     End If
 
 
                                 ElseIf sCHCinh = "NhomNC" Then
 
-                                    dgvlrn = FindNCRow(VTRows(i), iHMIndex)
+                                    iBangGiaRow = FindNCRow(VTRows(i), iHMIndex)
 
-                                    If dgvlrn > 0 Then
-                                        WSt.Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá NC'!E" & dgvlrn + 1
-                                        WSt.Cells(RowIndex, 5).Formula = "='Giá NC'!F" & dgvlrn + 1
-                                        WSt.Cells(RowIndex, 7).Formula = "='Giá NC'!K" & dgvlrn + 1
+                                    If iBangGiaRow > 0 Then
+                                        WSt.Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá NC'!E" & iBangGiaRow + 1
+                                        WSt.Cells(RowIndex, 5).Formula = "='Giá NC'!F" & iBangGiaRow + 1
+                                        WSt.Cells(RowIndex, 7).Formula = "='Giá NC'!K" & iBangGiaRow + 1
                                     End If
 
                                 ElseIf sCHCinh.StartsWith("NhomVL") Then
 
-                                    dgvlrn = FindVLRow(VTRows(i), iHMIndex)
-                                    If dgvlrn > 0 Then
-                                        WSt.Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá VL'!E" & dgvlrn + 1
-                                        WSt.Cells(RowIndex, 5).Formula = "='Giá VL'!F" & dgvlrn + 1
-                                        WSt.Cells(RowIndex, 7).Formula = "='Giá VL'!V" & dgvlrn + 1
+                                    iBangGiaRow = FindVLRow(VTRows(i), iHMIndex)
+                                    If iBangGiaRow > 0 Then
+                                        WSt.Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá VL'!E" & iBangGiaRow + 1
+                                        WSt.Cells(RowIndex, 5).Formula = "='Giá VL'!F" & iBangGiaRow + 1
+                                        WSt.Cells(RowIndex, 7).Formula = "='Giá VL'!V" & iBangGiaRow + 1
                                     End If
                                 End If
 
-                                WSt.Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(sCHCinh = "NhomM", "X", IIf(sCHCinh = "NhomNC", "W", "V")) & itlr + 1
+                                WSt.Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(sCHCinh = "NhomM", "X", IIf(sCHCinh = "NhomNC", "W", "V")) & TLRowIndex + 1
                             End If
                         End If
-                        If sCHCinh = "NhomM" AndAlso dgvlrn > 0 Then
-                            scDMBG += ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & dgvlrn + 1 & ")").Replace("z", RowIndex + 1)
-                            scLRM += ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & dgvlrn + 1 & ")").Replace("z", RowIndex + 1)
-                            scLVLPhu += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & dgvlrn + 1 & ")").Replace("z", RowIndex + 1)
+                        If sCHCinh = "NhomM" AndAlso iBangGiaRow > 0 Then
+                            scDMBG += ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                            scLRM += ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                            scLVLPhu += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
                         End If
                         ' Any material row closes an open adjustment group.
                         RowIndex_NhomBuGia = -1
@@ -540,8 +540,8 @@ Partial Module mExport_ChietTinh
                             Dim sFMMore As String = ""
                             Dim iTHMRow As Integer
                             If iVLTHTB > 0 Then
-                                If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sMSCongViec & ">" & itlrdt) Then
-                                    iTHMRow = mExport_THM.THM_CVMap(iHMIndex & ">" & sMSCongViec & ">" & itlrdt)
+                                If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sMSCongViec & ">" & SoThuTuTL) Then
+                                    iTHMRow = mExport_THM.THM_CVMap(iHMIndex & ">" & sMSCongViec & ">" & SoThuTuTL)
                                     If iTHMRow > 0 Then
                                         sFMMore = "+PRODUCT(" & "G" & (iVLTHTB + 1).ToString & ";" & "I" & (iVLTHTB + 1).ToString & ";" & "THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
                                     End If
@@ -565,8 +565,8 @@ Partial Module mExport_ChietTinh
 
                         Dim sFMMore As String = ""
                         If iVLTHTB > 0 Then
-                            If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sMSCongViec & ">" & itlrdt) Then
-                                Dim iTHMRow As Integer = mExport_THM.THM_CVMap(iHMIndex & ">" & sMSCongViec & ">" & itlrdt)
+                            If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sMSCongViec & ">" & SoThuTuTL) Then
+                                Dim iTHMRow As Integer = mExport_THM.THM_CVMap(iHMIndex & ">" & sMSCongViec & ">" & SoThuTuTL)
                                 If iTHMRow > 0 Then
                                     sFMMore = "+PRODUCT(" & "G" & (iVLTHTB + 1).ToString & ";" & "I" & (iVLTHTB + 1).ToString & ";" & "THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
                                 End If
