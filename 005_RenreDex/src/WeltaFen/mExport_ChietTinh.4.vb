@@ -31,13 +31,13 @@ Partial Module mExport_ChietTinh
     ''' <summary>
     ''' Writes one item's horizontal unit-price analysis rows starting at RowIndex and leaves
     ''' RowIndex one row past the last written row. Row numbers from the data are 0-based source
-    ''' rows (ibdrowb), and every formula taken from the data is rebased onto the target row
+    ''' rows (OldRowIndex), and every formula taken from the data is rebased onto the target row
     ''' RowIndex.
     ''' </summary>
     Private Function Write_ChietTinh_HM_ChietTinhNgang_HSDCDoc(HMData As cHMData, iHMIndex As Integer, WBV As SpreadsheetGear.Windows.Forms.WorkbookView, WS As SpreadsheetGear.IWorksheet, ByRef RowIndex As Integer) As Boolean
         Dim VTData As DataTable
-        Dim ibdrowt As Integer
-        Dim ibdrowb As Integer
+        Dim RowIndexOff As Integer
+        Dim OldRowIndex As Integer
         Dim i As Integer
         Dim WSt As SpreadsheetGear.IWorksheet
         Dim VTRows() As DataRow
@@ -54,14 +54,14 @@ Partial Module mExport_ChietTinh
         Dim sMSCongViec As String = ""
         Dim sThanhPhanHP As String = ""
         Dim sDVTinh As String
-        Dim sTMPF As String = ""
+        Dim sTCHS As String = ""
         Dim dDonGiaTH As Double
         Dim TLRowIndex As Integer = -1
         Dim sTLRows As String
         Dim SoThuTuTL As Integer
         Dim HSCPRow As Integer
-        Dim icsb As Integer
-        Dim dgmrn As Integer = -1
+        Dim NhomVTBeginRow As Integer
+        Dim DataStartRowIndex As Integer = -1
         Dim iPTVTRow As Integer = -1
         Dim iBangGiaRow As Integer = -1
         Dim sHSX As String = ""
@@ -74,7 +74,7 @@ Partial Module mExport_ChietTinh
         Dim iVLPTB As Integer = -1
         Dim iNCTB As Integer = -1
         Dim iMTB As Integer = -1
-        Dim sCHCinh As String = ""
+        Dim GridChietTinh_NhomPreviousTPHP As String = ""
         Try
 
             WSt = WS
@@ -99,15 +99,15 @@ Partial Module mExport_ChietTinh
             ' Rows are sorted by the source RowIndex column because the rebasing below relies on
             ' source and target rows advancing together.
             VTRows = VTData.Select("", "RowIndex")
-            ibdrowt = RowIndex
-            ibdrowb = -1
-            icsb = -1
+            RowIndexOff = RowIndex
+            OldRowIndex = -1
+            NhomVTBeginRow = -1
 
             For i = 0 To VTRows.Length - 1
 
                 cSTTiM1 = cSTTi
                 cSTTi = VTRows(i)("Nhom")
-                ibdrowb = VTRows(i)("RowIndex")
+                OldRowIndex = VTRows(i)("RowIndex")
 
                 sHSX = VTRows(i)("MSVT")
 
@@ -126,8 +126,8 @@ Partial Module mExport_ChietTinh
                     ' Maps "item, marker, column letter, 1-based source row" to the 1-based target
                     ' address. The first mapping for a key is kept, and later duplicates are
                     ' ignored.
-                    If Not adressMaps.ContainsKey(iHMIndex & BrameNix.ConstDefinition.sp_iDataRow & mMath.ABCHex(ColIndex) & ibdrowb + 1) Then
-                        adressMaps.Add(iHMIndex & BrameNix.ConstDefinition.sp_iDataRow & mMath.ABCHex(ColIndex) & ibdrowb + 1, mMath.ABCHex(ColIndex) & RowIndex + 1)
+                    If Not adressMaps.ContainsKey(iHMIndex & BrameNix.ConstDefinition.sp_iDataRow & mMath.ABCHex(ColIndex) & OldRowIndex + 1) Then
+                        adressMaps.Add(iHMIndex & BrameNix.ConstDefinition.sp_iDataRow & mMath.ABCHex(ColIndex) & OldRowIndex + 1, mMath.ABCHex(ColIndex) & RowIndex + 1)
                     End If
                 Next
 
@@ -161,17 +161,17 @@ Partial Module mExport_ChietTinh
                     WSt.Cells(RowIndex, 9).Formula = "=G" & RowIndex + 1 & "*H" & RowIndex + 1
                 ElseIf sValue.ToUpper.StartsWith("=J") And sValue.ToUpper.Contains("*G") Then
                     ' Handles "=J<n>*G…" by keeping the distance to the referenced row. For
-                    ' example, "=J10*G12" with ibdrowb 11 gives an offset of 1, and at RowIndex 40
+                    ' example, "=J10*G12" with OldRowIndex 11 gives an offset of 1, and at RowIndex 40
                     ' it becomes "=J39*G41", still two rows above.
                     sValue = sValue.Substring(2, sValue.IndexOf("*") - 2)
-                    sValue = ibdrowb - BrameNix.Converts.ToInt(sValue, 0)
+                    sValue = OldRowIndex - BrameNix.Converts.ToInt(sValue, 0)
                     WSt.Cells(RowIndex, 9).Formula = "=J" & RowIndex - sValue & "*G" & RowIndex + 1
 
                 ElseIf sValue.ToUpper.StartsWith("=J") And MiraLio.Checks.IsInt(sValue.Substring(2)) Then
-                    ' Handles "=J<n>" as a relative offset. For example, "=J15" with ibdrowb 11
+                    ' Handles "=J<n>" as a relative offset. For example, "=J15" with OldRowIndex 11
                     ' gives a delta of 4, and at RowIndex 40 it becomes "=J44", still three rows
                     ' below.
-                    sValue = BrameNix.Converts.ToInt(sValue.Substring(2), 0) - ibdrowb
+                    sValue = BrameNix.Converts.ToInt(sValue.Substring(2), 0) - OldRowIndex
                     sValue = "=J" & RowIndex + sValue
                     WSt.Cells(RowIndex, 9).Formula = sValue
                 ElseIf sValue.ToUpper.StartsWith("=SUM(J") Then
@@ -181,7 +181,7 @@ Partial Module mExport_ChietTinh
                     sValue = sValue.Replace(")", "")
                     sValue = sValue.Replace("J", "")
                     sArr = Split(sValue, ":")
-                    sValue = "=SUM(J" & RowIndex + BrameNix.Converts.ToInt(sArr(0), 0) - ibdrowb & ":J" & RowIndex + BrameNix.Converts.ToInt(sArr(1), 0) - ibdrowb & ")"
+                    sValue = "=SUM(J" & RowIndex + BrameNix.Converts.ToInt(sArr(0), 0) - OldRowIndex & ":J" & RowIndex + BrameNix.Converts.ToInt(sArr(1), 0) - OldRowIndex & ")"
                     WSt.Cells(RowIndex, 9).Formula = sValue
                 Else
 
@@ -198,7 +198,7 @@ Partial Module mExport_ChietTinh
                             CellFont = .Font
                             CellFont.Bold = True
                             ' Only the very first row of the block gets the larger title font.
-                            CellFont.Size = IIf(RowIndex = ibdrowt, 14, 11)
+                            CellFont.Size = IIf(RowIndex = RowIndexOff, 14, 11)
                         End With
                     Case "CH"
 
@@ -266,9 +266,9 @@ Partial Module mExport_ChietTinh
 
 
                         mSGFunctions.SetBorders(WSt.Range(RowIndex, 0, RowIndex, 18), SpreadsheetGear.BorderWeight.Thin, SpreadsheetGear.LineStyle.Double)
-                        ' dgmrn is the row after this CH row, and it marks where the final column
+                        ' DataStartRowIndex is the row after this CH row, and it marks where the final column
                         ' formatting starts.
-                        dgmrn = RowIndex + 1
+                        DataStartRowIndex = RowIndex + 1
 
                     Case "CV"
 
@@ -343,26 +343,26 @@ Partial Module mExport_ChietTinh
                     Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
 
                         WSt.Range(RowIndex, 0, RowIndex, 9).Font.Color = System.Drawing.Color.Blue
-                        icsb = RowIndex
+                        NhomVTBeginRow = RowIndex
 
                         WSt.Range(RowIndex, 0, RowIndex, 9).Font.Color = System.Drawing.Color.Blue
 
                         Select Case cSTTi
                             Case "NhomVL"
                                 iVLCTB = RowIndex
-                                sCHCinh = "NhomVL"
+                                GridChietTinh_NhomPreviousTPHP = "NhomVL"
                             Case "NhomVLC"
                                 iVLCTB = RowIndex
-                                sCHCinh = "NhomVLC"
+                                GridChietTinh_NhomPreviousTPHP = "NhomVLC"
                             Case "NhomVLP"
                                 iVLPTB = RowIndex
-                                sCHCinh = "NhomVLP"
+                                GridChietTinh_NhomPreviousTPHP = "NhomVLP"
                             Case "NhomNC"
                                 iNCTB = RowIndex
-                                sCHCinh = "NhomNC"
+                                GridChietTinh_NhomPreviousTPHP = "NhomNC"
                             Case "NhomM"
                                 iMTB = RowIndex
-                                sCHCinh = "NhomM"
+                                GridChietTinh_NhomPreviousTPHP = "NhomM"
                                 ' A machine group also clears the price-adjustment state. It
                                 ' starts with no open adjustment group and with empty K, L and M
                                 ' accumulators.
@@ -385,27 +385,27 @@ Partial Module mExport_ChietTinh
                             WSt.Cells(RowIndex, 7).Formula = "=J" & RowIndex
                         Else
                             If RowIndex_NhomBuGia > 0 Then
-                                WSt.Cells(RowIndex, 7).Formula = "=SUM(J" & icsb + 2 & ":J" & RowIndex_NhomBuGia + 1 & ")"
+                                WSt.Cells(RowIndex, 7).Formula = "=SUM(J" & NhomVTBeginRow + 2 & ":J" & RowIndex_NhomBuGia + 1 & ")"
                             Else
-                                WSt.Cells(RowIndex, 7).Formula = "=SUM(J" & icsb + 2 & ":J" & RowIndex & ")"
+                                WSt.Cells(RowIndex, 7).Formula = "=SUM(J" & NhomVTBeginRow + 2 & ":J" & RowIndex & ")"
                             End If
                         End If
 
                         If cSTTi.StartsWith("TichCacHeSo:") Then
-                            sTMPF = cSTTi.Replace("TichCacHeSo:", "")
+                            sTCHS = cSTTi.Replace("TichCacHeSo:", "")
 
                             ' VLC and VLP use the material coefficient, and the lowercase "VLp"
                             ' tag is matched through ToUpper. Materials use only hsRVL, while NC
                             ' and M use the product hsBG*hsR*hsKV.
-                            If sTMPF.ToUpper = "VLC" Or sTMPF.ToUpper = "VLP" Then
-                                sTMPF = "VL"
+                            If sTCHS.ToUpper = "VLC" Or sTCHS.ToUpper = "VLP" Then
+                                sTCHS = "VL"
                             End If
 
-                            If sTMPF = "VL" Then
-                                WSt.Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & sTMPF, iHMIndex)
+                            If sTCHS = "VL" Then
+                                WSt.Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & sTCHS, iHMIndex)
                             Else
-                                WSt.Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsBG" & sTMPF, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & sTMPF, iHMIndex) &
-                                    "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsKV" & sTMPF, iHMIndex)
+                                WSt.Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, "hsBG" & sTCHS, iHMIndex) & "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsR" & sTCHS, iHMIndex) &
+                                    "*" & FindHeSoAddress(WBV.ActiveWorkbook, "hsKV" & sTCHS, iHMIndex)
                             End If
 
                         Else
@@ -441,7 +441,7 @@ Partial Module mExport_ChietTinh
 
                             ' Quantity comes from 'Tiên lượng' column X for machines, W for labour
                             ' and V for materials.
-                            WSt.Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(sCHCinh = "NhomM", "X", IIf(sCHCinh = "NhomNC", "W", "V")) & TLRowIndex + 1
+                            WSt.Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(GridChietTinh_NhomPreviousTPHP = "NhomM", "X", IIf(GridChietTinh_NhomPreviousTPHP = "NhomNC", "W", "V")) & TLRowIndex + 1
                         Else
 
                             ' Every other row is added to the running G*H sum. Substring(1) later
@@ -457,18 +457,18 @@ Partial Module mExport_ChietTinh
                             ' found.
                             If BrameNix.Converts.ToStr(EtaR.Value, "").ToLower.Contains("theo đơn giá") Then
                                 If TLRowIndex > 0 Then
-                                    If sCHCinh = "NhomM" Then
+                                    If GridChietTinh_NhomPreviousTPHP = "NhomM" Then
                                         WSt.Cells(RowIndex, 7).Formula = "='Tiên lượng'!Q" & TLRowIndex + 1
-                                    ElseIf sCHCinh = "NhomNC" Then
+                                    ElseIf GridChietTinh_NhomPreviousTPHP = "NhomNC" Then
                                         WSt.Cells(RowIndex, 7).Formula = "='Tiên lượng'!P" & TLRowIndex + 1
-                                    ElseIf sCHCinh = "NhomVLP" Then
+                                    ElseIf GridChietTinh_NhomPreviousTPHP = "NhomVLP" Then
                                         WSt.Cells(RowIndex, 7).Formula = "='Tiên lượng'!O" & TLRowIndex + 1
-                                    ElseIf sCHCinh = "NhomVL" Or sCHCinh = "NhomVLC" Then
+                                    ElseIf GridChietTinh_NhomPreviousTPHP = "NhomVL" Or GridChietTinh_NhomPreviousTPHP = "NhomVLC" Then
                                         WSt.Cells(RowIndex, 7).Formula = "='Tiên lượng'!N" & TLRowIndex + 1
                                     End If
                                 End If
                             Else
-                                If sCHCinh = "NhomM" Then
+                                If GridChietTinh_NhomPreviousTPHP = "NhomM" Then
 
                                     iBangGiaRow = FindMRow(VTRows(i), iHMIndex)
 
@@ -481,7 +481,7 @@ Partial Module mExport_ChietTinh
                                     End If
 
 
-                                ElseIf sCHCinh = "NhomNC" Then
+                                ElseIf GridChietTinh_NhomPreviousTPHP = "NhomNC" Then
 
                                     iBangGiaRow = FindNCRow(VTRows(i), iHMIndex)
 
@@ -491,7 +491,7 @@ Partial Module mExport_ChietTinh
                                         WSt.Cells(RowIndex, 7).Formula = "='Giá NC'!K" & iBangGiaRow + 1
                                     End If
 
-                                ElseIf sCHCinh.StartsWith("NhomVL") Then
+                                ElseIf GridChietTinh_NhomPreviousTPHP.StartsWith("NhomVL") Then
 
                                     iBangGiaRow = FindVLRow(VTRows(i), iHMIndex)
                                     If iBangGiaRow > 0 Then
@@ -501,10 +501,10 @@ Partial Module mExport_ChietTinh
                                     End If
                                 End If
 
-                                WSt.Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(sCHCinh = "NhomM", "X", IIf(sCHCinh = "NhomNC", "W", "V")) & TLRowIndex + 1
+                                WSt.Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(GridChietTinh_NhomPreviousTPHP = "NhomM", "X", IIf(GridChietTinh_NhomPreviousTPHP = "NhomNC", "W", "V")) & TLRowIndex + 1
                             End If
                         End If
-                        If sCHCinh = "NhomM" AndAlso iBangGiaRow > 0 Then
+                        If GridChietTinh_NhomPreviousTPHP = "NhomM" AndAlso iBangGiaRow > 0 Then
                             scDMBG += ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
                             scLRM += ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
                             scLVLPhu += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
@@ -603,19 +603,19 @@ Partial Module mExport_ChietTinh
 
             WSt.Range("C5").EntireColumn.Hidden = True
 
-            WSt.Range("A" & dgmrn + 1 & ":S" & RowIndex + 1).VerticalAlignment = SpreadsheetGear.VAlign.Top
-            WSt.Range("S" & dgmrn + 1 & ":S" & RowIndex + 1).Font.Bold = True
-            WSt.Range("B" & dgmrn + 1 & ":B" & RowIndex + 1).HorizontalAlignment = SpreadsheetGear.HAlign.Center
+            WSt.Range("A" & DataStartRowIndex + 1 & ":S" & RowIndex + 1).VerticalAlignment = SpreadsheetGear.VAlign.Top
+            WSt.Range("S" & DataStartRowIndex + 1 & ":S" & RowIndex + 1).Font.Bold = True
+            WSt.Range("B" & DataStartRowIndex + 1 & ":B" & RowIndex + 1).HorizontalAlignment = SpreadsheetGear.HAlign.Center
 
-            WSt.Range("E" & dgmrn + 1 & ":E" & RowIndex + 1).WrapText = True
+            WSt.Range("E" & DataStartRowIndex + 1 & ":E" & RowIndex + 1).WrapText = True
 
-            WSt.Range("F" & dgmrn + 1 & ":F" & RowIndex + 1).HorizontalAlignment = SpreadsheetGear.HAlign.Center
+            WSt.Range("F" & DataStartRowIndex + 1 & ":F" & RowIndex + 1).HorizontalAlignment = SpreadsheetGear.HAlign.Center
 
-            WSt.Range("G" & dgmrn + 1 & ":G" & RowIndex + 1).HorizontalAlignment = SpreadsheetGear.HAlign.Right
-            WSt.Range("G" & dgmrn + 1 & ":G" & RowIndex + 1).NumberFormat = "###,###,##0.0000"
-            WSt.Range("I" & dgmrn + 1 & ":I" & RowIndex + 1).NumberFormat = "###,###,##0.0000"
-            WSt.Range("H" & dgmrn + 1 & ":H" & RowIndex + 1).NumberFormat = "###,###,###,###,##0"
-            WSt.Range("J" & dgmrn + 1 & ":S" & RowIndex + 1).NumberFormat = "###,###,###,###,##0"
+            WSt.Range("G" & DataStartRowIndex + 1 & ":G" & RowIndex + 1).HorizontalAlignment = SpreadsheetGear.HAlign.Right
+            WSt.Range("G" & DataStartRowIndex + 1 & ":G" & RowIndex + 1).NumberFormat = "###,###,##0.0000"
+            WSt.Range("I" & DataStartRowIndex + 1 & ":I" & RowIndex + 1).NumberFormat = "###,###,##0.0000"
+            WSt.Range("H" & DataStartRowIndex + 1 & ":H" & RowIndex + 1).NumberFormat = "###,###,###,###,##0"
+            WSt.Range("J" & DataStartRowIndex + 1 & ":S" & RowIndex + 1).NumberFormat = "###,###,###,###,##0"
 
             WSt = Nothing
 
