@@ -63,20 +63,20 @@ Namespace WeltaFen
                     Dim sbDVT As String = ""
                     Dim iThanhTien As Double
 
-                    Dim ncrn As Integer = -1
+                    Dim NhomVTBeginRow As Integer = -1
                     Dim iNhomBuGiaRowIndex As Integer = -1
                     Dim CongThucMayVeVatLieu As String = "VL"
-                    Dim ihxrn As Integer = -1
-                    Dim ptvtrn As Integer = -1
+                    Dim iBangGiaRow As Integer = -1
+                    Dim iPTVTRow As Integer = -1
                     Dim sCV As String = ""
-                    Dim tlrn As Integer = -1
+                    Dim TLRowIndex As Integer = -1
                     Dim TLRows_MayDan As Integer = -1
                     Dim iCT_ As String = ""
 
                     Dim sbgnc As String = ""
                     Dim sbgthanhca As String = ""
                     Dim sVLPartMa As String = ""
-                    Dim ptlr_RowIndex As Integer = -1
+                    Dim SoThuTuTL As Integer = -1
 
 
                     For i As Integer = 0 To ir.Length - 1
@@ -119,16 +119,16 @@ Namespace WeltaFen
                                 .Cells("D5").Value = "Mã hiệu"
                             Case "CV"
                                 sCV = ir(i).Item("TLRows")
-                                ' tlrn is the 0-based row on 'Tiên lượng'. Formulas add 1 to it,
-                                ' so tlrn 4 gives 'Tiên lượng'!C5.
-                                tlrn = FindTLRow(ir(i), iHMIndex, sCV, tlrn, False)
-                                ptlr_RowIndex = -1
-                                If TienLuong_RowIndexConversionInv.ContainsKey(tlrn) Then
-                                    sVal = TienLuong_RowIndexConversionInv(tlrn)
+                                ' TLRowIndex is the 0-based row on 'Tiên lượng'. Formulas add 1 to it,
+                                ' so TLRowIndex 4 gives 'Tiên lượng'!C5.
+                                TLRowIndex = FindTLRow(ir(i), iHMIndex, sCV, TLRowIndex, False)
+                                SoThuTuTL = -1
+                                If TienLuong_RowIndexConversionInv.ContainsKey(TLRowIndex) Then
+                                    sVal = TienLuong_RowIndexConversionInv(TLRowIndex)
                                     ' The text after '>' is parsed as an int (0 if it does not
                                     ' parse). It becomes part of the lookup key used for the
                                     ' adjustment rows.
-                                    ptlr_RowIndex = BrameNix.Converts.ToInt(Split(sVal, ">")(1), 0)
+                                    SoThuTuTL = BrameNix.Converts.ToInt(Split(sVal, ">")(1), 0)
                                 End If
 
                                 ' The previous work item's rows are closed (borders, group end)
@@ -138,17 +138,17 @@ Namespace WeltaFen
                                     mSGFunctions.SetBorders(.Range(iVTRowStartIndex, 0, RowIndex - 1, 9), SpreadsheetGear.BorderWeight.Hairline, SpreadsheetGear.LineStyle.None)
                                     .Range(iVTRowStartIndex, 0, RowIndex - 1, 9).VerticalAlignment = SpreadsheetGear.VAlign.Top
                                 End If
-                                If ncrn > 0 Then
-                                    EndNhomVT(WS, sVal_lastNhom, ncrn, RowIndex)
+                                If NhomVTBeginRow > 0 Then
+                                    EndNhomVT(WS, sVal_lastNhom, NhomVTBeginRow, RowIndex)
                                 End If
                                 iVTRowStartIndex = RowIndex
-                                If tlrn > 0 Then
+                                If TLRowIndex > 0 Then
                                     .Range(RowIndex, 2, RowIndex, 9).NumberFormat = "General"
-                                    .Cells(RowIndex, 2).Formula = "='Tiên lượng'!C" & tlrn + 1
+                                    .Cells(RowIndex, 2).Formula = "='Tiên lượng'!C" & TLRowIndex + 1
                                     ' D repeats C's link because column C is hidden at the end.
                                     .Cells(RowIndex, 3).Formula = .Cells(RowIndex, 2).Formula
-                                    .Cells(RowIndex, 4).Formula = "='Tiên lượng'!D" & tlrn + 1
-                                    .Cells(RowIndex, 5).Formula = "='Tiên lượng'!E" & tlrn + 1
+                                    .Cells(RowIndex, 4).Formula = "='Tiên lượng'!D" & TLRowIndex + 1
+                                    .Cells(RowIndex, 5).Formula = "='Tiên lượng'!E" & TLRowIndex + 1
                                 End If
 
 
@@ -160,10 +160,10 @@ Namespace WeltaFen
                                     sbDVT = .Item("DVTinh") : r.FromStr(1, 1, sbDVT) : sbDVT = r.Value
                                 End With
                             Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
-                                ' Opening a group closes the one before it. ncrn then holds this
+                                ' Opening a group closes the one before it. NhomVTBeginRow then holds this
                                 ' header row, which is the lower bound of the group's subtotal.
-                                EndNhomVT(WS, sVal_lastNhom, ncrn, RowIndex)
-                                ncrn = RowIndex
+                                EndNhomVT(WS, sVal_lastNhom, NhomVTBeginRow, RowIndex)
+                                NhomVTBeginRow = RowIndex
                                 .Range(RowIndex, 0, RowIndex, 9).Font.Color = System.Drawing.Color.Blue
                                 Select Case sVal_CurNhom
                                     Case "NhomVL"
@@ -174,27 +174,27 @@ Namespace WeltaFen
                                             ' NhomNC, Q for NhomM. NhomVL and NhomVLC write the
                                             ' same cell N, so the later header's link is the one
                                             ' kept.
-                                            wsTL.Cells(tlrn, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                            wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomVLC"
                                         CongThucMayVeVatLieu = "NhomVLC"
                                         If TuDongTinhLaiDonGia_VL Then
-                                            wsTL.Cells(tlrn, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                            wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomVLP"
                                         CongThucMayVeVatLieu = "NhomVLP"
                                         If TuDongTinhLaiDonGia_VL Then
-                                            wsTL.Cells(tlrn, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                            wsTL.Cells(TLRowIndex, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomNC"
                                         CongThucMayVeVatLieu = "NhomNC"
                                         If TuDongTinhLaiDonGia_VL Then
-                                            wsTL.Cells(tlrn, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                            wsTL.Cells(TLRowIndex, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomM"
                                         CongThucMayVeVatLieu = "NhomM"
                                         If TuDongTinhLaiDonGia_VL Then
-                                            wsTL.Cells(tlrn, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                            wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                         ' Only a machine group clears the three adjustment
                                         ' accumulators, so they sum machine rows of this group
@@ -209,14 +209,14 @@ Namespace WeltaFen
                                 iCT_ = ""
                                 TLRows_MayDan = -1
                             Case "VT"
-                                ihxrn = -1
-                                ptvtrn = FindPTVTRow(ir(i), iHMIndex, tlrn)
-                                If ptvtrn > 0 Then
-                                    .Cells(RowIndex, 6).Formula = "=PTVT!G" & ptvtrn + 1
+                                iBangGiaRow = -1
+                                iPTVTRow = FindPTVTRow(ir(i), iHMIndex, TLRowIndex)
+                                If iPTVTRow > 0 Then
+                                    .Cells(RowIndex, 6).Formula = "=PTVT!G" & iPTVTRow + 1
                                 End If
                                 .Cells(RowIndex, 6).NumberFormat = "###,##0.0000"
 
-                                ihxrn = -1
+                                iBangGiaRow = -1
                                 ' An item code that starts with "Z" and ends with "999" is a
                                 ' percentage line. Its price H is the group's earlier G*H terms
                                 ' divided by 100. With items on sheet rows 12 and 13, H becomes
@@ -230,37 +230,37 @@ Namespace WeltaFen
                                     ' This row is remembered so the adjustment rows can add an
                                     ' extra term built from its G and I.
                                     TLRows_MayDan = RowIndex
-                                    .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(CongThucMayVeVatLieu = "NhomM", "X", IIf(CongThucMayVeVatLieu = "NhomNC", "W", "V")) & (tlrn + 1)
+                                    .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(CongThucMayVeVatLieu = "NhomM", "X", IIf(CongThucMayVeVatLieu = "NhomNC", "W", "V")) & (TLRowIndex + 1)
                                 Else
                                     ' Replace swaps every "z" in the template, so the template
                                     ' must contain no other lowercase z.
                                     iCT_ &= ("+Gz*Hz").Replace("z", RowIndex + 1)
                                     If CongThucMayVeVatLieu = "NhomM" Then
-                                        ihxrn = FindMRow(ir(i), iHMIndex)
-                                        If ihxrn > 0 Then
+                                        iBangGiaRow = FindMRow(ir(i), iHMIndex)
+                                        If iBangGiaRow > 0 Then
                                             ' The machine price comes from column J when CoBuGiaCM
                                             ' is set, otherwise from column O.
-                                            .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & ihxrn + 1
+                                            .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & iBangGiaRow + 1
                                         End If
                                     ElseIf CongThucMayVeVatLieu = "NhomNC" Then
-                                        ihxrn = FindNCRow(ir(i), iHMIndex)
-                                        If ihxrn > 0 Then
-                                            .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & ihxrn + 1
+                                        iBangGiaRow = FindNCRow(ir(i), iHMIndex)
+                                        If iBangGiaRow > 0 Then
+                                            .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & iBangGiaRow + 1
                                         End If
                                     ElseIf CongThucMayVeVatLieu.StartsWith("NhomVL") Then
-                                        ihxrn = FindVLRow(ir(i), iHMIndex)
-                                        If ihxrn > 0 Then
-                                            .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & ihxrn + 1
+                                        iBangGiaRow = FindVLRow(ir(i), iHMIndex)
+                                        If iBangGiaRow > 0 Then
+                                            .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & iBangGiaRow + 1
                                         End If
                                     End If
                                 End If
-                                .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(CongThucMayVeVatLieu = "NhomM", "X", IIf(CongThucMayVeVatLieu = "NhomNC", "W", "V")) & (tlrn + 1)
+                                .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(CongThucMayVeVatLieu = "NhomM", "X", IIf(CongThucMayVeVatLieu = "NhomNC", "W", "V")) & (TLRowIndex + 1)
                                 .Cells(RowIndex, 9).Formula = ("=PRODUCT(Gz;Hz;Iz)").Replace("z", RowIndex + 1)
 
-                                If CongThucMayVeVatLieu = "NhomM" AndAlso ihxrn > 0 Then
-                                    sbgnc &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & ihxrn + 1 & ")").Replace("z", RowIndex + 1)
-                                    sbgthanhca &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & ihxrn + 1 & ")").Replace("z", RowIndex + 1)
-                                    sVLPartMa &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & ihxrn + 1 & ")").Replace("z", RowIndex + 1)
+                                If CongThucMayVeVatLieu = "NhomM" AndAlso iBangGiaRow > 0 Then
+                                    sbgnc &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                    sbgthanhca &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                    sVLPartMa &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
                                 End If
                             Case "BuGia"
                                 ' The adjustment type is taken from the text in column E. Matching
@@ -294,8 +294,8 @@ Namespace WeltaFen
 
                                     Dim sCCTH As String = ""
                                     Dim iB0RowIndex As Integer
-                                    If TLRows_MayDan > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sbMSVT & ">" & ptlr_RowIndex) Then
-                                        iB0RowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & sbMSVT & ">" & ptlr_RowIndex)
+                                    If TLRows_MayDan > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sbMSVT & ">" & SoThuTuTL) Then
+                                        iB0RowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & sbMSVT & ">" & SoThuTuTL)
                                         If iB0RowIndex > 0 Then
                                             sCCTH = "+PRODUCT(G" & TLRows_MayDan + 1 & ";I" & TLRows_MayDan + 1 & ";THM!Xz-THM!Rz".Replace("z", iB0RowIndex + 1) & ")"
                                         End If
@@ -312,8 +312,8 @@ Namespace WeltaFen
                                 If sCurPart <> "" Then
                                     Dim sCCTH As String = ""
                                     Dim iB0RowIndex As Integer
-                                    If TLRows_MayDan > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sbMSVT & ">" & ptlr_RowIndex) Then
-                                        iB0RowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & sbMSVT & ">" & ptlr_RowIndex)
+                                    If TLRows_MayDan > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sbMSVT & ">" & SoThuTuTL) Then
+                                        iB0RowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & sbMSVT & ">" & SoThuTuTL)
                                         If iB0RowIndex > 0 Then
                                             sCCTH = "+PRODUCT(G" & TLRows_MayDan + 1 & ";I" & TLRows_MayDan + 1 & ";THM!Xz-THM!Rz".Replace("z", iB0RowIndex + 1) & ")"
                                         End If
@@ -342,8 +342,8 @@ Namespace WeltaFen
 
                                     Dim sCCTH As String = ""
                                     Dim iB0RowIndex As Integer
-                                    If TLRows_MayDan > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sbMSVT & ">" & ptlr_RowIndex) Then
-                                        iB0RowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & sbMSVT & ">" & ptlr_RowIndex)
+                                    If TLRows_MayDan > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sbMSVT & ">" & SoThuTuTL) Then
+                                        iB0RowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & sbMSVT & ">" & SoThuTuTL)
                                         If iB0RowIndex > 0 Then
                                             sCCTH = "+PRODUCT(G" & TLRows_MayDan + 1 & ";I" & TLRows_MayDan + 1 & ";THM!Xz-THM!Rz".Replace("z", iB0RowIndex + 1) & ")"
                                         End If
@@ -371,15 +371,15 @@ Namespace WeltaFen
                                 ' 0-based. Otherwise the group subtotal runs from the row after
                                 ' the header down to the adjustment header, so that header's total
                                 ' is counted and the BuGia rows under it are not. With no
-                                ' adjustment, ncrn 10 and RowIndex 15 give =SUM(J12:J15).
+                                ' adjustment, NhomVTBeginRow 10 and RowIndex 15 give =SUM(J12:J15).
                                 If sVal_lastNhom.StartsWith("HSCP:") Then
                                     .Cells(RowIndex, 7).Formula = "=J" & RowIndex
                                 Else
 
                                     If iNhomBuGiaRowIndex > 0 Then
-                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & ncrn + 2 & ":J" & iNhomBuGiaRowIndex + 1 & ")"
+                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & NhomVTBeginRow + 2 & ":J" & iNhomBuGiaRowIndex + 1 & ")"
                                     Else
-                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & ncrn + 2 & ":J" & RowIndex & ")"
+                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & NhomVTBeginRow + 2 & ":J" & RowIndex & ")"
                                     End If
                                 End If
 
@@ -406,8 +406,8 @@ Namespace WeltaFen
                                 ' This row ends the cost groups. Group state and accumulators are
                                 ' cleared, so rows after it cannot extend a subtotal or an
                                 ' adjustment.
-                                EndNhomVT(WS, sVal_lastNhom, ncrn, RowIndex)
-                                ncrn = -1
+                                EndNhomVT(WS, sVal_lastNhom, NhomVTBeginRow, RowIndex)
+                                NhomVTBeginRow = -1
                                 iNhomBuGiaRowIndex = -1
                                 CongThucMayVeVatLieu = ""
                                 sbgnc = ""
@@ -441,9 +441,9 @@ Namespace WeltaFen
                                 Else
 
                                     If iNhomBuGiaRowIndex > 0 Then
-                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & ncrn + 2 & ":J" & iNhomBuGiaRowIndex + 1 & ")"
+                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & NhomVTBeginRow + 2 & ":J" & iNhomBuGiaRowIndex + 1 & ")"
                                     Else
-                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & ncrn + 2 & ":J" & RowIndex & ")"
+                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & NhomVTBeginRow + 2 & ":J" & RowIndex & ")"
                                     End If
                                 End If
                                 .Cells(RowIndex, 8).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sVal_CurNhom.Substring(5), iHMIndex)
@@ -473,7 +473,7 @@ Namespace WeltaFen
                                 ' A work item that ends right after an item row still closes its
                                 ' last group before the direct-cost line.
                                 If sVal_lastNhom = "VT" Then
-                                    EndNhomVT(WS, sVal_lastNhom, ncrn, RowIndex)
+                                    EndNhomVT(WS, sVal_lastNhom, NhomVTBeginRow, RowIndex)
                                 End If
                                 r = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(ir(i).Item(9), ""))
                                 .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(r.Formula, ir(i).Item("RowIndex"), RowIndex)
