@@ -73,9 +73,9 @@ Namespace WeltaFen
                     Dim TLRows_MayDan As Integer = -1
                     Dim iCT_ As String = ""
 
-                    Dim sbgnc As String = ""
-                    Dim sbgthanhca As String = ""
-                    Dim sVLPartMa As String = ""
+                    Dim GCTCongThucChoTP_Nguyengia As String = ""
+                    Dim GCTCongThucChoTP_May As String = ""
+                    Dim GCTCongThucChoTP_Nhienlieu As String = ""
                     Dim SoThuTuTL As Integer = -1
 
 
@@ -200,9 +200,9 @@ Namespace WeltaFen
                                         ' accumulators, so they sum machine rows of this group
                                         ' only.
                                         iNhomBuGiaRowIndex = -1
-                                        sbgnc = ""
-                                        sbgthanhca = ""
-                                        sVLPartMa = ""
+                                        GCTCongThucChoTP_Nguyengia = ""
+                                        GCTCongThucChoTP_May = ""
+                                        GCTCongThucChoTP_Nhienlieu = ""
                                 End Select
                                 ' Each group restarts its running G*H sum and its "other" line, so
                                 ' a percentage line covers only its own group.
@@ -258,9 +258,9 @@ Namespace WeltaFen
                                 .Cells(RowIndex, 9).Formula = ("=PRODUCT(Gz;Hz;Iz)").Replace("z", RowIndex + 1)
 
                                 If CongThucMayVeVatLieu = "NhomM" AndAlso iBangGiaRow > 0 Then
-                                    sbgnc &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
-                                    sbgthanhca &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
-                                    sVLPartMa &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                    GCTCongThucChoTP_Nguyengia &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                    GCTCongThucChoTP_May &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                    GCTCongThucChoTP_Nhienlieu &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
                                 End If
                             Case "BuGia"
                                 ' The adjustment type is taken from the text in column E. Matching
@@ -271,16 +271,16 @@ Namespace WeltaFen
                                 If sCurPart <> "" Then
                                     sCurPart = sCurPart.ToLower
                                     If sCurPart.Contains("nguyên giá") Then
-                                        If sbgnc <> "" Then
-                                            .Cells(RowIndex, 9).Formula = "=" & sbgnc.Substring(1)
+                                        If GCTCongThucChoTP_Nguyengia <> "" Then
+                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1)
                                         End If
                                     ElseIf sCurPart.Contains("lái") Then
-                                        If sbgthanhca <> "" Then
-                                            .Cells(RowIndex, 9).Formula = "=" & sbgthanhca.Substring(1)
+                                        If GCTCongThucChoTP_May <> "" Then
+                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1)
                                         End If
                                     ElseIf sCurPart.Contains("nhiên liệu") Then
-                                        If sVLPartMa <> "" Then
-                                            .Cells(RowIndex, 9).Formula = "=" & sVLPartMa.Substring(1)
+                                        If GCTCongThucChoTP_Nhienlieu <> "" Then
+                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1)
                                         End If
                                     End If
                                 End If
@@ -321,16 +321,16 @@ Namespace WeltaFen
 
                                     sCurPart = sCurPart.ToLower
                                     If sCurPart.Contains("nguyên giá") Then
-                                        If sbgnc <> "" Then
-                                            .Cells(RowIndex, 9).Formula = "=" & sbgnc.Substring(1) & sCCTH
+                                        If GCTCongThucChoTP_Nguyengia <> "" Then
+                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & sCCTH
                                         End If
                                     ElseIf sCurPart.Contains("lái") Then
-                                        If sbgthanhca <> "" Then
-                                            .Cells(RowIndex, 9).Formula = "=" & sbgthanhca.Substring(1) & sCCTH
+                                        If GCTCongThucChoTP_May <> "" Then
+                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & sCCTH
                                         End If
                                     ElseIf sCurPart.Contains("nhiên liệu") Then
-                                        If sVLPartMa <> "" Then
-                                            .Cells(RowIndex, 9).Formula = "=" & sVLPartMa.Substring(1) & sCCTH
+                                        If GCTCongThucChoTP_Nhienlieu <> "" Then
+                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & sCCTH
                                         End If
                                     End If
                                 End If
@@ -352,16 +352,16 @@ Namespace WeltaFen
 
                                     sCurPart = sCurPart.ToLower
                                     If sCurPart.Contains("nguyên giá") Then
-                                        If sbgnc <> "" Then
-                                            .Cells(RowIndex, 9).Formula = "=" & sbgnc.Substring(1) & sCCTH
+                                        If GCTCongThucChoTP_Nguyengia <> "" Then
+                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & sCCTH
                                         End If
                                     ElseIf sCurPart.Contains("lái") Then
-                                        If sbgthanhca <> "" Then
-                                            .Cells(RowIndex, 9).Formula = "=" & sbgthanhca.Substring(1) & sCCTH
+                                        If GCTCongThucChoTP_May <> "" Then
+                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & sCCTH
                                         End If
                                     ElseIf sCurPart.Contains("nhiên liệu") Then
-                                        If sVLPartMa <> "" Then
-                                            .Cells(RowIndex, 9).Formula = "=" & sVLPartMa.Substring(1) & sCCTH
+                                        If GCTCongThucChoTP_Nhienlieu <> "" Then
+                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & sCCTH
                                         End If
                                     End If
                                 End If
@@ -410,9 +410,9 @@ Namespace WeltaFen
                                 NhomVTBeginRow = -1
                                 iNhomBuGiaRowIndex = -1
                                 CongThucMayVeVatLieu = ""
-                                sbgnc = ""
-                                sbgthanhca = ""
-                                sVLPartMa = ""
+                                GCTCongThucChoTP_Nguyengia = ""
+                                GCTCongThucChoTP_May = ""
+                                GCTCongThucChoTP_Nhienlieu = ""
 
                                 With .Cells(RowIndex, 6)
                                     ' Substring(5) strips "HSCP:", so "HSCP:hsTTPK" looks up
