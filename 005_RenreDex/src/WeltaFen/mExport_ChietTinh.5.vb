@@ -658,12 +658,12 @@ Namespace WeltaFen
                             ' RowIndex_NhomBuGia=40, RowIndex=43 gives "=SUM(J42:J44)".
                             If RowIndex_NhomBuGia > 0 Then
                                 Dim vt_giatri As String = ""
-                                Dim ixn As Integer
+                                Dim THMRowIndex As Integer
 
                                 If GridChietTinh_Nguyenlieu_RowIndex > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & MaCongViec & ">" & TienLuong_TLinhRowIndex) Then
-                                    ixn = mExport_THM.THM_CVMap(iHMIndex & ">" & MaCongViec & ">" & TienLuong_TLinhRowIndex)
-                                    If ixn > 0 Then
-                                        vt_giatri = "+PRODUCT(G" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";I" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";THM!Xz-THM!Rz".Replace("z", ixn + 1) & ")"
+                                    THMRowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & MaCongViec & ">" & TienLuong_TLinhRowIndex)
+                                    If THMRowIndex > 0 Then
+                                        vt_giatri = "+PRODUCT(G" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";I" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                     End If
                                 End If
 
@@ -674,11 +674,11 @@ Namespace WeltaFen
                             Dim sHgia As String = Converts.ToStr(WSfr.Cells(RowIndex, 4).Value, "")
                             If sHgia <> "" Then
                                 Dim vt_giatri As String = ""
-                                Dim ixn As Integer
+                                Dim THMRowIndex As Integer
                                 If GridChietTinh_Nguyenlieu_RowIndex > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & MaCongViec & ">" & TienLuong_TLinhRowIndex) Then
-                                    ixn = mExport_THM.THM_CVMap(iHMIndex & ">" & MaCongViec & ">" & TienLuong_TLinhRowIndex)
-                                    If ixn > 0 Then
-                                        vt_giatri = "+PRODUCT(G" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";I" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";THM!Xz-THM!Rz".Replace("z", ixn + 1) & ")"
+                                    THMRowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & MaCongViec & ">" & TienLuong_TLinhRowIndex)
+                                    If THMRowIndex > 0 Then
+                                        vt_giatri = "+PRODUCT(G" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";I" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                     End If
                                 End If
                                 sHgia = sHgia.ToLower()
