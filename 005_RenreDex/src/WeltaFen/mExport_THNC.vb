@@ -543,8 +543,8 @@ Module mExport_THNC
     Friend Function Write_THNC(ByVal HMDatas() As cHMData, ByRef WBV As SpreadsheetGear.Windows.Forms.WorkbookView) As Boolean
         Try
             THNC_Map.Clear()
-            Dim sws As SpreadsheetGear.IWorksheet = WBV.ActiveWorkbook.Worksheets("THNC")
-            If sws Is Nothing Then Return False
+            Dim WS As SpreadsheetGear.IWorksheet = WBV.ActiveWorkbook.Worksheets("THNC")
+            If WS Is Nothing Then Return False
 
             Dim RowIndex As Integer = 0
             ' The view is taken from the first item's "Data8" info only. An empty name falls back
@@ -552,7 +552,7 @@ Module mExport_THNC
             TenMnuBangDangXem = Split(HMDatas(0).DatasInfos("Data8"), ";")(0)
             If TenMnuBangDangXem = "" Then TenMnuBangDangXem = "mnu_BangCLGiaHT"
 
-            With sws
+            With WS
                 ' Row 4 of G:AA is unmerged and cleared before G:J get their labels, so repeated
                 ' exports start from the same header.
                 With .Range("G4:AA4")
@@ -585,12 +585,12 @@ Module mExport_THNC
             For ir As Integer = 0 To HMDatas.Length - 1
                 ' The return value is ignored. A failing item is reported inside, and the next
                 ' item continues from the row where it stopped.
-                Write_THNC_HM(HMDatas(ir), ir, sws, RowIndex)
+                Write_THNC_HM(HMDatas(ir), ir, WS, RowIndex)
             Next
 
             'HIEN AN DONG
 
-            With sws
+            With WS
                 ' Hides columns from row 6 down to match the view. An unknown view name leaves all
                 ' columns shown.
                 Select Case TenMnuBangDangXem
@@ -619,22 +619,22 @@ Module mExport_THNC
             With AppMain.MyHMEditor.UNhanCong1.GridTHNC1 'Dung cot de export cung 1 step
                 If .ColWidths Is Nothing = False Then
                     For ic As Integer = 0 To .ColWidths.Length - 1
-                        sws.Range(6, ic).EntireColumn.ColumnWidth = .ColWidths(ic) / 7.06
+                        WS.Range(6, ic).EntireColumn.ColumnWidth = .ColWidths(ic) / 7.06
                     Next
                 End If
             End With
-            sws.UsedRange.Font.Name = AppMain.DefaultFontName
+            WS.UsedRange.Font.Name = AppMain.DefaultFontName
 
             ' The right print edge is the last column, up to AA, that has a positive width.
             Dim mxColIndex As Integer = ABCHexU("AA")
             For ic As Integer = 0 To mxColIndex
-                If sws.Range("@@6:@@6".Replace("@@", ABCHex(ic))).EntireColumn.ColumnWidth > 0 Then mxColIndex = ic
+                If WS.Range("@@6:@@6".Replace("@@", ABCHex(ic))).EntireColumn.ColumnWidth > 0 Then mxColIndex = ic
             Next
             ' PageSetup gets True only when the last column lies beyond J.
             If mxColIndex > 9 Then
-                PageSetup(sws, ABCHex(mxColIndex), True, 100, "Dự toán Eta 2012", "Trang &P", "", "4:5", "", 1, 4, 54, 54)
+                PageSetup(WS, ABCHex(mxColIndex), True, 100, "Dự toán Eta 2012", "Trang &P", "", "4:5", "", 1, 4, 54, 54)
             Else
-                PageSetup(sws, ABCHex(mxColIndex), False, 100, "Dự toán Eta 2012", "Trang &P", "", "4:5", "", 1, 4, 54, 54)
+                PageSetup(WS, ABCHex(mxColIndex), False, 100, "Dự toán Eta 2012", "Trang &P", "", "4:5", "", 1, 4, 54, 54)
             End If
         Catch ex As Exception
             mEEr.Report(ex, "mExport_GiaVL.Write_THNC")
