@@ -213,7 +213,7 @@ Module mExportExcFile
             '-
             WeltaFen.mExport_THNL.Write_THNL(dHMDatas, dWBV)
             '-
-            WeltaFen.methtklcx.Write_THTL(dHMDatas, dWBV)
+            WeltaFen.mExport_THTL.Write_THTL(dHMDatas, dWBV)
             '-
             Prog.Value = 13
             lb_Status.Text = "Xuất sheet Giá máy..."

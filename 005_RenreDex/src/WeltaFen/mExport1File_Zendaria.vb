@@ -221,7 +221,7 @@ Module mExport1File_Zendaria
             Write_BGCM(HM, v)
 
             WeltaFen.mExport_THNL.Write_THNL(HM, v)
-            WeltaFen.methtklcx.Write_THTL(HM, v)
+            WeltaFen.mExport_THTL.Write_THTL(HM, v)
 
             Prog.Value = 13
             lb_Status.Text = "Xuất sheet Giá máy..." : lb_Status.Refresh()

@@ -6,7 +6,7 @@ Imports BrameNix.ZentaLio
 
 
 Namespace WeltaFen
-Friend Module methtklcx
+Friend Module mExport_THTL
     Friend THTL_Map As New Collections.Hashtable
 
 #Region "Thong tin tong hop lap cac hang muc cua Du an"
