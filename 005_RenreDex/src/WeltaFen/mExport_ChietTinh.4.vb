@@ -67,9 +67,9 @@ Partial Module mExport_ChietTinh
         Dim sHSX As String = ""
         Dim iVLTHTB As Integer = -1
         Dim sDMBG As String = ""
-        Dim scDMBG As String = ""
-        Dim scLRM As String = ""
-        Dim scLVLPhu As String = ""
+        Dim GCTCongThucChoTP_Nguyengia As String = ""
+        Dim GCTCongThucChoTP_May As String = ""
+        Dim GCTCongThucChoTP_Nhienlieu As String = ""
         Dim iVLCTB As Integer = -1
         Dim iVLPTB As Integer = -1
         Dim iNCTB As Integer = -1
@@ -367,9 +367,9 @@ Partial Module mExport_ChietTinh
                                 ' starts with no open adjustment group and with empty K, L and M
                                 ' accumulators.
                                 RowIndex_NhomBuGia = -1
-                                scDMBG = ""
-                                scLRM = ""
-                                scLVLPhu = ""
+                                GCTCongThucChoTP_Nguyengia = ""
+                                GCTCongThucChoTP_May = ""
+                                GCTCongThucChoTP_Nhienlieu = ""
                         End Select
 
                         sDMBG = ""
@@ -505,9 +505,9 @@ Partial Module mExport_ChietTinh
                             End If
                         End If
                         If GridChietTinh_NhomPreviousTPHP = "NhomM" AndAlso iBangGiaRow > 0 Then
-                            scDMBG += ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
-                            scLRM += ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
-                            scLVLPhu += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                            GCTCongThucChoTP_Nguyengia += ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                            GCTCongThucChoTP_May += ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                            GCTCongThucChoTP_Nhienlieu += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
                         End If
                         ' Any material row closes an open adjustment group.
                         RowIndex_NhomBuGia = -1
@@ -519,16 +519,16 @@ Partial Module mExport_ChietTinh
                         If sBGText <> "" Then
                             sBGText = sBGText.ToLower
                             If sBGText.Contains("nguyên giá") Then
-                                If scDMBG <> "" Then
-                                    WSt.Cells(RowIndex, 9).Formula = "=" & scDMBG.Substring(1)
+                                If GCTCongThucChoTP_Nguyengia <> "" Then
+                                    WSt.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1)
                                 End If
                             ElseIf sBGText.Contains("lái") Then
-                                If scLRM <> "" Then
-                                    WSt.Cells(RowIndex, 9).Formula = "=" & scLRM.Substring(1)
+                                If GCTCongThucChoTP_May <> "" Then
+                                    WSt.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1)
                                 End If
                             ElseIf sBGText.Contains("nhiên liệu") Then
-                                If scLVLPhu <> "" Then
-                                    WSt.Cells(RowIndex, 9).Formula = "=" & scLVLPhu.Substring(1)
+                                If GCTCongThucChoTP_Nhienlieu <> "" Then
+                                    WSt.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1)
                                 End If
                             End If
                         End If
@@ -576,14 +576,14 @@ Partial Module mExport_ChietTinh
                         sBGText = sBGText.ToLower
 
                         If sBGText.Contains("nguyên giá") Then
-                            If scDMBG = "" Then Exit Select
-                            WSt.Cells(RowIndex, 9).Formula = "=" & scDMBG.Substring(1) & sFMMore
+                            If GCTCongThucChoTP_Nguyengia = "" Then Exit Select
+                            WSt.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & sFMMore
                         ElseIf sBGText.Contains("lái") Then
-                            If scLRM = "" Then Exit Select
-                            WSt.Cells(RowIndex, 9).Formula = "=" & scLRM.Substring(1) & sFMMore
+                            If GCTCongThucChoTP_May = "" Then Exit Select
+                            WSt.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & sFMMore
                         ElseIf sBGText.Contains("nhiên liệu") Then
-                            If scLVLPhu = "" Then Exit Select
-                            WSt.Cells(RowIndex, 9).Formula = "=" & scLVLPhu.Substring(1) & sFMMore
+                            If GCTCongThucChoTP_Nhienlieu = "" Then Exit Select
+                            WSt.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & sFMMore
                         End If
 
 
