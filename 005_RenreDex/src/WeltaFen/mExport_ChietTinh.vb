@@ -54,9 +54,9 @@ Partial Module mExport_ChietTinh
                 Dim TienLuongRow As Int32 = -1
                 Dim iDGRow As Int32 = -1
                 Dim gr As String = ""
-                Dim sCP1hs As String = ""
-                Dim sCP2hs As String = ""
-                Dim sCP1sc As String = ""
+                Dim GCTCongThucChoTP_Nguyengia As String = ""
+                Dim GCTCongThucChoTP_May As String = ""
+                Dim GCTCongThucChoTP_Nhienlieu As String = ""
 
                 RowIndex_NhomBuGia = -1
                 Dim InvTLRow As Int32 = -1
@@ -245,9 +245,9 @@ Partial Module mExport_ChietTinh
 
                                     RowIndex_NhomBuGia = -1
 
-                                    sCP1hs = ""
-                                    sCP2hs = ""
-                                    sCP1sc = ""
+                                    GCTCongThucChoTP_Nguyengia = ""
+                                    GCTCongThucChoTP_May = ""
+                                    GCTCongThucChoTP_Nhienlieu = ""
                             End Select
 
                             ' gr and iDGRow restart at every group header. The percentage row
@@ -348,9 +348,9 @@ Partial Module mExport_ChietTinh
                             .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(MucDich = "NhomM", "X", IIf(MucDich = "NhomNC", "W", "V")) & TienLuongRow + 1
                             .Cells(RowIndex, 9).Formula = "=PRODUCT(Gz;Hz;Iz)".Replace("z", RowIndex + 1)
                             If MucDich = "NhomM" AndAlso iVTRowTemp > 0 Then
-                                sCP1hs = sCP1hs & ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iVTRowTemp + 1 & ")").Replace("z", RowIndex + 1)
-                                sCP2hs = sCP2hs & ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iVTRowTemp + 1 & ")").Replace("z", RowIndex + 1)
-                                sCP1sc = sCP1sc & ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iVTRowTemp + 1 & ")").Replace("z", RowIndex + 1)
+                                GCTCongThucChoTP_Nguyengia = GCTCongThucChoTP_Nguyengia & ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iVTRowTemp + 1 & ")").Replace("z", RowIndex + 1)
+                                GCTCongThucChoTP_May = GCTCongThucChoTP_May & ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iVTRowTemp + 1 & ")").Replace("z", RowIndex + 1)
+                                GCTCongThucChoTP_Nhienlieu = GCTCongThucChoTP_Nhienlieu & ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iVTRowTemp + 1 & ")").Replace("z", RowIndex + 1)
                             End If
 
                             RowIndex_NhomBuGia = -1
@@ -362,16 +362,16 @@ Partial Module mExport_ChietTinh
                                 ' "nguyên giá" is never matched against the later phrases. An
                                 ' empty sum leaves the formula copied from the data row in J.
                                 If sMSHH.Contains("nguyên giá") Then
-                                    If sCP1hs <> "" Then
-                                        .Cells(RowIndex, 9).Formula = "=" & sCP1hs.Substring(1)
+                                    If GCTCongThucChoTP_Nguyengia <> "" Then
+                                        .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1)
                                     End If
                                 ElseIf sMSHH.Contains("lái") Then
-                                    If sCP2hs <> "" Then
-                                        .Cells(RowIndex, 9).Formula = "=" & sCP2hs.Substring(1)
+                                    If GCTCongThucChoTP_May <> "" Then
+                                        .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1)
                                     End If
                                 ElseIf sMSHH.Contains("nhiên liệu") Then
-                                    If sCP1sc <> "" Then
-                                        .Cells(RowIndex, 9).Formula = "=" & sCP1sc.Substring(1)
+                                    If GCTCongThucChoTP_Nhienlieu <> "" Then
+                                        .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1)
                                     End If
                                 End If
                             End If
@@ -420,14 +420,14 @@ Partial Module mExport_ChietTinh
 
                             sMSHH = sMSHH.ToLower
                             If sMSHH.Contains("nguyên giá") Then
-                                If sCP1hs = "" Then Exit Select
-                                .Cells(RowIndex, 9).Formula = "=" & sCP1hs.Substring(1) & sTHM
+                                If GCTCongThucChoTP_Nguyengia = "" Then Exit Select
+                                .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & sTHM
                             ElseIf sMSHH.Contains("lái") Then
-                                If sCP2hs = "" Then Exit Select
-                                .Cells(RowIndex, 9).Formula = "=" & sCP2hs.Substring(1) & sTHM
+                                If GCTCongThucChoTP_May = "" Then Exit Select
+                                .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & sTHM
                             ElseIf sMSHH.Contains("nhiên liệu") Then
-                                If sCP1sc = "" Then Exit Select
-                                .Cells(RowIndex, 9).Formula = "=" & sCP1sc.Substring(1) & sTHM
+                                If GCTCongThucChoTP_Nhienlieu = "" Then Exit Select
+                                .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & sTHM
                             End If
 
                         Case "NhomBuGia"
@@ -439,9 +439,9 @@ Partial Module mExport_ChietTinh
                             RowIndex_NhomBuGia = -1
                             MucDich = ""
 
-                            sCP1hs = ""
-                            sCP2hs = ""
-                            sCP1sc = ""
+                            GCTCongThucChoTP_Nguyengia = ""
+                            GCTCongThucChoTP_May = ""
+                            GCTCongThucChoTP_Nhienlieu = ""
 
                             With .Cells(RowIndex, 6)
                                 .Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sNhomcp.Substring(5), iHMIndex)
