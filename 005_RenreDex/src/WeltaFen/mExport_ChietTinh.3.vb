@@ -71,7 +71,7 @@ Partial Module mExport_ChietTinh
                 Dim cell As New MiraLio.WelroVan.Range(-1, -1)
                 Dim sItemCode As String
                 Dim NhomVT As String = ""
-                Dim NhomVTq As String = ""
+                Dim NhomVTPrev As String = ""
 
                 Dim arrStr() As String
 
@@ -82,10 +82,10 @@ Partial Module mExport_ChietTinh
                 Dim CVTopRow As Integer = -1
                 Dim tlTT_TLRows As String = ""
                 Dim tlTT_StartChietTinhRow As Integer = -1
-                Dim tlTT_seqhm As Integer = -1
+                Dim GridChietTinh_Nguyenlieu_RowIndex As Integer = -1
                 Dim tlTT_MSVT As String
 
-                Dim tlTT_SThm As Integer = -1
+                Dim NhomVTBeginRow As Integer = -1
                 Dim tlTT_VL As Integer = -1
                 Dim tlTT_VLp As Integer = -1
                 Dim tlTT_VLC As Integer = -1
@@ -110,9 +110,9 @@ Partial Module mExport_ChietTinh
 
                 For i As Integer = 0 To rNhomMVL.Length - 1
 
-                    ' NhomVTq keeps the previous row's group, which EndNhomVT closes and the
+                    ' NhomVTPrev keeps the previous row's group, which EndNhomVT closes and the
                     ' coefficient chaining checks.
-                    NhomVTq = NhomVT
+                    NhomVTPrev = NhomVT
                     NhomVT = rNhomMVL(i).Item("Nhom")
                     Dim RowIndexi As Integer = rNhomMVL(i).Item("RowIndex")
 
@@ -182,9 +182,9 @@ Partial Module mExport_ChietTinh
                             ' is advanced here. Each data row must still take exactly one sheet
                             ' row.
                             Case "SP"
-                                EndNhomVT(WS, NhomVTq, tlTT_SThm, RowIndex)
-                                NhomVTq = ""
-                                tlTT_SThm = -1
+                                EndNhomVT(WS, NhomVTPrev, NhomVTBeginRow, RowIndex)
+                                NhomVTPrev = ""
+                                NhomVTBeginRow = -1
                                 RowIndex += 1
                                 Continue For
 
@@ -251,7 +251,7 @@ Partial Module mExport_ChietTinh
 
                                 ' Group anchors are cleared per item so that CPTrucTiep and hsTTPK
                                 ' sum only this item's group rows.
-                                tlTT_seqhm = -1
+                                GridChietTinh_Nguyenlieu_RowIndex = -1
                                 tlTT_VL = -1
                                 tlTT_VLp = -1
                                 tlTT_NC = -1
@@ -327,8 +327,8 @@ Partial Module mExport_ChietTinh
                             ' becomes the start row for subtotals, and the formula strings
                             ' collected for the old group are cleared.
                             Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
-                                EndNhomVT(WS, NhomVTq, tlTT_SThm, RowIndex)
-                                tlTT_SThm = RowIndex
+                                EndNhomVT(WS, NhomVTPrev, NhomVTBeginRow, RowIndex)
+                                NhomVTBeginRow = RowIndex
                                 .Range(RowIndex, 0, RowIndex, 9).Font.Color = System.Drawing.Color.Blue
                                 tlTT_Nhom = NhomVT
                                 TLTT_DinhMucVT = ""
@@ -340,7 +340,7 @@ Partial Module mExport_ChietTinh
                                 Select Case NhomVT
 
                                     Case "NhomVL"
-                                        tlTT_SThm = RowIndex
+                                        NhomVTBeginRow = RowIndex
                                         tlTT_VL = RowIndex
                                         If TuDongTinhLaiDonGia_VL Then
                                             ' Each group's J is written back to 'Tiên lượng': VL
@@ -348,13 +348,13 @@ Partial Module mExport_ChietTinh
                                             wsTL.Cells(tlTT_StartChietTinhRow, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomVLC"
-                                        tlTT_SThm = RowIndex
+                                        NhomVTBeginRow = RowIndex
                                         tlTT_VL = RowIndex
                                         If TuDongTinhLaiDonGia_VL Then
                                             wsTL.Cells(tlTT_StartChietTinhRow, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomVLP"
-                                        tlTT_SThm = RowIndex
+                                        NhomVTBeginRow = RowIndex
                                         tlTT_VLp = RowIndex
                                         If TuDongTinhLaiDonGia_VL Then
                                             wsTL.Cells(tlTT_StartChietTinhRow, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
@@ -362,7 +362,7 @@ Partial Module mExport_ChietTinh
 
 
                                     Case "NhomNC"
-                                        tlTT_SThm = RowIndex
+                                        NhomVTBeginRow = RowIndex
                                         tlTT_NC = RowIndex
                                         If TuDongTinhLaiDonGia_VL Then
                                             wsTL.Cells(tlTT_StartChietTinhRow, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
@@ -378,8 +378,8 @@ Partial Module mExport_ChietTinh
                                 DataSumVLP = ""
                                 DataSumVLC = ""
                                 tlTT_NhomBuGia = -1
-                                tlTT_SThm = RowIndex
-                                tlTT_seqhm = -1
+                                NhomVTBeginRow = RowIndex
+                                GridChietTinh_Nguyenlieu_RowIndex = -1
 
                             Case "VT"
                                 Dim fVTRowIndex As Integer = -1
@@ -400,7 +400,7 @@ Partial Module mExport_ChietTinh
                                     If TLTT_DinhMucVT.Length >= 2 Then
                                         .Cells(RowIndex, 7).Formula = ("=(" & TLTT_DinhMucVT.Substring(1) & ")/100")
                                     End If
-                                    tlTT_seqhm = RowIndex
+                                    GridChietTinh_Nguyenlieu_RowIndex = RowIndex
                                     .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(tlTT_Nhom = "NhomM", "X", IIf(tlTT_Nhom = "NhomNC", "W", "V")) & tlTT_StartChietTinhRow + 1
                                 Else
 
@@ -523,13 +523,13 @@ Partial Module mExport_ChietTinh
                                         ' The THM term needs the row saved from the "Z…999"
                                         ' percentage item. The lookup key has the form
                                         ' "iHMIndex>SortedHeader>SoThuTuTL", for example "2>12>5".
-                                        If tlTT_seqhm > 0 Then
+                                        If GridChietTinh_Nguyenlieu_RowIndex > 0 Then
                                             Dim THMRowIndex As Integer = 0
 
                                             If THM_CVMap.ContainsKey(iHMIndex & ">" & SortedHeader & ">" & SoThuTuTL) Then
                                                 THMRowIndex = THM_CVMap(iHMIndex & ">" & SortedHeader & ">" & SoThuTuTL)
                                                 If THMRowIndex > 0 Then
-                                                    DataSumThuMay = "+PRODUCT(" & "G" & tlTT_seqhm + 1 & ";I" & tlTT_seqhm + 1 & ";" & "THM!X" & THMRowIndex + 1 & "-THM!R" & THMRowIndex + 1 & ")"
+                                                    DataSumThuMay = "+PRODUCT(" & "G" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";I" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";" & "THM!X" & THMRowIndex + 1 & "-THM!R" & THMRowIndex + 1 & ")"
                                                 End If
                                             End If
                                         End If
@@ -647,7 +647,7 @@ Partial Module mExport_ChietTinh
                                 ' When the previous row was also an HSCP coefficient row, H chains
                                 ' from that row's J ("J" & RowIndex is the previous row in A1
                                 ' terms). Otherwise H sums J from the row below the group header.
-                                If NhomVTq.StartsWith("HSCP:") Then
+                                If NhomVTPrev.StartsWith("HSCP:") Then
 
                                     .Cells(RowIndex, 7).Formula = "=J" & RowIndex
                                 Else
@@ -655,9 +655,9 @@ Partial Module mExport_ChietTinh
                                     ' after it are left out. With the header at 0-based row 20 and
                                     ' the current row at 26, the formula is =SUM(J22:J26).
                                     If tlTT_NhomBuGia > 0 Then
-                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & tlTT_SThm + 2 & ":J" & tlTT_NhomBuGia + 1 & ")"
+                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & NhomVTBeginRow + 2 & ":J" & tlTT_NhomBuGia + 1 & ")"
                                     Else
-                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & tlTT_SThm + 2 & ":J" & RowIndex & ")"
+                                        .Cells(RowIndex, 7).Formula = "=SUM(J" & NhomVTBeginRow + 2 & ":J" & RowIndex & ")"
                                     End If
                                 End If
 
@@ -686,7 +686,7 @@ Partial Module mExport_ChietTinh
                             Case "HSCP:hsTTPK"
                                 If Not PercentageRows.Contains(RowIndex) Then PercentageRows.Add(RowIndex)
 
-                                EndNhomVT(WS, NhomVTq, tlTT_SThm, RowIndex)
+                                EndNhomVT(WS, NhomVTPrev, NhomVTBeginRow, RowIndex)
                                 .Range(RowIndex, 0, RowIndex, 9).Font.Color = System.Drawing.Color.Blue
                                 sItemCode = ""
 
@@ -820,7 +820,7 @@ Partial Module mExport_ChietTinh
                                 .Size = 10
                             End With
 
-                            NhomVTq = ""
+                            NhomVTPrev = ""
                             CVTopRow = -1
                         End If
                     End If
