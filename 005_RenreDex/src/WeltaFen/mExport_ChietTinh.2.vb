@@ -384,7 +384,7 @@ Partial Module mExport_ChietTinh
                             ' header covering all of them.
                             If RowIndex_NhomBuGia <= 0 Then Exit Select
 
-                            Dim xu As String = ""
+                            Dim sTHM As String = ""
                             Dim THMRowIndex As Integer
                             If GridChietTinh_Nguyenlieu_RowIndex > 0 Then
                                 If THM_CVMap.ContainsKey(iHMIndex & ">" & MaCongViec & ">" & SoThuTuTL) Then
@@ -393,13 +393,13 @@ Partial Module mExport_ChietTinh
                                         ' Adds the Z...999 row's quantity times the difference of
                                         ' THM X and R at the row found for this item, group and
                                         ' quantity row.
-                                        xu = "+PRODUCT(G" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";I" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
+                                        sTHM = "+PRODUCT(G" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";I" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                     End If
                                 End If
                             End If
 
-                            ' xu is empty unless a Z...999 row and a THM row were found.
-                            .Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & RowIndex_NhomBuGia + 2 & ":J" & RowIndex + 1 & ")" & xu
+                            ' sTHM is empty unless a Z...999 row and a THM row were found.
+                            .Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & RowIndex_NhomBuGia + 2 & ":J" & RowIndex + 1 & ")" & sTHM
 
                         Case "NhomBuGia1"
                             ' This header holds the BuGia total itself, and RowIndex_NhomBuGia marks it for
@@ -409,26 +409,26 @@ Partial Module mExport_ChietTinh
                             If x1 = "" Then
                                 Exit Select
                             End If
-                            Dim xu As String = ""
+                            Dim sTHM As String = ""
                             Dim THMRowIndex As Integer
                             If GridChietTinh_Nguyenlieu_RowIndex > 0 Then
                                 If THM_CVMap.ContainsKey(iHMIndex & ">" & MaCongViec & ">" & SoThuTuTL) Then
                                     THMRowIndex = THM_CVMap(iHMIndex & ">" & MaCongViec & ">" & SoThuTuTL)
                                     If THMRowIndex > 0 Then
-                                        xu = "+PRODUCT(G" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";I" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
+                                        sTHM = "+PRODUCT(G" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";I" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                     End If
                                 End If
                             End If
                             x1 = x1.ToLower
                             If x1.Contains("nguyên giá") = True Then
                                 If GCTCongThucChoTP_Nguyengia = "" Then Exit Select
-                                .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & xu
+                                .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & sTHM
                             ElseIf x1.Contains("lái") = True Then
                                 If GCTCongThucChoTP_May = "" Then Exit Select
-                                .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & xu
+                                .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & sTHM
                             ElseIf x1.Contains("nhiên liệu") = True Then
                                 If GCTCongThucChoTP_Nhienlieu = "" Then Exit Select
-                                .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & xu
+                                .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & sTHM
                             End If
 
                         Case "NhomBuGia"
