@@ -366,15 +366,15 @@ Partial Module mExport_ChietTinh
                             .Cells(RowIndex, 9).Formula = "=Hz*Iz".Replace("z", RowIndex + 1)
 
                         Case "BuGia"
-                            Dim x1 As String = BrameNix.Converts.ToStr(.Cells(RowIndex, 4).Value, "")
-                            If x1 = "" Then
+                            Dim sHgia As String = BrameNix.Converts.ToStr(.Cells(RowIndex, 4).Value, "")
+                            If sHgia = "" Then
                             Else
-                                x1 = x1.ToLower
-                                If x1.Contains("nguyên giá") = True Then
+                                sHgia = sHgia.ToLower
+                                If sHgia.Contains("nguyên giá") = True Then
                                     If GCTCongThucChoTP_Nguyengia <> "" Then .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1)
-                                ElseIf x1.Contains("lái") = True Then
+                                ElseIf sHgia.Contains("lái") = True Then
                                     If GCTCongThucChoTP_May <> "" Then .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1)
-                                ElseIf x1.Contains("nhiên liệu") = True Then
+                                ElseIf sHgia.Contains("nhiên liệu") = True Then
                                     If GCTCongThucChoTP_Nhienlieu <> "" Then .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1)
                                 End If
                             End If
@@ -405,8 +405,8 @@ Partial Module mExport_ChietTinh
                             ' This header holds the BuGia total itself, and RowIndex_NhomBuGia marks it for
                             ' the coefficient sum that follows.
                             RowIndex_NhomBuGia = RowIndex
-                            Dim x1 As String = BrameNix.Converts.ToStr(.Cells(RowIndex, 4).Value, "")
-                            If x1 = "" Then
+                            Dim sHgia As String = BrameNix.Converts.ToStr(.Cells(RowIndex, 4).Value, "")
+                            If sHgia = "" Then
                                 Exit Select
                             End If
                             Dim sTHM As String = ""
@@ -419,14 +419,14 @@ Partial Module mExport_ChietTinh
                                     End If
                                 End If
                             End If
-                            x1 = x1.ToLower
-                            If x1.Contains("nguyên giá") = True Then
+                            sHgia = sHgia.ToLower
+                            If sHgia.Contains("nguyên giá") = True Then
                                 If GCTCongThucChoTP_Nguyengia = "" Then Exit Select
                                 .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & sTHM
-                            ElseIf x1.Contains("lái") = True Then
+                            ElseIf sHgia.Contains("lái") = True Then
                                 If GCTCongThucChoTP_May = "" Then Exit Select
                                 .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & sTHM
-                            ElseIf x1.Contains("nhiên liệu") = True Then
+                            ElseIf sHgia.Contains("nhiên liệu") = True Then
                                 If GCTCongThucChoTP_Nhienlieu = "" Then Exit Select
                                 .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & sTHM
                             End If
