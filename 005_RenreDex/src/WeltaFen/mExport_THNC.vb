@@ -325,11 +325,11 @@ Module mExport_THNC
                             ' The entry value is "row;divisor". The divisor is read only when the
                             ' row part is positive.
                             If mExport1File_Eta.CVTongHopParentRowIndex.ContainsKey(iHMIndex & "_" & TLRowIndex) Then
-                                Dim zs() As String
-                                zs = Split(mExport1File_Eta.CVTongHopParentRowIndex(iHMIndex & "_" & TLRowIndex), ";")
-                                If zs.Length >= 2 Then
-                                    zCVTHRowIndex = Converts.ToInt(zs(0), -1)
-                                    If zCVTHRowIndex > 0 Then CaParentRowIndex = Converts.ToDbl(zs(1), 0)
+                                Dim arrStr() As String
+                                arrStr = Split(mExport1File_Eta.CVTongHopParentRowIndex(iHMIndex & "_" & TLRowIndex), ";")
+                                If arrStr.Length >= 2 Then
+                                    zCVTHRowIndex = Converts.ToInt(arrStr(0), -1)
+                                    If zCVTHRowIndex > 0 Then CaParentRowIndex = Converts.ToDbl(arrStr(1), 0)
                                 End If
                             End If
 
