@@ -70,7 +70,7 @@ Namespace WeltaFen
                     Dim iPTVTRow As Integer = -1
                     Dim sCV As String = ""
                     Dim TLRowIndex As Integer = -1
-                    Dim TLRows_MayDan As Integer = -1
+                    Dim GridChietTinh_Nguyenlieu_RowIndex As Integer = -1
                     Dim iCT_ As String = ""
 
                     Dim GCTCongThucChoTP_Nguyengia As String = ""
@@ -207,7 +207,7 @@ Namespace WeltaFen
                                 ' Each group restarts its running G*H sum and its "other" line, so
                                 ' a percentage line covers only its own group.
                                 iCT_ = ""
-                                TLRows_MayDan = -1
+                                GridChietTinh_Nguyenlieu_RowIndex = -1
                             Case "VT"
                                 iBangGiaRow = -1
                                 iPTVTRow = FindPTVTRow(ir(i), iHMIndex, TLRowIndex)
@@ -229,7 +229,7 @@ Namespace WeltaFen
 
                                     ' This row is remembered so the adjustment rows can add an
                                     ' extra term built from its G and I.
-                                    TLRows_MayDan = RowIndex
+                                    GridChietTinh_Nguyenlieu_RowIndex = RowIndex
                                     .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(CongThucMayVeVatLieu = "NhomM", "X", IIf(CongThucMayVeVatLieu = "NhomNC", "W", "V")) & (TLRowIndex + 1)
                                 Else
                                     ' Replace swaps every "z" in the template, so the template
@@ -292,15 +292,15 @@ Namespace WeltaFen
                                 If iNhomBuGiaRowIndex > 0 Then
 
 
-                                    Dim sCCTH As String = ""
-                                    Dim iB0RowIndex As Integer
-                                    If TLRows_MayDan > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sbMSVT & ">" & SoThuTuTL) Then
-                                        iB0RowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & sbMSVT & ">" & SoThuTuTL)
-                                        If iB0RowIndex > 0 Then
-                                            sCCTH = "+PRODUCT(G" & TLRows_MayDan + 1 & ";I" & TLRows_MayDan + 1 & ";THM!Xz-THM!Rz".Replace("z", iB0RowIndex + 1) & ")"
+                                    Dim sTHM As String = ""
+                                    Dim THMRowIndex As Integer
+                                    If GridChietTinh_Nguyenlieu_RowIndex > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sbMSVT & ">" & SoThuTuTL) Then
+                                        THMRowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & sbMSVT & ">" & SoThuTuTL)
+                                        If THMRowIndex > 0 Then
+                                            sTHM = "+PRODUCT(G" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";I" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                         End If
                                     End If
-                                    .Cells(iNhomBuGiaRowIndex, 9).Formula = "=SUM(J" & iNhomBuGiaRowIndex + 2 & ":J" & RowIndex + 1 & ")" & sCCTH
+                                    .Cells(iNhomBuGiaRowIndex, 9).Formula = "=SUM(J" & iNhomBuGiaRowIndex + 2 & ":J" & RowIndex + 1 & ")" & sTHM
                                 End If
                             Case "NhomBuGia1"
                                 ' The formula this header writes stays only if no BuGia row
@@ -310,27 +310,27 @@ Namespace WeltaFen
                                 'set them cong thuc bu cho tung loai
                                 Dim sCurPart = BrameNix.Converts.ToStr(.Cells(RowIndex, 4).Value, "")
                                 If sCurPart <> "" Then
-                                    Dim sCCTH As String = ""
-                                    Dim iB0RowIndex As Integer
-                                    If TLRows_MayDan > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sbMSVT & ">" & SoThuTuTL) Then
-                                        iB0RowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & sbMSVT & ">" & SoThuTuTL)
-                                        If iB0RowIndex > 0 Then
-                                            sCCTH = "+PRODUCT(G" & TLRows_MayDan + 1 & ";I" & TLRows_MayDan + 1 & ";THM!Xz-THM!Rz".Replace("z", iB0RowIndex + 1) & ")"
+                                    Dim sTHM As String = ""
+                                    Dim THMRowIndex As Integer
+                                    If GridChietTinh_Nguyenlieu_RowIndex > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sbMSVT & ">" & SoThuTuTL) Then
+                                        THMRowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & sbMSVT & ">" & SoThuTuTL)
+                                        If THMRowIndex > 0 Then
+                                            sTHM = "+PRODUCT(G" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";I" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                         End If
                                     End If
 
                                     sCurPart = sCurPart.ToLower
                                     If sCurPart.Contains("nguyên giá") Then
                                         If GCTCongThucChoTP_Nguyengia <> "" Then
-                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & sCCTH
+                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & sTHM
                                         End If
                                     ElseIf sCurPart.Contains("lái") Then
                                         If GCTCongThucChoTP_May <> "" Then
-                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & sCCTH
+                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & sTHM
                                         End If
                                     ElseIf sCurPart.Contains("nhiên liệu") Then
                                         If GCTCongThucChoTP_Nhienlieu <> "" Then
-                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & sCCTH
+                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & sTHM
                                         End If
                                     End If
                                 End If
@@ -340,12 +340,12 @@ Namespace WeltaFen
                                 Dim sCurPart = BrameNix.Converts.ToStr(.Cells(RowIndex, 4).Value, "")
                                 If sCurPart <> "" Then
 
-                                    Dim sCCTH As String = ""
-                                    Dim iB0RowIndex As Integer
-                                    If TLRows_MayDan > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sbMSVT & ">" & SoThuTuTL) Then
-                                        iB0RowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & sbMSVT & ">" & SoThuTuTL)
-                                        If iB0RowIndex > 0 Then
-                                            sCCTH = "+PRODUCT(G" & TLRows_MayDan + 1 & ";I" & TLRows_MayDan + 1 & ";THM!Xz-THM!Rz".Replace("z", iB0RowIndex + 1) & ")"
+                                    Dim sTHM As String = ""
+                                    Dim THMRowIndex As Integer
+                                    If GridChietTinh_Nguyenlieu_RowIndex > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sbMSVT & ">" & SoThuTuTL) Then
+                                        THMRowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & sbMSVT & ">" & SoThuTuTL)
+                                        If THMRowIndex > 0 Then
+                                            sTHM = "+PRODUCT(G" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";I" & GridChietTinh_Nguyenlieu_RowIndex + 1 & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                         End If
                                     End If
 
@@ -353,15 +353,15 @@ Namespace WeltaFen
                                     sCurPart = sCurPart.ToLower
                                     If sCurPart.Contains("nguyên giá") Then
                                         If GCTCongThucChoTP_Nguyengia <> "" Then
-                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & sCCTH
+                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & sTHM
                                         End If
                                     ElseIf sCurPart.Contains("lái") Then
                                         If GCTCongThucChoTP_May <> "" Then
-                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & sCCTH
+                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & sTHM
                                         End If
                                     ElseIf sCurPart.Contains("nhiên liệu") Then
                                         If GCTCongThucChoTP_Nhienlieu <> "" Then
-                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & sCCTH
+                                            .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & sTHM
                                         End If
                                     End If
                                 End If
