@@ -65,13 +65,13 @@ Namespace WeltaFen
 
                     Dim NhomVTBeginRow As Integer = -1
                     Dim iNhomBuGiaRowIndex As Integer = -1
-                    Dim CongThucMayVeVatLieu As String = "VL"
+                    Dim GridChietTinh_NhomPreviousTPHP As String = "VL"
                     Dim iBangGiaRow As Integer = -1
                     Dim iPTVTRow As Integer = -1
                     Dim sCV As String = ""
                     Dim TLRowIndex As Integer = -1
                     Dim GridChietTinh_Nguyenlieu_RowIndex As Integer = -1
-                    Dim iCT_ As String = ""
+                    Dim CongThucPhanTramCP As String = ""
 
                     Dim GCTCongThucChoTP_Nguyengia As String = ""
                     Dim GCTCongThucChoTP_May As String = ""
@@ -167,7 +167,7 @@ Namespace WeltaFen
                                 .Range(RowIndex, 0, RowIndex, 9).Font.Color = System.Drawing.Color.Blue
                                 Select Case sVal_CurNhom
                                     Case "NhomVL"
-                                        CongThucMayVeVatLieu = "NhomVL"
+                                        GridChietTinh_NhomPreviousTPHP = "NhomVL"
                                         If TuDongTinhLaiDonGia_VL Then
                                             ' The header's J cell feeds the quantity sheet: column
                                             ' N for NhomVL and NhomVLC, O for NhomVLP, P for
@@ -177,22 +177,22 @@ Namespace WeltaFen
                                             wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomVLC"
-                                        CongThucMayVeVatLieu = "NhomVLC"
+                                        GridChietTinh_NhomPreviousTPHP = "NhomVLC"
                                         If TuDongTinhLaiDonGia_VL Then
                                             wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomVLP"
-                                        CongThucMayVeVatLieu = "NhomVLP"
+                                        GridChietTinh_NhomPreviousTPHP = "NhomVLP"
                                         If TuDongTinhLaiDonGia_VL Then
                                             wsTL.Cells(TLRowIndex, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomNC"
-                                        CongThucMayVeVatLieu = "NhomNC"
+                                        GridChietTinh_NhomPreviousTPHP = "NhomNC"
                                         If TuDongTinhLaiDonGia_VL Then
                                             wsTL.Cells(TLRowIndex, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomM"
-                                        CongThucMayVeVatLieu = "NhomM"
+                                        GridChietTinh_NhomPreviousTPHP = "NhomM"
                                         If TuDongTinhLaiDonGia_VL Then
                                             wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
@@ -206,7 +206,7 @@ Namespace WeltaFen
                                 End Select
                                 ' Each group restarts its running G*H sum and its "other" line, so
                                 ' a percentage line covers only its own group.
-                                iCT_ = ""
+                                CongThucPhanTramCP = ""
                                 GridChietTinh_Nguyenlieu_RowIndex = -1
                             Case "VT"
                                 iBangGiaRow = -1
@@ -223,41 +223,41 @@ Namespace WeltaFen
                                 ' =(G12*H12+G13*H13)/100. Substring(1) drops the leading '+'.
                                 If sMSVT.StartsWith("Z") And sMSVT.EndsWith("999") Then
                                     .Cells(RowIndex, 7).Formula = "=(0)/100"
-                                    If iCT_.Length >= 2 Then
-                                        .Cells(RowIndex, 7).Formula = "=(" & iCT_.Substring(1) & ")/100"
+                                    If CongThucPhanTramCP.Length >= 2 Then
+                                        .Cells(RowIndex, 7).Formula = "=(" & CongThucPhanTramCP.Substring(1) & ")/100"
                                     End If
 
                                     ' This row is remembered so the adjustment rows can add an
                                     ' extra term built from its G and I.
                                     GridChietTinh_Nguyenlieu_RowIndex = RowIndex
-                                    .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(CongThucMayVeVatLieu = "NhomM", "X", IIf(CongThucMayVeVatLieu = "NhomNC", "W", "V")) & (TLRowIndex + 1)
+                                    .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(GridChietTinh_NhomPreviousTPHP = "NhomM", "X", IIf(GridChietTinh_NhomPreviousTPHP = "NhomNC", "W", "V")) & (TLRowIndex + 1)
                                 Else
                                     ' Replace swaps every "z" in the template, so the template
                                     ' must contain no other lowercase z.
-                                    iCT_ &= ("+Gz*Hz").Replace("z", RowIndex + 1)
-                                    If CongThucMayVeVatLieu = "NhomM" Then
+                                    CongThucPhanTramCP &= ("+Gz*Hz").Replace("z", RowIndex + 1)
+                                    If GridChietTinh_NhomPreviousTPHP = "NhomM" Then
                                         iBangGiaRow = FindMRow(ir(i), iHMIndex)
                                         If iBangGiaRow > 0 Then
                                             ' The machine price comes from column J when CoBuGiaCM
                                             ' is set, otherwise from column O.
                                             .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & iBangGiaRow + 1
                                         End If
-                                    ElseIf CongThucMayVeVatLieu = "NhomNC" Then
+                                    ElseIf GridChietTinh_NhomPreviousTPHP = "NhomNC" Then
                                         iBangGiaRow = FindNCRow(ir(i), iHMIndex)
                                         If iBangGiaRow > 0 Then
                                             .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & iBangGiaRow + 1
                                         End If
-                                    ElseIf CongThucMayVeVatLieu.StartsWith("NhomVL") Then
+                                    ElseIf GridChietTinh_NhomPreviousTPHP.StartsWith("NhomVL") Then
                                         iBangGiaRow = FindVLRow(ir(i), iHMIndex)
                                         If iBangGiaRow > 0 Then
                                             .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & iBangGiaRow + 1
                                         End If
                                     End If
                                 End If
-                                .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(CongThucMayVeVatLieu = "NhomM", "X", IIf(CongThucMayVeVatLieu = "NhomNC", "W", "V")) & (TLRowIndex + 1)
+                                .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(GridChietTinh_NhomPreviousTPHP = "NhomM", "X", IIf(GridChietTinh_NhomPreviousTPHP = "NhomNC", "W", "V")) & (TLRowIndex + 1)
                                 .Cells(RowIndex, 9).Formula = ("=PRODUCT(Gz;Hz;Iz)").Replace("z", RowIndex + 1)
 
-                                If CongThucMayVeVatLieu = "NhomM" AndAlso iBangGiaRow > 0 Then
+                                If GridChietTinh_NhomPreviousTPHP = "NhomM" AndAlso iBangGiaRow > 0 Then
                                     GCTCongThucChoTP_Nguyengia &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
                                     GCTCongThucChoTP_May &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
                                     GCTCongThucChoTP_Nhienlieu &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
@@ -409,7 +409,7 @@ Namespace WeltaFen
                                 EndNhomVT(WS, sVal_lastNhom, NhomVTBeginRow, RowIndex)
                                 NhomVTBeginRow = -1
                                 iNhomBuGiaRowIndex = -1
-                                CongThucMayVeVatLieu = ""
+                                GridChietTinh_NhomPreviousTPHP = ""
                                 GCTCongThucChoTP_Nguyengia = ""
                                 GCTCongThucChoTP_May = ""
                                 GCTCongThucChoTP_Nhienlieu = ""
