@@ -46,8 +46,8 @@ Partial Module mExport_ChietTinh
         Dim sArr() As String
         Dim ColIndex As Integer
         Dim CellFont As SpreadsheetGear.IFont
-        Dim cSTTi As String = ""
-        Dim cSTTiM1 As String = ""
+        Dim sNhomcp As String = ""
+        Dim sNhomPrev As String = ""
         Dim CVRow As Integer = -1
         Dim iCV As Integer = 0
         Dim CVDataRow As DataRow = Nothing
@@ -105,8 +105,8 @@ Partial Module mExport_ChietTinh
 
             For i = 0 To VTRows.Length - 1
 
-                cSTTiM1 = cSTTi
-                cSTTi = VTRows(i)("Nhom")
+                sNhomPrev = sNhomcp
+                sNhomcp = VTRows(i)("Nhom")
                 OldRowIndex = VTRows(i)("RowIndex")
 
                 sHSX = VTRows(i)("MSVT")
@@ -133,7 +133,7 @@ Partial Module mExport_ChietTinh
 
                 ' Work rows show the text from source column 2 in column D, replacing the value
                 ' written in the loop above.
-                If cSTTi = "CV" Then
+                If sNhomcp = "CV" Then
                     CVDataRow = VTRows(i)
                     sValue = VTRows(i)(2)
                     EtaR.FromStr(1, 1, sValue)
@@ -190,7 +190,7 @@ Partial Module mExport_ChietTinh
                 End If
 
 
-                Select Case cSTTi
+                Select Case sNhomcp
                     Case "TH"
                         With WSt.Range(RowIndex, 0, RowIndex, 18)
                             .Merge()
@@ -347,7 +347,7 @@ Partial Module mExport_ChietTinh
 
                         WSt.Range(RowIndex, 0, RowIndex, 9).Font.Color = System.Drawing.Color.Blue
 
-                        Select Case cSTTi
+                        Select Case sNhomcp
                             Case "NhomVL"
                                 iVLCTB = RowIndex
                                 GridChietTinh_NhomPreviousTPHP = "NhomVL"
@@ -381,7 +381,7 @@ Partial Module mExport_ChietTinh
                         ' other. Otherwise it sums J from the row after the group header to the
                         ' row above. When an adjustment group is open, the sum stops at the
                         ' adjustment header row, because that row already totals its detail rows.
-                        If cSTTiM1.StartsWith("HSCP:") Then
+                        If sNhomPrev.StartsWith("HSCP:") Then
                             WSt.Cells(RowIndex, 7).Formula = "=J" & RowIndex
                         Else
                             If RowIndex_NhomBuGia > 0 Then
@@ -391,8 +391,8 @@ Partial Module mExport_ChietTinh
                             End If
                         End If
 
-                        If cSTTi.StartsWith("TichCacHeSo:") Then
-                            sTCHS = cSTTi.Replace("TichCacHeSo:", "")
+                        If sNhomcp.StartsWith("TichCacHeSo:") Then
+                            sTCHS = sNhomcp.Replace("TichCacHeSo:", "")
 
                             ' VLC and VLP use the material coefficient, and the lowercase "VLp"
                             ' tag is matched through ToUpper. Materials use only hsRVL, while NC
@@ -412,7 +412,7 @@ Partial Module mExport_ChietTinh
 
                             ' Substring(5) drops the "HSCP:" prefix and leaves the coefficient
                             ' name.
-                            WSt.Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, cSTTi.Substring(5), iHMIndex)
+                            WSt.Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sNhomcp.Substring(5), iHMIndex)
 
                         End If
 
