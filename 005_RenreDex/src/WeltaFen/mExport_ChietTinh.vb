@@ -45,10 +45,10 @@ Partial Module mExport_ChietTinh
                 Dim NhomVLPBeginRow As Integer = -1
                 Dim NhomNCBeginRow As Integer = -1
                 Dim NhomMBeginRow As Integer = -1
-                Dim MucDich As String = "VL"
+                Dim GridChietTinh_NhomPreviousTPHP As String = "VL"
 
-                Dim iVTRowTemp As Int32 = -1
-                Dim GCMRow As Int32 = -1
+                Dim iBangGiaRow As Int32 = -1
+                Dim iPTVTRow As Int32 = -1
 
                 Dim sTLRows As String = ""
                 Dim TienLuongRow As Int32 = -1
@@ -208,7 +208,7 @@ Partial Module mExport_ChietTinh
                             Select Case sNhomcp
                                 Case "NhomVL"
                                     NhomVLBeginRow = RowIndex
-                                    MucDich = "NhomVL"
+                                    GridChietTinh_NhomPreviousTPHP = "NhomVL"
                                     ' The quantity sheet's N, O, P and Q cells of the item point
                                     ' back to this group's J total. wsTL.Cells takes the
                                     ' zero-based TienLuongRow, while the A1 text adds one. NhomVL
@@ -218,19 +218,19 @@ Partial Module mExport_ChietTinh
                                     End If
                                 Case "NhomVLC"
                                     NhomVLBeginRow = RowIndex
-                                    MucDich = "NhomVLC"
+                                    GridChietTinh_NhomPreviousTPHP = "NhomVLC"
                                     If TuDongTinhLaiDonGia_VL Then
                                         wsTL.Cells(TienLuongRow, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
                                 Case "NhomVLP"
                                     NhomVLPBeginRow = RowIndex
-                                    MucDich = "NhomVLP"
+                                    GridChietTinh_NhomPreviousTPHP = "NhomVLP"
                                     If TuDongTinhLaiDonGia_VL Then
                                         wsTL.Cells(TienLuongRow, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
                                 Case "NhomNC"
                                     NhomNCBeginRow = RowIndex
-                                    MucDich = "NhomNC"
+                                    GridChietTinh_NhomPreviousTPHP = "NhomNC"
                                     If TuDongTinhLaiDonGia_VL Then
                                         wsTL.Cells(TienLuongRow, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
@@ -238,7 +238,7 @@ Partial Module mExport_ChietTinh
                                 ' row sees only machines of its own group.
                                 Case "NhomM"
                                     NhomMBeginRow = RowIndex
-                                    MucDich = "NhomM"
+                                    GridChietTinh_NhomPreviousTPHP = "NhomM"
                                     If TuDongTinhLaiDonGia_VL Then
                                         wsTL.Cells(TienLuongRow, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
@@ -271,16 +271,16 @@ Partial Module mExport_ChietTinh
                             RowIndex_NhomBuGia = -1
                         Case "VT"
                             'Vật tư
-                            iVTRowTemp = -1
+                            iBangGiaRow = -1
 
-                            GCMRow = FindPTVTRow(aNC(RowIndexInTableData), iHMIndex, TienLuongRow)
-                            If GCMRow > 0 Then
-                                .Cells(RowIndex, 6).Formula = "=PTVT!G" & GCMRow + 1
+                            iPTVTRow = FindPTVTRow(aNC(RowIndexInTableData), iHMIndex, TienLuongRow)
+                            If iPTVTRow > 0 Then
+                                .Cells(RowIndex, 6).Formula = "=PTVT!G" & iPTVTRow + 1
                             End If
 
                             .Cells(RowIndex, 6).NumberFormat = "###,##0.0000"
 
-                            iVTRowTemp = -1
+                            iBangGiaRow = -1
 
                             ' A code starting with "Z" and ending in "999" marks a percentage row.
                             ' Its price H becomes the sum of G*H over the ordinary rows written
@@ -293,17 +293,17 @@ Partial Module mExport_ChietTinh
                                     .Cells(RowIndex, 7).Formula = "=(" & gr.Substring(1) & ")/100"
                                 End If
                                 iDGRow = RowIndex
-                                .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(MucDich = "NhomM", "X", IIf(MucDich = "NhomNC", "W", "V")) & TienLuongRow + 1
+                                .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(GridChietTinh_NhomPreviousTPHP = "NhomM", "X", IIf(GridChietTinh_NhomPreviousTPHP = "NhomNC", "W", "V")) & TienLuongRow + 1
                             Else
 
                                 'Đơn giá, hệ số điều chỉnh, thành tiền
                                 gr = gr & "+Gz*Hz".Replace("z", RowIndex + 1)
-                                If MucDich = "NhomM" Then
-                                    iVTRowTemp = FindMRow(aNC(RowIndexInTableData), iHMIndex)
-                                    If iVTRowTemp > 0 Then
-                                        .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá Máy'!E" & iVTRowTemp + 1
-                                        .Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & iVTRowTemp + 1
-                                        .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & iVTRowTemp + 1
+                                If GridChietTinh_NhomPreviousTPHP = "NhomM" Then
+                                    iBangGiaRow = FindMRow(aNC(RowIndexInTableData), iHMIndex)
+                                    If iBangGiaRow > 0 Then
+                                        .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá Máy'!E" & iBangGiaRow + 1
+                                        .Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & iBangGiaRow + 1
+                                        .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & iBangGiaRow + 1
                                     ElseIf sMSCV = "" Then
                                         sCP = aNC(RowIndexInTableData)("ThanhPhanHP")
                                         R.FromStr(1, 1, sCP)
@@ -312,12 +312,12 @@ Partial Module mExport_ChietTinh
                                             .Cells(RowIndex, 7).Formula = "='Tiên lượng'!Q" & TienLuongRow + 1
                                         End If
                                     End If
-                                ElseIf MucDich = "NhomNC" Then
-                                    iVTRowTemp = FindNCRow(aNC(RowIndexInTableData), iHMIndex)
-                                    If iVTRowTemp > 0 Then
-                                        .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá NC'!E" & iVTRowTemp + 1
-                                        .Cells(RowIndex, 5).Formula = "='Giá NC'!F" & iVTRowTemp + 1
-                                        .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & iVTRowTemp + 1
+                                ElseIf GridChietTinh_NhomPreviousTPHP = "NhomNC" Then
+                                    iBangGiaRow = FindNCRow(aNC(RowIndexInTableData), iHMIndex)
+                                    If iBangGiaRow > 0 Then
+                                        .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá NC'!E" & iBangGiaRow + 1
+                                        .Cells(RowIndex, 5).Formula = "='Giá NC'!F" & iBangGiaRow + 1
+                                        .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & iBangGiaRow + 1
                                     ElseIf sMSCV = "" Then
                                         sCP = aNC(RowIndexInTableData)("ThanhPhanHP")
                                         R.FromStr(1, 1, sCP)
@@ -326,13 +326,13 @@ Partial Module mExport_ChietTinh
                                             .Cells(RowIndex, 7).Formula = "='Tiên lượng'!P" & TienLuongRow + 1
                                         End If
                                     End If
-                                ElseIf MucDich.StartsWith("NhomVL") Then
-                                    iVTRowTemp = FindVLRow(aNC(RowIndexInTableData), iHMIndex)
+                                ElseIf GridChietTinh_NhomPreviousTPHP.StartsWith("NhomVL") Then
+                                    iBangGiaRow = FindVLRow(aNC(RowIndexInTableData), iHMIndex)
                                     'Đơn giá tại Giá VL có sẵn thì lấy đơn giá đó, không thì lấy đơn giá tại Tiên lượng
-                                    If iVTRowTemp > 0 Then
-                                        .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá VL'!E" & iVTRowTemp + 1
-                                        .Cells(RowIndex, 5).Formula = "='Giá VL'!F" & iVTRowTemp + 1
-                                        .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & iVTRowTemp + 1
+                                    If iBangGiaRow > 0 Then
+                                        .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá VL'!E" & iBangGiaRow + 1
+                                        .Cells(RowIndex, 5).Formula = "='Giá VL'!F" & iBangGiaRow + 1
+                                        .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & iBangGiaRow + 1
                                     ElseIf sMSCV = "" Then
                                         sCP = aNC(RowIndexInTableData)("ThanhPhanHP")
                                         R.FromStr(1, 1, sCP)
@@ -345,12 +345,12 @@ Partial Module mExport_ChietTinh
                             End If
 
 
-                            .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(MucDich = "NhomM", "X", IIf(MucDich = "NhomNC", "W", "V")) & TienLuongRow + 1
+                            .Cells(RowIndex, 8).Formula = "='Tiên lượng'!" & IIf(GridChietTinh_NhomPreviousTPHP = "NhomM", "X", IIf(GridChietTinh_NhomPreviousTPHP = "NhomNC", "W", "V")) & TienLuongRow + 1
                             .Cells(RowIndex, 9).Formula = "=PRODUCT(Gz;Hz;Iz)".Replace("z", RowIndex + 1)
-                            If MucDich = "NhomM" AndAlso iVTRowTemp > 0 Then
-                                GCTCongThucChoTP_Nguyengia = GCTCongThucChoTP_Nguyengia & ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iVTRowTemp + 1 & ")").Replace("z", RowIndex + 1)
-                                GCTCongThucChoTP_May = GCTCongThucChoTP_May & ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iVTRowTemp + 1 & ")").Replace("z", RowIndex + 1)
-                                GCTCongThucChoTP_Nhienlieu = GCTCongThucChoTP_Nhienlieu & ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iVTRowTemp + 1 & ")").Replace("z", RowIndex + 1)
+                            If GridChietTinh_NhomPreviousTPHP = "NhomM" AndAlso iBangGiaRow > 0 Then
+                                GCTCongThucChoTP_Nguyengia = GCTCongThucChoTP_Nguyengia & ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                GCTCongThucChoTP_May = GCTCongThucChoTP_May & ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                GCTCongThucChoTP_Nhienlieu = GCTCongThucChoTP_Nhienlieu & ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
                             End If
 
                             RowIndex_NhomBuGia = -1
@@ -437,7 +437,7 @@ Partial Module mExport_ChietTinh
                             EndNhomVT(WS, sNhomPrev, NhomVTBeginRow, RowIndex)
                             NhomVTBeginRow = -1
                             RowIndex_NhomBuGia = -1
-                            MucDich = ""
+                            GridChietTinh_NhomPreviousTPHP = ""
 
                             GCTCongThucChoTP_Nguyengia = ""
                             GCTCongThucChoTP_May = ""
