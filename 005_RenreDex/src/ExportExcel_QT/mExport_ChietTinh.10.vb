@@ -33,10 +33,10 @@ Partial Module mExport_ChietTinh
                 GridChietTinh_CoPhanTichBuGia = Converts.ToBool(splits(1), True)
             End If
             If splits.Length >= 3 Then
-                nxhsbefhsok = Converts.ToBool(splits(2), False)
+                NhanHeSoTruocBuGiaCM = Converts.ToBool(splits(2), False)
             End If
             If splits.Length >= 4 Then
-                ctcpvtzasd = Converts.ToBool(splits(3), False)
+                ChiTinhCPVatTu = Converts.ToBool(splits(3), False)
             End If
             If splits.Length >= 5 Then
                 GridChietTinh_HienMSVT = Converts.ToBool(splits(4), True)

@@ -25,8 +25,8 @@ Partial Module mExport_ChietTinh
       Dim Info_SplitS() As String = Split(HMData.DatasInfos("GridChietTinh"), ";")
       If Info_SplitS.Length >= 5 Then
         GridChietTinh_CoPhanTichBuGia = Converts.ToBool(Info_SplitS(1), True)
-        nxhsbefhsok = Converts.ToBool(Info_SplitS(2), False)
-        ctcpvtzasd = Converts.ToBool(Info_SplitS(3), False)
+        NhanHeSoTruocBuGiaCM = Converts.ToBool(Info_SplitS(2), False)
+        ChiTinhCPVatTu = Converts.ToBool(Info_SplitS(3), False)
         GridChietTinh_HienMSVT = Converts.ToBool(Info_SplitS(4), True)
       End If
 
@@ -266,7 +266,7 @@ Partial Module mExport_ChietTinh
             ' The value is "VLC;VLP;NC;M" header rows, with -1 for groups not yet seen, e.g.
             ' "12;-1;20;-1". Each later group header of the item overwrites it, so the last one
             ' wins.
-            If ctcpvtzasd Then
+            If ChiTinhCPVatTu Then
               '------------------------------------------------------------------------------
               iGia = ChietTinh_CVMap_GetKey(iHMIndex, STTNum, MSCV, sThanhPhan, sDVTinhfst, Converts.ToDbl(WSCT.Cells(Start_STTRowS, 9).Value, 0), -1)
               If Not ChietTinh_CVMap.ContainsKey(iGia) Then

@@ -21,8 +21,8 @@ Partial Module mExport_ChietTinh
             Dim Arr = Split(strInfos, ";")
             If Arr.Length >= 5 Then
                 GridChietTinh_CoPhanTichBuGia = BrameNix.Converts.ToBool(Arr(1), True)
-                nxhsbefhsok = BrameNix.Converts.ToBool(Arr(2), False)
-                ctcpvtzasd = BrameNix.Converts.ToBool(Arr(3), False)
+                NhanHeSoTruocBuGiaCM = BrameNix.Converts.ToBool(Arr(2), False)
+                ChiTinhCPVatTu = BrameNix.Converts.ToBool(Arr(3), False)
                 GridChietTinh_HienMSVT = BrameNix.Converts.ToBool(Arr(4), True)
                 If Arr.Length >= 6 Then
                     GridChietTinh_GiaVTTheo = Arr(5)

@@ -39,8 +39,8 @@ Namespace ExportExcel_QT
                     If sSels.Length = 5 Then
 
                         GridChietTinh_CoPhanTichBuGia = BrameNix.Converts.ToBool(sSels(1), True)
-                        nxhsbefhsok = BrameNix.Converts.ToBool(sSels(2), False)
-                        ctcpvtzasd = BrameNix.Converts.ToBool(sSels(3), False)
+                        NhanHeSoTruocBuGiaCM = BrameNix.Converts.ToBool(sSels(2), False)
+                        ChiTinhCPVatTu = BrameNix.Converts.ToBool(sSels(3), False)
 
                         GridChietTinh_HienMSVT = BrameNix.Converts.ToBool(sSels(4), True)
 

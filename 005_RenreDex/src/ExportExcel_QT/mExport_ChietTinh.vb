@@ -8,13 +8,13 @@ Namespace ExportExcel_QT
         Private ChietTinh_CVMap As New Hashtable
         Private KieuChietTinh As String = ""
         Friend CoBuGiaCM As Boolean = False
-        Friend ctcpvtzasd As Boolean = False
+        Friend ChiTinhCPVatTu As Boolean = False
         Friend ChietTAdressMap As New Hashtable
         Friend ctmkrsf0 As New Hashtable
         Private GridChietTinh_HienMSVT As Boolean = False '' Visible MayThiCongnhieu
 
         Private GridChietTinh_CoPhanTichBuGia As Boolean = True '' CoDungPhuongPhapTinhNoiSuy
-        Private nxhsbefhsok As Boolean = False '' Không Cho Phép Tự Động Gán Giá VL, NC, Máy/1000V
+        Private NhanHeSoTruocBuGiaCM As Boolean = False '' Không Cho Phép Tự Động Gán Giá VL, NC, Máy/1000V
 
         Friend ggctsamtt1 As Boolean = True '' Giống ChietTinh
 

@@ -471,10 +471,10 @@ Module mExport_DGTH
                 If DGTHData IsNot Nothing Then
                     ' Tables with 20 or more columns use the wide layout. A category with no table
                     ' keeps the previous category's choice.
-                    ctcpvtzasd = (DGTHData.Columns.Count >= 20)
+                    ChiTinhCPVatTu = (DGTHData.Columns.Count >= 20)
                 End If
 
-                If ctcpvtzasd Then
+                If ChiTinhCPVatTu Then
                     Export_HM99(HMDatas(iHM), iHM, WS, RowIndex)
                 Else
                     Export_HM(HMDatas(iHM), iHM, WS, RowIndex)
@@ -490,7 +490,7 @@ Module mExport_DGTH
             End If
 
             ' The sheet-wide settings follow the layout of the last category processed.
-            If ctcpvtzasd Then
+            If ChiTinhCPVatTu Then
                 WS.Range("H7").EntireColumn.Hidden = True
                 WS.Range("M7").EntireColumn.Hidden = True
                 WS.Range("K7").EntireColumn.Hidden = True
