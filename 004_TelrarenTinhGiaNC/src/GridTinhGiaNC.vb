@@ -311,6 +311,10 @@ Public Class GridTinhGiaNC
                 barr = Nothing
 
                 Dim iBook As IWorkbook = Factory.GetWorkbook(FileName, ExcelCultureInfo)
+                Try
+                    System.IO.File.Delete(FileName)
+                Catch
+                End Try
                 Me.WBV.ActiveWorkbook = iBook
             End If
             With Me.WBV.ActiveWorkbook
