@@ -10,12 +10,14 @@ Module mCompareDGTH
         If IO.File.Exists(XlsFile) Then
             Dim iSheet As SpreadsheetGear.IWorksheet
             Dim iRng1 As SpreadsheetGear.IRange
+            Dim bLocked As Boolean = False
             Try
                 If Not (IO.File.Exists(XlsFile)) Then Exit Sub
 
                 WBV = New SpreadsheetGear.Windows.Forms.WorkbookView
 
                 WBV.GetLock()
+                bLocked = True
 
                 Dim bHasChange As Boolean = False
                 If Not mImports.OpenExcel(WBV, XlsFile) Then Exit Sub
@@ -49,9 +51,12 @@ Module mCompareDGTH
                 If bHasChange Then WBV.ActiveWorkbook.Save()
                 iSheet = Nothing
                 WBV.ReleaseLock()
+                bLocked = False
 
             Catch ex As Exception
                 mEEr.Report(ex, "ExtractGiaTB", "", Nothing)
+            Finally
+                If bLocked Then WBV.ReleaseLock()
             End Try
         End If ''IO.File.Exists(XlsFile) 
     End Sub
