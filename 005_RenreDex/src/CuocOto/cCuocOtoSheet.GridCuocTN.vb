@@ -681,9 +681,9 @@ Partial Public MustInherit Class cCuocOtoSheet
 
          ErrStep = "4444444444"
          Dim DRs_VLs() As DataRow
-         ' Only 'VL' items are taken, without 'ZV999' and without VTGroup 'TT'. Sorting by MSVT
-         ' places repeated entries next to each other.
-         DRs_VLs = AppMain.CurentHM.CTVT.Data.Select("(LoaiHP='VL')AND(MSVT<>'ZV999')AND(VTGroup<>'TT')", "MSVT")
+         ' Only 'VL' items are taken, without 'ZV999' and without VTGroup 'TT'. Sorting by MSVT,
+         ' TenVT and DVTinh places repeated entries next to each other.
+         DRs_VLs = AppMain.CurentHM.CTVT.Data.Select("(LoaiHP='VL')AND(MSVT<>'ZV999')AND(VTGroup<>'TT')", "MSVT, TenVT, DVTinh")
 
          ErrStep = "555555555"
          If Not DRs_VLs Is Nothing AndAlso DRs_VLs.Length > 0 Then
@@ -887,6 +887,7 @@ Partial Public MustInherit Class cCuocOtoSheet
                               ) _
                   )
          End If
+         Return True
 
       Catch ex As Exception
          BrameNix.mEEr.Report(ex, "GridCuocVC.mnu_ChenDong_Click")
