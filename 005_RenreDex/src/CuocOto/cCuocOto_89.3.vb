@@ -196,7 +196,7 @@ Namespace CuocOto
                 W += ColWidth(i)
             Next
             T0 = RowHeaderWidth
-            For i As Integer = 0 To StartColumn
+            For i As Integer = 0 To StartColumn - 1
                 T0 -= ColWidth(i)
             Next
 
@@ -225,7 +225,7 @@ Namespace CuocOto
                             If H1 < 24 Then H1 = 24
                         End If
                         R = New Rectangle(T0 + 3, T + 1, W - 3, H1 - 2)
-                        gr.DrawString(s, Acell.Font, New SolidBrush(Color.Black), R, Acell.StringFormat)
+                        gr.DrawString(s, Acell.Font, Brushes.Black, R, Acell.StringFormat)
                     End If
                     R = New Rectangle(T0, T, W, H1)
                 End If
@@ -448,7 +448,7 @@ Next_r:
                     If s <> "Hide" AndAlso W > 1 Then
                         R = New Rectangle(L, T + 1, W, BottomBorder - 1)
                         gr.FillRectangle(ColumnTitleBGBrush, New Rectangle(L + 1, T + 1, W - 1, BottomBorder - 1))
-                        gr.DrawString(s, TieuDeCotFont, New SolidBrush(Color.Black), R, StrFormatMiddleCenter)
+                        gr.DrawString(s, TieuDeCotFont, Brushes.Black, R, StrFormatMiddleCenter)
                         R = New Rectangle(L, T, W, BottomBorder)
                         gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
                         L += R.Width
@@ -476,7 +476,7 @@ Next_r:
                         s = a1(0)
                         R = New Rectangle(L, T + 1, W, BottomBorder - 1)
                         gr.FillRectangle(ColumnTitleBGBrush, New Rectangle(L + 1, T + 1, W - 1, BottomBorder - 1))
-                        gr.DrawString(s, TieuDeCotFont, New SolidBrush(Color.Black), R, StrFormatMiddleCenter)
+                        gr.DrawString(s, TieuDeCotFont, Brushes.Black, R, StrFormatMiddleCenter)
                     End If
 
                     R = New Rectangle(L, T, W, BottomBorder)
