@@ -21,12 +21,13 @@ Partial Public Class cCuocOto_89
         Dim StrFmt As New StringFormat()
         Dim R2 As New WelroVan.Range(-1, -1, 0, 0)
         Dim RowTextColor As Color = Color.Black
+        Dim RowTextBrush As New SolidBrush(RowTextColor)
         Dim F As Font = mFonts.CellFont
         Nhom = DR!Nhom 'VT, CH ...
         With DR
             H = .Item("Height")
             ' A negative Height hides the row: nothing is drawn and T is not advanced.
-            If H < 0 Then Exit Sub
+            If H < 0 Then BrushPhu.Dispose() : RowTextBrush.Dispose() : Exit Sub
             RowIndex = .Item("RowIndex")
             If RowIndex = 5 Then RowIndex = 5
             ' Height 0 means auto-size. Text is measured with R2.Font in a box one column wide and
@@ -87,7 +88,7 @@ Partial Public Class cCuocOto_89
                     gr.FillRectangle(DisableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_STT) - 1, H - 1))
                 End If
                 If (S <> "") Then
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopCenter)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopCenter)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_STT), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -102,7 +103,7 @@ Partial Public Class cCuocOto_89
                 ' Code, name and unit are drawn only when STT is not blank. Shading still follows
                 ' Nhom alone.
                 If S <> "" And Stt <> "" Then
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopLeft)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopLeft)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_MSVT), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -115,7 +116,7 @@ Partial Public Class cCuocOto_89
                     gr.FillRectangle(DisableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_TenVT) - 1, H - 1))
                 End If
                 If S <> "" And Stt <> "" Then
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopLeft)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopLeft)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_TenVT), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -128,7 +129,7 @@ Partial Public Class cCuocOto_89
                     gr.FillRectangle(DisableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_DVTinh) - 1, H - 1))
                 End If
                 If S <> "" And Stt <> "" Then
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopCenter)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopCenter)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_DVTinh), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -150,7 +151,7 @@ Partial Public Class cCuocOto_89
                         gr.FillRectangle(ErrorCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_KLDonVi) - 1, H - 1))
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_KLDonVi) - 1, H - 1))
-                        gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopCenter)
+                        gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopCenter)
                     End If
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_KLDonVi), H)
@@ -165,7 +166,7 @@ Partial Public Class cCuocOto_89
                 Else
                     If S <> "" Then
                         gr.FillRectangle(EnableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_BacHang) - 1, H - 1))
-                        gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopLeft)
+                        gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopLeft)
                     Else
                         gr.FillRectangle(ErrorCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_BacHang) - 1, H - 1))
                     End If
@@ -189,7 +190,7 @@ Partial Public Class cCuocOto_89
                         gr.FillRectangle(ErrorCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_HSBacHang) - 1, H - 1))
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_HSBacHang) - 1, H - 1))
-                        gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopCenter)
+                        gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopCenter)
                     End If
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_HSBacHang), H)
@@ -205,7 +206,7 @@ Partial Public Class cCuocOto_89
                     gr.FillRectangle(EnableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_NguonMua) - 1, H - 1))
                 End If
                 If S <> "" Then
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopLeft)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopLeft)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_NguonMua), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -220,7 +221,7 @@ Partial Public Class cCuocOto_89
                     gr.FillRectangle(ErrorCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_PhuongTien) - 1, H - 1))
                 Else
                     gr.FillRectangle(EnableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_PhuongTien) - 1, H - 1))
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopLeft)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopLeft)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_PhuongTien), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -246,7 +247,7 @@ Partial Public Class cCuocOto_89
                         gr.FillRectangle(ErrorCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_HSPhuongTien) - 1, H - 1))
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_HSPhuongTien) - 1, H - 1))
-                        gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopCenter)
+                        gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopCenter)
                     End If
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_HSPhuongTien), H)
@@ -266,7 +267,7 @@ Partial Public Class cCuocOto_89
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_LoaiDuong) - 1, H - 1))
                     End If
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopLeft)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopLeft)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_LoaiDuong), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -285,7 +286,7 @@ Partial Public Class cCuocOto_89
                     gr.FillRectangle(EnableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_CuLy) - 1, H - 1))
                 End If
                 If S <> "" Then
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopCenter)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopCenter)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_CuLy), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -305,7 +306,7 @@ Partial Public Class cCuocOto_89
                     gr.FillRectangle(DisableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_TongCuLy) - 1, H - 1))
                 End If
                 If S <> "" Then
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopCenter)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopCenter)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_TongCuLy), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -324,7 +325,7 @@ Partial Public Class cCuocOto_89
                     gr.FillRectangle(DisableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_CuocCoBan) - 1, H - 1))
                 End If
                 If S <> "" Then
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopRight)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopRight)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_CuocCoBan), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -338,7 +339,7 @@ Partial Public Class cCuocOto_89
                     gr.FillRectangle(DisableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_CuocSauThue) - 1, H - 1))
                 End If
                 If S <> "" Then
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopRight)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopRight)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_CuocSauThue), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -352,7 +353,7 @@ Partial Public Class cCuocOto_89
                     gr.FillRectangle(DisableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_CuocTruocThue) - 1, H - 1))
                 End If
                 If S <> "" Then
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopRight)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopRight)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_CuocTruocThue), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -372,7 +373,7 @@ Partial Public Class cCuocOto_89
                     gr.FillRectangle(EnableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_DMNCBocDo) - 1, H - 1))
                 End If
                 If S <> "" Then
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopCenter)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopCenter)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_DMNCBocDo), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -388,7 +389,7 @@ Partial Public Class cCuocOto_89
                     gr.FillRectangle(EnableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_CuocNangHa) - 1, H - 1))
                 End If
                 If S <> "" Then
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopRight)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopRight)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_CuocNangHa), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -403,7 +404,7 @@ Partial Public Class cCuocOto_89
                     gr.FillRectangle(DisableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_ThanhTienBocDo) - 1, H - 1))
                 End If
                 If S <> "" Then
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopRight)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopRight)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_ThanhTienBocDo), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -420,7 +421,7 @@ Partial Public Class cCuocOto_89
                     gr.FillRectangle(EnableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_GiaTB) - 1, H - 1))
                 End If
                 If S <> "" Then
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopCenter)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopCenter)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_GiaTB), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -439,7 +440,7 @@ Partial Public Class cCuocOto_89
                     gr.FillRectangle(EnableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_DMHaoHut) - 1, H - 1))
                 End If
                 If S <> "" Then
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopCenter)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopCenter)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_DMHaoHut), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -453,7 +454,7 @@ Partial Public Class cCuocOto_89
                 If S = "0" Then S = ""
 
                 If S <> "" Then
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopCenter)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopCenter)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_TTHaoHut), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -469,7 +470,7 @@ Partial Public Class cCuocOto_89
                     gr.FillRectangle(EnableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_ChiPhiKhac) - 1, H - 1))
                 End If
                 If S <> "" Then
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopRight)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopRight)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_ChiPhiKhac), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -485,7 +486,7 @@ Partial Public Class cCuocOto_89
                     gr.FillRectangle(DisableCellBrush, New Rectangle(X + 1, T + 1, ColWidth(ColIndex_TongCuoc) - 1, H - 1))
                 End If
                 If S <> "" Then
-                    gr.DrawString(S, F, New SolidBrush(RowTextColor), R, mStringFormats.StrFormatTopRight)
+                    gr.DrawString(S, F, RowTextBrush, R, mStringFormats.StrFormatTopRight)
                 End If
                 R = New Rectangle(X, T, ColWidth(ColIndex_TongCuoc), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -498,6 +499,8 @@ Partial Public Class cCuocOto_89
         ' bottom line uses HeaderGridPen, and the data part is dotted.
         T += H : gr.DrawLine(HeaderGridPen, 1, T, RowHeaderWidth - 1, T)
         gr.DrawLine(GridDotPen, RowHeaderWidth + 2, T, X, T)
+        BrushPhu.Dispose()
+        RowTextBrush.Dispose()
     End Sub
 
 
