@@ -352,11 +352,11 @@ Partial Public Class cCuocOto_89
         Copy()
     End Sub
     Private Sub mnu_Paste_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        ' Paste needs a selection. Only the row at RangeSelected.RowIndex is recalculated
-        ' afterwards.
+        ' Paste needs a selection. The whole sheet is recalculated afterwards, so every pasted
+        ' row is updated.
         If RangeSelected Is Nothing Then Exit Sub
         Paste()
-        CalcRow(RangeSelected.RowIndex)
+        CalcAll()
         Draw()
     End Sub
 
