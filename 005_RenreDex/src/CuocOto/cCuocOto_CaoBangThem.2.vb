@@ -160,7 +160,7 @@ Partial Public Class cCuocOto_CaoBangThem
                 With chk_CoDinhTieuDe
                     .Name = "chk_CoDinhTieuDe"
                     .Text = "Cố định tiêu đề"
-                    .Checked = CoTinhChiPhiHaoHut
+                    .Checked = FreezeRowCount > 0
                     .Location = New System.Drawing.Point(zTop + 3, 1)
                     .Visible = True
                     .AutoSize = True
