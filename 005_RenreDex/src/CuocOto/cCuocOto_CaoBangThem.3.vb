@@ -80,7 +80,7 @@ Partial Public Class cCuocOto_CaoBangThem
             ' SoDong = -1 and one row is inserted at the target's first RowIndex.
             Dim SoDong As Integer = VTDRs.Length - NguonDRs.Length
             If SoDong > 0 Then
-                Call RowRemove(RangeSelected.RowIndex + 1, SoDong)
+                Call RowRemove(CInt(VTDRs(0)("RowIndex")) + 1, SoDong)
                 Me.RangeSelected.RowCount = 1
 
                 Call RefreshScrollMap()
@@ -91,7 +91,7 @@ Partial Public Class cCuocOto_CaoBangThem
             End If
             ' Selected again because the removal or insertion above has renumbered RowIndex, and
             ' the earlier array can still hold rows that were removed.
-            VTDRs = Me._Data.Select("(MSVT='" & VTDRs(0)("MSVT") & "')AND(TenVT='" & VTDRs(0)("TenVT") & "')AND(DVTinh='" & VTDRs(0)("DVTinh") & "')", "RowIndex")
+            VTDRs = Me._Data.Select("(MSVT='" & ToStr(VTDRs(0)("MSVT"), "").Replace("'", "''") & "')AND(TenVT='" & ToStr(VTDRs(0)("TenVT"), "").Replace("'", "''") & "')AND(DVTinh='" & ToStr(VTDRs(0)("DVTinh"), "").Replace("'", "''") & "')", "RowIndex")
 
             If VTDRs Is Nothing Then Exit Sub
             ' Route fields are copied only when the counts now match, pairing source and target
@@ -131,7 +131,7 @@ Partial Public Class cCuocOto_CaoBangThem
 
             If Me._Data Is Nothing Then Exit Sub
 
-            Dim NguonDRs() As DataRow = Me._Data.Select("(MSVT='" & sDat(0) & "')AND(TenVT='" & sDat(1) & "')AND(DVTinh='" & sDat(2) & "')", "RowIndex")
+            Dim NguonDRs() As DataRow = Me._Data.Select("(MSVT='" & sDat(0).Replace("'", "''") & "')AND(TenVT='" & sDat(1).Replace("'", "''") & "')AND(DVTinh='" & sDat(2).Replace("'", "''") & "')", "RowIndex")
 
             If NguonDRs Is Nothing Then Exit Sub
             If NguonDRs.Length = 0 Then Exit Sub
@@ -164,7 +164,7 @@ Partial Public Class cCuocOto_CaoBangThem
                 sDat = Split(sK, sp_iDataRow)
                 If sDat.Length <> 3 Then Continue For
 
-                VTDRs = Me._Data.Select("(MSVT='" & sDat(0) & "')AND(TenVT='" & sDat(1) & "')AND(DVTinh='" & sDat(2) & "')", "RowIndex")
+                VTDRs = Me._Data.Select("(MSVT='" & sDat(0).Replace("'", "''") & "')AND(TenVT='" & sDat(1).Replace("'", "''") & "')AND(DVTinh='" & sDat(2).Replace("'", "''") & "')", "RowIndex")
                 GanCungDuong(NguonDRs, VTDRs)
             Next
 
