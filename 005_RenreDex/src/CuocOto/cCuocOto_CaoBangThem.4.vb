@@ -586,6 +586,8 @@ MyExit:
 				_UnRedo.Store(_UnRedoItem, mDataTable.Clone(_Data, ""))
 			End If
 
+			Return True
+
 		Catch ex As Exception
 			Report(ex, "GridCuocVC.mnu_ChenDong_Click")
 		End Try
