@@ -49,6 +49,8 @@ Partial Public Class cCuocOto_CaoBangThem
             s = Nothing
         Catch ex As Exception
             mEEr.Report(ex, "RefreshDanhMucBangCuocOto")
+        Finally
+            Lock_cb_DSBangCuoc_SelectedIndexChanged = False
         End Try
     End Sub
     ''' <summary>
@@ -262,6 +264,7 @@ Partial Public Class cCuocOto_CaoBangThem
                     LineGraphics.DrawLine(GridDotPen, e.X, 0, e.X, Pic_Main.Height - 1)
                 End If
 
+                LineGraphics.Dispose()
                 ' While resizing, the rest of the handler is skipped, so the cursor and selection
                 ' stay unchanged.
                 Exit Sub
