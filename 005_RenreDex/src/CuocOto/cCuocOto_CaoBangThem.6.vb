@@ -109,7 +109,7 @@ Partial Public Class cCuocOto_CaoBangThem
             '**********************************************************************************
             'I. Tính tọa độ X
             Dim X As Integer = RowHeaderWidth
-            For j As Integer = 0 To StartColumn
+            For j As Integer = 0 To StartColumn - 1
                 X -= Me.ColWidth(j)
             Next
             '**********************************************************************************
@@ -149,7 +149,7 @@ Partial Public Class cCuocOto_CaoBangThem
 
                             'Kích thước vùng
                             r_Rect = New Rectangle(X + 3, T + 1, W - 3, rH - 2)
-                            gr.DrawString(msvt, rg.Font, New SolidBrush(Color.Black), r_Rect, rg.StringFormat)
+                            gr.DrawString(msvt, rg.Font, Brushes.Black, r_Rect, rg.StringFormat)
                         End If
                         r_Rect = New Rectangle(X, T, W, rH)
                     End If
@@ -422,7 +422,7 @@ TiepTuc:
                     If s <> "Hide" AndAlso W > 1 Then
                         r_Rect = New Rectangle(X1, T + 1, W, rowIdx - 1)
                         gr.FillRectangle(ColumnTitleBGBrush, New Rectangle(X1 + 1, T + 1, W - 1, rowIdx - 1))
-                        gr.DrawString(s, mFonts.TieuDeCotFont, New SolidBrush(Color.Black), r_Rect, mStringFormats.StrFormatMiddleCenter)
+                        gr.DrawString(s, mFonts.TieuDeCotFont, Brushes.Black, r_Rect, mStringFormats.StrFormatMiddleCenter)
                         r_Rect = New Rectangle(X1, T, W, rowIdx)
                         gr.DrawLine(Pens.Black, r_Rect.Right, r_Rect.Top, r_Rect.Right, r_Rect.Bottom)
                         X1 += r_Rect.Width
@@ -450,7 +450,7 @@ TiepTuc:
                             s = as_S(0)
                             r_Rect = New Rectangle(X1, T + 1, W, rowIdx - 1)
                             gr.FillRectangle(ColumnTitleBGBrush, New Rectangle(X1 + 1, T + 1, W - 1, rowIdx - 1))
-                            gr.DrawString(s, mFonts.TieuDeCotFont, New SolidBrush(Color.Black), r_Rect, mStringFormats.StrFormatMiddleCenter)
+                            gr.DrawString(s, mFonts.TieuDeCotFont, Brushes.Black, r_Rect, mStringFormats.StrFormatMiddleCenter)
                         End If
                         r_Rect = New Rectangle(X1, T, W, rowIdx)
                         If s <> "Hide" Then
