@@ -64,10 +64,10 @@ Namespace CuocOto
                 ' 4 and the source 2, the value is 2 and two rows are removed.
                 Dim SoDongNguon As Integer = VTDRs.Length - NguonDRs.Length
                 If SoDongNguon > 0 Then
-                    ' Surplus rows are removed starting just below the selected row, so the target
-                    ' group is expected to begin at the selection. The selection is then cut to a
-                    ' single row.
-                    Me.RowRemove(Me.RangeSelected.RowIndex + 1, SoDongNguon)
+                    ' Surplus rows are removed starting just below the target group's first row,
+                    ' so the group's rows are expected to be contiguous. The selection is then cut
+                    ' to a single row.
+                    Me.RowRemove(CInt(VTDRs(0)("RowIndex")) + 1, SoDongNguon)
                     Me.RangeSelected.RowCount = 1
                     Me.RefreshScrollMap()
                 Else
