@@ -23,6 +23,7 @@ Namespace CuocOto
             ' what gets measured or drawn.
             Dim rg As New MiraLio.WelroVan.Range(-1, -1, 0, 0)
             Dim TextColor As Color = Color.Black, txtFont As Font = mFonts.CellFont
+            Dim TextBrush As New SolidBrush(TextColor)
             'Lệnh CH,XX,NC
             Dim strNhom As String = DR("Nhom")
             'Chiều cao dòng
@@ -92,7 +93,7 @@ Namespace CuocOto
                     If strNhom = "" Then
                         gr.FillRectangle(DisableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_STT) - 1, _rowHeight - 1))
                     End If
-                    If s <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopCenter)
+                    If s <> "" Then gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopCenter)
                     ' R1 is reset to the full cell so the border sits at its right edge and c
                     ' advances by the whole column width.
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_STT), _rowHeight)
@@ -108,7 +109,7 @@ Namespace CuocOto
                     If strNhom = "" Then
                         gr.FillRectangle(DisableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_MSVT) - 1, _rowHeight - 1))
                     End If
-                    If s <> "" And check <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopLeft)
+                    If s <> "" And check <> "" Then gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopLeft)
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_MSVT), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
                 End If
@@ -122,7 +123,7 @@ Namespace CuocOto
                     If strNhom = "" Then
                         gr.FillRectangle(DisableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_TenVT) - 1, _rowHeight - 1))
                     End If
-                    If s <> "" And check <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopLeft)
+                    If s <> "" And check <> "" Then gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopLeft)
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_TenVT), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
                 End If
@@ -134,7 +135,7 @@ Namespace CuocOto
                     c += R1.Width
                     R1 = New Rectangle(c, T + 1, Me.ColWidths(ColIndex_DVTinh), _rowHeight - 1)
                     If strNhom = "" Then gr.FillRectangle(DisableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_DVTinh) - 1, _rowHeight - 1))
-                    If s <> "" And check <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopCenter)
+                    If s <> "" And check <> "" Then gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopCenter)
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_DVTinh), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
                 End If
@@ -155,7 +156,7 @@ Namespace CuocOto
                         gr.FillRectangle(ErrorCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_KLDonVi) - 1, _rowHeight - 1))
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_KLDonVi) - 1, _rowHeight - 1))
-                        gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopCenter)
+                        gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopCenter)
                     End If
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_KLDonVi), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
@@ -171,7 +172,7 @@ Namespace CuocOto
                         gr.FillRectangle(DisableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_BacHang) - 1, _rowHeight - 1))
                     ElseIf s <> "" Then
                         gr.FillRectangle(EnableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_BacHang) - 1, _rowHeight - 1))
-                        gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopLeft)
+                        gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopLeft)
                     Else
                         gr.FillRectangle(ErrorCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_BacHang) - 1, _rowHeight - 1))
                     End If
@@ -196,7 +197,7 @@ Namespace CuocOto
                         gr.FillRectangle(ErrorCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_HSBacHang) - 1, _rowHeight - 1))
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_HSBacHang) - 1, _rowHeight - 1))
-                        gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopCenter)
+                        gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopCenter)
                     End If
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_HSBacHang), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
@@ -216,7 +217,7 @@ Namespace CuocOto
                         gr.FillRectangle(EnableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_NguonMua) - 1, _rowHeight - 1))
                     End If
 
-                    If s <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopLeft)
+                    If s <> "" Then gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopLeft)
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_NguonMua), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
                 End If
@@ -233,7 +234,7 @@ Namespace CuocOto
                         gr.FillRectangle(ErrorCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_PhuongTien) - 1, _rowHeight - 1))
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_PhuongTien) - 1, _rowHeight - 1))
-                        gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopLeft)
+                        gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopLeft)
                     End If
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_PhuongTien), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
@@ -241,6 +242,8 @@ Namespace CuocOto
 
                 'Cot HSPhuongTien
                 Dim HSPhuongTien As String = ""
+                rg.FromStr(1, 1, Converts.ToStr(DR("HSPhuongTien")))
+                HSPhuongTien = rg.Value
 
                 If Me.ColWidths(ColIndex_HSPhuongTien) > 1 AndAlso ColIndex_HSPhuongTien >= Me.StartColumn Then
                     s = Converts.ToStr(DR("HSPhuongTien"))
@@ -260,7 +263,7 @@ Namespace CuocOto
                         If s = "0" Then s = ""
                         If s <> "" Then
                             gr.FillRectangle(EnableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_HSPhuongTien) - 1, _rowHeight - 1))
-                            gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopCenter)
+                            gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopCenter)
                         Else
                             gr.FillRectangle(ErrorCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_HSPhuongTien) - 1, _rowHeight - 1))
                         End If
@@ -280,8 +283,8 @@ Namespace CuocOto
                     If s = "" Then
                         gr.FillRectangle(ErrorCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_LoaiDuong) - 1, _rowHeight - 1))
                     Else
-                        ' HSPhuongTien is filled only when its own column was drawn. With that
-                        ' column hidden it stays empty, so this cell always shades as editable.
+                        ' HSPhuongTien is read from the row whether or not its own column was
+                        ' drawn, so the lock shading does not depend on scrolling.
                         If HSPhuongTien.Contains("*L") Then
                             gr.FillRectangle(DisableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_LoaiDuong) - 1, _rowHeight - 1))
                         Else
@@ -289,7 +292,7 @@ Namespace CuocOto
                         End If
 
                         ' The road type text is still drawn when the cell is locked by "*L".
-                        gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopLeft)
+                        gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopLeft)
                     End If
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_LoaiDuong), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
@@ -313,7 +316,7 @@ Namespace CuocOto
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_CuLy) - 1, _rowHeight - 1))
                     End If
-                    If s <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopCenter)
+                    If s <> "" Then gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopCenter)
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_CuLy), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
                 End If
@@ -337,7 +340,7 @@ Namespace CuocOto
                     If strNhom = "" And s = "" Then
                         gr.FillRectangle(DisableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_TongCuLy) - 1, _rowHeight - 1))
                     End If
-                    If s <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopCenter)
+                    If s <> "" Then gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopCenter)
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_TongCuLy), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
                 End If
@@ -357,7 +360,7 @@ Namespace CuocOto
                         gr.FillRectangle(DisableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_CuocCoBan) - 1, _rowHeight - 1))
                     End If
                     ' Amounts are right-aligned, while quantities and coefficients are centred.
-                    If s <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopRight)
+                    If s <> "" Then gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopRight)
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_CuocCoBan), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
                 End If
@@ -374,7 +377,7 @@ Namespace CuocOto
                     If strNhom = "" And s = "" And _culy = 0 Then
                         gr.FillRectangle(DisableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_CuocSauThue) - 1, _rowHeight - 1))
                     End If
-                    If s <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopRight)
+                    If s <> "" Then gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopRight)
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_CuocSauThue), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
                 End If
@@ -392,7 +395,7 @@ Namespace CuocOto
                     If strNhom = "" And s = "" And _culy = 0 Then
                         gr.FillRectangle(DisableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_CuocTruocThue) - 1, _rowHeight - 1))
                     End If
-                    If s <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopRight)
+                    If s <> "" Then gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopRight)
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_CuocTruocThue), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
                 End If
@@ -414,7 +417,7 @@ Namespace CuocOto
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_DMNCBocDo) - 1, _rowHeight - 1))
                     End If
-                    If s <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopCenter)
+                    If s <> "" Then gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopCenter)
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_DMNCBocDo), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
                 End If
@@ -435,7 +438,7 @@ Namespace CuocOto
                         gr.FillRectangle(EnableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_CuocNangHa) - 1, _rowHeight - 1))
                     End If
 
-                    If s <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopRight)
+                    If s <> "" Then gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopRight)
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_CuocNangHa), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
                 End If
@@ -451,7 +454,7 @@ Namespace CuocOto
                     If strNhom = "" And s = "" And _culy = 0 Then
                         gr.FillRectangle(DisableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_ThanhTienBocDo) - 1, _rowHeight - 1))
                     End If
-                    If s <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopRight)
+                    If s <> "" Then gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopRight)
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_ThanhTienBocDo), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
                 End If
@@ -468,7 +471,7 @@ Namespace CuocOto
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_GiaTB) - 1, _rowHeight - 1))
                     End If
-                    If s <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopCenter)
+                    If s <> "" Then gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopCenter)
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_GiaTB), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
                 End If
@@ -488,7 +491,7 @@ Namespace CuocOto
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_DMHaoHut) - 1, _rowHeight - 1))
                     End If
-                    If s <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopCenter)
+                    If s <> "" Then gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopCenter)
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_DMHaoHut), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
                 End If
@@ -503,7 +506,7 @@ Namespace CuocOto
                     s = Converts.FormatDouble(Converts.ToDbl(s), 255) 'DO 1 la row 0
                     ' TTHaoHut gets no fill at all, and a formatted "0" is blanked.
                     If s = "0" Then s = ""
-                    If s <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopCenter)
+                    If s <> "" Then gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopCenter)
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_TTHaoHut), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
                 End If
@@ -521,7 +524,7 @@ Namespace CuocOto
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_ChiPhiKhac) - 1, _rowHeight - 1))
                     End If
-                    If s <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopRight)
+                    If s <> "" Then gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopRight)
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_ChiPhiKhac), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
                 End If
@@ -539,7 +542,7 @@ Namespace CuocOto
                     If strNhom = "" And s = "" Then
                         gr.FillRectangle(DisableCellBrush, New Rectangle(c + 1, T + 1, Me.ColWidths(ColIndex_TongCuoc) - 1, _rowHeight - 1))
                     End If
-                    If s <> "" Then gr.DrawString(s, txtFont, New SolidBrush(TextColor), R1, mStringFormats.StrFormatTopRight)
+                    If s <> "" Then gr.DrawString(s, txtFont, TextBrush, R1, mStringFormats.StrFormatTopRight)
                     R1 = New Rectangle(c, T, Me.ColWidths(ColIndex_TongCuoc), _rowHeight)
                     gr.DrawLine(Pens.Black, R1.Right, R1.Top, R1.Right, R1.Bottom)
                 End If
@@ -555,6 +558,9 @@ Namespace CuocOto
                 gr.DrawLine(HeaderGridPen, 1, T, RowHeaderWidth - 1, T)
                 gr.DrawLine(GridDotPen, RowHeaderWidth + 2, T, c, T)
             End If
+            DisableBrush.Dispose()
+            strFormat.Dispose()
+            TextBrush.Dispose()
         End Sub
     End Class
 End Namespace
