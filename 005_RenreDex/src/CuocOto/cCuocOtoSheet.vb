@@ -473,6 +473,7 @@ Partial Public MustInherit Class cCuocOtoSheet
 
                 ' Scrolls one step when the selection reaches past the bottom of Pic_Main and the
                 ' bar can still move.
+                .Rectangle = GetRectangle(RangeSelected)
                 If RangeSelected.Bottom >= Pic_Main.Height AndAlso VScrollBar1.Value < VScrollBar1.Maximum Then
                     VScrollBar1.Value += 1
                 Else
@@ -521,7 +522,7 @@ Partial Public MustInherit Class cCuocOtoSheet
             RangeSelected.ColumnCount = 1
 
             Lock_HScrollBar1_ValueChanged = True
-            HScrollBar1.Value = SheetView.HScrollMapLength - 1
+            HScrollBar1.Value = SheetView.HScrollMapLength - 3
             Lock_HScrollBar1_ValueChanged = False
 
             Draw(Nothing)
