@@ -105,11 +105,13 @@ Namespace CuocOto
                 If VTDRs Is Nothing Then Exit Sub
 
                 ' Makes the target group the same length as the source group. For example, 4
-                ' target rows and 2 source rows give 2, so two rows after the selected row are
+                ' target rows and 2 source rows give 2, so the group's last two rows are
                 ' removed; 2 target rows and 5 source rows give -3, so three rows are added.
                 Dim xChenhLech As Integer = VTDRs.Length - NguonDRs.Length
                 If xChenhLech > 0 Then
-                    Me.RowRemove(Me.RangeSelected.RowIndex + 1, xChenhLech)
+                    For i As Integer = VTDRs.Length - 1 To NguonDRs.Length Step -1
+                        Me.RowRemove(CInt(VTDRs(i)("RowIndex")), 1)
+                    Next
                     Me.RangeSelected.RowCount = 1
                     Me.RefreshScrollMap()
                 ElseIf xChenhLech < 0 Then
