@@ -484,6 +484,7 @@ Namespace CuocOto
                 ' Advanced only after the row is added, so the caller's next row follows on; if
                 ' Add throws, RowIndex is unchanged.
                 RowIndex += 1
+                FillDataRow = True
             Catch ex As Exception
                 ' Errors are reported and not rethrown; no row is added.
                 BrameNix.mEEr.Report(ex, "GridCuocVC.FillDataRow", "", Nothing)
