@@ -23,6 +23,7 @@ Partial Public Class cCuocOto_QuangBinh
         Dim SF As StringFormat = New StringFormat
         Dim R As MiraLio.WelroVan.Range = New MiraLio.WelroVan.Range(-1, -1, 0, 0)
         Dim FT As Color = Color.Black
+        Dim FTBrush As SolidBrush = New SolidBrush(FT)
         Dim F As Font = mFonts.CellFont
         ' IsBlock is local, so the lock starts cleared for every row.
         Dim IsBlock As Boolean = False
@@ -114,7 +115,7 @@ Partial Public Class cCuocOto_QuangBinh
                     ' right border at ColX stays visible. An empty Nhom marks a row whose cells
                     ' are shaded as locked.
                     If Nhom = "" Then gr.FillRectangle(DisableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_STT) - 1, RowH - 1))
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopCenter)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopCenter)
 
                     ' rc is reset to the full row height here for two reasons. The next block
                     ' reads rc.Width to place itself, and the right border must span the whole
@@ -133,7 +134,7 @@ Partial Public Class cCuocOto_QuangBinh
                     If Nhom = "" Then gr.FillRectangle(DisableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_MSVT) - 1, RowH - 1))
                     ' MSVT, TenVT and DVTinh text is drawn only when STT is non-empty. Without a
                     ' sequence number these cells stay blank even if the fields hold text.
-                    If StrVal <> "" And STT <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopLeft)
+                    If StrVal <> "" And STT <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopLeft)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_MSVT), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -147,7 +148,7 @@ Partial Public Class cCuocOto_QuangBinh
                     ColX += rc.Width
                     rc = New Rectangle(ColX, T + 1, Me.ColWidth(ColIndex_TenVT), RowH - 1)
                     If Nhom = "" Then gr.FillRectangle(DisableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_TenVT) - 1, RowH - 1))
-                    If StrVal <> "" And STT <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopLeft)
+                    If StrVal <> "" And STT <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopLeft)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_TenVT), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -161,7 +162,7 @@ Partial Public Class cCuocOto_QuangBinh
                     ColX += rc.Width
                     rc = New Rectangle(ColX, T + 1, Me.ColWidth(ColIndex_DVTinh), RowH - 1)
                     If Nhom = "" Then gr.FillRectangle(DisableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_DVTinh) - 1, RowH - 1))
-                    If StrVal <> "" And STT <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopCenter)
+                    If StrVal <> "" And STT <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopCenter)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_DVTinh), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -187,7 +188,7 @@ Partial Public Class cCuocOto_QuangBinh
                             gr.FillRectangle(ErrorCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_KLDonVi) - 1, RowH - 1))
                         Else
                             gr.FillRectangle(EnableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_KLDonVi) - 1, RowH - 1))
-                            gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopCenter)
+                            gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopCenter)
                         End If
                     End If
 
@@ -207,7 +208,7 @@ Partial Public Class cCuocOto_QuangBinh
                     Else
                         If StrVal <> "" Then
                             gr.FillRectangle(EnableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_BacHang) - 1, RowH - 1))
-                            gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopLeft)
+                            gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopLeft)
                         Else
                             gr.FillRectangle(ErrorCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_BacHang) - 1, RowH - 1))
                         End If
@@ -237,7 +238,7 @@ Partial Public Class cCuocOto_QuangBinh
                             gr.FillRectangle(ErrorCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_HSBacHang) - 1, RowH - 1))
                         Else
                             gr.FillRectangle(EnableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_HSBacHang) - 1, RowH - 1))
-                            gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopCenter)
+                            gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopCenter)
                         End If
                     End If
 
@@ -255,7 +256,7 @@ Partial Public Class cCuocOto_QuangBinh
                     ' NguonMua and GiaMua are shaded editable on every row, whatever Nhom or
                     ' IsBlock hold.
                     gr.FillRectangle(EnableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_NguonMua) - 1, RowH - 1))
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopLeft)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopLeft)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_NguonMua), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -268,7 +269,7 @@ Partial Public Class cCuocOto_QuangBinh
                     ColX += rc.Width
                     rc = New Rectangle(ColX, T + 1, Me.ColWidth(ColIndex_GiaMua), RowH - 1)
                     gr.FillRectangle(EnableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_GiaMua) - 1, RowH - 1))
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopRight)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopRight)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_GiaMua), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -293,7 +294,7 @@ Partial Public Class cCuocOto_QuangBinh
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_TyLeKL) - 1, RowH - 1))
                     End If
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopCenter)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopCenter)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_TyLeKL), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -307,7 +308,7 @@ Partial Public Class cCuocOto_QuangBinh
                     ColX += rc.Width
                     rc = New Rectangle(ColX, T + 1, Me.ColWidth(ColIndex_PhuongTien), RowH - 1)
                     ' PhuongTien and LoaiDuong get no fill, only their text and the right border.
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopLeft)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopLeft)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_PhuongTien), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -333,7 +334,7 @@ Partial Public Class cCuocOto_QuangBinh
                             gr.FillRectangle(ErrorCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_HSPhuongTien) - 1, RowH - 1))
                         Else
                             gr.FillRectangle(EnableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_HSPhuongTien) - 1, RowH - 1))
-                            gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopCenter)
+                            gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopCenter)
                         End If
                     End If
 
@@ -348,7 +349,7 @@ Partial Public Class cCuocOto_QuangBinh
 
                     ColX += rc.Width
                     rc = New Rectangle(ColX, T + 1, Me.ColWidth(ColIndex_LoaiDuong), RowH - 1)
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopLeft)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopLeft)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_LoaiDuong), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -371,7 +372,7 @@ Partial Public Class cCuocOto_QuangBinh
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_CuLy) - 1, RowH - 1))
                     End If
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopCenter)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopCenter)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_CuLy), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -399,7 +400,7 @@ Partial Public Class cCuocOto_QuangBinh
                     If Nhom = "" And StrVal = "" Then
                         gr.FillRectangle(DisableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_TongCuLy) - 1, RowH - 1))
                     End If
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopCenter)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopCenter)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_TongCuLy), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -416,7 +417,7 @@ Partial Public Class cCuocOto_QuangBinh
                     ' The cell is locked only when the row has no group, no rate and no total
                     ' distance. If any of the three is present, the cell is left plain.
                     If Nhom = "" And StrVal = "" And dblTongCuLy = 0 Then gr.FillRectangle(DisableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_CuocCoBan) - 1, RowH - 1))
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopRight)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopRight)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_CuocCoBan), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -438,7 +439,7 @@ Partial Public Class cCuocOto_QuangBinh
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_CPKhac) - 1, RowH - 1))
                     End If
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopRight)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopRight)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_CPKhac), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -450,18 +451,18 @@ Partial Public Class cCuocOto_QuangBinh
 
                     ColX += rc.Width
                     rc = New Rectangle(ColX, T + 1, Me.ColWidth(ColIndex_ThanhTienVC), RowH - 1)
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopRight)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopRight)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_ThanhTienVC), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
                 End If
 
+                ' IsBlock is set by comparing the raw field text with "Block", before Range
+                ' parsing. Because of the Or, it stays set for every later column of this row.
+                ' It is read outside the visibility check, so the lock on the following columns
+                ' holds even when this column is hidden or scrolled past.
+                IsBlock = IsBlock Or Converts.ToStr(.Item("TongChiPhiVC"), "") = "Block"
                 If ColWidths(ColIndex_TongChiPhiVC) > 1 AndAlso ColIndex_TongChiPhiVC >= Me.StartColumn Then
-                    ' IsBlock is set by comparing the raw field text with "Block", before Range
-                    ' parsing. Because of the Or, it stays set for every later column of this row.
-                    ' It is only read here, inside the visibility check, so the lock on the
-                    ' following columns takes effect only while this column is drawn.
-                    IsBlock = IsBlock Or Converts.ToStr(.Item("TongChiPhiVC"), "") = "Block"
                     R.FromStr(1, 1, Converts.ToStr(.Item("TongChiPhiVC"), ""))
                     StrVal = Converts.FormatDouble(Converts.ToDbl(R.Value, 0), 0, False, True)
 
@@ -470,7 +471,7 @@ Partial Public Class cCuocOto_QuangBinh
                     ' Totals and amounts from here on get no fill unless the row is blocked. The
                     ' norm columns beside them switch between locked and editable instead.
                     If IsBlock Then gr.FillRectangle(DisableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_TongChiPhiVC) - 1, RowH - 1))
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopRight)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopRight)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_TongChiPhiVC), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -490,7 +491,7 @@ Partial Public Class cCuocOto_QuangBinh
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_TC_DMBocXep) - 1, RowH - 1))
                     End If
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopCenter)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopCenter)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_TC_DMBocXep), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -503,7 +504,7 @@ Partial Public Class cCuocOto_QuangBinh
                     ColX += rc.Width
                     rc = New Rectangle(ColX, T + 1, Me.ColWidth(ColIndex_TC_TTBocXep), RowH - 1)
                     If IsBlock Then gr.FillRectangle(DisableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_TC_TTBocXep) - 1, RowH - 1))
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopRight)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopRight)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_TC_TTBocXep), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -523,7 +524,7 @@ Partial Public Class cCuocOto_QuangBinh
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_TC_DMHaoHut) - 1, RowH - 1))
                     End If
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopCenter)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopCenter)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_TC_DMHaoHut), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -536,7 +537,7 @@ Partial Public Class cCuocOto_QuangBinh
                     ColX += rc.Width
                     rc = New Rectangle(ColX, T + 1, Me.ColWidth(ColIndex_TC_TTHaoHut), RowH - 1)
                     If IsBlock Then gr.FillRectangle(DisableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_TC_TTHaoHut) - 1, RowH - 1))
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopRight)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopRight)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_TC_TTHaoHut), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -549,7 +550,7 @@ Partial Public Class cCuocOto_QuangBinh
                     ColX += rc.Width
                     rc = New Rectangle(ColX, T + 1, Me.ColWidth(ColIndex_TC_TongCP), RowH - 1)
                     If IsBlock Then gr.FillRectangle(DisableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_TC_TongCP) - 1, RowH - 1))
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopRight)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopRight)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_TC_TongCP), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -562,24 +563,24 @@ Partial Public Class cCuocOto_QuangBinh
                     ColX += rc.Width
                     rc = New Rectangle(ColX, T + 1, Me.ColWidth(ColIndex_GiaVLDenChanCT), RowH - 1)
                     If IsBlock Then gr.FillRectangle(DisableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_GiaVLDenChanCT) - 1, RowH - 1))
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopRight)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopRight)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_GiaVLDenChanCT), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
                 End If
 
+                ' This is a second source for IsBlock. It only changes the shading of columns
+                ' drawn after it, the HT_ group. TC_ columns and GiaVLDenChanCT to its left
+                ' were already drawn with the earlier value.
+                IsBlock = IsBlock Or Converts.ToStr(.Item("GiaVLBQDenChanCT"), "") = "Block"
                 If ColWidths(ColIndex_GiaVLBQDenChanCT) > 1 AndAlso ColIndex_GiaVLBQDenChanCT >= Me.StartColumn Then
-                    ' This is a second source for IsBlock. It only changes the shading of columns
-                    ' drawn after it, the HT_ group. TC_ columns and GiaVLDenChanCT to its left
-                    ' were already drawn with the earlier value.
-                    IsBlock = IsBlock Or Converts.ToStr(.Item("GiaVLBQDenChanCT"), "") = "Block"
                     R.FromStr(1, 1, Converts.ToStr(.Item("GiaVLBQDenChanCT"), ""))
                     StrVal = Converts.FormatDouble(Converts.ToDbl(R.Value, 0), 0, False, True)
 
                     ColX += rc.Width
                     rc = New Rectangle(ColX, T + 1, Me.ColWidth(ColIndex_GiaVLBQDenChanCT), RowH - 1)
                     If IsBlock Then gr.FillRectangle(DisableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_GiaVLBQDenChanCT) - 1, RowH - 1))
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopRight)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopRight)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_GiaVLBQDenChanCT), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -598,7 +599,7 @@ Partial Public Class cCuocOto_QuangBinh
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_HT_DMBocXep) - 1, RowH - 1))
                     End If
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopCenter)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopCenter)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_HT_DMBocXep), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -611,7 +612,7 @@ Partial Public Class cCuocOto_QuangBinh
                     ColX += rc.Width
                     rc = New Rectangle(ColX, T + 1, Me.ColWidth(ColIndex_HT_TTBocXep), RowH - 1)
                     If IsBlock Then gr.FillRectangle(DisableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_HT_TTBocXep) - 1, RowH - 1))
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopRight)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopRight)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_HT_TTBocXep), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -629,7 +630,7 @@ Partial Public Class cCuocOto_QuangBinh
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_HT_DMHaoHut) - 1, RowH - 1))
                     End If
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopCenter)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopCenter)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_HT_DMHaoHut), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -642,7 +643,7 @@ Partial Public Class cCuocOto_QuangBinh
                     ColX += rc.Width
                     rc = New Rectangle(ColX, T + 1, Me.ColWidth(ColIndex_HT_TTHaoHut), RowH - 1)
                     If IsBlock Then gr.FillRectangle(DisableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_HT_TTHaoHut) - 1, RowH - 1))
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopRight)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopRight)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_HT_TTHaoHut), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -655,7 +656,7 @@ Partial Public Class cCuocOto_QuangBinh
                     ColX += rc.Width
                     rc = New Rectangle(ColX, T + 1, Me.ColWidth(ColIndex_HT_HinhThuc), RowH - 1)
                     If IsBlock Then gr.FillRectangle(DisableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_HT_HinhThuc) - 1, RowH - 1))
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopLeft)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopLeft)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_HT_HinhThuc), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -672,7 +673,7 @@ Partial Public Class cCuocOto_QuangBinh
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_HT_CuLy) - 1, RowH - 1))
                     End If
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopCenter)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopCenter)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_HT_CuLy), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -689,7 +690,7 @@ Partial Public Class cCuocOto_QuangBinh
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_HT_DM10mDau) - 1, RowH - 1))
                     End If
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopCenter)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopCenter)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_HT_DM10mDau), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -706,7 +707,7 @@ Partial Public Class cCuocOto_QuangBinh
                     Else
                         gr.FillRectangle(EnableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_HT_DM10mTiep) - 1, RowH - 1))
                     End If
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopCenter)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopCenter)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_HT_DM10mTiep), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -719,7 +720,7 @@ Partial Public Class cCuocOto_QuangBinh
                     ColX += rc.Width
                     rc = New Rectangle(ColX, T + 1, Me.ColWidth(ColIndex_HT_ThanhTien), RowH - 1)
                     If IsBlock Then gr.FillRectangle(DisableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_HT_ThanhTien) - 1, RowH - 1))
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopRight)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopRight)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_HT_ThanhTien), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -732,7 +733,7 @@ Partial Public Class cCuocOto_QuangBinh
                     ColX += rc.Width
                     rc = New Rectangle(ColX, T + 1, Me.ColWidth(ColIndex_HT_CongCP), RowH - 1)
                     If IsBlock Then gr.FillRectangle(DisableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_HT_CongCP) - 1, RowH - 1))
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopRight)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopRight)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_HT_CongCP), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -749,7 +750,7 @@ Partial Public Class cCuocOto_QuangBinh
                     ' The cell is locked only when the row has no group and no price. A missing
                     ' price on a row that has a group is not flagged.
                     If Nhom = "" And StrVal = "" Then gr.FillRectangle(DisableCellBrush, New Rectangle(ColX + 1, T + 1, Me.ColWidth(ColIndex_GiaVLDenHT) - 1, RowH - 1))
-                    If StrVal <> "" Then gr.DrawString(StrVal, F, New SolidBrush(FT), rc, mStringFormats.StrFormatTopRight)
+                    If StrVal <> "" Then gr.DrawString(StrVal, F, FTBrush, rc, mStringFormats.StrFormatTopRight)
 
                     rc = New Rectangle(ColX, T, Me.ColWidth(ColIndex_GiaVLDenHT), RowH)
                     gr.DrawLine(Pens.Black, rc.Right, rc.Top, rc.Right, rc.Bottom)
@@ -767,6 +768,8 @@ Partial Public Class cCuocOto_QuangBinh
                 gr.DrawLine(GridDotPen, RowHeaderWidth + 2, T, ColX, T)
             End If
         End With
+        FTBrush.Dispose()
+        SelBrush.Dispose()
     End Sub
 
 End Class
