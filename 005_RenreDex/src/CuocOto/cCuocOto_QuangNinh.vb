@@ -142,6 +142,7 @@ Partial Public Class cCuocOto_QuangNinh
                     Me.FrontX = e.X
                     gr.DrawLine(Me.GridDotPen, e.X, 0, e.X, Me.Pic_Main.Height - 1)
                 End If
+                gr.Dispose()
             Else
 
                 If e.Y < Me.ColumnHeaderHeight Then
@@ -158,15 +159,6 @@ Partial Public Class cCuocOto_QuangNinh
                     If e.Button = System.Windows.Forms.MouseButtons.Left Then
                         R = Me.GetRange(Me.StartSelectedCell, Me.GetRange(e.Location, True))
 
-                        ' A sum of 2 means a single 1 x 1 cell, which is reported by its address.
-                        ' Larger ranges are reported as, for example, "3R x 2C".
-                        If R.ColumnCount + R.RowCount = 2 Then
-                            ' Rows 0 to 4 are header rows and never raise the selection event.
-                            If Me.RowCount > 0 AndAlso Me.RangeSelected.RowIndex > 4 Then Me.DoRangeSelectionChanged("")
-                        Else
-                            If Me.RowCount > 0 AndAlso Me.RangeSelected.RowIndex > 4 Then Me.DoRangeSelectionChanged(Me.RangeSelected.RowCount & "R x " & Me.RangeSelected.ColumnCount & "C")
-                        End If
-
                         If Me.RangeSelected Is Nothing Then Exit Sub
                         If Not (R.RowIndex = Me.RangeSelected.RowIndex) Or Not (R.RowCount = Me.RangeSelected.RowCount) Or Not (R.ColumnIndex = Me.RangeSelected.ColumnIndex) Or Not (R.ColumnCount = Me.RangeSelected.ColumnCount) Then
 
@@ -178,6 +170,15 @@ Partial Public Class cCuocOto_QuangNinh
                                 Me.SheetView.DrawRangeSelected(Me.Pic_Main, gr, Me.RangeSelected, Me.StartRow, True, True)
                             End If
                             Me.Pic_Main.Refresh()
+                        End If
+
+                        ' A sum of 2 means a single 1 x 1 cell, which is reported by its address.
+                        ' Larger ranges are reported as, for example, "3R x 2C".
+                        If R.ColumnCount + R.RowCount = 2 Then
+                            ' Rows 0 to 4 are header rows and never raise the selection event.
+                            If Me.RowCount > 0 AndAlso Me.RangeSelected.RowIndex > 4 Then Me.DoRangeSelectionChanged("")
+                        Else
+                            If Me.RowCount > 0 AndAlso Me.RangeSelected.RowIndex > 4 Then Me.DoRangeSelectionChanged(Me.RangeSelected.RowCount & "R x " & Me.RangeSelected.ColumnCount & "C")
                         End If
                     End If
                 End If
