@@ -175,7 +175,7 @@ Partial Public Class cCuocSong
             cb_DSBangCuoc_SelectedIndexChanged(Nothing, Nothing)
 
         Catch ex As Exception
-
+            mEEr.Report(ex, "cCuocSong.cmd_SuaBangCuoc_Click")
         End Try
     End Sub
 #End Region
