@@ -72,7 +72,7 @@ Namespace CuocSong
                     If sArr.Length = 3 Then
                         ' MSVT in the key is upper-cased. The match still holds only as long as
                         ' the table compares strings without case sensitivity.
-                        tDRS = Me._Data.Select("(MSVT='" & sArr(0) & "')AND(TenVT='" & sArr(1) & "')AND(DVTinh='" & sArr(2) & "')", "RowIndex")
+                        tDRS = Me._Data.Select("(MSVT='" & sArr(0).Replace("'", "''") & "')AND(TenVT='" & sArr(1).Replace("'", "''") & "')AND(DVTinh='" & sArr(2).Replace("'", "''") & "')", "RowIndex")
                         Me.GanCungDuong(tDRS_Source, tDRS)
                     End If
                 Next
@@ -436,6 +436,7 @@ Namespace CuocSong
                                           0, 0, 0, 0, 0, 0, _
                                           "VT", "", RowIndex, 0, "", ""))
                         RowIndex += 1
+                        Return True
                     End If
 
                 End With
