@@ -96,22 +96,21 @@ Namespace CuocSong
                 iRow = Rd("RowIndex")
                 HeSoSong = MiraLio.Converts.GetCellValue(R(iRD), ColIndex_HSLoaiSong, 0, True)
                 CuLy = MiraLio.Converts.GetCellValue(R(iRD), ColIndex_CuLy, 0, True)
-                ' The cargo class is read once and kept until a group closes, where it is reset to
-                ' that group's first row.
-                If String.IsNullOrEmpty(BacHang) Then
+                ' The cargo class is read from the first row of each group and kept for its rows.
+                val1 = BrameNix.Converts.ToStr(Rd("MSVT"), "") + sp_iDataRow + BrameNix.Converts.ToStr(Rd("TenVT"), "") + sp_iDataRow + BrameNix.Converts.ToStr(Rd("DVTinh"), "")
+                If String.IsNullOrEmpty(BacHang) OrElse val1 <> val0 Then
                     BacHang = MiraLio.Converts.GetCellValue(R(iRD), ColIndex_BacHang, "", False)
                 End If
                 CuLyQuyDoi = _BangCuoc.TinhCuocVCSongCaMau(BacHang, CuLy, val2, R(iRD)("RowIndex"))
                 Rd(ColIndex_CuLyQuyDoi) = CuLyQuyDoi & sp_iCell & val2
                 TongCuLy = CuLyQuyDoi * HeSoSong
-                Rd(ColIndex_TongCuLy) = TongCuLy & sp_iCell & "=Jz:Lz".Replace("z", iRow)
+                Rd(ColIndex_TongCuLy) = TongCuLy & sp_iCell & "=Jz*Lz".Replace("z", iRow + 1)
 
-                val1 = BrameNix.Converts.ToStr(Rd("MSVT"), "") + sp_iDataRow + BrameNix.Converts.ToStr(Rd("TenVT"), "") + sp_iDataRow + BrameNix.Converts.ToStr(Rd("DVTinh"), "")
                 If val1 <> val0 Then 'dong dau cua nhom du lieu moi
                     If iRowDauNhom >= 0 Then
                         R(iRowDauNhom)(ColIndex_GiaCuoc) = GiaCuoc & sp_iCell & "=SUM(Lz1:Lz2)".Replace("z1", R(iRowDauNhom)("RowIndex") + 1).Replace("z2", iRow)
 
-                        BacHang = MiraLio.Converts.GetCellValue(R(iRowDauNhom), ColIndex_BacHang, "", False)
+                        BacHang = MiraLio.Converts.GetCellValue(R(iRD), ColIndex_BacHang, "", False)
 
                         ChiPhiKhac = BrameNix.Converts.ToDbl(R(iRowDauNhom)(ColIndex_ChiPhiKhac), 0.0#)
                         TongCuoc = CDbl(MiraLio.Converts.GetCellValue(R(iRowDauNhom), ColIndex_KLDonVi, 0, True)) * GiaCuoc + ChiPhiKhac
@@ -144,7 +143,7 @@ Namespace CuocSong
                     RefreshDanhMucBangCuoc()
                 End If
             Catch ex As Exception
-
+                mEEr.Report(ex, "cCuocSong.cmd_TaiBangCuoc_Click")
             End Try
         End Sub
     End Class
