@@ -255,9 +255,9 @@ Friend Module mCuocSong
             Next
         End If
 
-        ' The keyword tests use TenVT as passed and are case-sensitive; only the catalog lookup
-        ' above lowercases it. The first matching branch wins, so the order of the branches sets
-        ' the result.
+        ' The keyword tests use TenVT lowercased, as the catalog lookup above does. The first
+        ' matching branch wins, so the order of the branches sets the result.
+        TenVT = TenVT.ToLower
         If TenVT.StartsWith("ngói") Then
             Return "Bậc 2"
         ElseIf TenVT.StartsWith("cây") Then
@@ -390,13 +390,13 @@ Friend Module mCuocSong
             If TenVT.StartsWith("tấm lợp") Then
                 Return 0.23
             ElseIf TenVT.StartsWith("gạch lát") Then
-                Return 0.00013
+                Return 1.3
             ElseIf TenVT.StartsWith("gạch men") Then
-                Return 0.00012
+                Return 1.2
             ElseIf TenVT.StartsWith("đá ốp") Then
-                Return 0.00014000000000000001
+                Return 1.4
             ElseIf TenVT.StartsWith("đá lát") Then
-                Return 0.00014000000000000001
+                Return 1.4
             End If
         End If
 
@@ -553,10 +553,10 @@ Friend Module mCuocSong
         ' For example, "đá dăm 1x2" becomes "đá 1x2", so the size rules below apply to crushed
         ' stone too.
         If TenVT.StartsWith("đá dăm ") Then TenVT = TenVT.Replace("đá dăm ", "đá ")
-        If TenVT.StartsWith("bột đá") Then
-            Return "0.25%"
-        ElseIf TenVT.StartsWith("bột đá") And TenVT.StartsWith("không bao") Then
+        If TenVT.StartsWith("bột đá") And TenVT.Contains("không bao") Then
             Return 2 & "%"
+        ElseIf TenVT.StartsWith("bột đá") Then
+            Return "0.25%"
         ElseIf TenVT.StartsWith("bột") And TenVT.Contains("chịu lửa") Then
             Return "0.25%"
         ElseIf TenVT.StartsWith("bột màu") Or TenVT.StartsWith("bột mầu") Then
