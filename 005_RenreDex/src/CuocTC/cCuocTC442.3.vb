@@ -48,9 +48,11 @@ Partial Public Class cCuocTC442
             ' target rows, 2 rows are inserted.
             Dim d As Integer = VTDRs.Length - NguonDRs.Length
             If d > 0 Then
-                ' Surplus rows are removed just below the selected row, and the selection is then
-                ' cut to a single row.
-                RowRemove(RangeSelected.RowIndex + 1, d)
+                ' The target group's surplus rows are removed from its end, and the selection is
+                ' then cut to a single row.
+                For i = VTDRs.Length - 1 To NguonDRs.Length Step -1
+                    RowRemove(CInt(VTDRs(i).Item("RowIndex")))
+                Next
                 RangeSelected.RowCount = 1
                 RefreshScrollMap()
             ElseIf d < 0 Then
