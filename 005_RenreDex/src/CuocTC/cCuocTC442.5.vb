@@ -164,7 +164,7 @@ Namespace CuocTC
         Friend Overrides Sub Pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
             Try
                 If Me.MouseMode = "Resize Column" AndAlso e.Button = Windows.Forms.MouseButtons.Left Then
-                    Dim gr As Graphics = Me.Pic_Main.CreateGraphics
+                    Using gr As Graphics = Me.Pic_Main.CreateGraphics
                     ' FrontX > 0 means a guide line was drawn before. The refresh erases it so
                     ' only one line shows.
                     If Me.FrontX > 0 Then Me.Pic_Main.Refresh()
@@ -174,6 +174,7 @@ Namespace CuocTC
                         Me.FrontX = e.X
                         gr.DrawLine(GridDotPen, e.X, 0, e.X, Me.Pic_Main.Height - 1)
                     End If
+                    End Using
                     Exit Sub
                 End If
                 ' While a cell is edited the cursor and selection stay fixed.
@@ -625,7 +626,7 @@ Namespace CuocTC
                             End If
 
                             newRect = New Rectangle(tmp + 3, T + 1, tHeights - 3, newRowHeight - 2)
-                            gr.DrawString(str, vrCell.Font, New SolidBrush(Color.Black), newRect, vrCell.StringFormat)
+                            gr.DrawString(str, vrCell.Font, Brushes.Black, newRect, vrCell.StringFormat)
                         End If
 
                         newRect = New Rectangle(tmp, T, tHeights, newRowHeight)
