@@ -77,7 +77,7 @@ Namespace CuocTC
                                 gr.DrawRectangle(Pens.Black, New Rectangle(T0, T, ColWidth(ColIndex_TongCuoc), mColHeigh - 3))
                                 ' A stored fraction is shown as a percentage, so 0.25 becomes
                                 ' "25%". Text that already ends in "%" is shown unchanged.
-                                If Not mText.EndsWith("%") Then mText = 100 * BrameNix.Converts.ToDbl(mText, 0) & "%"
+                                If Not mText.EndsWith("%") Then mText = CDbl(100 * CDec(BrameNix.Converts.ToDbl(mText, 0))) & "%"
                                 If mText <> "" Then gr.DrawString(mText, mFonts.CellFont, Brushes.Black, R, mStringFormats.StrFormatMiddleRight)
 
                             Case 5 'Cộng chung
@@ -212,7 +212,7 @@ Namespace CuocTC
                         If mText <> "Hide" AndAlso bW > 1 Then
                             R = New Rectangle(X0, T + 1, bW, Row0Height - 1)
                             gr.FillRectangle(ColumnTitleBGBrush, New Rectangle(X0 + 1, T + 1, bW - 1, Row0Height - 1))
-                            gr.DrawString(mText, mFonts.TieuDeCotFont, New Drawing.SolidBrush(Color.Black), R, mStringFormats.StrFormatMiddleCenter)
+                            gr.DrawString(mText, mFonts.TieuDeCotFont, Brushes.Black, R, mStringFormats.StrFormatMiddleCenter)
 
                             R = New Rectangle(X0, T, bW, Row0Height)
                             gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
@@ -243,7 +243,7 @@ Namespace CuocTC
                                 mText = ColTexts(0)
                                 R = New Rectangle(X0, T + 1, bW, Row0Height - 1)
                                 gr.FillRectangle(ColumnTitleBGBrush, New Rectangle(X0 + 1, T + 1, bW - 1, Row0Height - 1))
-                                gr.DrawString(mText, mFonts.TieuDeCotFont, New Drawing.SolidBrush(Color.Black), R, mStringFormats.StrFormatMiddleCenter)
+                                gr.DrawString(mText, mFonts.TieuDeCotFont, Brushes.Black, R, mStringFormats.StrFormatMiddleCenter)
                             End If
 
                             R = New Rectangle(X0, T, bW, Row0Height)
