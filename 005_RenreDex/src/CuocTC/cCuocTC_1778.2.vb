@@ -150,10 +150,12 @@ Partial Public Class cCuocTC_1778 : Inherits cCuocTCSheet : Implements iSoltaVex
             Dim mfr As New frmTextFileEditor
             mfr.fileName = nName
             mfr.ShowDialog(Form1)
+            mfr.Dispose()
             ' The list is reloaded after the editor closes, so it reflects the files as they now
             ' stand.
             RefreshDanhMucBangCuoc()
         Catch ex As Exception
+            mEEr.Report(ex, "cCuocTC_1778.cmd_SuaBangCuoc_Click", "", Nothing)
         End Try
     End Sub
 #End Region
