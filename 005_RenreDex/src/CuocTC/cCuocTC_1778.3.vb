@@ -17,6 +17,7 @@ Partial Public Class cCuocTC_1778
         Dim vH, vW, vRowIndex As Integer
         Dim Nhom, ST As String
         Dim Cr_VT As Color = Color.Black
+        Dim BrVT As New Drawing.SolidBrush(Cr_VT)
         Dim mFont As Font = MiraLio.mFonts.CellFont
 
         ' Nhom controls the styling below. An empty value greys most cells as disabled, "CH"
@@ -26,7 +27,7 @@ Partial Public Class cCuocTC_1778
             vH = .Item("Height")
             ' A negative stored height skips the row entirely: nothing is drawn, the row is not
             ' added to SheetView, and T is left unchanged.
-            If vH < 0 Then Exit Sub
+            If vH < 0 Then D.Dispose() : SF.Dispose() : BrVT.Dispose() : Exit Sub
             vRowIndex = .Item("RowIndex")
             ' A stored height of zero means the height is measured from the text. Each value wraps
             ' at its column width, and the tallest one wins.
@@ -44,7 +45,7 @@ Partial Public Class cCuocTC_1778
                     C = New MiraLio.WelroVan.Range(1, 1, Converts.ToStr(.Item("TenVT"), ""))
                     ST = C.Value
                     If ST <> "" Then
-                        vH = Math.Max(vH, gr.MeasureString(ST, C.Font, New Drawing.SizeF(ColWidth(ColIndex_NhomHang), 100)).Height)
+                        vH = Math.Max(vH, gr.MeasureString(ST, C.Font, New Drawing.SizeF(ColWidth(ColIndex_TenVT), 100)).Height)
                     End If
 
                     C = New MiraLio.WelroVan.Range(1, 1, Converts.ToStr(.Item("NhomHang"), ""))
@@ -116,7 +117,7 @@ Partial Public Class cCuocTC_1778
 
 
                 If ST <> "" Then
-                    gr.DrawString(ST, mFont, New Drawing.SolidBrush(Cr_VT), RC, MiraLio.mStringFormats.StrFormatTopCenter)
+                    gr.DrawString(ST, mFont, BrVT, RC, MiraLio.mStringFormats.StrFormatTopCenter)
                 End If
                 ' RC is widened back to the full row height so the right border spans the whole
                 ' cell.
@@ -135,7 +136,7 @@ Partial Public Class cCuocTC_1778
 
 
                 If ST <> "" And STT <> "" Then
-                    gr.DrawString(ST, mFont, New Drawing.SolidBrush(Cr_VT), RC, MiraLio.mStringFormats.StrFormatTopLeft)
+                    gr.DrawString(ST, mFont, BrVT, RC, MiraLio.mStringFormats.StrFormatTopLeft)
                 End If
                 RC = New Drawing.Rectangle(vW, T, ColWidth(ColIndex_MSVT), vH)
                 gr.DrawLine(Drawing.Pens.Black, RC.Right, RC.Top, RC.Right, RC.Bottom)
@@ -152,7 +153,7 @@ Partial Public Class cCuocTC_1778
 
 
                 If ST <> "" And STT <> "" Then
-                    gr.DrawString(ST, mFont, New Drawing.SolidBrush(Cr_VT), RC, MiraLio.mStringFormats.StrFormatTopLeft)
+                    gr.DrawString(ST, mFont, BrVT, RC, MiraLio.mStringFormats.StrFormatTopLeft)
                 End If
                 RC = New Drawing.Rectangle(vW, T, ColWidth(ColIndex_TenVT), vH)
                 gr.DrawLine(Drawing.Pens.Black, RC.Right, RC.Top, RC.Right, RC.Bottom)
@@ -169,7 +170,7 @@ Partial Public Class cCuocTC_1778
 
 
                 If ST <> "" And STT <> "" Then
-                    gr.DrawString(ST, mFont, New Drawing.SolidBrush(Cr_VT), RC, MiraLio.mStringFormats.StrFormatTopCenter)
+                    gr.DrawString(ST, mFont, BrVT, RC, MiraLio.mStringFormats.StrFormatTopCenter)
                 End If
                 RC = New Drawing.Rectangle(vW, T, ColWidth(ColIndex_DVTinh), vH)
                 gr.DrawLine(Drawing.Pens.Black, RC.Right, RC.Top, RC.Right, RC.Bottom)
@@ -186,7 +187,7 @@ Partial Public Class cCuocTC_1778
                     gr.FillRectangle(DisableCellBrush, New Drawing.Rectangle(vW + 1, T + 1, ColWidth(ColIndex_NhomHang) - 1, vH - 1))
                 Else
                     If ST <> "" Then
-                        gr.DrawString(ST, mFont, New Drawing.SolidBrush(Cr_VT), RC, MiraLio.mStringFormats.StrFormatTopLeft)
+                        gr.DrawString(ST, mFont, BrVT, RC, MiraLio.mStringFormats.StrFormatTopLeft)
                     Else
                         gr.FillRectangle(ErrorCellBrush, New Drawing.Rectangle(vW + 1, T + 1, ColWidth(ColIndex_NhomHang) - 1, vH - 1))
                     End If
@@ -204,7 +205,7 @@ Partial Public Class cCuocTC_1778
                     gr.FillRectangle(DisableCellBrush, New Drawing.Rectangle(vW + 1, T + 1, ColWidth(ColIndex_DVNhomHang) - 1, vH - 1))
                 Else
                     If ST <> "" Then
-                        gr.DrawString(ST, mFont, New Drawing.SolidBrush(Cr_VT), RC, MiraLio.mStringFormats.StrFormatTopCenter)
+                        gr.DrawString(ST, mFont, BrVT, RC, MiraLio.mStringFormats.StrFormatTopCenter)
                     Else
                         gr.FillRectangle(ErrorCellBrush, New Drawing.Rectangle(vW + 1, T + 1, ColWidth(ColIndex_DVNhomHang) - 1, vH - 1))
                     End If
@@ -241,7 +242,7 @@ Partial Public Class cCuocTC_1778
                         gr.FillRectangle(ErrorCellBrush, New Drawing.Rectangle(vW + 1, T + 1, ColWidth(ColIndex_HSQuyDoiDonVi) - 1, vH - 1))
                     Else
                         gr.FillRectangle(EnableCellBrush, New Drawing.Rectangle(vW + 1, T + 1, ColWidth(ColIndex_HSQuyDoiDonVi) - 1, vH - 1))
-                        gr.DrawString(ST, mFont, New Drawing.SolidBrush(Cr_VT), RC, MiraLio.mStringFormats.StrFormatTopCenter)
+                        gr.DrawString(ST, mFont, BrVT, RC, MiraLio.mStringFormats.StrFormatTopCenter)
 
                     End If
 
@@ -261,12 +262,12 @@ Partial Public Class cCuocTC_1778
                 If ST = "" Then
                     gr.FillRectangle(ErrorCellBrush, New Drawing.Rectangle(vW + 1, T + 1, ColWidth(ColIndex_DiaHinh) - 1, vH - 1))
                 End If
-                If ST <> "" Then gr.DrawString(ST, mFont, New Drawing.SolidBrush(Cr_VT), RC, MiraLio.mStringFormats.StrFormatTopLeft)
+                If ST <> "" Then gr.DrawString(ST, mFont, BrVT, RC, MiraLio.mStringFormats.StrFormatTopLeft)
                 RC = New Drawing.Rectangle(vW, T, ColWidth(ColIndex_DiaHinh), vH)
                 gr.DrawLine(Drawing.Pens.Black, RC.Right, RC.Top, RC.Right, RC.Bottom)
             End If
 
-            If Me.ColWidths(ColIndex_HSDiaHinh) > 1 AndAlso ColIndex_HSQuyDoiDonVi >= StartColumn Then
+            If Me.ColWidths(ColIndex_HSDiaHinh) > 1 AndAlso ColIndex_HSDiaHinh >= StartColumn Then
                 C = New MiraLio.WelroVan.Range(1, 1, Converts.ToStr(.Item("HSDiaHinh"), ""))
                 ST = Converts.ToDbl(C.Value, 0)
                 vW = vW + RC.Width
@@ -280,7 +281,7 @@ Partial Public Class cCuocTC_1778
                     gr.FillRectangle(ErrorCellBrush, New Drawing.Rectangle(vW + 1, T + 1, ColWidth(ColIndex_HSDiaHinh) - 1, vH - 1))
                 Else
                     gr.FillRectangle(EnableCellBrush, New Drawing.Rectangle(vW + 1, T + 1, ColWidth(ColIndex_HSDiaHinh) - 1, vH - 1))
-                    gr.DrawString(ST, mFont, New Drawing.SolidBrush(Cr_VT), RC, MiraLio.mStringFormats.StrFormatTopCenter)
+                    gr.DrawString(ST, mFont, BrVT, RC, MiraLio.mStringFormats.StrFormatTopCenter)
                 End If
                 RC = New Drawing.Rectangle(vW, T, ColWidth(ColIndex_HSDiaHinh), vH)
                 gr.DrawLine(Drawing.Pens.Black, RC.Right, RC.Top, RC.Right, RC.Bottom)
@@ -296,7 +297,7 @@ Partial Public Class cCuocTC_1778
                 If ST = "" Then
                     gr.FillRectangle(ErrorCellBrush, New Drawing.Rectangle(vW + 1, T + 1, ColWidth(ColIndex_HinhThucVC) - 1, vH - 1))
                 Else
-                    gr.DrawString(ST, mFont, New Drawing.SolidBrush(Cr_VT), RC, MiraLio.mStringFormats.StrFormatTopLeft)
+                    gr.DrawString(ST, mFont, BrVT, RC, MiraLio.mStringFormats.StrFormatTopLeft)
                 End If
                 RC = New Drawing.Rectangle(vW, T, ColWidth(ColIndex_HinhThucVC), vH)
                 gr.DrawLine(Drawing.Pens.Black, RC.Right, RC.Top, RC.Right, RC.Bottom)
@@ -320,13 +321,13 @@ Partial Public Class cCuocTC_1778
                     gr.FillRectangle(EnableCellBrush, New Drawing.Rectangle(vW + 1, T + 1, ColWidth(ColIndex_DMBocXep) - 1, vH - 1))
                 End If
 
-                If ST <> "" Then gr.DrawString(ST, mFont, New Drawing.SolidBrush(Cr_VT), RC, MiraLio.mStringFormats.StrFormatTopCenter)
+                If ST <> "" Then gr.DrawString(ST, mFont, BrVT, RC, MiraLio.mStringFormats.StrFormatTopCenter)
 
                 RC = New Drawing.Rectangle(vW, T, ColWidth(ColIndex_DMBocXep), vH)
                 gr.DrawLine(Drawing.Pens.Black, RC.Right, RC.Top, RC.Right, RC.Bottom)
             End If
 
-            If Me.ColWidths(ColIndex_DM10mDau) > 1 AndAlso ColIndex_DMBocXep >= StartColumn Then
+            If Me.ColWidths(ColIndex_DM10mDau) > 1 AndAlso ColIndex_DM10mDau >= StartColumn Then
                 C = New MiraLio.WelroVan.Range(1, 1, Converts.ToStr(.Item("DM10mDau"), ""))
                 ST = Converts.ToDbl(C.Value, 0)
                 vW = vW + RC.Width
@@ -342,13 +343,13 @@ Partial Public Class cCuocTC_1778
                 End If
 
 
-                If ST <> "" Then gr.DrawString(ST, mFont, New Drawing.SolidBrush(Cr_VT), RC, MiraLio.mStringFormats.StrFormatTopCenter)
+                If ST <> "" Then gr.DrawString(ST, mFont, BrVT, RC, MiraLio.mStringFormats.StrFormatTopCenter)
 
                 RC = New Drawing.Rectangle(vW, T, ColWidth(ColIndex_DM10mDau), vH)
                 gr.DrawLine(Drawing.Pens.Black, RC.Right, RC.Top, RC.Right, RC.Bottom)
             End If
 
-            If Me.ColWidths(ColIndex_DM10mTiep) > 1 AndAlso ColIndex_DMBocXep >= StartColumn Then
+            If Me.ColWidths(ColIndex_DM10mTiep) > 1 AndAlso ColIndex_DM10mTiep >= StartColumn Then
                 C = New MiraLio.WelroVan.Range(1, 1, Converts.ToStr(.Item("DM10mTiep"), ""))
                 ST = Converts.ToDbl(C.Value, 0)
                 vW = vW + RC.Width
@@ -364,7 +365,7 @@ Partial Public Class cCuocTC_1778
                 End If
 
 
-                If ST <> "" Then gr.DrawString(ST, mFont, New Drawing.SolidBrush(Cr_VT), RC, MiraLio.mStringFormats.StrFormatTopCenter)
+                If ST <> "" Then gr.DrawString(ST, mFont, BrVT, RC, MiraLio.mStringFormats.StrFormatTopCenter)
 
                 RC = New Drawing.Rectangle(vW, T, ColWidth(ColIndex_DM10mTiep), vH)
                 gr.DrawLine(Drawing.Pens.Black, RC.Right, RC.Top, RC.Right, RC.Bottom)
@@ -384,7 +385,7 @@ Partial Public Class cCuocTC_1778
 
                     gr.FillRectangle(EnableCellBrush, New Drawing.Rectangle(vW + 1, T + 1, ColWidth(ColIndex_CuLy) - 1, vH - 1))
                 End If
-                If ST <> "" Then gr.DrawString(ST, mFont, New Drawing.SolidBrush(Cr_VT), RC, MiraLio.mStringFormats.StrFormatTopCenter)
+                If ST <> "" Then gr.DrawString(ST, mFont, BrVT, RC, MiraLio.mStringFormats.StrFormatTopCenter)
                 RC = New Drawing.Rectangle(vW, T, ColWidth(ColIndex_CuLy), vH)
                 gr.DrawLine(Drawing.Pens.Black, RC.Right, RC.Top, RC.Right, RC.Bottom)
             End If
@@ -400,7 +401,7 @@ Partial Public Class cCuocTC_1778
                 ST = ST.Replace(".", Derchar)
                 If ST = "0" Then ST = ""
 
-                If ST <> "" Then gr.DrawString(ST, mFont, New Drawing.SolidBrush(Cr_VT), RC, MiraLio.mStringFormats.StrFormatTopRight)
+                If ST <> "" Then gr.DrawString(ST, mFont, BrVT, RC, MiraLio.mStringFormats.StrFormatTopRight)
                 RC = New Drawing.Rectangle(vW, T, ColWidth(ColIndex_TongDM), vH)
                 gr.DrawLine(Drawing.Pens.Black, RC.Right, RC.Top, RC.Right, RC.Bottom)
             End If
@@ -419,7 +420,7 @@ Partial Public Class cCuocTC_1778
                 gr.FillRectangle(EnableCellBrush, New Drawing.Rectangle(vW + 1, T + 1, ColWidth(ColIndex_ChiPhiKhac) - 1, vH - 1))
 
 
-                If ST <> "" Then gr.DrawString(ST, mFont, New Drawing.SolidBrush(Cr_VT), RC, MiraLio.mStringFormats.StrFormatTopRight)
+                If ST <> "" Then gr.DrawString(ST, mFont, BrVT, RC, MiraLio.mStringFormats.StrFormatTopRight)
                 RC = New Drawing.Rectangle(vW, T, ColWidth(ColIndex_ChiPhiKhac), vH)
                 gr.DrawLine(Drawing.Pens.Black, RC.Right, RC.Top, RC.Right, RC.Bottom)
             End If
@@ -439,7 +440,7 @@ Partial Public Class cCuocTC_1778
                     gr.FillRectangle(DisableCellBrush, New Drawing.Rectangle(vW + 1, T + 1, ColWidth(ColIndex_TongCuoc) - 1, vH - 1))
                 End If
 
-                If ST <> "" Then gr.DrawString(ST, mFont, New Drawing.SolidBrush(Cr_VT), RC, MiraLio.mStringFormats.StrFormatTopRight)
+                If ST <> "" Then gr.DrawString(ST, mFont, BrVT, RC, MiraLio.mStringFormats.StrFormatTopRight)
                 RC = New Drawing.Rectangle(vW, T, ColWidth(ColIndex_TongCuoc), vH)
                 gr.DrawLine(Drawing.Pens.Black, RC.Right, RC.Top, RC.Right, RC.Bottom)
             End If
@@ -459,6 +460,8 @@ Partial Public Class cCuocTC_1778
         gr.DrawLine(HeaderGridPen, 1, T, RowHeaderWidth - 1, T)
 
         gr.DrawLine(GridDotPen, RowHeaderWidth + 2, T, vW, T)
+
+        D.Dispose() : SF.Dispose() : BrVT.Dispose()
 
     End Sub
 
