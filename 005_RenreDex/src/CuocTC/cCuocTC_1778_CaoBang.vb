@@ -82,7 +82,7 @@ Namespace CuocTC
                     tSpec = key
                     tMapData = Split(tSpec, sp_iDataRow)
                     If tMapData.Length = 3 Then
-                        tSelect = _Data.Select("(MSVT='" & tMapData(0) & "')AND(TenVT='" & tMapData(1) & "')AND(DVTinh='" & tMapData(2) & "')", "RowIndex")
+                        tSelect = _Data.Select("(MSVT='" & Replace(tMapData(0), "'", "''") & "')AND(TenVT='" & Replace(tMapData(1), "'", "''") & "')AND(DVTinh='" & Replace(tMapData(2), "'", "''") & "')", "RowIndex")
                         GanCungDuong(tRows, tSelect)
                     End If
                 Next
@@ -463,6 +463,7 @@ Namespace CuocTC
                 _Data.Rows.Add(NewRowArr("", STT, tMSVT, tTenVT, tDVTinh, tNhomHang, tClassName, tHSQuyDoi, "Bằng phẳng", "1", "Gánh vác bộ", 0, 0, "", "", "", "0", "0", "VT", "", RowIndex, 0, "", ""))
                 ' RowIndex is ByRef, so the caller's next row follows the row added here.
                 RowIndex += 1
+                Return True
             Catch ex As Exception
                 mEEr.Report(ex, "GridCuocVC.FillDataRow", "", Nothing)
             End Try
