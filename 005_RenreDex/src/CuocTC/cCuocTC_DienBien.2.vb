@@ -102,7 +102,9 @@ Namespace CuocTC
                     Next
 
                     For Each ctlName As String In lsControlsName
+                        Dim ctlRemoved As Control = .Controls(ctlName)
                         .Controls.RemoveByKey(ctlName)
+                        If ctlRemoved IsNot Nothing Then ctlRemoved.Dispose()
                     Next
 
                     Me.chk_AnVTKoTinhCuoc = New CheckBox
@@ -210,6 +212,7 @@ Namespace CuocTC
                 ' The editor works directly on the table file; the list is refreshed after the
                 ' dialog closes.
                 frm.ShowDialog(Form1)
+                frm.Dispose()
 
                 Call RefreshDanhMucBangCuoc()
             Catch ex As Exception
