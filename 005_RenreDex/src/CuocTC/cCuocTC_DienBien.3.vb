@@ -58,7 +58,7 @@ Partial Public Class cCuocTC_DienBien
             If VTDRs Is Nothing Then Exit Sub
             Dim du As Integer = VTDRs.Length - NguonDRs.Length
             If du > 0 Then
-                RowRemove(RangeSelected.RowIndex + 1, du)
+                RowRemove(CInt(VTDRs(0)("RowIndex")) + 1, du)
                 RangeSelected.RowCount = 1
                 RefreshScrollMap()
             ElseIf du < 0 Then
@@ -69,7 +69,7 @@ Partial Public Class cCuocTC_DienBien
 
             ' Inserting or removing rows shifts RowIndex values, so the target rows are selected
             ' again. Sorting by RowIndex pairs the i-th source row with the i-th target row.
-            VTDRs = _Data.Select("(MSVT='" & VTDRs(0)("MSVT") & "')AND(TenVT='" & VTDRs(0)("TenVT") & "')AND(DVTinh='" & VTDRs(0)("DVTinh") & "')", "RowIndex")
+            VTDRs = _Data.Select("(MSVT='" & BrameNix.Converts.ToStr(VTDRs(0)("MSVT"), "").Replace("'", "''") & "')AND(TenVT='" & BrameNix.Converts.ToStr(VTDRs(0)("TenVT"), "").Replace("'", "''") & "')AND(DVTinh='" & BrameNix.Converts.ToStr(VTDRs(0)("DVTinh"), "").Replace("'", "''") & "')", "RowIndex")
             If VTDRs Is Nothing Then Exit Sub
             ' If the counts still differ, no values are copied.
             If VTDRs.Length = NguonDRs.Length Then
@@ -107,7 +107,7 @@ Partial Public Class cCuocTC_DienBien
             Dim TenVT As String = BrameNix.Converts.ToStr(New WelroVan.Range(1, 1, BrameNix.Converts.ToStr(Row("TenVT"), "")).Value, "").Trim
             Dim DVTinh As String = BrameNix.Converts.ToStr(New WelroVan.Range(1, 1, BrameNix.Converts.ToStr(Row("DVTinh"), "")).Value, "").Trim
 
-            Dim GVLRows() As DataRow = _Data.Select("(MSVT='" & MSVT & "')AND(TenVT='" & TenVT & "')AND(DVTinh='" & DVTinh & "')", "RowIndex")
+            Dim GVLRows() As DataRow = _Data.Select("(MSVT='" & MSVT.Replace("'", "''") & "')AND(TenVT='" & TenVT.Replace("'", "''") & "')AND(DVTinh='" & DVTinh.Replace("'", "''") & "')", "RowIndex")
             If GVLRows Is Nothing Then Return False
 
             Dim HMdt As System.Data.DataTable = Nothing
@@ -116,7 +116,7 @@ Partial Public Class cCuocTC_DienBien
             ' parsed into a separate table, so that table is only read here.
             HMdt = RenreDex.EtaMDB.MDBFunctions.Str2DataTable(DeCompressString(RenreDex.AppMain.MyCT.HangMucs(iHMIndex).GridData_CuocTC.Item("Data", "", True)))
             If HMdt Is Nothing Then Return False
-            Dim HMRows() As DataRow = HMdt.Select("(MSVT='" & MSVT & "')AND(TenVT='" & TenVT & "')AND(DVTinh='" & DVTinh & "')", "RowIndex")
+            Dim HMRows() As DataRow = HMdt.Select("(MSVT='" & MSVT.Replace("'", "''") & "')AND(TenVT='" & TenVT.Replace("'", "''") & "')AND(DVTinh='" & DVTinh.Replace("'", "''") & "')", "RowIndex")
             If HMRows Is Nothing Then Return False
             If HMRows.Length = 0 Then Return False
 
@@ -147,7 +147,7 @@ Partial Public Class cCuocTC_DienBien
             For Each RngK In HT.Keys
                 str = Split(RngK, ConstDefinition.sp_iDataRow)
                 If str.Length = 3 Then
-                    nRows = _Data.Select("(MSVT='" & str(0) & "')AND(TenVT='" & str(1) & "')AND(DVTinh='" & str(2) & "')", "RowIndex")
+                    nRows = _Data.Select("(MSVT='" & str(0).Replace("'", "''") & "')AND(TenVT='" & str(1).Replace("'", "''") & "')AND(DVTinh='" & str(2).Replace("'", "''") & "')", "RowIndex")
                     GanCungDuong(HMRows, nRows)
                 End If
             Next
