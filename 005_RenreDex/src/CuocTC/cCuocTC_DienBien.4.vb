@@ -38,7 +38,7 @@ Namespace CuocTC
                     Dim TenVT As String = Converts.ToStr(.Item("TenVT"), "")
                     Dim DVTinh As String = Converts.ToStr(.Item("DVTinh"), "")
                     Dim GiaTB As Double = Converts.ToDbl(.Item("GiaTB"), 0)
-                    Dim VTKey As String = MSVT.ToUpper & sp_iDataRow & TenVT & sp_iDataRow & DVTinh
+                    Dim VTKey As String = MSVT.Trim.ToUpper & sp_iDataRow & TenVT & sp_iDataRow & DVTinh
 
                     ' A cached material re-adds all its earlier lines, keeping user-edited method,
                     ' terrain and distance. This key must be built the same way as in
@@ -302,7 +302,7 @@ Namespace CuocTC
 
                 ' Only VL materials are listed, leaving out ZV999 and group TT. Sorting by MSVT
                 ' puts repeated entries of one material next to each other.
-                DRS = AppMain.CurentHM.CTVT.Data.Select("(LoaiHP='VL')AND(MSVT<>'ZV999')AND(VTGroup<>'TT')", "MSVT")
+                DRS = AppMain.CurentHM.CTVT.Data.Select("(LoaiHP='VL')AND(MSVT<>'ZV999')AND(VTGroup<>'TT')", "MSVT, TenVT, DVTinh")
 
                 'Fill Data
                 If DRS IsNot Nothing Then
@@ -430,6 +430,7 @@ Namespace CuocTC
                 Dim g As Graphics = Nothing
                 Draw(g)
                 If UnReDo Then _UnRedo.Store(UrAction, MiraLio.EtaDataTable.mDataTable.Clone(_Data, ""))
+                Return True
             Catch ex As Exception
                 mEEr.Report(ex, "GridCuocVC.mnu_ChenDong_Click", "", Nothing)
             End Try
