@@ -72,6 +72,7 @@ Partial Public Class cCuocTC_DienBien
                     FrontX = e.X
                     g.DrawLine(GridDotPen, e.X, 0, e.X, Pic_Main.Height - 1)
                 End If
+                g.Dispose()
             Else
                 If e.Y < ColumnHeaderHeight Then
                     If MouseInColumnRight(e.Location) >= 0 Then
@@ -88,12 +89,12 @@ Partial Public Class cCuocTC_DienBien
                             ' letter plus a 1-based row. Larger ranges are reported as "3R x 2C".
                             If RSTMP.ColumnCount + RSTMP.RowCount = 2 Then
                                 ' Rows 0 to 4 are never reported as a selection.
-                                If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then
-                                    RaiseEvent RangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & RangeSelected.RowIndex + 1, DataRow(RangeSelected.RowIndex), RangeSelected)
+                                If RowCount > 0 AndAlso RSTMP.RowIndex > 4 Then
+                                    RaiseEvent RangeSelectionChanged(mMath.ABCHex(RSTMP.ColumnIndex) & RSTMP.RowIndex + 1, DataRow(RSTMP.RowIndex), RSTMP)
                                 End If
                             Else
-                                If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then
-                                    RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", DataRow(RangeSelected.RowIndex), RangeSelected)
+                                If RowCount > 0 AndAlso RSTMP.RowIndex > 4 Then
+                                    RaiseEvent RangeSelectionChanged(RSTMP.RowCount & "R x " & RSTMP.ColumnCount & "C", DataRow(RSTMP.RowIndex), RSTMP)
                                 End If
                             End If
                         End If
@@ -461,7 +462,7 @@ Partial Public Class cCuocTC_DienBien
                             End If
                             'viet stt
                             Dim r As Rectangle = New Rectangle(L + 3, T + 1, w - 3, Hi - 2)
-                            gr.DrawString(s, d.Font, New System.Drawing.SolidBrush(System.Drawing.Color.Black), r, d.StringFormat)
+                            gr.DrawString(s, d.Font, Brushes.Black, r, d.StringFormat)
                         End If
                         Dim rh As New Rectangle(L, T, w, Hi)
                     End If
