@@ -32,9 +32,9 @@ Namespace CuocTC
                 If RowIndex = 4 Then Return False
 
                 Select Case ColumnIndex
-                    ' Below row 4, these columns are editable only while the row's STT is empty.
-                    ' The columns in the next case are always editable, and all others are
-                    ' read-only.
+                    ' Below row 4, these columns are editable only on a material's own row (STT
+                    ' filled); its added lines (STT empty) keep them read-only. The columns in the
+                    ' next case are always editable, and all others are read-only.
                     Case ColIndex_NhomHang, ColIndex_HSQuyDoiDV, ColIndex_NguonMua, ColIndex_ChiPhiKhac
                         Return (BrameNix.Converts.ToStr(Me.DataRow(RowIndex).Item("STT"), "") = "")
                     Case ColIndex_HinhThucVC, ColIndex_HSHinhThucVC, ColIndex_DiaHinh, ColIndex_HSDiaHinh, ColIndex_CuLy
@@ -393,7 +393,7 @@ Namespace CuocTC
                     ElseIf ColumnIndex = Me.ColIndex_TongCuoc Then
                         ' Row 4 is reset to "0%" so it keeps its percent form. The other TongCuoc
                         ' rows reset to "0".
-                        If RangeSelected.RowIndex = 4 Then
+                        If BrameNix.Converts.ToDbl(DR.Item("RowIndex")) = 4 Then
                             DR.Item(ColumnIndex) = "0%"
                         Else
                             DR.Item(ColumnIndex) = "0"
