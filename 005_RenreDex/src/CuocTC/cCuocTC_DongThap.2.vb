@@ -213,13 +213,14 @@ Namespace CuocTC
                 ' ShowDialog blocks until the editor closes, so the list refresh below sees the
                 ' saved file.
                 frm.ShowDialog(My.Forms.Form1)
+                frm.Dispose()
 
                 'Refresh danh sách cước
                 RefreshDanhMucBangCuoc()
 
 
             Catch ex As Exception
-
+                mEEr.Report(ex, "cCuocTC_DongThap.cmd_SuaBangCuoc_Click", "", Nothing)
             End Try
         End Sub
 
