@@ -28,9 +28,11 @@ Partial Public Class cCuocTC_DongThap
             ''SO sánh
             Dim c As Integer = VTDRs.Length - NguonDRs.Length
             If c > 0 Then
-                ' Extra rows are taken from just below the selected row, and the selection is then
-                ' collapsed to one row.
-                RowRemove(RangeSelected.RowIndex + 1, c)
+                ' The target's own last extra legs are removed, from the highest RowIndex down, and
+                ' the selection is then collapsed to one row.
+                For i As Integer = VTDRs.Length - 1 To NguonDRs.Length Step -1
+                    RowRemove(CInt(VTDRs(i)("RowIndex")), 1)
+                Next i
                 RangeSelected.RowCount = 1
                 RefreshScrollMap()
             ElseIf c < 0 Then
@@ -551,6 +553,7 @@ Partial Public Class cCuocTC_DongThap
                                                 "", RowIndex, 0, _
                                                 "", ""))
                 RowIndex += 1
+                Return True
             End If
         Catch ex As Exception
             Call mEEr.Report(ex, "GridCuocVC.FillDataRow", "", Nothing)
