@@ -25,6 +25,7 @@ Partial Public Class cCuocTC_DongThap
                     FrontX = e.X
                     grLine.DrawLine(GridDotPen, e.X, 0, e.X, Pic_Main.Height - 1)
                 End If
+                grLine.Dispose()
             ElseIf e.Y < ColumnHeaderHeight Then
                 'IsResizing
                 If MouseInColumnRight(e.Location) >= 0 Then
@@ -49,10 +50,10 @@ Partial Public Class cCuocTC_DongThap
                             RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", DataRow(RangeSelected.RowIndex), RangeSelected)
                         End If
                     End If
-                    ' VB's AndAlso binds tighter than Or, so the null check guards only the first
-                    ' comparison. The block runs whenever the dragged range differs from the
-                    ' current selection in row, row count, column or column count.
-                    If RangeSelected IsNot Nothing AndAlso r2.RowIndex <> RangeSelected.RowIndex Or r2.RowCount <> RangeSelected.RowCount Or r2.ColumnIndex <> RangeSelected.ColumnIndex Or r2.ColumnCount <> RangeSelected.ColumnCount Then
+                    ' The null check guards every comparison. The block runs whenever the dragged
+                    ' range differs from the current selection in row, row count, column or
+                    ' column count.
+                    If RangeSelected IsNot Nothing AndAlso (r2.RowIndex <> RangeSelected.RowIndex Or r2.RowCount <> RangeSelected.RowCount Or r2.ColumnIndex <> RangeSelected.ColumnIndex Or r2.ColumnCount <> RangeSelected.ColumnCount) Then
                         ' A data row above StartRow is scrolled out of view, so the selection is
                         ' only stored and nothing is painted for it.
                         If r2.RowIndex > 4 And r2.RowIndex < StartRow Then
@@ -461,9 +462,9 @@ Partial Public Class cCuocTC_DongThap
                 W += ColWidth(icol)
             Next
             ColL = RowHeaderWidth
-            ' The left edge is moved back by the widths of columns 0 through StartColumn, so the
+            ' The left edge is moved back by the widths of the columns before StartColumn, so the
             ' title scrolls with the columns.
-            For icol = 0 To StartColumn
+            For icol = 0 To StartColumn - 1
                 ColL -= ColWidth(icol)
             Next
             For n As Integer = 0 To rs.Length - 1
@@ -490,7 +491,7 @@ Partial Public Class cCuocTC_DongThap
                             End If
 
                             R = New Rectangle(ColL + 3, T + 1, W - 3, Height - 2)
-                            gr.DrawString(s, cr.Font, New SolidBrush(Color.Black), R, cr.StringFormat)
+                            gr.DrawString(s, cr.Font, Brushes.Black, R, cr.StringFormat)
                         End If
                         R = New Rectangle(ColL, T, W, Height)
                     End If
