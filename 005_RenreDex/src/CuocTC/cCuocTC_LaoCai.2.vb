@@ -176,10 +176,10 @@ Partial Public Class cCuocTC_LaoCai
             s = PathData() & "CuocVCThuCong\Mau_LaoCai\" & s & ".txt"
             If IO.File.Exists(s) = False Then Exit Sub
 
-            With New frmTextFileEditor
-                .fileName = s
-                .ShowDialog(My.Forms.Form1)
-            End With
+            Using frmEditor As New frmTextFileEditor
+                frmEditor.fileName = s
+                frmEditor.ShowDialog(My.Forms.Form1)
+            End Using
             ' The list is rebuilt after the editor closes so it reflects the table files on disk.
             RefreshDanhMucBangCuoc()
         Catch ex As Exception
