@@ -359,6 +359,7 @@ Namespace CuocTC
 				Dim gr As Graphics = Nothing
 				Draw(gr)
 				If UnReDo Then _UnRedo.Store(itm, MiraLio.EtaDataTable.mDataTable.Clone(_Data, ""))
+				Return True
 			Catch ex As Exception
 				mEEr.Report(ex, "GridCuocVC.mnu_ChenDong_Click", "", Nothing)
 			End Try
@@ -529,6 +530,7 @@ Namespace CuocTC
 						FrontX = e.X
 						gr.DrawLine(GridDotPen, e.X, 0, e.X, Pic_Main.Height - 1)
 					End If
+					gr.Dispose()
 				Else
 					If e.Y < ColumnHeaderHeight Then
 						If MouseInColumnRight(e.Location) >= 0 Then
