@@ -383,9 +383,9 @@ Namespace CuocTC
                 W += Me.ColWidth(i)
             Next
             X = Me.RowHeaderWidth
-            ' X is shifted left by the widths of columns 0 through StartColumn, and W is the total
+            ' X is shifted left by the widths of the columns before StartColumn, and W is the total
             ' of all widths, so the title spans the whole sheet.
-            For i As Integer = 0 To Me.StartColumn
+            For i As Integer = 0 To Me.StartColumn - 1
                 X -= Me.ColWidth(i)
             Next
             Dim Rtemp As Integer
@@ -414,7 +414,7 @@ Namespace CuocTC
                         End If
 
                         Dim TextRect As New Rectangle(X + 3, T + 1, W - 3, H - 2)
-                        gr.DrawString(s, R.Font, New SolidBrush(Color.Black), TextRect, R.StringFormat)
+                        gr.DrawString(s, R.Font, Brushes.Black, TextRect, R.StringFormat)
                     End If
                     Dim Rect As New Rectangle(X, T, W, H)
                 End If
