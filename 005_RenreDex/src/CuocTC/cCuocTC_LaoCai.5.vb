@@ -22,6 +22,8 @@ Namespace CuocTC
         Inherits cCuocTCSheet
         Implements iSoltaVex
 
+        Private _OwnedGr As Graphics
+
 
 
         Friend Overrides Sub DrawData(ByRef gr As Graphics, ByRef T As Integer)
@@ -56,12 +58,14 @@ Namespace CuocTC
         End Sub
         Friend Overrides Sub DrawHeaders()
             Dim Rec As New Rectangle(0, 0, Me.PicSize.Width, ColumnHeaderHeight)
-            gr.FillRectangle(New SolidBrush(Me.HeaderBackColor), Rec)
-            gr.DrawRectangle(Me.HeaderGridPen, Rec)
+            Using HeaderBrush As New SolidBrush(Me.HeaderBackColor)
+                gr.FillRectangle(HeaderBrush, Rec)
+                gr.DrawRectangle(Me.HeaderGridPen, Rec)
 
-            Rec = New Rectangle(0, 0, Me.RowHeaderWidth, PicSize.Height)
-            gr.FillRectangle(New SolidBrush(Me.HeaderBackColor), Rec)
-            gr.DrawRectangle(Me.HeaderGridPen, Rec)
+                Rec = New Rectangle(0, 0, Me.RowHeaderWidth, PicSize.Height)
+                gr.FillRectangle(HeaderBrush, Rec)
+                gr.DrawRectangle(Me.HeaderGridPen, Rec)
+            End Using
 
             gr.DrawLine(Me.HeaderGridPen, 1, ColumnHeaderHeight, Me.RowHeaderWidth - 1, ColumnHeaderHeight)
         End Sub
@@ -78,9 +82,15 @@ Namespace CuocTC
                 ' The picture must be taller than the column header, or there is no room for any
                 ' row.
                 If Me.PicSize.Width < 1 Or Me.PicSize.Height <= Me.ColumnHeaderHeight Then Return False
+                If _OwnedGr IsNot Nothing Then
+                    _OwnedGr.Dispose()
+                    _OwnedGr = Nothing
+                End If
+                If Me.bmp IsNot Nothing AndAlso Me.bmp IsNot Me.Pic_Main.Image Then Me.bmp.Dispose()
                 Me.bmp = New Bitmap(Me.Pic_Main.Width, Me.Pic_Main.Height)
                 If igr Is Nothing Then
                     Me.gr = Graphics.FromImage(bmp)
+                    _OwnedGr = Me.gr
                 Else
                     Me.gr = igr
                 End If
@@ -174,7 +184,9 @@ testRowHeight:
                         End If
                     End If
                 Next
+                Dim oldImage As Image = Pic_Main.Image
                 Pic_Main.Image = bmp
+                If oldImage IsNot Nothing AndAlso oldImage IsNot bmp Then oldImage.Dispose()
                 Return True
             Catch ex As Exception
                 mEEr.Report(ex, "GridGiaVL.Draw", "", Nothing)
@@ -223,7 +235,7 @@ testRowHeight:
         ''' <summary>
         ''' Rows 0 to 2 and row 4 are fully editable. In row 3 only ChiPhiKhac and TongCuoc are
         ''' editable. In data rows, CuLy, HSDoDoc, HSKhuVuc and ChiPhiKhac are always editable, and
-        ''' KLDonVi and NhomHang only while STT is empty. With no selection, or on an error, a cell
+        ''' KLDonVi and NhomHang only while STT is filled. With no selection, or on an error, a cell
         ''' counts as read-only.
         ''' </summary>
         Friend Overrides Function IsReadOnlyCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Boolean
@@ -594,10 +606,10 @@ testRowHeight:
                     If ColumnIndex = Me.ColIndex_ChiPhiKhac Then
                         DR(ColumnIndex) = ("")
                     ElseIf ColumnIndex = Me.ColIndex_TongCuoc Then
-                        ' The VAT row is recognised by the selected row index, not by the row
-                        ' being cleared. It resets to "0%", and the other TongCuoc cells reset to
-                        ' "0". Other LU columns are left alone.
-                        If Me.RangeSelected.RowIndex = 4 Then
+                        ' The VAT row is recognised by the row being cleared. It resets to "0%",
+                        ' and the other TongCuoc cells reset to "0". Other LU columns are left
+                        ' alone.
+                        If DR Is Me.DataRow(4) Then
                             DR(ColumnIndex) = ("0%")
                         Else
                             DR(ColumnIndex) = ("0")
