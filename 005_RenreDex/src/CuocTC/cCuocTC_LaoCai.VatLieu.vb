@@ -25,9 +25,9 @@ Namespace CuocTC
                 ' target with 1 row and a source with 3 gives -2, so two rows are added.
                 Dim iDistance As Integer = VTDRs.Length - NguonDRs.Length
                 If iDistance > 0 Then
-                    RowRemove(RangeSelected.RowIndex + 1, iDistance)
-                    ' The rows below the selection have just been removed, so the selection
-                    ' shrinks to one row.
+                    RowRemove(VTDRs(NguonDRs.Length).Item("RowIndex"), iDistance)
+                    ' The target material's extra rows have just been removed, and the selection
+                    ' is reset to one row.
                     RangeSelected.RowCount = 1
                     RefreshScrollMap()
                 ElseIf iDistance < 0 Then
@@ -39,8 +39,8 @@ Namespace CuocTC
                 ' RowRemove and ThemDongCuoc renumber RowIndex, so the earlier array may hold
                 ' deleted or moved rows. The material's rows are queried again, in RowIndex order.
                 VTDRs = _Data.Select("(MSVT='" &
-                                     VTDRs(0).Item("MSVT") & "')AND(TenVT='" _
-                                     & VTDRs(0).Item("TenVT") & "')AND(DVTinh='" & VTDRs(0).Item("DVTinh") & "')", "RowIndex")
+                                     BrameNix.Converts.ToStr(VTDRs(0).Item("MSVT"), "").Replace("'", "''") & "')AND(TenVT='" _
+                                     & BrameNix.Converts.ToStr(VTDRs(0).Item("TenVT"), "").Replace("'", "''") & "')AND(DVTinh='" & BrameNix.Converts.ToStr(VTDRs(0).Item("DVTinh"), "").Replace("'", "''") & "')", "RowIndex")
                 If VTDRs Is Nothing Then Exit Sub
                 ' Rows are paired by position in RowIndex order. If the resize did not give equal
                 ' counts, nothing is copied and no error is raised.
@@ -49,13 +49,13 @@ Namespace CuocTC
                     With VTDRs(iRow)
 
 
-                        .Item("NguonMua") = NguonDRs(iRow).Item("NguonMua")
+                        If .Table.Columns.Contains("NguonMua") AndAlso NguonDRs(iRow).Table.Columns.Contains("NguonMua") Then .Item("NguonMua") = NguonDRs(iRow).Item("NguonMua")
 
                         .Item("HinhThucVC") = NguonDRs(iRow).Item("HinhThucVC")
-                        .Item("HSHinhThucVC") = NguonDRs(iRow).Item("HSHinhThucVC")
+                        If .Table.Columns.Contains("HSHinhThucVC") AndAlso NguonDRs(iRow).Table.Columns.Contains("HSHinhThucVC") Then .Item("HSHinhThucVC") = NguonDRs(iRow).Item("HSHinhThucVC")
 
-                        .Item("DiaHinh") = NguonDRs(iRow).Item("DiaHinh")
-                        .Item("HSDiaHinh") = NguonDRs(iRow).Item("HSDiaHinh")
+                        If .Table.Columns.Contains("DiaHinh") AndAlso NguonDRs(iRow).Table.Columns.Contains("DiaHinh") Then .Item("DiaHinh") = NguonDRs(iRow).Item("DiaHinh")
+                        If .Table.Columns.Contains("HSDiaHinh") AndAlso NguonDRs(iRow).Table.Columns.Contains("HSDiaHinh") Then .Item("HSDiaHinh") = NguonDRs(iRow).Item("HSDiaHinh")
 
                         .Item("CuLy") = NguonDRs(iRow).Item("CuLy")
 
@@ -89,7 +89,7 @@ Namespace CuocTC
                 Dim iMSVT As String = BrameNix.Converts.ToStr(New MiraLio.WelroVan.Range(1, 1, BrameNix.Converts.ToStr(iDR.Item("MSVT"), "")).Value, "").Trim.ToUpper
                 Dim iTenVT As String = BrameNix.Converts.ToStr(New MiraLio.WelroVan.Range(1, 1, BrameNix.Converts.ToStr(iDR.Item("TenVT"), "")).Value, "").Trim
                 Dim iDVTinh As String = BrameNix.Converts.ToStr(New MiraLio.WelroVan.Range(1, 1, BrameNix.Converts.ToStr(iDR.Item("DVTinh"), "")).Value, "").Trim
-                Dim iDRs() As DataRow = _Data.Select("(MSVT='" & iMSVT & "')" & "AND(TenVT='" & iTenVT & "')AND(DVTinh='" & iDVTinh & "')", "RowIndex")
+                Dim iDRs() As DataRow = _Data.Select("(MSVT='" & iMSVT.Replace("'", "''") & "')" & "AND(TenVT='" & iTenVT.Replace("'", "''") & "')AND(DVTinh='" & iDVTinh.Replace("'", "''") & "')", "RowIndex")
                 If iDRs Is Nothing Then Return False
 
 
@@ -100,7 +100,7 @@ Namespace CuocTC
                 _SourceData = Str2DataTable(CompressFuns.DeCompressString(MyCT.HangMucs.Item(iHMIndex).GridData_CuocTC.Item("Data", "", True), ""))
                 If _SourceData Is Nothing Then Return False
 
-                Dim iSourceDRs() As DataRow = _SourceData.Select("(MSVT='" & iMSVT & "')" & "AND(TenVT='" & iTenVT & "')AND(DVTinh='" & iDVTinh & "')", "RowIndex")
+                Dim iSourceDRs() As DataRow = _SourceData.Select("(MSVT='" & iMSVT.Replace("'", "''") & "')" & "AND(TenVT='" & iTenVT.Replace("'", "''") & "')AND(DVTinh='" & iDVTinh.Replace("'", "''") & "')", "RowIndex")
                 If iSourceDRs Is Nothing Then Return False
                 If iSourceDRs.Length = 0 Then Return False
 
@@ -139,7 +139,7 @@ Namespace CuocTC
                     ' A key that does not split into exactly three parts is skipped without a
                     ' message.
                     If VTSplit.Length = 3 Then
-                        iSelDRs = _Data.Select("(MSVT='" & VTSplit(0) & "')" & "AND(TenVT='" & VTSplit(1) & "')AND(DVTinh='" & VTSplit(2) & "')", "RowIndex")
+                        iSelDRs = _Data.Select("(MSVT='" & VTSplit(0).Replace("'", "''") & "')" & "AND(TenVT='" & VTSplit(1).Replace("'", "''") & "')AND(DVTinh='" & VTSplit(2).Replace("'", "''") & "')", "RowIndex")
                         GanCungDuong(iSourceDRs, iSelDRs)
                     End If
                 Next
@@ -568,6 +568,7 @@ Namespace CuocTC
                                           iNhom, "Gánh vác bộ", 0, 0, 0, 0, 1, 1, "0", "0", _
                                                    "0", "VT", "", RowIndex, 0, "", ""))
                 RowIndex = RowIndex + 1
+                Return True
 
             Catch ex As Exception
                 BrameNix.mEEr.Report(ex, "GridCuocVC.FillDataRow")
