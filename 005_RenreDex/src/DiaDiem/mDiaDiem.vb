@@ -244,8 +244,8 @@ Module mDiaDiem
                             Return 2
                     End Select
                 Case "Hồ Chí Minh"
-                    ' Urban districts get 1 here. Of the remaining names, only those listed below
-                    ' get 1 or 2, and every other name falls to 4.
+                    ' Urban districts get 1 here. Of the remaining names, those listed below
+                    ' get 1 or 2, and every other name gets 2.
                     If QuanHuyen.StartsWith("Quận ") Then
                         Return 1
                     End If
@@ -255,7 +255,7 @@ Module mDiaDiem
                         Case "Cần Giờ"
                             Return 2
                         Case Else
-                            Return 4
+                            Return 2
                     End Select
                 Case "Hậu Giang"
                     Select Case QuanHuyen
@@ -282,7 +282,7 @@ Module mDiaDiem
                     Select Case QuanHuyen
                         Case "tp Nha Trang", "tp Cam Ranh"
                             Return 2
-                        Case "tx Ninh Hòa", "Can Lâm", "Diên Khánh", "Vạn Ninh"
+                        Case "tx Ninh Hòa", "Cam Lâm", "Can Lâm", "Diên Khánh", "Vạn Ninh"
                             Return 3
                         Case Else
                             Return 4
