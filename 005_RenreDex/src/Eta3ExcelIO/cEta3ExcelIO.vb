@@ -8,8 +8,9 @@ Class cEta3ExcelIO
 
     End Sub
     Public Function WriteExport(Data() As Byte, FileName As String, MauExcel As BrameNix.mEnums.MauExcelExportEnum, Optional VisibleSheets As List(Of String) = Nothing) As Boolean
-        Dim frm As New frmExportExcelProgress With {.MauExcel = MauExcel, .VisibleSheets = VisibleSheets, .Data = Data, .Filename = FileName}
-        Return frm.ShowDialog(Form1) = System.Windows.Forms.DialogResult.OK
+        Using frm As New frmExportExcelProgress With {.MauExcel = MauExcel, .VisibleSheets = VisibleSheets, .Data = Data, .Filename = FileName}
+            Return frm.ShowDialog(Form1) = System.Windows.Forms.DialogResult.OK
+        End Using
     End Function
 
 
