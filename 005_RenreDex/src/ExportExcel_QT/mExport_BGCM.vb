@@ -342,7 +342,7 @@ Module mExport_BGCM
 
 								' NG rows carry their adjustment as a fixed value in M instead of
 								' H*L.
-								sDVTinhNL = CStr(.Item("BuGia"))
+								sDVTinhNL = Converts.ToStr(.Item("BuGia"), "")
 
 								JRange = New WelroVan.Range(1, 1, sDVTinhNL)
 								WS.Cells("M" & RowIndex + 1).Value = Converts.ToDbl(JRange.Value, 0)
@@ -590,7 +590,7 @@ Module mExport_BGCM
 				If FirstHeSoRowIndex > 0 Then WS.Range("J" & FirstHeSoRowIndex + 1).Interior.Color = AppMain.EnableCellColor
 
 				'Bang gia nhien lieu - nhan cong
-				oRCell = WS.Range(TongHopMayLastIndex, 14, TongHopMayLastIndex + TongHopMay_Count, 17)
+				oRCell = WS.Range(TongHopMayLastIndex, 14, TongHopMayLastIndex + Math.Max(TongHopMay_Count - 1, 0), 17)
 				SetBorders(oRCell, BorderWeight.Hairline)
 
 				WS.Range("P" & TongHopMayLastIndex + 1 & ":P" & TongHopMayLastIndex + TongHopMay_Count).HorizontalAlignment = HAlign.Center
@@ -637,6 +637,7 @@ Module mExport_BGCM
 				  "A1:M" & RowIndex + 1, 1, 3, _
 				  54, 54)
 			End With
+			Return True
 
 		Catch ex As Exception
 			mEEr.Report(ex, "mExport_GiaVL.Write_BGCM", "", Nothing)
