@@ -178,6 +178,7 @@ Partial Module mExport_ChietTinh
             Else
                 PageSetup(ws, "J", False, 90, "Dự toán Eta 2012", "Trang &P", "", "5:5", "", 1, 4, 54.0, 54.0)
             End If
+            Return True
 
         Catch ex As Exception
             mEEr.Report(ex, "mExport_ChietTinh.Write_ChietTinh", "", Nothing)
