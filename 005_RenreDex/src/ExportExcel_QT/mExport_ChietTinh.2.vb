@@ -187,7 +187,7 @@ Partial Module mExport_ChietTinh
                     OldFormula = "=(" & RelocateFormula(OldFormula.Substring(2, OldFormula.Length - 3), OldRowIndex, NewRowIndex) & ")"
                     Return OldFormula
                 ElseIf OldFormula.Contains(")*") Then
-                    Dim arr() As String = Split(OldFormula, ")*")
+                    Dim arr() As String = Split(OldFormula, ")*", 2)
                     Return "(" & RelocateFormula(arr(0).Substring(2), OldRowIndex, NewRowIndex) & ")*" & RelocateFormula(arr(1), OldRowIndex, NewRowIndex)
                 End If
             ElseIf OldFormula.EndsWith(")") AndAlso Not OldFormula.Contains("(") Then
@@ -298,6 +298,7 @@ Partial Module mExport_ChietTinh
                 End If
                 Return "0"
             ElseIf OldFormula.Replace(" ", "").StartsWith("(1+G") And OldFormula.Replace(" ", "").EndsWith(")") Then
+                OldFormula = OldFormula.Replace(" ", "")
                 OldFormula = OldFormula.Substring(4, OldFormula.Length - 5)
                 iSim = NewRowIndex + (Converts.ToInt(OldFormula, 0) - OldRowIndex)
                 OldFormula = "(1+G" & iSim & ")"
