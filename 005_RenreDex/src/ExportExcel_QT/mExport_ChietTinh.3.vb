@@ -321,7 +321,7 @@ Partial Module mExport_ChietTinh
                     DataStr = Rows(cni)("ThanhPhanHP")
                     CellPos.FromStr(1, 1, DataStr)
                     ' The first three characters are dropped before matching "theo đơn giá".
-                    DataStr = Converts.ToStr(CellPos.Value, "").Substring(3)
+                    DataStr = Mid(Converts.ToStr(CellPos.Value, ""), 4)
                     If DataStr.ToLower.Contains("theo đơn giá") Then WSCT.Cells(RowIndex, 7).Formula = "='" & WSName_KLQT & "'!Q" & KLQTRow + 1
                   End If
                 End If
@@ -591,6 +591,7 @@ Partial Module mExport_ChietTinh
 
       ' Leaves one blank row after the block.
       RowIndex += 1
+      Return True
     Catch ex As Exception
       Report(ex, "mExport_ChietTinh.Write_ChietTinhDoc_HM", "", Nothing)
     End Try
