@@ -124,7 +124,7 @@ Partial Module mExport_ChietTinh
                             ' Example: item 2, grid row 14 gives "2J15". The first address stored
                             ' for a key is kept.
                             Dim sAddrKey As String = iHMIndex & "J" & (CurrentVT_INXLR_M + 1)
-                            Dim sAddr As String = .Cells(RowIndex, ColIndex).Address '---2009-02-24 Sửa lỗi chênh thành tiền giữa chi tiết và tổng hợp chỉ số VL
+                            Dim sAddr As String = .Address '---2009-02-24 Sửa lỗi chênh thành tiền giữa chi tiết và tổng hợp chỉ số VL
                             If Not ChietTAdressMap.ContainsKey(sAddrKey) Then ChietTAdressMap.Add(sAddrKey, sAddr)
                         Else
                             .Value = eC.Value
@@ -969,6 +969,7 @@ Partial Module mExport_ChietTinh
             sSheet = Nothing
             ' One empty row is left after the block.
             RowIndex += 1
+            Return True
 
         Catch ex As Exception
             BrameNix.mEEr.Report(ex, "mExport_ChietTinh.Write_ChietTinhTheoTHKPHM_HM", "", Nothing)
