@@ -158,6 +158,10 @@ Namespace ExportExcel_QT
             ' STT and TenCV are soft criteria: if nothing matches, the first candidate left after
             ' the hard filters is returned instead of failing.
             If STT <> "" Then
+                NewKeys = Filter(NewKeys, sp_iDataRow, True, CompareMethod.Text)
+                If NewKeys.Length = 0 Then
+                    Return ""
+                End If
                 fKey = NewKeys(0)
                 NewKeys = Filter(NewKeys, sp_iDataRow & STT & sp_iDataRow, True, CompareMethod.Text)
                 If NewKeys.Length = 0 Then
@@ -177,6 +181,10 @@ Namespace ExportExcel_QT
             End If
 
             If TenCV <> "" Then
+                NewKeys = Filter(NewKeys, sp_iDataRow, True, CompareMethod.Text)
+                If NewKeys.Length = 0 Then
+                    Return ""
+                End If
                 fKey = NewKeys(0)
                 NewKeys = Filter(NewKeys, sp_iDataRow & TenCV & sp_iDataRow, True, CompareMethod.Text)
                 If NewKeys.Length = 0 Then
@@ -334,7 +342,7 @@ Namespace ExportExcel_QT
                     Dim mNewKeys(mExport_TienLuong.TienLuong_CVMap.Count - 1) As String
                     mExport_TienLuong.TienLuong_CVMap.Keys.CopyTo(mNewKeys, 0)
 
-                    If mNewKeys IsNot Nothing Then mNewKeys = Filter(mNewKeys, iHMIndex & sp_iDataRow, True, CompareMethod.Text)
+                    If mNewKeys IsNot Nothing Then mNewKeys = Array.FindAll(mNewKeys, Function(k) k.StartsWith(iHMIndex & sp_iDataRow))
                     If mNewKeys IsNot Nothing Then mNewKeys = Filter(mNewKeys, sp_iDataRow & MSCV1 & sp_iDataRow, True, CompareMethod.Text)
                     If mNewKeys IsNot Nothing Then mNewKeys = Filter(mNewKeys, sp_iDataRow & ThanhPhanHP1 & sp_iDataRow, True, CompareMethod.Text)
                     If mNewKeys IsNot Nothing Then mNewKeys = Filter(mNewKeys, sp_iDataRow & DVTinh1 & sp_iDataRow, True, CompareMethod.Text)
@@ -520,10 +528,10 @@ Namespace ExportExcel_QT
                 Dim DonGia As Double = Converts.ToDbl(ioSRC.Value, 0)
 
 
-                Dim fKey As String = iHMIndex & "|||" & MSCV & "|||" & TenCV & "|||" & DVTinh & "|||" & EtaMath.Round(DonGia, 2)
+                Dim fKey As String = "NC|||" & iHMIndex & "|||" & MSCV & "|||" & TenCV & "|||" & DVTinh & "|||" & EtaMath.Round(DonGia, 2)
 
-                ' LogVTRows is shared with FindVLRow under the same key format, so an entry cached
-                ' by either function is returned by both.
+                ' LogVTRows is shared with FindVLRow; the "NC" prefix keeps labour entries apart
+                ' from material entries.
                 If LogVTRows.ContainsKey(fKey) Then
                     Return LogVTRows(fKey)
                 End If
