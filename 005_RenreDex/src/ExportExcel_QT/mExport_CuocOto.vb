@@ -288,6 +288,7 @@ Module mExport_CuocOto
 
             Return True
         Catch ex As Exception
+            mEEr.Report(ex, "CopySheetWB2WB", "", Nothing)
             Return False
         End Try
     End Function
@@ -338,6 +339,7 @@ Module mExport_CuocOto
             ElseIf CotTongCuoc <> "AL" Then
                 PageSetup(ws, CotTongCuoc, True, 80, "Dự toán Zendaria 2012", "Trang &P", "", "7:8", "", 1, 3, 54, 54)
             End If
+            Return True
 
         Catch ex As Exception
             mEEr.Report(ex, "mExport_GiaVL.Write_CuocOto", "", Nothing)
