@@ -389,7 +389,11 @@ Module mExport_DGTH
                                     ' When this setting is on, part 1 is added into column G
                                     ' instead of being written to H.
                                     If AppMain.DGTH99_GopVLCVoiVLP Then
-                                        .Cells(RowIndex, 6).Formula = "='Chiết tính'!J" & Converts.ToInt(outVals(0), 0) + 1 & "+" & "'Chiết tính'!J" & Converts.ToInt(outVals(1), 0) + 1
+                                        If Converts.ToInt(outVals(0), 0) > 0 Then
+                                            .Cells(RowIndex, 6).Formula = "='Chiết tính'!J" & Converts.ToInt(outVals(0), 0) + 1 & "+" & "'Chiết tính'!J" & Converts.ToInt(outVals(1), 0) + 1
+                                        Else
+                                            .Cells(RowIndex, 6).Formula = "='Chiết tính'!J" & Converts.ToInt(outVals(1), 0) + 1
+                                        End If
                                     Else
                                         .Cells(RowIndex, 7).Formula = "='Chiết tính'!J" & Converts.ToInt(outVals(1), 0) + 1
                                     End If
