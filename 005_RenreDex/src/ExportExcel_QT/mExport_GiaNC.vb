@@ -142,6 +142,7 @@ Ko_dua_vao_he_thong:
                 ReDim ArrKey(CachLapHM_VT_Keys.Keys.Count - 1)
                 CachLapHM_VT_Keys.Keys.CopyTo(ArrKey, 0)
                 Array.Sort(ArrKey)
+                If LonHon1SC Then ArrKey = ArrKey.OrderBy(Function(k) k.Trim().ToUpper().StartsWith("QN")).ToArray()
                 ' Text format keeps codes such as "0012" from turning into numbers.
                 .Range("C5:C" & Row_Begin + ArrKey.Length).NumberFormat = "@"       'Chọn format là Text cho cột C
                 Dim ArrCL() As String
@@ -176,7 +177,7 @@ Ko_dua_vao_he_thong:
                     MSVT = ArrCL(0)
                     'Nếu MSVT bắt đầu = QN thì chèn dòng tiêu đề nhóm quân đội (một lần)
                     If LonHon1SC And Not ht_ThuongBinh Then
-                        If MSVT.StartsWith("QN") Then
+                        If MSVT.Trim().ToUpper().StartsWith("QN") Then
                             With WSh.Cells(Row_Begin, 4)
                                 .Value = AppMain.QuanDoiMode_TenNhomNCQuanDoi
                                 .Font.Color = Color.Blue : .Font.Bold = True
