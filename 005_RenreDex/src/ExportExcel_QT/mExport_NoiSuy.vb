@@ -87,6 +87,7 @@ Module mExport_NoiSuy
                 WS.Cells(RowIndex, 1 + I).Value = X_TXT
             Next
             RowIndex = RowIndex + 8
+            Return True
 
         Catch ex As Exception
             BrameNix.mEEr.Report(ex, "mExport_NoiSuy.Write_NoiSuy_Table", "", Nothing)
