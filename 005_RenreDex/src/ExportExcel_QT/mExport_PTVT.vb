@@ -20,7 +20,7 @@ Module mExport_PTVT
     ''' <summary>
     ''' Finds the PTVT sheet row for a material or work item. Keys are built in Write_PTVT_HM from
     ''' these parts joined by sp_iDataRow: type, item index, code, name, unit, KLTC rounded to 6,
-    ''' KLDM rounded to 6, letter, TL row, sheet row, work item code. The Split part numbers used
+    ''' KLDM rounded to 6, letter, TL row, sheet row, work item code, GiaGoc rounded to 2. The Split part numbers used
     ''' below (1, 6, 8, 10) depend on that order. Returns -1 when a filter leaves no key.
     ''' </summary>
     Friend Function PTVT_Map_Find(ByVal Nhom As String, ByVal iHMIndex As Integer, ByVal iExcelTLRowIndex As Integer, ByVal MSVT As String, ByVal TenVT As String, ByVal DVTinh As String, ByVal KLTC As Double, Optional ByVal KLDM As Double = -1, _
@@ -126,7 +126,7 @@ Module mExport_PTVT
                     Parts = Split(Keys(i), sp_iDataRow)
                     If Parts.Length > 6 Then
                         ' Parts(6) is the stored KLDM, compared as a number rather than as text.
-                        If Converts.ToDbl(Parts(6)) <> KLDM Then
+                        If Converts.ToDbl(Parts(6)) <> MiraLio.EtaMath.mMath.Round(KLDM, 6) Then
                             Keys(i) = "AAAAAAAAAAAA"
                         End If
                     End If
@@ -333,7 +333,7 @@ Module mExport_PTVT
                                 iDonGiaIndex = mRowIndexs.TL_xlsTL.Item(iHMIndex & sp_iDataRow & iDonGiaIndex, "", True)
                                 ' Work item keys carry KLDM 0 and letter C. The sheet row in the
                                 ' key makes each key unique within one export.
-                                sKey = "CV" & sp_iDataRow & iHMIndex & sp_iDataRow & sMSCV & sp_iDataRow & sTenCV & sp_iDataRow & sDVT & sp_iDataRow & MiraLio.EtaMath.mMath.Round(dKLTC, 6) & sp_iDataRow & 0 & sp_iDataRow & "C" & sp_iDataRow & iDonGiaIndex & sp_iDataRow & RowIndex & sp_iDataRow & sMSCV
+                                sKey = "CV" & sp_iDataRow & iHMIndex & sp_iDataRow & sMSCV & sp_iDataRow & sTenCV & sp_iDataRow & sDVT & sp_iDataRow & MiraLio.EtaMath.mMath.Round(dKLTC, 6) & sp_iDataRow & 0 & sp_iDataRow & "C" & sp_iDataRow & iDonGiaIndex & sp_iDataRow & RowIndex & sp_iDataRow & sMSCV & sp_iDataRow & 0 & sp_iDataRow
                                 If Not PTVT_Map.ContainsKey(sKey) Then
                                     PTVT_Map.Add(sKey, RowIndex)
                                 End If
@@ -354,9 +354,9 @@ Module mExport_PTVT
                                 ' A resource row with no code whose name contains "theo đơn giá"
                                 ' is keyed by the code, name and unit of its work item.
                                 If sTmp_MSCV = "" And sTmp_TenCV.ToLower.Contains("theo đơn giá") Then
-                                    sKey = "VT" & sp_iDataRow & iHMIndex & sp_iDataRow & sMSCV & sp_iDataRow & sTenCV & sp_iDataRow & sDVT & sp_iDataRow & MiraLio.EtaMath.mMath.Round(dKLTC, 6) & sp_iDataRow & MiraLio.EtaMath.mMath.Round(dKLDM, 6) & sp_iDataRow & scLetter & sp_iDataRow & iDonGiaIndex & sp_iDataRow & RowIndex & sp_iDataRow & sMSCV
+                                    sKey = "VT" & sp_iDataRow & iHMIndex & sp_iDataRow & sMSCV & sp_iDataRow & sTenCV & sp_iDataRow & sDVT & sp_iDataRow & MiraLio.EtaMath.mMath.Round(dKLTC, 6) & sp_iDataRow & MiraLio.EtaMath.mMath.Round(dKLDM, 6) & sp_iDataRow & scLetter & sp_iDataRow & iDonGiaIndex & sp_iDataRow & RowIndex & sp_iDataRow & sMSCV & sp_iDataRow & MiraLio.EtaMath.mMath.Round(dGiaGoc, 2) & sp_iDataRow
                                 Else
-                                    sKey = "VT" & sp_iDataRow & iHMIndex & sp_iDataRow & sTmp_MSCV & sp_iDataRow & sTmp_TenCV & sp_iDataRow & sTmp_DVTinh & sp_iDataRow & MiraLio.EtaMath.mMath.Round(dKLTC, 6) & sp_iDataRow & MiraLio.EtaMath.mMath.Round(dKLDM, 6) & sp_iDataRow & scLetter & sp_iDataRow & iDonGiaIndex & sp_iDataRow & RowIndex & sp_iDataRow & sMSCV
+                                    sKey = "VT" & sp_iDataRow & iHMIndex & sp_iDataRow & sTmp_MSCV & sp_iDataRow & sTmp_TenCV & sp_iDataRow & sTmp_DVTinh & sp_iDataRow & MiraLio.EtaMath.mMath.Round(dKLTC, 6) & sp_iDataRow & MiraLio.EtaMath.mMath.Round(dKLDM, 6) & sp_iDataRow & scLetter & sp_iDataRow & iDonGiaIndex & sp_iDataRow & RowIndex & sp_iDataRow & sMSCV & sp_iDataRow & MiraLio.EtaMath.mMath.Round(dGiaGoc, 2) & sp_iDataRow
                                 End If
                                 If Not PTVT_Map.ContainsKey(sKey) Then
                                     PTVT_Map.Add(sKey, RowIndex)
@@ -667,6 +667,7 @@ Module mExport_PTVT
                 ' dropped.
                 PTVT_Map_FindLogs.Clear()
             End With
+            Return True
         Catch ex As Exception
             Call mEEr.Report(ex, "mExport_PTVT.Write_PTVT")
             Return False
