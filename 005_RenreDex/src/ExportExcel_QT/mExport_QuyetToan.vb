@@ -64,12 +64,13 @@ Namespace ExportExcel_QT
                 End If
 
                 Dim sSheets As List(Of String) = Nothing
-                Dim frm As frmExportSettings = New frmExportSettings()
-                If frm.ShowDialog() = DialogResult.OK Then
-                    sSheets = frm.VisibleSheets
-                Else
-                    Return False
-                End If
+                Using frm As frmExportSettings = New frmExportSettings()
+                    If frm.ShowDialog() = DialogResult.OK Then
+                        sSheets = frm.VisibleSheets
+                    Else
+                        Return False
+                    End If
+                End Using
 
                 Dim cUnits As String, tmp As String
 
@@ -102,7 +103,7 @@ Namespace ExportExcel_QT
                         Exit While
                     Catch ex As Exception
                         If MsgBox("Không thể tạo file '" & FileName & "' bởi vì có thể nó đang được mở bởi chương trình khác." & ControlChars.CrLf _
-                                & "Bạn có muốn lưu với tên file khác hay không?", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question) = MsgBoxResult.Yes Then
+                                & "Bạn có muốn lưu với tên file khác hay không?", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical) = MsgBoxResult.Yes Then
                             Dim SFD As SaveFileDialog = New SaveFileDialog
                             SFD.Filter = "*.xls|*.xls"
                             If SFD.ShowDialog() = DialogResult.OK Then
@@ -135,6 +136,7 @@ Namespace ExportExcel_QT
                             MiraLio.mSystem.OpenFolderContainsFile(FileName)
                         End Try
                     End If
+                    Return True
                 Else
                     MsgBox("Xuất Excel thất bại. Bạn vui lòng thử lại lần nữa.", MsgBoxStyle.Exclamation)
                 End If
@@ -164,6 +166,7 @@ Namespace ExportExcel_QT
             Try
                 Write_QuyetToan_PL03a("GridQTKLHT", HMDatas, WBV)
                 Write_QuyetToan_PL03a("GridQTKLPS", HMDatas, WBV)
+                Return True
             Catch ex As Exception
                 mEEr.Report(ex, "mExport_QuyetToan._Export")
             End Try
