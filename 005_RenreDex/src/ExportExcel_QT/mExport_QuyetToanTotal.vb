@@ -56,7 +56,7 @@ Module mExport_QuyetToanTotal
         End With
         ' The three cleared template rows plus Count - 3 inserted rows give one row per list
         ' entry; with 10 entries, rows 18 to 24 are inserted and the body spans rows 17 to 26.
-        .Range("A18:A" & 18 + lst.Count - 4).EntireRow.Insert(InsertShiftDirection.Down)
+        If lst.Count > 3 Then .Range("A18:A" & 18 + lst.Count - 4).EntireRow.Insert(InsertShiftDirection.Down)
 
         '----------------------------------------------------------------
         Dim iRow As Int32 = 16
@@ -147,7 +147,7 @@ Module mExport_QuyetToanTotal
           .Clear() : .ClearContents() : .ClearFormats()
         End With
         ' Same sizing as PL03a, one row lower: the body starts at row 18.
-        .Range("A19:A" & 19 + lst.Count - 4).EntireRow.Insert(InsertShiftDirection.Down)
+        If lst.Count > 3 Then .Range("A19:A" & 19 + lst.Count - 4).EntireRow.Insert(InsertShiftDirection.Down)
 
         '----------------------------------------------------------------
         Dim iRow As Int32 = 17
@@ -204,7 +204,7 @@ Module mExport_QuyetToanTotal
         .Range("A18:A" & iRow).HorizontalAlignment = HAlign.Center
         .Range("D18:D" & iRow).HorizontalAlignment = HAlign.Center
         .Range("E18:I" & iRow).NumberFormat = "###,##0.000"
-        .Range("I18:O" & iRow).NumberFormat = "###,###,###,##0"
+        .Range("I18:P" & iRow).NumberFormat = "###,###,###,##0"
         For Each iRow In lstHM
           rgBorder = .Range("Az:Qz".Replace("z", iRow + 1))
           SetBorders_All(rgBorder)
@@ -253,7 +253,8 @@ Module mExport_QuyetToanTotal
         lst.Add(String.Concat("THM", ConstDefinition.sp_iDataRow, "TỔNG CỘNG", ConstDefinition.sp_iDataRow, ConstDefinition.sp_iDataRow, ConstDefinition.sp_iDataRow) & "")
       End With
       Return lst
-    Catch
+    Catch ex As Exception
+      Call mEEr.Report(ex, "", "", Nothing)
       ' Any read error yields Nothing, which makes both writers return False.
       Return Nothing
     End Try
