@@ -15,7 +15,7 @@ Module mExport_THKPHM
     ''' <summary>
     ''' Cache of coefficient name to row, used by GetDienGiaiHeSo.
     ''' </summary>
-    Private HeSoLinks As System.Collections.Hashtable
+    Private HeSoLinks As New System.Collections.Hashtable
 
     Private WS_ThongTin As SpreadsheetGear.IWorksheet
 
@@ -69,7 +69,11 @@ Module mExport_THKPHM
             For j As Integer = 0 To Sps.Length - 1
                 If Ham.Contains(Sps(i) & Bien & Sps(j)) Then
                     If GiaTri = "#Error" Then Return "#Error"
-                    Ham = StringFunctions.ReplaceOne(Ham, Sps(i) & Bien & Sps(j), Sps(i) & GiaTri & Sps(j))
+                    Dim p As Integer = Ham.IndexOf(Sps(i) & Bien & Sps(j), System.StringComparison.Ordinal)
+                    Do While p >= 0
+                        Ham = Ham.Substring(0, p) & Sps(i) & GiaTri & Ham.Substring(p + Sps(i).Length + Bien.Length)
+                        p = Ham.IndexOf(Sps(i) & Bien & Sps(j), p + Sps(i).Length + GiaTri.Length, System.StringComparison.Ordinal)
+                    Loop
                 End If
             Next
         Next
@@ -143,6 +147,10 @@ Module mExport_THKPHM
             ' Get_State_Key returns "" when there is no State filter, and each token is then
             ' replaced by the plain total cell.
             Right_State_Str = Get_State_Key(Formula, _OperatorStr)
+            If Right_State_Str <> "" Then
+                Dim iState As Integer = Formula.ToLower.IndexOf("state" & _OperatorStr & "'")
+                Formula = Formula.Substring(0, iState) & "State" & Formula.Substring(iState + 5)
+            End If
 
             ' Rows here are 0-based row indexes and A1 references add 1. An item's rows on the
             ' KLQT sheet start two rows after the previous item's total and never above row 5.
@@ -196,7 +204,7 @@ Module mExport_THKPHM
                         ";""" & IIf(_OperatorStr = "=", "", _OperatorStr) & Right_State_Str & """;'" & WSName_KLQT & "'!R" & (iRow_S + 1).ToString & ":R" & iRow_E & ")" & _
                               "+SUMIF('" & WSName_KLQT & "'!A" & (iRow_S + 1).ToString & _
                         ":A" & iRow_E & _
-                        ";""" & Right_State_Str & """;'" & WSName_KLQT & "'!S" & (iRow_S + 1).ToString & ":S" & iRow_E & ")")
+                        ";""" & IIf(_OperatorStr = "=", "", _OperatorStr) & Right_State_Str & """;'" & WSName_KLQT & "'!S" & (iRow_S + 1).ToString & ":S" & iRow_E & ")")
                 Else
                     Formula = Formula.Replace("TienLuong.GTVL", "'" & WSName_KLQT & "'!R" & (iRow_E + 1).ToString & _
                         "+'" & WSName_KLQT & "'!S" & (iRow_E + 1).ToString)
@@ -209,11 +217,10 @@ Module mExport_THKPHM
                     If _OperatorStr = "<>" Then
                         If Formula.StartsWith("=") Then Formula = Formula.Substring(1)
                         ' For "<>" the result is the column T total minus the SUMIF of rows whose
-                        ' state equals the key. The total and the minus sign are put in front of
-                        ' the whole formula, so the rest of the formula follows the minus sign
-                        ' unchanged.
-                        Formula = "='" & WSName_KLQT & "'!T" & (iRow_E + 1).ToString & " - " & Formula.Replace("TienLuong.GTNC(State" & _OperatorStr & "'" & Right_State_Str & "')", _
-                            "SUMIF('" & WSName_KLQT & "'!A" & (iRow_S + 1).ToString & ":A" & iRow_E & ";""" & "=" & Right_State_Str & """;'" & WSName_KLQT & "'!T" & (iRow_S + 1).ToString & ":T" & iRow_E & ")")
+                        ' state equals the key. The difference is put in brackets in place of the
+                        ' token, so the rest of the formula applies to the whole difference.
+                        Formula = "=" & Formula.Replace("TienLuong.GTNC(State" & _OperatorStr & "'" & Right_State_Str & "')", _
+                            "('" & WSName_KLQT & "'!T" & (iRow_E + 1).ToString & " - SUMIF('" & WSName_KLQT & "'!A" & (iRow_S + 1).ToString & ":A" & iRow_E & ";""" & "=" & Right_State_Str & """;'" & WSName_KLQT & "'!T" & (iRow_S + 1).ToString & ":T" & iRow_E & "))")
                     Else
 
                         Formula = Formula.Replace("TienLuong.GTNC(State" & _OperatorStr & "'" & Right_State_Str & "')", _
@@ -254,32 +261,32 @@ Module mExport_THKPHM
         If THVL_Map.ContainsKey("THVLChinh" & iHMIndex.ToString) Then iKL_Dau = CInt(THVL_Map.Item("THVLChinh" & iHMIndex.ToString))
         If THVL_Map.ContainsKey("THVLPhu" & iHMIndex.ToString) Then iKLP_Dau = CInt(THVL_Map.Item("THVLPhu" & iHMIndex.ToString))
 
-        If Formula.Contains("THVL.TTGiaGoc.VLC") Then Formula = Formula.Replace("THVL.TTGiaGoc.VLC", IIf(iRow_S > 0, "'THVL'!L" & (iKL_Dau + 1).ToString, "0"))
-        If Formula.Contains("THVL.TTGiaGoc.VLP") Then Formula = Formula.Replace("THVL.TTGiaGoc.VLP", IIf(iRow_S > 0, "'THVL'!L" & (iKLP_Dau + 1).ToString, "0"))
+        If Formula.Contains("THVL.TTGiaGoc.VLC") Then Formula = Formula.Replace("THVL.TTGiaGoc.VLC", IIf(iRow_S > 0 AndAlso iKL_Dau >= 0, "'THVL'!L" & (iKL_Dau + 1).ToString, "0"))
+        If Formula.Contains("THVL.TTGiaGoc.VLP") Then Formula = Formula.Replace("THVL.TTGiaGoc.VLP", IIf(iRow_S > 0 AndAlso iKLP_Dau >= 0, "'THVL'!L" & (iKLP_Dau + 1).ToString, "0"))
         If Formula.Contains("THVL.TTGiaGoc") Then Formula = Formula.Replace("THVL.TTGiaGoc", IIf(iRow_S > 0, "'THVL'!L" & (iRow_S + 1).ToString, "0"))
-        If Formula.Contains("THVL.TTGiaTBxHS.VLC") Then Formula = Formula.Replace("THVL.TTGiaTBxHS.VLC", IIf(iRow_S > 0, "'THVL'!S" & (iKL_Dau + 1).ToString, "0"))
-        If Formula.Contains("THVL.TTGiaTBxHS.VLP") Then Formula = Formula.Replace("THVL.TTGiaTBxHS.VLP", IIf(iRow_S > 0, "'THVL'!S" & (iKLP_Dau + 1).ToString, "0"))
+        If Formula.Contains("THVL.TTGiaTBxHS.VLC") Then Formula = Formula.Replace("THVL.TTGiaTBxHS.VLC", IIf(iRow_S > 0 AndAlso iKL_Dau >= 0, "'THVL'!S" & (iKL_Dau + 1).ToString, "0"))
+        If Formula.Contains("THVL.TTGiaTBxHS.VLP") Then Formula = Formula.Replace("THVL.TTGiaTBxHS.VLP", IIf(iRow_S > 0 AndAlso iKLP_Dau >= 0, "'THVL'!S" & (iKLP_Dau + 1).ToString, "0"))
         If Formula.Contains("THVL.TTGiaTBxHS") Then Formula = Formula.Replace("THVL.TTGiaTBxHS", IIf(iRow_S > 0, "'THVL'!S" & (iRow_S + 1).ToString, "0"))
-        If Formula.Contains("THVL.TTCLGiaTBxHS.VLC") Then Formula = Formula.Replace("THVL.TTCLGiaTBxHS.VLC", IIf(iRow_S > 0, "'THVL'!U" & (iKL_Dau + 1).ToString, "0"))
-        If Formula.Contains("THVL.TTCLGiaTBxHS.VLP") Then Formula = Formula.Replace("THVL.TTCLGiaTBxHS.VLP", IIf(iRow_S > 0, "'THVL'!U" & (iKLP_Dau + 1).ToString, "0"))
+        If Formula.Contains("THVL.TTCLGiaTBxHS.VLC") Then Formula = Formula.Replace("THVL.TTCLGiaTBxHS.VLC", IIf(iRow_S > 0 AndAlso iKL_Dau >= 0, "'THVL'!U" & (iKL_Dau + 1).ToString, "0"))
+        If Formula.Contains("THVL.TTCLGiaTBxHS.VLP") Then Formula = Formula.Replace("THVL.TTCLGiaTBxHS.VLP", IIf(iRow_S > 0 AndAlso iKLP_Dau >= 0, "'THVL'!U" & (iKLP_Dau + 1).ToString, "0"))
         If Formula.Contains("THVL.TTCLGiaTBxHS") Then Formula = Formula.Replace("THVL.TTCLGiaTBxHS", IIf(iRow_S > 0, "'THVL'!U" & (iRow_S + 1).ToString, "0"))
-        If Formula.Contains("THVL.TTGiaTB.VLC") Then Formula = Formula.Replace("THVL.TTGiaTB.VLC", IIf(iRow_S > 0, "'THVL'!N" & (iKL_Dau + 1).ToString, "0"))
-        If Formula.Contains("THVL.TTGiaTB.VLP") Then Formula = Formula.Replace("THVL.TTGiaTB.VLP", IIf(iRow_S > 0, "'THVL'!N" & (iKLP_Dau + 1).ToString, "0"))
+        If Formula.Contains("THVL.TTGiaTB.VLC") Then Formula = Formula.Replace("THVL.TTGiaTB.VLC", IIf(iRow_S > 0 AndAlso iKL_Dau >= 0, "'THVL'!N" & (iKL_Dau + 1).ToString, "0"))
+        If Formula.Contains("THVL.TTGiaTB.VLP") Then Formula = Formula.Replace("THVL.TTGiaTB.VLP", IIf(iRow_S > 0 AndAlso iKLP_Dau >= 0, "'THVL'!N" & (iKLP_Dau + 1).ToString, "0"))
         If Formula.Contains("THVL.TTGiaTB") Then Formula = Formula.Replace("THVL.TTGiaTB", IIf(iRow_S > 0, "'THVL'!N" & (iRow_S + 1).ToString, "0"))
-        If Formula.Contains("THVL.TTCLGiaTB.VLC") Then Formula = Formula.Replace("THVL.TTCLGiaTB.VLC", IIf(iRow_S > 0, "'THVL'!P" & (iKL_Dau + 1).ToString, "0"))
-        If Formula.Contains("THVL.TTCLGiaTB.VLP") Then Formula = Formula.Replace("THVL.TTCLGiaTB.VLP", IIf(iRow_S > 0, "'THVL'!P" & (iKLP_Dau + 1).ToString, "0"))
+        If Formula.Contains("THVL.TTCLGiaTB.VLC") Then Formula = Formula.Replace("THVL.TTCLGiaTB.VLC", IIf(iRow_S > 0 AndAlso iKL_Dau >= 0, "'THVL'!P" & (iKL_Dau + 1).ToString, "0"))
+        If Formula.Contains("THVL.TTCLGiaTB.VLP") Then Formula = Formula.Replace("THVL.TTCLGiaTB.VLP", IIf(iRow_S > 0 AndAlso iKLP_Dau >= 0, "'THVL'!P" & (iKLP_Dau + 1).ToString, "0"))
         If Formula.Contains("THVL.TTCLGiaTB") Then Formula = Formula.Replace("THVL.TTCLGiaTB", IIf(iRow_S > 0, "'THVL'!P" & (iRow_S + 1).ToString, "0"))
 
-        If Formula.Contains("THVL.TTCuocVC.VLC") Then Formula = Formula.Replace("THVL.TTCuocVC.VLC", IIf(iRow_S > 0, "'THVL'!W" & (iKL_Dau + 1).ToString, "0"))
-        If Formula.Contains("THVL.TTCuocVC.VLP") Then Formula = Formula.Replace("THVL.TTCuocVC.VLP", IIf(iRow_S > 0, "'THVL'!W" & (iKLP_Dau + 1).ToString, "0"))
+        If Formula.Contains("THVL.TTCuocVC.VLC") Then Formula = Formula.Replace("THVL.TTCuocVC.VLC", IIf(iRow_S > 0 AndAlso iKL_Dau >= 0, "'THVL'!W" & (iKL_Dau + 1).ToString, "0"))
+        If Formula.Contains("THVL.TTCuocVC.VLP") Then Formula = Formula.Replace("THVL.TTCuocVC.VLP", IIf(iRow_S > 0 AndAlso iKLP_Dau >= 0, "'THVL'!W" & (iKLP_Dau + 1).ToString, "0"))
 
         If Formula.Contains("THVL.TTCuocVC") Then Formula = Formula.Replace("THVL.TTCuocVC", IIf(iRow_S > 0, "'THVL'!W" & (iRow_S + 1).ToString, "0"))
 
-        If Formula.Contains("THVL.TTGiaHT.VLC") Then Formula = Formula.Replace("THVL.TTGiaHT.VLC", IIf(iRow_S > 0, "'THVL'!Y" & (iKL_Dau + 1).ToString, "0"))
-        If Formula.Contains("THVL.TTGiaHT.VLP") Then Formula = Formula.Replace("THVL.TTGiaHT.VLP", IIf(iRow_S > 0, "'THVL'!Y" & (iKLP_Dau + 1).ToString, "0"))
+        If Formula.Contains("THVL.TTGiaHT.VLC") Then Formula = Formula.Replace("THVL.TTGiaHT.VLC", IIf(iRow_S > 0 AndAlso iKL_Dau >= 0, "'THVL'!Y" & (iKL_Dau + 1).ToString, "0"))
+        If Formula.Contains("THVL.TTGiaHT.VLP") Then Formula = Formula.Replace("THVL.TTGiaHT.VLP", IIf(iRow_S > 0 AndAlso iKLP_Dau >= 0, "'THVL'!Y" & (iKLP_Dau + 1).ToString, "0"))
         If Formula.Contains("THVL.TTGiaHT") Then Formula = Formula.Replace("THVL.TTGiaHT", IIf(iRow_S > 0, "'THVL'!Y" & (iRow_S + 1).ToString, "0"))
-        If Formula.Contains("THVL.TTCLGiaHT.VLC") Then Formula = Formula.Replace("THVL.TTCLGiaHT.VLC", IIf(iRow_S > 0, "'THVL'!AA" & (iKL_Dau + 1).ToString, "0"))
-        If Formula.Contains("THVL.TTCLGiaHT.VLP") Then Formula = Formula.Replace("THVL.TTCLGiaHT.VLP", IIf(iRow_S > 0, "'THVL'!AA" & (iKLP_Dau + 1).ToString, "0"))
+        If Formula.Contains("THVL.TTCLGiaHT.VLC") Then Formula = Formula.Replace("THVL.TTCLGiaHT.VLC", IIf(iRow_S > 0 AndAlso iKL_Dau >= 0, "'THVL'!AA" & (iKL_Dau + 1).ToString, "0"))
+        If Formula.Contains("THVL.TTCLGiaHT.VLP") Then Formula = Formula.Replace("THVL.TTCLGiaHT.VLP", IIf(iRow_S > 0 AndAlso iKLP_Dau >= 0, "'THVL'!AA" & (iKLP_Dau + 1).ToString, "0"))
         If Formula.Contains("THVL.TTCLGiaHT") Then Formula = Formula.Replace("THVL.TTCLGiaHT", IIf(iRow_S > 0, "'THVL'!AA" & (iRow_S + 1).ToString, "0"))
 
 
