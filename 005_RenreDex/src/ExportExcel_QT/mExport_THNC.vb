@@ -151,7 +151,7 @@ Module mExport_THNC
                 ' Write_THNC.
                 If RowIndex > 5 Then
                     .Range("A4:AA5").Copy(.Range("A" & RowIndex + 1 & ":AA" & RowIndex + 1))
-                    .Range("Az:Az".Replace("z", RowIndex + 1)).EntireRow.RowHeight /= 2
+                    .Range("Az:Az".Replace("z", RowIndex + 2)).EntireRow.RowHeight /= 2
                 End If
 
                 RowIndex += 2
@@ -160,6 +160,7 @@ Module mExport_THNC
                 ' in Write_THNC. The second sets the decimals of the J column here, defaulting to
                 ' 9 and reset to 4 when negative.
                 Dim ColHeaderInfo As String() = Split(HMData.DatasInfos("GridTHNC"), ";")
+                Round_THNC_KLVT = 9
                 If ColHeaderInfo.Length >= 2 Then
                     Round_THNC_KLVT = CInt(Converts.ToDbl(ColHeaderInfo(1), 9))
                 End If
@@ -520,7 +521,7 @@ Module mExport_THNC
                         For i As Integer = 0 To VatTuRows.Count - 1
                             Dim irow As Integer = VatTuRows(i)
                             Dim sTemp As String = Converts.ToStr(.Cells("E" & irow + 1).Value, "").ToLower
-                            nhomQ = sTemp.Contains("quân") Or sTemp.Contains("bộ đội") Or sTemp.Contains("đươn vị")
+                            nhomQ = sTemp.Contains("quân") Or sTemp.Contains("bộ đội") Or sTemp.Contains("đơn vị")
 
                             With .Range("A" & irow + 1 & ":AA" & irow + 1)
                                 .Font.Bold = True
@@ -561,6 +562,7 @@ Module mExport_THNC
                 End If
             End With
 
+            If HasNCD Then RowIndex += 2
             RowIndex += 1
             Return True
         Catch ex As Exception
