@@ -69,7 +69,7 @@ Friend Module mLANConnection
         TimerListen.Enabled = False
         Try
             If Listener.Pending = True Then
-                Dim ClientSocket = Listener.AcceptSocket
+                Using ClientSocket As Socket = Listener.AcceptSocket
                 Dim ClientIP As String = DirectCast(ClientSocket.RemoteEndPoint, Net.IPEndPoint).Address.ToString
 
                 Dim RevMess = mZendariaSockets.ReceiveString(ClientSocket, "")
@@ -80,6 +80,7 @@ Friend Module mLANConnection
                 Else
                     StopListen()
                 End If
+                End Using
             End If
         Catch ex As Exception
             Call BrameNix.mEEr.Report(ex, "mLANConnection.TimerListen_Tick", "", Nothing)
