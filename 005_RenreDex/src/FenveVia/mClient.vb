@@ -66,8 +66,8 @@ Friend Module mClient
         TimerListen.Enabled = False
         Try
             If Listener.Pending = True Then
-                StopListen()
                 Dim ClientSocket = Listener.AcceptSocket
+                StopListen()
                 Dim ServerIP As String = DirectCast(ClientSocket.RemoteEndPoint, Net.IPEndPoint).Address.ToString
 
                 Dim RevMess = mZendariaSockets.ReceiveString(ClientSocket, "")
