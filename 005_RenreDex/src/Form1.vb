@@ -149,8 +149,8 @@ Partial Public Class Form1
                     If UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex > 0 Then
                         UMainContents1.UHMEditor1.TabControl_Content.SelectedIndex -= 1
                     End If
+                    e.SuppressKeyPress = True
                 End If
-                e.SuppressKeyPress = True
             End If
         Catch ex As Exception
             mEEr.Report(ex, "Form1_KeyDown", "", Nothing)
@@ -171,7 +171,7 @@ Partial Public Class Form1
                 ' An unquoted path containing spaces arrives split over several arguments, so the
                 ' following arguments are joined back with single spaces until the text ends in
                 ' ".eta" or ".telraren". For example, "C:\My" and "Job.eta" become "C:\My Job.eta".
-                If (Not BT.ToLower.EndsWith(".eta") Or Not BT.ToLower.EndsWith(".telraren")) AndAlso My.Application.CommandLineArgs.Count > 1 Then
+                If (Not BT.ToLower.EndsWith(".eta") And Not BT.ToLower.EndsWith(".telraren")) AndAlso My.Application.CommandLineArgs.Count > 1 Then
                     Dim i As Integer
                     For i = 1 To My.Application.CommandLineArgs.Count - 1
                         Dim MyString2 As String = My.Application.CommandLineArgs.Item(i)
@@ -352,6 +352,7 @@ KiemTraDonGia:
                 End If
             End With
         Catch ex As Exception
+            mEEr.Report(ex, "SetDonGia", "", Nothing)
         End Try
     End Sub
 
