@@ -449,8 +449,9 @@ Namespace GiaTBIO
                         ' by sp_oDataRow.
                         s = s & ConstDefinition.sp_oDataRow & key & ConstDefinition.sp_iDataRow & GTB.Item(key)
                     Next
-                    If MiraLio.mSystem.WriteStrFile(file, s, True, "<FILE_KEY_1>") AndAlso Ask Then
-                        MsgBox("Đã lưu xong bảng giá thông báo " & txt & ".   ", MsgBoxStyle.Information, AppMain.AppName)
+                    If MiraLio.mSystem.WriteStrFile(file, s, True, "<FILE_KEY_1>") Then
+                        If Ask Then MsgBox("Đã lưu xong bảng giá thông báo " & txt & ".   ", MsgBoxStyle.Information, AppMain.AppName)
+                        Return True
                     End If
                 End With
 
