@@ -80,14 +80,14 @@ Partial Class GridGiaMQT
                 CheckPPTinhGiaMayANDopts()
                 Exit Sub
             End If
+            If MyGD.CTVT Is Nothing Then
+                TaoCTVT()
+            ElseIf MyGD.CTVT.Data Is Nothing Then
+                TaoCTVT()
+            ElseIf MyGD.CTVT.Data.Rows.Count = 0 Then
+                TaoCTVT()
+            End If
             If MyGD.CTVT.Data.Rows.Count > 0 Then
-                If MyGD.CTVT Is Nothing Then
-                    TaoCTVT()
-                ElseIf MyGD.CTVT.Data Is Nothing Then
-                    TaoCTVT()
-                ElseIf MyGD.CTVT.Data.Rows.Count = 0 Then
-                    TaoCTVT()
-                End If
                 'xem co nhom may quan doi khong
                 Dim HaveQD As Boolean = False
                 Dim HaveAddQuanDoi As Boolean = False
@@ -366,10 +366,12 @@ Partial Class GridGiaMQT
     ''' </summary>
     Private Sub DrawHeaders()
         Dim R As New Rectangle(0, 0, PicSize.Width, ColumnHeaderHeight)
-        gr.FillRectangle(New SolidBrush(HeaderBackColor), R)
-        gr.DrawRectangle(HeaderGridPen, R)
-        R = New Rectangle(0, 0, RowHeaderWidth, PicSize.Height)
-        gr.FillRectangle(New SolidBrush(HeaderBackColor), R)
+        Using HeaderBrush As New SolidBrush(HeaderBackColor)
+            gr.FillRectangle(HeaderBrush, R)
+            gr.DrawRectangle(HeaderGridPen, R)
+            R = New Rectangle(0, 0, RowHeaderWidth, PicSize.Height)
+            gr.FillRectangle(HeaderBrush, R)
+        End Using
         gr.DrawRectangle(HeaderGridPen, R)
         Dim NextRowTop As Integer = ColumnHeaderHeight
         gr.DrawLine(HeaderGridPen, 1, NextRowTop, RowHeaderWidth - 1, NextRowTop)
@@ -401,7 +403,7 @@ Partial Class GridGiaMQT
                 RectangleWidth += Me(Index)
             Next
             Dim L As Integer = RowHeaderWidth
-            For iC1 As Integer = 0 To StartColumn
+            For iC1 As Integer = 0 To StartColumn - 1
                 L = L - Me(iC1)
             Next
             For i As Integer = 0 To Rows.Length - 1
@@ -432,7 +434,7 @@ Partial Class GridGiaMQT
                     End If
                     '
                     RH = New Rectangle(L + 3, T + 1, RectangleWidth - 3, h - 2)
-                    gr.DrawString(SR3, R3.Font, New SolidBrush(Color.Black), RH, R3.StringFormat)
+                    gr.DrawString(SR3, R3.Font, Brushes.Black, RH, R3.StringFormat)
                 End If
                 RH = New Rectangle(L, T, RectangleWidth, h)
                 RH = New Rectangle(-2, T, RowHeaderWidth + 4, h)
@@ -490,7 +492,7 @@ Partial Class GridGiaMQT
                             s = R.Value
                             RH = New Rectangle(L, T + 1, Me(i), H - 1)
                             gr.FillRectangle(ColumnTitleBGBrush, New Rectangle(L + 1, T + 1, Me(i) - 1, H - 1))
-                            gr.DrawString(s, mFonts.TieuDeCotFont, New SolidBrush(Color.Black), RH, mStringFormats.StrFormatMiddleCenter)
+                            gr.DrawString(s, mFonts.TieuDeCotFont, Brushes.Black, RH, mStringFormats.StrFormatMiddleCenter)
                             RH = New Rectangle(L, T, Me(i), H)
                             gr.DrawLine(Pens.Black, RH.Right, RH.Top, RH.Right, RH.Bottom)
                             L += RH.Width
@@ -504,7 +506,9 @@ Partial Class GridGiaMQT
                     gr.DrawLine(Pens.Black, SheetView.ColLeft(ColIndex_State, -1), RH.Bottom, L, RH.Bottom)
                     '------------------
                     RH = New Rectangle(0, 0, PicSize.Width, ColumnHeaderHeight)
-                    gr.FillRectangle(New SolidBrush(HeaderBackColor), RH)
+                    Using HeaderBrush As New SolidBrush(HeaderBackColor)
+                        gr.FillRectangle(HeaderBrush, RH)
+                    End Using
                     gr.DrawRectangle(HeaderGridPen, RH)
 
                     T += H
