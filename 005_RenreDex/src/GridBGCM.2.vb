@@ -489,7 +489,7 @@ Done:
             StartColumn = SheetView.HScrollMap(SheetView.HScrollMapLength - 3)
             RangeSelected.ColumnIndex = SheetView.HScrollMap(SheetView.HScrollMapLength - 1)
             Lock_HScrollBar1_ValueChanged = True
-            HScrollBar1.Value = SheetView.HScrollMapLength - 1
+            HScrollBar1.Value = SheetView.HScrollMapLength - 3
             Lock_HScrollBar1_ValueChanged = False
 
             Me.InitHeaderRanges()
