@@ -167,6 +167,7 @@ Partial Public Class GridBGCM
                     FrontX = e.X
                     g2.DrawLine(GridDotPen, e.X, 0, e.X, Pic_Main.Height - 1)
                 End If
+                g2.Dispose()
                 Exit Sub
             ElseIf e.Y < ColumnHeaderHeight Then
                 If MouseInColumnRight(e.Location) >= 0 Then
@@ -242,8 +243,10 @@ Partial Public Class GridBGCM
     Private Sub pn_Bottom_Paint(sender As Object, e As PaintEventArgs) Handles pn_Bottom.Paint
         If MeLoadOK Then
             ' The top border line stops where the scrollbar begins.
-            e.Graphics.DrawLine(New Pen(Color.FromArgb(CType(CType(172, Integer), Byte), CType(CType(168, Integer), Byte), CType(CType(153, Integer), Byte))), 0, 0, Me.HScrollBar1.Left, 0)
-            e.Graphics.DrawLine(New Pen(Color.FromArgb(CType(CType(172, Integer), Byte), CType(CType(168, Integer), Byte), CType(CType(153, Integer), Byte))), 0, 0, 0, pn_Bottom.Height - 1)
+            Using BorderPen As New Pen(Color.FromArgb(CType(CType(172, Integer), Byte), CType(CType(168, Integer), Byte), CType(CType(153, Integer), Byte)))
+                e.Graphics.DrawLine(BorderPen, 0, 0, Me.HScrollBar1.Left, 0)
+                e.Graphics.DrawLine(BorderPen, 0, 0, 0, pn_Bottom.Height - 1)
+            End Using
         End If
     End Sub
 
