@@ -102,7 +102,7 @@ Partial Public Class GridBGCM
                     hsChia = 1
                 End If
             End If
-            Dim frm As New frmThongSoBinhOnGiaNL
+            Using frm As New frmThongSoBinhOnGiaNL
             frm.MSVT = msvt
             frm.TenVT = tenvt
             frm.HeSoChia = hsChia
@@ -115,9 +115,10 @@ Partial Public Class GridBGCM
                 _FillData()
                 _Draw()
             End If
+            End Using
 
         Catch ex As Exception
-
+            mEEr.Report(ex, "GridBGCM.mnu_SuaThongSoBinhOnGia_Click", "", Nothing)
         End Try
     End Sub
     Private Sub mnu_CachTinhGiaHTTL_Click(sender As Object, e As EventArgs)
@@ -190,7 +191,7 @@ Partial Public Class GridBGCM
             Draw()
 
         Catch ex As Exception
-
+            mEEr.Report(ex, "GridBGCM.mnu_TinhGiaGocNCLaiMay_Click", "", Nothing)
         End Try
     End Sub
     Private Sub mnu_TuDongNoiSuyNguyenGiaGoc_CheckedChanged(sender As Object, e As EventArgs)
