@@ -206,6 +206,7 @@ Partial Public Class GridBGCM
                                 End If
 
                                 If _VanBanTinhGiaTL_HT = "TT152019" OrElse _VanBanTinhGiaTL_HT = "TT132021" Then
+                                    GiaHT_TP = 0
                                     NhanCong = TT152019NC.GetNC(MS_TP)
                                     If NhanCong IsNot Nothing Then
                                         Ten_TP = NhanCong.Ten
@@ -495,6 +496,8 @@ Partial Public Class GridBGCM
                                                 GiaHT_TP = .GiaNLHT_Diezel
                                             Case "M"
                                                 GiaHT_TP = .GiaNLHT_Mazut
+                                            Case Else
+                                                GiaHT_TP = -1
                                         End Select
                                     End With
 
