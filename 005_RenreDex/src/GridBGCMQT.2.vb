@@ -553,6 +553,7 @@ NextStep:
                             r.ColumnIndex = ColIndex_GiaGoc
                             r.ColumnCount = 3
                     End Select
+                    r.Rectangle = GetRectangle(r)
                 Else
                     ' The column index must be within rTieuDeCot.
                     r = rTieuDeCot(r.ColumnIndex)
