@@ -356,7 +356,7 @@ loop1:
 			StartColumn = SheetView.HScrollMap(SheetView.HScrollMapLength - 3)
 			RangeSelected.ColumnIndex = SheetView.HScrollMap(SheetView.HScrollMapLength - 1)
 			Lock_HScrollBar1_ValueChanged = True
-			HScrollBar1.Value = SheetView.HScrollMapLength - 1
+			HScrollBar1.Value = SheetView.HScrollMapIndexes(StartColumn)
 			Lock_HScrollBar1_ValueChanged = False
 			InitHeaderRanges()
 			Draw()
@@ -497,6 +497,7 @@ loop1:
 					BeginEdit(True)
 			End Select
 		Catch ex As Exception
+			mEEr.Report(ex, "GridBGCMQT.txt_Focus_KeyDown", "", Nothing)
 		End Try
 	End Sub
 End Class
