@@ -89,6 +89,7 @@ Partial Public Class GridBGCMQT
 
 
         Catch er As Exception
+            mEEr.Report(er, "GridBGCM.Pic_Main_MouseDoubleClick", "", Nothing)
         End Try
 
     End Sub
@@ -159,7 +160,7 @@ Partial Public Class GridBGCMQT
         Me.OnMouseMove(e)
         Try
             If MouseMode = "Resize Column" AndAlso e.Button = System.Windows.Forms.MouseButtons.Left Then
-                Dim g As Graphics = Pic_Main.CreateGraphics
+                Using g As Graphics = Pic_Main.CreateGraphics
                 ' FrontX > 0 means a guide line was drawn earlier; Refresh erases it before the
                 ' next one.
                 If FrontX > 0 Then
@@ -171,6 +172,7 @@ Partial Public Class GridBGCMQT
                     FrontX = e.X
                     g.DrawLine(GridDotPen, e.X, 0, e.X, Pic_Main.Height() - 1)
                 End If
+                End Using
 
                 Exit Sub
             End If
@@ -193,16 +195,16 @@ Partial Public Class GridBGCMQT
                     ' 1-based row. Row index 5 gives row "6".
                     If (Rg.ColumnCount + Rg.RowCount) = 2 Then
                         If RowCount > 0 Then
-                            If RangeSelected.RowIndex > 4 Then
-                                RaiseEvent RangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & CStr(RangeSelected.RowIndex + 1), DataRow(RangeSelected.RowIndex), RangeSelected)
+                            If Rg.RowIndex > 4 Then
+                                RaiseEvent RangeSelectionChanged(mMath.ABCHex(Rg.ColumnIndex) & CStr(Rg.RowIndex + 1), DataRow(Rg.RowIndex), Rg)
                             End If
                         End If
 
                     Else
 
                         If RowCount > 0 AndAlso Not (RangeSelected Is Nothing) Then
-                            If RangeSelected.RowIndex > 4 Then
-                                RaiseEvent RangeSelectionChanged(CStr(RangeSelected.RowCount) + "R x " + CStr(RangeSelected.ColumnCount) + "C", DataRow(RangeSelected.RowIndex), RangeSelected)
+                            If Rg.RowIndex > 4 Then
+                                RaiseEvent RangeSelectionChanged(CStr(Rg.RowCount) + "R x " + CStr(Rg.ColumnCount) + "C", DataRow(Rg.RowIndex), Rg)
                             End If
                         End If
                     End If
@@ -260,7 +262,7 @@ Partial Public Class GridBGCMQT
 
             If RowCount > 0 Then
                 If Not (RangeSelected Is Nothing) Then
-                    If RangeSelected.RowIndex < 0 Then Exit Sub
+                    If RangeSelected.RowIndex <= 4 Then Exit Sub
                     RaiseEvent RangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & CStr(RangeSelected.RowIndex + 1), DataRow(RangeSelected.RowIndex), RangeSelected)
                 End If
 
@@ -273,8 +275,10 @@ Partial Public Class GridBGCMQT
 
     Private Sub pn_Bottom_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pn_Bottom.Paint
         If MeLoadOK Then
-            e.Graphics.DrawLine(New Pen(Color.FromArgb(172, 168, 153)), 0, 0, HScrollBar1.Left, 0)
-            e.Graphics.DrawLine(New Pen(Color.FromArgb(172, 168, 153)), 0, 0, 0, pn_Bottom.Height - 1)
+            Using p As New Pen(Color.FromArgb(172, 168, 153))
+                e.Graphics.DrawLine(p, 0, 0, HScrollBar1.Left, 0)
+                e.Graphics.DrawLine(p, 0, 0, 0, pn_Bottom.Height - 1)
+            End Using
         End If
 
     End Sub
@@ -442,7 +446,8 @@ Partial Public Class GridBGCMQT
             Dim ctdmmay As String = mMays.GetChuoiDinhMucMay(MSVT, ctdulieu, True, True, True, True, "", "", "")
             Dim DinhMuc As New cDMMay(ctdmmay)
 
-            With New frmTraVT
+            Using frm As New frmTraVT
+            With frm
                 .ChuoiTimKiem = ""
                 .LoaiHP = "NC"
                 ' Insert and replace are disabled; the picker is used only to choose one item.
@@ -468,6 +473,7 @@ Partial Public Class GridBGCMQT
                     Draw()
                 End If
             End With
+            End Using
 
         Catch er As Exception
             mEEr.Report(er, "GridBGCM.mnu_NCThem_Click", "", Nothing)
@@ -537,7 +543,8 @@ Partial Public Class GridBGCMQT
             Dim ctdmmay As String = mMays.GetChuoiDinhMucMay(MSVT, ctdulieu, True, True, True, True, "", "", "")
             Dim DinhMuc As New cDMMay(ctdmmay)
 
-            With New frmTraVT
+            Using frm As New frmTraVT
+            With frm
                 .ChuoiTimKiem = ""
                 .LoaiHP = "NL"
                 .opt_Insert.Enabled = False
@@ -556,6 +563,7 @@ Partial Public Class GridBGCMQT
                 FillData()
                 Draw()
             End With
+            End Using
         Catch er As Exception
             mEEr.Report(er, "GridBGCM.mnu_NLThem_Click", "", Nothing)
         End Try
