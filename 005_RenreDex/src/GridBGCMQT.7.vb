@@ -58,7 +58,7 @@ Partial Public Class GridBGCMQT
                 End If
             End If
 
-            Dim frm As New frmThongSoBinhOnGiaNL
+            Using frm As New frmThongSoBinhOnGiaNL
             frm.MSVT = MSVT
             frm.TenVT = TenVT
             frm.HeSoChia = hsChia
@@ -70,10 +70,12 @@ Partial Public Class GridBGCMQT
             ' values.
             AppMain.DefaultValue("hsBOG_" & MSVT, Nothing) = frm.HeSoChia & sp_iCell & frm.LePhiNL & sp_iCell & frm.PhiLapQuyBOGNL
             AppMain.SaveDefaultValues()
+            End Using
 
             Me._FillData()
             Me._Draw()
         Catch ex As Exception
+            mEEr.Report(ex, "GridBGCM.mnu_SuaThongSoBinhOnGia_Click", "", Nothing)
         End Try
     End Sub
 
@@ -146,7 +148,7 @@ Partial Public Class GridBGCMQT
             FillData()
             Draw()
         Catch ex As Exception
-
+            mEEr.Report(ex, "GridBGCM.mnu_TinhGiaGocNCLaiMay_Click", "", Nothing)
         End Try
     End Sub
 
@@ -211,6 +213,7 @@ Partial Public Class GridBGCMQT
             UApGiaTBList = New frmEtaGiaNL
             UApGiaTBList.ShowDialog(Me)
         Catch ex As Exception
+            mEEr.Report(ex, "GridBGCM.mnu_LoadGiaNL_Click", "", Nothing)
         End Try
     End Sub
 
