@@ -481,6 +481,8 @@ Partial Public Class GridBGCMQT
                                             GiaHT = .GiaNLHT_Diezel
                                         Case "M"
                                             GiaHT = .GiaNLHT_Mazut
+                                        Case Else
+                                            GiaHT = -1
                                     End Select
                                 End With
                                 ' The stage's prices are 0 where no current price is set, so the base price is used.
