@@ -59,7 +59,7 @@ Partial Public Class GridGiaMQT
             Dim L As Integer
             Dim GiaGoc As Double, GiaTB As Double, GiaTBxHS As Double, GiaToanXD As Double, ChenhLech As Double
             Dim BuGiaNC As Double, BuGiaNL As Double, BuGiaNG As Double, BuGia As Double
-            Dim GroupBrush As New SolidBrush(Color_GroupBG)
+            Using GroupBrush As New SolidBrush(Color_GroupBG)
             With DR
                 H = .Item("Height") 'Chiều cao dòng.
                 RIndex = .Item("RowIndex")
@@ -125,9 +125,9 @@ Partial Public Class GridGiaMQT
                 If ColWidths(ColIndex_MSDM) > 0 Then 'Nếu cột MSDM có chiều rộng lớn hơn 0 thì được phép vẽ.
                     s = .Item("MSDM")
                     L += f.Width
-                    f = New Rectangle(L + 3, T + 1, Me(ColIndex_MSVT) - 3, H - 1)
+                    f = New Rectangle(L + 3, T + 1, Me(ColIndex_MSDM) - 3, H - 1)
                     If s <> "" Then gr.DrawString(s, CellFont, Brushes.Black, f, StrFormatTopLeft)
-                    f = New Rectangle(L, T, Me(ColIndex_MSVT), H)
+                    f = New Rectangle(L, T, Me(ColIndex_MSDM), H)
                     gr.DrawLine(Pens.Black, f.Right, f.Top, f.Right, f.Bottom)
                 End If
                 'Ve cot TenVT.
@@ -140,7 +140,9 @@ Partial Public Class GridGiaMQT
                         gr.FillRectangle(GroupBrush, New Rectangle(L + 1, T + 1, Me(ColIndex_TenVT) - 1, H - 1))
                         If s <> "" Then
                             ' Group names are drawn bold and in blue.
-                            gr.DrawString(s, New Font(CellFont.FontFamily, CellFont.Size, FontStyle.Bold), Brushes.Blue, f, StrFormatTopLeft)
+                            Using BoldFont As New Font(CellFont.FontFamily, CellFont.Size, FontStyle.Bold)
+                                gr.DrawString(s, BoldFont, Brushes.Blue, f, StrFormatTopLeft)
+                            End Using
                         End If
                     Else
                         If s <> "" Then
@@ -211,7 +213,9 @@ Partial Public Class GridGiaMQT
                         If s <> "" Then
                             gr.FillRectangle(EnableCellBrush, New Rectangle(L + 1, T + 1, Me(ColIndex_GiaTB) - 1, H - 1))
                         Else
-                            gr.FillRectangle(New SolidBrush(Color.FromArgb(255, 200, 200)), f)
+                            Using PinkBrush As New SolidBrush(Color.FromArgb(255, 200, 200))
+                                gr.FillRectangle(PinkBrush, f)
+                            End Using
                         End If
                     End If
                     If s <> "" Then
@@ -276,7 +280,9 @@ Partial Public Class GridGiaMQT
                         If s <> "" Then
                             gr.FillRectangle(EnableCellBrush, New Rectangle(L + 1, T + 1, Me(ColIndex_GiaTBxHS) - 1, H - 1))
                         Else
-                            gr.FillRectangle(New SolidBrush(Color.FromArgb(255, 200, 200)), f)
+                            Using PinkBrush As New SolidBrush(Color.FromArgb(255, 200, 200))
+                                gr.FillRectangle(PinkBrush, f)
+                            End Using
                         End If
                     End If
                     If s <> "" Then
@@ -421,6 +427,7 @@ Partial Public Class GridGiaMQT
                     gr.DrawLine(Pens.Black, f.Right, f.Top, f.Right, f.Bottom)
                 End If
             End With
+            End Using
             ' T only advances when the whole row drew. A failure reported in the Catch leaves T
             ' unchanged, and the next row is drawn at the same top.
             T += H
