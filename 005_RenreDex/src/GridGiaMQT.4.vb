@@ -171,6 +171,7 @@ Partial Public Class GridGiaMQT
             VScrollBar1.Value = 0
             Lock_VScrollBar1_ValueChanged = False
 
+            Lock_HScrollBar1_ValueChanged = True
             HScrollBar1.Value = 0
             Lock_HScrollBar1_ValueChanged = False
 
@@ -362,7 +363,7 @@ Partial Public Class GridGiaMQT
             StartColumn = SheetView.HScrollMap(SheetView.HScrollMapLength - 3)
             RangeSelected.ColumnIndex = SheetView.HScrollMap(SheetView.HScrollMapLength - 1)
             Lock_HScrollBar1_ValueChanged = True
-            HScrollBar1.Value = SheetView.HScrollMapLength - 1
+            HScrollBar1.Value = SheetView.HScrollMapLength - 3
             Lock_HScrollBar1_ValueChanged = False
             Draw()
         Catch ex As Exception
@@ -501,7 +502,7 @@ Partial Public Class GridGiaMQT
         Dim mouseRow As Integer
         mouseRow = SheetView.GetRowIndexFromY(e.Y)
 
-        If _Data.Rows.Count > 0 AndAlso RangeSelected.RowIndex >= 0 Then
+        If _Data IsNot Nothing AndAlso _Data.Rows.Count > 0 AndAlso RangeSelected.RowIndex >= 0 Then
             InitShow_cmdEnableSuggestGiaTB()
             RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C",
                                              DataRow(RangeSelected.RowIndex), RangeSelected)
@@ -511,7 +512,7 @@ Partial Public Class GridGiaMQT
         Me.OnMouseMove(e)
         Try
             If MouseMode = "Resize Column" AndAlso (e.Button = Windows.Forms.MouseButtons.Left) Then
-                Dim g As Graphics = Pic_Main.CreateGraphics
+                Using g As Graphics = Pic_Main.CreateGraphics
                 ' Refresh erases the previous guide line before the next one is drawn.
                 If FrontX > 0 Then Pic_Main.Refresh()
 
@@ -521,6 +522,7 @@ Partial Public Class GridGiaMQT
                     FrontX = e.X
                     g.DrawLine(GridDotPen, e.X, 0, e.X, Pic_Main.Height - 1)
                 End If
+                End Using
             Else
 
                 If e.Y < ColumnHeaderHeight Then
@@ -542,14 +544,14 @@ Partial Public Class GridGiaMQT
                         ' address, such as the letter from ABCHex followed by the 1-based row.
                         If (R.ColumnCount + R.RowCount) = 2 Then
                             'Select mot cell
-                            If RowCount > 0 AndAlso RangeSelected IsNot Nothing AndAlso RangeSelected.RowIndex > 4 Then
-                                RaiseEvent RangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & RangeSelected.RowIndex + 1, DataRow(RangeSelected.RowIndex), RangeSelected)
+                            If RowCount > 0 AndAlso RangeSelected IsNot Nothing AndAlso R.RowIndex > 4 Then
+                                RaiseEvent RangeSelectionChanged(mMath.ABCHex(R.ColumnIndex) & R.RowIndex + 1, DataRow(R.RowIndex), R)
                             End If
                         Else
                             'select cell
-                            If RowCount > 0 AndAlso RangeSelected IsNot Nothing AndAlso RangeSelected.RowIndex > 4 Then
-                                RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C",
-                                                             DataRow(RangeSelected.RowIndex), RangeSelected)
+                            If RowCount > 0 AndAlso RangeSelected IsNot Nothing AndAlso R.RowIndex > 4 Then
+                                RaiseEvent RangeSelectionChanged(R.RowCount & "R x " & R.ColumnCount & "C",
+                                                             DataRow(R.RowIndex), R)
                             End If
                         End If
 
