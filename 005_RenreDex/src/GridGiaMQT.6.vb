@@ -56,7 +56,7 @@ Partial Public Class GridGiaMQT
                     ' clipboard text and is not written.
                     If I = Rows.Length - 1 AndAlso TabRs.Length = 1 AndAlso MaxColLen > 1 Then Exit For
 
-                    For K As Integer = 0 To TabRs.Length - 1
+                    For K As Integer = 0 To Math.Min(TabRs.Length, ColIndex_GiaHT + 1 - ColIndexP) - 1
                         ' Only columns from ColIndex_GiaGoc to ColIndex_GiaHT are normalised as
                         ' numbers; other columns get the pasted text as it is.
                         If ColIndexP + K >= ColIndex_GiaGoc AndAlso ColIndexP + K <= ColIndex_GiaHT Then
@@ -110,9 +110,7 @@ Partial Public Class GridGiaMQT
                             ' UpdateData gets one entry per row.
                             If Not HTb.ContainsKey(RowIndexP + I) Then HTb.Add(RowIndexP + I, ColIndexP + K)
                         End If
-                        ' A paste wider than the table throws here. The Catch then reports it, and
-                        ' neither UpdateData nor the undo store is reached, but cells already
-                        ' written keep their new values.
+                        ' Pasted fields past the GiaHT column, the last one shown, are not written.
                         Rw(ColIndexP + K) = TabRs(K)
                     Next
                 End If
@@ -373,8 +371,10 @@ Partial Public Class GridGiaMQT
 
     Private Sub pn_Bottom_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pn_Bottom.Paint
         If Not MeLoadOK Then Exit Sub
-        e.Graphics.DrawLine(New Pen(Color.FromArgb(172, 168, 153)), 0, 0, HScrollBar1.Left, 0)
-        e.Graphics.DrawLine(New Pen(Color.FromArgb(172, 168, 153)), 0, 0, 0, pn_Bottom.Height - 1)
+        Using BorderPen As New Pen(Color.FromArgb(172, 168, 153))
+            e.Graphics.DrawLine(BorderPen, 0, 0, HScrollBar1.Left, 0)
+            e.Graphics.DrawLine(BorderPen, 0, 0, 0, pn_Bottom.Height - 1)
+        End Using
     End Sub
 
     Private Sub Pic_Main_Click(sender As Object, e As EventArgs) Handles Pic_Main.Click
@@ -544,8 +544,9 @@ Partial Public Class GridGiaMQT
             Dim FieldNames As String = ""
             Dim frm As New DalleRa.ExcelIO.frmGiaTri
             frm.ExcelFile = opf.FileName
-            If Not frm.ShowDialog(Me) = DialogResult.OK Then Exit Sub
+            If Not frm.ShowDialog(Me) = DialogResult.OK Then frm.Dispose() : Exit Sub
             Dim RowStrs As System.Collections.Generic.List(Of String) = frm.Values
+            frm.Dispose()
             Dim GiaTBs As New Hashtable
             If Not RowStrs Is Nothing Then
                 If RowStrs.Count > 0 Then
@@ -569,8 +570,8 @@ Partial Public Class GridGiaMQT
                     Dim KeyStr As String = ""
                     For Each RowStr As String In RowStrs
                         Cols = Split(RowStr, ConstDefinition.sp_iDataRow)
-                        ' Rows with fewer than three fields are skipped.
-                        If Cols.Length >= 3 Then
+                        ' Rows with fewer than four fields are skipped.
+                        If Cols.Length >= 4 Then
                             KeyStr = ""
                             If Has_MSVT Then KeyStr = Cols(0)
                             If Has_TenVT Then
