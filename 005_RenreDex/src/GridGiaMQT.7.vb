@@ -124,6 +124,8 @@ Partial Public Class GridGiaMQT
         If Not MeLoadOK Then Exit Sub
         Try
             ColWidths(ColIndex_GiaTB) = IIf(chk_HienGiaTB.Checked, 90, 0)
+            ColWidths(ColIndex_HSGiaTB) = IIf(chk_HienGiaTB.Checked AndAlso chk_HienGiaTBxHS.Checked, 60, 0)
+            ColWidths(ColIndex_GiaTBxHS) = IIf(chk_HienGiaTB.Checked AndAlso chk_HienGiaTBxHS.Checked, 100, 0)
             SheetView.SetColumns(ColWidths, RowHeaderWidth, Me.StartColumn)
             Draw()
         Catch ex As Exception
