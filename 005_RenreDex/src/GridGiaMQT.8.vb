@@ -202,6 +202,7 @@ Partial Public Class GridGiaMQT
             UApGiaTBList = New frmEtaGiaTBMay
             UApGiaTBList.fileExt = "GCM"
             UApGiaTBList.ShowDialog(Me)
+            UApGiaTBList.Dispose()
         Else
             MessageBox.Show("Không có vật liệu nào cần áp giá", "Eta", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
@@ -222,7 +223,10 @@ Partial Public Class GridGiaMQT
             txt_Focus.Text = GiaTB
             EndEdit()
             Dim dr As DataRow = DataRow(RangeSelected.RowIndex)
-            If dr Is Nothing Then Exit Sub
+            If dr Is Nothing Then
+                RangeSelected.ColumnIndex = Si
+                Exit Sub
+            End If
             ToStr(dr("MSVT") & ConstDefinition.sp_iDataRow & dr("TenVT") & ConstDefinition.sp_iDataRow & dr("DVTinh"))
             ' Puts the user's selected column back as it was before the edit.
             RangeSelected.ColumnIndex = Si
