@@ -228,7 +228,10 @@ Partial Public Class GridGiaNC
             Me.EndEdit()
 
             Dim DR As DataRow = Me.DataRow(RangeSelected.RowIndex)
-            If (DR Is Nothing) Then Exit Sub
+            If (DR Is Nothing) Then
+                RangeSelected.ColumnIndex = lastIndex
+                Exit Sub
+            End If
             CB_ThongTinTimKiem.Text = "" & DR.Item("MSVT") & sp_iDataRow & DR.Item("TenVT") & sp_iDataRow & DR.Item("DVTinh")
 
             RangeSelected.ColumnIndex = lastIndex
