@@ -466,7 +466,7 @@ Partial Public Class GridGiaNCQT
         End If
         ' Header rows never raise the change event. The text gives the selection size, such as "2R
         ' x 3C", and the data row is looked up by RowIndex.
-        If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", DataRow(RangeSelected.RowIndex), RangeSelected.ColumnIndex)
+        If RowCount > 0 AndAlso RangeSelected.RowIndex >= 4 Then RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", DataRow(RangeSelected.RowIndex), RangeSelected.ColumnIndex)
         Return True
     End Function
 #End Region
