@@ -99,6 +99,7 @@ Partial Public Class GridGiaNCQT
                     FrontX = e.X
                     GraphicsR.DrawLine(GridDotPen, e.X, 0, e.X, Pic_Main.Height - 1)
                 End If
+                GraphicsR.Dispose()
                 Exit Sub
             End If
 
@@ -119,9 +120,9 @@ Partial Public Class GridGiaNCQT
                 ' row index 5 as row 6. Larger ranges are reported as "3R x 2C".
                 If c.ColumnCount + c.RowCount = 2 Then
                     ' Rows up to index 4 raise no selection event.
-                    If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(ABCHex(RangeSelected.ColumnIndex) & (RangeSelected.RowIndex + 1), Me.DataRow(RangeSelected.RowIndex), RangeSelected.ColumnIndex)
+                    If RowCount > 0 AndAlso c.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(ABCHex(c.ColumnIndex) & (c.RowIndex + 1), Me.DataRow(c.RowIndex), c.ColumnIndex)
                 Else
-                    If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", Me.DataRow(RangeSelected.RowIndex), RangeSelected.ColumnIndex)
+                    If RowCount > 0 AndAlso c.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(c.RowCount & "R x " & c.ColumnCount & "C", Me.DataRow(c.RowIndex), c.ColumnIndex)
                 End If
                 If RangeSelected IsNot Nothing AndAlso ((c.RowIndex <> RangeSelected.RowIndex) Or (c.RowCount <> RangeSelected.RowCount) Or (c.ColumnIndex <> RangeSelected.ColumnIndex) Or (c.ColumnCount <> RangeSelected.ColumnCount)) Then
                     ' A range starting above StartRow is out of view, so only the full Refresh
