@@ -93,8 +93,10 @@ Partial Public Class GridGiaNCQT
         If MeLoadOK = False Then Exit Sub
         ' Two border lines are drawn: the top one stops at the scrollbar's left edge, and the
         ' other runs down the left side.
-        e.Graphics.DrawLine(New Pen(Color.FromArgb(172, 168, 153)), 0, 0, HScrollBar1.Left, 0)
-        e.Graphics.DrawLine(New Pen(Color.FromArgb(172, 168, 153)), 0, 0, 0, pn_Bottom.Height - 1)
+        Using p As New Pen(Color.FromArgb(172, 168, 153))
+            e.Graphics.DrawLine(p, 0, 0, HScrollBar1.Left, 0)
+            e.Graphics.DrawLine(p, 0, 0, 0, pn_Bottom.Height - 1)
+        End Using
     End Sub
 
 #End Region
