@@ -24,12 +24,14 @@ Partial Public Class GridGiaNCQT
             Dim frm As New frmTraVT()
             frm.LoaiHP = "NC"
             If (frm.ShowDialog() <> DialogResult.OK) Then
+                frm.Dispose()
                 Exit Sub
             End If
 
             Dim nc As ElriNia.cVatTu
 
             nc = frm.ChuoiVTChon
+            frm.Dispose()
             If nc Is Nothing Then
                 Return
             End If
@@ -263,10 +265,10 @@ Partial Public Class GridGiaNCQT
             Me.BeginEdit(False)
             Me.txt_Focus.Text = CStr(GiaTB)
             Me.EndEdit()
+            Me.RangeSelected.ColumnIndex = sColIndex
             Dim DR As DataRow = Me.DataRow(Me.RangeSelected.RowIndex)
             If (DR Is Nothing) Then Return
             Dim RangeDes As String = DR("MSVT") & ConstDefinition.sp_iDataRow & DR("TenVT") & ConstDefinition.sp_iDataRow & DR("DVTinh")
-            Me.RangeSelected.ColumnIndex = sColIndex
             Me.Draw()
         Catch ex As Exception
             mEEr.Report(ex, "", "", Nothing)
