@@ -198,7 +198,7 @@ Partial Class GridGiaNCQT
         '
         Me.mnu_ThayNhomA.Name = "mnu_ThayNhomA"
         Me.mnu_ThayNhomA.Size = New System.Drawing.Size(324, 26)
-        Me.mnu_ThayNhomA.Text = "Dùng ""Nhân công bậc 3,0/7 - Nhóm 2"""
+        Me.mnu_ThayNhomA.Text = "Dùng ""Nhân công bậc 3,0/7 - Nhóm 1"""
         '
         'mnu_ThayNhomB
         '
