@@ -95,12 +95,14 @@ Partial Public Class GridGiaNCQT
             Dim r As System.Drawing.Rectangle
             '....Draw Background
             r = New Rectangle(0, 0, PicSize.Width, ColumnHeaderHeight)
-            gr.FillRectangle(New System.Drawing.SolidBrush(HeaderBackColor), r)
-            gr.DrawRectangle(HeaderGridPen, r)
+            Using bgBrush As New System.Drawing.SolidBrush(HeaderBackColor)
+                gr.FillRectangle(bgBrush, r)
+                gr.DrawRectangle(HeaderGridPen, r)
 
-            r = New Rectangle(0, 0, RowHeaderWidth, PicSize.Height)
-            gr.FillRectangle(New System.Drawing.SolidBrush(HeaderBackColor), r)
-            gr.DrawRectangle(HeaderGridPen, r)
+                r = New Rectangle(0, 0, RowHeaderWidth, PicSize.Height)
+                gr.FillRectangle(bgBrush, r)
+                gr.DrawRectangle(HeaderGridPen, r)
+            End Using
 
             ' y is the top of the current row-number cell. It grows by each drawn row's height, so
             ' the numbers 1 to 4 follow the ranges' heights.
