@@ -23,8 +23,12 @@ Partial Public Class GridGiaVL
             txt_Focus.Text = GiaTB
             EndEdit()
             Dim DR = Me.DataRow(RangeSelected.RowIndex)
-            ' With no data row, the selection stays on the price column and nothing is redrawn.
-            If DR Is Nothing Then Exit Sub
+            ' With no data row, the saved column is restored and the grid redrawn before leaving.
+            If DR Is Nothing Then
+                RangeSelected.ColumnIndex = CurCol
+                Draw()
+                Exit Sub
+            End If
             Dim SoHieuVT As String = DR("MSVT") & ConstDefinition.sp_iDataRow & DR("TenVT") & ConstDefinition.sp_iDataRow & DR("DVTinh")
             RangeSelected.ColumnIndex = CurCol
             Draw()
