@@ -257,16 +257,16 @@ Partial Public Class GridGiaVL
                                         ' Each cell string holds the computed value, then
                                         ' sp_iCell, then the formula. RowIndex counts from zero
                                         ' and already includes the heading rows, while sheet rows
-                                        ' count from one. RowIndex 4 gives "=SUM(M5:S5)". Replace
+                                        ' count from one. RowIndex 4 gives "=SUM(M5:T5)". Replace
                                         ' changes every "z", so a formula here must contain no
                                         ' other z.
-                                        CongThuc_TongVC = SumVC & sp_iCell & "=SUM(Mz:Sz)".Replace("z", RowIndex + 1)
+                                        CongThuc_TongVC = SumVC & sp_iCell & "=SUM(Mz:Tz)".Replace("z", RowIndex + 1)
                                         CongThuc_GiaHT = "=Jz+Tz".Replace("z", RowIndex + 1)
 
                                         With ParentHM
                                             Select Case .VL_CachTinhGiaVL
                                                 Case CachTinhGiaVLEnum.GiaNhap
-                                                    CongThuc_GiaHT = GiaHT & sp_iCell & "=J" & RowIndex + 1 & "+T" & RowIndex + 1
+                                                    CongThuc_GiaHT = GiaHT & sp_iCell & "=L" & RowIndex + 1 & "+U" & RowIndex + 1
 
                                                 Case CachTinhGiaVLEnum.GiaTB_VanTai
                                                     Key5 = AppMain.GetVTKey(dr, New String() {"MSVT", "TenVT", "DVTinh"})
@@ -435,7 +435,7 @@ Partial Public Class GridGiaVL
                                                     SumVC = CuocOto + CuocOto588 + CuocSong + CuocBo + CuocBien
                                                     CongThuc_TongVC = SumVC & sp_iCell & "=SUM(Mz:Sz)".Replace("z", RowIndex + 1)
                                                     GiaHT = GiaTBxHS + SumVC
-                                                    CongThuc_GiaHT = GiaHT & sp_iCell & "=L" & RowIndex + 1 & "+T" & RowIndex + 1
+                                                    CongThuc_GiaHT = GiaHT & sp_iCell & "=L" & RowIndex + 1 & "+U" & RowIndex + 1
 
                                             End Select
                                         End With
@@ -466,8 +466,8 @@ Partial Public Class GridGiaVL
                                             .HSGiaTB = CDbl(RowAr(10))
                                             ' Only the first material with a given Key5 is kept in
                                             ' VatLieus.
-                                            If Not AppMain.CurentHM.VatLieus.ContainsKey(.Key5) Then
-                                                AppMain.CurentHM.VatLieus.Add(.Key5, .Clone)
+                                            If Not ParentHM.VatLieus.ContainsKey(.Key5) Then
+                                                ParentHM.VatLieus.Add(.Key5, .Clone)
                                             End If
                                         End With
                                         ' Store the index of the row just added. This must stay
