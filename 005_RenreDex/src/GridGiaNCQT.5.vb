@@ -274,7 +274,7 @@ Partial Public Class GridGiaNCQT
                     ' ends the paste.
                     If i = Rows.Length - 1 AndAlso Cells.Length = 1 AndAlso MaxColCount > 1 Then Exit For
 
-                    For j As Integer = 0 To Cells.Length - 1
+                    For j As Integer = 0 To Math.Min(Cells.Length, ColIndex_GiaHT + 1 - StartColumnIndex) - 1
                         ColIndex = StartColumnIndex + j
                         ' Price text is normalised. Either way dots are dropped and a comma
                         ' becomes the decimal point, so "1 250 000,5" becomes "1250000.5".
@@ -297,9 +297,8 @@ Partial Public Class GridGiaNCQT
                             End If
                         End If
 
-                        ' The text is assigned as a string and the column's type converts it. A
-                        ' value the column cannot take throws. Rows already written keep their
-                        ' pasted values, and no undo step is stored.
+                        ' The text is assigned as a string and the column's type converts it.
+                        ' Fields past the GiaHT column, the last one shown, are not written.
                         DR(ColIndex) = Cells(j)
                     Next
                 End If
