@@ -207,19 +207,19 @@ Partial Public Class GridGiaMQT
                         ' Each price cell is stored as the computed value, then sp_iCell, then a
                         ' formula whose row is RI + 1 because RowIndex counts from zero. For
                         ' example, with RI = 4, GiaTB = 100 and HSGiaTB = 1.2, GiaTBxHS becomes
-                        ' "120" & sp_iCell & "=J5*K5".
+                        ' "120" & sp_iCell & "=H5*I5".
                         .Item("GiaHT") = (GiaTB & sp_iCell & "=H" & (RI + 1))
 
                     Case CachTinhGiaMayEnum.TinhTheoBuGia, _
                          CachTinhGiaMayEnum.TinhTheoBuGia
-                        .Item("GiaHT") = (GiaTB + BuGia & sp_iCell & "=J" & (RI + 1) & "+N" & (RI + 1))
+                        .Item("GiaHT") = (GiaTB + BuGia & sp_iCell & "=H" & (RI + 1) & "+N" & (RI + 1))
 
                     Case CachTinhGiaMayEnum.NhanHeSo
-                        .Item("GiaTBxHS") = (GiaTB * HSGiaTB & sp_iCell & "=J" & (RI + 1) & "*K" & (RI + 1))
-                        .Item("GiaHT") = (GiaTB * HSGiaTB & sp_iCell & "=J" & (RI + 1) & "*K" & (RI + 1))
+                        .Item("GiaTBxHS") = (GiaTB * HSGiaTB & sp_iCell & "=H" & (RI + 1) & "*I" & (RI + 1))
+                        .Item("GiaHT") = (GiaTB * HSGiaTB & sp_iCell & "=H" & (RI + 1) & "*I" & (RI + 1))
 
                     Case CachTinhGiaMayEnum.NhanHeSoVaBuGia
-                        .Item("GiaTBxHS") = (GiaTB * HSGiaTB & sp_iCell & "=J" & (RI + 1) & "*K" & (RI + 1))
+                        .Item("GiaTBxHS") = (GiaTB * HSGiaTB & sp_iCell & "=H" & (RI + 1) & "*I" & (RI + 1))
                         .Item("GiaHT") = (GiaTB * HSGiaTB + BuGia & sp_iCell & "=J" & (RI + 1) & "+N" & (RI + 1))
 
                 End Select
