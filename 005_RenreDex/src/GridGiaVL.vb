@@ -261,7 +261,7 @@ Partial Public Class GridGiaVL
                                         ' changes every "z", so a formula here must contain no
                                         ' other z.
                                         CongThuc_TongVC = SumVC & sp_iCell & "=SUM(Mz:Tz)".Replace("z", RowIndex + 1)
-                                        CongThuc_GiaHT = "=Jz+Tz".Replace("z", RowIndex + 1)
+                                        CongThuc_GiaHT = "=Lz+Uz".Replace("z", RowIndex + 1)
 
                                         With ParentHM
                                             Select Case .VL_CachTinhGiaVL
