@@ -423,6 +423,38 @@ Public Class PriceSheetTests
     End Try
   End Sub
 
+  ' The machine sheet of item 2 on "average price x coefficient" with automatic average prices: the price taken from
+  ' item 1 leaves the machine's "average x coefficient" cell with its value and the formula of the sheet's own columns,
+  ' average price (H) times coefficient (I).
+  <Fact>
+  Public Sub AMachinePriceTakenFromTheItemAboveKeepsTheSheetsFormulaForAverageTimesCoefficient()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.DA.CongTrinh.HangMucs.Add(New cHangMuc("") With {.TLData = New RenreDex.Zendaria.WelroVan.cTLData(10)})
+    AppMain.DA.CongTrinh.TuDongLayGiaTBTuCacHMTren_M = True
+    AppMain.DA.CongTrinh.HangMucs(0).GiaTBs.Add("M101", 900.0)
+    AppMain.HMIndex = 1
+    AppMain.CurentHM.May_CachTinhGiaMay = BrameNix.mEnums.CachTinhGiaMayEnum.NhanHeSo
+    Dim r As DataRow = AppMain.CurentHM.TLData(5)
+    r("MSCV") = "AF.11111" : r("KL") = "10"
+    r("VTs") = "§¿§¿§¿" & New ElriNia.cHP("", "M101", "", "Máy trộn", "ca", 0.1, 500, 500, 500, "M", "", "", "").ToStrX
+    AppMain.CurentHM.CTVT = Nothing
+    Dim ed As New RenreDex.uHMEditor With {.Dock = Windows.Forms.DockStyle.Fill}
+    Dim Frm As New Windows.Forms.Form
+    Try
+      AppMain.StartUpOK = True
+      Frm.Controls.Add(ed)
+      Frm.Show()
+      Assert.Equal("", BoxesShownBy(Sub() ed.TabControl_Content.SelectedIndex = 3, True))
+      Dim m As DataRow = ed.UMay1.GridGiaM1.Data.Select("MSVT='M101'")(0), Row As Integer = CInt(m("RowIndex")) + 1
+      Assert.Equal("900" & sp_iCell & "=H" & Row & "*I" & Row, CStr(m("GiaTBxHS")))
+    Finally
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+      AppMain.HMIndex = 0
+    End Try
+  End Sub
+
   ' The item editor: a work typed on the quantities tab after the item's lists were made (the tab on screen) is on the
   ' materials tab once shown.
   <Fact>
