@@ -339,6 +339,23 @@ Public Class CuocOtoSheetTests
         Assert.Equal("", shown)
     End Sub
 
+    ' A work whose materials list the cement under one code with two names, the first of them twice (PC30, PC40, PC30):
+    ' the item's road tab lists each name once, PC30 and PC40, numbered 1 and 2.
+    <Fact>
+    Public Sub ACodeUnderTwoNamesIsListedOnceForEachNameOnTheRoadTab()
+        Dim PC30 As New ElriNia.cHP("", "X1", "", "Xi măng PC30", "tấn", 0.3, 1000, 1000, 1000, "VL", "", "", "")
+        Dim PC40 As New ElriNia.cHP("", "X1", "", "Xi măng PC40", "tấn", 0.2, 1200, 1200, 1200, "VL", "", "", "")
+        Dim PC30b As New ElriNia.cHP("", "X1", "", "Xi măng PC30", "tấn", 0.1, 1000, 1000, 1000, "VL", "", "", "")
+        Dim shown As String = OnMainWindow(
+            Sub(f)
+                ShowTab(f, "n_hm0", "CuocOto")
+                Dim Listed = f.UMainContents1.UHMEditor1.UVatLieu1.es_CuocOto.Data.Select("Nhom='VT'", "RowIndex")
+                Assert.Equal({"Xi măng PC30", "Xi măng PC40"}, Listed.Select(Function(r) CStr(r("TenVT"))).ToArray)
+                Assert.Equal({"1", "2"}, Listed.Select(Function(r) CStr(r("STT"))).ToArray)
+            End Sub, {PC30, PC40, PC30b})
+        Assert.Equal("", shown)
+    End Sub
+
     ' The material price sheet's method decides whose freight its site price adds: the cement's road freight worked out on
     ' the item's road tab (15,000) is not taken under "Nhập tay" (a new item's), whose site price adds the freight typed on
     ' the cement's own row (1,000 + 500); "Cộng cước VC" adds the road sheet's (1,000 + 15,000).
