@@ -226,10 +226,10 @@ Partial Public Class cCuocOto_89
                 R = New Rectangle(X, T, ColWidth(ColIndex_PhuongTien), H)
                 gr.DrawLine(Pens.Black, R.Right, R.Top, R.Right, R.Bottom)
             End If
-            ' HSPT is filled only while the HSPhuongTien column is visible, and LoaiDuong reads it
-            ' below, so this block must stay ahead of LoaiDuong. With HSPhuongTien hidden, HSPT
-            ' stays "" and the road type is never shaded disabled.
+            ' HSPT is read from the row whether or not the HSPhuongTien column is visible, so the
+            ' road type's lock shading below does not depend on scrolling.
             Dim HSPT As String = ""
+            R2.FromStr(1, 1, Converts.ToStr(.Item("HSPhuongTien"))) : HSPT = R2.Value
             If ColWidths(ColIndex_HSPhuongTien) > 1 AndAlso ColIndex_HSPhuongTien >= StartColumn Then
                 S = Converts.ToStr(.Item("HSPhuongTien"))
                 R2.FromStr(1, 1, S) : S = R2.Value
