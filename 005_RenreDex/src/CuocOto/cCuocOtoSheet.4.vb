@@ -637,7 +637,7 @@ Partial Public MustInherit Class cCuocOtoSheet
             AllColW += Me.ColWidths(C)
         Next
         RH = Me.RowHeaderWidth
-        For C As Integer = 0 To StartColumn
+        For C As Integer = 0 To StartColumn - 1
             RH -= Me.ColWidths(C)
         Next
         For Each HD In _Data.Select("(RowIndex>=" & StartRow & ")AND(Nhom='TH')", "RowIndex")
