@@ -86,6 +86,7 @@ Module mExport_NoiSuy
 
             ' Moves past the key row and leaves seven empty rows before the next output.
             RowIndex += 8
+            Return True
 
         Catch ex As Exception
             BrameNix.mEEr.Report(ex, "mExport_NoiSuy.Write_NoiSuy_Table", "", Nothing)
