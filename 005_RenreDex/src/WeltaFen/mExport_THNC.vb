@@ -493,7 +493,7 @@ Module mExport_THNC
                             sager = Converts.ToStr(WS.Cells("E" & iiD + 1).Value, "").ToLower
                             ' Headings whose text contains these words go to "NhomQ" and the rest
                             ' go to "NhomT". Only the first heading of each kind is recorded.
-                            Dim TU As Boolean = sager.Contains("quân") Or sager.Contains("bộ đội") Or sager.Contains("đươn vị")
+                            Dim TU As Boolean = sager.Contains("quân") Or sager.Contains("bộ đội") Or sager.Contains("đơn vị")
                             With WS.Range("A" & iiD + 1 & ":AA" & iiD + 1)
                                 .Font.Bold = True
                                 .Font.Color = Drawing.Color.Blue
@@ -526,6 +526,7 @@ Module mExport_THNC
                     '------------------------------------
                 End If
             End With
+            If HasNCD Then RowIndex += 2
             RowIndex += 1
 
             Return True
