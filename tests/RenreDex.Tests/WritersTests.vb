@@ -54,4 +54,23 @@ Public Class WritersTests
         Assert.True(RenreDex.WeltaFen.mExport_GGTXD.Write_GGTXD("", "", v))
         Assert.Equal(1680.0, Converts.ToDbl(v.ActiveWorkbook.Worksheets("GGTXD").Cells("H11").Value, 0))
     End Sub
+    ' A line whose formula names one symbol twice between the same signs (NC x 2% + NC x 3%) links both to its row:
+    ' 1000 x 1% + 500 x 2% + 500 x 3% = 35.
+    <Fact>
+    Public Sub THKPHM_SymbolNamedTwiceIsLinkedBothTimes()
+        If RenreDex.AppMain.MyCT Is Nothing Then RenreDex.AppMain.DA.CreateDefault()
+        RenreDex.ExportExcel_QT.mExport_THKPHM.HSCP_Map.Clear()
+        Dim mau As New RenreDex.Zendaria.cMauTHKPHM
+        mau.Lines = New RenreDex.Zendaria.cMauTHKPHMLine() {
+            New RenreDex.Zendaria.cMauTHKPHMLine("", "1", "Chi phí vật liệu", "VL", "", "1000", "1000"),
+            New RenreDex.Zendaria.cMauTHKPHMLine("", "2", "Chi phí nhân công", "NC", "", "500", "500"),
+            New RenreDex.Zendaria.cMauTHKPHMLine("", "", "Chi phí khác", "K", "VL x 1% + NC x 2% + NC x 3%", "", "VL x 1% + NC x 2% + NC x 3%")}
+        RenreDex.AppMain.MyCT.HangMucs(0).MauTHKPHM = mau
+        Dim v As New SpreadsheetGear.Windows.Forms.WorkbookView
+        v.ActiveWorkbook = Factory.GetWorkbookSet(ZentaLio.GetCultureInfos).Workbooks.Add()
+        Assert.True(RenreDex.ExportExcel_QT.mExport_THKPHM.Write_THKPHM(New RenreDex.Zendaria.EtaData.cHMData() {New RenreDex.Zendaria.EtaData.cHMData("Móng")}, v))
+        Dim ws As IWorksheet = v.ActiveWorkbook.Worksheets("THKPHM")
+        Assert.Equal("K", CStr(ws.Cells("D9").Value))
+        Assert.Equal(35.0, Converts.ToDbl(ws.Cells("F9").Value, 0), 6)
+    End Sub
 End Class
