@@ -73,4 +73,37 @@ Public Class WritersTests
         Assert.Equal("K", CStr(ws.Cells("D9").Value))
         Assert.Equal(35.0, Converts.ToDbl(ws.Cells("F9").Value, 0), 6)
     End Sub
+    ' Two works of the same quantity, each using the same material at a norm of 1/3 (0.3333333333): the PTVT sheet
+    ' keeps the norm rounded to 6 places, and a lookup with the norm as the grid holds it finds the material's row.
+    <Fact>
+    Public Sub PTVT_MaterialIsFoundByItsUnroundedNorm()
+        Dim t As New DataTable
+        For Each c As String In {"State", "STT", "MSCV", "TenCV", "DVTinh", "KLTC", "KLDM", "GiaGoc", "GiaHT", "C9", "C10", "C11", "C12", "C13", "C14", "C15", "C16", "Nhom"}
+            t.Columns.Add(c)
+        Next
+        t.Columns.Add("RowIndex", GetType(Integer)) : t.Columns.Add("Height", GetType(Integer))
+        For w As Integer = 0 To 1
+            t.Rows.Add("", CStr(w + 1), "AF.1111" & w, "Bê tông " & w, "m3", "3", "", "", "", "", "", "", "", "", "", "", "", "", 3 * w, 0)
+            t.Rows.Add("", "", "VL", "Vật liệu", "", "", "", "", "", "", "", "", "", "", "", "", "", "VL", 3 * w + 1, 0)
+            t.Rows.Add("", "", "V001", "Xi măng", "kg", "", "0.3333333333", "1000", "1000", "", "", "", "", "", "", "", "", "VL", 3 * w + 2, 0)
+        Next
+        Dim Keys() As String = {"0" & ConstDefinition.sp_iDataRow & "0", "0" & ConstDefinition.sp_iDataRow & "3", "0" & ConstDefinition.sp_iDataRow & "-1"}
+        Try
+            ' Each work's quantities sheet row, as the settlement's sheets map them (none written here).
+            RenreDex.mRowIndexs.PTVT_TienLuong.Item(Keys(0)) = "-1" : RenreDex.mRowIndexs.PTVT_TienLuong.Item(Keys(1)) = "-1"
+            RenreDex.mRowIndexs.TL_xlsTL.Item(Keys(2)) = "-1"
+            Dim hm As New RenreDex.Zendaria.EtaData.cHMData("Móng")
+            hm.Datas("GridPTVT") = t : hm.DatasInfos("GridPTVT") = ""
+            Dim v As New SpreadsheetGear.Windows.Forms.WorkbookView
+            v.ActiveWorkbook = Factory.GetWorkbookSet(ZentaLio.GetCultureInfos).Workbooks.Add()
+            v.ActiveWorkbook.Worksheets.Add().Name = "PTVT"
+            Assert.Equal("", BoxesShownBy(Sub() Assert.True(RenreDex.ExportExcel_QT.mExport_PTVT.Write_PTVT(New RenreDex.Zendaria.EtaData.cHMData() {hm}, v)), True))
+            ' The titles take rows 0-2 and the column header 3-4, so the two material rows are 7 and 10.
+            Dim r As Integer = RenreDex.ExportExcel_QT.mExport_PTVT.PTVT_Map_Find("VT", 0, 0, "V001", "Xi măng", "kg", 3, 0.3333333333, -1, "", 0, "")
+            Assert.Contains(r, {7, 10})
+        Finally
+            RenreDex.mRowIndexs.PTVT_TienLuong.Remove(Keys(0)) : RenreDex.mRowIndexs.PTVT_TienLuong.Remove(Keys(1))
+            RenreDex.mRowIndexs.TL_xlsTL.Remove(Keys(2))
+        End Try
+    End Sub
 End Class
