@@ -172,7 +172,7 @@ Partial Public Class cCuocOto_CaoBang
         With Me.chk_CoDinhTieuDe
             .Name = "chk_CoDinhTieuDe"
             .Text = "Cố định tiêu đề"
-            .Checked = CoTinhChiPhiHaoHut
+            .Checked = FreezeRowCount > 0
             .Location = New System.Drawing.Point(PosX + 3, 1)
             .Visible = True
             .AutoSize = True
