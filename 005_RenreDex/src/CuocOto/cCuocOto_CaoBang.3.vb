@@ -578,6 +578,8 @@ Partial Public Class cCuocOto_CaoBang
             FileNames = Nothing
         Catch ex As Exception
             BrameNix.mEEr.Report(ex, "RefreshDanhMucBangCuocOto", "", Nothing)
+        Finally
+            Lock_cb_DSBangCuoc_SelectedIndexChanged = False
         End Try
     End Sub
     Friend Overrides Sub InitBacHang()

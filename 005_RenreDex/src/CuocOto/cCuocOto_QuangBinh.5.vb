@@ -460,6 +460,8 @@ Namespace CuocOto
                 End If
             Catch ex As Exception
                 mEEr.Report(ex, "RefreshDanhMucBangCuocOto", "", Nothing)
+            Finally
+                Lock_cb_DSBangCuoc_SelectedIndexChanged = False
             End Try
         End Sub
 #End Region
