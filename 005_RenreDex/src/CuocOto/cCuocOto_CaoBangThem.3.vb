@@ -219,7 +219,7 @@ Partial Public Class cCuocOto_CaoBangThem
 
                 ' A material with no matching rows in the other work item ends the whole call with
                 ' False.
-                If Me._Data.Select("(MSVT='" & VT_MSVT & "')AND(TenVT='" & VT_TenVT & "')AND(DVTinh='" & VT_DVTinh & "')", "RowIndex") Is Nothing Then Return False
+                If Me._Data.Select("(MSVT='" & VT_MSVT.Replace("'", "''") & "')AND(TenVT='" & VT_TenVT.Replace("'", "''") & "')AND(DVTinh='" & VT_DVTinh.Replace("'", "''") & "')", "RowIndex") Is Nothing Then Return False
 
                 Dim NguonDT As DataTable = Nothing
                 If AppMain.MyCT.HangMucs(iHMIndex).GridData_CuocOto(False) Is Nothing Then Return False
@@ -228,12 +228,12 @@ Partial Public Class cCuocOto_CaoBangThem
                 NguonDT = MDBFunctions.Str2DataTable(DeCompressString(AppMain.MyCT.HangMucs(iHMIndex).GridData_CuocOto(False).Item("Data", "", True), ""))
                 If NguonDT Is Nothing Then Return False
 
-                Dim NguonDRs() As DataRow = NguonDT.Select("(MSVT='" & VT_MSVT & "')AND(TenVT='" & VT_TenVT & "')AND(DVTinh='" & VT_DVTinh & "')", "RowIndex")
+                Dim NguonDRs() As DataRow = NguonDT.Select("(MSVT='" & VT_MSVT.Replace("'", "''") & "')AND(TenVT='" & VT_TenVT.Replace("'", "''") & "')AND(DVTinh='" & VT_DVTinh.Replace("'", "''") & "')", "RowIndex")
                 If NguonDRs Is Nothing Then Return False
                 If NguonDRs.Length = 0 Then Return False
 
                 'Lay cac dong vat tu hien tai
-                Dim VTDRs() As DataRow = Me._Data.Select("(STT<>'')AND(MSVT='" & VT_MSVT & "')AND(TenVT='" & VT_TenVT & "')AND(DVTinh='" & VT_DVTinh & "')", "RowIndex")
+                Dim VTDRs() As DataRow = Me._Data.Select("(STT<>'')AND(MSVT='" & VT_MSVT.Replace("'", "''") & "')AND(TenVT='" & VT_TenVT.Replace("'", "''") & "')AND(DVTinh='" & VT_DVTinh.Replace("'", "''") & "')", "RowIndex")
                 Dim VTCol2 As New Hashtable              'Cac vat tu currently
                 If Not VTDRs Is Nothing Then
                     For i As Integer = 0 To VTDRs.Length - 1
@@ -253,7 +253,7 @@ Partial Public Class cCuocOto_CaoBangThem
                     sDat = Split(j, sp_iDataRow)
                     If sDat.Length <> 3 Then Continue For
 
-                    VTDRs = Me._Data.Select("(MSVT='" & sDat(0) & "')AND(TenVT='" & sDat(1) & "')AND(DVTinh='" & sDat(2) & "')", "RowIndex")
+                    VTDRs = Me._Data.Select("(MSVT='" & sDat(0).Replace("'", "''") & "')AND(TenVT='" & sDat(1).Replace("'", "''") & "')AND(DVTinh='" & sDat(2).Replace("'", "''") & "')", "RowIndex")
                     GanCungDuong(NguonDRs, VTDRs)
                 Next
             Next

@@ -81,7 +81,7 @@ Namespace CuocOto
                 End If
                 ' The target rows are fetched again because the resize above shifted RowIndex
                 ' values. Sorting by RowIndex pairs target row i with source row i.
-                VTDRs = Me._Data.Select("(MSVT='" & VTDRs(0)("MSVT") & "')AND(TenVT='" & VTDRs(0)("TenVT") & "')AND(DVTinh='" & VTDRs(0)("DVTinh") & "')", "RowIndex")
+                VTDRs = Me._Data.Select("(MSVT='" & ToStr(VTDRs(0)("MSVT"), "").Replace("'", "''") & "')AND(TenVT='" & ToStr(VTDRs(0)("TenVT"), "").Replace("'", "''") & "')AND(DVTinh='" & ToStr(VTDRs(0)("DVTinh"), "").Replace("'", "''") & "')", "RowIndex")
                 If VTDRs Is Nothing Then Return
                 ' If the counts still differ, nothing is copied, but the resize above is still
                 ' committed by AcceptChanges.
@@ -117,14 +117,14 @@ Namespace CuocOto
                 Dim MSVT As String = ToStr(New MiraLio.WelroVan.Range(1, 1, ToStr(_DataRowSelected("MSVT"), "")).Value, "").Trim.ToUpper
                 Dim TenVT As String = ToStr(New MiraLio.WelroVan.Range(1, 1, ToStr(_DataRowSelected("TenVT"), "")).Value, "").Trim
                 Dim DVTinh As String = ToStr(New MiraLio.WelroVan.Range(1, 1, ToStr(_DataRowSelected("DVTinh"), "")).Value, "").Trim
-                If Me._Data.Select(String.Concat("(MSVT='", MSVT, "')AND(TenVT='", TenVT, "')AND(DVTinh='", DVTinh, "')"), "RowIndex") Is Nothing Then Return False
+                If Me._Data.Select(String.Concat("(MSVT='", MSVT.Replace("'", "''"), "')AND(TenVT='", TenVT.Replace("'", "''"), "')AND(DVTinh='", DVTinh.Replace("'", "''"), "')"), "RowIndex") Is Nothing Then Return False
                 Dim _dTemp As DataTable = Nothing
                 If AppMain.MyCT.HangMucs(iHMIndex).GridData_CuocOto(False) Is Nothing Then Return False
                 ' The other item's grid is stored as a compressed string under "Data" and is
                 ' rebuilt here as a separate DataTable, so its rows are read only as a source.
                 _dTemp = MDBFunctions.Str2DataTable(CompressFuns.DeCompressString(AppMain.MyCT.HangMucs(iHMIndex).GridData_CuocOto(False).Item("Data", "", True), ""))
                 If _dTemp Is Nothing Then Return False
-                Dim VTDRs() As DataRow = _dTemp.Select(String.Concat("(MSVT='", MSVT, "')AND(TenVT='", TenVT, "')AND(DVTinh='", DVTinh, "')"), "RowIndex")
+                Dim VTDRs() As DataRow = _dTemp.Select(String.Concat("(MSVT='", MSVT.Replace("'", "''"), "')AND(TenVT='", TenVT.Replace("'", "''"), "')AND(DVTinh='", DVTinh.Replace("'", "''"), "')"), "RowIndex")
                 If VTDRs Is Nothing Then Return False
                 If VTDRs.Length = 0 Then Return False
                 Dim RowIDTemp As String
@@ -155,7 +155,7 @@ Namespace CuocOto
                     ' A value containing sp_iDataRow splits into more than three parts, and that
                     ' material is skipped without notice.
                     If VLID.Length = 3 Then
-                        DR_temp = Me._Data.Select(String.Concat("(MSVT='", VLID(0), "')AND(TenVT='", VLID(1), "')AND(DVTinh='", VLID(2), "')"), "RowIndex")
+                        DR_temp = Me._Data.Select(String.Concat("(MSVT='", VLID(0).Replace("'", "''"), "')AND(TenVT='", VLID(1).Replace("'", "''"), "')AND(DVTinh='", VLID(2).Replace("'", "''"), "')"), "RowIndex")
                         Me.GanCungDuong(VTDRs, DR_temp)
                     End If
                 Next
@@ -187,13 +187,13 @@ Namespace CuocOto
                 If acResults.Length <> 3 Then Return
                 If Me._Data Is Nothing Then Return
                 ' Here the source rows come from this same sheet.
-                Dim NguonDRs() As DataRow = Me._Data.Select(String.Concat("(MSVT='", acResults(0), "')AND(TenVT='", acResults(1), "')AND(DVTinh='", acResults(2), "')"), "RowIndex")
+                Dim NguonDRs() As DataRow = Me._Data.Select(String.Concat("(MSVT='", acResults(0).Replace("'", "''"), "')AND(TenVT='", acResults(1).Replace("'", "''"), "')AND(DVTinh='", acResults(2).Replace("'", "''"), "')"), "RowIndex")
                 If NguonDRs Is Nothing Then Return
                 If NguonDRs.Length = 0 Then Return
                 Dim _DataRowSelected As DataRow
                 _DataRowSelected = Me.DataRow(Me.RangeSelected.RowIndex)
                 If _DataRowSelected Is Nothing Then Return
-                If Me._Data.Select("(MSVT='" & _DataRowSelected("MSVT") & "')AND(TenVT='" & _DataRowSelected("TenVT") & "')AND(DVTinh='" & _DataRowSelected("DVTinh") & "')", "RowIndex") Is Nothing Then Return
+                If Me._Data.Select("(MSVT='" & ToStr(_DataRowSelected("MSVT"), "").Replace("'", "''") & "')AND(TenVT='" & ToStr(_DataRowSelected("TenVT"), "").Replace("'", "''") & "')AND(DVTinh='" & ToStr(_DataRowSelected("DVTinh"), "").Replace("'", "''") & "')", "RowIndex") Is Nothing Then Return
                 Dim VTDR() As DataRow = Me._Data.Select(String.Concat("(STT<>'')AND(RowIndex>=", Me.RangeSelected.RowIndex, ")AND(RowIndex<=", Me.RangeSelected.BottomRowIndex, ")"), "RowIndex")
                 Dim htVLs As New Hashtable
                 If VTDR IsNot Nothing Then
@@ -212,7 +212,7 @@ Namespace CuocOto
                 For Each VLID In htVLs.Keys
                     acResults = Split(VLID, ConstDefinition.sp_iDataRow)
                     If acResults.Length = 3 Then
-                        VTDR = Me._Data.Select(String.Concat("(MSVT='", acResults(0), "')AND(TenVT='", acResults(1), "')AND(DVTinh='", acResults(2), "')"), "RowIndex")
+                        VTDR = Me._Data.Select(String.Concat("(MSVT='", acResults(0).Replace("'", "''"), "')AND(TenVT='", acResults(1).Replace("'", "''"), "')AND(DVTinh='", acResults(2).Replace("'", "''"), "')"), "RowIndex")
                         Me.GanCungDuong(NguonDRs, VTDR)
                     End If
                 Next

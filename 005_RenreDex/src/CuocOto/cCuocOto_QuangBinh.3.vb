@@ -124,7 +124,7 @@ Namespace CuocOto
                 ' RowRemove and ThemDongCuoc change the table, so the target rows are selected
                 ' again by material and RowIndex order before copying. The copy runs only when the
                 ' two counts match; otherwise no route column is changed.
-                VTDRs = Me._Data.Select("(MSVT='" & VTDRs(0)("MSVT") & "')AND(TenVT='" & VTDRs(0)("TenVT") & "')AND(DVTinh='" & VTDRs(0)("DVTinh") & "')", "RowIndex")
+                VTDRs = Me._Data.Select("(MSVT='" & ToStr(VTDRs(0)("MSVT"), "").Replace("'", "''") & "')AND(TenVT='" & ToStr(VTDRs(0)("TenVT"), "").Replace("'", "''") & "')AND(DVTinh='" & ToStr(VTDRs(0)("DVTinh"), "").Replace("'", "''") & "')", "RowIndex")
 
                 If VTDRs Is Nothing Then Exit Sub
                 If VTDRs.Length = NguonDRs.Length Then
@@ -161,7 +161,7 @@ Namespace CuocOto
                 Dim xTenVT As String = ToStr((New WelroVan.Range(1, 1, ToStr(xDR("TenVT"), ""))).Value, "").Trim
                 Dim xDVTinh As String = ToStr((New WelroVan.Range(1, 1, ToStr(xDR("DVTinh"), ""))).Value, "").Trim
 
-                Dim xVTDRs() As DataRow = Me._Data.Select("(MSVT='" & xMSVT & "')AND(TenVT='" & xTenVT & "')AND(DVTinh='" & xDVTinh & "')", "RowIndex")
+                Dim xVTDRs() As DataRow = Me._Data.Select("(MSVT='" & xMSVT.Replace("'", "''") & "')AND(TenVT='" & xTenVT.Replace("'", "''") & "')AND(DVTinh='" & xDVTinh.Replace("'", "''") & "')", "RowIndex")
                 If xVTDRs Is Nothing Then Return False
 
                 Dim xDataTable As DataTable = Nothing
@@ -172,7 +172,7 @@ Namespace CuocOto
                 xDataTable = EtaMDB.MDBFunctions.Str2DataTable(FenveVia.Compression.CompressFuns.DeCompressString(AppMain.MyCT.HangMucs(iHMIndex).GridData_CuocOto(False)("Data", "", True), ""))
                 If xDataTable Is Nothing Then Return False
 
-                Dim xNguonDRs() As DataRow = xDataTable.Select("(MSVT='" & xMSVT & "')AND(TenVT='" & xTenVT & "')AND(DVTinh='" & xDVTinh & "')", "RowIndex")
+                Dim xNguonDRs() As DataRow = xDataTable.Select("(MSVT='" & xMSVT.Replace("'", "''") & "')AND(TenVT='" & xTenVT.Replace("'", "''") & "')AND(DVTinh='" & xDVTinh.Replace("'", "''") & "')", "RowIndex")
                 If xNguonDRs Is Nothing Then Return False
                 If xNguonDRs.Length = 0 Then Return False
 
@@ -203,7 +203,7 @@ Namespace CuocOto
                 For Each xKey In xHash.Keys
                     xSplit = Split(xKey, ConstDefinition.sp_iDataRow)
                     If xSplit.Length = 3 Then
-                        xVTDRs = Me._Data.Select("(MSVT='" & xSplit(0) & "')AND(TenVT='" & xSplit(1) & "')AND(DVTinh='" & xSplit(2) & "')", "RowIndex")
+                        xVTDRs = Me._Data.Select("(MSVT='" & xSplit(0).Replace("'", "''") & "')AND(TenVT='" & xSplit(1).Replace("'", "''") & "')AND(DVTinh='" & xSplit(2).Replace("'", "''") & "')", "RowIndex")
                         Me.GanCungDuong(xNguonDRs, xVTDRs)
                     End If
                 Next
@@ -242,14 +242,14 @@ Namespace CuocOto
                 If Me._Data Is Nothing Then Exit Sub
                 ' The source rows are taken from this same sheet. Targets are found and copied the
                 ' same way as in CopyCungDuongTuHMKhac.
-                Dim xNguonDRs() As DataRow = Me._Data.Select("(MSVT='" & xSplit(0) & "')AND(TenVT='" & xSplit(1) & "')AND(DVTinh='" & xSplit(2) & "')", "RowIndex")
+                Dim xNguonDRs() As DataRow = Me._Data.Select("(MSVT='" & xSplit(0).Replace("'", "''") & "')AND(TenVT='" & xSplit(1).Replace("'", "''") & "')AND(DVTinh='" & xSplit(2).Replace("'", "''") & "')", "RowIndex")
                 If xNguonDRs Is Nothing Then Exit Sub
                 If xNguonDRs.Length = 0 Then Exit Sub
 
                 Dim xDR As DataRow = Me.DataRow(Me.RangeSelected.RowIndex)
                 If xDR Is Nothing Then Exit Sub
 
-                Dim xVTDRs() As DataRow = Me._Data.Select("(MSVT='" & xDR("MSVT") & "')AND(TenVT='" & xDR("TenVT") & "')AND(DVTinh='" & xDR("DVTinh") & "')", "RowIndex")
+                Dim xVTDRs() As DataRow = Me._Data.Select("(MSVT='" & ToStr(xDR("MSVT"), "").Replace("'", "''") & "')AND(TenVT='" & ToStr(xDR("TenVT"), "").Replace("'", "''") & "')AND(DVTinh='" & ToStr(xDR("DVTinh"), "").Replace("'", "''") & "')", "RowIndex")
                 If xVTDRs Is Nothing Then Exit Sub
                 xVTDRs = Me._Data.Select("(STT<>'')AND(RowIndex>=" & Me.RangeSelected.RowIndex & ")AND(RowIndex<=" & Me.RangeSelected.BottomRowIndex & ")", "RowIndex")
                 Dim xHash As New Hashtable
@@ -269,7 +269,7 @@ Namespace CuocOto
                 For Each xKey In xHash.Keys
                     xSplit = Split(xKey, ConstDefinition.sp_iDataRow)
                     If xSplit.Length = 3 Then
-                        xVTDRs = Me._Data.Select("(MSVT='" & xSplit(0) & "')AND(TenVT='" & xSplit(1) & "')AND(DVTinh='" & xSplit(2) & "')", "RowIndex")
+                        xVTDRs = Me._Data.Select("(MSVT='" & xSplit(0).Replace("'", "''") & "')AND(TenVT='" & xSplit(1).Replace("'", "''") & "')AND(DVTinh='" & xSplit(2).Replace("'", "''") & "')", "RowIndex")
                         Me.GanCungDuong(xNguonDRs, xVTDRs)
                     End If
                 Next
