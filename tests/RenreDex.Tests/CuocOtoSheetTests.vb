@@ -100,6 +100,29 @@ Public Class CuocOtoSheetTests
         Assert.Equal("Block", CStr(b("GiaVLBQDenChanCT")))
     End Sub
 
+    ' Quảng Bình, "copy the route of ..." with the sand (two rows) selected: the cement (three rows) takes the route of
+    ' the stone (one row); the cement's own two further legs go, the sand keeps both its rows.
+    <Fact>
+    Public Sub QuangBinh_RouteCopiedOntoAMaterialDropsItsOwnSurplusRowsOnly()
+        Dim s As New cCuocOto_QuangBinh
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        QBRow(t, 9, "Nhom", "VT", "MSVT", "C1", "TenVT", "Cát vàng", "DVTinh", "m3", "CuLy", "2")
+        QBRow(t, 10, "Nhom", "", "MSVT", "C1", "TenVT", "Cát vàng", "DVTinh", "m3", "CuLy", "1")
+        QBRow(t, 11, "Nhom", "VT", "MSVT", "X1", "TenVT", "Xi măng", "DVTinh", "tấn", "CuLy", "3")
+        QBRow(t, 12, "Nhom", "", "MSVT", "X1", "TenVT", "Xi măng", "DVTinh", "tấn", "CuLy", "4")
+        QBRow(t, 13, "Nhom", "", "MSVT", "X1", "TenVT", "Xi măng", "DVTinh", "tấn", "CuLy", "5")
+        QBRow(t, 14, "Nhom", "VT", "MSVT", "D1", "TenVT", "Đá 1x2", "DVTinh", "m3", "CuLy", "7")
+        s.Data = t
+        s.RangeSelected = New MiraLio.WelroVan.Range(9, 2, 2, 1)
+        GetType(cCuocOto_QuangBinh).GetMethod("GanCungDuong", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(s, _
+            New Object() {t.Select("MSVT='D1'", "RowIndex"), t.Select("MSVT='X1'", "RowIndex")})
+        Assert.Equal(New Integer() {9, 10}, t.Select("MSVT='C1'", "RowIndex").Select(Function(r) CInt(r("RowIndex"))).ToArray())
+        Dim XiMang() As DataRow = t.Select("MSVT='X1'", "RowIndex")
+        Assert.Equal(New Integer() {11}, XiMang.Select(Function(r) CInt(r("RowIndex"))).ToArray())
+        Assert.Equal("7", CStr(XiMang(0)("CuLy")))
+    End Sub
+
     ' Cao Bằng: a material of 1.5 t per unit (goods class factor 1.1) goes 2 km on a class 1 road, then 1 km on a class 2
     ' road; each leg takes its class's rate at the whole route (3 km, linear). Loading 0.5 workday at the wage of row 3,
     ' loss 2% of the price.
@@ -142,6 +165,35 @@ Public Class CuocOtoSheetTests
         Assert.Equal(17450.4, Value(t.Rows(2)("ThanhTienVC")), 6)
         Assert.Equal(10470.24, Value(t.Rows(3)("ThanhTienVC")), 6)
         Assert.Equal(129920.64, Value(t.Rows(2)("TongCuoc")), 6)
+    End Sub
+
+    ' Cao Bằng thêm, "copy the route of ..." with the sand (two rows) selected: the cement (three rows) takes the route of
+    ' the stone (one row); the cement's own two further legs go, the sand keeps both its rows.
+    <Fact>
+    Public Sub CaoBangThem_RouteCopiedOntoAMaterialDropsItsOwnSurplusRowsOnly()
+        Dim s As New cCuocOto_CaoBangThem
+        s.DataClear()
+        Dim t As DataTable = s.Data
+        t.Rows.Add(s.NewRowArr("", "1", "C1", "Cát vàng", "m3", "1.5", "", "100000", "Bậc 1", "1", "Ô tô", "1", "Loại 1", "2", "", "", "", "", _
+                               "", "", "", "", "", "", "VT", "", 8, 20, "", ""))
+        t.Rows.Add(s.NewRowArr("", "", "C1", "Cát vàng", "m3", "", "", "", "", "", "Ô tô", "1", "Loại 2", "1", "", "", "", "", _
+                               "", "", "", "", "", "", "", "", 9, 20, "", ""))
+        t.Rows.Add(s.NewRowArr("", "2", "X1", "Xi măng", "tấn", "1", "", "1000000", "Bậc 1", "1", "Ô tô", "1", "Loại 1", "3", "", "", "", "", _
+                               "", "", "", "", "", "", "VT", "", 10, 20, "", ""))
+        t.Rows.Add(s.NewRowArr("", "", "X1", "Xi măng", "tấn", "", "", "", "", "", "Ô tô", "1", "Loại 2", "4", "", "", "", "", _
+                               "", "", "", "", "", "", "", "", 11, 20, "", ""))
+        t.Rows.Add(s.NewRowArr("", "", "X1", "Xi măng", "tấn", "", "", "", "", "", "Ô tô", "1", "Loại 3", "5", "", "", "", "", _
+                               "", "", "", "", "", "", "", "", 12, 20, "", ""))
+        t.Rows.Add(s.NewRowArr("", "3", "D1", "Đá 1x2", "m3", "1.6", "", "200000", "Bậc 1", "1", "Ô tô", "1", "Loại 1", "7", "", "", "", "", _
+                               "", "", "", "", "", "", "VT", "", 13, 20, "", ""))
+        s.Data = t
+        s.RangeSelected = New MiraLio.WelroVan.Range(8, 2, 2, 1)
+        GetType(cCuocOto_CaoBangThem).GetMethod("GanCungDuong", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(s, _
+            New Object() {t.Select("MSVT='D1'", "RowIndex"), t.Select("MSVT='X1'", "RowIndex")})
+        Assert.Equal(New Integer() {8, 9}, t.Select("MSVT='C1'", "RowIndex").Select(Function(r) CInt(r("RowIndex"))).ToArray())
+        Dim XiMang() As DataRow = t.Select("MSVT='X1'", "RowIndex")
+        Assert.Equal(New Integer() {10}, XiMang.Select(Function(r) CInt(r("RowIndex"))).ToArray())
+        Assert.Equal("7", CStr(XiMang(0)("CuLy")))
     End Sub
 
     ' Quảng Ninh: the goods groups of its rate table are offered on a material's group cell; choosing one gives the
