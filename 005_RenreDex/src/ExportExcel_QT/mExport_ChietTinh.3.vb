@@ -336,7 +336,7 @@ Partial Module mExport_ChietTinh
                   If MSVTStr = "" Then
                     DataStr = Rows(cni)("ThanhPhanHP")
                     CellPos.FromStr(1, 1, DataStr)
-                    DataStr = Converts.ToStr(CellPos.Value, "").Substring(3)
+                    DataStr = Mid(Converts.ToStr(CellPos.Value, ""), 4)
                     If DataStr.ToLower.Contains("theo đơn giá") Then WSCT.Cells(RowIndex, 7).Formula = "='" & WSName_KLQT & "'!P" & KLQTRow + 1
                   End If
                 End If
@@ -352,7 +352,7 @@ Partial Module mExport_ChietTinh
                   If MSVTStr = "" Then
                     DataStr = Rows(cni)("ThanhPhanHP")
                     CellPos.FromStr(1, 1, DataStr)
-                    DataStr = Converts.ToStr(CellPos.Value, "").Substring(3)
+                    DataStr = Mid(Converts.ToStr(CellPos.Value, ""), 4)
                     If DataStr.ToLower.Contains("theo đơn giá") Then WSCT.Cells(RowIndex, 7).Formula = "='" & WSName_KLQT & "'!N" & KLQTRow + 1
                   End If
                 End If
