@@ -304,7 +304,7 @@ Partial Module mExport_ChietTinh
                                     ElseIf MSVT_Row = "" Then
                                         Value1 = SortedRows(imaxrw)("ThanhPhanHP")
                                         rc.FromStr(1, 1, Value1)
-                                        Value1 = Converts.ToStr(rc.Value, "").Substring(3)
+                                        Value1 = Mid(Converts.ToStr(rc.Value, ""), 4)
                                         ' Rows without a code priced "theo đơn giá" take their
                                         ' price from the item's KLQT row. Here that is column Q
                                         ' for machines.
@@ -322,7 +322,7 @@ Partial Module mExport_ChietTinh
                                     ElseIf MSVT_Row = "" Then
                                         Value1 = SortedRows(imaxrw)("ThanhPhanHP")
                                         rc.FromStr(1, 1, Value1)
-                                        Value1 = Converts.ToStr(rc.Value, "").Substring(3)
+                                        Value1 = Mid(Converts.ToStr(rc.Value, ""), 4)
                                         If Value1.ToLower.Contains("theo đơn giá") Then
                                             .Cells(RowIndex, 7).Formula = "='" & mExportExcFile.WSName_KLQT & "'!P" & CStr(TLRowIndex + 1)
                                         End If
@@ -336,7 +336,7 @@ Partial Module mExport_ChietTinh
                                     ElseIf MSVT_Row = "" Then
                                         Value1 = SortedRows(imaxrw)("ThanhPhanHP")
                                         rc.FromStr(1, 1, Value1)
-                                        Value1 = Converts.ToStr(rc.Value, "").Substring(3)
+                                        Value1 = Mid(Converts.ToStr(rc.Value, ""), 4)
                                         If Value1.ToLower.Contains("theo đơn giá") Then
                                             ' For materials, "phụ" in the label selects KLQT
                                             ' column O, and otherwise column N.
