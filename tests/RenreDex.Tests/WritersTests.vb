@@ -106,4 +106,43 @@ Public Class WritersTests
             RenreDex.mRowIndexs.TL_xlsTL.Remove(Keys(2))
         End Try
     End Sub
+    ' The wide "ĐGTH" layout with the materials parts in one column (DGTH99_GopVLCVoiVLP): a work whose breakdown has no
+    ' main materials group ("-1" in its "Chiết tính" rows) takes its auxiliary materials row alone in G.
+    <Fact>
+    Public Sub DGTHWide_MaterialsInOneColumnWithoutMainMaterialsTakeTheAuxiliaryRow()
+        Dim t As New DataTable
+        For c As Integer = 0 To 19 : t.Columns.Add("C" & c).DefaultValue = "" : Next
+        For Each n As String In {"Nhom", "STT", "MSCV", "TenCV", "DVTinh", "KL", "DonGia", "RowIndex"} : t.Columns.Add(n).DefaultValue = "" : Next
+        t.Rows.Add(t.NewRow()) : t.Rows(0)("Nhom") = "TH" : t.Rows(0)("RowIndex") = "0"
+        t.Rows.Add(t.NewRow()) : t.Rows(1)("Nhom") = "CV" : t.Rows(1)("RowIndex") = "1"
+        t.Rows(1)("STT") = "1" : t.Rows(1)("MSCV") = "AF.111" : t.Rows(1)("TenCV") = "Bê tông" : t.Rows(1)("DVTinh") = "m3" : t.Rows(1)("DonGia") = "300"
+        Dim hm As New RenreDex.Zendaria.EtaData.cHMData("Móng")
+        hm.Datas.Add("GridDGTH", t)
+        ' The breakdown export's map of the work to its groups' rows ("Chiết tính" is written first).
+        Dim map As Hashtable = CType(GetType(RenreDex.ExportExcel_QT.mExport_ChietTinh).GetField("ChietTinh_CVMap", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), Hashtable)
+        map.Clear()
+        map.Add(RenreDex.ExportExcel_QT.mExport_ChietTinh.ChietTinh_CVMap_GetKey(0, "1", "AF.111", "Bê tông", "m3", 300), "-1;7;9;11")
+        Dim v As New SpreadsheetGear.Windows.Forms.WorkbookView
+        v.ActiveWorkbook = Factory.GetWorkbookSet(ZentaLio.GetCultureInfos).Workbooks.Add()
+        v.ActiveWorkbook.Worksheets(0).Name = "ĐGTH"
+        Dim ct As IWorksheet = v.ActiveWorkbook.Worksheets.Add()
+        ct.Name = "Chiết tính"
+        ct.Cells("J1").Value = "BẢNG CHIẾT TÍNH" : ct.Cells("J8").Value = 120
+        Dim Gop As Boolean = RenreDex.AppMain.DGTH99_GopVLCVoiVLP
+        RenreDex.AppMain.DGTH99_GopVLCVoiVLP = True
+        Try
+            Assert.True(RenreDex.ExportExcel_QT.mExport_DGTH.Write_DGTH(New RenreDex.Zendaria.EtaData.cHMData() {hm}, v))
+        Finally
+            RenreDex.AppMain.DGTH99_GopVLCVoiVLP = Gop
+        End Try
+        v.ActiveWorkbook.WorkbookSet.Calculate()
+        Assert.Equal(120.0, Converts.ToDbl(v.ActiveWorkbook.Worksheets("ĐGTH").Cells("G2").Value, 0))
+    End Sub
+    ' The breakdown export moves a row's formula with the row (10 rows down here): the coefficient typed with spaces
+    ' "(1 + G12)" points at G22, and a formula of two sums times a coefficient keeps all three factors.
+    <Fact>
+    Public Sub BreakdownFormulasMoveWithTheirRow()
+        Assert.Equal("(1+G22)", RenreDex.ExportExcel_QT.mExport_ChietTinh.RelocateFormula("(1 + G12)", 10, 20))
+        Assert.Equal("(J21+J22)*(J23+J24)*G25", RenreDex.ExportExcel_QT.mExport_ChietTinh.RelocateFormula("=(J11+J12)*(J13+J14)*G15", 14, 24))
+    End Sub
 End Class
