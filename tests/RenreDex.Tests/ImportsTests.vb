@@ -63,6 +63,12 @@ Public Class ImportsTests
     Assert.Equal(3, RenreDex.DiaDiem.GetVung("Tỉnh lạ", "Huyện X"))
   End Sub
 
+  ' Khánh Hòa's district Cam Lâm is in region III, as Diên Khánh and Vạn Ninh.
+  <Fact>
+  Public Sub CamLamInKhanhHoaGivesRegionIII()
+    Assert.Equal(3, RenreDex.DiaDiem.GetVung("Khánh Hòa", "Huyện Cam Lâm"))
+  End Sub
+
   <Fact>
   Public Sub ExcelFileGivesItsWorksAndQuantities()
     Dim wb As New NPOI.HSSF.UserModel.HSSFWorkbook()
