@@ -180,13 +180,13 @@ Partial Public Class cCuocTC_DienBien
             Dim str() As String = Split(vCopyTag, ConstDefinition.sp_iDataRow)
             If str.Length <> 3 Then Exit Sub
             If _Data Is Nothing Then Exit Sub
-            Dim nRows() As DataRow = _Data.Select("(MSVT='" & str(0) & "')AND(TenVT='" & str(1) & "')AND(DVTinh='" & str(2) & "')", "RowIndex")
+            Dim nRows() As DataRow = _Data.Select("(MSVT='" & str(0).Replace("'", "''") & "')AND(TenVT='" & str(1).Replace("'", "''") & "')AND(DVTinh='" & str(2).Replace("'", "''") & "')", "RowIndex")
             If nRows Is Nothing Then Exit Sub
             If nRows.Length = 0 Then Exit Sub
 
             Dim Row As DataRow = DataRow(RangeSelected.RowIndex)
             If Row Is Nothing Then Exit Sub
-            If _Data.Select("(MSVT='" & Row("MSVT") & "')AND(TenVT='" & Row("TenVT") & "')AND(DVTinh='" & Row("DVTinh") & "')", "RowIndex") Is Nothing Then Exit Sub
+            If _Data.Select("(MSVT='" & BrameNix.Converts.ToStr(Row("MSVT"), "").Replace("'", "''") & "')AND(TenVT='" & BrameNix.Converts.ToStr(Row("TenVT"), "").Replace("'", "''") & "')AND(DVTinh='" & BrameNix.Converts.ToStr(Row("DVTinh"), "").Replace("'", "''") & "')", "RowIndex") Is Nothing Then Exit Sub
 
             ' Every distinct material in the selected rows receives the source material's route
             ' rows.
@@ -210,7 +210,7 @@ Partial Public Class cCuocTC_DienBien
             For Each vCopyTag In orT.Keys
                 str = Split(vCopyTag, ConstDefinition.sp_iDataRow)
                 If str.Length = 3 Then
-                    oRows = _Data.Select("(MSVT='" & str(0) & "')AND(TenVT='" & str(1) & "')AND(DVTinh='" & str(2) & "')", "RowIndex")
+                    oRows = _Data.Select("(MSVT='" & str(0).Replace("'", "''") & "')AND(TenVT='" & str(1).Replace("'", "''") & "')AND(DVTinh='" & str(2).Replace("'", "''") & "')", "RowIndex")
                     GanCungDuong(nRows, oRows)
                 End If
             Next
