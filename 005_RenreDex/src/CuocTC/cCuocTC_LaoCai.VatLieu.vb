@@ -172,13 +172,13 @@ Namespace CuocTC
                 If VTSplit.Length <> 3 Then Exit Sub
                 If _Data Is Nothing Then Exit Sub
 
-                Dim iSourceDRs() As DataRow = _Data.Select("(MSVT='" & VTSplit(0) & "')AND(TenVT='" & VTSplit(1) & "')AND(DVTinh='" & VTSplit(2) & "')", "RowIndex")
+                Dim iSourceDRs() As DataRow = _Data.Select("(MSVT='" & VTSplit(0).Replace("'", "''") & "')AND(TenVT='" & VTSplit(1).Replace("'", "''") & "')AND(DVTinh='" & VTSplit(2).Replace("'", "''") & "')", "RowIndex")
                 If iSourceDRs Is Nothing Then Exit Sub
                 If iSourceDRs.Length = 0 Then Exit Sub
                 Dim iDR As DataRow = DataRow(RangeSelected.RowIndex)
                 If iDR Is Nothing Then Exit Sub
-                Dim iDRs() As DataRow = _Data.Select("(MSVT='" & iDR.Item("MSVT") & "')" & "AND(TenVT='" _
-                & iDR.Item("TenVT") & "')AND(DVTinh='" & iDR.Item("DVTinh") & "')", "RowIndex")
+                Dim iDRs() As DataRow = _Data.Select("(MSVT='" & BrameNix.Converts.ToStr(iDR.Item("MSVT"), "").Replace("'", "''") & "')" & "AND(TenVT='" _
+                & BrameNix.Converts.ToStr(iDR.Item("TenVT"), "").Replace("'", "''") & "')AND(DVTinh='" & BrameNix.Converts.ToStr(iDR.Item("DVTinh"), "").Replace("'", "''") & "')", "RowIndex")
                 If iDRs Is Nothing Then Exit Sub
 
 
@@ -209,7 +209,7 @@ Namespace CuocTC
                 For Each iDVT In KeepVTCuoc.Keys
                     VTSplit = Split(iDVT, BrameNix.ConstDefinition.sp_iDataRow)
                     If VTSplit.Length = 3 Then
-                        iSelDRs = _Data.Select("(MSVT='" & VTSplit(0) & "')" & "AND(TenVT='" & VTSplit(1) & "')AND(DVTinh='" & VTSplit(2) & "')", "RowIndex")
+                        iSelDRs = _Data.Select("(MSVT='" & VTSplit(0).Replace("'", "''") & "')" & "AND(TenVT='" & VTSplit(1).Replace("'", "''") & "')AND(DVTinh='" & VTSplit(2).Replace("'", "''") & "')", "RowIndex")
                         GanCungDuong(iSourceDRs, iSelDRs)
                     End If
                 Next
