@@ -512,7 +512,7 @@ Partial Public Class cCuocTC_DongThap
                 DVTinh = BrameNix.Converts.ToStr(.Item("DVTinh"), "")
             End With
 
-            DRKey = MSVT.ToUpper & sp_iDataRow & TenVT & sp_iDataRow & DVTinh
+            DRKey = MSVT.Trim.ToUpper & sp_iDataRow & TenVT & sp_iDataRow & DVTinh
             ' A material that already has saved freight lines is rebuilt from them. Otherwise it
             ' gets one default row: transport "Phương tiện thô sơ", coefficient 1, distance 0 and
             ' price 0. RowIndex is passed ByRef and advanced past every row written, so the caller
