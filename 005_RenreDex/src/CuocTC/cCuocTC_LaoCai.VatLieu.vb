@@ -523,7 +523,7 @@ Namespace CuocTC
 
                 ' A material already routed is keyed by MSVT (upper-cased), TenVT and DVTinh. It
                 ' gets its stored route lines back instead of a fresh default row.
-                iDVT = iMSVT.ToUpper & BrameNix.ConstDefinition.sp_iDataRow & iTenVT & BrameNix.ConstDefinition.sp_iDataRow & iDVTinh
+                iDVT = iMSVT.Trim.ToUpper & BrameNix.ConstDefinition.sp_iDataRow & iTenVT & BrameNix.ConstDefinition.sp_iDataRow & iDVTinh
                 If VTDaTinhCuoc.ContainsKey(iDVT) Then
                     Return FillDataRow_CuocLines(VTDaTinhCuoc.Item(iDVT), STT, RowIndex)
                 End If
