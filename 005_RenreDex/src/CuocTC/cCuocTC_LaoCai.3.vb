@@ -226,10 +226,10 @@ Namespace CuocTC
 					TaoCTVT()
 				End If
 
-				' Rows are sorted by MSVT only, and a material is merged only with the row just
+				' Rows are sorted by code, name and unit, and a material is merged with the row just
 				' before it. Two rows with the same code but different names or units therefore
 				' each get their own line.
-				drs = CurentHM.CTVT.Data.Select("(LoaiHP='VL')AND(MSVT<>'ZV999')AND(VTGroup<>'TT')", "MSVT")
+				drs = CurentHM.CTVT.Data.Select("(LoaiHP='VL')AND(MSVT<>'ZV999')AND(VTGroup<>'TT')", "MSVT, TenVT, DVTinh")
 				If drs IsNot Nothing Then
 					If drs.Length > 0 Then
 						Dim LastVT As String = ""
