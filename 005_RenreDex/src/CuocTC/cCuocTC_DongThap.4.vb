@@ -306,7 +306,7 @@ Public Function _FillData() As Boolean
             End If
         End If
 
-        Dim aVLs() As DataRow = AppMain.CurentHM.CTVT.Data.Select("(LoaiHP='VL')AND(MSVT<>'ZV999')AND(VTGroup<>'TT')", "MSVT")
+        Dim aVLs() As DataRow = AppMain.CurentHM.CTVT.Data.Select("(LoaiHP='VL')AND(MSVT<>'ZV999')AND(VTGroup<>'TT')", "MSVT, TenVT, DVTinh")
         If aVLs Is Nothing Then GoTo NextActive
         If aVLs.Length = 0 Then GoTo NextActive
         Dim VTCurent As String = ""
@@ -314,7 +314,7 @@ Public Function _FillData() As Boolean
         Dim STT As Integer = 1
         For i = 0 To aVLs.Length - 1
             cvCurent = aVLs(i).Item("MSVT") & "<>" & aVLs(i).Item("TenVT") & "<>" & aVLs(i).Item("DVTinh")
-            ' Materials are sorted by MSVT, and only the first row of each consecutive
+            ' Materials are sorted by MSVT, TenVT and DVTinh, and only the first row of each consecutive
             ' MSVT<>TenVT<>DVTinh run is filled. STT counts distinct materials, not source rows.
             If Not cvCurent = VTCurent Then
                 FillDataRow(aVLs(i), STT, CurRowIndex)
