@@ -45,9 +45,9 @@ Partial Public Class cCuocTC_DongThap
                             ' Rows 0 to 4 hold the title and header rows, so only data rows raise
                             ' the event. A sum of 2 means r2 is a single cell, reported as column
                             ' letters plus a 1-based row number.
-                            If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(ABCHex(RangeSelected.ColumnIndex) & RangeSelected.RowIndex + 1, DataRow(RangeSelected.RowIndex), RangeSelected)
-                        ElseIf RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then
-                            RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", DataRow(RangeSelected.RowIndex), RangeSelected)
+                            If RowCount > 0 AndAlso r2.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(ABCHex(r2.ColumnIndex) & r2.RowIndex + 1, DataRow(r2.RowIndex), r2)
+                        ElseIf RowCount > 0 AndAlso r2.RowIndex > 4 Then
+                            RaiseEvent RangeSelectionChanged(r2.RowCount & "R x " & r2.ColumnCount & "C", DataRow(r2.RowIndex), r2)
                         End If
                     End If
                     ' The null check guards every comparison. The block runs whenever the dragged
