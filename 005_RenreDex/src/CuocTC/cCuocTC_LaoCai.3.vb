@@ -548,12 +548,12 @@ Namespace CuocTC
 								' is reported by column and 1-based row; a block is reported as
 								' "nR x mC".
 								If CR.ColumnCount + CR.RowCount = 2 Then
-									If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then
-										RaiseEvent RangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & RangeSelected.RowIndex + 1, Me.DataRow(RangeSelected.RowIndex), RangeSelected)
+									If RowCount > 0 AndAlso CR.RowIndex > 4 Then
+										RaiseEvent RangeSelectionChanged(mMath.ABCHex(CR.ColumnIndex) & CR.RowIndex + 1, Me.DataRow(CR.RowIndex), CR)
 									End If
 								Else
-									If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then
-										RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", Me.DataRow(RangeSelected.RowIndex), RangeSelected)
+									If RowCount > 0 AndAlso CR.RowIndex > 4 Then
+										RaiseEvent RangeSelectionChanged(CR.RowCount & "R x " & CR.ColumnCount & "C", Me.DataRow(CR.RowIndex), CR)
 									End If
 								End If
 							End If
