@@ -1069,9 +1069,9 @@ ve_luoi:
                 If ColumnIndex = ColIndex_ChiPhiKhac Then
                     DR.Item(ColumnIndex) = ""
                 ElseIf ColumnIndex = ColIndex_TongCuoc Then
-                    ' This choice depends on the top row of the selection, RangeSelected.RowIndex,
-                    ' not on DR. Row 4 is reset to "0%", and other rows to "0".
-                    If RangeSelected.RowIndex = 4 Then
+                    ' This choice depends on the row being cleared, DR. Row 4 is reset to "0%",
+                    ' and other rows to "0".
+                    If BrameNix.Converts.ToDbl(DR.Item("RowIndex")) = 4 Then
                         DR.Item(ColumnIndex) = "0%"
                     Else
 
