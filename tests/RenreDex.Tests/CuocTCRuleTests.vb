@@ -133,6 +133,37 @@ Public Class CuocTCRuleTests
         Assert.Equal(1760.0, So(r("TongCuoc")), 6)
     End Sub
 
+    ' Copying a route onto the materials of a selection (GanCungDuong, for each of them): the selection starts on the
+    ' sand (one line, 40 m); the stone below it has three lines and takes the sand's one, so its own two extra lines
+    ' go: it keeps its first line, now at 40 m, and the cement under it keeps its line (Dien Bien, Dong Thap, Lao Cai).
+    <Fact>
+    Public Sub CopyingARouteDropsTheTargetsOwnExtraLines()
+        Dim db As New cCuocTC_DienBien, dt As New cCuocTC_DongThap, lc As New cCuocTC_LaoCai
+        Dim t1 As DataTable = Nothing, t2 As DataTable = Nothing, t3 As DataTable = Nothing
+        db.DataClear(t1) : dt.DataClear(t2) : lc.DataClear(t3)
+        For Each t As DataTable In {t1, t2, t3}
+            Dong(t, 5, "STT", "1", "MSVT", "C1", "TenVT", "Cát", "DVTinh", "m3", "HinhThucVC", "Xe cút kít", "CuLy", "40", "Nhom", "VT")
+            Dong(t, 6, "STT", "2", "MSVT", "D1", "TenVT", "Đá", "DVTinh", "m3", "CuLy", "10", "Nhom", "VT")
+            Dong(t, 7, "MSVT", "D1", "TenVT", "Đá", "DVTinh", "m3", "CuLy", "20")
+            Dong(t, 8, "MSVT", "D1", "TenVT", "Đá", "DVTinh", "m3", "CuLy", "30")
+            Dong(t, 9, "STT", "3", "MSVT", "X1", "TenVT", "Xi măng", "DVTinh", "kg", "CuLy", "50", "Nhom", "VT")
+        Next
+        db.Data = t1 : dt.Data = t2 : lc.Data = t3
+        db.RangeSelected = New MiraLio.WelroVan.Range(5, 1, 5, 1)
+        dt.RangeSelected = New MiraLio.WelroVan.Range(5, 1, 5, 1)
+        lc.RangeSelected = New MiraLio.WelroVan.Range(5, 1, 5, 1)
+        Dim Sheets() As Object = {db, dt, lc}, Tables() As DataTable = {t1, t2, t3}
+        For i As Integer = 0 To 2
+            Dim t As DataTable = Tables(i)
+            Sheets(i).GetType().GetMethod("GanCungDuong", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Sheets(i), New Object() {t.Select("MSVT='C1'"), t.Select("MSVT='D1'", "RowIndex")})
+            Dim Da() As DataRow = t.Select("MSVT='D1'", "RowIndex")
+            Assert.Equal(1, Da.Length)
+            Assert.Equal("2", Converts.ToStr(Da(0)("STT"), ""))
+            Assert.Equal("40", Converts.ToStr(Da(0)("CuLy"), ""))
+            Assert.Equal("50", Converts.ToStr(t.Select("MSVT='X1'")(0)("CuLy"), ""))
+        Next
+    End Sub
+
     ' Lao Cai: cement by barrow 25 m with loading, slope factor 1.2, steps rounded up (the default): (1 + 0.4 +
     ' 2 x 0.2) x 0.8 x 1.2 x 100,000 per tonne; the material weighs 0.5 t a unit, VAT 10%.
     <Fact>
