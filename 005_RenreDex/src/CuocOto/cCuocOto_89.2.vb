@@ -121,7 +121,7 @@ Namespace CuocOto
                 If l > 0 Then
                     ' After removal, the selection is reduced to one row and the scroll map is
                     ' rebuilt to match the new row count.
-                    RowRemove(RangeSelected.RowIndex + 1, l)
+                    RowRemove(CInt(VTDRs(0)("RowIndex")) + 1, l)
                     RangeSelected.RowCount = 1
                     RefreshScrollMap()
                 ElseIf l < 0 Then 'Se thuc hien ThemDong
@@ -134,7 +134,7 @@ Namespace CuocOto
                 ' Re-select the target group after rows were added or removed, because the old
                 ' array no longer matches the table. Rows are sorted by RowIndex so the i-th
                 ' target row pairs with the i-th source row.
-                VTDRs = _Data.Select("(MSVT='" & VTDRs(0).Item("MSVT") & "')AND(TenVT='" & VTDRs(0).Item("TenVT") & "')AND(DVTinh='" & VTDRs(0).Item("DVTinh") & "')", "RowIndex")
+                VTDRs = _Data.Select("(MSVT='" & ToStr(VTDRs(0).Item("MSVT"), "").Replace("'", "''") & "')AND(TenVT='" & ToStr(VTDRs(0).Item("TenVT"), "").Replace("'", "''") & "')AND(DVTinh='" & ToStr(VTDRs(0).Item("DVTinh"), "").Replace("'", "''") & "')", "RowIndex")
                 If VTDRs Is Nothing Then Return
 
                 ' Route fields are copied only when both groups have the same number of rows. If
@@ -171,7 +171,7 @@ Namespace CuocOto
                 Dim sMSVT As String = BrameNix.Converts.ToStr(New Range(1, 1, BrameNix.Converts.ToStr(dr.Item("MSVT"))).Value).Trim.ToUpper
                 Dim sTenVT As String = BrameNix.Converts.ToStr(New Range(1, 1, BrameNix.Converts.ToStr(dr.Item("TenVT"))).Value).Trim
                 Dim sDVTinh As String = BrameNix.Converts.ToStr(New Range(1, 1, BrameNix.Converts.ToStr(dr.Item("DVTinh"))).Value).Trim
-                Dim sCheck As String = "(MSVT='" & sMSVT & "')AND(TenVT='" & sTenVT & "')AND(DVTinh='" & sDVTinh & "')"
+                Dim sCheck As String = "(MSVT='" & sMSVT.Replace("'", "''") & "')AND(TenVT='" & sTenVT.Replace("'", "''") & "')AND(DVTinh='" & sDVTinh.Replace("'", "''") & "')"
                 Dim vtdrs() As DataRow = _Data.Select(sCheck, "RowIndex")
                 If vtdrs Is Nothing Then Return False
 
@@ -215,7 +215,7 @@ Namespace CuocOto
                     ' A key that does not split into exactly three parts is skipped. This happens
                     ' when a value itself contains sp_iDataRow.
                     If sParts.Length = 3 Then
-                        sCheck = "(MSVT='" & sParts(0) & "')AND(TenVT='" & sParts(1) & "')AND(DVTinh='" & sParts(2) & "')"
+                        sCheck = "(MSVT='" & sParts(0).Replace("'", "''") & "')AND(TenVT='" & sParts(1).Replace("'", "''") & "')AND(DVTinh='" & sParts(2).Replace("'", "''") & "')"
                         seROws = _Data.Select(sCheck, "RowIndex")
                         GanCungDuong(nguondrs, seROws)
                     End If
@@ -250,13 +250,13 @@ Namespace CuocOto
 
                 If _Data Is Nothing Then Return
 
-                Dim nguondrs() As DataRow = _Data.Select("(MSVT='" & sParts(0) & "')AND(TenVT='" & sParts(1) & "')AND(DVTinh='" & sParts(2) & "')", "RowIndex")
+                Dim nguondrs() As DataRow = _Data.Select("(MSVT='" & sParts(0).Replace("'", "''") & "')AND(TenVT='" & sParts(1).Replace("'", "''") & "')AND(DVTinh='" & sParts(2).Replace("'", "''") & "')", "RowIndex")
                 If nguondrs Is Nothing Then Return
                 If nguondrs.Length = 0 Then Return
 
                 Dim dr As DataRow = DataRow(RangeSelected.RowIndex)
                 If dr Is Nothing Then Return
-                Dim vtdrs() As DataRow = _Data.Select("(MSVT='" & dr.Item("MSVT") & "')AND(TenVT='" & dr.Item("TenVT") & "')AND(DVTinh='" & dr.Item("DVTinh") & "')", "RowIndex")
+                Dim vtdrs() As DataRow = _Data.Select("(MSVT='" & ToStr(dr.Item("MSVT"), "").Replace("'", "''") & "')AND(TenVT='" & ToStr(dr.Item("TenVT"), "").Replace("'", "''") & "')AND(DVTinh='" & ToStr(dr.Item("DVTinh"), "").Replace("'", "''") & "')", "RowIndex")
                 If vtdrs Is Nothing Then Return
 
                 Dim seROws() As DataRow = _Data.Select("(STT<>'')AND(RowIndex>=" & CStr(RangeSelected.RowIndex) & ")AND(RowIndex<=" & CStr(RangeSelected.BottomRowIndex) & ")", "RowIndex")
@@ -279,7 +279,7 @@ Namespace CuocOto
                 For Each sCheck In hshVTs.Keys
                     sParts = Split(sCheck, sp_iDataRow)
                     If sParts.Length = 3 Then
-                        seROws = _Data.Select("(MSVT='" & sParts(0) & "')AND(TenVT='" & sParts(1) & "')AND(DVTinh='" & sParts(2) & "')", "RowIndex")
+                        seROws = _Data.Select("(MSVT='" & sParts(0).Replace("'", "''") & "')AND(TenVT='" & sParts(1).Replace("'", "''") & "')AND(DVTinh='" & sParts(2).Replace("'", "''") & "')", "RowIndex")
                         GanCungDuong(nguondrs, seROws)
                     End If
                 Next
