@@ -668,7 +668,7 @@ Partial Public MustInherit Class cCuocOtoSheet
                 If ColumnIndex = ColIndex_ChiPhiKhac Then
                     DR.Item(ColumnIndex) = ""
                 ElseIf ColumnIndex = ColIndex_TongCuoc Then
-                    If RangeSelected.RowIndex = 4 Then
+                    If BrameNix.Converts.ToDbl(DR.Item("RowIndex")) = 4 Then
                         DR.Item(ColumnIndex) = "0%"
                     Else
                         DR.Item(ColumnIndex) = "0"
