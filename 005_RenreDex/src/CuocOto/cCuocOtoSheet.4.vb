@@ -65,6 +65,8 @@ Partial Public MustInherit Class cCuocOtoSheet
 
         Catch ex As Exception
             mEEr.Report(ex, "RefreshDanhMucBangCuocOto", "", Nothing)
+        Finally
+            Lock_cb_DSBangCuoc_SelectedIndexChanged = False
         End Try
     End Sub
     Friend Overridable Sub InitBacHang()
