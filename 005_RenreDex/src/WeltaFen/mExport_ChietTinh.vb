@@ -307,7 +307,7 @@ Partial Module mExport_ChietTinh
                                     ElseIf sMSCV = "" Then
                                         sCP = aNC(RowIndexInTableData)("ThanhPhanHP")
                                         R.FromStr(1, 1, sCP)
-                                        sCP = Converts.ToStr(R.Value, "").Substring(3)
+                                        sCP = Mid(Converts.ToStr(R.Value, ""), 4)
                                         If sCP.ToLower.Contains("theo đơn giá") Then
                                             .Cells(RowIndex, 7).Formula = "='Tiên lượng'!Q" & TienLuongRow + 1
                                         End If
@@ -321,7 +321,7 @@ Partial Module mExport_ChietTinh
                                     ElseIf sMSCV = "" Then
                                         sCP = aNC(RowIndexInTableData)("ThanhPhanHP")
                                         R.FromStr(1, 1, sCP)
-                                        sCP = Converts.ToStr(R.Value, "").Substring(3)
+                                        sCP = Mid(Converts.ToStr(R.Value, ""), 4)
                                         If sCP.ToLower.Contains("theo đơn giá") Then
                                             .Cells(RowIndex, 7).Formula = "='Tiên lượng'!P" & TienLuongRow + 1
                                         End If
@@ -336,7 +336,7 @@ Partial Module mExport_ChietTinh
                                     ElseIf sMSCV = "" Then
                                         sCP = aNC(RowIndexInTableData)("ThanhPhanHP")
                                         R.FromStr(1, 1, sCP)
-                                        sCP = Converts.ToStr(R.Value, "").Substring(3)
+                                        sCP = Mid(Converts.ToStr(R.Value, ""), 4)
                                         If sCP.ToLower.Contains("theo đơn giá") Then
                                             .Cells(RowIndex, 7).Formula = "='Tiên lượng'!N" & TienLuongRow + 1
                                         End If
