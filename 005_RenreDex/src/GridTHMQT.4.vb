@@ -375,7 +375,7 @@ Partial Public Class GridTHMQT
 
             'Ô Bugia
             If ColWidths(ColIndex_BuGia) > 0 AndAlso ColIndex_BuGia >= StartColumn Then
-                gt = CStr(.Item("BuGia"))
+                gt = Converts.ToStr(.Item("BuGia"), "")
                 If Math.Abs(Converts.ToDbl(gt, 0)) < 1000 Then
                     gt = Converts.FormatDouble(gt, 1, False, True)
                     If gt.EndsWith(AppMain.Derchar & "0") Then
