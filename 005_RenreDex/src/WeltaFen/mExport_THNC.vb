@@ -159,7 +159,7 @@ Module mExport_THNC
                 ' A1 rows 4–5. Later items copy that header under their own titles.
                 If RowIndex > 5 Then
                     .Range("A4:AA5").Copy(.Range("A" & RowIndex + 1 & ":AA" & RowIndex + 1))
-                    .Range("Az:Az".Replace("z", RowIndex + 1)).EntireRow.RowHeight /= 2
+                    .Range("Az:Az".Replace("z", RowIndex + 2)).EntireRow.RowHeight /= 2
                 End If
                 ' Skips the two header rows, so data starts below them.
                 RowIndex += 2
