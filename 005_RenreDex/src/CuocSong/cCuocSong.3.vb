@@ -31,7 +31,7 @@ Namespace CuocSong
                 MSVT_Selected = BrameNix.Converts.ToStr(New WelroVan.Range(1, 1, BrameNix.Converts.ToStr(tDataRow.Item("MSVT"), "")).Value, "").Trim.ToUpper
                 TenVT_Selected = BrameNix.Converts.ToStr(New WelroVan.Range(1, 1, BrameNix.Converts.ToStr(tDataRow.Item("TenVT"), "")).Value, "").Trim
                 DVTinh_Selected = BrameNix.Converts.ToStr(New WelroVan.Range(1, 1, BrameNix.Converts.ToStr(tDataRow.Item("DVTinh"), "")).Value, "").Trim
-                If Me._Data.Select("(MSVT='" & MSVT_Selected & "')AND(TenVT='" & TenVT_Selected & "')AND(DVTinh='" & DVTinh_Selected & "')", "RowIndex") Is Nothing Then Return False
+                If Me._Data.Select("(MSVT='" & MSVT_Selected.Replace("'", "''") & "')AND(TenVT='" & TenVT_Selected.Replace("'", "''") & "')AND(DVTinh='" & DVTinh_Selected.Replace("'", "''") & "')", "RowIndex") Is Nothing Then Return False
                 Dim tmpData As DataTable = Nothing
 
                 If AppMain.MyCT.HangMucs(iHMIndex).GridData_CuocSong(False) Is Nothing Then Return False
@@ -39,7 +39,7 @@ Namespace CuocSong
                 ' and parsed back into a table before searching.
                 tmpData = Str2DataTable(FenveVia.Compression.CompressFuns.DeCompressString(AppMain.MyCT.HangMucs(iHMIndex).GridData_CuocSong(False).Item("Data", "", True), ""))
                 If tmpData Is Nothing Then Return False
-                Dim tDRS_Source() As DataRow = tmpData.Select("(MSVT='" & MSVT_Selected & "')AND(TenVT='" & TenVT_Selected & "')AND(DVTinh='" & DVTinh_Selected & "')", "RowIndex")
+                Dim tDRS_Source() As DataRow = tmpData.Select("(MSVT='" & MSVT_Selected.Replace("'", "''") & "')AND(TenVT='" & TenVT_Selected.Replace("'", "''") & "')AND(DVTinh='" & DVTinh_Selected.Replace("'", "''") & "')", "RowIndex")
                 If tDRS_Source Is Nothing Then Return False
                 If tDRS_Source.Length = 0 Then Return False
 
@@ -124,13 +124,13 @@ Namespace CuocSong
                 If sArr.Length <> 3 Then Exit Sub
                 If Me._Data Is Nothing Then Exit Sub
 
-                iDataRow = Me._Data.Select("(MSVT='" & sArr(0) & "')AND(TenVT='" & sArr(1) & "')AND(DVTinh='" & sArr(2) & "')", "RowIndex")
+                iDataRow = Me._Data.Select("(MSVT='" & sArr(0).Replace("'", "''") & "')AND(TenVT='" & sArr(1).Replace("'", "''") & "')AND(DVTinh='" & sArr(2).Replace("'", "''") & "')", "RowIndex")
                 If iDataRow Is Nothing Then Exit Sub
                 If iDataRow.Length = 0 Then Exit Sub
 
                 tRowsTarget = Me.DataRow(Me.RangeSelected.RowIndex)
                 If tRowsTarget Is Nothing Then Exit Sub
-                If Me._Data.Select("(MSVT='" & tRowsTarget.Item("MSVT") & "')AND(TenVT='" & tRowsTarget.Item("TenVT") & "')AND(DVTinh='" & tRowsTarget.Item("DVTinh") & "')", "RowIndex") Is Nothing Then Exit Sub
+                If Me._Data.Select("(MSVT='" & tRowsTarget.Item("MSVT").ToString.Replace("'", "''") & "')AND(TenVT='" & tRowsTarget.Item("TenVT").ToString.Replace("'", "''") & "')AND(DVTinh='" & tRowsTarget.Item("DVTinh").ToString.Replace("'", "''") & "')", "RowIndex") Is Nothing Then Exit Sub
 
                 '-------------------------------------------------------------------------------------
                 tRowsSource = Me._Data.Select("(STT<>'')AND(RowIndex>=" & Me.RangeSelected.RowIndex & ")AND(RowIndex<=" & Me.RangeSelected.BottomRowIndex & ")", "RowIndex")
@@ -157,7 +157,7 @@ Namespace CuocSong
                 For Each Key In DSVLCopy.Keys
                     sArr = Split(Key, BrameNix.ConstDefinition.sp_iDataRow)
                     If sArr.Length = 3 Then
-                        tRowsSource = Me._Data.Select("(MSVT='" & sArr(0) & "')AND(TenVT='" & sArr(1) & "')AND(DVTinh='" & sArr(2) & "')", "RowIndex")
+                        tRowsSource = Me._Data.Select("(MSVT='" & sArr(0).Replace("'", "''") & "')AND(TenVT='" & sArr(1).Replace("'", "''") & "')AND(DVTinh='" & sArr(2).Replace("'", "''") & "')", "RowIndex")
                         Me.GanCungDuong(iDataRow, tRowsSource)
                     End If
                 Next
