@@ -38,7 +38,7 @@ Namespace CuocTC
                 tTenVT = BrameNix.Converts.ToStr(New MiraLio.WelroVan.Range(1, 1, BrameNix.Converts.ToStr(tCurrVL.Item("TenVT"), "")).Value, "").Trim
                 tDVTinh = BrameNix.Converts.ToStr(New MiraLio.WelroVan.Range(1, 1, BrameNix.Converts.ToStr(tCurrVL.Item("DVTinh"), "")).Value, "").Trim
 
-                tSelect = _Data.Select("(MSVT='" & tMSVT & "')AND(TenVT='" & tTenVT & "')AND(DVTinh='" & tDVTinh & "')", "RowIndex")
+                tSelect = _Data.Select("(MSVT='" & Replace(tMSVT, "'", "''") & "')AND(TenVT='" & Replace(tTenVT, "'", "''") & "')AND(DVTinh='" & Replace(tDVTinh, "'", "''") & "')", "RowIndex")
                 If tSelect Is Nothing Then Return False
 
                 Dim tData As DataTable = Nothing
@@ -50,7 +50,7 @@ Namespace CuocTC
 
                 ' These rows of the other work item, in RowIndex order, are the source for every
                 ' material selected here. If the material is absent there, nothing changes.
-                Dim tRows As DataRow() = tData.Select("(MSVT='" & tMSVT & "')AND(TenVT='" & tTenVT & "')AND(DVTinh='" & tDVTinh & "')", "RowIndex")
+                Dim tRows As DataRow() = tData.Select("(MSVT='" & Replace(tMSVT, "'", "''") & "')AND(TenVT='" & Replace(tTenVT, "'", "''") & "')AND(DVTinh='" & Replace(tDVTinh, "'", "''") & "')", "RowIndex")
                 If tRows Is Nothing Then Return False
                 If tRows.Length = 0 Then Return False
 
@@ -111,13 +111,13 @@ Namespace CuocTC
                 Dim P() As String = Split(tSpecs, sp_iDataRow)
                 If P.Length <> 3 Then Exit Sub
                 If _Data Is Nothing Then Exit Sub
-                Dim sRows As DataRow() = _Data.Select("(MSVT='" & P(0) & "')AND(TenVT='" & P(1) & "')AND(DVTinh='" & P(2) & "')", "RowIndex")
+                Dim sRows As DataRow() = _Data.Select("(MSVT='" & Replace(P(0), "'", "''") & "')AND(TenVT='" & Replace(P(1), "'", "''") & "')AND(DVTinh='" & Replace(P(2), "'", "''") & "')", "RowIndex")
                 If sRows Is Nothing Then Exit Sub
                 If sRows.Length = 0 Then Exit Sub
 
                 Dim tDr As DataRow = Me.DataRow(RangeSelected.RowIndex)
                 If tDr Is Nothing Then Exit Sub
-                If _Data.Select("(MSVT='" & tDr.Item("MSVT") & "')AND(TenVT='" & tDr.Item("TenVT") & "')AND(DVTinh='" & tDr.Item("DVTinh") & "')", "RowIndex") Is Nothing Then Exit Sub
+                If _Data.Select("(MSVT='" & Replace(tDr.Item("MSVT") & "", "'", "''") & "')AND(TenVT='" & Replace(tDr.Item("TenVT") & "", "'", "''") & "')AND(DVTinh='" & Replace(tDr.Item("DVTinh") & "", "'", "''") & "')", "RowIndex") Is Nothing Then Exit Sub
                 Dim tSelectRows As DataRow() = _Data.Select("(STT<>'')AND(RowIndex>=" & Me.RangeSelected.RowIndex & ")AND(RowIndex<=" & Me.RangeSelected.BottomRowIndex & ")", "RowIndex")
                 Dim tSelectSpecs As New Hashtable
                 If tSelectRows IsNot Nothing Then
@@ -139,7 +139,7 @@ Namespace CuocTC
                     tSpecs = key
                     tMapData = Split(tSpecs, sp_iDataRow)
                     If tMapData.Length = 3 Then
-                        tSelectRows = _Data.Select("(MSVT='" & tMapData(0) & "')AND(TenVT='" & tMapData(1) & "')AND(DVTinh='" & tMapData(2) & "')", "RowIndex")
+                        tSelectRows = _Data.Select("(MSVT='" & Replace(tMapData(0), "'", "''") & "')AND(TenVT='" & Replace(tMapData(1), "'", "''") & "')AND(DVTinh='" & Replace(tMapData(2), "'", "''") & "')", "RowIndex")
                         ' sRows come from the material picked in the menu and are copied onto each
                         ' selected material. A selected row of that same material is also a
                         ' target.
