@@ -341,9 +341,10 @@ Partial Public Class cCuocSong
             ' target rows against 3 source rows gives dLen = 2, so 2 rows are removed.
             Dim dLen As Integer = VTDRs.Length - NguonDRs.Length
             If dLen > 0 Then
-                ' Extra rows are removed just below the selected row, so the selection has to sit
-                ' on the target material's first row.
-                RowRemove(RangeSelected.RowIndex + 1, dLen)
+                ' The target material's extra rows are removed from its end.
+                For jj As Integer = VTDRs.Length - 1 To NguonDRs.Length Step -1
+                    RowRemove(CInt(VTDRs(jj).Item("RowIndex")))
+                Next
                 RangeSelected.RowCount = 1
                 RefreshScrollMap()
             ElseIf dLen < 0 Then
