@@ -310,12 +310,13 @@ Partial Public Class cCuocTC_1778 : Inherits cCuocTCSheet : Implements iSoltaVex
         Try
             If VTDRs Is Nothing Then Return
             ' Positive g means the target material has more route rows than the source: the extras
-            ' are removed starting one row below the selection, so the selected row is taken to be
-            ' the target's first row. For example, 3 target rows and 1 source row give g = 2, and
-            ' two rows are removed.
+            ' are removed from the end of the target's rows. For example, 3 target rows and 1
+            ' source row give g = 2, and two rows are removed.
             Dim g As Integer = VTDRs.Length - NguonDRs.Length
             If g > 0 Then
-                Me.RowRemove(Me.RangeSelected.RowIndex + 1, g)
+                For i As Integer = VTDRs.Length - 1 To NguonDRs.Length Step -1
+                    Me.RowRemove(VTDRs(i)("RowIndex"))
+                Next
                 Me.RangeSelected.RowCount = 1
                 Call Me.RefreshScrollMap()
             ElseIf g < 0 Then
