@@ -214,6 +214,34 @@ Public Class CuocTCRuleTests
         End Try
     End Sub
 
+    ' River, Ca Mau method: bricks of class 2 (no rates in data\cuocsong.cse), then sand of class 1, 10 km on a river of
+    ' factor 1: the sand's group takes its own class, 5,000 at 10 km; its leg's total distance is the converted distance
+    ' times the factor of its own sheet row (J2*L2).
+    <Fact>
+    Public Sub CuocSong_CaMauPricesEachMaterialByItsOwnClass()
+        Dim s As New RenreDex.CuocSong.cCuocSong
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        Dong(t, 0, "MSVT", "G1", "TenVT", "Gạch chỉ", "DVTinh", "viên", "KLDonVi", "1", "BacHang", "Bậc 2", "HSLoaiSong", "1", "CuLy", "10", "Nhom", "VT")
+        Dim r As DataRow = Dong(t, 1, "MSVT", "C1", "TenVT", "Cát vàng", "DVTinh", "m3", "KLDonVi", "1", "BacHang", "Bậc 1", _
+            "HSLoaiSong", "1", "CuLy", "10", "Nhom", "VT")
+        s.Data = t
+        Dim b As New RenreDex.CuocSong.cBieuCuocSong
+        b.Load(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(CuocTCRuleTests).Assembly.Location), "data", "cuocsong.cse"))
+        GetType(RenreDex.CuocSong.cCuocSong).GetField("_BangCuoc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(s, b)
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Try
+            AppMain.DA = New cDuAn : AppMain.HMIndex = 0
+            AppMain.CurentHM.VL_CachTinhCuocSong = RenreDex.CuocSong.mCuocSong.DSCachTinhCuocSong(1)
+            Assert.True(CalcAll(s))
+            Assert.Equal(5000.0, So(r("GiaCuoc")), 6)
+            Assert.Equal(5000.0, So(r("TongCuoc")), 6)
+            Assert.EndsWith("=J2*L2", CStr(r("TongCuLy")))
+        Finally
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
     ' The item on screen as the workbook rules read it: a new project whose one item uses MSVT (TenVT, DVTinh) in a work
     ' (its materials list built again from the works).
     Private Shared Sub HangMucVoiVatLieu(ByVal MSVT As String, ByVal TenVT As String, ByVal DVTinh As String)
