@@ -304,9 +304,9 @@ Public Class CuocOtoSheetTests
     End Sub
 
     ' Road freight (QĐ 89, the shipped sample table: 3,000 a tonne-km at 5 km, 2,000 at 10 km, class 1 road) typed on the
-    ' main window's road tab: item 1's cement (t) 5 km and its steel (kg) 10 km. Item 2, chosen in the tree, shows its own
-    ' materials with no freight, and takes item 1's route of the cement they share from the sheet's menu ("copy the freight
-    ' from item ..."); saved and opened again, each item shows its own freight.
+    ' main window's road tab: item 1's cement (t, goods of class 3: x 1.3) 5 km and its steel (kg) 10 km. Item 2, chosen
+    ' in the tree, shows its own materials with no freight, and takes item 1's route of the cement they share from the
+    ' sheet's menu ("copy the freight from item ..."); saved and opened again, each item shows its own freight.
     <Fact>
     Public Sub RoadFreightTypedOnAnItemIsKeptWithItThroughSaveAndOpenAndCopiedToAnotherItem()
         Dim XiMang As New ElriNia.cHP("", "X1", "", "Xi măng PC30", "tấn", 0.3, 1000, 1000, 1000, "VL", "", "", "")
@@ -330,7 +330,7 @@ Public Class CuocOtoSheetTests
                 Type(Road.Invoke, 8, Road.Invoke.ColIndex_CuLy, "10")
                 Type(Road.Invoke, 9, Road.Invoke.ColIndex_CuLy, "5")
                 Assert.Equal(20.0, Freight("T1"), 6)
-                Assert.Equal(15000.0, Freight("X1"), 6)
+                Assert.Equal(19500.0, Freight("X1"), 6)
 
                 Show("n_hm1")
                 Assert.Equal({"D1", "X1"}, Listed())
@@ -344,7 +344,7 @@ Public Class CuocOtoSheetTests
                 Assert.Equal("Hạng mục 1", s.mnu_CopyCuoctuHM.DropDownItems(0).Text)
                 s.mnu_CopyCuoctuHM.DropDownItems(0).PerformClick()
                 s.CMS_Main.Close()
-                Assert.Equal(15000.0, Freight("X1"), 6)
+                Assert.Equal(19500.0, Freight("X1"), 6)
                 Assert.Equal(0.0, Freight("D1"), 6)
 
                 AppMain.DA.FullName = file
@@ -353,19 +353,19 @@ Public Class CuocOtoSheetTests
                 Show("n_hm0")
                 Assert.Equal({"T1", "X1"}, Listed())
                 Assert.Equal(20.0, Freight("T1"), 6)
-                Assert.Equal(15000.0, Freight("X1"), 6)
+                Assert.Equal(19500.0, Freight("X1"), 6)
                 Show("n_hm1")
                 Assert.Equal({"D1", "X1"}, Listed())
-                Assert.Equal(15000.0, Freight("X1"), 6)
+                Assert.Equal(19500.0, Freight("X1"), 6)
             End Sub, {XiMang, Thep}, {XiMang, Da})
         IO.File.Delete(file)
         Assert.Equal("", shown)
     End Sub
 
-    ' The cement's road freight (15,000 a tonne, 5 km on the shipped table) worked out on the item's road tab shows on its
-    ' material price sheet as its road freight, taken from the road sheet's total, and raises its site price (1,000 +
-    ' 15,000, "Cộng cước VC" chosen on the sheet), which the materials summary takes; the steel carried nowhere keeps its
-    ' price.
+    ' The cement's road freight (19,500 a tonne: 5 km on the shipped table, goods of class 3) worked out on the item's road
+    ' tab shows on its material price sheet as its road freight, taken from the road sheet's total, and raises its site
+    ' price (1,000 + 19,500, "Cộng cước VC" chosen on the sheet), which the materials summary takes; the steel carried
+    ' nowhere keeps its price.
     <Fact>
     Public Sub RoadFreightWorkedOutRaisesTheSitePriceOnTheItemsMaterialPriceSheet()
         Dim XiMang As New ElriNia.cHP("", "X1", "", "Xi măng PC30", "tấn", 0.3, 1000, 1000, 1000, "VL", "", "", "")
@@ -381,12 +381,12 @@ Public Class CuocOtoSheetTests
                 vl.SelectedTabChanged("GiaVL") : vl.GridGiaVL1.opt_CuocVC.PerformClick()
                 Dim Row = Function(MSVT As String) vl.GridGiaVL1.Data.Select("MSVT='" & MSVT & "'")(0)
                 Assert.Equal(mEnums.CachTinhGiaVLEnum.CongCuocVC, AppMain.CurentHM.VL_CachTinhGiaVL)
-                Assert.Equal(15000.0, Value(Row("X1")("CuocOto")), 6)
+                Assert.Equal(19500.0, Value(Row("X1")("CuocOto")), 6)
                 Assert.EndsWith("'Cước ô tô'!Y10", CStr(Row("X1")("CuocOto")))
-                Assert.Equal(16000.0, Value(Row("X1")("GiaHT")), 6)
+                Assert.Equal(20500.0, Value(Row("X1")("GiaHT")), 6)
                 Assert.Equal(10.0, Value(Row("T1")("GiaHT")), 6)
                 vl.SelectedTabChanged("THVL")
-                Assert.Equal(16000.0, Value(vl.GridTHVL1.Data.Select("MSVT='X1'")(0)("GiaHT")), 6)
+                Assert.Equal(20500.0, Value(vl.GridTHVL1.Data.Select("MSVT='X1'")(0)("GiaHT")), 6)
             End Sub, {XiMang, Thep})
         Assert.Equal("", shown)
     End Sub
@@ -409,8 +409,8 @@ Public Class CuocOtoSheetTests
     End Sub
 
     ' The material price sheet's method decides whose freight its site price adds: the cement's road freight worked out on
-    ' the item's road tab (15,000) is not taken under "Nhập tay" (a new item's), whose site price adds the freight typed on
-    ' the cement's own row (1,000 + 500); "Cộng cước VC" adds the road sheet's (1,000 + 15,000).
+    ' the item's road tab (19,500) is not taken under "Nhập tay" (a new item's), whose site price adds the freight typed on
+    ' the cement's own row (1,000 + 500); "Cộng cước VC" adds the road sheet's (1,000 + 19,500).
     <Fact>
     Public Sub TheSitePriceAddsTheFreightSheetsUnderCongCuocVCAndTheRowsOwnUnderNhapTay()
         Dim shown As String = OnMainWindow(
@@ -428,8 +428,8 @@ Public Class CuocOtoSheetTests
                 g.BeginEdit(False) : g.txt_Focus.Text = "500" : g.EndEdit()
                 Assert.Equal(1500.0, Value(X1()("GiaHT")), 6)
                 g.opt_CuocVC.PerformClick()
-                Assert.Equal(15000.0, Value(X1()("CuocOto")), 6)
-                Assert.Equal(16000.0, Value(X1()("GiaHT")), 6)
+                Assert.Equal(19500.0, Value(X1()("CuocOto")), 6)
+                Assert.Equal(20500.0, Value(X1()("GiaHT")), 6)
             End Sub, {New ElriNia.cHP("", "X1", "", "Xi măng PC30", "tấn", 0.3, 1000, 1000, 1000, "VL", "", "", "")})
         Assert.Equal("", shown)
     End Sub

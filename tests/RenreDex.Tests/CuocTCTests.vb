@@ -100,13 +100,13 @@ Public Class CuocTCTests
         Assert.Equal("", shown)
     End Sub
 
-    ' River freight on the item's river tab (the shipped sample table: class 1, 20,000 a tonne at 10 km, 60,000 at 50 km,
-    ' river type 1 factor 1): the cement (kg, 0.001 t) carried 30 km is priced 40,000 a tonne, 40 a kg, which the material
+    ' River freight on the item's river tab (the shipped sample table: class 3, 26,000 a tonne at 10 km, 78,000 at 50 km,
+    ' river type 1 factor 1): the cement (kg, 0.001 t) carried 30 km is priced 52,000 a tonne, 52 a kg, which the material
     ' price sheet ("Cộng cước VC" chosen) takes as its river freight from the sheet's total column P (site price 1,000 +
-    ' 40); the stone with no distance has none. The item keeps them: after item 2 is shown, and after File > Save and
-    ' open, its price sheet takes the 40 again and the river tab shows it. The export (File > export to Excel; its box
+    ' 52); the stone with no distance has none. The item keeps them: after item 2 is shown, and after File > Save and
+    ' open, its price sheet takes the 52 again and the river tab shows it. The export (File > export to Excel; its box
     ' asking to work the sheets out again aside) links the cement's river freight on "Giá VL" to the river sheet's total:
-    ' 40, site price 1,040.
+    ' 52, site price 1,052.
     <Fact>
     Public Sub RiverFreightReachesThePriceSheetAndStaysWithTheItem()
         Dim XiMang As New ElriNia.cHP("", "V0001", "", "Xi măng PC30", "kg", 0.5, 1000, 1000, 1000, "VL", "", "", "")
@@ -124,7 +124,7 @@ Public Class CuocTCTests
                 s.BeginEdit()
                 s.txt_Focus.Text = "30"
                 s.EndEdit()
-                Assert.Equal(40.0, Freight("V0001"), 6)
+                Assert.Equal(52.0, Freight("V0001"), 6)
                 Assert.Equal(0.0, Freight("V0002"), 6)
                 vl.SelectedTabChanged("GiaVL") : vl.GridGiaVL1.opt_CuocVC.PerformClick()
                 For Each Again As Integer In {0, 1, 2}
@@ -135,17 +135,17 @@ Public Class CuocTCTests
                         Assert.True(RenreDex.Zendaria.ImportData.ImportData.Import(file, RenreDex.Zendaria.ImportData.ImportData.FileFilterEnum.DuToan_All))
                     End If
                     CuocOtoSheetTests.ShowTab(f, "n_hm0", "GiaVL")
-                    Assert.Equal("40" & ConstDefinition.sp_iCell & "='Cước sông'!P" & (CInt(vl.es_CuocSong.Data.Select("MSVT='V0001'")(0)("RowIndex")) + 1), CStr(Row("V0001")("CuocDuongSong")))
-                    Assert.Equal(1040.0, MiraLio.GetCellDouble(CStr(Row("V0001")("GiaHT")), 0), 6)
+                    Assert.Equal("52" & ConstDefinition.sp_iCell & "='Cước sông'!P" & (CInt(vl.es_CuocSong.Data.Select("MSVT='V0001'")(0)("RowIndex")) + 1), CStr(Row("V0001")("CuocDuongSong")))
+                    Assert.Equal(1052.0, MiraLio.GetCellDouble(CStr(Row("V0001")("GiaHT")), 0), 6)
                     Assert.Equal(100.0, MiraLio.GetCellDouble(CStr(Row("V0002")("GiaHT")), 0), 6)
                 Next
                 vl.SelectedTabChanged("CuocSong")
-                Assert.Equal(40.0, Freight("V0001"), 6)
+                Assert.Equal(52.0, Freight("V0001"), 6)
                 Assert.DoesNotContain("Lỗi", ExportBoxes(f, xls))
                 Dim ws As SpreadsheetGear.IWorksheet = SpreadsheetGear.Factory.GetWorkbook(xls).Worksheets("Giá VL")
                 Assert.Equal("V0001", CStr(ws.Cells("C5").Value))
-                Assert.Equal(40.0, Converts.ToDbl(ws.Cells("N5").Value, 0), 6)
-                Assert.Equal(1040.0, Converts.ToDbl(ws.Cells("V5").Value, 0), 6)
+                Assert.Equal(52.0, Converts.ToDbl(ws.Cells("N5").Value, 0), 6)
+                Assert.Equal(1052.0, Converts.ToDbl(ws.Cells("V5").Value, 0), 6)
             End Sub, {XiMang, Da}, {Da})
         IO.File.Delete(file) : IO.File.Delete(xls)
         Assert.DoesNotContain("Lỗi", shown)
