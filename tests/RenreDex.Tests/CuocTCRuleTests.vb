@@ -242,6 +242,16 @@ Public Class CuocTCRuleTests
         End Try
     End Sub
 
+    ' Cao Bang norms by name and unit: floor tiles load 0.013 workday a m2, so 1.3 a 100 m2; stone powder not in bags
+    ' loses 2 %, other stone powder 0.25 %.
+    <Fact>
+    Public Sub CuocSong_CaoBangNormsByNameAndUnit()
+        Assert.Equal(0.013, RenreDex.CuocSong.mCuocSong.AutoDetect_DMBocXep_CaoBang("Gạch lát 40x40", "m2"), 9)
+        Assert.Equal(1.3, RenreDex.CuocSong.mCuocSong.AutoDetect_DMBocXep_CaoBang("Gạch lát 40x40", "100m2"), 9)
+        Assert.Equal("2%", RenreDex.CuocSong.mCuocSong.AutoDetect_DMhaoHut_CaoBang("Bột đá không bao", "tấn"))
+        Assert.Equal("0.25%", RenreDex.CuocSong.mCuocSong.AutoDetect_DMhaoHut_CaoBang("Bột đá", "tấn"))
+    End Sub
+
     ' The item on screen as the workbook rules read it: a new project whose one item uses MSVT (TenVT, DVTinh) in a work
     ' (its materials list built again from the works).
     Private Shared Sub HangMucVoiVatLieu(ByVal MSVT As String, ByVal TenVT As String, ByVal DVTinh As String)
