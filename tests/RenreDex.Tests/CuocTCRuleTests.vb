@@ -75,6 +75,27 @@ Public Class CuocTCRuleTests
         Assert.EndsWith("=SUM(Q1:Q2)+SUM(T1:T2)+SUM(X1:X2)", CStr(vt("TongCuoc")))
     End Sub
 
+    ' 442, route copied from the sand (2 rows) onto the cement (3 rows) with both selected from the sand's row: the
+    ' cement's surplus row goes, the sand keeps its leg, and the cement takes the sand's route.
+    <Fact>
+    Public Sub CuocTC442_RouteCopiedOntoALongerMaterialDropsItsOwnSurplusRow()
+        Dim s As New cCuocTC442
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        Dong(t, 0, "STT", "1", "MSVT", "C1", "TenVT", "Cát vàng", "DVTinh", "m3", "LoaiDuong", "Loại 1", "CuLy", "2", "Nhom", "VT")
+        Dong(t, 1, "MSVT", "C1", "TenVT", "Cát vàng", "DVTinh", "m3", "LoaiDuong", "Loại 2", "CuLy", "1", "Nhom", "")
+        Dong(t, 2, "STT", "2", "MSVT", "X1", "TenVT", "Xi măng", "DVTinh", "tấn", "LoaiDuong", "Loại 1", "CuLy", "5", "Nhom", "VT")
+        Dong(t, 3, "MSVT", "X1", "TenVT", "Xi măng", "DVTinh", "tấn", "LoaiDuong", "Loại 3", "CuLy", "3", "Nhom", "")
+        Dong(t, 4, "MSVT", "X1", "TenVT", "Xi măng", "DVTinh", "tấn", "LoaiDuong", "Loại 3", "CuLy", "4", "Nhom", "")
+        s.Data = t
+        s.RangeSelected = New MiraLio.WelroVan.Range(0, s.ColIndex_CuLy, 5, 1)
+        Dim Rows = Function(MSVT As String) s.Data.Select("MSVT='" & MSVT & "'", "RowIndex")
+        GetType(cCuocTC442).GetMethod("GanCungDuong", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(s, New Object() {Rows("C1"), Rows("X1")})
+        Assert.Equal({"2", "1"}, Rows("C1").Select(Function(r) CStr(r("CuLy"))).ToArray)
+        Assert.Equal({"2", "1"}, Rows("X1").Select(Function(r) CStr(r("CuLy"))).ToArray)
+        Assert.Equal({"Loại 1", "Loại 2"}, Rows("X1").Select(Function(r) CStr(r("LoaiDuong"))).ToArray)
+    End Sub
+
     ' 1778: sand by barrow (0.8) 25 m on a slope (1.5): 37.5 m, the first 10 m step and 2.75 further steps (the
     ' distance interpolated), loading included; norms times the mode's coefficient, times the wage 200,000.
     <Fact>
