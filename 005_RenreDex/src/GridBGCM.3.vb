@@ -184,11 +184,11 @@ Partial Public Class GridBGCM
                         If RowCount > 0 Then
                             ' The single-cell label is the column letter plus a 1-based row
                             ' number, because + binds tighter than &. Row index 9 shows as 10.
-                            If RangeSelected.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & RangeSelected.RowIndex + 1, get_DataRow(RangeSelected.RowIndex), RangeSelected)
+                            If rDau.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(mMath.ABCHex(rDau.ColumnIndex) & rDau.RowIndex + 1, get_DataRow(rDau.RowIndex), rDau)
                         End If
                     Else
                         If RowCount > 0 AndAlso RangeSelected IsNot Nothing Then
-                            If RangeSelected.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", get_DataRow(RangeSelected.RowIndex), RangeSelected)
+                            If rDau.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(rDau.RowCount & "R x " & rDau.ColumnCount & "C", get_DataRow(rDau.RowIndex), rDau)
                         End If
                     End If
                     If RangeSelected IsNot Nothing Then
@@ -232,7 +232,7 @@ Partial Public Class GridBGCM
             End If
 
             If Not My.Computer.Keyboard.ShiftKeyDown Then
-                If RowCount > 0 AndAlso RangeSelected IsNot Nothing AndAlso RangeSelected.RowIndex >= 0 Then
+                If RowCount > 0 AndAlso RangeSelected IsNot Nothing AndAlso RangeSelected.RowIndex > 4 Then
                     RaiseEvent RangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & RangeSelected.RowIndex + 1, get_DataRow(RangeSelected.RowIndex), RangeSelected)
                 End If
             End If
