@@ -1050,4 +1050,34 @@ Public Class PriceSheetTests
     End Using
   End Sub
 
+  ' The machine price sheet filled again (its own FillData) after a machine work was typed into an item whose list of
+  ' materials was worked out while it had no work: the empty list is worked out again and the machine is listed.
+  <Fact>
+  Public Sub TheMachineSheetFilledAgainListsAMachineTypedAfterTheItemsEmptyListWasWorkedOut()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim ed As New RenreDex.uHMEditor With {.Dock = Windows.Forms.DockStyle.Fill}
+    Dim Frm As New Windows.Forms.Form With {.Width = 1000, .Height = 700}
+    Try
+      AppMain.StartUpOK = True
+      Frm.Controls.Add(ed)
+      Frm.Show()
+      Dim g As RenreDex.GridGiaMQT = ed.UMay1.GridGiaM1
+      Assert.Equal("", BoxesShownBy(Sub()
+                                      ed.HM = AppMain.CurentHM
+                                      ed.TabControl_Content.SelectedIndex = 3
+                                    End Sub, True))
+      Assert.Equal(0, AppMain.MyGD.CTVT.Data.Rows.Count)
+      Dim hpcv As New cHPCV("")
+      hpcv.Mays = {New ElriNia.cHP("", "M101", "", "Máy trộn", "ca", 0.1, 500, 500, 500, "M", "", "", "")}
+      AppMain.CurentHM.TLData(5)("MSCV") = "AF.11111" : AppMain.CurentHM.TLData(5)("KL") = "10" : AppMain.CurentHM.TLData(5)("VTs") = hpcv.ToStrX
+      Assert.Equal("", BoxesShownBy(Sub() g.FillData(), True))
+      Assert.Equal(1, g.Data.Select("MSVT='M101'").Length)
+    Finally
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+    End Try
+  End Sub
+
 End Class
