@@ -398,4 +398,16 @@ Public Class Form1Tests
     Assert.Equal(1000.0, ws.Cells(row, dgvl).Value)
   End Sub
 
+  ' A plain PageUp (no Ctrl) reaches the control that has the focus, as a plain PageDown does; only Ctrl+PageUp steps
+  ' the editor's tabs.
+  <Fact>
+  Public Sub APlainPageUpIsLeftToTheControlWithTheFocusAsPageDownIs()
+    Dim f = Started()
+    For Each k As Keys In {Keys.PageDown, Keys.PageUp}
+      Dim e As New KeyEventArgs(k)
+      GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {e})
+      Assert.False(e.SuppressKeyPress, k.ToString)
+    Next
+  End Sub
+
 End Class
