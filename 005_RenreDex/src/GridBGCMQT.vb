@@ -422,6 +422,7 @@ Partial Public Class GridBGCMQT
                         If arrStr.Length >= 7 Then
                             'Tính giá nhiên liệu vật liệu luân chuyển
                             MSNL_HT = arrStr(1).Trim.ToUpper
+                            strTenVT_TP = "" : DVTinh_TP = ""
                             DGCollection.DGCollect.Get_TenVT_DVTinh(MSNL_HT, strTenVT_TP, DVTinh_TP)
 
                             ' The quantity is rounded to 6 decimals before it is used in every
