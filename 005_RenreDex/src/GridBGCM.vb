@@ -443,6 +443,7 @@ Partial Public Class GridBGCM
                             mArr = Split(DM_NLKH(I), ";")
                             If mArr.Length >= 7 Then
                                 MS_TP = mArr(1).Trim.ToUpper
+                                Ten_TP = "" : DVT_TP = ""
                                 DGCollect.Get_TenVT_DVTinh(MS_TP, Ten_TP, DVT_TP)
                                 SoLuong = Converts.ToDbl(mArr(2), 0)
 
