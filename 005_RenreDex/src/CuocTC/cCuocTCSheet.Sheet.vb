@@ -189,11 +189,10 @@ Partial Public MustInherit Class cCuocTCSheet
             For j As Integer = 0 To (ColWidths.Length - 1)
                 w += ColWidth(j)
             Next
-            ' L starts left of the row header by the widths of columns 0 through StartColumn, both
-            ' included. For example, RowHeaderWidth 40, StartColumn 0 and ColWidth(0) 30 give
-            ' L=10.
+            ' L starts left of the row header by the widths of the columns before StartColumn.
+            ' For example, RowHeaderWidth 40, StartColumn 1 and ColWidth(0) 30 give L=10.
             Dim L As Integer = (RowHeaderWidth) 'Bo cot
-            For j As Integer = 0 To StartColumn
+            For j As Integer = 0 To StartColumn - 1
                 L -= ColWidth(j)
             Next
             For j As Integer = 0 To rw.Length - 1
