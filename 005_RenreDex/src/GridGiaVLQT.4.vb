@@ -302,7 +302,7 @@ Partial Public Class GridGiaVLQT : Inherits System.Windows.Forms.UserControl
             StartColumn = SheetView.HScrollMap(SheetView.HScrollMapLength - 3)
             Me.RangeSelected.ColumnIndex = SheetView.HScrollMap(SheetView.HScrollMapLength - 1)
             Lock_HScrollBar1_ValueChanged = True
-            HScrollBar1.Value = SheetView.HScrollMapLength - 1
+            HScrollBar1.Value = SheetView.HScrollMapIndexes(StartColumn)
             Lock_HScrollBar1_ValueChanged = False
             Draw()
         Catch ex As Exception

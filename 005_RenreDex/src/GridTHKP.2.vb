@@ -29,7 +29,7 @@ Partial Public Class GridTHKP
             ' The lock stays set only for this assignment. It is cleared right after, so later
             ' user scrolling is handled normally.
             Lock_HScrollBar1_ValueChanged = True
-            Me.HScrollBar1.Value = SheetView.HScrollMapLength - 1
+            Me.HScrollBar1.Value = SheetView.HScrollMapIndexes(StartColumn)
             Lock_HScrollBar1_ValueChanged = False
 
             ' The event text reads like "3R x 2C" for a selection of 3 rows by 2 columns.

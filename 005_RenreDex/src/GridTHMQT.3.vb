@@ -215,7 +215,7 @@ Partial Public Class GridTHMQT
             StartColumn = SheetView.HScrollMap(SheetView.HScrollMapLength - 3)
             RangeSelected.ColumnIndex = SheetView.HScrollMap(SheetView.HScrollMapLength - 1)
             Me.Lock_HScrollBar1_ValueChanged = True
-            HScrollBar1.Value = SheetView.HScrollMapLength - 1
+            HScrollBar1.Value = SheetView.HScrollMapIndexes(StartColumn)
             Me.Lock_HScrollBar1_ValueChanged = False
             InitHeaderRanges()
             Draw()

@@ -425,7 +425,7 @@ Partial Public Class GridTHVLQT
             StartColumn = SheetView.HScrollMap(SheetView.HScrollMapLength - 3)
             RangeSelected.ColumnIndex = SheetView.HScrollMap(SheetView.HScrollMapLength - 1)
             Lock_HScrollBar1_ValueChanged = True
-            HScrollBar1.Value = SheetView.HScrollMapLength - 1
+            HScrollBar1.Value = SheetView.HScrollMapIndexes(StartColumn)
             Lock_HScrollBar1_ValueChanged = False
             InitHeaderRanges()
             Draw()

@@ -733,7 +733,7 @@ ve_luoi:
             Me.RangeSelected.ColumnIndex = Me.SheetView.HScrollMap(Me.SheetView.HScrollMapLength - 1)
             Me.RangeSelected.RowCount = 1
             Me.RangeSelected.ColumnCount = 1
-            Me.Lock_HScrollBar1_ValueChanged = True : Me.HScrollBar1.Value = Me.SheetView.HScrollMapLength - 1 : Me.Lock_HScrollBar1_ValueChanged = False
+            Me.Lock_HScrollBar1_ValueChanged = True : Me.HScrollBar1.Value = Me.SheetView.HScrollMapIndexes(Me.StartColumn) : Me.Lock_HScrollBar1_ValueChanged = False
             Me.Draw()
         Catch ex As System.Exception
             BrameNix.mEEr.Report(ex, "GridTHM.GotoCell_LastColumn", "", Nothing)
