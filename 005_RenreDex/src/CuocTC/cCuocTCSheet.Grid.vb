@@ -693,6 +693,7 @@ ve_luoi:
             End With
             ' When the new selection reaches past the bottom of the picture, it scrolls instead of
             ' drawing, and the scroll handler repaints.
+            Me.RangeSelected.Rectangle = Me.GetRectangle(Me.RangeSelected)
             If Me.RangeSelected.Bottom >= Me.Pic_Main.Height AndAlso Me.VScrollBar1.Value < Me.VScrollBar1.Maximum Then
                 Me.VScrollBar1.Value += 1
             Else
