@@ -294,14 +294,14 @@ Partial Public Class cCuocOto_CaoBangThem
                     Dim newRangeSelected As Range = GetRange(StartSelectedCell, GetRange(e.Location, True))
                     If Not RangeSelected Is Nothing Then
                         If newRangeSelected.ColumnCount + newRangeSelected.RowCount = 2 Then
-                            If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then
+                            If RowCount > 0 AndAlso newRangeSelected.RowIndex > 4 Then
                                 ' The column letter is combined with RowIndex + 1, so the
                                 ' displayed row number is one-based.
-                                RaiseEvent RangeSelectionChanged(ABCHex(RangeSelected.ColumnIndex) & RangeSelected.RowIndex + 1, DataRow(RangeSelected.RowIndex), RangeSelected)
+                                RaiseEvent RangeSelectionChanged(ABCHex(newRangeSelected.ColumnIndex) & newRangeSelected.RowIndex + 1, DataRow(newRangeSelected.RowIndex), newRangeSelected)
                             End If
                         Else
-                            If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then
-                                RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", DataRow(RangeSelected.RowIndex), RangeSelected)
+                            If RowCount > 0 AndAlso newRangeSelected.RowIndex > 4 Then
+                                RaiseEvent RangeSelectionChanged(newRangeSelected.RowCount & "R x " & newRangeSelected.ColumnCount & "C", DataRow(newRangeSelected.RowIndex), newRangeSelected)
                             End If
                         End If
                     End If

@@ -198,12 +198,12 @@ Namespace CuocTC
                         ' x 2C".
                         If tmpRange.ColumnCount + tmpRange.RowCount = 2 Then
                             ' No selection event is raised for rows 0 to 4.
-                            If Me.RowCount > 0 AndAlso Me.RangeSelected.RowIndex > 4 Then
-                                RaiseEvent RangeSelectionChanged(ABCHex(Me.RangeSelected.ColumnIndex) & Me.RangeSelected.RowIndex + 1, Me.DataRow(Me.RangeSelected.RowIndex), Me.RangeSelected)
+                            If Me.RowCount > 0 AndAlso tmpRange.RowIndex > 4 Then
+                                RaiseEvent RangeSelectionChanged(ABCHex(tmpRange.ColumnIndex) & tmpRange.RowIndex + 1, Me.DataRow(tmpRange.RowIndex), tmpRange)
                             End If
                         Else
-                            If Me.RowCount > 0 AndAlso Me.RangeSelected.RowIndex > 4 Then
-                                RaiseEvent RangeSelectionChanged(Me.RangeSelected.RowCount & "R x " & Me.RangeSelected.ColumnCount & "C", Me.DataRow(Me.RangeSelected.RowIndex), Me.RangeSelected)
+                            If Me.RowCount > 0 AndAlso tmpRange.RowIndex > 4 Then
+                                RaiseEvent RangeSelectionChanged(tmpRange.RowCount & "R x " & tmpRange.ColumnCount & "C", Me.DataRow(tmpRange.RowIndex), tmpRange)
                             End If
                         End If
                     End If
