@@ -386,7 +386,7 @@ Partial Public Class GridGiaVLQT
                                                             ' in this method. GiaHT here adds it to GiaTB, not
                                                             ' to the coefficient-adjusted GiaBQ.
                                                             CuocKhac = CuocOto + CuocSong + CuocTC
-                                                            t_CuocKhac = CuocKhac & sp_iCell & "=M" & (RowIndex + 1) & "+P" & (RowIndex + 1)
+                                                            t_CuocKhac = CuocKhac & sp_iCell & "=M" & (RowIndex + 1) & "+N" & (RowIndex + 1) & "+P" & (RowIndex + 1)
                                                             GiaHT = GiaTB + CuocKhac
                                                             t_TongCuocVC = GiaHT & sp_iCell & "=J" & (RowIndex + 1) & "+U" & (RowIndex + 1)
                                                         End If
@@ -483,7 +483,7 @@ Partial Public Class GridGiaVLQT
                                                         End If
 
                                                         CuocKhac = CuocOto + CuocSong + CuocTC
-                                                        t_CuocKhac = CuocKhac & sp_iCell & "=M" & (RowIndex + 1) & "+P" & (RowIndex + 1)
+                                                        t_CuocKhac = CuocKhac & sp_iCell & "=M" & (RowIndex + 1) & "+N" & (RowIndex + 1) & "+P" & (RowIndex + 1)
                                                         ' Unlike ByGiaBQ, freight is added to GiaBQ, and the
                                                         ' formula uses column L rather than J.
                                                         GiaHT = GiaBQ + CuocKhac
