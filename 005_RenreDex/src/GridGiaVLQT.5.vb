@@ -109,6 +109,7 @@ Partial Public Class GridGiaVLQT
 
             'Gọi hàm để tùy chọn cập nhật giá trị.
             FillAndUpdateGiaTris(giaTris, KieuDuLieu, ColName)
+            Return True
 
         Catch ex As Exception
             mEEr.Report(ex, "GridGiaVL.LoadGiaTriFromExcel")
@@ -357,7 +358,7 @@ Partial Public Class GridGiaVLQT
             ColWidths_Save()
             Me.Draw()
         Catch ex As Exception
-
+            mEEr.Report(ex, "GridGiaVL.mnu_ColumnHide_Click")
         End Try
     End Sub
 
@@ -417,16 +418,18 @@ Partial Public Class GridGiaVLQT
             System.Threading.Thread.Sleep(10)
             bytZipped = Nothing
             Dim excelView As New SpreadsheetGear.Windows.Forms.WorkbookView()
-            ' The lock taken here is released only after saving; every access to the workbook set
-            ' in between depends on it.
+            ' The lock taken here is released after saving, or on failure; every access to the
+            ' workbook set in between depends on it.
+            Dim oSheet As SpreadsheetGear.IWorksheet = Nothing
             excelView.GetLock()
+            Try
             excelView.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbook(strFileExcel, AppMain.MyCultureInfo)
             excelView.ActiveWorkbookSet.DefaultFontName = AppMain.DefaultFontName
             excelView.ActiveWorkbookSet.DefaultFontSize = AppMain.DefaultFontSize
             Dim RowIndex As Integer = 0
             ' The new sheet is added before the template sheets are deleted, so the workbook never
             ' has zero sheets and only "Giá VL" remains.
-            Dim oSheet As SpreadsheetGear.IWorksheet = excelView.ActiveWorkbook.Worksheets.Add
+            oSheet = excelView.ActiveWorkbook.Worksheets.Add
             With oSheet
                 .Name = "Giá VL"
                 .Cells(0, 0).Value = ("BẢNG GIÁ THÔNG BÁO VẬT LIỆU")
@@ -524,18 +527,21 @@ Partial Public Class GridGiaVLQT
             Else
                 excelView.ActiveWorkbook.Save()
             End If
-            excelView.ReleaseLock()
-            excelView.Dispose()
+            Finally
+                excelView.ReleaseLock()
+                excelView.Dispose()
+            End Try
             System.Threading.Thread.Sleep(100)
             If strFileExcel.EndsWith(".xlsx") Then
                 Try
                     If IO.File.Exists(strFileExcel & ".tmp.xlsx") Then
-                        ' Errors from the swap are swallowed, so the success message still shows
-                        ' if the rename fails.
+                        ' Errors from the swap are passed to the outer handler, so no success
+                        ' message shows if the rename fails.
                         If IO.File.Exists(strFileExcel) Then Kill(strFileExcel)
                         Rename(strFileExcel & ".tmp.xlsx", strFileExcel)
                     End If
                 Catch
+                    Throw
                 End Try
             End If
 
