@@ -170,10 +170,15 @@ Partial Public Class GridPTVT
             gr.DrawLine(bluePen, 1, 2, 1, H - 3)
             gr.DrawLine(bluePen, W - 2, 2, W - 2, H - 3)
 
-            gr.DrawString("Ẩn/ hiện cột", New Font("Tahoma", 7.5!, FontStyle.Bold, GraphicsUnit.Point), Brushes.Black, 2, 2)
+            Dim fnt As New Font("Tahoma", 7.5!, FontStyle.Bold, GraphicsUnit.Point)
+            gr.DrawString("Ẩn/ hiện cột", fnt, Brushes.Black, 2, 2)
+            fnt.Dispose()
+            bluePen.Dispose()
             bluePen = Nothing
             gr.Dispose()
+            Dim oldImage As Image = pic_AnHienCot.Image
             pic_AnHienCot.Image = bmp
+            If oldImage IsNot Nothing Then oldImage.Dispose()
         Catch ex As Exception
             BrameNix.mEEr.Report(ex, "GridPTVT.pic_AnHienCot_MouseEnter", "", Nothing)
         End Try
@@ -186,9 +191,13 @@ Partial Public Class GridPTVT
             Dim bmp As New Bitmap(W, H)
             Dim gr As Graphics = Graphics.FromImage(bmp)
             gr.Clear(pic_AnHienCot.Parent.BackColor)
-            gr.DrawString("Ẩn/ hiện cột", New Font("Tahoma", 7.5!, FontStyle.Bold, GraphicsUnit.Point), Brushes.Black, 2, 2)
+            Dim fnt As New Font("Tahoma", 7.5!, FontStyle.Bold, GraphicsUnit.Point)
+            gr.DrawString("Ẩn/ hiện cột", fnt, Brushes.Black, 2, 2)
+            fnt.Dispose()
             gr.Dispose()
+            Dim oldImage As Image = pic_AnHienCot.Image
             pic_AnHienCot.Image = bmp
+            If oldImage IsNot Nothing Then oldImage.Dispose()
         Catch ex As Exception
             BrameNix.mEEr.Report(ex, "GridPTVT.pic_AnHienCot_MouseLeave", "", Nothing)
         End Try
@@ -470,6 +479,7 @@ Partial Public Class GridPTVT
                     FrontX = e.X
                     gr.DrawLine(GridDotPen, e.X, 0, e.X, Pic_Main.Height - 1)
                 End If
+                gr.Dispose()
                 Return
             End If
 
@@ -489,11 +499,11 @@ Partial Public Class GridPTVT
                         ' a column label plus the 1-based row number; larger ranges report "rows R
                         ' x columns C".
                         If (CurrRange.ColumnCount + CurrRange.RowCount) = 2 Then
-                            If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then
-                                RaiseEvent RangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & (RangeSelected.RowIndex + 1), get_DataRow(RangeSelected.RowIndex), RangeSelected.ColumnIndex)
+                            If RowCount > 0 AndAlso CurrRange.RowIndex > 4 Then
+                                RaiseEvent RangeSelectionChanged(mMath.ABCHex(CurrRange.ColumnIndex) & (CurrRange.RowIndex + 1), get_DataRow(CurrRange.RowIndex), CurrRange.ColumnIndex)
                             End If
-                        ElseIf RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then
-                            RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", get_DataRow(RangeSelected.RowIndex), RangeSelected.ColumnIndex)
+                        ElseIf RowCount > 0 AndAlso CurrRange.RowIndex > 4 Then
+                            RaiseEvent RangeSelectionChanged(CurrRange.RowCount & "R x " & CurrRange.ColumnCount & "C", get_DataRow(CurrRange.RowIndex), CurrRange.ColumnIndex)
                         End If
                     End If
 
@@ -599,8 +609,10 @@ Partial Public Class GridPTVT
     Private Sub pn_Bottom_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pn_Bottom.Paint
         ' Border lines are drawn only once loading has completed.
         If MeLoadOK Then
-            e.Graphics.DrawLine(New Pen(Color.FromArgb(172, 168, 153)), 0, 0, HScrollBar1.Left, 0)
-            e.Graphics.DrawLine(New Pen(Color.FromArgb(172, 168, 153)), 0, 0, 0, pn_Bottom.Height - 1)
+            Using borderPen As New Pen(Color.FromArgb(172, 168, 153))
+                e.Graphics.DrawLine(borderPen, 0, 0, HScrollBar1.Left, 0)
+                e.Graphics.DrawLine(borderPen, 0, 0, 0, pn_Bottom.Height - 1)
+            End Using
         End If
     End Sub
 End Class
