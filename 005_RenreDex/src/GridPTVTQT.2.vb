@@ -392,7 +392,7 @@ MoveDown:
                     If RangeSelected.RowIndex < LastRowIndex Then RangeSelected.RowIndex += 1
                     ' When the new row reaches the last visible data row, the view is scrolled one
                     ' row through the scrollbar instead of redrawing the selection here.
-                    If RangeSelected.RowIndex >= StartRow + ViewDataRowCount - 1 Then
+                    If RangeSelected.RowIndex >= StartRow + ViewDataRowCount - 1 AndAlso VScrollBar1.Value < VScrollBar1.Maximum Then
                         VScrollBar1.Value += 1
                     Else
                         RangeSelected.Rectangle = GetRectangle(RangeSelected)
