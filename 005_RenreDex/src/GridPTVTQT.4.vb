@@ -154,12 +154,14 @@ Partial Public Class GridPTVTQT
             G.DrawLine(P, 2, H - 2, W - 3, H - 2)
             G.DrawLine(P, 1, 2, 1, H - 3)
             G.DrawLine(P, W - 2, 2, W - 2, H - 3)
-            G.DrawString("Ẩn/ hiện cột", New Font("Tahoma", 9 - 1.5, FontStyle.Bold _
-                                                    , GraphicsUnit.Point) _
-                                                    , Brushes.Black, 2, 2)
-            P = Nothing
+            Using F As New Font("Tahoma", 9 - 1.5, FontStyle.Bold, GraphicsUnit.Point)
+                G.DrawString("Ẩn/ hiện cột", F, Brushes.Black, 2, 2)
+            End Using
+            P.Dispose()
             G.Dispose()
+            Dim OldImage As Image = pic_AnHienCot.Image
             pic_AnHienCot.Image = B
+            If OldImage IsNot Nothing Then OldImage.Dispose()
         Catch ex As Exception
             mEEr.Report(ex, "GridPTVT.pic_AnHienCot_MouseEnter", "", Nothing)
         End Try
@@ -172,11 +174,13 @@ Partial Public Class GridPTVTQT
             ' Clearing to the parent's colour makes the resting caption blend into its
             ' surroundings.
             G.Clear(pic_AnHienCot.Parent.BackColor)
-            G.DrawString("Ẩn/ hiện cột", New Font("Tahoma", 9 - 1.5, FontStyle.Bold _
-                                                    , GraphicsUnit.Point) _
-                                                    , Brushes.Black, 2, 2)
+            Using F As New Font("Tahoma", 9 - 1.5, FontStyle.Bold, GraphicsUnit.Point)
+                G.DrawString("Ẩn/ hiện cột", F, Brushes.Black, 2, 2)
+            End Using
             G.Dispose()
+            Dim OldImage As Image = pic_AnHienCot.Image
             pic_AnHienCot.Image = B
+            If OldImage IsNot Nothing Then OldImage.Dispose()
         Catch ex As Exception
             mEEr.Report(ex, "GridPTVT.pic_AnHienCot_MouseLeave", "", Nothing)
         End Try
@@ -432,6 +436,7 @@ Partial Public Class GridPTVTQT
                     FrontX = e.X
                     tmpG.DrawLine(GridDotPen, e.X, 0, e.X, Pic_Main.Height - 1)
                 End If
+                tmpG.Dispose()
                 Exit Sub
             End If
             If e.Y < ColumnHeaderHeight Then
@@ -557,8 +562,10 @@ Partial Public Class GridPTVTQT
     Private Sub pn_Bottom_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pn_Bottom.Paint
         If MeLoadOK Then
             ' The top border stops where HScrollBar1 begins.
-            e.Graphics.DrawLine(New Drawing.Pen(Drawing.Color.FromArgb(172, 168, 153)), 0, 0, HScrollBar1.Left, 0)
-            e.Graphics.DrawLine(New Drawing.Pen(Drawing.Color.FromArgb(172, 168, 153)), 0, 0, 0, pn_Bottom.Height - 1)
+            Using BorderPen As New Drawing.Pen(Drawing.Color.FromArgb(172, 168, 153))
+                e.Graphics.DrawLine(BorderPen, 0, 0, HScrollBar1.Left, 0)
+                e.Graphics.DrawLine(BorderPen, 0, 0, 0, pn_Bottom.Height - 1)
+            End Using
         End If
     End Sub
 End Class
