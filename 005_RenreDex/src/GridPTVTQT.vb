@@ -106,8 +106,11 @@ Partial Public Class GridPTVTQT
 
         ' r is now one past the last 0-based row, which is the spreadsheet number of the last
         ' resource row.
-        DataRow(RI)("TTGiaGoc") = _GiaGoc & sp_iCell & "=SUM(K" & (RI + 2) & ":K" & r & ")"
-        DataRow(RI)("TTGiaTB") = TTGiaTB & sp_iCell & "=SUM(M" & (RI + 2) & ":M" & r & ")"
-        DataRow(RI)("TTGiaHT") = _GiaHT & sp_iCell & "=SUM(Q" & (RI + 2) & ":Q" & r & ")"
+        If r > RI + 1 Then
+            DataRow(RI)("TTGiaGoc") = _GiaGoc & sp_iCell & "=SUM(K" & (RI + 2) & ":K" & r & ")"
+            DataRow(RI)("TTGiaTB") = TTGiaTB & sp_iCell & "=SUM(M" & (RI + 2) & ":M" & r & ")"
+            DataRow(RI)("TTGiaHT") = _GiaHT & sp_iCell & "=SUM(Q" & (RI + 2) & ":Q" & r & ")"
+        End If
+        Return True
     End Function
 End Class
