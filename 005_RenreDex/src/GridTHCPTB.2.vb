@@ -286,7 +286,7 @@ Partial Public Class GridTHCPTB
                 DR = DRs(RowIndex_SUM)
 
                 Rng = New Range
-                Rng.Formula = "=SUM(I12:I" & RowIndex_SUM
+                Rng.Formula = "=SUM(I12:I" & DR.Item("RowIndex") & ")"
                 Rng.Value = SUM_1
                 DR.Item("TTTT") = Rng.ToStrX
                 ' The grand totals are also pushed to the project, so they must come from
@@ -295,13 +295,13 @@ Partial Public Class GridTHCPTB
 
 
                 Rng = New Range
-                Rng.Formula = "=SUM(J12:J" & RowIndex_SUM
+                Rng.Formula = "=SUM(J12:J" & DR.Item("RowIndex") & ")"
                 Rng.Value = SUM_2
                 DR.Item("TTVAT") = Rng.ToStrX
                 MyCT.ChiPhiThietBiThue = SUM_2
 
                 Rng = New Range
-                Rng.Formula = "=SUM(K12:K" & RowIndex_SUM
+                Rng.Formula = "=SUM(K12:K" & DR.Item("RowIndex") & ")"
                 Rng.Value = SUM_3
                 DR.Item("TTST") = Rng.ToStrX
                 MyCT.ChiPhiThietBiSauThue = SUM_3
@@ -497,6 +497,7 @@ Partial Public Class GridTHCPTB
                 End If
             End If
 
+            Return True
         Catch ex As Exception
             mEEr.Report(ex, "GridTHCPTB.UpdateThueVAT")
             Return False
