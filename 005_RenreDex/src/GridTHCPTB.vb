@@ -101,12 +101,12 @@ Partial Public Class GridTHCPTB
         End If
         ' When nothing was deleted, no indexes are shifted and the sheet is not recalculated.
         If nDelete <> 0 Then
-            ' Select skips rows already marked Deleted, so only surviving rows after the removed
-            ' block are renumbered.
-            DRs = _Data.Select("RowIndex>" & (RowIndex + nDelete - 1))
+            ' Select skips rows already marked Deleted, so the surviving rows from the start of
+            ' the removed block onward are renumbered in order.
+            DRs = _Data.Select("RowIndex>=" & RowIndex, "RowIndex")
             If DRs IsNot Nothing Then
                 For i As Integer = 0 To DRs.Length - 1
-                    With DRs(i) : .Item("RowIndex") -= nDelete : End With
+                    With DRs(i) : .Item("RowIndex") = RowIndex + i : End With
                 Next
                 DRs = Nothing
             End If
@@ -335,7 +335,7 @@ L1:
                             RangeSelected = GetRange(New Point(RangeSelected.Left + 2, RangeSelected.Top - 2))
                         End If
                     Case AppMain.DirectionEnum.Down
-                        If RangeSelected.RowIndex = Me.RowHeights.Length - 1 Then
+                        If RangeSelected.RowIndex = Me.RowHeights.Length - 1 + StartRow Then
                             If RangeSelected.RowIndex - 1 < AppMain.CurentHM.TLData.RowCount + 5 Then GoTo L1
                         Else
                             ' For a "Group" range the probe point is moved right by Me(1) before
@@ -441,6 +441,7 @@ L1:
             'Hạn chế giá trị nhỏ nhất
             If RangeSelected.ColumnIndex < StartColumn Then
                 StartColumn = SheetView.HScrollMap(SheetView.HScrollMapIndexes(StartColumn) - 1)
+                SheetView.SetColumns(ColWidths, RowHeaderWidth, StartColumn)
                 Lock_HScrollBar1_ValueChanged = True : Me.HScrollBar1.Value -= 1 : Lock_HScrollBar1_ValueChanged = False
             End If
             Draw()
@@ -464,6 +465,7 @@ L1:
                 Lock_HScrollBar1_ValueChanged = True
                 Me.HScrollBar1.Value += 1
                 StartColumn = SheetView.HScrollMap(SheetView.HScrollMapIndexes(StartColumn) + 1)
+                SheetView.SetColumns(ColWidths, RowHeaderWidth, StartColumn)
                 Lock_HScrollBar1_ValueChanged = False
             End If
             Draw()
