@@ -43,7 +43,7 @@ Partial Public Class GridTHKP
 
 #Region "Xu ly phim bam"
     ''' <summary>
-    ''' Every exception is swallowed here, so a failing action leaves the key silently ignored.
+    ''' Every exception is reported here, and the failing action leaves the key ignored.
     ''' </summary>
     Private Sub txt_Focus_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
         Try
@@ -307,6 +307,7 @@ Partial Public Class GridTHKP
                     End If
             End Select
         Catch ex As Exception
+            mEEr.Report(ex, "GridTHVL.txt_Focus_KeyDown", "", Nothing)
         End Try
     End Sub
 
@@ -330,11 +331,13 @@ Partial Public Class GridTHKP
         ' The column header band spans the full width and the row header band the full height.
         ' They overlap in the top-left corner.
         Dim rect As New Rectangle(0, 0, PicSize.Width, ColumnHeaderHeight)
-        gr.FillRectangle(New SolidBrush(HeaderBackColor), rect)
-        gr.DrawRectangle(HeaderGridPen, rect)
-        rect = New Rectangle(0, 0, RowHeaderWidth, PicSize.Height)
-        gr.FillRectangle(New SolidBrush(HeaderBackColor), rect)
-        gr.DrawRectangle(HeaderGridPen, rect)
+        Using HeaderBrush As New SolidBrush(HeaderBackColor)
+            gr.FillRectangle(HeaderBrush, rect)
+            gr.DrawRectangle(HeaderGridPen, rect)
+            rect = New Rectangle(0, 0, RowHeaderWidth, PicSize.Height)
+            gr.FillRectangle(HeaderBrush, rect)
+            gr.DrawRectangle(HeaderGridPen, rect)
+        End Using
         ' This line separates the corner from the row header area below it.
         gr.DrawLine(Me.HeaderGridPen, 1, ColumnHeaderHeight, RowHeaderWidth - 1, ColumnHeaderHeight)
         ' Columns are laid out starting at StartColumn, to the right of the row header.
