@@ -337,8 +337,6 @@ Partial Public Class GridTHKP
                                 r.FromStr(1, 1, Formula)
                                 r.Value = ""
 
-                            End If
-
                             .Item(ColIndex_DienGiaiCongThuc) = r.ToStrX
 
                             Formula = Converts.ToStr(.Item(ColIndex_KyHieu), "")
@@ -359,6 +357,7 @@ Partial Public Class GridTHKP
 
                             If Not OKCells.ContainsKey(tCell) Then
                                 OKCells.Add(tCell, Value)
+                            End If
                             End If
 
                         End If
@@ -605,7 +604,7 @@ Partial Public Class GridTHKP
 
                         If IsNumeric(Formula) Then
                             Formula = Converts.ToDbl(Formula, 0)
-                            htbOK.Add(GxdFormula, Converts.ToDbl(Formula, 0))
+                            htbOK.Add("Gxd", Converts.ToDbl(Formula, 0))
                             If Not OKCells.ContainsKey(GxdCell) Then
                                 OKCells.Add(GxdCell, Converts.ToDbl(Formula, 0))
                             End If
