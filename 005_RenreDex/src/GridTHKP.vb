@@ -296,7 +296,8 @@ RangeSelectionChanged:
             End If
             Return True
         Catch ex As Exception
-            ' Failures return False without being reported.
+            ' Failures are reported and return False.
+            mEEr.Report(ex, "GridTHKP.MoveSelection", "", Nothing)
             Return False
         End Try
     End Function
