@@ -197,7 +197,7 @@ PhanMem:
                                 RangeSelected = rTieuDeCot(2)
                             Case 3, 4 'Tieu de cot
                                 RangeSelected = GetRange(New Point(RangeSelected.Left + 2, RangeSelected.Bottom + 2), False)
-                            Case Me.RowHeights.Length - 1 'Nếu là lưới nhập liệu thì dòng dưới
+                            Case Me.RowHeights.Length - 1 + Me.StartRow - 5 'Nếu là lưới nhập liệu thì dòng dưới
                                 If RangeSelected.RowIndex - 1 < AppMain.CurentHM.TLData.RowCount + 5 Then GoTo PhanMem
 
                             Case Else
@@ -405,11 +405,11 @@ PhanMem:
     Private Sub GotoCell_LastColumn()
         Try
             If RangeSelected.RowIndex = LastRowIndex Then Return
-            ' StartColumn is three entries from the end of HScrollMap, but the scrollbar is set to
-            ' the last entry.
+            ' StartColumn is three entries from the end of HScrollMap, and the scrollbar is set to
+            ' the same position.
             StartColumn = SheetView.HScrollMap(SheetView.HScrollMapLength - 3)
             RangeSelected.ColumnIndex = SheetView.HScrollMap(SheetView.HScrollMapLength - 1)
-            Lock_HScrollBar1_ValueChanged = True : HScrollBar1.Value = SheetView.HScrollMapLength - 1 : Lock_HScrollBar1_ValueChanged = False
+            Lock_HScrollBar1_ValueChanged = True : HScrollBar1.Value = SheetView.HScrollMapIndexes(StartColumn) : Lock_HScrollBar1_ValueChanged = False
             InitHeaderRanges()
             Me.Draw()
         Catch ex As Exception
