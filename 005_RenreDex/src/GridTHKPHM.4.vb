@@ -98,7 +98,7 @@ Partial Public Class GridTHKPHM
             '-----------------------------------------------------
             If cbBox.SelectedIndex < 0 Then
                 If ChonMauDauTien = True Then
-                    cbBox.SelectedIndex = 0
+                    cbBox.SelectedIndex = If(cbBox.Items.Count > 1, 1, 0)
                 Else
                     If MauTHKPHM(True) Is Nothing Then
                         setcbxDSBangCuoc(cbBox, AppMain.TenMauTHKPHMMacDinh)
@@ -226,7 +226,7 @@ Partial Public Class GridTHKPHM
 
     Private Sub mnu_OpenHSCP_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnu_OpenHSCP.Click
         Try
-            Dim Dialog As New OpenFileDialog
+            Using Dialog As New OpenFileDialog
             With Dialog
                 .Filter = "File hệ số CP Eta|*.hscp"
                 .Multiselect = False
@@ -249,7 +249,7 @@ Partial Public Class GridTHKPHM
             Dim MauHeSo As New Zendaria.cMauTHKPHM()
             MauHeSo = Me.MauTHKPHM(True)
 
-            Dim Hash As Hashtable = CType(MauHeSo.HeSo.Clone(), Hashtable)
+            Dim Hash As Hashtable = If(MauHeSo.HeSo Is Nothing, New Hashtable, CType(MauHeSo.HeSo.Clone(), Hashtable))
             For i As Integer = 0 To DataRowList.Length - 1
                 arrColWidth = Split(DataRowList(i), sp_iDataRow)
 
@@ -275,6 +275,7 @@ Partial Public Class GridTHKPHM
             '-------------------------------------------------------------------------------------------------------------------------------------------------------
             FillDataFromMau()
             _Draw()
+            End Using
         Catch ex As Exception
             mEEr.Report(ex, "mnu_OpenHSCP_Click", "", Nothing)
         End Try
