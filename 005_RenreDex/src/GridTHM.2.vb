@@ -221,10 +221,12 @@ Private Sub txt_Focus_KeyDown(sender As Object, e As System.Windows.Forms.KeyEve
         rIn = New Rectangle(0, 0, PicSize.Width, ColumnHeaderHeight)
         ' The whole top strip and left strip are painted in the header color first. The column
         ' titles and row header cells are then drawn over them.
-        gr.FillRectangle(New SolidBrush(HeaderBackColor), rIn)
-        gr.DrawRectangle(HeaderGridPen, rIn)
-        rIn = New Rectangle(0, 0, RowHeaderWidth, PicSize.Height)
-        gr.FillRectangle(New SolidBrush(HeaderBackColor), rIn)
+        Using HeaderBrush As New SolidBrush(HeaderBackColor)
+            gr.FillRectangle(HeaderBrush, rIn)
+            gr.DrawRectangle(HeaderGridPen, rIn)
+            rIn = New Rectangle(0, 0, RowHeaderWidth, PicSize.Height)
+            gr.FillRectangle(HeaderBrush, rIn)
+        End Using
         gr.DrawRectangle(HeaderGridPen, rIn)
 
         TopCols = ColumnHeaderHeight
