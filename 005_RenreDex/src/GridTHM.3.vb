@@ -28,6 +28,7 @@ Partial Public Class GridTHM
         Dim BGB As SolidBrush = Brushes.White
         Dim aRng As New WelroVan.Range(-1, -1, 0, 0)
         Dim F As Font
+        Dim Owned As New System.Collections.Generic.List(Of IDisposable)
         ' Work rows, where IsVatTu is false, are drawn in gray with CVFont. Material rows are
         ' drawn in black with VTFont.
         If IsVatTu Then
@@ -56,10 +57,10 @@ Partial Public Class GridTHM
             ' HasNhom is a field, not a local, so it stays set after this call and changes how
             ' later ZM999 rows are drawn.
             If BrameNix.Converts.ToStr(.Item("State"), "") = "Nhom" Then
-                BGB = New SolidBrush(Color_GroupBG)
+                BGB = Track(Owned, New SolidBrush(Color_GroupBG))
                 FBrush = Brushes.Blue
                 HasNhom = True
-                F = New Font(F, FontStyle.Bold)
+                F = Track(Owned, New Font(F, FontStyle.Bold))
                 IsNhom = True
             End If
             RName = BrameNix.Converts.ToStr(.Item("MSVT"), "")
@@ -68,9 +69,9 @@ Partial Public Class GridTHM
             ' set HasNhom. Drawing rows in a different order can change its look.
             If RName = "ZM999" Then
                 If HasNhom Then
-                    BGB = New SolidBrush(Color_GroupBG)
+                    BGB = Track(Owned, New SolidBrush(Color_GroupBG))
                     FBrush = Brushes.Blue
-                    F = New Font(F, FontStyle.Bold)
+                    F = Track(Owned, New Font(F, FontStyle.Bold))
                     IsNhom = True
                 End If
             ElseIf RName = "SUMVT" Then
@@ -78,7 +79,7 @@ Partial Public Class GridTHM
                 ' on HasNhom.
                 BGB = ColumnTitleBGBrush
                 FBrush = Brushes.Blue
-                F = New Font(F, FontStyle.Bold)
+                F = Track(Owned, New Font(F, FontStyle.Bold))
                 IsNhom = True
             End If
 
@@ -139,7 +140,7 @@ Partial Public Class GridTHM
             ' overrides the bold group font chosen above.
             If RName = "SUMVT" Or RName = "LVLChinhPhu" Then
                 FBrush = Brushes.Blue
-                F = New Font(VTFont.FontFamily, 10, FontStyle.Bold, GraphicsUnit.Point)
+                F = Track(Owned, New Font(VTFont.FontFamily, 10, FontStyle.Bold, GraphicsUnit.Point))
                 If RName = "SUMVT" Then
                     ' Only SUMVT gets a separator line across the whole grid width, along the top
                     ' of the row.
@@ -500,7 +501,16 @@ Partial Public Class GridTHM
         gr.DrawLine(HeaderGridPen, 1, T, RowHeaderWidth - 1, T)
         gr.DrawLine(GridDotPen, RowHeaderWidth + 2, T, L, T)
 
+        For Each D As IDisposable In Owned
+            D.Dispose()
+        Next
+
     End Sub
+
+    Private Shared Function Track(Of TItem As IDisposable)(ByVal Owned As System.Collections.Generic.List(Of IDisposable), ByVal Item As TItem) As TItem
+        Owned.Add(Item)
+        Return Item
+    End Function
 
 #End Region
 #End Region
