@@ -337,7 +337,7 @@ Partial Public Class GridTHM
 
             ' The price-compensation view and the full on-site view can only be picked when the
             ' machine price method is Mot_Don_gia.
-            mnu_BangBuGia.Enabled = CurentHM.May_CachTinhGiaMay = mEnums.CachTinhGiaMayEnum.Mot_Don_gia
+            mnu_BangBuGia.Enabled = CurentHM IsNot Nothing AndAlso CurentHM.May_CachTinhGiaMay = mEnums.CachTinhGiaMayEnum.Mot_Don_gia
             mnu_BangGiaHTDayDu.Enabled = mnu_BangBuGia.Enabled
             mnu_ChiHienVTCoCL.Checked = ChiHienVTCoCL
 
