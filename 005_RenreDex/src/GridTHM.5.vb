@@ -179,6 +179,7 @@ Partial Public Class GridTHM
             If ColWidths.Length = 0 Then Return False
             CurentHM.getProperties().Item("GridTHM.ColWidths", "", True) = ArrayInt2Str(ColWidths, ";")
             DA.Changed = True
+            Return True
         Catch ex As Exception
         End Try
     End Function
@@ -207,6 +208,7 @@ Partial Public Class GridTHM
                             ReDim ColWidths(ColWidths1.Length - 1)
                             ColWidths = ColWidths1.Clone()
                             ColWidths1 = Nothing
+                            ColWidths_FromMyHM = True
                             ' Leaving here skips the preset fallback and does not set DA.Changed.
                             Exit Try
                         End If
@@ -221,8 +223,10 @@ Partial Public Class GridTHM
                 ' marked changed.
                 Case "BuGia"
                     mnu_BangCLGiaHT_Click(Nothing, Nothing)
+                    ColWidths_FromMyHM = True
                 Case "TrucTiep"
                     mnu_BangGiaHT_Click(Nothing, Nothing)
+                    ColWidths_FromMyHM = True
             End Select
             DA.Changed = True
         Catch ex As Exception
