@@ -560,12 +560,12 @@ Lb_MoveDown:
     End Sub
     Private Sub GotoCell_LastColumn()
         Try
-            ' StartColumn takes the third-last map position while the scroll bar gets
-            ' HScrollMapLength - 1. HScrollMap needs at least three entries.
+            ' StartColumn and the scroll bar both take the third-last map position.
+            ' HScrollMap needs at least three entries.
             StartColumn = SheetView.HScrollMap(SheetView.HScrollMapLength - 3)
             RangeSelected.ColumnIndex = SheetView.HScrollMap(SheetView.HScrollMapLength - 1)
             Lock_HScrollBar1_ValueChanged = True
-            HScrollBar1.Value = SheetView.HScrollMapLength - 1
+            HScrollBar1.Value = SheetView.HScrollMapIndexes(StartColumn)
             Lock_HScrollBar1_ValueChanged = False
             InitHeaderRanges()
             Draw()
