@@ -21,6 +21,7 @@ Partial Public Class GridTHMQT
         Dim b As SolidBrush = Brushes.White
         Dim MaDuToan As String
         Dim f As Font
+        Dim created As New List(Of IDisposable)
         Dim rg1 As MiraLio.WelroVan.Range
         rg1 = New WelroVan.Range(-1, -1, 0, 0)
 
@@ -49,12 +50,12 @@ Partial Public Class GridTHMQT
                 If rh < DefaultRowHeight Then rh = DefaultRowHeight
             End If
             If Converts.ToStr(.Item("State"), "") = "Nhom" Then
-                b = New SolidBrush(AppMain.Color_GroupBG)
+                b = Track(created, New SolidBrush(AppMain.Color_GroupBG))
                 Nen = Brushes.Blue
                 ' HasNhom is only ever set to True here, never cleared. A later ZM999 row gets
                 ' group styling only after some Nhom row has been drawn.
                 HasNhom = True
-                f = New Font(f, FontStyle.Bold)
+                f = Track(created, New Font(f, FontStyle.Bold))
                 IsNhom = True
             End If
             MaDuToan = Converts.ToStr(.Item("MSVT"), "")
@@ -62,9 +63,9 @@ Partial Public Class GridTHMQT
             ' normal styling.
             If MaDuToan = "ZM999" Then
                 If HasNhom Then
-                    b = New SolidBrush(AppMain.Color_GroupBG)
+                    b = Track(created, New SolidBrush(AppMain.Color_GroupBG))
                     Nen = Brushes.Blue
-                    f = New Font(f, FontStyle.Bold)
+                    f = Track(created, New Font(f, FontStyle.Bold))
                     IsNhom = True
                 End If
             ElseIf MaDuToan = "SUMVT" Then
@@ -72,7 +73,7 @@ Partial Public Class GridTHMQT
                 ' used for Nhom rows.
                 b = ColumnTitleBGBrush
                 Nen = Brushes.Blue
-                f = New Font(f, FontStyle.Bold)
+                f = Track(created, New Font(f, FontStyle.Bold))
                 IsNhom = True
             End If
             cIndex = CInt(.Item("RowIndex"))
@@ -133,7 +134,7 @@ Partial Public Class GridTHMQT
             ' keeps the earlier font.
             If MaDuToan = "SUMVT" Or MaDuToan = "LVLChinhPhu" Then
                 Nen = Brushes.Blue
-                f = New Font(mFonts.VTFont.FontFamily, 10, FontStyle.Bold, GraphicsUnit.Point)
+                f = Track(created, New Font(mFonts.VTFont.FontFamily, 10, FontStyle.Bold, GraphicsUnit.Point))
                 If MaDuToan = "SUMVT" Then
                     ' The total row gets a separator across the whole grid, from the row header to
                     ' GridRec.Right, along its top edge.
@@ -494,6 +495,15 @@ Partial Public Class GridTHMQT
         ' across the data cells up to x.
         gr.DrawLine(HeaderGridPen, 1, T, RowHeaderWidth - 1, T)
         gr.DrawLine(GridDotPen, RowHeaderWidth + 2, T, x, T)
+
+        For Each d As IDisposable In created
+            d.Dispose()
+        Next
     End Sub
+
+    Private Shared Function Track(Of TItem As IDisposable)(ByVal list As List(Of IDisposable), ByVal item As TItem) As TItem
+        list.Add(item)
+        Return item
+    End Function
 
 End Class
