@@ -190,6 +190,7 @@ Partial Public Class GridTHMQT
                     gr.DrawString(ABCHex(I), mFonts.HeaderFont, Brushes.Black, R, mStringFormats.StrFormatMiddleCenter)
                 End If
             Next
+            Return True
         Catch ex As Exception
             mEEr.Report(ex, "GridTHM.Draw", "", Nothing)
             Return False
@@ -302,14 +303,17 @@ Partial Public Class GridTHMQT
                 End If
             End With
             _IsEditing = True
+            Return True
         Catch ex As Exception
+            mEEr.Report(ex, "GridTHM.BeginEdit", "", Nothing)
+            Return False
         End Try
     End Function
 
     Private Function IsReadOnlyCell(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Boolean
         If RangeSelected.RowIndex < 0 Then Return False
         If RangeSelected.ColumnIndex < 0 Then Return False
-        If RangeSelected.Lock Then Return False
+        If RangeSelected.Lock Then Return True
 
         ' Row 0 (title) is editable and rows 1 and 2 never are. In row 3 only GiaGoc, GiaTB and
         ' GiaHT are editable, each only while its amount column is hidden. Every other cell, row 4
@@ -456,6 +460,7 @@ Partial Public Class GridTHMQT
                     FrontX = e.X
                     g.DrawLine(GridDotPen, e.X, 0, e.X, Pic_Main.Height - 1)
                 End If
+                g.Dispose()
                 Exit Sub
             End If
 
@@ -472,9 +477,9 @@ Partial Public Class GridTHMQT
                     ' One row plus one column means a single cell, reported as column letters and
                     ' a one-based row number. Header rows 0 to 4 raise nothing.
                     If NewRange.ColumnCount + NewRange.RowCount = 2 Then
-                        If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(ABCHex(RangeSelected.ColumnIndex) & CStr(RangeSelected.RowIndex + 1), Me.DataRow(RangeSelected.RowIndex), RangeSelected)
+                        If RowCount > 0 AndAlso NewRange.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(ABCHex(NewRange.ColumnIndex) & CStr(NewRange.RowIndex + 1), Me.DataRow(NewRange.RowIndex), NewRange)
                     Else
-                        If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", Me.DataRow(RangeSelected.RowIndex), RangeSelected)
+                        If RowCount > 0 AndAlso NewRange.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(NewRange.RowCount & "R x " & NewRange.ColumnCount & "C", Me.DataRow(NewRange.RowIndex), NewRange)
                     End If
 
                     If Not RangeSelected Is Nothing AndAlso (Not (NewRange.RowIndex = RangeSelected.RowIndex) Or Not (NewRange.RowCount = RangeSelected.RowCount) Or _
@@ -521,10 +526,12 @@ Partial Public Class GridTHMQT
     End Sub
     Private Sub pn_Bottom_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pn_Bottom.Paint
         If Not MeLoadOK Then Exit Sub
-        With e.Graphics
-            .DrawLine(New Pen(Color.FromArgb(172, 168, 153)), 0, 0, HScrollBar1.Left, 0)
-            .DrawLine(New Pen(Color.FromArgb(172, 168, 153)), 0, 0, 0, pn_Bottom.Height - 1)
-        End With
+        Using p As New Pen(Color.FromArgb(172, 168, 153))
+            With e.Graphics
+                .DrawLine(p, 0, 0, HScrollBar1.Left, 0)
+                .DrawLine(p, 0, 0, 0, pn_Bottom.Height - 1)
+            End With
+        End Using
     End Sub
 
     ''' <summary>
@@ -587,10 +594,14 @@ Partial Public Class GridTHMQT
             g.DrawLine(p, 2, H - 2, W - 3, H - 2)
             g.DrawLine(p, 1, 2, 1, H - 3)
             g.DrawLine(p, W - 2, 2, W - 2, H - 3)
-            g.DrawString("Ẩn/ hiện cột", New Font("Tahoma", 7.5, FontStyle.Bold, GraphicsUnit.Point), Brushes.Black, 2, 2)
-            p = Nothing
+            Using f As New Font("Tahoma", 7.5, FontStyle.Bold, GraphicsUnit.Point)
+                g.DrawString("Ẩn/ hiện cột", f, Brushes.Black, 2, 2)
+            End Using
+            p.Dispose()
             g.Dispose()
+            Dim oldImage As Image = pic_AnHienCot.Image
             pic_AnHienCot.Image = bm
+            If oldImage IsNot Nothing Then oldImage.Dispose()
         Catch ex As Exception
             mEEr.Report(ex, "GridPTVT.pic_AnHienCot_MouseEnter", "", Nothing)
         End Try
@@ -603,9 +614,13 @@ Partial Public Class GridTHMQT
             Dim bm As Bitmap = New Bitmap(W, H)
             Dim g As Graphics = Graphics.FromImage(bm)
             g.Clear(pic_AnHienCot.Parent.BackColor)
-            g.DrawString("Ẩn/ hiện cột", New Font("Tahoma", 7.5, FontStyle.Bold, GraphicsUnit.Point), Brushes.Black, 2, 2)
+            Using f As New Font("Tahoma", 7.5, FontStyle.Bold, GraphicsUnit.Point)
+                g.DrawString("Ẩn/ hiện cột", f, Brushes.Black, 2, 2)
+            End Using
             g.Dispose()
+            Dim oldImage As Image = pic_AnHienCot.Image
             pic_AnHienCot.Image = bm
+            If oldImage IsNot Nothing Then oldImage.Dispose()
         Catch ex As Exception
             mEEr.Report(ex, "GridPTVT.pic_AnHienCot_MouseLeave", "", Nothing)
         End Try
