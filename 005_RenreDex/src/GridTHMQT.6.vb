@@ -334,12 +334,13 @@ Partial Public Class GridTHMQT
             ' Preset items are recognised only by the "mnu_Bang" name prefix. Exactly the item
             ' whose name matches the stored preset is checked, so item names must equal the
             ' strings assigned in the preset handlers.
+            Dim tenBang As String = BrameNix.Converts.ToStr(AppMain.MyGD.getProperties()("THM.TenMnuBangDangXem", "", True), "")
             For i As Integer = 0 To CMS_Grid.Items.Count - 1
                 If CMS_Grid.Items(i).Name.StartsWith("mnu_Bang") Then
-                    TryCast(CMS_Grid.Items(i), System.Windows.Forms.ToolStripMenuItem).Checked = CMS_Grid.Items(i).Name = TenMnuBangDangXem
+                    TryCast(CMS_Grid.Items(i), System.Windows.Forms.ToolStripMenuItem).Checked = CMS_Grid.Items(i).Name = tenBang
                 End If
             Next
-            If TenMnuBangDangXem = "" Then
+            If tenBang = "" Then
                 mnu_BangKhac.Checked = True
             End If
 
