@@ -120,6 +120,8 @@ Partial Public Class GridTHMQT
             chk_HienGG.Checked = True
             chk_HienGG_GiaGoc.Checked = True
             chk_HienGG_TT.Checked = True
+            chk_HienGTB.Checked = False
+            chk_HienCLGTB.Checked = False
             ' Price-adjustment columns appear in the full table only when the machine price method
             ' is TinhTheoBuGia.
             If MyGD.May_CachTinhGiaMay = mEnums.CachTinhGiaMayEnum.TinhTheoBuGia Then
@@ -164,6 +166,7 @@ Partial Public Class GridTHMQT
             ' ColWidths_FromMyHM reads the same key back.
             MyGD.getProperties.Item("GridTHM.ColWidths", "", True) = Converts.ArrayInt2Str(ColWidths, ";")
             DA.Changed = True
+            Return True
         Catch ex As Exception
 
         End Try
