@@ -114,7 +114,7 @@ Partial Public Class GridTHNC
                         ColWidths = arrs.Clone
                         arrs = Nothing
                         strWidths = Nothing
-                        Exit Function
+                        Return True
                     End If
 
                 End If
@@ -199,7 +199,7 @@ Partial Public Class GridTHNC
             dRows = Nothing
             _Data.AcceptChanges()
         Catch ex As Exception
-
+            mEEr.Report(ex, "GridTHNC.AutoSTT", "", Nothing)
         End Try
 
     End Sub
