@@ -48,12 +48,16 @@ Partial Public Class GridTHNC
         InitHeaderRanges()
         ' ---- Tô phần Header (Background of  Header) ---
         Dim rBkColor As Rectangle = New Rectangle(0, 0, PicSize.Width, Me.ColumnHeaderHeight)
-        gr.FillRectangle(New SolidBrush(Me.HeaderBackColor), rBkColor)
+        Using bkBrush As New SolidBrush(Me.HeaderBackColor)
+            gr.FillRectangle(bkBrush, rBkColor)
+        End Using
         gr.DrawRectangle(Me.HeaderGridPen, rBkColor)
         ' The left strip overlaps the top strip at the corner, and both are filled in the same
         ' colour.
         rBkColor = New Rectangle(0, 0, Me.RowHeaderWidth, PicSize.Height)
-        gr.FillRectangle(New SolidBrush(Me.HeaderBackColor), rBkColor)
+        Using bkBrush As New SolidBrush(Me.HeaderBackColor)
+            gr.FillRectangle(bkBrush, rBkColor)
+        End Using
         gr.DrawRectangle(Me.HeaderGridPen, rBkColor)
         ' ---------------------------------------------
         Dim cell_Top As Integer = Me.ColumnHeaderHeight
