@@ -91,10 +91,15 @@ Partial Public Class GridTHVL
             g.DrawLine(p, 2, h - 2, w - 3, h - 2)
             g.DrawLine(p, 1, 2, 1, h - 3)
             g.DrawLine(p, w - 2, 2, w - 2, h - 3)
-            g.DrawString("Ẩn/ hiện cột", New Font("Tahoma", 7.5, FontStyle.Bold, GraphicsUnit.Point), Brushes.Black, 2, 2)
+            Using fnt As New Font("Tahoma", 7.5, FontStyle.Bold, GraphicsUnit.Point)
+                g.DrawString("Ẩn/ hiện cột", fnt, Brushes.Black, 2, 2)
+            End Using
+            p.Dispose()
             p = Nothing
             g.Dispose()
+            Dim oldImg As Image = pic_AnHienCot.Image
             pic_AnHienCot.Image = bm
+            If oldImg IsNot Nothing Then oldImg.Dispose()
         Catch ex As Exception
             mEEr.Report(ex, "GridPTVT.pic_AnHienCot_MouseEnter", "", Nothing)
         End Try
@@ -110,9 +115,13 @@ Partial Public Class GridTHVL
             Dim bm As New Bitmap(w, h)
             Dim g As Graphics = Graphics.FromImage(bm)
             g.Clear(pic_AnHienCot.Parent.BackColor)
-            g.DrawString("Ẩn/ hiện cột", New Font("Tahoma", 7.5, FontStyle.Bold, GraphicsUnit.Point), Brushes.Black, 2, 2)
+            Using fnt As New Font("Tahoma", 7.5, FontStyle.Bold, GraphicsUnit.Point)
+                g.DrawString("Ẩn/ hiện cột", fnt, Brushes.Black, 2, 2)
+            End Using
             g.Dispose()
+            Dim oldImg As Image = pic_AnHienCot.Image
             pic_AnHienCot.Image = bm
+            If oldImg IsNot Nothing Then oldImg.Dispose()
         Catch ex As Exception
             mEEr.Report(ex, "GridPTVT.pic_AnHienCot_MouseLeave", "", Nothing)
         End Try
@@ -253,6 +262,7 @@ Partial Public Class GridTHVL
             ' row passed is the one at the range's first row.
             RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", Me.DataRow(RangeSelected.RowIndex), RangeSelected)
         Catch ex As Exception
+            mEEr.Report(ex, "GridTHVL.DoRangeSelectionChanged", "", Nothing)
         End Try
     End Sub
 #End Region
