@@ -263,11 +263,13 @@ Partial Public Class GridTHVL
         ' Top band: full picture width, ColumnHeaderHeight high. Left band: RowHeaderWidth
         ' wide, full height.
         Dim rectTieude As New Rectangle(0, 0, PicSize.Width, ColumnHeaderHeight)
-        gr.FillRectangle(New SolidBrush(HeaderBackColor), rectTieude)
-        gr.DrawRectangle(HeaderGridPen, rectTieude)
-        rectTieude = New Rectangle(0, 0, RowHeaderWidth, PicSize.Height)
-        gr.FillRectangle(New SolidBrush(HeaderBackColor), rectTieude)
-        gr.DrawRectangle(HeaderGridPen, rectTieude)
+        Using headerBrush As New SolidBrush(HeaderBackColor)
+            gr.FillRectangle(headerBrush, rectTieude)
+            gr.DrawRectangle(HeaderGridPen, rectTieude)
+            rectTieude = New Rectangle(0, 0, RowHeaderWidth, PicSize.Height)
+            gr.FillRectangle(headerBrush, rectTieude)
+            gr.DrawRectangle(HeaderGridPen, rectTieude)
+        End Using
 
         Dim _top As Integer = ColumnHeaderHeight
         gr.DrawLine(HeaderGridPen, 1, ColumnHeaderHeight, RowHeaderWidth - 1, ColumnHeaderHeight)
