@@ -548,6 +548,7 @@ Partial Public Class GridTHVLQT
             ' starting 2 px right of the header.
             gr.DrawLine(HeaderGridPen, 1, T, RowHeaderWidth - 1, T)
             gr.DrawLine(GridDotPen, RowHeaderWidth + 2, T, L, T)
+            If MaSo = "SUMVT" Or MaSo = "LVLChinhPhu" Then f.Dispose()
 
         End With
 
