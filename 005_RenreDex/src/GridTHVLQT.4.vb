@@ -590,6 +590,7 @@ Partial Public Class GridTHVLQT
         ' DA.Changed is set so the stored widths count as a change to the data.
         AppMain.mygd.properties("GridTHVL.ColWidths") = Converts.ArrayInt2Str(Me.ColWidths, ";")
         DA.Changed = True
+        Return True
     End Function
 
     Friend Function ColWidths_FromMyGD() As Boolean
@@ -614,7 +615,7 @@ Partial Public Class GridTHVLQT
                             ' Clone gives ColWidths its own array, separate from the parsed one.
                             Me.ColWidths = arr.Clone
                             arr = Nothing
-                            Return Nothing
+                            Return True
                         End If
                     End If
                 End If
