@@ -375,6 +375,8 @@ Partial Public Class GridTHVLQT
             Me._IsEditing = True
 
         Catch ex As Exception
+            mEEr.Report(ex, "GridTHVL.BeginEdit", "", Nothing)
+            Return False
         End Try
     End Function
 
@@ -515,18 +517,19 @@ NEXT0:
 
             If MouseMode = "Resize Column" Then
                 If e.Button = Windows.Forms.MouseButtons.Left Then
-                    Dim gr As Graphics = Pic_Main.CreateGraphics
-                    ' Refresh wipes the previous guide line before the new one is drawn.
-                    If FrontX > 0 Then
-                        Pic_Main.Refresh()
-                    End If
+                    Using gr As Graphics = Pic_Main.CreateGraphics
+                        ' Refresh wipes the previous guide line before the new one is drawn.
+                        If FrontX > 0 Then
+                            Pic_Main.Refresh()
+                        End If
 
-                    ' The guide line is drawn only right of the column's left edge, so a drag
-                    ' cannot show a negative width.
-                    If e.X > MouseDownColumnLeft Then
-                        FrontX = e.X
-                        gr.DrawLine(Me.GridDotPen, e.X, 0, e.X, Pic_Main.Height - 1)
-                    End If
+                        ' The guide line is drawn only right of the column's left edge, so a drag
+                        ' cannot show a negative width.
+                        If e.X > MouseDownColumnLeft Then
+                            FrontX = e.X
+                            gr.DrawLine(Me.GridDotPen, e.X, 0, e.X, Pic_Main.Height - 1)
+                        End If
+                    End Using
                     Exit Sub
                 End If
             End If
@@ -605,8 +608,10 @@ NEXT0:
 
     Private Sub pn_Bottom_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pn_Bottom.Paint
         If Not MeLoadOK Then Return
-        e.Graphics.DrawLine(New Pen(Color.FromArgb(172, 168, 153)), 0, 0, HScrollBar1.Left, 0)
-        e.Graphics.DrawLine(New Pen(Color.FromArgb(172, 168, 153)), 0, 0, 0, pn_Bottom.Height - 1)
+        Using p As New Pen(Color.FromArgb(172, 168, 153))
+            e.Graphics.DrawLine(p, 0, 0, HScrollBar1.Left, 0)
+            e.Graphics.DrawLine(p, 0, 0, 0, pn_Bottom.Height - 1)
+        End Using
     End Sub
 
 #Region "Khi mouse di chuyển biên cột = con trỏ"
