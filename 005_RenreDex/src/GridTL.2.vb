@@ -336,11 +336,11 @@ Partial Public Class GridTL
                     If My.Computer.Keyboard.CtrlKeyDown Then
                         ' Ctrl+End shows the last row as the fourth row of the view and selects
                         ' its last visible column.
-                        StartRow = CurentHM.TLData.LastRowIndex - 3
+                        StartRow = Math.Max(CurentHM.TLData.LastRowIndex - 3, 5)
                         Lock_VScrollBar1_ValueChanged = True
                         VScrollBar1.Value = VScrollBar1.Maximum
                         Lock_VScrollBar1_ValueChanged = False
-                        RangeSelected.RowIndex = StartRow + 3
+                        RangeSelected.RowIndex = CurentHM.TLData.LastRowIndex
                         RangeSelected.ColumnIndex = LastCol
                         Draw()
                         Exit Sub
