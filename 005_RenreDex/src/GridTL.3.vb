@@ -189,6 +189,7 @@ Partial Public Class GridTL
                 End If
             End If
 
+            frmTraCV.Dispose()
             frmTraCV = Nothing
             ToolBar.mToolBar.ResetUndoRedoEnable()
 
@@ -531,13 +532,15 @@ Partial Public Class GridTL
                     _giaGoc = ToDbl(_dr.Item("GiaGoc"), 0)
                     _giaTB = ToDbl(_dr.Item("GiaTB"), 0)
                     ' Only prices that differ from GiaGoc are recorded. An existing entry is
-                    ' overwritten and never removed.
+                    ' overwritten, and removed once the price matches GiaGoc again.
                     If _giaTB <> _giaGoc Then
                         If .GiaTBs.ContainsKey(_msvt) Then
                             .GiaTBs(_msvt) = _giaTB
                         Else
                             .GiaTBs.Add(_msvt, _giaTB)
                         End If
+                    ElseIf .GiaTBs.ContainsKey(_msvt) Then
+                        .GiaTBs.Remove(_msvt)
                     End If
                 Next
             End With
@@ -553,7 +556,10 @@ Partial Public Class GridTL
 
             Dim _Frm As New frmTraLaiDGDMAll
             _Frm.chk_TraLaiTenCV.Checked = ThayTenCVKhiTraLaiCV
-            If _Frm.ShowDialog <> Windows.Forms.DialogResult.OK Then Exit Sub
+            If _Frm.ShowDialog <> Windows.Forms.DialogResult.OK Then
+                _Frm.Dispose()
+                Exit Sub
+            End If
 
             ' Current average prices are captured before the snapshot and before norms are
             ' restored, so GiaTBs already holds them when "keep average price" is chosen.
@@ -584,6 +590,7 @@ Partial Public Class GridTL
 
                 .TLData.ttctt619ef(LoaiDGEnum.cttct, -1)
             End With
+            _Frm.Dispose()
 
             DanhDauSaiLechDG(False, 0)
             Draw()
