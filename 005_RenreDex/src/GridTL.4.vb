@@ -43,7 +43,7 @@ Partial Public Class GridTL
             End If
             '
             If AppMain.CurentHM.TLData.TraLaiDM_All(PCVuaEnum.PhanTich, AppMain.CurentHM.GiaTBs) Then
-                RaiseEvent RangeSelectionChanged(Me.RangeSelected.Description, AppMain.CurentHM.TLData(Me.RangeSelected.RowIndex), Me.RangeSelected.RowIndex, Me.RangeSelected.ColumnIndex)
+                If Me.RangeSelected IsNot Nothing Then RaiseEvent RangeSelectionChanged(Me.RangeSelected.Description, AppMain.CurentHM.TLData(Me.RangeSelected.RowIndex), Me.RangeSelected.RowIndex, Me.RangeSelected.ColumnIndex)
                 DanhDauSaiLechDG(True)
                 DA.Changed = True
             End If
@@ -169,8 +169,8 @@ Partial Public Class GridTL
                     DA.Changed = True
                     Me.DoRangeSelectionChanged()
                 End If
+                _UnRedo.Store(NewItem, mDataTable.Clone(AppMain.CurentHM.TLData.Data, "GridTL"))
             End If
-            _UnRedo.Store(NewItem, mDataTable.Clone(AppMain.CurentHM.TLData.Data, "GridTL"))
         Catch ex As Exception
             BrameNix.mEEr.Report(ex, "GridTL.mnu_TinhLaiDGCT_Click", "", Nothing)
         End Try
@@ -280,6 +280,7 @@ Partial Public Class GridTL
                     ' grid row position.
                     drCV = AppMain.CurentHM.TLData.GetPrevCV(AppMain.CurentHM.TLData(r.RowIndex)("RowIndex"))
                     _Hp = PCVuas.mPCVuas.ChuyenMaVua(drCV, Ma)
+                    _Hp.UpdateColHaoPhi()
                     ' Column 31 receives the serialized mix. The index is positional, so the
                     ' table's column order must not change.
                     drCV(31) = _Hp.ToStrX()
