@@ -8,7 +8,7 @@ Partial Public Class GridTL
 
     Private Sub mnu_DoiPCVua_Click(sender As Object, e As System.EventArgs)
         Try
-            Dim frm As New frmChuyenDoiPC
+            Using frm As New frmChuyenDoiPC
             If frm.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
             ' The default is saved even when no rows match below.
             If frm.cbxSetDefaultVua.Checked Then
@@ -32,7 +32,9 @@ Partial Public Class GridTL
             CurentHM.VL_CuocOto588_HasLoaded = False
             DanhDauSaiLechDG(False, 0)
             Draw() : DoRangeSelectionChanged()
+            End Using
         Catch ex As Exception
+            mEEr.Report(ex, "GridTL.mnu_DoiPCVua_Click", "", Nothing)
         End Try
     End Sub
 
