@@ -43,7 +43,7 @@ Partial Public Class GridTL
         For i As Integer = StartColumnIndex To EndColumnIndex
             If Me.ColWidth(i) > 0 Then
                 Value = TLRow(i)
-                If Value Is Nothing Then Return i
+                If Value Is Nothing OrElse IsDBNull(Value) Then Return i
                 If Value.GetType.ToString.EndsWith("String") Then
                     ' Strings are only tested for emptiness and are never compared with 0.
                     If Value = "" Then Return i
@@ -124,6 +124,7 @@ loc_MoveFor:
                             GoTo loc_MoveFor
                         End If
                     End If
+                    RangeSelected.Rectangle = GetRectangle(RangeSelected)
 
                 Else
                     Dim VTs As String = BrameNix.Converts.ToStr(CurentHM.TLData(RangeSelected.RowIndex).Item("VTs"), "")
