@@ -255,7 +255,7 @@ Partial Public Class GridTLQT
     Friend Sub mnu_TraLaiDGDMAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnu_TraLaiDGDMAll.Click
         Try
             AppMain.MyGD.VL_CuocOto588_HasLoaded = False
-            Dim f As New frmTraLaiDGDMAll
+            Using f As New frmTraLaiDGDMAll
             f.chk_TraLaiTenCV.Checked = Me.ThayTenCVKhiTraLaiCV
             ' Cancelling the dialog exits before any snapshot is taken, so no undo item is stored
             ' for it.
@@ -302,6 +302,7 @@ Partial Public Class GridTLQT
             AppMain.DA.Changed = True
 
             Me._UnRedo.Store(U, MiraLio.EtaDataTable.mDataTable.Clone(Me.TLData.Data, "GridTLQT"))
+            End Using
 
         Catch ex As Exception
             mEEr.Report(ex, "GridTLQT.mnu_TraLaiDGDMAll_Click", "", Nothing)
