@@ -106,6 +106,7 @@ Partial Public Class GridTLQT
                                 End If
                         End Select
                         '============================================================================
+                        If DCot > aTable.Columns.Count - 1 Then Exit For
                         Dim aDataColumn As DataColumn = aTable.Columns(DCot)
                         Dim sDataType As String = aDataColumn.DataType.ToString
                         Dim sColumnName As String = aDataColumn.ColumnName
@@ -219,13 +220,14 @@ Partial Public Class GridTLQT
             End If
             '=====================================================================
             If NhieuDong Then
-                Dim aFrom5 As New frmInsertRows
+                Using aFrom5 As New frmInsertRows
                 ' Cancelling exits after the snapshot, so no undo entry is stored.
                 If aFrom5.ShowDialog <> Windows.Forms.DialogResult.OK Then Exit Sub
                 Dim _Above As Integer = 1
                 ' Above inserts at the selected row; otherwise the rows go after it.
                 If aFrom5.Above = True Then _Above = 0
                 TLData.RowAdd(RangeSelected.RowIndex + _Above, aFrom5.RowCount)
+                End Using
             Else
                 TLData.RowAdd(RangeSelected.RowIndex, 1)
             End If
@@ -304,12 +306,13 @@ Partial Public Class GridTLQT
                     For Col As Integer = 0 To If(WholeRows, -1, RangeSelected.ColumnCount - 1)
                         ' Some columns carry linked cells: column 2 also clears 31, column 3
                         ' clears 11, and columns 21 to 23 rework columns 13 to 16.
+                        Dim bOldCV As Boolean = (.Cell(RangeSelected.RowIndex + Row, 2) <> "")
                         .ClearCell(RangeSelected.RowIndex + Row, RangeSelected.ColumnIndex + Col)
                         Select Case RangeSelected.ColumnIndex + Col
                             Case 2
                                 .Cell(RangeSelected.RowIndex + Row, 2) = ""
                                 .Cell(RangeSelected.RowIndex + Row, 31) = ""
-                                If .Cell(RangeSelected.RowIndex + Row, 2) <> "" Then _Calc = True
+                                If bOldCV Then _Calc = True
                             Case 3
                                 .Cell(RangeSelected.RowIndex + Row, 11) = ""
                                 .RefreshRow(RangeSelected.RowIndex + Row, True)
