@@ -13,10 +13,11 @@ Partial Public Class GridTLQT
         Try
             If cViec Is Nothing Then Return 0
 
-            ' A code starting with "TH^^^" is filled as a composite item, but execution then falls
-            ' through to the general fill below, which writes the same row again.
+            ' A code starting with "TH^^^" is filled as a composite item, and the general fill
+            ' below is skipped.
             If (cViec.MSCV.StartsWith("TH^^^")) Then
                 RaiCongTac_CVTongHop(DR, cViec, LayGiaTuCongTacCu)
+                Return 1
             End If
 
             If (Not DR Is Nothing) Then
@@ -472,6 +473,7 @@ Partial Public Class GridTLQT
                 End If
             End If
 
+            frm.Dispose()
             frm = Nothing
 
 
