@@ -159,7 +159,7 @@ Partial Public Class GridTLQT
             ' 11-12 empty, row 13 filled, so LastRowIndex = 13; 5 rows needed gives 13 - (10 + 5 -
             ' 1) = -1, and the loop runs 0 To 1, adding 2 rows.
             Dim SoDongCanThemVao As Integer = LastRowIndex - (RangeSelected.RowIndex + TongSoDongChen - 1)
-            If SoDongCanThemVao < 0 Then
+            If SoDongCanThemVao < 1 Then
                 For i As Integer = 0 To -SoDongCanThemVao
                     TLData.RowAdd(RangeSelected.RowIndex + 1, 1)
                 Next
