@@ -92,7 +92,7 @@ Partial Public Class GridTLQT
     Private Function _GetFormat(ByVal Range As Range, ByVal key As String) As Object
         Try
 
-            If Range Is Nothing Then Return False
+            If Range Is Nothing Then Return Nothing
             Dim r As Range()
             Dim val As Object = Nothing
 
@@ -344,6 +344,7 @@ Partial Public Class GridTLQT
             Draw()
 
         Catch ex As Exception
+            BrameNix.mEEr.Report(ex, "mnu_TinhLaiDGKL_Click", "", Nothing)
         End Try
     End Sub
 
