@@ -66,6 +66,7 @@ Partial Public Class GridTLQT
                                         "Đơn vị tính của công tác '" & mscv & "' theo đơn giá là '" & duLieuDonGia.DVTinh.Trim & "'"
                                 End If
                             End If
+                            If BrameNix.Converts.ToStr(.Item("Infos"), "") <> FenveVia.Compression.CompressFuns.CompressString(Infos.ToString, "") Then Changed = True
                             .Item("Infos") = FenveVia.Compression.CompressFuns.CompressString(Infos.ToString, "")
                         End If
 
@@ -135,6 +136,7 @@ Partial Public Class GridTLQT
                         End If
                         ' The cell string is rewritten with its new back color. The value and
                         ' formula are kept as parsed.
+                        If BrameNix.Converts.ToStr(.Item("DGVL"), "") <> JRange.ToString Then Changed = True
                         .Item("DGVL") = JRange.ToString
 
                         IsError = False
@@ -152,6 +154,7 @@ Partial Public Class GridTLQT
                                 IsError = True
                             End If
                         End If
+                        If BrameNix.Converts.ToStr(.Item("DGVLp"), "") <> JRange.ToString Then Changed = True
                         .Item("DGVLp") = JRange.ToString
 
                         IsError = False
@@ -169,6 +172,7 @@ Partial Public Class GridTLQT
                                 IsError = True
                             End If
                         End If
+                        If BrameNix.Converts.ToStr(.Item("DGNC"), "") <> JRange.ToString Then Changed = True
                         .Item("DGNC") = JRange.ToString
 
                         IsError = False
@@ -186,6 +190,7 @@ Partial Public Class GridTLQT
                                 IsError = True
                             End If
                         End If
+                        If BrameNix.Converts.ToStr(.Item("DGM"), "") <> JRange.ToString Then Changed = True
                         .Item("DGM") = JRange.ToString
 
                     End With
