@@ -143,7 +143,9 @@ Partial Public Class GridTLQT
                     gr.Clear(Color.FromArgb(i, r, g, b))
                     ' The border is drawn on row 0 and column 0 only, so pixel (1,1) still holds
                     ' the fill. The click handlers read the colour from that pixel.
-                    gr.DrawRectangle(New Pen(cBorder), 0, 0, 16, 16)
+                    Using pBorder As New Pen(cBorder)
+                        gr.DrawRectangle(pBorder, 0, 0, 16, 16)
+                    End Using
                     gr.Dispose()
                     ' The item text is the base name plus its alpha, e.g. "Red   51".
                     .Add(sender.Text & "   " & i, bm)
