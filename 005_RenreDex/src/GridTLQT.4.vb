@@ -74,8 +74,12 @@ Partial Public Class GridTLQT
         ' Rows with zero height are hidden, so nothing is drawn for them.
         If Height = 0 Then Exit Sub
         Dim R As New Rectangle(0, Top, RowHeaderWidth, Height)
-        gr.FillRectangle(New SolidBrush(HeaderBackColor), R)
-        gr.DrawRectangle(New Pen(HeaderGridColor), R)
+        Using HeaderBrush As New SolidBrush(HeaderBackColor)
+            gr.FillRectangle(HeaderBrush, R)
+        End Using
+        Using HeaderPen As New Pen(HeaderGridColor)
+            gr.DrawRectangle(HeaderPen, R)
+        End Using
         ' This widens the text area by 2 px each side so the 1-based row number is not clipped by
         ' the border.
         R.Inflate(2, 0)
@@ -168,6 +172,7 @@ Partial Public Class GridTLQT
 
             Dim R As New Rectangle(RowHeaderWidth + 1, Top + 1, LastColumnRight - RowHeaderWidth - 1, rHeight - 1)
             gr.FillRectangle(GroupBrush, R)
+            GroupBrush.Dispose()
 
             Dim RowIndex As Integer = ToInt(DR("RowIndex"))
             Dim DVTinh As Integer = ToInt(DR("DVTinh"))
@@ -219,6 +224,7 @@ Partial Public Class GridTLQT
                     GroupWhere &= "AND(STT='" & (GroupLevel - 1) & "')"
                 End If
                 Left = ColumnLeft(17)
+                R = New Rectangle(Left, Top, 0, rHeight)
 
                 If Columns(17).Width > 0 Then
                     ' DataRow columns 17 to 20 line up with grid columns 17 to 20, and are rounded
