@@ -85,6 +85,7 @@ Partial Public Class GridTLQT
             ' are overridden to black bold on the group background before any column is drawn.
             Dim IsCotGroup As Boolean = MSCV.StartsWith("#")
             If IsCotGroup Then
+                BrushBG.Dispose()
                 BrushBG = New SolidBrush(AppMain.Color_GroupBG)
                 Infos = BrameNix.Converts.ToStr(DR("MoreInfo"), "")
                 If Infos <> "" Then
@@ -93,6 +94,7 @@ Partial Public Class GridTLQT
                     ' background stays. Black itself can therefore never be chosen as a group
                     ' colour.
                     If Not (mColor.R = 0 And mColor.G = 0 And mColor.B = 0) Then
+                        BrushBG.Dispose()
                         BrushBG = New SolidBrush(BrameNix.Converts.Hex2Color(Infos))
                     End If
                 End If
@@ -117,6 +119,8 @@ Partial Public Class GridTLQT
             ' stays negative for the caller, and no tooltip is written back.
             If rH < 0 Then 'xu ly khi dong bi an
                 gr.DrawLine(Pens.Black, 1, Y + 1, RowHeaderWidth - 1, Y + 1)
+                mBrushStruct.Dispose()
+                BrushBG.Dispose()
                 Return
             End If
 
@@ -222,7 +226,7 @@ Partial Public Class GridTLQT
                     If _CD Then
                         ' A changed norm gets a semi-transparent red (alpha 50) over the column
                         ' background.
-                        gr.FillRectangle(New SolidBrush(Color.FromArgb(50, Color.Red)), New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
+                        FillCellColor(gr, Color.FromArgb(50, Color.Red), New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
                     Else
                         gr.FillRectangle(rowF(R).BackColorBrush, New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
                     End If
@@ -264,7 +268,7 @@ Partial Public Class GridTLQT
                                             ' This error fill is painted over the changed-norm
                                             ' tint from above, so the error colour wins on this
                                             ' cell.
-                                            gr.FillRectangle(New SolidBrush(AppMain.ErrorCellColor), New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
+                                            FillCellColor(gr, AppMain.ErrorCellColor, New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
 
                                         End If
                                     End If
@@ -501,9 +505,9 @@ Partial Public Class GridTLQT
                     ' Fill priority: error text first, then a non-white range colour, then the row
                     ' format.
                     If Infos.StartsWith("#") Then
-                        gr.FillRectangle(New SolidBrush(AppMain.ErrorCellColor), New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
+                        FillCellColor(gr, AppMain.ErrorCellColor, New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
                     ElseIf Rng.BackColor.ToKnownColor <> KnownColor.White Then
-                        gr.FillRectangle(New SolidBrush(Rng.BackColor), New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
+                        FillCellColor(gr, Rng.BackColor, New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
                     Else
                         gr.FillRectangle(rowF(R).BackColorBrush, New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
                     End If
@@ -550,14 +554,14 @@ Partial Public Class GridTLQT
                         ' convert gives RowRef -1, which is also marked. Formulas without exactly
                         ' one "*V" keep -2 and skip the check.
                         If RowRef > -2 And RowRef <> RowIndex Then
-                            gr.FillRectangle(New SolidBrush(AppMain.ErrorCellColor), New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
+                            FillCellColor(gr, AppMain.ErrorCellColor, New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
                         Else
                             ' Deviation colouring needs DanhDauSaiLechDG_Enabled and a non-white
                             ' range colour. _Exists_SaiLech records that it was painted.
                             If DanhDauSaiLechDG_Enabled _
                             AndAlso Rng.BackColor.ToKnownColor <> KnownColor.White _
                             Then
-                                gr.FillRectangle(New SolidBrush(Rng.BackColor), New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
+                                FillCellColor(gr, Rng.BackColor, New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
                                 _Exists_SaiLech = True
                             End If
 
@@ -566,7 +570,7 @@ Partial Public Class GridTLQT
                             ' held before.
                             If Not _Exists_SaiLech Then 'Khong phat hien thay sai lech gia don gia
                                 If hpcv.CoGiaVTBangKhong Then
-                                    gr.FillRectangle(New SolidBrush(ErrorCellColorLight), New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
+                                    FillCellColor(gr, ErrorCellColorLight, New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
                                     ' The name list has its last two characters dropped, so
                                     ' TenVTGiaBangKhong must hold at least two characters here.
                                     ' Otherwise Substring throws and the rest of the row goes to
@@ -607,10 +611,10 @@ Partial Public Class GridTLQT
                         ' other row number is compared with RowIndex. Columns 15 and 16 use the
                         ' same rule with "*W0" and "*X0".
                         If Rng.Formula.EndsWith("*V0") Then
-                            gr.FillRectangle(New SolidBrush(AppMain.ErrorCellColor), New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
+                            FillCellColor(gr, AppMain.ErrorCellColor, New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
                         Else
                             If DanhDauSaiLechDG_Enabled AndAlso Rng.BackColor.ToKnownColor <> KnownColor.White Then
-                                gr.FillRectangle(New SolidBrush(Rng.BackColor), New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
+                                FillCellColor(gr, Rng.BackColor, New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
                             End If
                         End If
                     End If
@@ -635,10 +639,10 @@ Partial Public Class GridTLQT
 
                     If Not IsCotGroup Then
                         If Rng.Formula.EndsWith("*W0") Then
-                            gr.FillRectangle(New SolidBrush(AppMain.ErrorCellColor), New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
+                            FillCellColor(gr, AppMain.ErrorCellColor, New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
                         Else
                             If DanhDauSaiLechDG_Enabled AndAlso Rng.BackColor.ToKnownColor <> KnownColor.White Then
-                                gr.FillRectangle(New SolidBrush(Rng.BackColor), New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
+                                FillCellColor(gr, Rng.BackColor, New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
                             End If
                         End If
                     End If
@@ -662,10 +666,10 @@ Partial Public Class GridTLQT
 
                     If Not IsCotGroup Then
                         If Rng.Formula.EndsWith("*X0") Then
-                            gr.FillRectangle(New SolidBrush(AppMain.ErrorCellColor), New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
+                            FillCellColor(gr, AppMain.ErrorCellColor, New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
                         Else
                             If DanhDauSaiLechDG_Enabled AndAlso Rng.BackColor.ToKnownColor <> KnownColor.White Then
-                                gr.FillRectangle(New SolidBrush(Rng.BackColor), New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
+                                FillCellColor(gr, Rng.BackColor, New Rectangle(By + 1, Y + 1, Columns(R).Width - 1, rH - 1))
                             End If
                         End If
                     End If
@@ -817,10 +821,10 @@ Partial Public Class GridTLQT
             If IsCotGroup Then
                 ' Group rows get solid lines above and below. Other rows get only a dotted bottom
                 ' line spanning the painted width.
-                gr.DrawLine(AppMain.GridPen, Me.Left + 1, Y - rH, By, Y - rH)
-                gr.DrawLine(AppMain.GridPen, Me.Left + 1, Y, By, Y)
+                gr.DrawLine(AppMain.GridPen, 1, Y - rH, By, Y - rH)
+                gr.DrawLine(AppMain.GridPen, 1, Y, By, Y)
             Else
-                gr.DrawLine(GridDotPen, Me.Left + 1, Y, By, Y)
+                gr.DrawLine(GridDotPen, 1, Y, By, Y)
             End If
 
             ' Tooltips are written back on every paint of a visible, non-group row. Group rows
@@ -828,12 +832,20 @@ Partial Public Class GridTLQT
             ' untouched. If an exception reaches the outer handler, this line is also skipped.
             DR("Infos") = FenveVia.Compression.CompressFuns.CompressString(StrInfos1.ToStrX, "")
 
+            mBrushStruct.Dispose()
+            BrushBG.Dispose()
             DataRow = Nothing
 
         Catch ex As Exception
             BrameNix.mEEr.Report(ex, "GridTLQT.DrawTLDataRow", "", Nothing)
         End Try
 
+    End Sub
+
+    Private Sub FillCellColor(ByVal gr As Graphics, ByVal c As Color, ByVal rc As Rectangle)
+        Using b As New SolidBrush(c)
+            gr.FillRectangle(b, rc)
+        End Using
     End Sub
 
 
