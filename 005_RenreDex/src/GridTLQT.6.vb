@@ -83,7 +83,7 @@ Partial Public Class GridTLQT
         Next
         vRowDraw += 1
         xR = LastColumnRight
-        gr.DrawLine(Pens.Black, Me.Left + 1, xT, xR, xT)
+        gr.DrawLine(Pens.Black, 1, xT, xR, xT)
 
         ' This holds only when the loop reached the last selected row, so the total rows are drawn
         ' only when the end of the data is in view.
@@ -161,7 +161,9 @@ Partial Public Class GridTLQT
             ' The background covers the label and columns 17-20 with a one-pixel inset, so the
             ' grid lines drawn afterwards stay visible.
             R = New Rectangle(L + 1, T + 1, W + Columns(17).Width + Columns(18).Width + Columns(19).Width + Columns(20).Width - 1, rH - 1)
-            gr.FillRectangle(New SolidBrush(BGColor), R)
+            Using BGBrush As New SolidBrush(BGColor)
+                gr.FillRectangle(BGBrush, R)
+            End Using
 
             R = New Rectangle(L, T, W, rH)
             gr.DrawString(Text, Font, B, R, StrFormatMiddleRight)
@@ -201,6 +203,7 @@ Partial Public Class GridTLQT
             T += rH
             gr.DrawLine(HeaderGridPen, 1, T, RowHeaderWidth - 1, T)
             gr.DrawLine(Pens.Black, RowHeaderWidth + 1, T, L + W, T)
+            B.Dispose()
 
         Catch ex As Exception
         End Try
@@ -327,7 +330,7 @@ Partial Public Class GridTLQT
                         ' (5-10, 13-16, 17-20 and 21-23). Their lines start below that header row,
                         ' so they do not cut through the merged caption.
                         Case 5, 6, 7, 8, 9, 13, 14, 15, 17, 18, 19, 21, 22
-                            gr.DrawLine(AppMain.GridPen, L, T + RowHeights(5 - 1), L, GridRec.Bottom)
+                            gr.DrawLine(AppMain.GridPen, L, T + RowHeights(3), L, GridRec.Bottom)
                         Case Else
                             gr.DrawLine(AppMain.GridPen, L, T, L, GridRec.Bottom)
                     End Select
@@ -383,7 +386,7 @@ Partial Public Class GridTLQT
             ' position.
             If iStartRow > 4 Then
                 For i = 0 To TLData.ScrollMap.Length - 1
-                    If TLData.ScrollMap(i) >= iStartRow AndAlso VScrollBar1.Value <> i Then
+                    If TLData.ScrollMap(i) >= iStartRow Then
                         If i < VScrollBar1.Maximum Then
                             VScrollBar1.Value = i
                             Exit For
@@ -471,7 +474,7 @@ Partial Public Class GridTLQT
         Dim P As New Pen(Color.FromArgb(172, 168, 153))
         e.Graphics.DrawLine(P, 0, 0, 0, pn_Bottom.Height)
         e.Graphics.DrawLine(P, 0, 0, HScrollBar1.Left, 0)
-        P = Nothing
+        P.Dispose()
     End Sub
 
     Private Sub pn_Bottom_SizeChanged(sender As Object, e As EventArgs) Handles pn_Bottom.SizeChanged
@@ -553,7 +556,7 @@ Partial Public Class GridTLQT
                 Exit For
             End If
         Next
-        If vColIndex = -2 Then
+        If vColIndex = -1 Then
             For j = Columns.Length - 1 To 0 Step -1
                 If Columns(j).Width > 0 Then
                     vColIndex = j
