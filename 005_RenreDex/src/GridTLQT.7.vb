@@ -121,6 +121,7 @@ Partial Public Class GridTLQT
                     .ColumnCount = 37
                 End With
                 MouseMode = "Select Rows"
+                MouseDownPoint = e.Location
                 DrawRangeSelected(RangeSelected, True)
                 StartSelectedCell = GetRange(e.Location, False)
                 Return
@@ -211,6 +212,7 @@ Partial Public Class GridTLQT
                         FrontX = e.X
                         PicGraphics.DrawLine(AppMain.GridDotPen, e.X, 0, e.X, Pic_Main.Height - 1)
                     End If
+                    PicGraphics.Dispose()
                     Return
                 End If
 
@@ -242,11 +244,11 @@ Partial Public Class GridTLQT
                         ' RowCount + ColumnCount = 2 means a single cell. That case is reported as
                         ' its address, e.g. the column letter plus the 1-based row.
                         If CellsRange.ColumnCount + CellsRange.RowCount = 2 Then
-                            If TLData.RowCount > 0 AndAlso RangeSelected IsNot Nothing AndAlso RangeSelected.RowIndex > 4 Then
-                                RaiseEvent RangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & (RangeSelected.RowIndex + 1), TLData(RangeSelected.RowIndex), RangeSelected.RowIndex, RangeSelected.ColumnIndex)
+                            If TLData.RowCount > 0 AndAlso RangeSelected IsNot Nothing AndAlso CellsRange.RowIndex > 4 Then
+                                RaiseEvent RangeSelectionChanged(mMath.ABCHex(CellsRange.ColumnIndex) & (CellsRange.RowIndex + 1), TLData(CellsRange.RowIndex), CellsRange.RowIndex, CellsRange.ColumnIndex)
                             End If
-                        ElseIf TLData.RowCount > 0 AndAlso RangeSelected IsNot Nothing AndAlso RangeSelected.RowIndex > 4 Then
-                            RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", TLData(RangeSelected.RowIndex), RangeSelected.RowIndex, RangeSelected.ColumnIndex)
+                        ElseIf TLData.RowCount > 0 AndAlso RangeSelected IsNot Nothing AndAlso CellsRange.RowIndex > 4 Then
+                            RaiseEvent RangeSelectionChanged(CellsRange.RowCount & "R x " & CellsRange.ColumnCount & "C", TLData(CellsRange.RowIndex), CellsRange.RowIndex, CellsRange.ColumnIndex)
                         End If
 
                         If RangeSelected IsNot Nothing AndAlso (CellsRange.RowIndex <> RangeSelected.RowIndex Or CellsRange.RowCount <> RangeSelected.RowCount Or CellsRange.ColumnIndex <> RangeSelected.ColumnIndex Or CellsRange.ColumnCount <> RangeSelected.ColumnCount) Then
@@ -504,10 +506,14 @@ Partial Public Class GridTLQT
                     Dim DrawPen As Pen
                     If IsSelect Then
                         DrawPen = New Pen(Me.HeaderActiveGridColor)
-                        gr.FillRectangle(New SolidBrush(Me.HeaderActiveBackColor), Rec)
+                        Using FillBrush As New SolidBrush(Me.HeaderActiveBackColor)
+                            gr.FillRectangle(FillBrush, Rec)
+                        End Using
                     Else
                         DrawPen = New Pen(Me.HeaderGridColor)
-                        gr.FillRectangle(New SolidBrush(Me.HeaderBackColor), Rec)
+                        Using FillBrush As New SolidBrush(Me.HeaderBackColor)
+                            gr.FillRectangle(FillBrush, Rec)
+                        End Using
                     End If
                     gr.DrawLine(DrawPen, RowHeaderWidth, Y1 + 1, RowHeaderWidth, Y2)
 
@@ -531,6 +537,7 @@ Partial Public Class GridTLQT
                             End If
                         End If
                     Next
+                    DrawPen.Dispose()
                     Step0 = 9
                 End If
             End If
@@ -554,10 +561,14 @@ Partial Public Class GridTLQT
                 Dim DrawPen As Pen
                 If IsSelect Then
                     DrawPen = New Pen(Me.HeaderActiveGridColor)
-                    gr.FillRectangle(New SolidBrush(Me.HeaderActiveBackColor), Rec)
+                    Using FillBrush As New SolidBrush(Me.HeaderActiveBackColor)
+                        gr.FillRectangle(FillBrush, Rec)
+                    End Using
                 Else
                     DrawPen = New Pen(Me.HeaderGridColor)
-                    gr.FillRectangle(New SolidBrush(Me.HeaderBackColor), Rec)
+                    Using FillBrush As New SolidBrush(Me.HeaderBackColor)
+                        gr.FillRectangle(FillBrush, Rec)
+                    End Using
                 End If
                 gr.DrawLine(DrawPen, X1 + 1, ColumnHeaderHeight, X2, ColumnHeaderHeight)
 
@@ -573,6 +584,7 @@ Partial Public Class GridTLQT
                         gr.DrawLine(DrawPen, ColLeft, 1, ColLeft, ColumnHeaderHeight - 1)
                     End If
                 Next
+                DrawPen.Dispose()
             End If
         End If
     End Sub
@@ -594,6 +606,7 @@ Partial Public Class GridTLQT
                 End With
                 ' Graphics is taken again from the image that was just reassigned, so header
                 ' drawing goes onto that bitmap.
+                If Me.gr IsNot Nothing Then Me.gr.Dispose()
                 Me.gr = Graphics.FromImage(Me.Pic_Main.Image)
             End If
 
