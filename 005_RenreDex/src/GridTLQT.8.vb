@@ -472,7 +472,7 @@ Partial Public Class GridTLQT
                                     txt_edit = txt_edit.Replace(",", ".")
                                 End If
                             End If
-                            txt_edit = Converts.ToDbl(txt_edit, 0)
+                            txt_edit = "=" & Converts.ToDbl(txt_edit.Trim.Substring(1), 0).ToString(System.Globalization.CultureInfo.InvariantCulture)
                         End If
 
                         If ss.Length > 1 Then
