@@ -25,7 +25,7 @@ Partial Public Class GridTLQT
     End Function
 
     ''' <summary>
-    ''' Returns the first visible column between the two bounds whose value is Nothing, an empty
+    ''' Returns the first visible column between the two bounds whose value is Nothing, a database null, an empty
     ''' string or zero. Returns -1 when the range is inverted or no such cell exists. Zero-width
     ''' columns are never chosen.
     ''' </summary>
@@ -34,7 +34,7 @@ Partial Public Class GridTLQT
         For i As Integer = StartColumnIndex To EndColumnIndex
             If Me.Columns(i).Width > 0 Then
                 Dim kq As Object = TLRow.Item(i)
-                If kq Is Nothing Then Return i
+                If kq Is Nothing OrElse IsDBNull(kq) Then Return i
                 If kq.GetType.ToString.EndsWith("String") Then
                     If kq = "" Then Return i
                 ElseIf kq = 0 Then
@@ -52,6 +52,7 @@ Partial Public Class GridTLQT
     Private Function AutoGotoCell() As Boolean
         Try
             If RangeSelected Is Nothing Then
+                RangeSelected = New Range(5, 2, 1, 1)
                 RangeSelected.RowIndex = 5
                 RangeSelected.ColumnIndex = 2
                 RangeSelected.Rectangle = GetRectangle(RangeSelected)
@@ -122,6 +123,7 @@ Partial Public Class GridTLQT
                                     End If
                                 Loop
                             End If
+                            RangeSelected.Rectangle = GetRectangle(RangeSelected)
 
                         Else
                             Dim VTs As String = BrameNixMod.Converts.ToStr(Me.TLData(RangeSelected.RowIndex).Item("VTs"), "")
