@@ -78,6 +78,8 @@ Partial Class GridTLThamTra
             PicSize = Pic_Main.Size
             If PicSize.Width < 1 Or PicSize.Height <= ColumnHeaderHeight Then Return False
 
+            If gr IsNot Nothing Then gr.Dispose()
+            If bmp IsNot Nothing AndAlso bmp IsNot Pic_Main.Image Then bmp.Dispose()
             bmp = New Bitmap(Pic_Main.Width, Pic_Main.Height)
             gr = Graphics.FromImage(bmp)
             gr.Clear(Color.White)
@@ -109,7 +111,7 @@ Partial Class GridTLThamTra
             GridRec = New Rectangle(RowHeaderWidth, GridRec.Top, GridRec.Width, Top - GridRec.Top)
 
             Dim B As Rectangle
-            For I As Integer = 0 To ColWidths.Length - 1
+            For I As Integer = StartColumn To ColWidths.Length - 1
                 ' Zero-width columns get no letter and no grid line. LastViewColumn is the last
                 ' column whose right edge is still inside the bitmap.
                 If ColWidths(I) > 0 Then
@@ -128,7 +130,9 @@ Partial Class GridTLThamTra
             gr.DrawLine(HeaderGridPen, RowHeaderWidth, 0, RowHeaderWidth, ColumnHeaderHeight)
 
 
+            Dim OldImage As Image = Pic_Main.Image
             Pic_Main.Image = bmp
+            If OldImage IsNot Nothing AndAlso OldImage IsNot bmp Then OldImage.Dispose()
             Return True
         Catch ex As Exception
             mEEr.Report(ex, "GridGiaM.Draw", "", Nothing)
@@ -322,13 +326,14 @@ Partial Class GridTLThamTra
                 'Tim I cuoi cung
                 Dim r1 As Integer = Converts.ToInt(R(I)!DVTinh, 0)
                 Dim I1 As Integer
+                Dim I0 As Integer = I
                 Do
                     I1 = R(I)!RowIndex
                     Select Case I1
                         Case r1
                             Continue For
                         Case Is > r1
-                            I = I - 1
+                            If I > I0 Then I = I - 1
                             Continue For
                     End Select
                     I += 1
@@ -365,10 +370,10 @@ Partial Class GridTLThamTra
             ' does not redraw with a stale position.
             If VScrollBar1.Value > VScrollMap.Count - 1 Then
                 Lock_VScrollBar1_ValueChanged = True
-                VScrollBar1.Value = VScrollMap.Count - 1
+                VScrollBar1.Value = Math.Max(0, VScrollMap.Count - 1)
                 Lock_VScrollBar1_ValueChanged = False
             End If
-            VScrollBar1.Maximum = VScrollMap.Count - 1
+            VScrollBar1.Maximum = Math.Max(0, VScrollMap.Count - 1)
         Catch ex As Exception
 
         End Try
@@ -513,7 +518,7 @@ Partial Class GridTLThamTra
 
             Dim RowData As DataRow = Me(RangeSelected.RowIndex)
             If RowData Is Nothing Then Return False
-            OldValue = RowData(RangeSelected.ColumnIndex)
+            OldValue = Converts.ToStr(RowData(RangeSelected.ColumnIndex), "")
             Dim Rng As New Range(-1, -1, 0, 0)
             ' The old cell string is parsed first so only its Value is replaced and its other
             ' encoded settings are written back by ToStrX.
