@@ -79,13 +79,14 @@ Partial Class GridTLThamTra
         If e.Button = Windows.Forms.MouseButtons.Right Then
             oldRange = GetRange(e.Location, False)
             ' A right click inside the current selection keeps it. On column 0 the handler ends at
-            ' once; on other columns it jumps straight to showing CMS_State.
+            ' once; on other columns it also ends, letting the sheet's right-click menu open.
             If RangeSelected IsNot Nothing AndAlso RangeSelected.ContainsCell(oldRange) Then
                 If RangeSelected.ColumnIndex = 0 Then
                     GoTo BoQuaHanhDongBen_Duoi_
                 Else
                     'Khac cot Maso nhung van nam trong selected range thi-> ko doi selected range--> Thi show sheet right menu
-                    GoTo Show_Sheet_Right_Menu_
+                    CMS_Grid_Opening_Cancel = False
+                    GoTo BoQuaHanhDongBen_Duoi_
                 End If
             End If
         End If
@@ -199,7 +200,7 @@ BoQuaHanhDongBen_Duoi_:
                 'Resize Columns
                 If e.Button = Windows.Forms.MouseButtons.Left Then
                     If MouseMode = "Resize Column" Then
-                        Dim LineGr As Graphics = Pic_Main.CreateGraphics()
+                        Using LineGr As Graphics = Pic_Main.CreateGraphics()
                         ' A guide line was drawn before when FrontX > 0. Refresh wipes it so only
                         ' one dotted line is visible.
                         If FrontX > 0 Then Pic_Main.Refresh()
@@ -208,6 +209,7 @@ BoQuaHanhDongBen_Duoi_:
                             FrontX = e.X
                             LineGr.DrawLine(GridDotPen, e.X, 0, e.X, Pic_Main.Height - 1)
                         End If
+                        End Using
                     End If
                 Else
                     If MouseInColumnRight(e.Location) >= 0 Then
@@ -223,14 +225,14 @@ BoQuaHanhDongBen_Duoi_:
                     ' One column plus one row gives 2, a single cell. Its label uses a one-based
                     ' row, so RowIndex 5 is shown as row 6.
                     If moRange.ColumnCount + moRange.RowCount = 2 Then
-                        If RowCount > 0 AndAlso RangeSelected IsNot Nothing AndAlso RangeSelected.RowIndex > 4 Then
-                            RaiseEvent RangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & (RangeSelected.RowIndex + 1), Me.Item(RangeSelected.RowIndex), RangeSelected)
+                        If RowCount > 0 AndAlso RangeSelected IsNot Nothing AndAlso moRange.RowIndex > 4 Then
+                            RaiseEvent RangeSelectionChanged(mMath.ABCHex(moRange.ColumnIndex) & (moRange.RowIndex + 1), Me.Item(moRange.RowIndex), moRange)
                         End If
                     Else
                         'Neu la 1 dong-->Select ten cach 1 dong
                         'la nhieu dong chuyen thanh "3R x 2C"
-                        If RowCount > 0 AndAlso RangeSelected IsNot Nothing AndAlso RangeSelected.RowIndex > 4 Then
-                            RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", Me.Item(RangeSelected.RowIndex), RangeSelected)
+                        If RowCount > 0 AndAlso RangeSelected IsNot Nothing AndAlso moRange.RowIndex > 4 Then
+                            RaiseEvent RangeSelectionChanged(moRange.RowCount & "R x " & moRange.ColumnCount & "C", Me.Item(moRange.RowIndex), moRange)
                         End If
                     End If
 
