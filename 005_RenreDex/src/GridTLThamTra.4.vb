@@ -155,7 +155,7 @@ Partial Friend Class GridTLThamTra
                         End If
 
                         'Giá phụ
-                        If Math.Abs(GiaCu_p * HSVL - GiaCu_p_CV * HSVL) > 0 Then
+                        If Math.Abs(GiaCu_p - GiaCu_p_CV) > 0 Then
                             .Item("DGVLp") = GiaCu_p_CV * HSVL & vbCrLf & GiaCu_p * HSVL
                             .Item("State") = "Error"
                         Else
@@ -195,8 +195,8 @@ Cont:
         Dim CV As String = ToStr(DR.Item("MSCV"), "").Trim
         If CV = "HM" OrElse CV = "THM" OrElse CV = "T" OrElse CV = "T*" OrElse CV.StartsWith("*") OrElse CV.StartsWith("#") Then Exit Sub
         Dim Index As Integer = CInt(DR.Item("RowIndex"))
-        ' If no coded row follows this one, the method exits here and the item is not compared.
-        Dim DRS() As DataRow = _Data.Select("(RowIndex>" & Index & ")AND(MSCV<>'')", "RowIndex")
+        ' If no row follows this one, the method exits here and the item is not compared.
+        Dim DRS() As DataRow = _Data.Select("(RowIndex>" & Index & ")", "RowIndex")
         If DRS Is Nothing OrElse DRS.Length = 0 Then Exit Sub
         '1.Tìm dòng cơ sở
         Dim CSkl As String
