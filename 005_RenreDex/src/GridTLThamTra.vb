@@ -130,7 +130,7 @@ Partial Friend Class GridTLThamTra
             Dim mRows() As DataRow = _Data.Select("RowIndex=" & RowIndex)
             If mRows IsNot Nothing Then
                 If mRows.Length > 0 Then
-                    mRows(0) = value
+                    mRows(0).ItemArray = value.ItemArray
                 End If
             End If
         End Set
@@ -271,15 +271,16 @@ Partial Friend Class GridTLThamTra
     Friend Sub RowInsert(Optional ByVal NhieuDong As Boolean = False)
         Try
             If NhieuDong Then
-                Dim frm As New frmInsertRows
-                If frm.ShowDialog() <> DialogResult.OK Then
-                    Return
-                End If
-                Dim mOffset As Integer = 1
-                If frm.Above Then
-                    mOffset = 0
-                End If
-                RowAdd(RangeSelected.RowIndex + mOffset, frm.RowCount)
+                Using frm As New frmInsertRows
+                    If frm.ShowDialog() <> DialogResult.OK Then
+                        Return
+                    End If
+                    Dim mOffset As Integer = 1
+                    If frm.Above Then
+                        mOffset = 0
+                    End If
+                    RowAdd(RangeSelected.RowIndex + mOffset, frm.RowCount)
+                End Using
             Else
                 RowAdd(RangeSelected.RowIndex, 1)
             End If
