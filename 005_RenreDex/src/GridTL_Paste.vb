@@ -12,10 +12,11 @@ Partial Public Class GridTL
                             Optional SetKLEqualsPrevCV As Boolean = False)
         Try
             If cViec Is Nothing Then Exit Sub
-            ' Composite items are expanded first. The steps below still run on the same row
-            ' afterwards and write its fields again.
+            ' Composite items are expanded separately and fully written there; the steps below
+            ' are skipped for them.
             If cViec.MoreInfo.StartsWith("TH^^^") Then
                 RaiCongTac_CVTongHop(DR, cViec, LayGiaTuCongTacCu)
+                Exit Sub
             End If
             If DR Is Nothing Then Exit Sub
 
