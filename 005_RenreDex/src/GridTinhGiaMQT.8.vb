@@ -50,6 +50,7 @@ Partial Public Class GridTinhGiaMQT
         ElseIf Nhom = "M" Then
             fn = MiraLio.mFonts.BaseFonts_BaseBold
         End If
+        Dim CellBrush As New SolidBrush(ColorCell)
 
         With DR
 
@@ -72,7 +73,7 @@ Partial Public Class GridTinhGiaMQT
                     ' Left edge of the spanning block: after the row header and the State column.
                     L = RowHeaderWidth + Me.Item(ColIndex_State)
                     _drawRect = New Rectangle(L + 3, T + 1, SheetView.ColsWidth(ColIndex_STT, ColIndex_ThanhTien, 0) - 3, H - 2)
-                    If strVal <> "" Then gr.DrawString(strVal, oCellKLDM.Font, New SolidBrush(ColorCell), _drawRect, oCellKLDM.StringFormat)
+                    If strVal <> "" Then gr.DrawString(strVal, oCellKLDM.Font, CellBrush, _drawRect, oCellKLDM.StringFormat)
 
                     _drawRect = New Rectangle(L, T, SheetView.ColsWidth(ColIndex_STT, ColIndex_ThanhTien, 0), H)
 
@@ -214,10 +215,10 @@ Partial Public Class GridTinhGiaMQT
                             _Cell.Alignment = Drawing.StringAlignment.Center
                             _Cell.FontBold = True
                             gr.FillRectangle(HeaderBrush2, New Rectangle(L + 1, T + 1, Me.Item(ColIndex_STT) - 1, H - 1))
-                            gr.DrawString(strVal, _Cell.Font, New SolidBrush(ColorCell), _drawRect, _Cell.StringFormat)
+                            gr.DrawString(strVal, _Cell.Font, CellBrush, _drawRect, _Cell.StringFormat)
                         Else
                             If strVal <> "" Then
-                                gr.DrawString(strVal, fn, New SolidBrush(ColorCell), _drawRect, mStringFormats.StrFormatTopCenter)
+                                gr.DrawString(strVal, fn, CellBrush, _drawRect, mStringFormats.StrFormatTopCenter)
                             End If
                         End If
                         _drawRect = New Rectangle(L, T, Me.Item(ColIndex_STT), H)
@@ -237,12 +238,12 @@ Partial Public Class GridTinhGiaMQT
                             _Cell.Alignment = Drawing.StringAlignment.Center
                             _Cell.FontBold = True
                             gr.FillRectangle(HeaderBrush2, New Rectangle(L + 1, T + 1, Me.Item(ColIndex_MSVT) - 1, H - 1))
-                            gr.DrawString(strVal, _Cell.Font, New SolidBrush(ColorCell), _drawRect, _Cell.StringFormat)
+                            gr.DrawString(strVal, _Cell.Font, CellBrush, _drawRect, _Cell.StringFormat)
                         Else
                             ' In non-CH rows the code shows only for M rows, or for every row when
                             ' HienMSVT is set. CT rows never show it, even with HienMSVT.
                             If (Nhom <> "M" And HienMSVT = False) Or Nhom = "CT" Then strVal = ""
-                            If strVal <> "" Then gr.DrawString(strVal, fn, New SolidBrush(ColorCell), _drawRect, _Cell.StringFormat)
+                            If strVal <> "" Then gr.DrawString(strVal, fn, CellBrush, _drawRect, _Cell.StringFormat)
                         End If
                         _drawRect = New Rectangle(L, T, Me.Item(ColIndex_MSVT), H)
                         If Nhom <> "TH" Then gr.DrawLine(Pens.Black, _drawRect.Right, _drawRect.Top, _drawRect.Right, _drawRect.Bottom)
@@ -260,10 +261,10 @@ Partial Public Class GridTinhGiaMQT
                             _Cell.Alignment = Drawing.StringAlignment.Center
                             _Cell.FontBold = True
                             gr.FillRectangle(HeaderBrush2, New Rectangle(L + 1, T + 1, Me.Item(ColIndex_TenVT) - 1, H - 1))
-                            gr.DrawString(strVal, _Cell.Font, New SolidBrush(ColorCell), _drawRect, _Cell.StringFormat)
+                            gr.DrawString(strVal, _Cell.Font, CellBrush, _drawRect, _Cell.StringFormat)
                         Else
                             If strVal <> "" Then
-                                gr.DrawString(strVal, fn, New SolidBrush(ColorCell), _drawRect, _Cell.StringFormat)
+                                gr.DrawString(strVal, fn, CellBrush, _drawRect, _Cell.StringFormat)
                             End If
                         End If
                         _drawRect = New Rectangle(L, T, Me.Item(ColIndex_TenVT), H)
@@ -282,10 +283,10 @@ Partial Public Class GridTinhGiaMQT
                             _Cell.Alignment = Drawing.StringAlignment.Center
                             _Cell.FontBold = True
                             gr.FillRectangle(HeaderBrush2, New Rectangle(L + 1, T + 1, Me.Item(ColIndex_DVTinh) - 1, H - 1))
-                            gr.DrawString(strVal, _Cell.Font, New SolidBrush(ColorCell), _drawRect, _Cell.StringFormat)
+                            gr.DrawString(strVal, _Cell.Font, CellBrush, _drawRect, _Cell.StringFormat)
                         Else
                             If strVal <> "" Then
-                                gr.DrawString(strVal, fn, New SolidBrush(ColorCell), _drawRect, mStringFormats.StrFormatTopCenter)
+                                gr.DrawString(strVal, fn, CellBrush, _drawRect, mStringFormats.StrFormatTopCenter)
                             End If
                         End If
                         _drawRect = New Rectangle(L, T, Me.Item(ColIndex_DVTinh), H)
@@ -305,7 +306,7 @@ Partial Public Class GridTinhGiaMQT
                             _Cell.Alignment = Drawing.StringAlignment.Center
                             _Cell.FontBold = True
                             gr.FillRectangle(HeaderBrush2, New Rectangle(L + 1, T + 1, Me.Item(ColIndex_DinhMuc) - 1, H - 1))
-                            gr.DrawString(strVal, _Cell.Font, New SolidBrush(ColorCell), _drawRect, _Cell.StringFormat)
+                            gr.DrawString(strVal, _Cell.Font, CellBrush, _drawRect, _Cell.StringFormat)
                         Else
                             If Not Me.IsReadOnlyCell(RowIndex, ColIndex_DinhMuc) Then
                                 ' The check is on the raw cell text, so only exactly "" or "0" is
@@ -321,7 +322,7 @@ Partial Public Class GridTinhGiaMQT
                                 ' applied. Example: "0.25" shows as "0,25" when Derchar is a
                                 ' comma.
                                 strVal = strVal.Replace(".", AppMain.Derchar)
-                                gr.DrawString(strVal, fn, New SolidBrush(ColorCell), _drawRect, mStringFormats.StrFormatTopCenter)
+                                gr.DrawString(strVal, fn, CellBrush, _drawRect, mStringFormats.StrFormatTopCenter)
                             End If
                         End If
                         _drawRect = New Rectangle(L, T, Me.Item(ColIndex_DinhMuc), H)
@@ -343,7 +344,7 @@ Partial Public Class GridTinhGiaMQT
                             _Cell.Alignment = Drawing.StringAlignment.Center
                             _Cell.FontBold = True
                             gr.FillRectangle(HeaderBrush2, New Rectangle(L + 1, T + 1, Me.Item(ColIndex_Gia) - 1, H - 1))
-                            gr.DrawString(strVal, _Cell.Font, New SolidBrush(ColorCell), _drawRect, _Cell.StringFormat)
+                            gr.DrawString(strVal, _Cell.Font, CellBrush, _drawRect, _Cell.StringFormat)
                         Else
                             ' A missing price is flagged for NL rows except ZNL999, for NC rows,
                             ' and for M rows whose code does not start with QM.
@@ -375,7 +376,7 @@ Partial Public Class GridTinhGiaMQT
                                 End If
                             End If
                             If strVal <> "" Then
-                                gr.DrawString(strVal, fn, New SolidBrush(ColorCell), _drawRect, mStringFormats.StrFormatTopRight)
+                                gr.DrawString(strVal, fn, CellBrush, _drawRect, mStringFormats.StrFormatTopRight)
                             End If
                         End If
                         _drawRect = New Rectangle(L, T, Me.Item(ColIndex_Gia), H)
@@ -394,7 +395,7 @@ Partial Public Class GridTinhGiaMQT
                             _Cell.Alignment = Drawing.StringAlignment.Center
                             _Cell.FontBold = True
                             gr.FillRectangle(HeaderBrush2, New Rectangle(L + 1, T + 1, Me.Item(ColIndex_SoCaTrenNam) - 1, H - 1))
-                            gr.DrawString(strVal, _Cell.Font, New SolidBrush(ColorCell), _drawRect, _Cell.StringFormat)
+                            gr.DrawString(strVal, _Cell.Font, CellBrush, _drawRect, _Cell.StringFormat)
                         Else
                             ' Only M rows flag a missing shifts-per-year value.
                             If Nhom = "M" Then
@@ -406,7 +407,7 @@ Partial Public Class GridTinhGiaMQT
                             End If
                             If IsNumeric(strVal) Then strVal = BrameNix.Converts.FormatDouble(BrameNix.Converts.ToDbl(strVal, 0), 0, False, True)
                             If strVal <> "" Then
-                                gr.DrawString(strVal, fn, New SolidBrush(ColorCell), _drawRect, mStringFormats.StrFormatTopCenter)
+                                gr.DrawString(strVal, fn, CellBrush, _drawRect, mStringFormats.StrFormatTopCenter)
                             End If
                         End If
                         _drawRect = New Rectangle(L, T, Me.Item(ColIndex_SoCaTrenNam), H)
@@ -425,7 +426,7 @@ Partial Public Class GridTinhGiaMQT
                             _Cell.Alignment = Drawing.StringAlignment.Center
                             _Cell.FontBold = True
                             gr.FillRectangle(HeaderBrush2, New Rectangle(L + 1, T + 1, Me.Item(ColIndex_HSPhu) - 1, H - 1))
-                            gr.DrawString(strVal, _Cell.Font, New SolidBrush(ColorCell), _drawRect, _Cell.StringFormat)
+                            gr.DrawString(strVal, _Cell.Font, CellBrush, _drawRect, _Cell.StringFormat)
                         Else
                             ' For NL rows a coefficient of 1 counts as not set, as do "" and "0".
                             ' For CT rows only CPKhauHao is checked.
@@ -450,7 +451,7 @@ Partial Public Class GridTinhGiaMQT
                             If IsNumeric(strVal) Then strVal = BrameNix.Converts.FormatDouble(BrameNix.Converts.ToDbl(strVal, 0), AppMain.DA.CongTrinh.Round_HeSo, False, True)
                             If MSVT = "ZNL999" Then strVal = ""
                             If strVal <> "" Then
-                                gr.DrawString(strVal, fn, New SolidBrush(ColorCell), _drawRect, mStringFormats.StrFormatTopRight)
+                                gr.DrawString(strVal, fn, CellBrush, _drawRect, mStringFormats.StrFormatTopRight)
                             End If
 
                             _drawRect = New Rectangle(L, T, Me.Item(ColIndex_HSPhu), H)
@@ -470,12 +471,12 @@ Partial Public Class GridTinhGiaMQT
                             _Cell.Alignment = Drawing.StringAlignment.Center
                             _Cell.FontBold = True
                             gr.FillRectangle(HeaderBrush2, New Rectangle(L + 1, T + 1, Me.Item(ColIndex_ThanhTien) - 1, H - 1))
-                            gr.DrawString(strVal, _Cell.Font, New SolidBrush(ColorCell), _drawRect, _Cell.StringFormat)
+                            gr.DrawString(strVal, _Cell.Font, CellBrush, _drawRect, _Cell.StringFormat)
                         Else
                             ' The amount is shown with Round_ThanhTien decimals.
                             If IsNumeric(strVal) Then strVal = BrameNix.Converts.FormatDouble(BrameNix.Converts.ToDbl(strVal, 0), AppMain.DA.CongTrinh.Round_ThanhTien, False, True)
                             If strVal <> "" Then
-                                gr.DrawString(strVal, fn, New SolidBrush(ColorCell), _drawRect, mStringFormats.StrFormatTopRight)
+                                gr.DrawString(strVal, fn, CellBrush, _drawRect, mStringFormats.StrFormatTopRight)
                             End If
                             _drawRect = New Rectangle(L, T, Me.Item(ColIndex_ThanhTien), H)
                         End If
@@ -526,6 +527,9 @@ Partial Public Class GridTinhGiaMQT
             End If
 
         End With
+
+        HeaderBrush2.Dispose()
+        CellBrush.Dispose()
 
     End Sub
 #End Region
