@@ -33,7 +33,7 @@ Partial Public Class GridTinhGiaM
             UApGiaTBList = New frmZendariaGiaNL
             UApGiaTBList.ShowDialog(Me)
         Catch ex As Exception
-
+            mEEr.Report(ex, "GridBGCM.mnu_LoadGiaNL_Click")
         End Try
     End Sub
     Private Sub UApGiaTBList_ApGiaMaxEvent(ByVal giaNLieu As Zendaria.GiaOnLines.GiaTBNhienLieu) Handles UApGiaTBList.ApGiaEvent
