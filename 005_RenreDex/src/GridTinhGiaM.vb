@@ -424,7 +424,7 @@ Partial Public Class GridTinhGiaM
                             Final_ThanhTien = "=SUM(Jz1:Jz2)".Replace("z1", CStr(iRow_NhienLieu + 2)).Replace("z2", CStr(RowIndex))
                         End If
                         ThanhTienSuDung = SoLuong * ChiSoPhu * tsk / 100
-                        Final_MMTT_ThanhTien = "=Fz*Gz/100".Replace("z", CStr(RowIndex + 1))
+                        Final_MMTT_ThanhTien = "=Fz*Gz*Iz/100".Replace("z", CStr(RowIndex + 1))
                     Else
                         GiaGoc = DGCollect.GiaGoc(nlht, 0, "")
                         ' Price order is the project special price, then the standard electricity,
