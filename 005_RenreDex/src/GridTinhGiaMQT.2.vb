@@ -211,7 +211,11 @@ Partial Public Class GridTinhGiaMQT
             End If
 
             Dim NCTT_Count As Integer = 0
-            If SDTinhGiaNCLaiMay_Arr IsNot Nothing Then NCTT_Count = SDTinhGiaNCLaiMay_Arr.Length
+            If SDTinhGiaNCLaiMay_Arr IsNot Nothing Then
+                For Each sNC As String In SDTinhGiaNCLaiMay_Arr
+                    If Split(sNC, ";").Length >= 7 Then NCTT_Count += 1
+                Next
+            End If
 
 
             If MSVT.StartsWith("QM") Then
@@ -264,9 +268,8 @@ Partial Public Class GridTinhGiaMQT
                 gia = gt
                 ' Points the machine price at column J of the fuel header row. That row sits at
                 ' 0-based RowIndex + 6 + NCTT_Count: the machine row, one CT0 row, three rate
-                ' rows, the NC0 row, then one row per labour entry. Example: RowIndex 10 with 2
-                ' labour entries gives "=J19". The offset holds only while every labour entry adds
-                ' a row.
+                ' rows, the NC0 row, then one row per labour entry of seven fields or more. Example:
+                ' RowIndex 10 with 2 labour entries gives "=J19".
                 GiaToiasCT = "=J" & (RowIndex + 7 + NCTT_Count)
                 CPKhauHao = 1
             End If
@@ -345,9 +348,10 @@ Partial Public Class GridTinhGiaMQT
             If SDTinhGiaNCLaiMay_Arr IsNot Nothing Then
                 For i = 0 To SDTinhGiaNCLaiMay_Arr.Length - 1
                     arr = Split(SDTinhGiaNCLaiMay_Arr(i), ";")
-                    ' Entries with fewer than 7 fields add no row, but NCTT_Count still counts
-                    ' them, so the offset used for QM prices counts them too.
+                    ' Entries with fewer than 7 fields add no row, and NCTT_Count leaves them
+                    ' out too, so the offset used for QM prices matches the rows written.
                     If arr.Length >= 7 Then
+                        NCLaiMays = False
                         DVTinhs = arr(1).Trim.ToUpper
 
                         gMTCT = DVTinhs
@@ -430,9 +434,8 @@ Partial Public Class GridTinhGiaMQT
                             gt = AppMain.MyGD.TinhGiaNC(IVTH, _VanBanTinhGiaNCLaiMay, TinhGiaCM_Round_CPNL, True)
                         End If
 
-                        ' NCLaiMays is set by the first entry whose name came from the project
-                        ' infos. It stays set for the remaining entries of this machine, and their
-                        ' prices then come from "GiaHT.".
+                        ' NCLaiMays is set when this entry's name came from the project infos.
+                        ' It applies to this entry only, and its price then comes from "GiaHT.".
                         If NCLaiMays Or gt <= 0 Then
                             gt = BrameNix.Converts.ToDbl(AppMain.MyCT.Infos.Item("GiaHT." & IVTH, "", False), 0)
                         End If
@@ -491,7 +494,7 @@ Partial Public Class GridTinhGiaMQT
                             GiaToiasCT = "=SUM(Jz1:Jz2)".Replace("z1", RowIndexNLTH + 2).Replace("z2", RowIndex)
                         End If
                         TongTien = dblth * KConvert * gt / 100
-                        CPNLTT_CT = "=Fz*Gz/100".Replace("z", RowIndex + 1)
+                        CPNLTT_CT = "=Fz*Gz*Iz/100".Replace("z", RowIndex + 1)
                     Else
                         giaHT_VT = DGCollection.DGCollect.GiaGoc(DVTinhs, 0, "")
                         gt = AppMain.MyGD.SpecialGia("GiaNLHT_" & DVTinhs, -1)
