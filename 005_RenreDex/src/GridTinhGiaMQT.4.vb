@@ -112,13 +112,15 @@ Partial Public Class GridTinhGiaMQT
     Private Sub DrawHeaders()
         Dim R As Rectangle
 
-        R = New Rectangle(0, 0, PicSize.Width, Me.ColumnHeaderHeight)
-        gr.FillRectangle(New SolidBrush(Me.HeaderBackColor), R)
-        gr.DrawRectangle(HeaderGridPen, R)
+        Using HeaderBrush As New SolidBrush(Me.HeaderBackColor)
+            R = New Rectangle(0, 0, PicSize.Width, Me.ColumnHeaderHeight)
+            gr.FillRectangle(HeaderBrush, R)
+            gr.DrawRectangle(HeaderGridPen, R)
 
-        R = New Rectangle(0, 0, RowHeaderWidth, PicSize.Height)
-        gr.FillRectangle(New SolidBrush(Me.HeaderBackColor), R)
-        gr.DrawRectangle(HeaderGridPen, R)
+            R = New Rectangle(0, 0, RowHeaderWidth, PicSize.Height)
+            gr.FillRectangle(HeaderBrush, R)
+            gr.DrawRectangle(HeaderGridPen, R)
+        End Using
 
         Dim Top = Me.ColumnHeaderHeight
         gr.DrawLine(HeaderGridPen, 1, Me.ColumnHeaderHeight, RowHeaderWidth - 1, Me.ColumnHeaderHeight)
@@ -239,6 +241,7 @@ Partial Public Class GridTinhGiaMQT
                 End If
 
             Next i
+            Return True
         Catch ex As Exception
             mEEr.Report(ex, "GridGiaVL.Draw", "", Nothing)
             Return False
@@ -480,7 +483,7 @@ Partial Public Class GridTinhGiaMQT
 
                                 ' Numeric columns show the stored dot as Derchar, so the editor
                                 ' uses that decimal separator. EndEdit turns commas back into dots
-                                ' for norm, price and coefficient.
+                                ' for norm, price, coefficient and shifts per year.
                                 val = val.replace(".", Derchar)
                         End Select
 
@@ -499,6 +502,7 @@ Partial Public Class GridTinhGiaMQT
             End With
 
             _IsEditing = True
+            Return True
         Catch ex As Exception
             mEEr.Report(ex, "GridGiaM.BeginEdit", "", Nothing)
         End Try
@@ -548,7 +552,8 @@ Partial Public Class GridTinhGiaMQT
         Select Case RangeSelected.ColumnIndex
             Case ColIndex_DinhMuc,
                  ColIndex_Gia,
-                 ColIndex_HSPhu
+                 ColIndex_HSPhu,
+                 ColIndex_SoCaTrenNam
                 txt = txt.Replace(",", ".")
         End Select
 
@@ -588,11 +593,11 @@ Partial Public Class GridTinhGiaMQT
                             NeedRecalcMay = NeedRecalcMay Or
                             DGCollection.DGCollect.DinhMucVT_Update(MSVTm & DonViTinh_VBTCM,
                                                                     MSVT, txt, "KL")
-                            ' A norm change on a labour or fuel row returns right after refilling.
-                            ' It skips the save, recalculation, Draw and the Changed flag further
-                            ' down.
+                            ' A norm change on a labour or fuel row refills the grid and then
+                            ' continues to the save, recalculation, Draw and the Changed flag
+                            ' further down.
                             Me.FillData()
-                            Exit Function
+                            Exit Select
 
                         Case Me.ColIndex_Gia
 
@@ -676,7 +681,7 @@ Partial Public Class GridTinhGiaMQT
                                 txt_Focus.Text = ""
                                 FillData()
                                 Draw()
-                                Return True
+                                Exit Select
                             End If
 
                     End Select
@@ -769,10 +774,13 @@ Partial Public Class GridTinhGiaMQT
 
     End Function
 
+    Private _CopyFailed As Boolean
+
     Public Sub Cut()
         Try
             ' The selection is cleared only after it has been copied.
             Copy()
+            If _CopyFailed Then Exit Sub
             ClearSelection()
         Catch ex As Exception
             mEEr.Report(ex, "GridTL.Cut", "", Nothing)
@@ -780,6 +788,7 @@ Partial Public Class GridTinhGiaMQT
     End Sub
 
     Public Sub Copy()
+        _CopyFailed = False
         Try
             If RangeSelected Is Nothing Then Exit Sub
             If RangeSelected.RowIndex < 0 Then Exit Sub
@@ -826,6 +835,7 @@ Partial Public Class GridTinhGiaMQT
 
 
         Catch ex As Exception
+            _CopyFailed = True
             mEEr.Report(ex, "GridGiaM.Copy", "", Nothing)
         End Try
     End Sub
