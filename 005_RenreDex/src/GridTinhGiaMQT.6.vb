@@ -31,6 +31,7 @@ Partial Public Class GridTinhGiaMQT
             frm.opt_ThayThe.Enabled = False
             frm.ShowDialog()
             Dim ChuoiVTChon As cVatTu = frm.ChuoiVTChon
+            frm.Dispose()
             If ChuoiVTChon Is Nothing Then Exit Sub
 
             'Thêm thợ lái vào định mức
@@ -68,6 +69,7 @@ Partial Public Class GridTinhGiaMQT
             frm.opt_ThayThe.Enabled = False
             frm.ShowDialog()
             Dim ChuoiVTChon As cVatTu = frm.ChuoiVTChon
+            frm.Dispose()
             If ChuoiVTChon Is Nothing Then Exit Sub
 
             'Thêm NL vào định mức
@@ -190,7 +192,7 @@ Partial Public Class GridTinhGiaMQT
             s = Converts.ToStr(Clipboard.GetText(), "")
             If s <> "" Then
                 s = DeCompressString(s, "asjdkhausd786a879aodjasld")
-                mnu_PasteDMMay.Enabled = s <> ""
+                mnu_PasteDMMay.Enabled = mnu_PasteDMMay.Enabled AndAlso s <> ""
             End If
         Catch ex As Exception
             mEEr.Report(ex, "GridTinhGiaM.CMS_Grid_Opening", "", Nothing)
@@ -473,6 +475,7 @@ Partial Public Class GridTinhGiaMQT
             'Tính toán lại
             FillAndDraw()
 
+            mToolBar.EnableSaveButton(True)
         Catch ex As Exception
             mEEr.Report(ex, "mnu_PasteDMMay_Click", "", Nothing)
         End Try
@@ -531,6 +534,7 @@ Partial Public Class GridTinhGiaMQT
             End If
             Return True
         Catch ex As Exception
+            mEEr.Report(ex, "UpdateDMMayFrom_ChuoiDinhMuc", "", Nothing)
             Return False
         End Try
     End Function
