@@ -18,7 +18,7 @@ Partial Public Class GridTinhGiaMQT
     ''' </summary>
     Private Sub mnu_CachTinhGiaHTTL_Click(sender As System.Object, e As System.EventArgs) Handles mnu_CachTinhGiaHTTL.Click
         Try
-            Dim frm As frmCachTinhGiaHTTL = New frmCachTinhGiaHTTL
+            Using frm As frmCachTinhGiaHTTL = New frmCachTinhGiaHTTL
             frm.CachTinhGiaHTNCLaiMay = AppMain.MyGD.CachTinhGiaHTNCLaiMay
             If frm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
                 AppMain.MyGD.CachTinhGiaHTNCLaiMay = frm.CachTinhGiaHTNCLaiMay
@@ -26,6 +26,7 @@ Partial Public Class GridTinhGiaMQT
                 _Draw()
                 ToolBar.mToolBar.EnableSaveButton(True)
             End If
+            End Using
         Catch ex As Exception
         End Try
     End Sub
@@ -47,6 +48,8 @@ Partial Public Class GridTinhGiaMQT
         Try
             UApGiaTBList = New frmEtaGiaNL
             UApGiaTBList.ShowDialog(Me)
+            UApGiaTBList.Dispose()
+            UApGiaTBList = Nothing
         Catch ex As Exception
         End Try
     End Sub
