@@ -26,6 +26,8 @@ Partial Public Class GridTinhGiaNCQT
 
         'TenTieuDe
         Dim tieudebang As String = mTelteTro.TieuDeBang(Me.GetType.Name, -1)
+        ' Whether the table held no sheet before this fill.
+        Dim bChuaCoDuLieu As Boolean = (_Data Is Nothing OrElse _Data.Rows.Count < 3)
         DataClear()
         ' Prices are only added to NC_GiaTrucTieps when their key is absent, so the dictionary
         ' must be emptied here or prices from an earlier fill would win.
@@ -199,7 +201,7 @@ Partial Public Class GridTinhGiaNCQT
                 Dim LoadDuLieu As Boolean = False
                 If _Data Is Nothing Then
                     LoadDuLieu = True
-                ElseIf _Data.Rows.Count < 3 Then
+                ElseIf bChuaCoDuLieu Then
                     LoadDuLieu = True
                 End If
 
