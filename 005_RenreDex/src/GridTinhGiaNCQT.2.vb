@@ -209,6 +209,7 @@ Partial Class GridTinhGiaNCQT
         ' Moves the caller's row counter on, but only after a row was added. Rejected input leaves
         ' it unchanged.
         RowIndex += 1
+        Return True
     End Function
     Public Function FillData() As Boolean
         ' Stops the SelectedIndexChanged handler reacting while the text is set from code. It is
