@@ -412,6 +412,7 @@ Namespace IDFormula
                 If n_iS < 0 Then Exit Do
 
                 n_iE = IDFormula.IndexOf("»", n_iS)
+                If n_iE < 0 Then Exit Do
                 If n_iE > n_iS Then
                     s_id = IDFormula.Substring(n_iS + 1, n_iE - n_iS - 1)
                     i_id = CInt(s_id)
@@ -419,7 +420,7 @@ Namespace IDFormula
                     ' Every occurrence of the same «id» is replaced at once, so each ID is looked
                     ' up only once. The row number written is RowIndex + 1, e.g. V«6» with RowID 6
                     ' at RowIndex 9 becomes V10.
-                    IDFormula = IDFormula.Replace("«" & i_id & "»", CStr(n_idx + 1))
+                    IDFormula = IDFormula.Replace("«" & s_id & "»", CStr(n_idx + 1))
                 End If
             Loop
 
