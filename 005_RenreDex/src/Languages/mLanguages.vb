@@ -131,7 +131,7 @@ Module mLanguages
         obj.Text = _Trans(obj.Text)
     End Function
     Private Function _ControlTrans_MenuStrip(ByRef obj As MenuStrip) As Boolean
-        For Each td As ToolStripMenuItem In obj.Items
+        For Each td As ToolStripItem In obj.Items
             _ControlTrans_ToolStripMenuItem(td)
         Next
     End Function
@@ -142,7 +142,7 @@ Module mLanguages
 
             Case Else
                 obj.Text = _Trans(obj.Text)
-                If obj.HasDropDownItems Then
+                If TypeOf obj Is ToolStripDropDownItem AndAlso obj.HasDropDownItems Then
                     For Each obj1 As Object In obj.DropDownItems
                         _ControlTrans_ToolStripMenuItem(obj1)
                     Next
@@ -161,11 +161,12 @@ Module mLanguages
 
                 Case "ToolStripComboBox"
 
-                    For Each txt As String In obj.Items
-                        _Trans(txt)
+                    For i As Integer = 0 To obj.Items.Count - 1
+                        obj.Items(i) = _Trans(CStr(obj.Items(i)))
                     Next
 
                 Case "ToolStripSplitButton" 'Button
+                    obj.Text = _Trans(obj.Text)
 
                     If obj.HasDropDownItems Then
                         For Each td As ToolStripItem In obj.DropDownItems
@@ -193,7 +194,7 @@ Module mLanguages
         ado = New MiraLio.MyADO
         If ado.Connect(PathData() & "Languages\Languages.mdb", False) Then
             For Each txt As String In _NeedTrans
-                ado.Execute("INSERT INTO Languages(Vietnamese) VALUES('" & txt.Replace("'", "`") & "')")
+                ado.Execute("INSERT INTO Languages(Vietnamese) VALUES('" & txt.Replace("'", "''") & "')")
             Next
             ado.Disconnect()
         End If
