@@ -5,7 +5,7 @@ Imports System.IO
 Friend Class MapFileMaMayTT
 
     ''' <summary>
-    ''' Keyed by the trimmed first column. Each value holds all the columns of its line.
+    ''' Keyed by the trimmed, upper-cased first column. Each value holds all the columns of its line.
     ''' </summary>
     Private Shared _row As Dictionary(Of String, String())
     Public Shared titleRow() As String
@@ -41,7 +41,7 @@ Friend Class MapFileMaMayTT
                 isTitleRow = False
                 titleRow = cols
             ElseIf Not _row.ContainsKey(cols(0).Trim.ToUpper) Then
-                _row.Add(cols(0).Trim, cols)
+                _row.Add(cols(0).Trim.ToUpper, cols)
             End If
         Next
     End Sub
