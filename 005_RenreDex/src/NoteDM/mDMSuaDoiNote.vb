@@ -288,6 +288,7 @@ Module mDMSuaDoiNote
                 End Try
                 st = "fffff"
                 If ts00 <> "" Then
+                    ivs += vbCrLf.Length - 1
                     Try
                         rtxt.Select(ivs, ts00.Length)
                         rtxt.SelectionFont = New System.Drawing.Font(rtxt.SelectionFont.FontFamily, 9, FontStyle.Regular)
@@ -504,6 +505,7 @@ Module mDMSuaDoiNote
                                         ' A used mortar's KL is overwritten so it is not matched
                                         ' to another material.
                                         Vuas(j).KL = -192374
+                                        Exit For
                                     End If
                                 Next
                             End If
@@ -533,7 +535,7 @@ Module mDMSuaDoiNote
                                 Chuoi = GVT3(MSVT)
                                 Tbs = Split(Chuoi, ";")
                                 GiaVL = Converts.ToDbl(Tbs(0), -1)
-                                If Tbs.Length >= 2 Then GiaM = Converts.ToDbl(Tbs(1), -1)
+                                If Tbs.Length >= 2 Then GiaM = Converts.ToDbl(Tbs(1), -1) Else GiaM = -1
 
                                 HPCVt.SetGiaVT(MSVT, GiaVL, GiaM)
 
