@@ -21,9 +21,9 @@ Module TT152019VL
     Public Function LoadData(Optional fileName As String = "") As Boolean
         Dim Wbv As New WorkbookView()
         If String.IsNullOrEmpty(fileName) Then
-            MessageBox.Show("Tên file không được để trống: " + fileName) : Return False
+            MessageBox.Show("Tên file không được để trống: " + fileName) : Wbv.Dispose() : Return False
         Else
-            If Not System.IO.File.Exists(fileName) Then MessageBox.Show("Không tìm thấy file: " + fileName) : Return False
+            If Not System.IO.File.Exists(fileName) Then MessageBox.Show("Không tìm thấy file: " + fileName) : Wbv.Dispose() : Return False
             Wbv.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbookSet.Workbooks.OpenFromStream(IOExcel.Excel.Read(fileName))
         End If
         ' The lock is held while cells are read. Finally releases it and disposes the view on
