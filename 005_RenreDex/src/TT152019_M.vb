@@ -18,8 +18,13 @@ Module TT152019M
         Dim Wbv As New WorkbookView()
         ' An empty name or a missing file shows a message and returns False, leaving any earlier
         ' table cached.
-        If String.IsNullOrEmpty(fileName) OrElse Not System.IO.File.Exists(fileName) Then MessageBox.Show("Không tìm thấy file: " + fileName) : Return False
-        Wbv.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbookSet.Workbooks.OpenFromStream(IOExcel.Excel.Read(fileName))
+        If String.IsNullOrEmpty(fileName) OrElse Not System.IO.File.Exists(fileName) Then Wbv.Dispose() : MessageBox.Show("Không tìm thấy file: " + fileName) : Return False
+        Try
+            Wbv.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbookSet.Workbooks.OpenFromStream(IOExcel.Excel.Read(fileName))
+        Catch
+            Wbv.Dispose()
+            Throw
+        End Try
             Wbv.GetLock()
         Try
             Dim MyWS As IWorksheet = Wbv.ActiveWorkbook.ActiveSheet
