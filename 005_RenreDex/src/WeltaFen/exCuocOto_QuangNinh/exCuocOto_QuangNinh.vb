@@ -81,13 +81,17 @@ Module exCuocOto_QuangNinh
                             .Value = Value
                             .HorizontalAlignment = HAlign.Right
                         End With
-                        Value = BrameNix.Converts.ToDbl(New MiraLio.WelroVan.Range(1, 1, BrameNix.Converts.ToStr(DataRows(i).Item(.ColIndex_TongCuoc))).Value, 0)
+                        Dim TongCuoc As Object = New MiraLio.WelroVan.Range(1, 1, BrameNix.Converts.ToStr(DataRows(i).Item(.ColIndex_TongCuoc))).Value
+                        Value = BrameNix.Converts.ToStr(TongCuoc)
                         ' The second LU row is shown as a percentage, so 0.05 becomes "5%".
                         If i = 1 Then Value = (100 * BrameNix.Converts.ToDbl(Value, 0)) & "%"
                         With WS.Cells(RowIndex, .ColIndex_TongCuoc)
-                            ' LU rows 3 and 5 are written as numbers. Dots are dropped and commas
-                            ' become decimal points, so "1.234,5" becomes 1234.5.
-                            If i = 3 Or i = 5 Then
+                            ' LU rows 3 and 5 are written as numbers. A number is written as it is;
+                            ' in a text, dots are dropped and commas become decimal points, so
+                            ' "1.234,5" becomes 1234.5.
+                            If (i = 3 Or i = 5) AndAlso TypeOf TongCuoc Is Double Then
+                                .Value = TongCuoc
+                            ElseIf i = 3 Or i = 5 Then
                                 Value = Value.Replace(".", "")
                                 Value = Value.Replace(",", ".")
                                 .Value = BrameNix.Converts.ToDbl(Value, 0)
