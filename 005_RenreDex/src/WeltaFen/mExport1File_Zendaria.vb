@@ -54,6 +54,8 @@ Module mExport1File_Zendaria
     ''' sheets left visible.
     ''' </summary>
     Friend Function Export1File_Zendaria(ByVal Data As Byte(), ByVal FileName As String, ByRef Prog As ProgressBar, ByRef lb_Status As Label, ByVal VisibleSheets As List(Of String)) As Boolean
+        Dim v As WorkbookView = Nothing
+        Dim vLocked As Boolean = False
         Try
             mExport_TinhGiaNC.TinhGiaNC_SheetVisible = False
 
@@ -116,8 +118,9 @@ Module mExport1File_Zendaria
 
             Prog.Value = 1
 
-            Dim v As New WorkbookView
+            v = New WorkbookView
             v.GetLock()
+            vLocked = True
             v.ActiveWorkbook = Factory.GetWorkbook(FileName, MyCultureInfo)
             v.ActiveWorkbookSet.DefaultFontName = DefaultFontName
             v.ActiveWorkbookSet.DefaultFontSize = DefaultFontSize
@@ -488,7 +491,9 @@ Module mExport1File_Zendaria
             ' Saves to the path the workbook was loaded from, recreating FileName.
             v.ActiveWorkbook.Save()
             v.ReleaseLock()
+            vLocked = False
             v.Dispose()
+            v = Nothing
 
             Threading.Thread.Sleep(100)
 
@@ -499,6 +504,11 @@ Module mExport1File_Zendaria
 
         Catch ex As Exception
             mEEr.Report(ex, "Export1File_Zendaria", "", Nothing)
+            If v IsNot Nothing Then
+                If vLocked Then v.ReleaseLock()
+                If v.ActiveWorkbook IsNot Nothing Then v.ActiveWorkbook.Close()
+                v.Dispose()
+            End If
             Return False
         End Try
     End Function
