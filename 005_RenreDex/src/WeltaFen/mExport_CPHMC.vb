@@ -14,7 +14,7 @@ Module mExport_CPHMC
             For Each igxd As Integer In listGXD.Keys
                 strRegex = "Gxd." & (igxd + 1)
                 For row As Integer = 5 To Math.Min(500, wsHMC.UsedRange.Row + wsHMC.UsedRange.RowCount)
-                    If wsHMC.Cells("D" & row).Text.Contains(strRegex) Then
+                    If System.Text.RegularExpressions.Regex.IsMatch(wsHMC.Cells("D" & row).Text, System.Text.RegularExpressions.Regex.Escape(strRegex) & "(?!\d)") Then
                         ' The stored value is a single 0-based row, so element 0 is that row.
                         Dim curGXD As Object = Split(listGXD(igxd), "|")
                         Dim HCP As String = wsHMC.Cells("F" & row).Formula
