@@ -131,7 +131,7 @@ Namespace WeltaFen
                         value = arrRows(iRowIndex).Item(Cot)
                         eRange.FromStr(1, 1, value)
                         With WSfr.Cells(RowIndex, Cot)
-                            If Cot = 9 AndAlso Not String.IsNullOrEmpty(eRange.Formula) AndAlso (.Cells(RowIndex, 5).Value & "" = "NC") Then
+                            If Cot = 9 AndAlso Not String.IsNullOrEmpty(eRange.Formula) AndAlso (WSfr.Cells(RowIndex, 5).Value & "" = "NC") Then
                                 value = RelocateFormula(eRange.Formula, x, RowIndex)
                                 If Not value.StartsWith("=") Then value = "=" & value
                                 .Formula = value
@@ -295,7 +295,7 @@ Namespace WeltaFen
                             If ppHangMuc_ThanhPhanHP <> "" Then
                                 ppHangMuc_ThanhPhanHP = RelocateFormula(ppHangMuc_ThanhPhanHP, x, RowIndex)
                             Else
-                                ppHangMuc_ThanhPhanHP = "=" & eRange.Value
+                                ppHangMuc_ThanhPhanHP = Converts.ToStr(eRange.Value, "")
                             End If
 
                             If ppHangMuc_ThanhPhanHP = "" Then ppHangMuc_ThanhPhanHP = "0"
@@ -349,7 +349,7 @@ Namespace WeltaFen
                                         Dim sTPHP1 As String = arrRows(iRowIndex + 1).Item("ThanhPhanHP")
                                         eRange = New WelroVan.Range(1, 1, sTPHP1)
                                         sTPHP1 = Converts.ToStr(eRange.Value, "")
-                                        If Not sTPHP1.EndsWith("theo đơn giá") Then
+                                        If GridChietTinh_CVTongHop_Parent_RowIndex > 0 AndAlso Not sTPHP1.EndsWith("theo đơn giá") Then
                                             wsTL.Cells(GridChietTinh_CVTongHop_Parent_RowIndex, 13).Formula = "='Chiết tính'!J" & (RowIndex + 1)
                                         End If
                                     End If
