@@ -544,6 +544,7 @@ Namespace WeltaFen
                 End With
                 ' One blank row is left after the block.
                 RowIndex += 1
+                Return True
             Catch ex As Exception
                 BrameNix.mEEr.Report(ex, "mExport_ChietTinh.Write_ChietTinhDoc_ThuyLoi_HM", "", Nothing)
             End Try
