@@ -611,10 +611,12 @@ Partial Module mExport_ChietTinh
             ' Leaves one blank row after the table. This is skipped when an exception is caught,
             ' so RowIndex then stays at the failing row.
             RowIndex += 1
+            Return True
         Catch ex As Exception
             ' The exception is reported and not rethrown. Rows written before it stay on the
             ' sheet.
             Call mEEr.Report(ex, "mExport_ChietTinh.Write_ChietTinhDoc_HM", "", Nothing)
+            Return False
 
         End Try
     End Function
