@@ -60,6 +60,7 @@ Namespace WeltaFen
 
                 If Keys.Length = 1 Then
                     Temp = Split(Keys(0), sp_iDataRow)
+                    If GiaCuoc <> -1 AndAlso Converts.ToDbl(Temp(4)) <> GiaCuoc Then Return -1
                     iHMIndex = Converts.ToInt(Temp(0))
                     Return CInt(CuocOto_VTMap(Keys(0)))
                 Else
@@ -86,6 +87,7 @@ Namespace WeltaFen
 
                         If Keys.Length = 1 Then
                             Temp = Split(Keys(0), sp_iDataRow)
+                            If iHMIndex >= 0 AndAlso Keys(0).StartsWith(iHMIndex & sp_iDataRow) = False Then Return -1
                             iHMIndex = Converts.ToInt(Temp(0))
                             Return CInt(CuocOto_VTMap(Keys(0)))
                         Else
@@ -307,9 +309,9 @@ Namespace WeltaFen
                 If CuocOto_CotTongCuoc.Count > 0 Then
                     Dim Cots(CuocOto_CotTongCuoc.Count - 1) As String
                     CuocOto_CotTongCuoc.Values.CopyTo(Cots, 0)
-                    ' Column letters sort as text, so the last one is the alphabetical maximum,
-                    ' not the rightmost column: {"W", "AL"} sorts to {"AL", "W"} and gives "W".
-                    System.Array.Sort(Cots)
+                    ' Column letters are ordered by length and then as text, so the last one is the
+                    ' rightmost column: {"W", "AL"} sorts to {"W", "AL"} and gives "AL".
+                    System.Array.Sort(Cots, Function(a As String, b As String) If(Len(a) <> Len(b), Len(a).CompareTo(Len(b)), String.CompareOrdinal(a, b)))
 
                     cTongCuoc = Cots(Cots.Length - 1)
                 End If
@@ -354,6 +356,7 @@ Namespace WeltaFen
                             54, _
                             54)
                 End If
+                Return True
             Catch ex As Exception
                 mEEr.Report(ex, "mExport_GiaVL.Write_CuocOto")
             End Try
