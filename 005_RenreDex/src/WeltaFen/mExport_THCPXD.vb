@@ -178,6 +178,7 @@ Module mExport_THCPXD
                 .Cells("B2").Value = ""
                 .UsedRange.Font.Name = AppMain.DefaultFontName
             End With
+            Return True
 
         Catch ex As Exception
             BrameNix.mEEr.Report(ex, "mExport_THCPXD.Write_THCPXD", "", Nothing)
