@@ -176,6 +176,7 @@ Module mExport_THGiaDuThau
             End With
             ' The font is applied last so it covers every cell written above.
             WSheet.UsedRange.Font.Name = AppMain.DefaultFontName
+            Return True
 
         Catch ex As Exception
             BrameNix.mEEr.Report(ex, "mExport_THGiaDuThau.Write_THGiaDuThau", "", Nothing)
