@@ -34,6 +34,7 @@ Module mExport_THNL
                 .UsedRange.Font.Name = AppMain.DefaultFontName
                 PageSetup(WS, "O", True, 100, "Dự toán Eta 2012", "Trang &P", "", "", "A1:O" & RowIndex + 1, 1, 3, 54, 54)
             End With
+            Return True
 
         Catch ex As Exception
             mEEr.Report(ex, "Write_THNL", "", Nothing)
