@@ -380,6 +380,7 @@ Module mExport_TinhGiaM
                 End With
             Next
             WS.UsedRange.Font.Name = AppMain.DefaultFontName
+            Return True
         Catch ex As Exception
             mEEr.Report(ex, "mExport_GiaVL.ExportVatLieu", "", Nothing)
             Return False
