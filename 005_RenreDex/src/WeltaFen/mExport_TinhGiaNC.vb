@@ -442,7 +442,7 @@ Module mExport_TinhGiaNC
             Else : WS.PageSetup.Orientation = SpreadsheetGear.PageOrientation.Landscape
             End If
 
-            Exit Function
+            Return True
         Catch ex As Exception
             mEEr.Report(ex, "mExport_GiaVL.Write_TinhGiaNC")
             Return False
