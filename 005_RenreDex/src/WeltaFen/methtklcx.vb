@@ -32,6 +32,7 @@ Friend Module mExport_THTL
                 .UsedRange.Font.Name = DefaultFontName
                 PageSetup(WS, "O", True, 90, "Dự toán Eta 2012", "Trang &P", "", "", "A1:O" & (RowIndex + 1), 1, 3, 54, 54)
             End With
+            Return True
 
         Catch ex As Exception
             ' Any failure is reported and the export returns False.
