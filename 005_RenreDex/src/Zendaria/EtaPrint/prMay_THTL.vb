@@ -99,6 +99,8 @@ Public Class prMay_THTL
         Return _PagesBreak(ReAutoCelWidth)
     End Function
     Private Function _PagesBreak(Optional ByVal ReAutoCelWidth As Boolean = True) As Integer
+        Dim MeasureBmp As System.Drawing.Bitmap = Nothing
+        Dim gr As Graphics = Nothing
         Try
             ' These minimum widths replace the ones given in the declaration every time pages are
             ' broken. Each entry matches a column index, and 0 means no minimum.
@@ -107,7 +109,8 @@ Public Class prMay_THTL
 
             Dim PrnArea As Rectangle = mEtaPrint.PrintSettings.PrintArea
             ' This bitmap is used only for measuring text and is never shown.
-            Dim gr As Graphics = Graphics.FromImage(New System.Drawing.Bitmap(mEtaPrint.PrintSettings.PageWidth, mEtaPrint.PrintSettings.PageHeight))
+            MeasureBmp = New System.Drawing.Bitmap(mEtaPrint.PrintSettings.PageWidth, mEtaPrint.PrintSettings.PageHeight)
+            gr = Graphics.FromImage(MeasureBmp)
             Dim ContentArea As Rectangle
             Dim celText As String
             Dim cH As Integer
@@ -235,6 +238,9 @@ Public Class prMay_THTL
         Catch ex As Exception
             BrameNix.mEEr.Report(ex, "prTienLuong.PagesBreak", "", Nothing)
             Return 0
+        Finally
+            If gr IsNot Nothing Then gr.Dispose()
+            If MeasureBmp IsNot Nothing Then MeasureBmp.Dispose()
         End Try
 
     End Function
@@ -592,7 +598,7 @@ Public Class prMay_THTL
                     celText = CStr(.Item("TenVT"))
                     If celText <> "" Then
                         'Chi do cao cua cot mo ta
-                        cH = gr.MeasureString(celText, curFont, New SizeF(ColWidths(Me.gTHTL.ColIndex_TenVT), 100)).Height
+                        cH = gr.MeasureString(celText, curFont, New SizeF(ColWidths(Me.gTHTL.ColIndex_TenVT) - 3, 300)).Height
                     End If
                     If cH < Me.DefaultRowHeight Then cH = Me.DefaultRowHeight
                 End If
