@@ -263,6 +263,9 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             Return BreakIndexs.Length
         Catch ex As Exception
             mEEr.Report(ex, "prTienLuong.PagesBreak")
+        Finally
+            If g IsNot Nothing Then g.Dispose()
+            If bm IsNot Nothing Then bm.Dispose()
         End Try
     End Function
 
@@ -611,7 +614,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
                 If tRec.Width > 0 And tRec.Height > 0 Then
                     gr.FillRectangle(AppMain.Brush_ColTitleBG, tRec)
                     gr.DrawRectangle(Pens.Black, tRec)
-                    gr.DrawString(STR, TieuDeCotFont, New SolidBrush(Color.Black), tRec, mStringFormats.StrFormatMiddleCenter)
+                    gr.DrawString(STR, TieuDeCotFont, Brushes.Black, tRec, mStringFormats.StrFormatMiddleCenter)
                     gr.DrawLine(Pens.Black, tRec.Right, tRec.Top, tRec.Right, tRec.Bottom)
                 End If
                 If tRec.Width > 0 Then
@@ -635,7 +638,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
                 If tRec.Width > 0 And tRec.Height > 0 Then
                     gr.FillRectangle(AppMain.Brush_ColTitleBG, tRec)
                     gr.DrawRectangle(Pens.Black, tRec)
-                    gr.DrawString(STR, TieuDeCotFont, New SolidBrush(Color.Black), tRec, mStringFormats.StrFormatMiddleCenter)
+                    gr.DrawString(STR, TieuDeCotFont, Brushes.Black, tRec, mStringFormats.StrFormatMiddleCenter)
                     gr.DrawLine(Pens.Black, tRec.Right, tRec.Top, tRec.Right, tRec.Bottom)
                 End If
                 If tRec.Width > 0 Then
@@ -663,7 +666,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
                 If tRec.Width > 0 And tRec.Height > 0 Then
                     gr.FillRectangle(AppMain.Brush_ColTitleBG, tRec)
                     gr.DrawRectangle(Pens.Black, tRec)
-                    gr.DrawString(STR, TieuDeCotFont, New SolidBrush(Color.Black), tRec, mStringFormats.StrFormatMiddleCenter)
+                    gr.DrawString(STR, TieuDeCotFont, Brushes.Black, tRec, mStringFormats.StrFormatMiddleCenter)
                     gr.DrawLine(Pens.Black, tRec.Right, tRec.Top, tRec.Right, tRec.Bottom)
                 End If
                 If tRec.Width > 0 Then
@@ -1342,7 +1345,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
 
         With Me.ReportFooter
             ' The footer is placed below the table bottom returned by DrawData.
-            .Top = CInt((RowH + 12) / Me.ScaleFactor)
+            .Top = RowH + CInt(12 / Me.ScaleFactor)
             .Left = CInt(mEtaPrint.PrintSettings.LeftMargin / Me.ScaleFactor)
             .Width = CInt((mEtaPrint.PrintSettings.PageWidth - mEtaPrint.PrintSettings.HorizontalMargin) / Me.ScaleFactor)
             If .Visible Then _
@@ -1420,6 +1423,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             GridDotPen.DashStyle = Drawing2D.DashStyle.Dot
             GridDotPen.Width = 1
             Draw(g, iPageIndex)
+            g.Dispose()
             Return bm
         Catch ex As Exception
             mEEr.Report(ex, "prTienLuong.PreView")
