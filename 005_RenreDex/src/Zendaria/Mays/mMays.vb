@@ -705,17 +705,17 @@ Module mMays
         TenMay = TenMay.Replace("(", "( ")
 
         If TenMay.Contains(" tấn") Then
-            For J = 0 To 0
-                TenMay = TenMay.Replace(CStr(J) & " tấn", CStr(J) & "T")
+            For J = 0 To 9
+                TenMay = TenMay.Replace(CStr(J) & " tấn", CStr(J) & "t")
             Next
         End If
         If TenMay.Contains(" cv") Then
-            For J = 0 To 0
+            For J = 0 To 9
                 TenMay = TenMay.Replace(CStr(J) & " cv", CStr(J) & "cv")
             Next
         End If
         If TenMay.Contains(" m3") Then
-            For J = 0 To 0
+            For J = 0 To 9
                 TenMay = TenMay.Replace(CStr(J) & " m3", CStr(J) & "m3")
             Next
         End If
