@@ -53,6 +53,7 @@ Friend Module mZendariaSockets
           received.Write(chunk, 0, count)
         Loop
         Client.Close()
+        If received.Length < Length Then Return Nothing
         Return received.ToArray()
       End Using
     Catch ex As Exception
@@ -135,6 +136,8 @@ Friend Module mZendariaSockets
     Catch ex As Exception
       Call BrameNix.mEEr.Report(ex, "ReceiveString", "", Nothing)
       Return ""
+    Finally
+      If Client IsNot Nothing Then Client.Close()
     End Try
   End Function
 
@@ -173,7 +176,12 @@ Friend Module mZendariaSockets
       Dim bytLen(3) As Byte
       Socket.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, 10000)
       Try
-        Socket.Receive(bytLen, 0, bytLen.Length, SocketFlags.None)
+        Dim got As Integer = 0
+        Do While got < bytLen.Length
+          Dim n As Integer = Socket.Receive(bytLen, got, bytLen.Length - got, SocketFlags.None)
+          If n <= 0 Then Return 0
+          got += n
+        Loop
         If bytLen Is Nothing Then Return 0
         Dim Length As Integer = 0
         For i = 0 To 3
