@@ -141,7 +141,7 @@ Namespace Zendaria.ThongTuHeSoChiPhi
                 .Replace("%", "") _
                 .Replace(",", ".") _
                 .Replace(" ", "")
-            Double.TryParse(input, result)
+            Double.TryParse(input, System.Globalization.NumberStyles.Float Or System.Globalization.NumberStyles.AllowThousands, System.Globalization.CultureInfo.InvariantCulture, result)
             Return result
         End Function
     End Class
