@@ -594,7 +594,7 @@ KO_CHAP_NHAN_COMMA_DOT:
             ' column 3. If that gives 0, it is the product of G to K stored with its formula;
             ' RowIndex 4 gives "=PRODUCT(G5:K5)". Its columns 12 to 20 are cleared.
             If MSCV = "" Then
-                Dim DienGiai As String = R(3)
+                Dim DienGiai As String = ToStr(R(3), "")
                 Dim KLPhu As Double = 0
                 Dim DGKL As cDienGiaiKL
                 If DienGiai <> "" Then
@@ -672,10 +672,8 @@ KO_CHAP_NHAN_COMMA_DOT:
                             End If
 
                             If CoTraLai_DGVL Then
-                                ' CDbl raises on a blank or non-number quantity. The catch then
-                                ' returns False, with earlier rows already changed and CalcSheet
-                                ' not run.
-                                KL = CDbl(.Item(21))
+                                ' A blank or non-number quantity counts as 0.
+                                KL = ToDbl(.Item(21), 0)
                                 DG = ToDbl(CV.DGVL, 0)
                                 ' Each price cell is stored as value, then sp_iCell, then formula.
                                 ' The quantity column is given by sheet letter: 21 is V, 22 is W,
@@ -685,19 +683,19 @@ KO_CHAP_NHAN_COMMA_DOT:
                             End If
 
                             If CoTraLai_DGVLp Then
-                                KL = CDbl(.Item(21))
+                                KL = ToDbl(.Item(21), 0)
                                 DG = ToDbl(CV.DGVLp, 0)
                                 .Item(14) = KL * DG & sp_iCell & "=" & DG & "*V" & (iRow + 1)
                             End If
 
                             If CoTraLai_DGNC Then
-                                KL = CDbl(.Item(22))
+                                KL = ToDbl(.Item(22), 0)
                                 DG = ToDbl(CV.DGNC, 0)
                                 .Item(15) = KL * DG & sp_iCell & "=" & DG & "*W" & (iRow + 1)
                             End If
 
                             If CoTraLai_DGM Then
-                                KL = CDbl(.Item(23))
+                                KL = ToDbl(.Item(23), 0)
                                 DG = ToDbl(CV.DGM, 0)
                                 .Item(16) = KL * DG & sp_iCell & "=" & DG & "*X" & (iRow + 1)
                             End If
