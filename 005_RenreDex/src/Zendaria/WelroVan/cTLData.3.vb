@@ -44,9 +44,10 @@ Namespace Zendaria.WelroVan
                     Dim MSPLV As String = ChuyenDoiPC_MSPLV(MSVT, ToPC)
                     ' The detail-display setting is carried over to the replacement item.
                     Dim HTChitietTP As Boolean = HP.HienThiChiTietThanhPhan(True)
-                    HP = DGCollection.DGCollect.GetHP(MSPLV, 0, "")
+                    Dim NewHP As cHP = DGCollection.DGCollect.GetHP(MSPLV, 0, "")
 
-                    If HP Is Nothing Then Return False
+                    If NewHP Is Nothing Then Return False
+                    HP = NewHP
 
                     HP.KL = KL
                     HP.HienThiChiTietThanhPhan(True) = HTChitietTP
@@ -317,8 +318,8 @@ Namespace Zendaria.WelroVan
 
                 Dim DG1, DG2, DG3 As Double
                 DG1 = MiraLio.Converts.GetCellValue(CVDR, 21, 1, True)
-                DG2 = MiraLio.Converts.GetCellValue(CVDR, 21, 1, True)
-                DG3 = MiraLio.Converts.GetCellValue(CVDR, 21, 1, True)
+                DG2 = MiraLio.Converts.GetCellValue(CVDR, 22, 1, True)
+                DG3 = MiraLio.Converts.GetCellValue(CVDR, 23, 1, True)
                 ' A zero divisor is replaced by 1 so the formulas below never divide by zero.
                 If DG1 = 0 Then DG1 = 1
                 If DG2 = 0 Then DG2 = 1
@@ -362,7 +363,7 @@ Namespace Zendaria.WelroVan
                             strF = strF.Substring(1)
                             If strF = "" Then strF = "0"
                             If MiraLio.Checks.IsNumber(strF) Then
-                                iC.Value = BrameNix.Converts.ToDbl(strF, 0) * HSQuyDoi / DG
+                                iC.Value = BrameNix.Converts.ToDbl(strF, 0) * HSQuyDoi
                                 iC.Formula = "=" & (BrameNix.Converts.ToDbl(iC.Value, 0) / DG) & "*" & ColStr & (RowIndex + 1)
                             ElseIf strF.Contains("*" & ColStr) Then
                                 iC.Value = BrameNix.Converts.ToDbl(iC.Value, 0) * HSQuyDoi
@@ -472,8 +473,8 @@ Namespace Zendaria.WelroVan
                     If bo Then
                         RowStart = CurCVDR("RowIndex") + 1
                         RowEnd = NextCVDR("RowIndex")
-                        ' The boundary row is excluded only when it lies before the last row.
-                        If RowEnd < LastRowIndexSUM Then
+                        ' The boundary row is excluded only when it is a work row or a marker row.
+                        If MSCV = "Ñ" Or MSCV <> "" Then
                             RowEnd -= 1
                         End If
                     End If
