@@ -46,6 +46,7 @@ Partial Class cTLData
             End If
         Next
         Dr1(0).Item("VTs") = HPCV.ToStrX
+        Return True
     End Function
 
 
