@@ -284,6 +284,7 @@ Namespace Zendaria.WelroVan
             If CVs Is Nothing OrElse CVs.Length = 0 Then Return Nothing
             ' The mortar is taken from the first material of that row.
             Dim hp As New cHPCV(CVs(0).Item("VTs"))
+            If hp.VatLieuCs Is Nothing OrElse hp.VatLieuCs.Length = 0 Then Return Nothing
 
             Dim maVua As String = hp.VatLieuCs(0).MSVT
             ' At least two characters are needed because the first two form the group prefix
@@ -368,18 +369,19 @@ Namespace Zendaria.WelroVan
         ''' Asks which mortar group to switch, then applies it from row 0 to LastRowIndex.
         ''' </summary>
         Friend Function _PhanTichVua_All(Optional ByVal PhanTich As Boolean = True) As Boolean
-            Dim frm As New frmVua_BeTong_Or_XayTrat_Select
-            ' Cancelling the dialog returns False with no rows changed.
-            If frm.ShowDialog <> Windows.Forms.DialogResult.OK Then Return False
+            Using frm As New frmVua_BeTong_Or_XayTrat_Select
+                ' Cancelling the dialog returns False with no rows changed.
+                If frm.ShowDialog <> Windows.Forms.DialogResult.OK Then Return False
 
-            ' When neither option is checked, CoDinh applies, and every material is switched.
-            Dim nv As NhomVuaEnum = NhomVuaEnum.All
-            If frm.opt_VuaXayTrat.Checked Then
-                nv = NhomVuaEnum.XayTrat
-            ElseIf frm.opt_VuaBeTong.Checked Then
-                nv = NhomVuaEnum.BeTong
-            End If
-            Return PhanTichVua(0, Me.LastRowIndex, PhanTich, nv)
+                ' When neither option is checked, CoDinh applies, and every material is switched.
+                Dim nv As NhomVuaEnum = NhomVuaEnum.All
+                If frm.opt_VuaXayTrat.Checked Then
+                    nv = NhomVuaEnum.XayTrat
+                ElseIf frm.opt_VuaBeTong.Checked Then
+                    nv = NhomVuaEnum.BeTong
+                End If
+                Return PhanTichVua(0, Me.LastRowIndex, PhanTich, nv)
+            End Using
         End Function
         Friend Function PhanTichVua(ByVal Range As Range, Optional ByVal PhanTich As Boolean = True) As Boolean
             If Range Is Nothing Then Return False
@@ -443,7 +445,7 @@ Namespace Zendaria.WelroVan
                         End Select
 
                         ' The same rule runs for both material lists below.
-                        If id Then i.HienThiChiTietThanhPhan(True) = PhanTich
+                        If id AndAlso i IsNot Nothing Then i.HienThiChiTietThanhPhan(True) = PhanTich
                     Next
                 End If
 
@@ -466,7 +468,7 @@ Namespace Zendaria.WelroVan
                                 id = True
                         End Select
 
-                        If id Then i.HienThiChiTietThanhPhan(True) = PhanTich
+                        If id AndAlso i IsNot Nothing Then i.HienThiChiTietThanhPhan(True) = PhanTich
                     Next
                 End If
 
@@ -475,6 +477,7 @@ Namespace Zendaria.WelroVan
 
                 Return True
             Catch ex As Exception
+                Call BrameNix.mEEr.Report(ex, "TLData.PhanTichVua a", "", Nothing)
                 Return False
             End Try
         End Function
