@@ -214,8 +214,10 @@ Partial Public Class cTLData
             If sResult = "" Then Return 0
 
             If sResult = "" Then Return 0
-            Dim gs As Graphics = Graphics.FromImage(New Bitmap(500, 30))
-            Dim siz As SizeF = gs.MeasureString(sResult, fnt, New SizeF(500.0F, 30.0F))
+            Dim siz As SizeF
+            Using bmp As New Bitmap(500, 30), gs As Graphics = Graphics.FromImage(bmp)
+                siz = gs.MeasureString(sResult, fnt, New SizeF(500.0F, 30.0F))
+            End Using
             ' The width is the measured text plus 8 px, but never below xMin. For example, text
             ' measuring 41.7 px gives 49 if xMin is 37.
             Return CInt(Math.Max(xMin, Math.Floor(siz.Width) + 8))
