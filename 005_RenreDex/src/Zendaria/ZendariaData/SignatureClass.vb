@@ -129,7 +129,7 @@ Friend Class cSignature
                 '----------------------------------------------------------------
                 ' Thay the lai nhung gia tri #ABC
                 '----------------------------------------------------------------
-                aTxt = aTxt.Replace("#TinhTP", DGCollection.DGCollect.TenTinh)
+                aTxt = aTxt.Replace("#TinhTP", Form1.UToolBar1.cb_TinhTP.Text)
                 ' Day and month are padded to two digits. On 5 March this gives "05" and "03", and
                 ' #Year gives all four digits. The tags are matched case-sensitively.
                 Dim aG1 As String = Now.Day
@@ -219,6 +219,7 @@ Friend Class cSignature
 
                 aF = GetFont(aTxt, BaseFonts_BaseItalic)
                 gr.DrawString(aTxt, aF, Brushes.Black, New Rectangle(x, y, AreaWidth, 17), StrFormatMiddleCenter)
+                If aF IsNot BaseFonts_BaseItalic Then aF.Dispose()
             End If
         End With
         y += 17
@@ -235,6 +236,7 @@ Friend Class cSignature
                 ' downward.
                 aW = gr.MeasureString(aTxt, aF, AreaWidth).Height
                 gr.DrawString(aTxt, aF, Brushes.Black, New Rectangle(x, y, AreaWidth, aW), StrFormatMiddleCenter)
+                If aF IsNot BaseFonts_BaseBold Then aF.Dispose()
             End If
         End With
         ' Advances by the signing space whatever the title's measured height. Every row advances
@@ -250,6 +252,7 @@ Friend Class cSignature
                 aTxt = ._txtHoTen
                 aF = GetFont(aTxt, BaseFonts_Base)
                 gr.DrawString(aTxt, aF, Brushes.Black, New Rectangle(x, y, AreaWidth, 20), StrFormatMiddleCenter)
+                If aF IsNot BaseFonts_Base Then aF.Dispose()
             End If
         End With
         y += 20
@@ -262,6 +265,7 @@ Friend Class cSignature
                 aTxt = ._txtGhiChu
                 aF = GetFont(aTxt, BaseFonts_Base)
                 gr.DrawString(aTxt, aF, Brushes.Black, New Rectangle(x, y, AreaWidth, 17), StrFormatMiddleCenter)
+                If aF IsNot BaseFonts_Base Then aF.Dispose()
             End If
         End With
     End Sub
@@ -271,6 +275,7 @@ Friend Class cSignature
     ''' opening tag is present.
     ''' </summary>
     Private Function GetFont(ByRef txt As String, ByVal FO As Font) As Font
+        Dim aBase As Font = FO
         If txt.Contains("<B>") Then
             txt = txt.Replace("<B>", "").Replace("</B>", "")
             If Not FO.Bold Then
@@ -278,7 +283,7 @@ Friend Class cSignature
                 ' The guard above matters because adding a style flag that is already set carries
                 ' into another bit. For example, Bold (1) plus Bold (1) gives 2, which is Italic.
                 S += FontStyle.Bold
-                FO = New Font(FO.FontFamily, FO.Size, S)
+                FO = NewStyle(FO, S, aBase)
             End If
         End If
         If txt.Contains("<I>") Then
@@ -286,7 +291,7 @@ Friend Class cSignature
             If Not FO.Italic Then
                 Dim S = FO.Style
                 S += FontStyle.Italic
-                FO = New Font(FO.FontFamily, FO.Size, S)
+                FO = NewStyle(FO, S, aBase)
             End If
         End If
         If txt.Contains("<U>") Then
@@ -294,7 +299,7 @@ Friend Class cSignature
             If Not FO.Underline Then
                 Dim S = FO.Style
                 S += FontStyle.Underline
-                FO = New Font(FO.FontFamily, FO.Size, S)
+                FO = NewStyle(FO, S, aBase)
             End If
         End If
         If txt.Contains("<S>") Then
@@ -302,10 +307,15 @@ Friend Class cSignature
             If Not FO.Strikeout Then
                 Dim S = FO.Style
                 S += FontStyle.Strikeout
-                FO = New Font(FO.FontFamily, FO.Size, S)
+                FO = NewStyle(FO, S, aBase)
             End If
         End If
         Return FO
+    End Function
+    Private Function NewStyle(ByVal FO As Font, ByVal S As FontStyle, ByVal Base As Font) As Font
+        Dim NF As New Font(FO.FontFamily, FO.Size, S)
+        If FO IsNot Base Then FO.Dispose()
+        Return NF
     End Function
 End Class
 ''' <summary>
