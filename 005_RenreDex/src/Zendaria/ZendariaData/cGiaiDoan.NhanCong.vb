@@ -30,7 +30,7 @@ Namespace Zendaria.ZendariaData
             Get
                 Try
                     If _LuongTTvung >= 0 Then Return _LuongTTvung
-                    Return DGCollection.DGCollect("").LuongTTChung
+                    Return DGCollection.DGCollect("").LuongTTVung
                 Catch ex As Exception
                     mEEr.Report(ex, "_LuongTTvung", "", Nothing)
                     Return 1150000
