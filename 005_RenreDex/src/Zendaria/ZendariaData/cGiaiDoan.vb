@@ -766,7 +766,7 @@ Namespace Zendaria.ZendariaData
                     g.FillData()
                     _GridData_THNC.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THNC.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
-                    _GridData_THVL.Item("HienChiTietKL", "", True) = g.HienChiTietKL.ToString
+                    _GridData_THNC.Item("HienChiTietKL", "", True) = g.HienChiTietKL.ToString
                     g = Nothing
                 End If
                 Return _GridData_THNC
@@ -837,7 +837,7 @@ Namespace Zendaria.ZendariaData
                     ' As the materials summary, a fill that finds nothing leaves the rows it held.
                     If g.FillData() Then _GridData_THM.Item("Data", "", True) = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(g.Data), "")
                     _GridData_THM.Item("ColWidths", "", True) = Converts.ArrayInt2Str(g.ColWidths, ",")
-                    _GridData_THVL.Item("HienChiTietKL", "", True) = g.HienChiTietKL.ToString
+                    _GridData_THM.Item("HienChiTietKL", "", True) = g.HienChiTietKL.ToString
                     g = Nothing
                 End If
                 Return _GridData_THM
@@ -1339,7 +1339,7 @@ Namespace Zendaria.ZendariaData
                 ' widths.
                 If iss IsNot Nothing AndAlso iss.Length >= 23 Then
                     'khắc phục trường hợp thêm Cột
-                    For i As Integer = 0 To 23
+                    For i As Integer = 0 To 22
                         g.ColumnWidth(i) = iss(i)
                     Next
                 End If
@@ -1445,13 +1445,13 @@ Namespace Zendaria.ZendariaData
                 If shi.ContainsKey("_TLData.DataClass") Then
                     s = Split(shi.Item("_TLData.DataClass"), sp_iHMInfos)
                     _TLData = New RenreDex.Zendaria.WelroVan.cTLData(s(0))
-                    If s.Length >= 2 Then SetGridTLInfos(s(1))
+                    If shi.ContainsKey("GetGridTLInfos") Then SetGridTLInfos(shi.Item("GetGridTLInfos"))
                 End If
                 ' From here on _TLData is set, unless an earlier step threw. CTVT, _VTs_FromTLData
                 ' and GetGiaTBs read it.
                 If _TLData Is Nothing Then _TLData = New RenreDex.Zendaria.WelroVan.cTLData(10)
                 If shi.ContainsKey("GetGridTLInfos") Then
-                    ' Only the column widths are taken from this entry, into the tender grid
+                    ' The column widths from this entry are also copied into the tender grid
                     ' snapshot.
                     Dim shinfos As New StringHash(shi.Item("GetGridTLInfos"))
                     If shinfos IsNot Nothing AndAlso shinfos.ContainsKey("ColWidths") Then
@@ -1488,6 +1488,7 @@ Namespace Zendaria.ZendariaData
                 If shi.ContainsKey("_GridData_CuocSong") Then _GridData_CuocSong = New StringHash(shi.Item("_GridData_CuocSong"))
                 If shi.ContainsKey("GridData_CuocTC") Then _GridData_CuocTC = New StringHash(shi.Item("GridData_CuocTC"))
                 If shi.ContainsKey("VL_TenBangCuocOto") Then VL_TenBangCuocOto = shi.Item("VL_TenBangCuocOto")
+                If shi.ContainsKey("VL_TenBangCuocTC") Then VL_TenBangCuocTC = shi.Item("VL_TenBangCuocTC")
 
                 If shi.ContainsKey("NC_CachTinhGiaNC") Then
                     NC_CachTinhGiaNC = Converts.ToInt(shi.Item("NC_CachTinhGiaNC"), 0)
