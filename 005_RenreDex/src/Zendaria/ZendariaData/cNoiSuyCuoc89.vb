@@ -151,7 +151,7 @@ Namespace Zendaria.EtaData
             For XRow As Integer = 0 To tRows.Length - 2
                 tCuLy = Converts.ToDbl(tRows(XRow).Item("CuLy"), 0)
                 If tCuLy = xCuLy Then
-                    Return Converts.ToDbl(tRows(XRow + 1).Item(CotLoaiDuong), 0)
+                    Return Converts.ToDbl(tRows(XRow).Item(CotLoaiDuong), 0)
                 ElseIf tCuLy > xCuLy Then
                     Return Converts.ToDbl(tRows(XRow).Item(CotLoaiDuong), 0)
                 End If
