@@ -147,6 +147,7 @@ Namespace Zendaria
                     End If
                 End If
                 If GhiChu <> "" Then
+                    If Words.Length < 2 Then ReDim Preserve Words(1)
                     Words(Words.Length - 1) = GhiChu
                 End If
                 If _HeSo.ContainsKey(key) Then
@@ -302,6 +303,7 @@ Namespace Zendaria
                         rs = True
                     End If
                 Next
+                If _Lines.Length > Idx Then ReDim Preserve _Lines(Idx - 1)
                 Return rs
             Catch ex As Exception
                 ' Errors here, such as a non-numeric height, are swallowed without a report.
@@ -400,11 +402,10 @@ Namespace Zendaria
             ' "6,5%". The project type comes from the global current project, not from the parent
             ' work item.
             If TenMau.Contains("TT06/2016") Then
-                ' AndAlso binds tighter than Or, so the ContainsKey check guards only the first
-                ' alternative; a project type name containing "dân dụng" reaches the Split even
-                ' without an hsCPC key.
-                If _HeSo.ContainsKey("hsCPC") AndAlso (AppMain.MyCT.LoaiCongTrinh = BrameNix.mEnums.Dan_Dung AndAlso AppMain.MyCT.TenLoaiCongTrinh Is Nothing) Or
-                    AppMain.MyCT.TenLoaiCongTrinh IsNot Nothing AndAlso AppMain.MyCT.TenLoaiCongTrinh.Contains("dân dụng") Then
+                ' The ContainsKey check guards both alternatives; without an hsCPC key the
+                ' branch is skipped.
+                If _HeSo.ContainsKey("hsCPC") AndAlso ((AppMain.MyCT.LoaiCongTrinh = BrameNix.mEnums.Dan_Dung AndAlso AppMain.MyCT.TenLoaiCongTrinh Is Nothing) Or
+                    AppMain.MyCT.TenLoaiCongTrinh IsNot Nothing AndAlso AppMain.MyCT.TenLoaiCongTrinh.Contains("dân dụng")) Then
                     Dim ss() As String = Split(_HeSo("hsCPC"), "Æ")
                     If BrameNix.Converts.ToDbl(ss(0), 0) <= 0.051 Then
                         ss = New String() {Nothing}
@@ -416,6 +417,7 @@ Namespace Zendaria
                     End If
                 End If
             End If
+            Return True
         End Function
         Public Function SetHeSosToParentHangMuc() As Boolean
             If _HeSo Is Nothing OrElse _HeSo.Count = 0 Then Return False
@@ -430,6 +432,7 @@ Namespace Zendaria
                     .getProperties.Item(HKeys(iKey)) = _HeSo(HKeys(iKey))
                 Next
             End With
+            Return True
         End Function
         Public Property CPCTheoNC As Boolean
             Get
@@ -500,19 +503,20 @@ Namespace Zendaria
                 _CreatedTime = ss(3)
                 _Path = iPath
                 ' And does not short-circuit, so the summary lines are parsed even when the rates
-                ' fail; the load succeeds only if both return True, and an empty lines field makes
-                ' it fail.
-                Return HeSoFromStr(ss(4)) And LinesFromStr(ss(5))
+                ' fail; the load succeeds only if both return True, and an empty lines field is
+                ' accepted as no lines.
+                Return HeSoFromStr(ss(4)) And (ss(5) = "" OrElse LinesFromStr(ss(5)))
             Catch ex As Exception
                 BrameNix.mEEr.Report(ex, "cMauTHKPHM.FromStr", "", Nothing)
                 Return False
             End Try
         End Function
         Public Function Clone() As cMauTHKPHM
-            ' The clone shares the Lines array, the parent links and ThongTuLoaiCT with the
-            ' original. Only the rate table is copied, and its values are immutable strings.
+            ' The clone shares the parent links and ThongTuLoaiCT with the original. The rate
+            ' table is copied, and its values are immutable strings; each summary line is cloned.
             Dim rs As cMauTHKPHM = MemberwiseClone()
             rs.HeSo = _HeSo.Clone
+            If _Lines IsNot Nothing Then rs.Lines = Array.ConvertAll(Of cMauTHKPHMLine, cMauTHKPHMLine)(_Lines, Function(l) l.Clone())
             Return rs
         End Function
 #End Region
