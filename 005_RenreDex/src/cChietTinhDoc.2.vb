@@ -27,6 +27,7 @@ Partial Public Class cChietTinhDoc
         Dim ThanhTien_VL, ThanhTien_VLP, ThanhTien_NC, ThanhTien_M As Double
         Dim sCVKey As String = ""
         Dim DonGiaChuyenNoi As Double = 0
+        Dim bLoi As Boolean = False
         Try
             ' Per-item machinery state is reset before each work item.
             MayKhacRowIndex = -1
@@ -779,6 +780,8 @@ Partial Public Class cChietTinhDoc
                     sTT = sTT & "+Gxdnt"
                     If PosLine.ContainsKey("Gxdnt") Then
                         sTT = sTT.Replace("Gxdnt", "J" & (CInt(PosLine("Gxdnt")) + 1))
+                    Else
+                        sTT = sTT.Replace("Gxdnt", "0")
                     End If
                 End If
 
@@ -813,8 +816,9 @@ Partial Public Class cChietTinhDoc
             End With
             Return True
         Catch ex As Exception
-            ' Any error is reported and the method returns False. The Finally block still caches
-            ' the key.
+            ' Any error is reported and the method returns False. The Finally block does not
+            ' cache the key.
+            bLoi = True
             BrameNix.mEEr.Report(ex, "cChietTinhDoc.FillTLRow", "", Nothing)
             Return False
         Finally
@@ -822,7 +826,7 @@ Partial Public Class cChietTinhDoc
             ' duplicates never overwrite it.
             Try
                 If hmOrgd.ChietTinh_GopCacCongTacGiongNhau Then
-                    If sCVKey <> "" Then
+                    If sCVKey <> "" AndAlso Not bLoi Then
                         If DSCVDaChietTinh Is Nothing Then
                             DSCVDaChietTinh = New Hashtable
                         End If
