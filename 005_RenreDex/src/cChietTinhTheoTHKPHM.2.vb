@@ -86,6 +86,7 @@ Partial Public Class cChietTinhTheoTHKPHM
       Me.HeSoCP = New Hashtable
       Dim sh As MiraLio.WelroVan.Range
       Dim HSs() As String
+      If MauTHKPHM.HeSo IsNot Nothing Then
       With MauTHKPHM.HeSo
         For Each key As String In .Keys
           ' Only the first "Æ"-separated part of each coefficient is kept.
@@ -95,6 +96,7 @@ Partial Public Class cChietTinhTheoTHKPHM
           End If
         Next
       End With
+      End If
 
 
       '---Tìm Start của Đuôi
@@ -165,7 +167,7 @@ Partial Public Class cChietTinhTheoTHKPHM
               StartDuoiLineIndex = k5
             ElseIf KMCP.Contains("chi phí xây dựng sau thuế") = True Then
               StartDuoiLineIndex = k5
-            ElseIf (KMCP.Contains("lán trại") = True) Or (sCellLine(1).Contains("nhà tạm") = True) Then
+            ElseIf (KMCP.Contains("lán trại") = True) OrElse (sCellLine.Length > 1 AndAlso sCellLine(1).Contains("nhà tạm") = True) Then
               StartDuoiLineIndex = k5
             End If
           End If
@@ -216,7 +218,7 @@ NEXT_:
         If ThamSoCell = "" Then Continue For
         If ThamSoCell = "@TT" Then Continue For
 
-        KyHieuTongCPXD = sCellLine(1).Trim()
+        KyHieuTongCPXD = ThamSoCell
         Exit For
       Next
 
