@@ -96,6 +96,7 @@ Partial Public Class cChietTinhTheoTHKPHM
         For Each kh As String In DiaChis.Keys
             For i As Integer = 0 To kytudacbiets.Length - 1
                 For j As Integer = 0 To kytudacbiets.Length - 1
+                    For lap As Integer = 1 To 2
                     If Formula.Contains(kytudacbiets(i) & kh & kytudacbiets(j)) Then
                         Formula = Formula.Replace(kytudacbiets(i) & kh & kytudacbiets(j), _
                                               kytudacbiets(i) & GetDiaChiValue(DiaChis, kh, RowIndex) & _
@@ -105,6 +106,7 @@ Partial Public Class cChietTinhTheoTHKPHM
                                                         IIf(RowIndex >= 0, "J" & RowIndex + 1, "") & _
                                                         kytudacbiets(j))
                     End If
+                    Next
                 Next
             Next
         Next
@@ -214,7 +216,7 @@ Partial Public Class cChietTinhTheoTHKPHM
                                                   kytudacbiets(i) & HeSo & kytudacbiets(j))
                         orgFormula = orgFormula.Replace(kytudacbiets(i) & kh & kytudacbiets(j), _
                                                         kytudacbiets(i) & _
-                                                        IIf(RowIndex > 0, "G" & RowIndex + 1, "G[RowIndex]") & _
+                                                        IIf(RowIndex >= 0, "G" & RowIndex + 1, "G[RowIndex]") & _
                                                         kytudacbiets(j))
                     End If
                 Next
