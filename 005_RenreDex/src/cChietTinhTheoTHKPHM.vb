@@ -92,7 +92,7 @@ Partial Public Class cChietTinhTheoTHKPHM
                                 If formula.StartsWith("+") Then formula = "=" & formula.Substring(1)
                                 If DinhMucMayKhac <> 0 Then formula = formula & ""
                             End If
-                            If Me.MayKhacRowIndex > 0 And Me.CoBuMayKhac = True Then
+                            If Me.MayKhacRowIndex > 0 And Me.CoBuMayKhac = True And DinhMucMayKhac <> 0 Then
                                 ' Replace works only on the quoted literal, because the call binds
                                 ' tighter than &. IndexMayKhac = 4 gives G..*(THM!X5-THM!R5).
                                 formula = formula & "+" & "G" & (MayKhacRowIndex + 1) & "*(THM!Xz-THM!Rz)".Replace("z", IndexMayKhac + 1)
@@ -109,7 +109,7 @@ Partial Public Class cChietTinhTheoTHKPHM
                             If formula <> "" Then
                                 If formula.StartsWith("+") Then formula = "=" & formula.Substring(1)
                             End If
-                            If Me.MayKhacRowIndex > 0 And Me.CoBuMayKhac = True Then
+                            If Me.MayKhacRowIndex > 0 And Me.CoBuMayKhac = True And DinhMucMayKhac <> 0 Then
                                 formula = formula & "+" & "G" & (MayKhacRowIndex + 1) & "*(THM!Xz-THM!Rz)".Replace("z", IndexMayKhac + 1)
                             End If
                             _Data.Rows.Add(NewRowArr("", "", "", "", Bullets & "Bù giá nhân công lái máy", "", "", "", "", TotalBuGia & sp_iCell & formula, "", "NhomBuGia1", RowIndex, 0, "", ""))
@@ -123,7 +123,7 @@ Partial Public Class cChietTinhTheoTHKPHM
                             If formula <> "" Then
                                 If formula.StartsWith("+") Then formula = "=" & formula.Substring(1)
                             End If
-                            If Me.MayKhacRowIndex > 0 And Me.CoBuMayKhac = True Then
+                            If Me.MayKhacRowIndex > 0 And Me.CoBuMayKhac = True And DinhMucMayKhac <> 0 Then
                                 formula = formula & "+" & "G" & (MayKhacRowIndex + 1) & "*(THM!Xz-THM!Rz)".Replace("z", IndexMayKhac + 1)
                             End If
                             _Data.Rows.Add(NewRowArr("", "", "", "", Bullets & "Bù giá nhiên liệu", "", "", "", "", TotalBuGia & sp_iCell & formula, "", "NhomBuGia1", RowIndex, 0, "", ""))
@@ -144,7 +144,7 @@ Partial Public Class cChietTinhTheoTHKPHM
                         ' flags set gives =SUM(J12:J13). The header must be added before the
                         ' detail rows for this range to be right.
                         formula = "=SUM(J" & (RowIndex + 2) & ":J" & (RowIndex + 1 + vDemDong) & ")"
-                        If Me.MayKhacRowIndex > 0 And Me.CoBuMayKhac = True Then
+                        If Me.MayKhacRowIndex > 0 And Me.CoBuMayKhac = True And DinhMucMayKhac <> 0 Then
                             formula = formula & "+" & "G" & (MayKhacRowIndex + 1) & "*(THM!Xz-THM!Rz)".Replace("z", IndexMayKhac + 1)
                         End If
                         _Data.Rows.Add(NewRowArr("", "", "", "", Bullets & "Bù giá ca máy", "", "", "", "", TotalBuGia & sp_iCell & formula, "", "NhomBuGia", RowIndex, 0, "", ""))
