@@ -161,7 +161,7 @@ Public Class cCuocTC_588
                     Dim rng As String = String.Format("{0}{1}", mMath.ABCHex(Col_CuLy), (e.Range.Row + 1))
                     Dim rowDau As Integer = 0
                     Dim rowFirst As Integer = e.Range.Row
-                    Dim rowEnd As Integer = e.Range.Row
+                    Dim rowEnd As Integer = e.Range.Row + 1
                     For i As Integer = e.Range.Row To rowTB Step -1
                         ' If no material row is found down to row 9, rowDau stays 0.
                         If e.Range.Worksheet.Cells(i, Col_MSVT).Value IsNot Nothing AndAlso e.Range.Worksheet.Cells(i, Col_MSVT).Value.ToString <> "" Then
