@@ -13,7 +13,7 @@ Public Class cCuocTC_TT10
     Dim DiaHinh As New Collections.Hashtable
 
     ''' <summary>
-    ''' Column indexes are zero-based. The cost formula, the J lock and the A–M clear in FillData
+    ''' Column indexes are zero-based. The cost formula, the J lock and the A–Q clear in FillData
     ''' depend on these positions.
     ''' </summary>
     Public Overrides ReadOnly Property Col_DoDoc As Integer
@@ -113,6 +113,7 @@ Public Class cCuocTC_TT10
                 newFormula1 = newFormula1.Substring(0, newFormula1.IndexOf("+"))
             End If
             newFormula1 = newFormula1 & "+" & newformula
+            If Not newFormula1.StartsWith("=") Then newFormula1 = "=" & newFormula1
             e.RangeSelection.Worksheet.Cells(vtRow, colcucly).Formula = newFormula1
         End If
     End Sub
@@ -142,8 +143,8 @@ Public Class cCuocTC_TT10
             ElseIf e.Range.Column = Col_CuLy Then
                 ' A row with no MSVT is a sub-row. Its owning material row is searched up to row
                 ' index 9, and the cost formula is written only once that owner has both a unit
-                ' factor and a goods group. The formula itself still reads the current row's own
-                ' cells.
+                ' factor and a goods group. The formula reads the distance from the current row and
+                ' the norms, factors and unit factor from the owner row.
                 If IsNothing(e.Range.Worksheet.Cells(e.Range.Row, Col_MSVT).Value) Then
                     Dim dR As Integer = 9
                     Dim newformula As String = String.Format("{0}{1}", ABCHex(Col_CuLy), e.Range.Row + 1)
@@ -177,7 +178,7 @@ Public Class cCuocTC_TT10
                         ' distance 30, load 2, unload 1, first 10 m 0.5, next 10 m 0.4, slope 1.2,
                         ' terrain 1, factor 1 gives 2 + 1 + 0.5 + 0.1 + 0.8 + 0.16 = 4.56, times
                         ' H9.
-                        e.Range.Worksheet.Cells(e.Range.Row, Col_TongCuoc).Formula = String.Format("=H9*IF({1}{0}>0;(({2}{0}+{3}{0}+{4}{0}+{4}{0}*({5}{0}-1)+{4}{0}*({6}{0}-1)+IF({1}{0}>10;({1}{0}-10)*{7}{0}/10+({1}{0}-10)*{7}{0}/10*({5}{0}-1)+({1}{0}-10)*{7}{0}/10*({6}{0}-1);0))/{8}{0});0)",
+                        e.Range.Worksheet.Cells(e.Range.Row, Col_TongCuoc).Formula = String.Format("=H9*IF({1}{0}>0;(({2}{9}+{3}{9}+{4}{9}+{4}{9}*({5}{9}-1)+{4}{9}*({6}{9}-1)+IF({1}{0}>10;({1}{0}-10)*{7}{9}/10+({1}{0}-10)*{7}{9}/10*({5}{9}-1)+({1}{0}-10)*{7}{9}/10*({6}{9}-1);0))/{8}{9});0)",
                                                                                                                                e.Range.Row + 1,
                                                                                                                                ABCHex(Col_CuLy),
                                                                                                                                ABCHex(Col_Dm_BocLen),
@@ -186,7 +187,8 @@ Public Class cCuocTC_TT10
                                                                                                                                ABCHex(Col_DoDocHeSo),
                                                                                                                                ABCHex(Col_DiaHinhHeSo),
                                                                                                                                ABCHex(Col_Dm_10mTiep),
-                                                                                                                               ABCHex(Col_HeSoQuyDoiDV))
+                                                                                                                               ABCHex(Col_HeSoQuyDoiDV),
+                                                                                                                               vtRow + 1)
                     End If
                 Else
                     If Not IsNothing(e.Range.Worksheet.Cells(e.Range.Row, Col_HeSoQuyDoiDV).Value) AndAlso Not IsNothing(e.Range.Worksheet.Cells(e.Range.Row, Col_NhomHang).Value) Then
@@ -214,13 +216,12 @@ Public Class cCuocTC_TT10
         Dim dt = CurentHM.CTVT.Data.Select("(LoaiHP='VL' OR LoaiHP='V')AND(MSVT<>'ZV999')AND(VTGroup<>'TT')", "MSVT")
         Dim Worksheet As IWorksheet = WBV.ActiveWorksheet
         ' This is one past the last used row as a zero-based index; A1 references add 1 to it.
-        ' Only columns A to M are cleared, so columns from Col_Dm_BocXuong on keep their old
-        ' content unless _FillDataRow writes them.
+        ' Columns A to Q, up to Col_TongCuoc, are cleared.
         Dim row As Integer = Worksheet.UsedRange.Row + Worksheet.UsedRange.RowCount
         'xoa may done nay
         'lam sach vung lam viec
 
-        Dim CR As IRange = Worksheet.Range(String.Format("A{0}:M{1}", RowIndex + 1, row + 1))
+        Dim CR As IRange = Worksheet.Range(String.Format("A{0}:Q{1}", RowIndex + 1, row + 1))
         CR.ClearComments()
         CR.ClearContents()
         CR.ClearOutline()
@@ -555,8 +556,8 @@ Public Class cCuocTC_TT10
                     VL.Key = Key
                     VL.NhomHang = Converts.ToStr(Worksheet.Cells(i, Col_NhomHang).Value, "")
                     VL.CuLy = Converts.ToDbl(Worksheet.Cells(i, Col_CuLy).Value, 0)
-                    VL.DoDoc = Converts.ToStr(Worksheet.Cells(i, Col_DoDoc).Value.Trim, "")
-                    VL.DiaHinh = Converts.ToStr(Worksheet.Cells(i, Col_DiaHinh).Value.Trim, "")
+                    VL.DoDoc = Converts.ToStr(Worksheet.Cells(i, Col_DoDoc).Value, "").Trim
+                    VL.DiaHinh = Converts.ToStr(Worksheet.Cells(i, Col_DiaHinh).Value, "").Trim
                     VL.HSQuyDoiDV = Converts.ToDbl(Worksheet.Cells(i, Col_HeSoQuyDoiDV).Value, 0)
                     VL.BocXepLen = Worksheet.Cells(i, Col_Dm_BocLen).Value
                     If CurentHM.VL_CuocTCTT10.ContainsKey(Key) = False Then CurentHM.VL_CuocTCTT10.Add(Key, VL)
