@@ -31,8 +31,8 @@ Public Class frmChonDonGia
             If (Not String.IsNullOrEmpty(curDG)) Then
                 For I As Integer = 0 To dgvDonGia.Rows.Count - 1
                     ' curDG is the ", "-joined list saved by btnApply_Click, and a row is ticked
-                    ' when its name occurs anywhere in that string.
-                    If (curDG.Contains(dgvDonGia.Rows(I).Cells("TenDonGia").Value.ToString)) Then
+                    ' when its name equals one of the entries in that list.
+                    If (Array.IndexOf(curDG.Split(New String() {", "}, StringSplitOptions.None), dgvDonGia.Rows(I).Cells("TenDonGia").Value.ToString) >= 0) Then
                         dgvDonGia.Rows(I).Cells("Checked").Value = True
                         btnApply.Enabled = True
                         lblInfo.Visible = Not btnApply.Enabled
