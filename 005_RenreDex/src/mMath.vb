@@ -154,9 +154,9 @@ Module mMath
                 'unary plus
                 Return EvaluateExpression(strExpr.Substring(1), ChoPhepDonViTrongBieuhuc)
             Else
-                ' A function call needs a name, brackets and an argument, so "sin(1)" is the
-                ' shortest form (6 characters).
-                If lg > 5 And strExpr.EndsWith(")") Then
+                ' A function call needs a name, brackets and an argument, so "ln(1)" is the
+                ' shortest form (5 characters).
+                If lg > 4 And strExpr.EndsWith(")") Then
                     Dim ind = strExpr.IndexOf("(")
                     If ind > 0 Then
                         Dim funcName = strExpr.Substring(0, ind)
@@ -291,6 +291,9 @@ Module mMath
                             Else
                                 kq_b = Math.Min(CDbl(kq_c), kq_b)
                             End If
+                            ' Text after the closing bracket is worked out with the result in
+                            ' place of the call, so "max(1;2)+3" gives 5.
+                            If idx1 < s.Length - 1 Then Return TinhBieuThuc(kq_b & s.Substring(idx1 + 1), ChoPhepDonViTrongBieuhuc)
                             Return kq_b
                         End If
                     End If
@@ -311,7 +314,7 @@ Module mMath
         Dim strCheck As String = " 0123456789()"
         ' Text without any operator or "(" is rejected. Plain numbers have already been returned
         ' above.
-        If (s.Contains("+")) = False And (s.Contains("-")) = False And (s.Contains("*")) = False And (s.Contains("x")) = False And (s.Contains("/")) = False And (s.Contains("(")) = False And (s.Contains("%")) = False And (s.Contains("^")) = False Then
+        If (s.Contains("+")) = False And (s.Contains("-")) = False And (s.Contains("*")) = False And (s.Contains("x")) = False And (s.Contains("/")) = False And (s.Contains("(")) = False And (s.Contains("%")) = False And (s.Contains("^")) = False And (s.Contains("\")) = False Then
             Return "Error:Biểu thức không đúng."
         End If
         ''SOANTHAO,MAVACH THEM DAU *
@@ -362,6 +365,7 @@ Module mMath
         ' Implicit multiplication: "2(3+4)" becomes "2*(3+4)" and "(1)(2)" becomes "(1)*(2)".
         s = s.Replace(")(", ")*(")
         s = s.Replace("0(", "0*(")
+        s = s.Replace("log10*(", "log10(")
         s = s.Replace("1(", "1*(")
         s = s.Replace("2(", "2*(")
         s = s.Replace("3(", "3*(")
@@ -471,23 +475,29 @@ Module mMath
             Dim Ngoac = 0
             Dim Cong_Tru = False
             Dim id, Id2 As Integer
+            Dim MoNgoac As New System.Collections.Generic.Stack(Of Integer)
+            Dim CongTruNgoai As New System.Collections.Generic.Stack(Of Boolean)
             id = -1 : Id2 = -1
-            ' Only a bracket pair with no "+" or "-" since its "(" is marked, because only then
-            ' can a factor be moved across its ")". The marks are one character each, so the
-            ' indices still point at the right places.
+            ' Only a bracket pair with no "+" or "-" since its "(", and no "/" just before that
+            ' "(", is marked, because only then can a factor be moved across its ")". The marks
+            ' are one character each, so the indices still point at the right places.
             For j = 0 To s.Length - 1
                 Select Case s(j)
                     Case "("
                         Ngoac += 1
+                        MoNgoac.Push(j)
+                        CongTruNgoai.Push(Cong_Tru)
                         id = j
                         Cong_Tru = False
                     Case ")"
                         Ngoac -= 1
                         Id2 = j
-                        If Cong_Tru = False Then
+                        If MoNgoac.Count > 0 Then id = MoNgoac.Pop()
+                        If Cong_Tru = False AndAlso Not (id > 0 AndAlso s(id - 1) = "/") Then
                             s = s.Substring(0, id) & "«" & s.Substring(id + 1)
                             s = s.Substring(0, Id2) & "»" & s.Substring(Id2 + 1)
                         End If
+                        If CongTruNgoai.Count > 0 Then Cong_Tru = CongTruNgoai.Pop() Or Cong_Tru
                     Case "+", "-"
                         Cong_Tru = True
                 End Select
@@ -498,84 +508,84 @@ Module mMath
             ' The « » marks mean a text such as "(a/10)/0.1" reaches these patterns as
             ' "«a/10»/0.1". Each pattern swaps two adjacent scale factors for their product, here
             ' 1/10 divided by 0.1 = 1, so the text becomes "«a", then "a".
-            s = s.Replace("/10»/0.1", "")
-            s = s.Replace("/10»/0.1", "")
-            s = s.Replace("/100»/0.1", "/10")
-            s = s.Replace("/1000»/0.1", "/100")
-            s = s.Replace("/10»/0.01", "*10")
-            s = s.Replace("/100»/0.01", "")
-            s = s.Replace("/1000»/0.01", "/10")
+            s = ThayTheTronSo(s, "/10»/0.1", "")
+            s = ThayTheTronSo(s, "/10»/0.1", "")
+            s = ThayTheTronSo(s, "/100»/0.1", "/10")
+            s = ThayTheTronSo(s, "/1000»/0.1", "/100")
+            s = ThayTheTronSo(s, "/10»/0.01", "*10")
+            s = ThayTheTronSo(s, "/100»/0.01", "")
+            s = ThayTheTronSo(s, "/1000»/0.01", "/10")
 
-            s = s.Replace("/10»/0.001", "*100")
-            s = s.Replace("/100»/0.001", "*10")
-            s = s.Replace("/1000»/0.001", "")
+            s = ThayTheTronSo(s, "/10»/0.001", "*100")
+            s = ThayTheTronSo(s, "/100»/0.001", "*10")
+            s = ThayTheTronSo(s, "/1000»/0.001", "")
 
 
             ' Longer divisors must be replaced before shorter ones, because "/0.1»/10" is a prefix
             ' of "/0.1»/100" and "/0.1»/1000" and would otherwise match them wrongly. The same
             ' holds for every group below.
-            s = s.Replace("/0.1»/1000", "/100")
-            s = s.Replace("/0.01»/1000", "/10")
-            s = s.Replace("/0.001»/1000", "")
+            s = ThayTheTronSo(s, "/0.1»/1000", "/100")
+            s = ThayTheTronSo(s, "/0.01»/1000", "/10")
+            s = ThayTheTronSo(s, "/0.001»/1000", "")
 
-            s = s.Replace("/0.1»/100", "/10")
-            s = s.Replace("/0.01»/100", "")
-            s = s.Replace("/0.001»/100", "*10")
-
-
-            s = s.Replace("/0.1»/10", "")
-            s = s.Replace("/0.01»/10", "*10")
-            s = s.Replace("/0.001»/10", "*100")
+            s = ThayTheTronSo(s, "/0.1»/100", "/10")
+            s = ThayTheTronSo(s, "/0.01»/100", "")
+            s = ThayTheTronSo(s, "/0.001»/100", "*10")
 
 
-            s = s.Replace("/10»/1000", "/10000")
-            s = s.Replace("/100»/1000", "/100000")
-            s = s.Replace("/1000»/1000", "/1000000")
-
-            s = s.Replace("/10»/100", "/1000")
-            s = s.Replace("/100»/100", "/10000")
-            s = s.Replace("/1000»/100", "/100000")
-
-            s = s.Replace("/10»/10", "/100")
-            s = s.Replace("/100»/10", "/1000")
-            s = s.Replace("/1000»/10", "/10000")
-
-            s = s.Replace("*1000»*1000", "*1000000")
-            s = s.Replace("*100»*1000", "*100000")
-            s = s.Replace("*10»*1000", "*10000")
-
-            s = s.Replace("*10»*100", "*1000")
-            s = s.Replace("*100»*100", "*10000")
-            s = s.Replace("*1000»*100", "*100000")
-
-            s = s.Replace("*10»*10", "*100")
-            s = s.Replace("*100»*10", "*1000")
-            s = s.Replace("*1000»*10", "*10000")
-
-            s = s.Replace("*1000»/1000", "")
-            s = s.Replace("*100»/1000", "/10")
-            s = s.Replace("*10»/1000", "/100")
-
-            s = s.Replace("*10»/100", "/10")
-            s = s.Replace("*100»/100", "")
-            s = s.Replace("*1000»/100", "*10")
-
-            s = s.Replace("*10»/10", "")
-            s = s.Replace("*100»/10", "*10")
-            s = s.Replace("*1000»/10", "*100")
+            s = ThayTheTronSo(s, "/0.1»/10", "")
+            s = ThayTheTronSo(s, "/0.01»/10", "*10")
+            s = ThayTheTronSo(s, "/0.001»/10", "*100")
 
 
-            s = s.Replace("*10»/0.1", "*100")
-            s = s.Replace("*10»/0.01", "*1000")
-            s = s.Replace("*10»/0.001", "*10000")
+            s = ThayTheTronSo(s, "/10»/1000", "/10000")
+            s = ThayTheTronSo(s, "/100»/1000", "/100000")
+            s = ThayTheTronSo(s, "/1000»/1000", "/1000000")
 
-            s = s.Replace("*100»/0.1", "*1000")
-            s = s.Replace("*100»/0.01", "*10000")
-            s = s.Replace("*100»/0.001", "*100000")
+            s = ThayTheTronSo(s, "/10»/100", "/1000")
+            s = ThayTheTronSo(s, "/100»/100", "/10000")
+            s = ThayTheTronSo(s, "/1000»/100", "/100000")
 
-            s = s.Replace("*1000»/0.1", "*10000")
-            s = s.Replace("*1000»/0.01", "*100000")
-            s = s.Replace("*1000»/0.001", "*1000000")
+            s = ThayTheTronSo(s, "/10»/10", "/100")
+            s = ThayTheTronSo(s, "/100»/10", "/1000")
+            s = ThayTheTronSo(s, "/1000»/10", "/10000")
+
+            s = ThayTheTronSo(s, "*1000»*1000", "*1000000")
+            s = ThayTheTronSo(s, "*100»*1000", "*100000")
+            s = ThayTheTronSo(s, "*10»*1000", "*10000")
+
+            s = ThayTheTronSo(s, "*10»*100", "*1000")
+            s = ThayTheTronSo(s, "*100»*100", "*10000")
+            s = ThayTheTronSo(s, "*1000»*100", "*100000")
+
+            s = ThayTheTronSo(s, "*10»*10", "*100")
+            s = ThayTheTronSo(s, "*100»*10", "*1000")
+            s = ThayTheTronSo(s, "*1000»*10", "*10000")
+
+            s = ThayTheTronSo(s, "*1000»/1000", "")
+            s = ThayTheTronSo(s, "*100»/1000", "/10")
+            s = ThayTheTronSo(s, "*10»/1000", "/100")
+
+            s = ThayTheTronSo(s, "*10»/100", "/10")
+            s = ThayTheTronSo(s, "*100»/100", "")
+            s = ThayTheTronSo(s, "*1000»/100", "*10")
+
+            s = ThayTheTronSo(s, "*10»/10", "")
+            s = ThayTheTronSo(s, "*100»/10", "*10")
+            s = ThayTheTronSo(s, "*1000»/10", "*100")
+
+
+            s = ThayTheTronSo(s, "*10»/0.1", "*100")
+            s = ThayTheTronSo(s, "*10»/0.01", "*1000")
+            s = ThayTheTronSo(s, "*10»/0.001", "*10000")
+
+            s = ThayTheTronSo(s, "*100»/0.1", "*1000")
+            s = ThayTheTronSo(s, "*100»/0.01", "*10000")
+            s = ThayTheTronSo(s, "*100»/0.001", "*100000")
+
+            s = ThayTheTronSo(s, "*1000»/0.1", "*10000")
+            s = ThayTheTronSo(s, "*1000»/0.01", "*100000")
+            s = ThayTheTronSo(s, "*1000»/0.001", "*1000000")
 
             s = s.Replace("«", "")
             s = s.Replace("»", "")
@@ -586,6 +596,11 @@ Module mMath
             Return BieuThuc
         End Try
 
+    End Function
+
+    Private Function ThayTheTronSo(ByVal s As String, ByVal Mau As String, ByVal ThayBang As String) As String
+        ' Replaces Mau only where the number at its end is not followed by more digits.
+        Return System.Text.RegularExpressions.Regex.Replace(s, System.Text.RegularExpressions.Regex.Escape(Mau) & "(?![0-9.])", ThayBang)
     End Function
 
     Friend Function AutoDetect_Paste_DerSepChar(ByVal PasteData$, Optional ByVal CancelColumnIndexs$ = "") As String
@@ -744,15 +759,19 @@ ThoatDeTim:
             ' mark deleted. With ThapPhan "." and PhanCach ",", the text "1.234,5" becomes
             ' "1234.5".
             If (Not PhanCach = "") And (Not ThapPhan = "") Then
-                Dim ss() = Split(PasteData, vbTab)
-                For i As Integer = 0 To ss.Length - 1
-                    ''KIEMTRA NEN BO KHONG
-                    If Not CancelColumnIndexs.Contains(";" & i & ";") Then
-                        ss(i) = ss(i).Replace(ThapPhan, "")
-                        ss(i) = ss(i).Replace(PhanCach, ".")
-                    End If
+                Dim rr() = Split(PasteData, vbCrLf)
+                For r As Integer = 0 To rr.Length - 1
+                    Dim ss() = Split(rr(r), vbTab)
+                    For i As Integer = 0 To ss.Length - 1
+                        ''KIEMTRA NEN BO KHONG
+                        If Not CancelColumnIndexs.Contains(";" & i & ";") Then
+                            ss(i) = ss(i).Replace(ThapPhan, "")
+                            ss(i) = ss(i).Replace(PhanCach, ".")
+                        End If
+                    Next
+                    rr(r) = Join(ss, vbTab)
                 Next
-                PasteData = Join(ss, vbTab)
+                PasteData = Join(rr, vbCrLf)
             End If
             Return PasteData
         Catch ex As Exception
