@@ -88,7 +88,7 @@ Module mUpdate
                     pathDirName = basePath & p.DirName.Substring(1)
                 End If
 
-                Dim FileNames() As String = Directory.GetFiles(pathDirName)
+                Dim FileNames() As String = If(Directory.Exists(pathDirName), Directory.GetFiles(pathDirName), Nothing)
                 If FileNames IsNot Nothing Then
                     For Each pname As String In FileNames
                         If p.FileName = Path.GetFileNameWithoutExtension(pname) AndAlso p.LastWriteTime = ZentaLio.ConvertDate2Str(File.GetLastWriteTime(pname)) Then
@@ -105,6 +105,7 @@ Module mUpdate
 
 
         Catch ex As Exception
+            mEEr.Report(ex, "mUpdate.getFileToUpdate", urlUpdate, Nothing)
         End Try
         Return stack
     End Function
