@@ -6,6 +6,7 @@ Partial Class uTongHopVT
   Private Col_MSVT As Integer = 1
   Private Col_TenVT As Integer = 2
   Private Col_DVTinh As Integer = 3
+  Private _FillFailed As Boolean = False
 #Region "Private Method"
   ''' <summary>
   ''' Cho thực hiện khi được lock
@@ -34,6 +35,7 @@ Partial Class uTongHopVT
     ' The previous lock state is saved and restored in Finally, so nested calls (GetWB, FillData,
     ' ShowHideCol) hand back the state they found.
     Dim nLock As Boolean = GetLock()
+    _FillFailed = False
     Try
       Dim iRowStart As Integer = 6
 
@@ -132,13 +134,13 @@ Partial Class uTongHopVT
               sKeyOld = sKeyNew
             Next
           End If
-          WBV.ActiveWorksheet.Range.Rows("A" & iRowStart + 1).EntireRow.Delete()
         End If
         WBV.ActiveWorksheet.Range.Rows("A" & iRowStart + 1).EntireRow.Delete()
         ShowHideCol()
       End With
 
     Catch ex As Exception
+      _FillFailed = True
       MessageBox.Show(ex.Message & "==" & ex.StackTrace)
     Finally
       ReleaseLock(nLock)
@@ -184,6 +186,7 @@ Partial Class uTongHopVT
       ' requested for export.
       Me.WBV = SgView1.WBV
       FillData()
+      If _FillFailed Then Return Nothing
       Return WBV.ActiveWorkbook
     Catch ex As Exception
       Return Nothing
