@@ -86,6 +86,7 @@ Public Class ucCuocBien
             ctc.FillData(WBV)
 
         Catch ex As Exception
+            SgView1.WBV.ActiveWorkbook = Nothing
             MessageBox.Show(ex.Message & "==" & ex.StackTrace)
         Finally
             isFillData = False
@@ -175,6 +176,7 @@ Public Class ucCuocBien
         Dim iCurHMIndex = AppMain.HMIndex
         Dim MeLock = GetLock()
         Try
+            If Not MeLoadOK Then ucCuocBien_Load(Nothing, Nothing)
             AppMain.HMIndex = iHMIndex
             WBV = SgView1.WBV
             FillData()
