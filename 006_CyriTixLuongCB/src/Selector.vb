@@ -29,7 +29,7 @@ Public Class Selector
             Dim strLen As Integer = 0
             Dim maxStrLen As Integer = 0
             Dim I As Integer = 0
-            Dim G As Graphics = ComboBox1.CreateGraphics
+            Using G As Graphics = ComboBox1.CreateGraphics
             Dim textSize As New SizeF
 
             With ComboBox1
@@ -53,7 +53,7 @@ Public Class Selector
                     End If
 
 
-                    textSize = G.MeasureString(.GetItemText(ComboBox1.Items(I)), _
+                    textSize = G.MeasureString(.GetItemText(ComboBox1.Items(.Items.Count - 1)), _
                                                ComboBox1.Font)
                     strLen = textSize.Width
                     If strLen > maxStrLen Then maxStrLen = strLen
@@ -67,6 +67,7 @@ Public Class Selector
             ' Resize the control to the ComboBox's preferred width.
             Dim preferredSize As Size = ComboBox1.GetPreferredSize(ComboBox1.Size)
             Me.Width = preferredSize.Width
+            End Using
 
         Catch ex As Exception
             mEEr.Report(ex, "RefreshCombo")
@@ -122,11 +123,12 @@ Public Class Selector
     End Sub
 
     Private Sub ThemVungMoi()
-        Dim frm As New frmThemVungMoi
+        Using frm As New frmThemVungMoi
         If frm.ShowDialog(Me) = DialogResult.OK Then
             _RefreshCombo()
             ComboBox1.DroppedDown = True
         End If
+        End Using
     End Sub
 
 #Region "TinhTP"
