@@ -47,7 +47,7 @@ Public Class cDMMay
     End Function
     Public Function ThoLais_RemoveAt(index As Integer) As Boolean
         If ThoLais Is Nothing Then Return False
-        If ThoLais.Count <= index Then Return False
+        If index < 0 OrElse ThoLais.Count <= index Then Return False
         ThoLais.RemoveAt(index)
 
         Return True
