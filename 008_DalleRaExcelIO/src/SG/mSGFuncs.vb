@@ -12,11 +12,11 @@ Public Module mSGFuncs
             If Not cell.Font Is Nothing Then
                 sFontName = mConverts.ToStr(cell.Font.Name, "")
             End If
-            ' The ".vn" prefix is tested first and ignores case. The "vni" suffix is
-            ' case-sensitive.
+            ' The ".vn" prefix is tested first and ignores case. The "vni" prefix or
+            ' suffix test also ignores case.
             If sFontName.ToLower.StartsWith(".vn") Then
                 Return mConverts.ABC2Uni(cValue)
-            ElseIf sFontName.EndsWith("vni") Then
+            ElseIf sFontName.ToLower.StartsWith("vni") OrElse sFontName.ToLower.EndsWith("vni") Then
                 Return mConverts.VniToUni(cValue)
             End If
             Return cValue
