@@ -90,10 +90,14 @@ Public Class frmCustomImport
         Dim [OF] As New OpenFileDialog
         [OF].Filter = "Tệp Excel(*.xls*)|*.xls*"
         If [OF].ShowDialog <> Windows.Forms.DialogResult.OK Then Return
-        Dim FilePath As String = [OF].FileName
-        Dim WBV As New SpreadsheetGear.Windows.Forms.WorkbookView
-        WBV.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbook(FilePath, AppMain.MyCultureInfo)
-        Me.WBV = WBV
+        Try
+            Dim FilePath As String = [OF].FileName
+            Dim WBV As New SpreadsheetGear.Windows.Forms.WorkbookView
+            WBV.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbook(FilePath, AppMain.MyCultureInfo)
+            Me.WBV = WBV
+        Catch ex As Exception
+            EEr.mEEr.Report(ex, "frmCustomImport.mnu_Open_Click")
+        End Try
 
     End Sub
     Public Property TLIndex() As Integer
@@ -151,6 +155,7 @@ Public Class frmCustomImport
                 Case 2 : CB = Me.txt_MSCV
                 Case 3 : CB = Me.txt_TenCV
                 Case 4 : CB = Me.txt_DVTinh
+                Case 12 : CB = Me.txt_KL
                 Case 13 : CB = Me.txt_DGVL
                 Case 14 : CB = Me.txt_DGVLp
                 Case 15 : CB = Me.txt_DGNC
