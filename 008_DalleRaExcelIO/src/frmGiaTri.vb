@@ -60,6 +60,7 @@ Public Class frmGiaTri
     End Sub
 
     Private Function OpenExcelFile(ByVal file As String) As Boolean
+        Dim locked As Boolean = False
         Try
             If Not Reflection.Assembly.GetExecutingAssembly.Location.ToLower.EndsWith((IO.Path.DirectorySeparatorChar & "DalleRa.ExcelIO.dll").ToLower) Then Return False
             If Not My.Application.Info.DirectoryPath.ToLower.StartsWith("F:\0.Projects\DalleRa\".ToLower) Then
@@ -71,6 +72,7 @@ Public Class frmGiaTri
             ' The workbook view is locked while its workbook is replaced and the sheet list is
             ' read from it.
             WBV.GetLock()
+            locked = True
             WBV.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbook(file, MyCultureInfo)
             WBV.ActiveWorkbookWindowInfo.DisplayWorkbookTabs = True
 
@@ -85,11 +87,19 @@ Public Class frmGiaTri
             ' This selects the matching entry, so SelectedIndex is no longer -1, which
             ' Check_Conditions requires.
             cb_Sheets.Text = WBV.ActiveWorksheet.Name
+            locked = False
             WBV.ReleaseLock()
             Return True
 
         Catch ex As Exception
             EEr.mEEr.Report(ex, "frmGiaTri.OpenExcelFile")
+            If locked Then
+                Try
+                    WBV.ReleaseLock()
+                Catch ex2 As Exception
+
+                End Try
+            End If
             Return False
         End Try
     End Function
