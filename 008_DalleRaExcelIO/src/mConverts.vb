@@ -47,7 +47,7 @@ Module mConverts
         ' 3.5 gives 4.
         If IsNumeric(obj) Then Return obj
         If obj.ToString = "" Then Return DefaultValue
-        Return obj
+        Return DefaultValue
     End Function
 
     'Chuyển đổi sheet index sang excel column index
@@ -184,9 +184,9 @@ Module mConverts
             value = -value
         End If
         If Digits = -1 Then
-            s = value
-        Else : s = System.Math.Round(value, Digits, MidpointRounding.AwayFromZero)
-            ' Splitting on "." assumes the Double-to-String conversion writes "." as the decimal
+            s = value.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        Else : s = System.Math.Round(value, Digits, MidpointRounding.AwayFromZero).ToString(System.Globalization.CultureInfo.InvariantCulture)
+            ' The Double-to-String conversion uses the invariant culture, so "." is the decimal
             ' separator.
             Dim aStr() As String = Split(s, ".")
             If aStr.Length = 1 Then
