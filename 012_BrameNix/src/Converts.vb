@@ -83,7 +83,7 @@ Partial Public Module Converts
                 Dim n As Integer = 0
                 If a.Length = 2 Then n = a(1).Length
                 n = Digits - n
-                If n > 0 Then S &= New String("0"c, n)
+                If n > 0 Then S &= If(a.Length = 1, ".", "") & New String("0"c, n)
             Else
                 S = CStr(percent)
             End If
@@ -402,7 +402,9 @@ Partial Public Module Converts
             If FontStr = "" Then Return mfo
             Dim a() As String = Split(FontStr, ";")
             If a.Length <> 3 Then Return mfo
-            mfo = New Font(a(0), CSng(a(1)), CType(CInt(a(2)), FontStyle), GraphicsUnit.Point)
+            Dim nfo As New Font(a(0), CSng(a(1)), CType(CInt(a(2)), FontStyle), GraphicsUnit.Point)
+            mfo.Dispose()
+            mfo = nfo
             Return mfo
         Catch ex As Exception
             mEEr.Report(ex, "Font2Str", "")
@@ -575,7 +577,7 @@ Partial Public Module Converts
         Str = Str.Replace("ỳm", "úm")
         Str = Str.Replace("ỳt", "út")
         Str = Str.Replace("ỳy", "úy")
-        Str = Str.Replace("nõng", "nặng")
+        Str = Str.Replace("nõng", "nâng")
         Str = Str.Replace("ỏnh", "ánh")
         Str = Str.Replace("gõm", "gâm")
         Str = Str.Replace("mỏi", "mái")
