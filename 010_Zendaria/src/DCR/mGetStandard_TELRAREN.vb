@@ -69,6 +69,7 @@ Friend Module mGetStandard_TELRAREN
         strTemp(1) = "GetHMInfos" & strTemp(1)
       End If
     End If
+    If strTemp.Length < 2 Then Return Nothing
     FileString = strTemp(1)
     If FileString = "" Then Return Nothing
 
