@@ -213,7 +213,8 @@ Partial Class GridTL
         Set(ByVal value As System.Data.DataRow)
             Dim Rows() As System.Data.DataRow = _Data.Select("RowIndex=" & CStr(RowIndex))
             If Rows IsNot Nothing AndAlso Rows.Length <> 0 Then
-                Rows(0) = value
+                Rows(0).ItemArray = value.ItemArray
+                Rows(0)("RowIndex") = RowIndex
             End If
         End Set
     End Property
