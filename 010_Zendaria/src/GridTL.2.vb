@@ -47,7 +47,9 @@ Partial Friend Class GridTL
             PicSize = Pic_Main.Size
             ' At least one pixel must remain below the column header.
             If (PicSize.Width < 1) Or (PicSize.Height <= ColumnHeaderHeight) Then Return False
+            Dim OldBmp As Image = bmp
             bmp = New Bitmap(Pic_Main.Width, Pic_Main.Height)
+            If Not (gr Is Nothing) Then gr.Dispose()
             gr = Graphics.FromImage(bmp)
             gr.Clear(Color.White)
             gr.TextContrast = 10
@@ -92,6 +94,7 @@ Partial Friend Class GridTL
             Next
             gr.DrawLine(HeaderGridPen, RowHeaderWidth, 0, RowHeaderWidth, ColumnHeaderHeight)
             Pic_Main.Image = bmp
+            If (Not OldBmp Is Nothing) AndAlso (Not OldBmp Is bmp) Then OldBmp.Dispose()
             Return True
         Catch ex As Exception
             EEr.EEr.Report(ex, "GridGiaM.Draw", "")
@@ -235,7 +238,7 @@ Partial Friend Class GridTL
         Dim RCol As Int32 = Math.Max(R1.RightColumnIndex, R2.RightColumnIndex)
 
         Dim R As Range
-        R = New Range(iRow, iCol, BRow - iRow, RCol - iCol)
+        R = New Range(iRow, iCol, BRow - iRow + 1, RCol - iCol + 1)
         R.Rectangle = SheetView.GetRectangle(R)
         Return R
     End Function
@@ -285,6 +288,7 @@ Partial Friend Class GridTL
             If (Rows(Ir).Item("MSCV") = "Ñ") AndAlso (Rows(Ir).Item("Height") < 0) Then
                 Dim RowIndex_VTinh As Int32 = Converts.ToInt(Rows(Ir).Item("DVTinh"), 0)
                 Dim RowIndex_Current As Int32
+                Dim Ir_Start As Int32 = Ir
                 Do
                     RowIndex_Current = Rows(Ir).Item("RowIndex")
                     If RowIndex_Current = RowIndex_VTinh Then
@@ -292,7 +296,7 @@ Partial Friend Class GridTL
                     ElseIf RowIndex_Current > RowIndex_VTinh Then
                         ' When the target RowIndex is not in Rows, this steps back one so that
                         ' Next lands on the first row past it.
-                        Ir -= 1
+                        If Ir > Ir_Start Then Ir -= 1
                         Exit Do
                     End If
                     Ir += 1
@@ -335,7 +339,7 @@ Partial Friend Class GridTL
             VScrollBar1.Maximum = VScrollMap.Count - 1
 
         Catch ex As Exception
-
+            Lock_VScrollBar1_ValueChanged = False
         End Try
     End Sub
     Private Sub txt_Focus_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles txt_Focus.MouseWheel
@@ -540,7 +544,7 @@ Partial Friend Class GridTL
                 Child = Split(Rows(ir), vbTab)
                 MaxCol = Math.Max(MaxCol, Child.Length)
                 If ir = Rows.Length - 1 Then
-                    If (Child.Length = 1) AndAlso (MaxCol > 1) Then Exit For
+                    If (Child.Length = 1) AndAlso ((MaxCol > 1) OrElse (Child(0) = "")) Then Exit For
                 End If
                 For ic As Int32 = 0 To Child.Length - 1
                     ' Grid rows map to DataTable rows by subtracting StartDataRow. Example:
