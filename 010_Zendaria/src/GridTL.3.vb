@@ -89,7 +89,7 @@ Partial Friend Class GridTL
 
         txt_Focus.Focus()
         SheetView.GetRowIndexFromY(e.Y, -1)
-        If _Data.Rows.Count > 0 AndAlso Not RangeSelected Is Nothing Then
+        If Not _Data Is Nothing AndAlso _Data.Rows.Count > 0 AndAlso Not RangeSelected Is Nothing Then
             If RangeSelected.ColumnIndex = 0 Then
 
                 Dim R As DataRow = Rows(RangeSelected.RowIndex)
@@ -144,7 +144,7 @@ xCMS:
             If e.Y < ColumnHeaderHeight Then
                 If e.Button = Windows.Forms.MouseButtons.Left Then
                     If MouseMode = "Resize Column" Then
-                        Dim g As Graphics = Pic_Main.CreateGraphics()
+                        Using g As Graphics = Pic_Main.CreateGraphics()
                         ' Repainting removes the previous guide line before the next one is drawn.
                         ' Lines are drawn only to the right of the column's left edge.
                         If FrontX > 0 Then Pic_Main.Refresh()
@@ -152,6 +152,7 @@ xCMS:
                             FrontX = e.X
                             g.DrawLine(GridDotPen, e.X, 0, e.X, Pic_Main.Height - 1)
                         End If
+                        End Using
                     End If
                 Else
                     'Bắt chuột
@@ -479,7 +480,7 @@ xChuaCoDonGia:
                         [cStr] = Converts.ToStr(RG.Value, "")
                         Dim DGVLs() As String = Split([cStr], vbCrLf)
                         ' Prices are divided by their coefficient to get back the base price
-                        ' before comparing. Example: DGVL 1200 with HSVL 1.2 gives 1000; if the
+                        ' and the reference is scaled by it for comparing. Example: DGVL 1200 with HSVL 1.2 gives 1000; if the
                         ' reference is 1000 the cell is rewritten as 1200, and if it is 950 it
                         ' becomes "1200", newline, "1140" and the row is marked Error.
                         Dim mDGVL As Double = IIf(HSVL = 0, 0, Converts.ToDbl(DGVLs(0), 0) / HSVL)
@@ -513,27 +514,27 @@ xChuaCoDonGia:
                         Else
                             Row("DVTinh") = mDvt
                         End If
-                        ' The comparison is exact: any floating-point difference, however small,
+                        ' The comparison is exact on the scaled prices: any floating-point difference, however small,
                         ' marks the row as Error.
-                        If Math.Abs(dgvl_goc - mDGVL) > 0 Then
+                        If Math.Abs(dgvl_goc * HSVL - Converts.ToDbl(DGVLs(0), 0)) > 0 Then
                             Row("DGVL") = (mDGVL * HSVL) & vbCrLf & (dgvl_goc * HSVL)
                             Row("State") = "Error"
                         Else
                             Row("DGVL") = mDGVL * HSVL
                         End If
-                        If Math.Abs(dgvlp_goc * HSVL - mDGVLp * HSVL) > 0 Then
+                        If Math.Abs(dgvlp_goc * HSVL - Converts.ToDbl(DGVLps(0), 0)) > 0 Then
                             Row("DGVLp") = (mDGVLp * HSVL) & vbCrLf & (dgvlp_goc * HSVL)
                             Row("State") = "Error"
                         Else
                             Row("DGVLp") = mDGVLp * HSVL
                         End If
-                        If Math.Abs(dgnc_goc - mDGNC) > 0 Then
+                        If Math.Abs(dgnc_goc * HSNC - Converts.ToDbl(DGNCs(0), 0)) > 0 Then
                             Row("DGNC") = (mDGNC * HSNC) & vbCrLf & (dgnc_goc * HSNC)
                             Row("State") = "Error"
                         Else
                             Row("DGNC") = mDGNC * HSNC
                         End If
-                        If Math.Abs(dgm_goc - mDGM) > 0 Then
+                        If Math.Abs(dgm_goc * HSM - Converts.ToDbl(DGMs(0), 0)) > 0 Then
                             Row("DGM") = (mDGM * HSM) & vbCrLf & (dgm_goc * HSM)
                             Row("State") = "Error"
                         Else
