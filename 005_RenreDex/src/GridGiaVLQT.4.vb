@@ -143,7 +143,7 @@ Partial Public Class GridGiaVLQT : Inherits System.Windows.Forms.UserControl
     Private Sub GotoCell_FirstRow()
         Try
             Me.RangeSelected.RowIndex = 0
-            StartRow = ColIndex_STT
+            StartRow = SheetView.VScrollMap(0)
             Lock_VScrollBar1_ValueChanged = True
             VScrollBar1.Value = 0
             Lock_VScrollBar1_ValueChanged = False
@@ -238,7 +238,7 @@ Partial Public Class GridGiaVLQT : Inherits System.Windows.Forms.UserControl
             End If
 
             ' Moving above the visible data area scrolls up one step instead of drawing the frame.
-            If Me.RangeSelected.RowIndex >= 4 AndAlso Me.RangeSelected.RowIndex < StartRow + 4 AndAlso Me.VScrollBar1.Value > 0 Then
+            If Me.RangeSelected.RowIndex >= 4 AndAlso Me.RangeSelected.RowIndex < StartRow AndAlso Me.VScrollBar1.Value > 0 Then
                 Me.VScrollBar1.Value -= 1
             Else
                 ' Title rows are selected across STT through GiaHT, the same span GetRange gives
@@ -470,7 +470,7 @@ Partial Public Class GridGiaVLQT : Inherits System.Windows.Forms.UserControl
                     L = New System.Drawing.Rectangle(L0, T + 1, Me.ColWidths(i), H0 - 1)
                     gr.FillRectangle(ColumnTitleBGBrush, New Rectangle(L0 + 1, T + 1, ColWidths(i) - 1, H0 - 1))
 
-                    gr.DrawString(S, MiraLio.mFonts.TieuDeCotFont, New System.Drawing.SolidBrush(System.Drawing.Color.Black), L, MiraLio.mStringFormats.StrFormatMiddleCenter)
+                    gr.DrawString(S, MiraLio.mFonts.TieuDeCotFont, Brushes.Black, L, MiraLio.mStringFormats.StrFormatMiddleCenter)
 
                     L = New System.Drawing.Rectangle(L0, T, Me.ColWidths(i), H0)
                     gr.DrawLine(Pens.Black, L.Right, L.Top, L.Right, L.Bottom)
