@@ -414,7 +414,7 @@ Partial Public Class GridGiaVLQT : Inherits System.Windows.Forms.UserControl
                     End If
 
                     Dim r1 As New System.Drawing.Rectangle(L0 + 3, T + 1, tWidth - 3, H - 2)
-                    gr.DrawString(S, ER.Font, New System.Drawing.SolidBrush(System.Drawing.Color.Black), r1, ER.StringFormat)
+                    gr.DrawString(S, ER.Font, Brushes.Black, r1, ER.StringFormat)
                 End If
                 Dim rc As New System.Drawing.Rectangle(L0, T, tWidth, H)
                 rc = New System.Drawing.Rectangle(-2, T, RowHeaderWidth + 4, H)
@@ -488,7 +488,7 @@ Partial Public Class GridGiaVLQT : Inherits System.Windows.Forms.UserControl
             ' This fill comes after the heading cells, so anything inside the top
             ' ColumnHeaderHeight pixels is painted over.
             L = New System.Drawing.Rectangle(0, 0, Me.PicSize.Width, Me.ColumnHeaderHeight)
-            gr.FillRectangle(New System.Drawing.SolidBrush(Me.HeaderBackColor), L)
+            gr.FillRectangle(ColumnTitleBGBrush, L)
             gr.DrawRectangle(Me.HeaderGridPen, L)
 
             T += H0
