@@ -453,9 +453,9 @@ Partial Public Class GridPTVTQT
                         ' A 1 x 1 range reports a cell name from mMath.ABCHex of the column and
                         ' the 1-based row. Larger ranges report their size.
                         If tmpRange.ColumnCount + tmpRange.RowCount = 2 Then
-                            If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & RangeSelected.RowIndex + 1, DataRow(RangeSelected.RowIndex), RangeSelected.ColumnIndex)
+                            If RowCount > 0 AndAlso tmpRange.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(mMath.ABCHex(tmpRange.ColumnIndex) & tmpRange.RowIndex + 1, DataRow(tmpRange.RowIndex), tmpRange.ColumnIndex)
                         Else
-                            If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R" & " x " & RangeSelected.ColumnCount & "C", DataRow(RangeSelected.RowIndex), RangeSelected.ColumnIndex)
+                            If RowCount > 0 AndAlso tmpRange.RowIndex > 4 Then RaiseEvent RangeSelectionChanged(tmpRange.RowCount & "R" & " x " & tmpRange.ColumnCount & "C", DataRow(tmpRange.RowIndex), tmpRange.ColumnIndex)
                         End If
                     End If
                     If Not RangeSelected Is Nothing AndAlso (tmpRange.RowIndex <> RangeSelected.RowIndex _
