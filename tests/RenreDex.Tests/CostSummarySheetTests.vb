@@ -71,4 +71,29 @@ Public Class CostSummarySheetTests
         Assert.Equal("SUMVT", rows(1)("MSVT"))
         Assert.Equal(500.0, CDbl(rows(1)("TTGiaGoc")), 6)
     End Sub
+
+    ' A line over a project total the sheet does not know (#KhaoSat) stays unresolved and keeps its own explanation.
+    <Fact>
+    Public Sub THKP_AnUnresolvedLineKeepsItsExplanation()
+        If RenreDex.AppMain.MyCT Is Nothing Then RenreDex.AppMain.DA.CreateDefault()
+        Dim g As New GridTHKP
+        g.Data.Rows.Add("", "1", "Chi phí xây dựng", "Gxd", "", "", "1000", "", "", "", 0, 4, "")
+        g.Data.Rows.Add("", "2", "Chi phí khảo sát", "Gks", "Theo hợp đồng", "", Cell("=#KhaoSat"), "", "", "", 0, 5, "")
+        g.RefreshMe()
+        Assert.Equal("Theo hợp đồng", New MiraLio.WelroVan.Range(0, 0, Converts.ToStr(g(5)(g.ColIndex_DienGiaiCongThuc), "")).Value)
+    End Sub
+
+    ' The total row of the equipment sheet sums its column from row 12 down to the row above it.
+    <Fact>
+    Public Sub THCPTB_TotalRowSumsTheLinesAboveIt()
+        If RenreDex.AppMain.MyCT Is Nothing Then RenreDex.AppMain.DA.CreateDefault()
+        Dim sp As String = ConstDefinition.sp_iDataRow
+        RenreDex.AppMain.MyCT.Infos.Item("CPTBs", "", True) = String.Join(sp, New String() {"011", "", "1", "Máy bơm", "cái", "2", "100",
+            Cell("=F12*10%"), "", "", "", "", "TB", "11", "0", ""})
+        Dim g As New GridTHCPTB
+        g.FillAndDraw()
+        Dim total As New MiraLio.WelroVan.Range(0, 0, Converts.ToStr(g.Data.Rows.Find(12)("TTTT"), ""))
+        Assert.Equal("=SUM(I12:I12)", total.Formula)
+        Assert.Equal(200.0, Converts.ToDbl(total.Value, 0), 6)
+    End Sub
 End Class
