@@ -549,4 +549,26 @@ Public Class CuocOtoSheetTests
         Assert.Equal("", shown)
     End Sub
 
+    ' Under "Cộng cước VC" the cement's freight is its road, river and manual freight: the river freight the river sheet
+    ' hands on (300) is in the value and in the formula of its freight total (=M+N+P), and the site price adds it.
+    <Fact>
+    Public Sub UnderCongCuocVCTheFreightTotalFormulaTakesTheRiverFreight()
+        Dim shown As String = OnMainWindow(
+            Sub(f)
+                Dim vl As RenreDex.uVatLieuQT = f.UMainContents1.UHMEditor1.UVatLieu1
+                ShowTab(f, "n_hm0", "GiaVL")
+                Dim g As RenreDex.GridGiaVLQT = vl.GridGiaVL1
+                g.opt_CuocVC.PerformClick()
+                Dim sp As String = ConstDefinition.sp_iDataRow
+                vl.CuocSongValues = New Hashtable From {{"X1" & sp & "Xi măng PC30" & sp & "tấn", "300" & sp & "6"}}
+                vl.CotTongCuocSong = "K"
+                g.FillData()
+                Dim X1 As DataRow = g.Data.Select("MSVT='X1'")(0)
+                Dim r As Integer = CInt(X1("RowIndex")) + 1
+                Assert.Equal(300.0, Value(X1(g.ColIndex_TongCuocVC)), 6)
+                Assert.Equal("=M" & r & "+N" & r & "+P" & r, New MiraLio.WelroVan.Range(0, 0, CStr(X1(g.ColIndex_TongCuocVC))).Formula)
+                Assert.Equal(1300.0, Value(X1("GiaHT")), 6)
+            End Sub, {New ElriNia.cHP("", "X1", "", "Xi măng PC30", "tấn", 0.3, 1000, 1000, 1000, "VL", "", "", "")})
+        Assert.Equal("", shown)
+    End Sub
 End Class
