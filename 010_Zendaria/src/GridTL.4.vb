@@ -390,7 +390,7 @@ Partial Friend Class GridTL
             StartColumn = SheetView.HScrollMap(SheetView.HScrollMapLength - 3)
             RangeSelected.ColumnIndex = SheetView.HScrollMap(SheetView.HScrollMapLength - 1)
             Lock_HScrollBar1_ValueChanged = True
-            HScrollBar1.Value = SheetView.HScrollMapLength - 1
+            HScrollBar1.Value = SheetView.HScrollMapIndexes(StartColumn)
             Lock_HScrollBar1_ValueChanged = False
             Draw()
         Catch ex As Exception

@@ -864,7 +864,7 @@ Public Class Sheet
             startColumnIndex = hScrollMap(HScrollMapLength - 3)
             RangeSelected.ColumnIndex = hScrollMap(HScrollMapLength - 1)
             lock_HScrollBar1_ValueChanged = True
-            hScrollBar1.Value = HScrollMapLength - 1
+            hScrollBar1.Value = hScrollMapIndexes(startColumnIndex)
             lock_HScrollBar1_ValueChanged = False
             Draw()
         Catch ex As Exception
