@@ -328,12 +328,13 @@ Partial Public Class GridTHM
 
             ' Exactly one mnu_Bang* item is checked: the one whose Name equals the stored view
             ' name.
+            Dim tenBang As String = If(CurentHM Is Nothing, "", Converts.ToStr(CurentHM.getProperties.Item("THM.TenMnuBangDangXem", , True)))
             For i As Integer = 0 To CMS_Grid.Items.Count - 1
                 If CMS_Grid.Items.Item(i).Name.StartsWith("mnu_Bang") Then
-                    TryCast(CMS_Grid.Items.Item(i), ToolStripMenuItem).Checked = CMS_Grid.Items.Item(i).Name = TenMnuBangDangXem
+                    TryCast(CMS_Grid.Items.Item(i), ToolStripMenuItem).Checked = CMS_Grid.Items.Item(i).Name = tenBang
                 End If
             Next
-            If TenMnuBangDangXem = "" Then mnu_BangKhac.Checked = True
+            If tenBang = "" Then mnu_BangKhac.Checked = True
 
             ' The price-compensation view and the full on-site view can only be picked when the
             ' machine price method is Mot_Don_gia.

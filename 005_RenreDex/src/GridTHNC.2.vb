@@ -295,12 +295,13 @@ Partial Public Class GridTHNC
             mnu_HienDVCV.Checked = chk_HienDVCV.Checked
             ' Only items whose names start with mnu_Bang are treated as preset views, and just the
             ' stored one is checked.
+            Dim tenBang As String = Converts.ToStr(CurentHM.getProperties().Item("THNC.TenMnuBangDangXem"))
             For i As Integer = 0 To CMS_Grid.Items.Count - 1
                 If CMS_Grid.Items.Item(i).Name.StartsWith("mnu_Bang") Then
-                    TryCast(CMS_Grid.Items(i), ToolStripMenuItem).Checked = (CMS_Grid.Items(i).Name = TenMnuBangDangXem)
+                    TryCast(CMS_Grid.Items(i), ToolStripMenuItem).Checked = (CMS_Grid.Items(i).Name = tenBang)
                 End If
             Next
-            If TenMnuBangDangXem = "" Then
+            If tenBang = "" Then
                 mnu_BangKhac.Checked = True
             End If
             ' The detailed site-price view is enabled only when labour price is calculated by the

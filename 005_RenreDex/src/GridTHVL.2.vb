@@ -377,12 +377,13 @@ Partial Public Class GridTHVL
 
             ' Every item whose name starts with "mnu_Bang" is checked only when its name equals
             ' the current layout name, so at most one preset shows as checked.
+            Dim tenBang As String = ToStr(AppMain.CurentHM.getProperties().Item("THVL.TenMnuBangDangXem", "", True), "")
             For i As Integer = 0 To CMS_Grid.Items.Count - 1
                 If CMS_Grid.Items(i).Name.StartsWith("mnu_Bang") Then
-                    TryCast(CMS_Grid.Items(i), System.Windows.Forms.ToolStripMenuItem).Checked = CMS_Grid.Items(i).Name = TenMnuBangDangXem
+                    TryCast(CMS_Grid.Items(i), System.Windows.Forms.ToolStripMenuItem).Checked = CMS_Grid.Items(i).Name = tenBang
                 End If
             Next
-            If TenMnuBangDangXem = "" Then
+            If tenBang = "" Then
                 mnu_BangKhac.Checked = True
             End If
         Catch ex As Exception
