@@ -555,14 +555,14 @@ NEXT0:
                 ' event.
                 If R.ColumnCount + R.RowCount = 2 Then
                     If Me.RowCount > 0 Then
-                        If Me.RangeSelected.RowIndex > 4 Then
-                            RaiseEvent RangeSelectionChanged(mMath.ABCHex(Me.RangeSelected.ColumnIndex) & Me.RangeSelected.RowIndex + 1, Me.DataRow(Me.RangeSelected.RowIndex), Me.RangeSelected)
+                        If R.RowIndex > 4 Then
+                            RaiseEvent RangeSelectionChanged(mMath.ABCHex(R.ColumnIndex) & R.RowIndex + 1, Me.DataRow(R.RowIndex), R)
                         End If
                     End If
                 Else
                     If Me.RowCount > 0 Then
-                        If Me.RangeSelected.RowIndex > 4 Then
-                            RaiseEvent RangeSelectionChanged(Me.RangeSelected.RowCount & "R x " & Me.RangeSelected.ColumnCount & "C", Me.DataRow(Me.RangeSelected.RowIndex), Me.RangeSelected)
+                        If R.RowIndex > 4 Then
+                            RaiseEvent RangeSelectionChanged(R.RowCount & "R x " & R.ColumnCount & "C", Me.DataRow(R.RowIndex), R)
                         End If
                     End If
                 End If

@@ -489,11 +489,11 @@ Partial Public Class GridTinhGiaMQT
                         ' A single cell reports its address, such as "C10". A larger range reports
                         ' its size, such as "3R x 2C".
                         If R1.ColumnCount + R1.RowCount = 2 Then
-                            If Me.RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then
-                                RaiseEvent RangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & (RangeSelected.RowIndex + 1), DataRow(RangeSelected.RowIndex), RangeSelected)
+                            If Me.RowCount > 0 AndAlso R1.RowIndex > 4 Then
+                                RaiseEvent RangeSelectionChanged(mMath.ABCHex(R1.ColumnIndex) & (R1.RowIndex + 1), DataRow(R1.RowIndex), R1)
                             End If
-                        ElseIf Me.RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then
-                            RaiseEvent RangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", DataRow(RangeSelected.RowIndex), RangeSelected)
+                        ElseIf Me.RowCount > 0 AndAlso R1.RowIndex > 4 Then
+                            RaiseEvent RangeSelectionChanged(R1.RowCount & "R x " & R1.ColumnCount & "C", DataRow(R1.RowIndex), R1)
                         End If
                         If RangeSelected IsNot Nothing AndAlso _
                             (R1.RowIndex <> RangeSelected.RowIndex Or _

@@ -269,11 +269,11 @@ Partial Public MustInherit Class cCuocOtoSheet
                             ' e.g. "3R x 2C".
                             If NewSelected.ColumnCount + NewSelected.RowCount = 2 Then
                                 If Me.RowCount > 0 Then
-                                    If Me.RangeSelected.RowIndex > 4 Then RaiseRangeSelectionChanged(mMath.ABCHex(Me.RangeSelected.ColumnIndex) & Me.RangeSelected.RowIndex + 1, Me.DataRow(Me.RangeSelected.RowIndex), Me.RangeSelected)
+                                    If NewSelected.RowIndex > 4 Then RaiseRangeSelectionChanged(mMath.ABCHex(NewSelected.ColumnIndex) & NewSelected.RowIndex + 1, Me.DataRow(NewSelected.RowIndex), NewSelected)
                                 End If
                             Else
                                 If Me.RowCount > 0 Then
-                                    If Me.RangeSelected.RowIndex > 4 Then RaiseRangeSelectionChanged(Me.RangeSelected.RowCount & "R x " & Me.RangeSelected.ColumnCount & "C", Me.DataRow(Me.RangeSelected.RowIndex), Me.RangeSelected)
+                                    If NewSelected.RowIndex > 4 Then RaiseRangeSelectionChanged(NewSelected.RowCount & "R x " & NewSelected.ColumnCount & "C", Me.DataRow(NewSelected.RowIndex), NewSelected)
                                 End If
                             End If
 

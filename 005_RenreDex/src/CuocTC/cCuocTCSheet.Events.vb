@@ -92,12 +92,12 @@ Partial Public MustInherit Class cCuocTCSheet
                             ' letter plus a 1-based row. Larger ranges are reported as "3R x 2C".
                             If RSTMP.ColumnCount + RSTMP.RowCount = 2 Then
                                 ' Rows 0 to 4 are never reported as a selection.
-                                If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then
-                                    RaiseRangeSelectionChanged(mMath.ABCHex(RangeSelected.ColumnIndex) & RangeSelected.RowIndex + 1, DataRow(RangeSelected.RowIndex), RangeSelected)
+                                If RowCount > 0 AndAlso RSTMP.RowIndex > 4 Then
+                                    RaiseRangeSelectionChanged(mMath.ABCHex(RSTMP.ColumnIndex) & RSTMP.RowIndex + 1, DataRow(RSTMP.RowIndex), RSTMP)
                                 End If
                             Else
-                                If RowCount > 0 AndAlso RangeSelected.RowIndex > 4 Then
-                                    RaiseRangeSelectionChanged(RangeSelected.RowCount & "R x " & RangeSelected.ColumnCount & "C", DataRow(RangeSelected.RowIndex), RangeSelected)
+                                If RowCount > 0 AndAlso RSTMP.RowIndex > 4 Then
+                                    RaiseRangeSelectionChanged(RSTMP.RowCount & "R x " & RSTMP.ColumnCount & "C", DataRow(RSTMP.RowIndex), RSTMP)
                                 End If
                             End If
                         End If
