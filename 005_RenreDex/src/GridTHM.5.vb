@@ -133,6 +133,8 @@ Partial Public Class GridTHM
             chk_HienGG.Checked = True
             chk_HienGG_GiaGoc.Checked = True
             chk_HienGG_TT.Checked = True
+            chk_HienGTB.Checked = False
+            chk_HienCLGTB.Checked = False
 
             ' Price-compensation columns appear only when the item's machine pricing method is
             ' BuGia. Otherwise only the parent box is cleared, and its sub-boxes keep their
