@@ -267,4 +267,23 @@ Public Class SummarySheetTests
             RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
         End Try
     End Sub
+
+    ' The machines' full table after the average-price table: the average-price columns of the one before are
+    ' taken off again, so the full table is the same whichever table was shown before.
+    <Fact>
+    Public Sub THM_FullTableAfterTheAveragePriceTableHidesTheAveragePriceColumns()
+        Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
+        Try
+            RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+            RenreDex.AppMain.HMIndex = 0
+            Dim u As New RenreDex.uMayQT
+            u.GridTHM1.mnu_BangGiaTB_BuGia.PerformClick()
+            Assert.True(u.GridTHM1.chk_HienGTB.Checked)
+            u.GridTHM1.mnu_BangDayDu.PerformClick()
+            Assert.False(u.GridTHM1.chk_HienGTB.Checked)
+            Assert.False(u.GridTHM1.chk_HienCLGTB.Checked)
+        Finally
+            RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
+        End Try
+    End Sub
 End Class
