@@ -456,7 +456,7 @@ MoveDown:
                             RangeSelected.ColumnIndex = ColIndex
                             ' The view starts three rows above the last row, so the last row is
                             ' shown near the top with some context above it.
-                            StartRow = LastRowIndex - 3
+                            StartRow = Max(LastRowIndex - 3, StartDataRow)
                             Draw()
                         Else
                             SheetView.DrawRangeSelected(Pic_Main, gr, RangeSelected, StartRow, False, True)

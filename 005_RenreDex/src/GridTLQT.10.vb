@@ -433,15 +433,15 @@ Partial Public Class GridTLQT
                     End While
 
                     If My.Computer.Keyboard.CtrlKeyDown Then
-                        ' Ctrl+End shows the last four rows and selects the last one (StartRow + 3
-                        ' = LastRowIndex).
-                        Me.StartRow = TLData.LastRowIndex - 3
+                        ' Ctrl+End shows the last four rows and selects the last one; the view never
+                        ' starts above row 5, the first data row.
+                        Me.StartRow = Math.Max(TLData.LastRowIndex - 3, 5)
 
                         Lock_VScrollBar1_ValueChanged = True
                         VScrollBar1.Value = VScrollBar1.Maximum
                         Lock_VScrollBar1_ValueChanged = False
 
-                        RangeSelected.RowIndex = Me.StartRow + 3
+                        RangeSelected.RowIndex = TLData.LastRowIndex
                         RangeSelected.ColumnIndex = ColIndex
                         Me.Draw()
                     Else
