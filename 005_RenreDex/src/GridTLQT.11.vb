@@ -457,8 +457,8 @@ Partial Public Class GridTLQT
             AppMain.MyGD.VL_CuocOto588_HasLoaded = False
 
             Dim U As MiraLio.EtaUnReDo.cEtaUnReDoItem = Nothing
-            ' The snapshot is taken before the dialog opens. Store still runs when the dialog is
-            ' cancelled or the recalculation fails, recording an unchanged table.
+            ' The snapshot is taken before the dialog opens. Store runs only when the dialog is
+            ' confirmed, also when the recalculation fails.
             U = New MiraLio.EtaUnReDo.cEtaUnReDoItem("", "DataTable", "", "", MiraLio.EtaDataTable.mDataTable.Clone(Me.TLData.Data, "GridTL"), Nothing, Nothing)
             If MiraLio.EtaDataTable.mDataTable.OutOfMemory = True Then
                 Me._UnRedo.Clear(True, True)
@@ -532,8 +532,8 @@ Partial Public Class GridTLQT
                     Me.DoRangeSelectionChanged()
                 End If
 
+                Me._UnRedo.Store(U, MiraLio.EtaDataTable.mDataTable.Clone(Me.TLData.Data, "GridTL"))
             End If
-            Me._UnRedo.Store(U, MiraLio.EtaDataTable.mDataTable.Clone(Me.TLData.Data, "GridTL"))
 
         Catch ex As Exception
             mEEr.Report(ex, "GridTL.mnu_TinhLaiDGCT_Click", "", Nothing)
