@@ -217,8 +217,8 @@ Partial Public Class GridTLQT
     ''' For every CTVT row whose VTGroup is not 'TT', this copies GiaTB into AppMain.MyGD.GiaTBs
     ''' under the trimmed, upper-cased MSVT, but only when GiaTB differs from GiaGoc. For example,
     ''' MSVT " xm01 " with GiaGoc 1000 and GiaTB 1200 gives GiaTBs("XM01") = 1200. If GiaTB were
-    ''' 1000, nothing would be written. Existing keys are overwritten, and entries are never
-    ''' removed. With no matching rows it returns False, and exceptions are swallowed.
+    ''' 1000, an existing entry would be removed. Existing keys are overwritten. With no
+    ''' matching rows it returns False, and exceptions are swallowed.
     ''' </summary>
     Private Function GiaTBs_Save() As Boolean
         Try
@@ -243,6 +243,8 @@ Partial Public Class GridTLQT
                             Else
                                 AppMain.MyGD.GiaTBs(MSVT) = GiaTB
                             End If
+                        ElseIf AppMain.MyGD.GiaTBs.ContainsKey(MSVT) Then
+                            AppMain.MyGD.GiaTBs.Remove(MSVT)
                         End If
 
                     End With
