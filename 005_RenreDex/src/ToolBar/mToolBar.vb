@@ -60,7 +60,7 @@ Namespace ToolBar
             Try
                 Dim G As GridTLQT = AppMain.MyHMEditor.UTienLuong1.GridTL1
                 If G Is Nothing OrElse G.TLData Is Nothing OrElse G.RangeSelected Is Nothing Then Exit Sub
-                Dim frm As New frmChuyenDoiPC
+                Using frm As New frmChuyenDoiPC
                 If frm.ShowDialog() <> DialogResult.OK Then Exit Sub
                 Dim rg As MiraLio.WelroVan.Range = G.RangeSelected
                 If frm.DoiPCVuaAllCV Then rg = New MiraLio.WelroVan.Range(5, 0, G.TLData.LastRowIndex - 4, 1)
@@ -71,6 +71,7 @@ Namespace ToolBar
                     AppMain.DA.Changed = True
                     G.Draw()
                 End If
+                End Using
             Catch ex As Exception
                 BrameNix.mEEr.Report(ex, "mToolBar.GridTL_mnu_ChuyenDoiPC_Click", "", Nothing)
             End Try
