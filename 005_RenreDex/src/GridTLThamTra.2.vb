@@ -594,9 +594,9 @@ Partial Class GridTLThamTra
             For I As Integer = 0 To RowData.Length - 1
                 ColData = Split(RowData(I), vbTab)
                 MaxCol = Math.Max(MaxCol, ColData.Length)
-                ' Skips a trailing single-cell line once earlier lines had several cells.
-                ' Clipboard text ending in CRLF leaves such a line.
-                If I = RowData.Length - 1 AndAlso ColData.Length = 1 AndAlso MaxCol > 1 Then
+                ' Skips a trailing single-cell line once earlier lines had several cells, or
+                ' when it is empty. Clipboard text ending in CRLF leaves such a line.
+                If I = RowData.Length - 1 AndAlso ColData.Length = 1 AndAlso (MaxCol > 1 OrElse ColData(0) = "") Then
                     'Dong cuoi cung, chi co mot Text
                     Exit For
                 End If
