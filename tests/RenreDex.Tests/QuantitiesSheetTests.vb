@@ -317,4 +317,34 @@ Public Class QuantitiesSheetTests
     End Using
   End Sub
 
+  ' A one-column block pasted with its closing line break (as text copied from a sheet ends) fills its cells and
+  ' leaves the cell below it as it was.
+  <Fact>
+  Public Sub AOneColumnPasteEndingInALineBreakLeavesTheCellBelow()
+    Dim g As New RenreDex.GridTLThamTra
+    For i As Integer = 0 To 7
+      g.RowAdd()
+    Next
+    g(6)("MSCV") = "AF.11111"
+    g.RangeSelected = New MiraLio.WelroVan.Range(5, g(5).Table.Columns("MSCV").Ordinal, 1, 1)
+    Clipboard.SetText("AB.11312" & vbCrLf)
+    g.Paste()
+    Assert.Equal("AB.11312", g(5)("MSCV"))
+    Assert.Equal("AF.11111", g(6)("MSCV"))
+  End Sub
+
+  ' Two works chosen in the work list for a row just above a filled one take the row and one inserted below it:
+  ' the filled row moves down, none is written over.
+  <Fact>
+  Public Sub WorksChosenAboveAFilledRowPushItDown()
+    Using s As New SheetOnScreen
+      s.Type(6, 2, "AB.11111")
+      s.Sheet.GotoCell(5, 2)
+      Dim cv As ElriNia.CongViec = RenreDex.DGCollection.DGCollect.getDonGias("AB.11111")
+      GetType(RenreDex.GridTLQT).GetMethod("UTraCV1_CVSelected", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(s.Sheet, {New List(Of ElriNia.CongViec) From {cv, cv}})
+      Assert.Equal(3, AppMain.MyGD.TLData.Data.Select("MSCV='AB.11111'").Length)
+      Assert.Equal("AB.11111", AppMain.MyGD.TLData(7)("MSCV"))
+    End Using
+  End Sub
+
 End Class
