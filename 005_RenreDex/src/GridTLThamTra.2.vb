@@ -602,6 +602,7 @@ Partial Class GridTLThamTra
                 End If
 
                 For J As Integer = 0 To ColData.Length - 1
+                    If C + J > _Data.Columns.Count - 1 Then Exit For
                     ' Grid rows map to table rows by subtracting StartDataRow.
                     _Data.Rows(R + I - StartDataRow)(C + J) = ColData(J)
                 Next

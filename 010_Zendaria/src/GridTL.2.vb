@@ -547,6 +547,7 @@ Partial Friend Class GridTL
                     If (Child.Length = 1) AndAlso ((MaxCol > 1) OrElse (Child(0) = "")) Then Exit For
                 End If
                 For ic As Int32 = 0 To Child.Length - 1
+                    If iCol + ic > _Data.Columns.Count - 1 Then Exit For
                     ' Grid rows map to DataTable rows by subtracting StartDataRow. Example:
                     ' StartDataRow 5 and grid row 7 write to _Data.Rows(2). If an index is out of
                     ' range, the rows already written stay written, and nothing is redrawn.
