@@ -271,7 +271,7 @@ Partial Class GridTLThamTra
         Dim Row2 As Integer = Math.Max(R1.BottomRowIndex, R2.BottomRowIndex)
         Dim Col1 As Integer = Math.Min(R1.ColumnIndex, R2.ColumnIndex)
         Dim Col2 As Integer = Math.Max(R1.RightColumnIndex, R2.RightColumnIndex)
-        R3 = New Range(Row1, Col1, Row2 - Row1, Col2 - Col1)
+        R3 = New Range(Row1, Col1, Row2 - Row1 + 1, Col2 - Col1 + 1)
         R3.Rectangle = SheetView.GetRectangle(R3)
         Return R3
     End Function
