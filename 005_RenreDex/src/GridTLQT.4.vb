@@ -181,8 +181,8 @@ Partial Public Class GridTLQT
             Text = RowIndex
             R = New Rectangle(-2, Top, RowHeaderWidth + 4, rHeight)
             gr.DrawString(Text + 1, mFonts.HeaderFont, Brushes.Black, R, mStringFormats.StrFormatBottomCenter)
-            gr.DrawLine(AppMain.GridPen, Me.Left + 1, Top, LastColumnRight, Top)
-            gr.DrawLine(AppMain.GridPen, Me.Left + 1, Top + rHeight, LastColumnRight, Top + rHeight)
+            gr.DrawLine(AppMain.GridPen, 1, Top, LastColumnRight, Top)
+            gr.DrawLine(AppMain.GridPen, 1, Top + rHeight, LastColumnRight, Top + rHeight)
             Dim Left As Integer = RowHeaderWidth
             If Columns(0).Width > 0 Then
                 Left += Columns(0).Width
