@@ -59,6 +59,7 @@ Partial Public Class GridTL
     Private Function AutoGotoCell() As Boolean
         Try
             If RangeSelected Is Nothing Then
+                RangeSelected = New MiraLio.WelroVan.Range(5, 2, 1, 1)
                 RangeSelected.RowIndex = 5
                 RangeSelected.ColumnIndex = 2
                 RangeSelected.Rectangle = GetRectangle(RangeSelected)
