@@ -132,16 +132,17 @@ Partial Public Class GridTLQT
     Private Sub DrawHeaders()
         Try
             If rTieuDeBang Is Nothing Then InitHeaderRanges()
-            gr.FillRectangle(New SolidBrush(HeaderBackColor), New Rectangle(0, 0, PicSize.Width, ColumnHeaderHeight))
-            gr.DrawRectangle(HeaderGridPen, New Rectangle(0, 0, PicSize.Width, ColumnHeaderHeight))
-            gr.FillRectangle(New SolidBrush(HeaderBackColor), New Rectangle(0, 0, RowHeaderWidth, PicSize.Height))
+            Using HeaderBrush As New SolidBrush(HeaderBackColor)
+                gr.FillRectangle(HeaderBrush, New Rectangle(0, 0, PicSize.Width, ColumnHeaderHeight))
+                gr.DrawRectangle(HeaderGridPen, New Rectangle(0, 0, PicSize.Width, ColumnHeaderHeight))
+                gr.FillRectangle(HeaderBrush, New Rectangle(0, 0, RowHeaderWidth, PicSize.Height))
+            End Using
             gr.DrawRectangle(HeaderGridPen, New Rectangle(0, 0, RowHeaderWidth, PicSize.Height))
             For i As Integer = 0 To 4
                 ReDrawRowHeaderCell(gr, i, RowTops(i), RowHeaderWidth, RowHeights(i))
             Next
-            Dim white As New SolidBrush(Color.White)
             For Each r As Range In New Range() {rTieuDeBang, rTenCongTrinh, rTenHangMuc}
-                gr.FillRectangle(white, r.Rectangle)
+                gr.FillRectangle(Brushes.White, r.Rectangle)
                 r.Draw(gr, False)
             Next
             For Each r As Range In New Range() {rDienGiaiKL, rDonGia, rThanhTien, rHeSoDieuChinh}

@@ -43,6 +43,7 @@ Partial Class GridTLThamTra
         Dim HeaderBrush As New SolidBrush(Color.FromArgb(239, 235, 222))
         gr.FillRectangle(HeaderBrush, 0, 0, PicSize.Width, ColumnHeaderHeight)
         gr.FillRectangle(HeaderBrush, 0, 0, RowHeaderWidth, PicSize.Height)
+        HeaderBrush.Dispose()
         gr.DrawLine(HeaderGridPen, 0, ColumnHeaderHeight, PicSize.Width, ColumnHeaderHeight)
         gr.DrawLine(HeaderGridPen, RowHeaderWidth, 0, RowHeaderWidth, PicSize.Height)
         SheetView.SetColumns(ColWidths, RowHeaderWidth, StartColumn)
@@ -128,7 +129,11 @@ Partial Class GridTLThamTra
         Next
         For Each r As Range In cells
             r.Rectangle = New Rectangle(r.Rectangle.Left, T, r.Rectangle.Width, H)
-            If r.BackColor.A > 0 AndAlso r.BackColor <> Color.White Then gr.FillRectangle(New SolidBrush(r.BackColor), r.Rectangle)
+            If r.BackColor.A > 0 AndAlso r.BackColor <> Color.White Then
+                Using CellBrush As New SolidBrush(r.BackColor)
+                    gr.FillRectangle(CellBrush, r.Rectangle)
+                End Using
+            End If
             r.Draw(gr, False)
             gr.DrawRectangle(Pens.Silver, r.Rectangle)
         Next
