@@ -347,4 +347,34 @@ Public Class QuantitiesSheetTests
     End Using
   End Sub
 
+  ' A unit price typed as a formula whose number has one thousands dot and one decimal comma keeps its number (and
+  ' its "="), so the amount is worked out from it.
+  <Fact>
+  Public Sub AUnitPriceFormulaWithAThousandsDotAndADecimalCommaKeepsItsNumber()
+    Using s As New SheetOnScreen
+      s.Type(5, 2, "AB.11111")
+      s.Type(5, 12, "2")
+      s.Type(5, 15, "=1.234,5")
+      Assert.Equal(1234.5, s.Value(5, "DGNC"), 6)
+      Assert.Equal(2469.0, s.Value(5, "GTNC"), 6)
+    End Using
+  End Sub
+
+  ' The review (Thẩm tra) also compares the sheet's last work: its quantity 5 against the 6 that the description
+  ' below it gives marks it as an error.
+  <Fact>
+  Public Sub TheReviewComparesTheLastWorksQuantityWithItsDescription()
+    Using frm As New RenreDex.frmThamTra
+      Dim g As RenreDex.GridTLThamTra = frm.UTienLuongThamTra1.GridTL1
+      For i As Integer = 0 To 6
+        g.RowAdd()
+      Next
+      g(5)("MSCV") = "AB.11111"
+      g(5)("KL") = "5"
+      g(6)("TenCV") = "2*3"
+      g.ThamTra()
+      Assert.Equal("Error", g(5)("State"))
+    End Using
+  End Sub
+
 End Class
