@@ -13,10 +13,10 @@ Partial Friend Class GridTL
         ' HM, THM, T and T* are exact matches, but any code starting with * or # is also skipped.
         If (MSCV = "HM") OrElse (MSCV = "THM") OrElse (MSCV = "T") OrElse (MSCV = "T*") OrElse (MSCV.StartsWith("*")) OrElse (MSCV.StartsWith("#")) Then Exit Sub
         Dim STT As Integer = DR("RowIndex")
-        Dim Filter As String = "(RowIndex>" & STT & ")AND(MSCV<>'')"
+        Dim Filter As String = "(RowIndex>" & STT & ")"
         Dim DRs() As DataRow = _Data.Select(Filter, "RowIndex")
         If DRs Is Nothing Then Exit Sub
-        ' If no row after this one has a code, the item is left unchecked.
+        ' If no row follows this one, the item is left unchecked.
         If DRs.Length = 0 Then Exit Sub
         Dim sText As String
         Dim I As Integer = -1
