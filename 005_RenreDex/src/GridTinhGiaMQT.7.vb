@@ -51,6 +51,7 @@ Partial Public Class GridTinhGiaMQT
             UApGiaTBList.Dispose()
             UApGiaTBList = Nothing
         Catch ex As Exception
+            ReportError(ex, "GridTinhGiaM.mnu_LoadGiaNL_Click")
         End Try
     End Sub
     ''' <summary>
