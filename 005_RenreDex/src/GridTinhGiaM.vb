@@ -215,6 +215,7 @@ Partial Public Class GridTinhGiaM
                         infoTen = ""
                         infoDVT = ""
                         GiaNC = 0
+                        IsCanHSPhu = False
                         nlht = stemp(1).Trim.ToUpper
                         SoCaNL = Converts.ToDbl(stemp(2), 0)
 
@@ -358,9 +359,9 @@ Partial Public Class GridTinhGiaM
                         End If
 
 
-                        ' IsCanHSPhu is never reset in this loop, so once one entry takes its name
-                        ' from the estimate, every later entry also takes its price from there. A
-                        ' price of zero or less has the same fallback.
+                        ' An entry whose name came from the estimate takes its price from there
+                        ' (IsCanHSPhu is set per entry). A price of zero or less has the same
+                        ' fallback.
                         If IsCanHSPhu Or GiaNC <= 0 Then GiaNC = Converts.ToDbl(MyCT.Infos("GiaHT." & MaNC, "", False), 0) 'Bổ sung lấy giá theo Dtoan.
 
                         ' The first price recorded for a code is kept.
