@@ -426,11 +426,13 @@ Partial Public Class GridTLQT
             idx1 = StrFormula.IndexOf("«")
             If idx1 < 0 Then Exit Do
             idx2 = StrFormula.IndexOf("»", idx1)
-            TempID = ToInt(StrFormula.Substring(idx1 + 1, idx2 - idx1 - 1), 0)
+            If idx2 < 0 Then Exit Do
+            Dim sID As String = StrFormula.Substring(idx1 + 1, idx2 - idx1 - 1)
+            TempID = ToInt(sID, 0)
             TempRowIndex = IDFormula.mIDFormula.GetRowIndex(TLData.Data, TempID)
             ' Replace rewrites every copy of the same token at once, so the loop ends when no « is
             ' left.
-            StrFormula = StrFormula.Replace("«" & TempID & "»", TempRowIndex + ChenhLech + 1)
+            StrFormula = StrFormula.Replace("«" & sID & "»", TempRowIndex + ChenhLech + 1)
         Loop
         ' The rebuilt formula must start with "=" before being put back into the cell.
         If StrFormula.StartsWith("=") = False Then StrFormula = "=" & StrFormula
