@@ -24,7 +24,12 @@ Module TT152019VL
             MessageBox.Show("Tên file không được để trống: " + fileName) : Wbv.Dispose() : Return False
         Else
             If Not System.IO.File.Exists(fileName) Then MessageBox.Show("Không tìm thấy file: " + fileName) : Wbv.Dispose() : Return False
-            Wbv.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbookSet.Workbooks.OpenFromStream(IOExcel.Excel.Read(fileName))
+            Try
+                Wbv.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbookSet.Workbooks.OpenFromStream(IOExcel.Excel.Read(fileName))
+            Catch
+                Wbv.Dispose()
+                Throw
+            End Try
         End If
         ' The lock is held while cells are read. Finally releases it and disposes the view on
         ' every path, including the early Return False.

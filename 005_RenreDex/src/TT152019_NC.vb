@@ -20,16 +20,21 @@ Module TT152019NC
         Dim Wbv As New WorkbookView()
         ' An empty name, EVN234.xls or TT132021NC.xls is treated as a file in the data folder. Any
         ' other name must be a full path.
-        If Not String.IsNullOrEmpty(fileName) AndAlso fileName <> "EVN234.xls" AndAlso fileName <> "TT132021NC.xls" Then
-            If Not System.IO.File.Exists(fileName) Then MessageBox.Show("Không tìm thấy file: " + fileName) : Return False
-            Wbv.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbookSet.Workbooks.OpenFromStream(IOExcel.Excel.Read(fileName))
-        Else
-            ' An empty name falls back to the default TT152019NC.xls table.
-            If String.IsNullOrEmpty(fileName) Then fileName = "TT152019NC.xls"
-            Dim filePath As String = BrameNix.ZentaLio.PathData() & fileName
-            If Not System.IO.File.Exists(filePath) Then MessageBox.Show("Không tìm thấy file: " + fileName) : Return False
-            Wbv.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbook(filePath, AppMain.MyCultureInfo)
-        End If
+        Try
+            If Not String.IsNullOrEmpty(fileName) AndAlso fileName <> "EVN234.xls" AndAlso fileName <> "TT132021NC.xls" Then
+                If Not System.IO.File.Exists(fileName) Then MessageBox.Show("Không tìm thấy file: " + fileName) : Wbv.Dispose() : Return False
+                Wbv.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbookSet.Workbooks.OpenFromStream(IOExcel.Excel.Read(fileName))
+            Else
+                ' An empty name falls back to the default TT152019NC.xls table.
+                If String.IsNullOrEmpty(fileName) Then fileName = "TT152019NC.xls"
+                Dim filePath As String = BrameNix.ZentaLio.PathData() & fileName
+                If Not System.IO.File.Exists(filePath) Then MessageBox.Show("Không tìm thấy file: " + fileName) : Wbv.Dispose() : Return False
+                Wbv.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbook(filePath, AppMain.MyCultureInfo)
+            End If
+        Catch
+            Wbv.Dispose()
+            Throw
+        End Try
         Wbv.GetLock()
         Try
             ' This reads the first worksheet, not the active sheet as the other tables do.
