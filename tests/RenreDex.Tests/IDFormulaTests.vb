@@ -24,4 +24,14 @@ Public Class IDFormulaTests
     ' A reference to a row that is not in the table gets id -1.
     Assert.Equal("E«-1»", RenreDex.IDFormula.mIDFormula.ConvertFormulaToIDFormula(t, "E9"))
   End Sub
+
+  ' An id written with a leading zero names its row as the plain id does (the conversion never ended).
+  <Fact>
+  Public Sub AnIdWithALeadingZeroNamesItsRow()
+    Dim t As DataTable = Table()
+    Dim Conversion = Threading.Tasks.Task.Run(Function() RenreDex.IDFormula.mIDFormula.ConvertIDFormulaToFormula(t, "=B«011»*2"))
+    Assert.True(Conversion.Wait(10000))
+    Assert.Equal("B2*2", Conversion.Result)
+  End Sub
+
 End Class
