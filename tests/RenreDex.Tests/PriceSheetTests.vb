@@ -1080,4 +1080,37 @@ Public Class PriceSheetTests
     End Try
   End Sub
 
+  ' The mixer's norm in the project (under TT062010, which no machine table rewrites) lists first an operator the
+  ' project names (its name and price in the project's infos), then the book's N1307: N1307 keeps the price worked out
+  ' for it (it took the project's price for its code, 0).
+  <Fact>
+  Public Sub AMachinesBookOperatorKeepsItsPriceAfterAnOperatorTheProjectNames()
+    WithMachineSheet(
+      Sub(g)
+        Dim Price As Double = MiraLio.GetCellDouble(CStr(MachineRow(g, "N1307")("Gia")), 0)
+        Assert.True(Price > 0)
+        AppMain.MyGD.VanBanTinhGiaCM = "TT062010"
+        RenreDex.Zendaria.Mays.mMays.ChuoiDinhMucMay(AppMain.MyCT, "M1201", "TT062010") = "62000000;200;1;0.18;0.06;0.05///;NX01;1;C;NC;;\\\;N1307;1;C;NC;;\\\;Đ;10.8;C;NL;;"
+        AppMain.MyCT.Infos.Item("TenVT.NX01", "", True) = "Thợ lái"
+        AppMain.MyCT.Infos.Item("GiaHT.NX01", "", True) = "300000"
+        g.FillData()
+        Assert.Equal(300000.0, MiraLio.GetCellDouble(CStr(MachineRow(g, "NX01")("Gia")), 0))
+        Assert.Equal(Price, MiraLio.GetCellDouble(CStr(MachineRow(g, "N1307")("Gia")), 0))
+      End Sub)
+  End Sub
+
+  ' Shifts a year typed with a decimal comma for the mixer (as the editor shows a decimal) are 200.5, not 2005.
+  <Fact>
+  Public Sub ShiftsAYearTypedWithADecimalCommaKeepTheirFraction()
+    WithMachineSheet(
+      Sub(g)
+        g.GotoCell(CInt(MachineRow(g, "M1201")("RowIndex")), g.ColIndex_SoCaTrenNam)
+        GetType(RenreDex.GridTinhGiaMQT).GetMethod("BeginEdit", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {True})
+        g.txt_Focus.Text = "200,5"
+        Assert.Equal("", BoxesShownBy(Sub() GetType(Windows.Forms.Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g.txt_Focus, {New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.Enter)}), True))
+        g.FillData()
+        Assert.Equal(200.5, MiraLio.GetCellDouble(CStr(MachineRow(g, "M1201")("SoCaTrenNam")), 0))
+      End Sub)
+  End Sub
+
 End Class
