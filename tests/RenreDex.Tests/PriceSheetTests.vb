@@ -1113,4 +1113,21 @@ Public Class PriceSheetTests
       End Sub)
   End Sub
 
+  ' The machine code map (Data\mapMaMayTT.txt) written with lower-case codes, one of them twice: it loads, and a code
+  ' is found whatever its case, by the first of its lines.
+  <Fact>
+  Public Sub TheMachineCodeMapFindsALowerCaseCodeWrittenTwice()
+    Dim f As String = BrameNix.ZentaLio.PathData() & "mapMaMayTT.txt"
+    Dim Cache As Reflection.FieldInfo = GetType(RenreDex.MapFileMaMayTT).GetField("_row", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+    IO.File.WriteAllLines(f, {"Mã|TT11", "m101|M1.0101", "m101|M1.0102"})
+    Try
+      Cache.SetValue(Nothing, Nothing)
+      Assert.Equal("M1.0101", RenreDex.MapFileMaMayTT.GetMaTT("M101", 1))
+      Assert.Equal("M1.0101", RenreDex.MapFileMaMayTT.GetMaTT("m101", 1))
+    Finally
+      Cache.SetValue(Nothing, Nothing)
+      IO.File.Delete(f)
+    End Try
+  End Sub
+
 End Class
