@@ -375,7 +375,7 @@ Namespace WeltaFen
                                         Dim sTPHP1 As String = arrRows(iRowIndex + 1).Item("ThanhPhanHP")
                                         eRange = New WelroVan.Range(1, 1, sTPHP1)
                                         sTPHP1 = Converts.ToStr(eRange.Value, "")
-                                        If Not sTPHP1.EndsWith("theo đơn giá") Then
+                                        If GridChietTinh_CVTongHop_Parent_RowIndex > 0 AndAlso Not sTPHP1.EndsWith("theo đơn giá") Then
                                             wsTL.Cells(GridChietTinh_CVTongHop_Parent_RowIndex, 13).Formula = "='Chiết tính'!J" & (RowIndex + 1)
                                         End If
                                     End If
@@ -385,7 +385,7 @@ Namespace WeltaFen
                                         Dim sTPHP1 As String = arrRows(iRowIndex + 1).Item("ThanhPhanHP")
                                         eRange = New WelroVan.Range(1, 1, sTPHP1)
                                         sTPHP1 = Converts.ToStr(eRange.Value, "")
-                                        If Not sTPHP1.EndsWith("theo đơn giá") Then
+                                        If GridChietTinh_CVTongHop_Parent_RowIndex > 0 AndAlso Not sTPHP1.EndsWith("theo đơn giá") Then
                                             wsTL.Cells(GridChietTinh_CVTongHop_Parent_RowIndex, 14).Formula = "='Chiết tính'!J" & (RowIndex + 1)
                                         End If
                                     End If
@@ -411,7 +411,7 @@ Namespace WeltaFen
                                         Dim sTPHP1 As String = arrRows(iRowIndex + 1).Item("ThanhPhanHP")
                                         eRange = New WelroVan.Range(1, 1, sTPHP1)
                                         sTPHP1 = Converts.ToStr(eRange.Value, "")
-                                        If Not sTPHP1.EndsWith("theo đơn giá") Then
+                                        If GridChietTinh_CVTongHop_Parent_RowIndex > 0 AndAlso Not sTPHP1.EndsWith("theo đơn giá") Then
                                             wsTL.Cells(GridChietTinh_CVTongHop_Parent_RowIndex, 15).Formula = "='Chiết tính'!J" & (RowIndex + 1)
                                         End If
                                     End If
@@ -454,7 +454,7 @@ Namespace WeltaFen
                                         Dim sTPHP1 As String = arrRows(iRowIndex + 1).Item("ThanhPhanHP")
                                         eRange = New WelroVan.Range(1, 1, sTPHP1)
                                         sTPHP1 = Converts.ToStr(eRange.Value, "")
-                                        If Not sTPHP1.EndsWith("theo đơn giá") Then
+                                        If GridChietTinh_CVTongHop_Parent_RowIndex > 0 AndAlso Not sTPHP1.EndsWith("theo đơn giá") Then
                                             wsTL.Cells(GridChietTinh_CVTongHop_Parent_RowIndex, 16).Formula = "='Chiết tính'!J" & (RowIndex + 1)
                                         End If
                                     End If
