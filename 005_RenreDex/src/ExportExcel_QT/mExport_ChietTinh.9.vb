@@ -922,6 +922,7 @@ Namespace ExportExcel_QT
 
                 ' Leaves one blank row before the next item.
                 RowIndex += 1
+                Return True
 
             Catch ex As Exception
                 ' On error RowIndex stays where writing stopped, and the rows already written
