@@ -55,6 +55,7 @@ Module mExport_CuocOto
         ElseIf keys.Length = 1 Then
             Dim ss() As String
             ss = Split(keys(0), sp_iDataRow)
+            If GiaCuoc <> -1 AndAlso mMath.Round(ToDbl(ss(4)), 0) <> mMath.Round(GiaCuoc, 0) Then Return -1
             iHMIndex = ToInt(ss(0))
             Return CuocOto_VTMap(keys(0))
         End If
@@ -94,6 +95,7 @@ Module mExport_CuocOto
         ElseIf keys.Length = 1 Then
             Dim ss() As String
             ss = Split(keys(0), sp_iDataRow)
+            If iHMIndex >= 0 AndAlso Not keys(0).StartsWith(iHMIndex & sp_iDataRow) Then Return -1
             iHMIndex = ToInt(ss(0))
             Return CuocOto_VTMap(keys(0))
         End If
@@ -318,9 +320,10 @@ Module mExport_CuocOto
             If CuocOto_CotTongCuoc.Count > 0 Then
                 Dim keys(CuocOto_CotTongCuoc.Count - 1) As String
                 CuocOto_CotTongCuoc.Values.CopyTo(keys, 0)
-                ' This is a string sort, not a column order: with "W" and "AL" the last key is
-                ' "W". "Y" is used when no item set a column (an item that kept no sheet gives "").
-                Array.Sort(keys)
+                ' Column letters are ordered by length and then as text, so the last key is the
+                ' rightmost column: with "W" and "AL" it is "AL". "Y" is used when no item set a
+                ' column (an item that kept no sheet gives "").
+                Array.Sort(keys, Function(a As String, b As String) If(Len(a) <> Len(b), Len(a).CompareTo(Len(b)), String.CompareOrdinal(a, b)))
                 If keys(keys.Length - 1) <> "" Then CotTongCuoc = keys(keys.Length - 1)
             End If
 
