@@ -59,6 +59,8 @@ Friend Module mZendariaSockets
     Catch ex As Exception
       Call BrameNix.mEEr.Report(ex, "ReceiveByte", "", Nothing)
       Return Nothing
+    Finally
+      If Client IsNot Nothing Then Client.Close()
     End Try
   End Function
 #End Region
@@ -152,6 +154,8 @@ Friend Module mZendariaSockets
     Catch ex As Exception
       Call BrameNix.mEEr.Report(ex, "ReceiveString", "", Nothing)
       Return ""
+    Finally
+      If Client IsNot Nothing Then Client.Close()
     End Try
   End Function
 #End Region
