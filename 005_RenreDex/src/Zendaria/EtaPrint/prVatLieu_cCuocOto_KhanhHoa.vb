@@ -450,7 +450,7 @@ NextRow:        If Height > 0 Then T += Height
                     If Str <> "Hide" AndAlso Width > 1 Then
                         Bound = New Rectangle(X1, T + 1, Width, Height - 1)
                         gr.FillRectangle(AppMain.Brush_ColTitleBG, New Rectangle(X1 + 1, T + 1, Width - 1, Height - 1))
-                        gr.DrawString(Str, mFonts.BaseFonts_11Bold, New SolidBrush(Color.Black), Bound, mStringFormats.StrFormatMiddleCenter)
+                        gr.DrawString(Str, mFonts.BaseFonts_11Bold, Brushes.Black, Bound, mStringFormats.StrFormatMiddleCenter)
                         Bound = New Rectangle(X1, T, Width, Height)
                         gr.DrawLine(Pens.Black, Bound.Right, Bound.Top, Bound.Right, Bound.Bottom) 'o dong dau tien la huong tren
                         X1 += Bound.Width
@@ -475,7 +475,7 @@ NextRow:        If Height > 0 Then T += Height
                             Arr = Split(Str, ConstDefinition.sp_iCell)
                             Str = Arr(0)
                             Bound = New Rectangle(X1, T + 1, Width, Height - 1)
-                            gr.DrawString(Str, mFonts.BaseFonts_11Bold, New SolidBrush(Color.Black), Bound, mStringFormats.StrFormatMiddleCenter)
+                            gr.DrawString(Str, mFonts.BaseFonts_11Bold, Brushes.Black, Bound, mStringFormats.StrFormatMiddleCenter)
                         End If
                         Bound = New Rectangle(X1, T, Width, Height)
                         If Str <> "Hide" Then
