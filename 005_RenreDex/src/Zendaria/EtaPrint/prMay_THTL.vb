@@ -903,6 +903,7 @@ Public Class prMay_THTL
             Me.GridDotPen.Width = 1
 
             Me.Draw(gr, iPageIndex)
+            gr.Dispose()
 
             Return PrnPreView
 

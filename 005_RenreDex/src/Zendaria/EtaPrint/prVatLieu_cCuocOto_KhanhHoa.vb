@@ -875,6 +875,7 @@ NextRow:        If Height > 0 Then T += Height
                 Dim gr As Graphics = Graphics.FromImage(Bmp)
                 GridDotPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Dot : GridDotPen.Width = 1
                 Draw(gr, iPageIndex)
+                gr.Dispose()
                 Return Bmp
             Catch ex As Exception
                 BrameNix.mEEr.Report(ex, "prTienLuong.PreView") : Return Nothing
