@@ -14,4 +14,11 @@ Public Class RenreDexCoreTests
     Assert.False(New cNhanCongs().ContainsNC("", "", ""))
   End Sub
 
+  ' A machine's size in its name ("5 tấn", "10 tấn") moves its fuel class under TT01/2015: below 7.5 t to X1, below 25 t to X2.
+  <Fact>
+  Public Sub AMachinesTonnageInItsNameSetsItsFuelClass()
+    Assert.Equal(";NLX1", RenreDex.Zendaria.Mays.mMays.AutoConvertNCTheoVanBan("TT012015", ";NLX3", "M1", "Ô tô tự đổ 5 tấn"))
+    Assert.Equal(";NLX2", RenreDex.Zendaria.Mays.mMays.AutoConvertNCTheoVanBan("TT012015", ";NLX3", "M1", "Ô tô tự đổ 10 tấn"))
+  End Sub
+
 End Class
