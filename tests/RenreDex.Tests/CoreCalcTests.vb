@@ -46,4 +46,27 @@ Public Class CoreCalcTests
     Assert.Equal(0.0, BrameNix.Converts.ToDbl(tl(0)("GTNC"), -1), 6)
   End Sub
 
+  ' A unit change rescales each price by its own coefficient column: the labour price (=1000*W1) by HSNC (W), not HSVL (V).
+  <Fact>
+  Public Sub AUnitChangeRescalesTheLabourPriceByItsOwnCoefficient()
+    Dim tl As New cTLData(1)
+    tl(0)("MSCV") = "AF.1" : tl(0)("DVTinh") = "m3" : tl(0)("HSVL") = 2 : tl(0)("HSNC") = 4
+    tl(0)("DGNC") = "4000" & BrameNix.ConstDefinition.sp_iCell & "=1000*W1"
+    Assert.True(tl.DoiDonViTinh(tl(0), "100m3", True, True, False, False, 100))
+    Assert.Equal("=10*W1", New MiraLio.WelroVan.Range(1, 1, CStr(tl(0)("DGNC"))).Formula)
+  End Sub
+
+  ' A work's quantity sums its own detail rows only, also when the next work sits on the sheet's last row.
+  <Fact>
+  Public Sub AWorksQuantitySumStopsBeforeTheNextWorkOnTheLastRow()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    Dim tl As New cTLData(3)
+    tl(0)("MSCV") = "AF.1"
+    tl(1)("TenCV") = "Móng: 2*3"
+    tl(2)("MSCV") = "AF.2" : tl(2)("KL") = "7"
+    Assert.True(tl.DatLaiCongThucSUMKhoiLuong(1))
+    Assert.Contains("SUM(L2:L2)", CStr(tl(0)("KL")))
+  End Sub
+
 End Class
