@@ -145,4 +145,23 @@ Public Class WritersTests
         Assert.Equal("(1+G22)", RenreDex.ExportExcel_QT.mExport_ChietTinh.RelocateFormula("(1 + G12)", 10, 20))
         Assert.Equal("(J21+J22)*(J23+J24)*G25", RenreDex.ExportExcel_QT.mExport_ChietTinh.RelocateFormula("=(J11+J12)*(J13+J14)*G15", 14, 24))
     End Sub
+    ' The freight lookup of the material price export: of two road freight rows of sand, priced 1200 and 500, a price of
+    ' 12 finds neither (1200 only starts with its digits), in both copies of the lookup.
+    <Fact>
+    Public Sub FreightLookupDoesNotTakeAPriceThatOnlyStartsWithTheDigits()
+        Dim sp As String = ConstDefinition.sp_iDataRow
+        For Each map As Hashtable In {RenreDex.WeltaFen.mExport_CuocOto.CuocOto_VTMap, RenreDex.ExportExcel_QT.mExport_CuocOto.CuocOto_VTMap}
+            map.Clear()
+            map.Add("0" & sp & "C1" & sp & "Cát" & sp & "m3" & sp & "1200", 7)
+            map.Add("0" & sp & "C1" & sp & "Cát" & sp & "m3" & sp & "500", 9)
+        Next
+        Try
+            Assert.Equal(-1, RenreDex.WeltaFen.mExport_CuocOto.CuocOto_Find(0, "C1", "Cát", "m3", 12))
+            Assert.Equal(-1, RenreDex.ExportExcel_QT.mExport_CuocOto.CuocOto_Find(0, "C1", "Cát", "m3", 12))
+            Assert.Equal(7, RenreDex.ExportExcel_QT.mExport_CuocOto.CuocOto_Find(0, "C1", "Cát", "m3", 1200))
+        Finally
+            RenreDex.WeltaFen.mExport_CuocOto.CuocOto_VTMap.Clear()
+            RenreDex.ExportExcel_QT.mExport_CuocOto.CuocOto_VTMap.Clear()
+        End Try
+    End Sub
 End Class
