@@ -117,6 +117,7 @@ Public Class cCuocTC_TT12
                 If TienCong.LastIndexOf("+") >= 0 Then TienCong = TienCong.Substring(0, TienCong.IndexOf("+"))
 
                 TienCong &= "+" & StartFormullaMul1
+                If Not TienCong.StartsWith("=") Then TienCong = "=" & TienCong
 
                 CType(e, CellEndEditEventArgs).RangeSelection.Worksheet.Cells(RowHaveFormula, ColY).Formula = TienCong
             End If
@@ -199,8 +200,8 @@ Public Class cCuocTC_TT12
                         ' first-10 m norm.
                         CType(e, RangeChangedEventArgs).Range.Worksheet.Cells(CType(e, RangeChangedEventArgs).Range.Row, Col_TongCuoc).Formula =
                String.Format(
-                         "=H9*IF({1}{0}>0;(({2}{0}+{3}{0}+{4}{0}+{4}{0}*({5}{0}-1)+{4}{0}*({6}{0}-1)+IF({1}{0}>10;({1}{0}-10)*{7}{0}/10+({1}{0}-10)*{7}{0}/10*({5}{0}-1)+({1}{0}-10)*{7}{0}/10*({6}{0}-1);0))/{8}{0});0)",
-                         CType(e, RangeChangedEventArgs).Range.Row + 1, mMath.ABCHex(Col_CuLy), mMath.ABCHex(Col_Dm_BocLen), mMath.ABCHex(Col_Dm_BocXuong), mMath.ABCHex(Col_Dm_10m_dau), mMath.ABCHex(Col_DoDocHeSo), mMath.ABCHex(Col_DiaHinhHeSo), mMath.ABCHex(Col_Dm_10mTiep), mMath.ABCHex(Col_HeSoQuyDoiDV))
+                         "=H9*IF({1}{0}>0;(({2}{9}+{3}{9}+{4}{9}+{4}{9}*({5}{9}-1)+{4}{9}*({6}{9}-1)+IF({1}{0}>10;({1}{0}-10)*{7}{9}/10+({1}{0}-10)*{7}{9}/10*({5}{9}-1)+({1}{0}-10)*{7}{9}/10*({6}{9}-1);0))/{8}{9});0)",
+                         CType(e, RangeChangedEventArgs).Range.Row + 1, mMath.ABCHex(Col_CuLy), mMath.ABCHex(Col_Dm_BocLen), mMath.ABCHex(Col_Dm_BocXuong), mMath.ABCHex(Col_Dm_10m_dau), mMath.ABCHex(Col_DoDocHeSo), mMath.ABCHex(Col_DiaHinhHeSo), mMath.ABCHex(Col_Dm_10mTiep), mMath.ABCHex(Col_HeSoQuyDoiDV), RowHaveFormula + 1)
                     End If
                 Else
 
@@ -236,7 +237,7 @@ Public Class cCuocTC_TT12
         Dim WS As IWorksheet = WBV.ActiveWorksheet
         Dim rowEND As Integer = WS.UsedRange.Row + WS.UsedRange.RowCount
 
-        With WS.Range(String.Format("A{0}:M{1}", rowStartVatLieu + 1, rowEND + 1))
+        With WS.Range(String.Format("A{0}:Q{1}", rowStartVatLieu + 1, rowEND + 1))
 
             .ClearComments()
             .ClearContents()
