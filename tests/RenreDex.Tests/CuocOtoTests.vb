@@ -41,4 +41,10 @@ Public Class CuocOtoTests
         System.IO.File.Delete(f)
     End Sub
 
+    ' Upper bound: a distance that is a table's own distance takes that row's rate (2 km: 6000), not the next row's.
+    <Fact>
+    Public Sub NoiSuyCuoc89_UpperBoundAtATableDistanceTakesThatRow()
+        Assert.Equal(6000.0, Bang().NoiSuy(2, "DuongLoai1", mEnums.PPNoiSuyEnum.Can_Tren), 6)
+    End Sub
+
 End Class
