@@ -286,4 +286,22 @@ Public Class SummarySheetTests
             RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
         End Try
     End Sub
+
+    ' Cost summary template: a rate given with a note for a key it does not hold yet keeps its value beside the note.
+    <Fact>
+    Public Sub THKPHM_NewRateWithANoteKeepsItsValue()
+        Dim m As New cMauTHKPHM
+        m("hsMoi", 0, False, "Ghi chú") = 0.05
+        Assert.Equal(0.05, m("hsMoi"), 6)
+    End Sub
+
+    ' A cost summary template with no summary lines reads back from the text its writer gives.
+    <Fact>
+    Public Sub THKPHM_TemplateWithoutLinesReadsBack()
+        Dim m As New cMauTHKPHM With {.TenMau = "Không dòng", .HeSo = New Hashtable From {{"hsCPC", "6.5%Æ6,5%ÆChi phí chung"}}}
+        Dim r As New cMauTHKPHM
+        Assert.True(r.FromStr(m.ToStrX, ""))
+        Assert.Equal(0.065, r("hsCPC"), 6)
+    End Sub
+
 End Class
