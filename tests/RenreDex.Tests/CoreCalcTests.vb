@@ -69,4 +69,23 @@ Public Class CoreCalcTests
     Assert.Contains("SUM(L2:L2)", CStr(tl(0)("KL")))
   End Sub
 
+  ' The price expressions' simplifier (mMath.RutGonBieuThuc, which cTLData uses on a unit price's expression) keeps
+  ' the value: a division by a bracketed product keeps its brackets, and a scale pattern does not eat the front of a
+  ' longer number (0.15).
+  <Fact>
+  Public Sub SimplifyingAPriceExpressionKeepsADivisionByABracketedProduct()
+    Assert.Equal(1.0, CDbl(RenreDex.mMath.TinhBieuThuc(RenreDex.mMath.RutGonBieuThuc("10/(2*5)"))), 6)
+  End Sub
+
+  <Fact>
+  Public Sub SimplifyingAPriceExpressionLeavesALongerDivisorWhole()
+    Assert.Equal(20.0, CDbl(RenreDex.mMath.TinhBieuThuc(RenreDex.mMath.RutGonBieuThuc("(30/10)/0.15"))), 6)
+  End Sub
+
+  ' max and min followed by more operators: the rest counts too.
+  <Fact>
+  Public Sub MaxFollowedByMoreOperatorsCountsTheRest()
+    Assert.Equal(5.0, CDbl(RenreDex.mMath.TinhBieuThuc("max(1;2)+3")), 6)
+  End Sub
+
 End Class
