@@ -117,4 +117,12 @@ Public Class ExcelImportTests
       IO.File.Delete(file) : IO.File.Delete(eta)
     End Try
   End Sub
+  ' The custom import's first row: text that is no number gives no row (-1) rather than an error.
+  <Fact>
+  Public Sub CustomImportFirstRowThatIsNoNumberGivesNoRow()
+    Using frm As New DalleRa.ExcelIO.frmCustomImport
+      frm.DongBD = "abc"
+      Assert.Equal(-1, CInt(frm.DongBD))
+    End Using
+  End Sub
 End Class
