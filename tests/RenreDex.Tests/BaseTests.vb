@@ -109,4 +109,9 @@ Public Class BaseTests
     Dim okPass As String = "", usingX As Boolean
     Assert.Equal(data, ZendariaFileIO.ZendariaFileIO.ReadFile(f, okPass, usingX))
   End Sub
+  ' A percent that rounds to a whole number keeps its decimal mark before the padding zeros.
+  <Fact>
+  Public Sub ToPercentStrPadsAWholePercentAfterTheDecimalMark()
+    Assert.Equal("12,00%", BrameNix.Converts.ToPercentStr(0.12, 2))
+  End Sub
 End Class
