@@ -77,4 +77,12 @@ Public Class DuAnTests
     End Try
   End Sub
 
+  ' A phase's chosen manual freight table comes back with the phase.
+  <Fact>
+  Public Sub APhaseKeepsItsManualFreightTableThroughItsText()
+    Dim gd As New RenreDex.Zendaria.ZendariaData.cGiaiDoan()
+    gd.VL_TenBangCuocTC = "Mau_CuocTC"
+    Assert.Equal("Mau_CuocTC", New RenreDex.Zendaria.ZendariaData.cGiaiDoan(gd.DataClass()).VL_TenBangCuocTC)
+  End Sub
+
 End Class
