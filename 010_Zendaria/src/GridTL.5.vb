@@ -96,9 +96,9 @@ Partial Class GridTL
                 If _Data Is Nothing Then Return -1
                 If _Data.Rows.Count = 0 Then Return -1
                 LastRowIndex = Me.LastRowIndex
-                ' At the last row going down, or at row 0 going up, the current row is returned
-                ' unchanged rather than -1.
-                If Direction = mEnums.VDirectionEnum.Down AndAlso CurrentRowIndex = LastRowIndex Then Return CurrentRowIndex
+                ' At the last row going down nothing lies below, so -1 is returned. At row 0 going
+                ' up, 0 is returned.
+                If Direction = mEnums.VDirectionEnum.Down AndAlso CurrentRowIndex = LastRowIndex Then Return -1
                 If Direction = mEnums.VDirectionEnum.Up AndAlso CurrentRowIndex = 0 Then Return 0
 
                 ColName = ""
@@ -168,8 +168,9 @@ Partial Class GridTL
         If RangeSelected Is Nothing Then Exit Sub
 
         Dim CurrentRowIndex As Integer = RangeSelected.RowIndex
-        ' Rows 0 to 4 are never searched, so the search never starts above row 5.
-        If CurrentRowIndex < 5 Then CurrentRowIndex = 5
+        ' From rows 0 to 4, a search down starts after row 4, so row 5 is searched too; a search
+        ' up starts at row 5.
+        If CurrentRowIndex < 5 Then CurrentRowIndex = If(Direction = mEnums.VDirectionEnum.Down, 4, 5)
         Dim time As Integer = 0
         Dim rowIndex As Integer
 
@@ -182,7 +183,7 @@ Partial Class GridTL
                 If time = 0 Then
                     time += 1
                     If Direction = mEnums.VDirectionEnum.Down Then
-                        CurrentRowIndex = 5
+                        CurrentRowIndex = 4
                     ElseIf Direction = mEnums.VDirectionEnum.Up Then
                         CurrentRowIndex = LastRowIndex
                     End If
