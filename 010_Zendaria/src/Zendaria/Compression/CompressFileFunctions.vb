@@ -24,6 +24,13 @@ Module CompressFileFunctions
     Friend Function DeCompressFile(ByVal inFile As String, ByVal outFile As String, ByVal Password As String) As Boolean
         Try
             If System.IO.File.Exists(inFile) = False Then Return False
+            Dim b() As Byte = System.IO.File.ReadAllBytes(inFile)
+            Dim _B As Exception = Nothing
+            b = CompressFuns.DecompressByte(b, BasePassword & Password, _B)
+            If _B IsNot Nothing Then
+                EEr.EEr.Report(_B, "DeCompressFile", "")
+                Return False
+            End If
             If System.IO.File.Exists(outFile) = True Then
                 Try
                     Kill(outFile)
@@ -31,9 +38,6 @@ Module CompressFileFunctions
                     Return False
                 End Try
             End If
-            Dim b() As Byte = System.IO.File.ReadAllBytes(inFile)
-            Dim _B As Exception = Nothing
-            b = CompressFuns.DecompressByte(b, BasePassword & Password, _B)
             System.IO.File.WriteAllBytes(outFile, b)
             b = Nothing
             Return True
