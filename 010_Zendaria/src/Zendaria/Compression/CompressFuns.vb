@@ -84,12 +84,13 @@ Module CompressFuns
     ''' </summary>
     Friend Function ReadBinaryFile(ByVal path As String) As Byte()
         Try
-            Dim fs As New FileStream(path, FileMode.Open)
-            Dim imageFile As New BinaryReader(fs)
-            Dim abyte() As Byte = imageFile.ReadBytes(CInt(FileLen(path)))
-            fs.Close()
-            imageFile.Close()
-            Return abyte
+            Using fs As New FileStream(path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                Dim imageFile As New BinaryReader(fs)
+                Dim abyte() As Byte = imageFile.ReadBytes(CInt(FileLen(path)))
+                fs.Close()
+                imageFile.Close()
+                Return abyte
+            End Using
         Catch Ex As Exception
             Global.Zendaria.EEr.EEr.Report(Ex, "ReadBinaryFile", "")
             Return Nothing
@@ -100,11 +101,12 @@ Module CompressFuns
         Try
             ' FileMode.Create replaces an existing file. The bytes are written raw, with no length
             ' prefix.
-            Dim FS As New IO.FileStream(Path, IO.FileMode.Create)
-            Dim BW As New BinaryWriter(FS)
-            BW.Write(Data)
-            BW.Close()
-            FS.Close()
+            Using FS As New IO.FileStream(Path, IO.FileMode.Create)
+                Dim BW As New BinaryWriter(FS)
+                BW.Write(Data)
+                BW.Close()
+                FS.Close()
+            End Using
             Return True
         Catch Ex As Exception
             Global.Zendaria.EEr.EEr.Report(Ex, "WriteBinaryFile", "")
