@@ -113,18 +113,18 @@ Namespace Zendaria.EtaData
                 Dim Arr() As String
                 For i As Integer = 0 To Rows.Length - 1
                     Arr = Split(Rows(i), sp_iDataRow)
-                    ' The table is keyed by field 1 of each row. A row with fewer than two fields,
+                    ' The table is keyed by field 1 of each row. A non-empty row with fewer than two fields,
                     ' or a code seen twice, throws. Load then reports the error and returns False
                     ' with the tables partly filled.
-                    Me.VTs.Add(Arr(1), Rows(i))
+                    If Rows(i) <> "" Then Me.VTs.Add(Arr(1), Rows(i))
                 Next
 
                 ' Dữ liệu Định mức sử dụng Vật Tư
                 Rows = Split(Strs(2), sp_oDataRow)
                 For i As Integer = 0 To Rows.Length - 1
-                    ' Only the text between the first and second colon becomes the value, and the
+                    ' All the text after the first colon becomes the value, and the
                     ' first occurrence of a code wins. A non-empty row without a colon throws.
-                    Arr = Split(Rows(i), ":")
+                    Arr = Split(Rows(i), ":", 2)
                     If Arr(0) <> "" Then
                         If Me.DMs.ContainsKey(Arr(0)) = False Then
                             Me.DMs.Add(Arr(0), Arr(1))
@@ -277,7 +277,7 @@ Namespace Zendaria.EtaData
                 If MSVT = "" Then Return Nothing
                 Dim VT As String = ""
                 ' Nếu tìm trong đơn giá trước
-                If DonGia Is Nothing Then Return Nothing
+                If DonGia Is Nothing Then TimTrongDonGiaTruoc = False
                 If TimTrongDonGiaTruoc Then
                     ' Lấy từ Đơn Giá, nếu được thì sử dụng kết. Đồng thời cache lại
                     VT = ToStr(DonGia.Item(TenDG).VTs(MSVT))
@@ -525,7 +525,7 @@ Namespace Zendaria.EtaData
                     End If
                     Me.DMs(MSDM) = NewStr
                     ' DM is reused here to hold a DonGia name.
-                    DM = DonGia.FindDonGiaContants(MSDM)
+                    If DonGia IsNot Nothing Then DM = DonGia.FindDonGiaContants(MSDM)
                     If DM <> "" Then
                         DonGia.Item(DM).DMs(MSDM) = NewStr
                     End If
@@ -732,19 +732,21 @@ Namespace Zendaria.EtaData
                     S = S1(i)
                     If S <> "" Then
                         S2 = Split(S, ";")
-                        ' Only entries with exactly four fields, read as code, quantity, LastTime
-                        ' and MoreInfo, are used. Other entries are skipped.
-                        If S2.Length = 4 Then
+                        ' Entries with four fields, read as code, quantity, LastTime and MoreInfo,
+                        ' or seven fields, read as State;MSVT;KL;LVL;LoaiHP;LastTime;MoreInfo, are
+                        ' used. Other entries are skipped.
+                        If S2.Length = 4 OrElse S2.Length = 7 Then
+                            Dim o As Integer = If(S2.Length = 7, 1, 0)
                             ReDim Preserve HPs(Idx)
                             ' Entries whose code does not resolve are left out and Idx is not
                             ' advanced. The array therefore holds only resolved items and is
                             ' Nothing when none resolve.
-                            HPs(Idx) = Me.GetVT(S2(0))
+                            HPs(Idx) = Me.GetVT(S2(o))
                             If HPs(Idx) IsNot Nothing Then
                                 With HPs(Idx)
-                                    .KL = S2(1)
-                                    .LastTime = S2(2)
-                                    .MoreInfo = S2(3)
+                                    .KL = S2(o + 1)
+                                    .LastTime = S2(S2.Length - 2)
+                                    .MoreInfo = S2(S2.Length - 1)
                                 End With
                                 Idx += 1
                             End If
@@ -815,7 +817,7 @@ Namespace Zendaria.EtaData
                             S1 = Split(D, sp_iDataRow)
                             D = ""
                             For i As Integer = 0 To S1.Length - 1
-                                If S1(i).StartsWith(zMSVT & ";") Then
+                                If S1(i).StartsWith(zMSVT & ";") OrElse S1(i).StartsWith(Split(S1(i), ";")(0) & ";" & zMSVT & ";") Then
                                     S1(i) = zState & ";" & zMSVT & ";" & CStr(zKL) & ";" & zLVL & ";" & zLoaiHP & ";" & zLastTime & ";" & zMoreInfo
                                 End If
                                 D &= sp_iDataRow & S1(i)
@@ -945,8 +947,8 @@ Namespace Zendaria.EtaData
                 D = ""
                 For i As Integer = 0 To S1.Length - 1
                     ' Empty entries are dropped as well. The test matches entry text that starts
-                    ' with an empty State followed by the code.
-                    If S1(i) <> "" AndAlso Not S1(i).StartsWith(";" & zMSVT & ";") Then
+                    ' with any State followed by the code.
+                    If S1(i) <> "" AndAlso Not S1(i).StartsWith(Split(S1(i), ";")(0) & ";" & zMSVT & ";") Then
                         D &= sp_iDataRow & S1(i)
                     End If
                 Next
@@ -996,7 +998,7 @@ Namespace Zendaria.EtaData
                 End If
 
                 ' Chế biến lại
-                TenNhanCong = TenNhanCong.ToLower.Replace(NhomCu.ToLower, NhomMoi.ToLower)
+                If NhomCu <> "" Then TenNhanCong = TenNhanCong.ToLower.Replace(NhomCu.ToLower, NhomMoi.ToLower)
 
                 ' Tìm kiếm
                 Dim NCs() As String = Nothing
