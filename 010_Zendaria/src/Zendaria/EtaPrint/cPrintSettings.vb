@@ -238,7 +238,7 @@ Friend Class cPrintSettings
             'v = CmHeaderTopMargin in Point + HardMargin Left/Top
             'CmHeaderTopMargin in Point =  CmHeaderTopMargin x OnePointInCm
             v = PrtSettings.cmHeaderTopMargin * PrtSettings.OnePointInCm _
-                + IIf(PrtSettings.Landscape, PrintableArea.Top, PrintableArea.Left)
+                + IIf(PrtSettings.Landscape, PrintableArea.Left, PrintableArea.Top)
             MarginButtonRecs.Add("Header", New Rectangle(0, v - 1, PageWidth, 4))
             'Footer
             'PageHeight - PrtSettings.CmBottomMargin 
