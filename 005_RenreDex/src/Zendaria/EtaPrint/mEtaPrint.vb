@@ -50,6 +50,7 @@ Friend Module mEtaPrint
                 PrintSettings.PageCount = ppv.prPage.PageCount
             End If
             ppv.ShowDialog()
+            ppv.Dispose()
             Return True
         Catch ex As Exception
             mEEr.Report(ex, "mEtaPrint.Preview", "")
