@@ -57,7 +57,7 @@ Module mImport
 
             s = DecompressByte(s, "YOUR_DECOMPRESS_PASSWORD", Nothing)
             Dim sData As String = System.Text.Encoding.UTF8.GetString(s)
-            Dim Base As String() = Nothing
+            Dim Base As String() = New String() {}
             If sData <> "" Then Base = Split(sData, sp_oDataRow)
 
             Dim ArrFW As String()
@@ -74,8 +74,8 @@ Module mImport
                     If Base(i) <> "" Then
                         ArrFW = Split(Base(i), sp_iDataRow)
 
-                        ' Records with 10 or fewer fields are skipped.
-                        If ArrFW.Length > 10 Then
+                        ' Records with 15 or fewer fields are skipped.
+                        If ArrFW.Length > 15 Then
 
                             Dim State As String = ArrFW(0).Trim
                             Dim stt As Integer = 0
