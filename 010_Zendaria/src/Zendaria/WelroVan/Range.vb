@@ -394,7 +394,9 @@ UnknownStr:
         Friend Sub Draw(ByRef gr As Graphics)
             If _Rectangle.Width > 0 AndAlso _Rectangle.Height > 0 AndAlso _Value IsNot Nothing Then
                 _Text = CType(Value, String)
-                gr.DrawString(_Text, _Font, Brushes.Black, _Rectangle, _StrFormat)
+                Using ForeBrush As New SolidBrush(_ForeColor)
+                    gr.DrawString(_Text, _Font, ForeBrush, _Rectangle, _StrFormat)
+                End Using
             End If
         End Sub
 
@@ -620,7 +622,7 @@ UnknownStr:
                     'A2,AB10
                     Dim TmpP As Point = Address2RowCol(reference)
                     If TmpP.X >= 0 And TmpP.Y >= 0 Then
-                        Return Me.Item(TmpP.X, TmpP.Y)
+                        Return Me.Item(TmpP.Y, TmpP.X)
                     Else
                         Return Nothing
                     End If
@@ -778,7 +780,7 @@ UnknownStr:
                 Return TmpResult
             End If
             TspV = TspV - 1
-            TmpResult = New Point(CType(TspH, Integer), CType(TspV - 1, Integer))
+            TmpResult = New Point(ABCHexU(CType(TspH, String)), CType(TspV, Integer))
             TspH = Nothing
             TspV = Nothing
             Return TmpResult
