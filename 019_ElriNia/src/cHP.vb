@@ -164,6 +164,7 @@ Friend Class cDienGiaiKL
     Public Function Draw(ByRef gr As System.Drawing.Graphics, ByVal rec As Rectangle, Optional ByVal IsDRC As Boolean = False) As Boolean
         Dim S As String = DienGiaiStr
         ' DRC lines use the brush created here, not the colour given in the field initializer.
+        If BrushesBlueDRC IsNot Nothing Then BrushesBlueDRC.Dispose()
         BrushesBlueDRC = New System.Drawing.SolidBrush(Color.FromArgb(0, 0, 200))
         If S = "" Then
             Return True
