@@ -283,6 +283,7 @@ Partial Friend Class cHPCV
             Dim VL() As cHP = tVLCs
             Dim i As Integer = VL.Length
             Dim vZV999At As Integer = -1
+            Dim bAdded(tVLPs.Length - 1) As Boolean
 
             For x As Integer = 0 To VL.Length - 1
                 If VL(x).MSVT = "ZV999" Then
@@ -290,29 +291,26 @@ Partial Friend Class cHPCV
                 End If
 
                 For y As Integer = 0 To tVLPs.Length - 1
-                    ' State is used as a scratch mark here. It is cleared on the first outer pass,
-                    ' which always runs because ShowedVatLieuCs never returns an empty array.
-                    If x = 0 Then tVLPs(y).State = ""
+                    ' bAdded marks the extra items already merged into a main entry. The main
+                    ' entry is cloned first (all its properties, HSGiaTB among them) so the summed KL
+                    ' is not set on the stored object.
                     If VL(x).IsSame(tVLPs(y)) Then
+                        VL(x) = VL(x).Clone()
                         VL(x).KL += tVLPs(y).KL
-                        tVLPs(y).State = "AddOK"
+                        bAdded(y) = True
                     End If
                 Next
             Next
 
             i = VL.Length
             For y As Integer = 0 To tVLPs.Length - 1
-                If Not tVLPs(y).State = "AddOK" Then
+                If Not bAdded(y) Then
                     ReDim Preserve VL(i)
                     VL(i) = tVLPs(y)
                     If VL(i).MSVT = "ZV999" Then
                         vZV999At = i
                     End If
                     i += 1
-                Else
-                    ' Marks are reset, so extra items leave with an empty State; ToDMs writes
-                    ' State out.
-                    tVLPs(y).State = ""
                 End If
             Next
 
@@ -821,7 +819,7 @@ Partial Friend Class cHPCV
                     End If
                 Next
                 ' Drops the leading "§¶", which is two characters.
-                iHPs = iHPs.Substring(2)
+                If iHPs <> "" Then iHPs = iHPs.Substring(2)
             End If
             Re = iHPs : iHPs = ""
             If _VatLieuPs IsNot Nothing Then
@@ -830,7 +828,7 @@ Partial Friend Class cHPCV
                         iHPs &= "§¶" & _VatLieuPs(x).ToStrX
                     End If
                 Next
-                iHPs = iHPs.Substring(2)
+                If iHPs <> "" Then iHPs = iHPs.Substring(2)
             End If
             Re &= "§¿" & iHPs : iHPs = ""
             If _NhanCongs IsNot Nothing Then
@@ -839,7 +837,7 @@ Partial Friend Class cHPCV
                         iHPs &= "§¶" & _NhanCongs(x).ToStrX
                     End If
                 Next
-                iHPs = iHPs.Substring(2)
+                If iHPs <> "" Then iHPs = iHPs.Substring(2)
             End If
             Re &= "§¿" & iHPs : iHPs = ""
             If _Mays IsNot Nothing Then
@@ -848,7 +846,7 @@ Partial Friend Class cHPCV
                         iHPs &= "§¶" & _Mays(x).ToStrX
                     End If
                 Next
-                iHPs = iHPs.Substring(2)
+                If iHPs <> "" Then iHPs = iHPs.Substring(2)
             End If
             Re &= "§¿" & iHPs
 
