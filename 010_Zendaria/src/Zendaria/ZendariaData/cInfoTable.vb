@@ -85,7 +85,7 @@ Friend Class cInfoTable
         End Get
     End Property
     ''' <summary>
-    ''' Each line is turned to text, so a stored Nothing entry would fail here.
+    ''' Each line is turned to text; a stored Nothing entry gives an empty string.
     ''' </summary>
     Public ReadOnly Property ValuesStr() As String()
         Get
@@ -94,7 +94,7 @@ Friend Class cInfoTable
             _Infos.Values.CopyTo(tmpLS, 0)
             Dim r(tmpLS.Length - 1) As String, i As Integer
             For i = 0 To tmpLS.Length - 1
-                r(i) = tmpLS(i).ToStrX
+                If tmpLS(i) Is Nothing Then r(i) = "" Else r(i) = tmpLS(i).ToStrX
             Next i
             tmpLS = Nothing
             Return r
