@@ -133,6 +133,8 @@ Public Class cPageHeader
             If Parts.Length >= 2 Then
                 Parts(0) = path.Substring(0, path.Length - Parts(Parts.Length - 1).Length)
                 Parts(1) = Parts(Parts.Length - 1)
+            Else
+                Parts = New String() {"", path}
             End If
         End If
         Return str.Replace("[Path]", Parts(0)).Replace("[File]", Parts(1))
