@@ -104,7 +104,7 @@ Public Class cReportHeader
                 ' measured text, at least DefaultRowHeight, so a stored positive Height only
                 ' spaces rows with empty text.
                 If H >= 0 Then
-                    Dim str As String = CStr(Rows(r)(3))
+                    Dim str As String = Rows(r)(3).ToString()
                     If str <> "" Then
                         Dim CellRange As New Global.Zendaria.Zendaria.WelroVan.Range(-1, -1, 0, 0) : CellRange.FromStr(1, 1, str)
                         str = CStr(CellRange.Value)
