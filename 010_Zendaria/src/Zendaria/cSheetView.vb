@@ -35,12 +35,12 @@ Namespace Zendaria
 			End If
 		End Sub
 		''' <summary>
-		''' A row with no stored rectangle, at or after StartDataRow, gets a zero-size rectangle at
-		''' the bottom of row StartDataRow-1.
+		''' A row with no stored rectangle, at or after a positive StartDataRow, gets a zero-size
+		''' rectangle at the bottom of row StartDataRow-1.
 		''' </summary>
 		Public Function RowRec(ByVal RowIndex As Integer) As Rectangle
 			If Not _RowsRec.ContainsKey(RowIndex) Then
-				If RowIndex >= StartDataRow Then
+				If RowIndex >= StartDataRow AndAlso StartDataRow > 0 Then
 					RowRec = New Rectangle(0, _RowsRec(StartDataRow - 1).Bottom, 0, 0)
 				Else
 					RowRec = New Rectangle(0, 0, 0, 0)
@@ -388,10 +388,14 @@ Namespace Zendaria
 						Rec = New Rectangle(1, i + 1, RowHeaderWidth - 1, j - i - 1)
 						If IsSelect Then
 							pn = New Pen(Me.HeaderActiveGridColor)
-							gr.FillRectangle(New SolidBrush(Me.HeaderActiveBackColor), Rec)
+							Using br As New SolidBrush(Me.HeaderActiveBackColor)
+								gr.FillRectangle(br, Rec)
+							End Using
 						Else
 							pn = New Pen(Me.HeaderGridColor)
-							gr.FillRectangle(New SolidBrush(Me.HeaderBackColor), Rec)
+							Using br As New SolidBrush(Me.HeaderBackColor)
+								gr.FillRectangle(br, Rec)
+							End Using
 						End If
 						gr.DrawLine(pn, RowHeaderWidth, i + 1, RowHeaderWidth, j)
 						Dim yPos As Integer = i
@@ -406,6 +410,7 @@ Namespace Zendaria
 							yPos = yPos + RowHeight(j)
 							gr.DrawLine(pn, 1, yPos, RowHeaderWidth - 1, yPos)
 						Next
+						pn.Dispose()
 
 					End If
 				End If
@@ -428,10 +433,14 @@ Namespace Zendaria
 					Rec = New Rectangle(i + 1, 1, j - i - 1, Me.ColumnHeaderHeight - 1)
 					If IsSelect Then
 						pn = New Pen(Me.HeaderActiveGridColor)
-						gr.FillRectangle(New SolidBrush(Me.HeaderActiveBackColor), Rec)
+						Using br As New SolidBrush(Me.HeaderActiveBackColor)
+							gr.FillRectangle(br, Rec)
+						End Using
 					Else
 						pn = New Pen(Me.HeaderGridColor)
-						gr.FillRectangle(New SolidBrush(Me.HeaderBackColor), Rec)
+						Using br As New SolidBrush(Me.HeaderBackColor)
+							gr.FillRectangle(br, Rec)
+						End Using
 					End If
 					gr.DrawLine(pn, i + 1, Me.ColumnHeaderHeight, j, Me.ColumnHeaderHeight)
 					Dim NextPos As Integer = i
@@ -449,6 +458,7 @@ Namespace Zendaria
 							gr.DrawLine(pn, NextPos, 1, NextPos, Me.ColumnHeaderHeight - 1)
 						End If
 					Next
+					pn.Dispose()
 
 				End If
 			End If
@@ -492,8 +502,12 @@ Namespace Zendaria
 			Dim Rec As Rectangle
 			If Height = 0 Then Exit Sub
 			Rec = New Rectangle(0, Top, RowHeaderWidth, Height)
-			gr.FillRectangle(New SolidBrush(Me.HeaderBackColor), Rec)
-			gr.DrawRectangle(New Pen(Me.HeaderGridColor), Rec)
+			Using br As New SolidBrush(Me.HeaderBackColor)
+				gr.FillRectangle(br, Rec)
+			End Using
+			Using hp As New Pen(Me.HeaderGridColor)
+				gr.DrawRectangle(hp, Rec)
+			End Using
 			Rec = New Rectangle(-2, Top, RowHeaderWidth + 4, Height)
 			gr.DrawString((RowIndex + 1).ToString, Me.HeaderFont, Brushes.Black, Rec, StrFormatBottomCenter)
 		End Sub
