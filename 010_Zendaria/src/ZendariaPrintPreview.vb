@@ -148,11 +148,12 @@ Friend Class ZendariaPrintPreview
         Try
             ' This draws outside Paint, so the border is redrawn after every FitPage. The black
             ' strips make a 3 px shadow right and below.
-            Dim G As Graphics = Me.pn_Main.CreateGraphics
-            G.Clear(Color.Gray)
-            G.DrawRectangle(Pens.Black, New Rectangle(pic_Main.Left - 1, pic_Main.Top - 1, pic_Main.Width + 1, pic_Main.Height + 1))
-            G.FillRectangle(Brushes.Black, New Rectangle(pic_Main.Right + 1, pic_Main.Top + 2, 3, pic_Main.Height + 2))
-            G.FillRectangle(Brushes.Black, New Rectangle(pic_Main.Left + 2, pic_Main.Bottom + 1, pic_Main.Width, 3))
+            Using G As Graphics = Me.pn_Main.CreateGraphics
+                G.Clear(Color.Gray)
+                G.DrawRectangle(Pens.Black, New Rectangle(pic_Main.Left - 1, pic_Main.Top - 1, pic_Main.Width + 1, pic_Main.Height + 1))
+                G.FillRectangle(Brushes.Black, New Rectangle(pic_Main.Right + 1, pic_Main.Top + 2, 3, pic_Main.Height + 2))
+                G.FillRectangle(Brushes.Black, New Rectangle(pic_Main.Left + 2, pic_Main.Bottom + 1, pic_Main.Width, 3))
+            End Using
         Catch ex As Exception
             EEr.Report(ex, "ZendariaPrintPreview.DrawPicMainBorder", "")
         End Try
