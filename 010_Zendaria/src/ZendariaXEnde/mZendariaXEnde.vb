@@ -4,7 +4,12 @@ Namespace ZendariaXEnde
     Module mZendariaXEnde
         Private Declare Function _GetKeys Lib "ZendariaIO.dll" Alias "GetKeys" (ByVal key As IntPtr) As IntPtr
         Friend Function GetKeys(ByVal key As String) As String
-            Return Marshal.PtrToStringUni(_GetKeys(Marshal.StringToHGlobalUni(key)))
+            Dim ptrKey As IntPtr = Marshal.StringToHGlobalUni(key)
+            Try
+                Return Marshal.PtrToStringUni(_GetKeys(ptrKey))
+            Finally
+                Marshal.FreeHGlobal(ptrKey)
+            End Try
         End Function
 
         Private Declare Function EncryptBytes Lib "ZendariaIO.dll" (ByVal PBytesHEXStr As IntPtr, ByVal PBytesHEXPass As IntPtr) As IntPtr
@@ -22,14 +27,19 @@ Namespace ZendariaXEnde
             ElseIf b.Length <= BaseLen Then
                 Dim intPtr As IntPtr = Str2IntPtr(ToHexString(b), False)
                 Dim intPtr_Pass As IntPtr = Str2IntPtr(ToHexString(ASCII_pass), False)
-                Return BytesFromHexString(Marshal.PtrToStringAnsi(EncryptBytes(intPtr, intPtr_Pass)))
+                Try
+                    Return BytesFromHexString(Marshal.PtrToStringAnsi(EncryptBytes(intPtr, intPtr_Pass)))
+                Finally
+                    Marshal.FreeHGlobal(intPtr)
+                    Marshal.FreeHGlobal(intPtr_Pass)
+                End Try
             Else
                 Dim b32(BaseLen - 1) As Byte
                 Dim i As Integer
                 For i = 0 To BaseLen - 1
                     b32(i) = b(i)
                 Next
-                b32 = ZendariaXEncrypt(b32, ASCII_pass)
+                b32 = ZendariaXEncrypt(b32, ASCII_pass, BaseLen)
                 For i = 0 To BaseLen - 1
                     b(i) = b32(i)
                 Next
@@ -46,14 +56,19 @@ Namespace ZendariaXEnde
             ElseIf b.Length <= BaseLen Then
                 Dim intPtr As IntPtr = Str2IntPtr(ToHexString(b), False)
                 Dim intPtr_Pass As IntPtr = Str2IntPtr(ToHexString(ASCII_pass), False)
-                Return BytesFromHexString(Marshal.PtrToStringAnsi(DecryptBytes(intPtr, intPtr_Pass)))
+                Try
+                    Return BytesFromHexString(Marshal.PtrToStringAnsi(DecryptBytes(intPtr, intPtr_Pass)))
+                Finally
+                    Marshal.FreeHGlobal(intPtr)
+                    Marshal.FreeHGlobal(intPtr_Pass)
+                End Try
             Else
                 Dim b32(BaseLen - 1) As Byte
                 Dim i As Integer
                 For i = 0 To BaseLen - 1
                     b32(i) = b(i)
                 Next
-                b32 = ZendariaXDecrypt(b32, ASCII_pass)
+                b32 = ZendariaXDecrypt(b32, ASCII_pass, BaseLen)
                 For i = 0 To BaseLen - 1
                     b(i) = b32(i)
                 Next
