@@ -39,6 +39,7 @@ Friend Class frmUnRAR
             DC.UnPackAll(_FolderExtractTo)
         Catch ex As Exception
             EEr.EEr.Report(ex, "frmUnRAR.StartUnRAR", "")
+            Me.DialogResult = Windows.Forms.DialogResult.Cancel
         End Try
     End Sub
 
