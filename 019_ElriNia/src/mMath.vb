@@ -227,6 +227,36 @@ Module mMath
             Return "Error:Không thể tính được giá trị của biểu thức '" + expression & "'."
         End Try
      End Function
+    ' Each '%' becomes "/100)" and its operand (the text back to the previous operator or
+    ' bracket, as in 50% or 20m3%, or a parenthesized group with any function name before it)
+    ' gets an opening '(' in front, so 50% is (50/100).
+    Private Function ThayPhanTram(ByVal s As String) As String
+        Dim p As Integer = s.IndexOf("%")
+        Do While p >= 0
+            Dim j As Integer = p - 1
+            If j >= 0 AndAlso s(j) = ")"c Then
+                Dim level As Integer = 0
+                Do While j >= 0
+                    If s(j) = ")"c Then level += 1
+                    If s(j) = "("c Then level -= 1
+                    If level = 0 Then Exit Do
+                    j -= 1
+                Loop
+                j -= 1
+                Do While j >= 0 AndAlso Char.IsLetter(s(j))
+                    j -= 1
+                Loop
+            Else
+                Do While j >= 0 AndAlso "+-*/^\();%".Contains(s(j)) = False
+                    j -= 1
+                Loop
+            End If
+            If j < -1 Then j = -1
+            s = s.Substring(0, j + 1) & "(" & s.Substring(j + 1, p - j - 1) & "/100)" & s.Substring(p + 1)
+            p = s.IndexOf("%", p)
+        Loop
+        Return s
+    End Function
     Public Function TinhBieuThuc(BieuThuc As String, Optional ChoPhepDonViTrongBieuhuc As Boolean = False) As Object
         If BieuThuc = "" Then Return "Error:Biểu thức rỗng."
         Dim s = BieuThuc.Replace(" ", "")
@@ -248,7 +278,7 @@ Module mMath
             Next
         End If
         ' kiem tra tro tinh toan dung
-        If s.Contains("+") = False And s.Contains("-") = False And s.Contains("*") = False And s.Contains("x") = False And s.Contains("/") = False And s.Contains("(") = False And s.Contains("%") = False And s.Contains("^") = False Then
+        If s.Contains("+") = False And s.Contains("-") = False And s.Contains("*") = False And s.Contains("x") = False And s.Contains("/") = False And s.Contains("\") = False And s.Contains("(") = False And s.Contains("%") = False And s.Contains("^") = False Then
             Return "Error:Biểu thức không đúng."
         End If
         Dim TS As String = " 0123456789()"
@@ -257,10 +287,10 @@ Module mMath
             s = s.Replace(TS(i) & "x", TS(i) & "*")
             s = s.Replace("x" & TS(i), "*" & TS(i))
         Next i
-        ' Percent becomes division by 100 before evaluation, so 50% is 50/100. No '%' reaches the
-        ' Modulus branch from here. This must run before the digit-'(' rules so that 5%(2) becomes
-        ' 5/100(2) and then 5/100*(2).
-        s = s.Replace("%", "/100")
+        ' Percent becomes division by 100 before evaluation, so 50% is (50/100). No '%' reaches the
+        ' Modulus branch from here. This must run before the ')(' rule so that 5%(2) becomes
+        ' (5/100)(2) and then (5/100)*(2).
+        s = ThayPhanTram(s)
         'Thêm dấu nhân
         s = s.Replace(")(", ")*(")
         ' A digit followed by '(' means implicit multiplication: 2(3+1) becomes 2*(3+1).
