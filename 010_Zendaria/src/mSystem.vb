@@ -52,22 +52,24 @@ Module mSystem
     Friend Function FontsSystemList() As String()
         Try
             Dim Flist As New System.Drawing.Text.InstalledFontCollection
-            If Flist Is Nothing Then Return Nothing
-            If Flist.Families Is Nothing Then Return Nothing
-            If Flist.Families.Length = 0 Then Return Nothing
+            Using Flist
+                If Flist Is Nothing Then Return Nothing
+                If Flist.Families Is Nothing Then Return Nothing
+                If Flist.Families.Length = 0 Then Return Nothing
 
-            Dim count As Integer = 0
+                Dim count As Integer = 0
 
-            Dim strs(Flist.Families.Length - 1) As String
-            For i As Integer = 0 To Flist.Families.Length - 1
-                strs(i) = Flist.Families(i).Name
-                count += 1
-                If count > 1000 Then Exit For
-            Next
-            Flist = Nothing
+                Dim strs(Flist.Families.Length - 1) As String
+                For i As Integer = 0 To Flist.Families.Length - 1
+                    strs(i) = Flist.Families(i).Name
+                    count += 1
+                    If count > 1000 Then Exit For
+                Next
+                Flist = Nothing
 
-            Array.Sort(Of String)(strs)
-            Return strs
+                Array.Sort(Of String)(strs)
+                Return strs
+            End Using
         Catch ex As Exception
             EEr.EEr.Report(ex, "mSystem.SystemFontsList", "")
             Return Nothing
@@ -168,9 +170,11 @@ Module mSystem
         End Try
     End Function
     ''' <summary>
-    ''' An unset value, or any value containing x86, counts as not 64-bit.
+    ''' A 32-bit process on 64-bit Windows counts as 64-bit. Otherwise an unset value, or any
+    ''' value containing x86, counts as not 64-bit.
     ''' </summary>
     Friend Function isWin64bit() As Boolean
+        If System.Environment.GetEnvironmentVariable("PROCESSOR_ARCHITEW6432") <> "" Then Return True
         Dim T As String = System.Environment.GetEnvironmentVariable("PROCESSOR_ARCHITECTURE")
         If T = "" Then Return False
         If T.ToLower.Contains("x86") Then Return False
