@@ -41,8 +41,6 @@ Friend Class uTaiDonGiaLine
 
     Private Sub cmd_Download_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmd_Download.Click
         Try
-            pn_Center.Visible = True
-            pn_Right.Visible = False
             WC_Mode = "Download"
             If Me.Link = "" Then
                 MsgBox("Liên kết không tồn tại.")
@@ -59,6 +57,8 @@ Friend Class uTaiDonGiaLine
                 End If
 
                 WC.DownloadFileAsync(New Uri(Me.Link), Me.FolderExtractTo & "\temp_" & Me.FileName)
+                pn_Center.Visible = True
+                pn_Right.Visible = False
             End If
 
         Catch ex As Exception
@@ -141,7 +141,13 @@ Friend Class uTaiDonGiaLine
 
                             State_Completed(False)
 
+                        Else
+                            State_Ready()
+                            MsgBox("Không giải nén được tập tin.")
                         End If
+                    Else
+                        State_Ready()
+                        MsgBox("Không tìm thấy tập tin đã tải.")
                     End If
 
                 End If
