@@ -6,6 +6,7 @@ Public Module BitmapUtil
     Public Sub GetGraphics(ByRef gr As System.Drawing.Graphics, ByRef picImg As Image, ByVal picSize As System.Drawing.Size)
         If gr Is Nothing OrElse picImg Is Nothing OrElse picImg.Width <> picSize.Width OrElse picImg.Height <> picSize.Height Then
             '----------- tạo mới ------------------
+            If Not gr Is Nothing Then gr.Dispose()
             If Not picImg Is Nothing Then picImg.Dispose()
             picImg = New Bitmap(picSize.Width, picSize.Height)
             gr = Graphics.FromImage(picImg)
