@@ -182,7 +182,7 @@ End Class
 ''' <summary>
 ''' Style and width are bare integers with no range check.
 ''' </summary>
-Public Class CellBorder
+<Serializable()> Public Class CellBorder
     Private _BdrColor As String
     Private _BdrStyle As Integer
     Private _BdrWidth As Integer
