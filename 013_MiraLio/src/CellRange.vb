@@ -587,6 +587,7 @@ Public Class CellRange
         If Me.RowSpan = 1 Then
             _Rec.Height = _sht.RowHeight(_RowIndex)
         ElseIf 1 < Me.RowSpan Then
+            _Rec.Height = 0
             For i = 0 To Me.RowSpan - 1
                 _Rec.Height += _sht.RowHeight(_RowIndex + i)
             Next
@@ -595,6 +596,7 @@ Public Class CellRange
         If Me.ColumnSpan = 1 Then
             _Rec.Width = _sht.ColWidth(_ColumnIndex)
         ElseIf 1 < Me.ColumnSpan Then
+            _Rec.Width = 0
             For i = 0 To Me.ColumnSpan - 1
                 _Rec.Width += _sht.ColWidth(_ColumnIndex + i)
             Next
@@ -606,19 +608,29 @@ Public Class CellRange
             Me.Text = Me.Value
             ' The fill starts one pixel in from the left and top, so those edge lines are left
             ' unpainted. With Left 10 and Width 50 it covers x 11 to 59, and Right is 60.
-            gr.FillRectangle(BackColorBrush, New Rectangle(Left + 1, Top + 1, Width - 1, Height - 1))
-            If BorderTop IsNot Nothing Then
-                gr.DrawLine(BorderTop, Left, Top, Right, Top)
-            End If
-            If BorderLeft IsNot Nothing Then
-                gr.DrawLine(BorderLeft, Left, Top, Left, Bottom)
-            End If
-            If BorderBottom IsNot Nothing Then
-                gr.DrawLine(BorderBottom, Left, Bottom, Right, Bottom)
-            End If
-            If BorderRight IsNot Nothing Then
-                gr.DrawLine(BorderRight, Right, Top, Right, Bottom)
-            End If
+            Using bb As SolidBrush = BackColorBrush
+                gr.FillRectangle(bb, New Rectangle(Left + 1, Top + 1, Width - 1, Height - 1))
+            End Using
+            Using bp As Pen = BorderTop
+                If bp IsNot Nothing Then
+                    gr.DrawLine(bp, Left, Top, Right, Top)
+                End If
+            End Using
+            Using bp As Pen = BorderLeft
+                If bp IsNot Nothing Then
+                    gr.DrawLine(bp, Left, Top, Left, Bottom)
+                End If
+            End Using
+            Using bp As Pen = BorderBottom
+                If bp IsNot Nothing Then
+                    gr.DrawLine(bp, Left, Bottom, Right, Bottom)
+                End If
+            End Using
+            Using bp As Pen = BorderRight
+                If bp IsNot Nothing Then
+                    gr.DrawLine(bp, Right, Top, Right, Bottom)
+                End If
+            End Using
 
             ' A value that reads as zero, such as "0" or "0.0", is drawn as an empty cell.
             If IsNumeric(_Text) Then
@@ -626,10 +638,11 @@ Public Class CellRange
             End If
             ' Alignment values map onto StringAlignment, where 0, 1 and 2 are Near, Center and
             ' Far.
-            Dim sft As New StringFormat
-            sft.LineAlignment = VAlignment
-            sft.Alignment = Alignment
-            gr.DrawString(_Text, Font, ForeColorBrush, _Rec, sft)
+            Using sft As New StringFormat, fnt As Font = Me.Font, fb As SolidBrush = ForeColorBrush
+                sft.LineAlignment = VAlignment
+                sft.Alignment = Alignment
+                gr.DrawString(_Text, fnt, fb, _Rec, sft)
+            End Using
         End If
 
 
