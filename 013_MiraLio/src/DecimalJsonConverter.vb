@@ -24,8 +24,16 @@ Public Class DecimalJsonConverter
     End Function
 
     Public Overrides Sub WriteJson(writer As JsonWriter, value As Object, serializer As JsonSerializer)
-        ' The value is written as a JSON string, e.g. 1.5 becomes "1.5". A Double or Single
-        ' outside the Decimal range, or NaN, makes CDec throw OverflowException.
+        ' The value is written as a JSON string, e.g. 1.5 becomes "1.5". A Double or Single that
+        ' Decimal can't hold (NaN, infinity, beyond its range, or so small that it would become 0)
+        ' is written in round-trip form instead.
+        If TypeOf value Is Double OrElse TypeOf value Is Single Then
+            Dim d As Double = CDbl(value)
+            If Double.IsNaN(d) OrElse Double.IsInfinity(d) OrElse System.Math.Abs(d) > 7.9E+28 OrElse (d <> 0 AndAlso System.Math.Abs(d) < 1.0E-28) Then
+                writer.WriteValue(DirectCast(value, IFormattable).ToString("R", CultureInfo.InvariantCulture))
+                Return
+            End If
+        End If
         writer.WriteValue(CDec(value).ToString(CultureInfo.InvariantCulture))
     End Sub
 
