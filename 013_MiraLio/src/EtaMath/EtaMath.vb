@@ -258,18 +258,17 @@ Namespace EtaMath
                 If k < 0 Then
                     Return Expression
                 End If
-                ' Groups holding fewer than two characters, such as "()" or "(5)", come back
-                ' unchanged, and the caller reads that as no progress.
-                If k0 - k - 2 < 1 Then
+                ' Groups of any length are reduced, including "()" as in "pi()" and "(5)".
+                If k0 - k - 1 < 0 Then
                     Return Expression
                 End If
 
                 Dim BieuThucTrongNgoac = Expression.Substring(k + 1, k0 - k - 1)
                 Dim TenHam = ""
-                ' The function name is the text between the previous "+", "-", "*", "/" or "(" and
-                ' the opening bracket. An empty name means plain grouping.
+                ' The function name is the text between the previous "+", "-", "*", "/", "(", ";",
+                ' "^" or "¥" and the opening bracket. An empty name means plain grouping.
                 If k > 0 Then
-                    Const ds = "+-*/("
+                    Const ds = "+-*/(;^¥"
                     k0 = k
                     While k >= 0
                         k -= 1
@@ -314,7 +313,7 @@ Namespace EtaMath
                     If k2 > k1 Then
                         Dim s1 = Expression.Substring(k1, k2 - k1)
                         s1 = RepairSUM(s1)
-                        Expression = s1 & Expression.Substring(k2 + 1)
+                        Expression = "(" & s1 & ")" & Expression.Substring(k2 + 1)
                     End If
                 End If
             End If
@@ -340,7 +339,7 @@ Namespace EtaMath
                     End If
                     Dim s1 = Expression.Substring(k1, k2 - k1)
                     s1 = RepairSUM(s1)
-                    Expression = Expression.Substring(0, k1 - gop.Length + 1) & s1 & Expression.Substring(k2 + 1)
+                    Expression = Expression.Substring(0, k1 - gop.Length + 1) & "(" & s1 & ")" & Expression.Substring(k2 + 1)
                     dt += 1
                     If dt > 100 Then Exit While
                 End While
@@ -555,6 +554,7 @@ Namespace EtaMath
                     End If
                     Dim s1 = Expression.Substring(k1, k2 - k1)
                     s1 = RepairSUMIF(s1, Cells)
+                    If s1.Contains("+") Then s1 = "(" & s1 & ")"
                     Expression = Expression.Substring(0, k1 - gop.Length + 1) & s1 & Expression.Substring(k2 + 1)
                     dt += 1
                     If dt > 100 Then Exit While
