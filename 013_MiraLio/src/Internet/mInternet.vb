@@ -15,9 +15,14 @@ Public Module mInternet
         Try
             Dim wrq As WebRequest = WebRequest.Create(Url)
             wrq.Timeout = Timeout
-            Dim wrp As WebResponse = wrq.GetResponse
-            Dim WebStream As Stream = wrp.GetResponseStream
-            Dim str As String = (New StreamReader(WebStream, Encoding)).ReadToEnd
+            Dim str As String
+            Using wrp As WebResponse = wrq.GetResponse
+                Using WebStream As Stream = wrp.GetResponseStream
+                    Using reader As New StreamReader(WebStream, Encoding)
+                        str = reader.ReadToEnd
+                    End Using
+                End Using
+            End Using
             If str <> "" Then
                 If str.Length > 2 Then
                     ' Strips one pair of surrounding double quotes. A bare "" of length 2 is left
