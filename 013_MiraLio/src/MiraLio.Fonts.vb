@@ -46,7 +46,7 @@ Public Module mFonts
             BaseFonts_1075 = New Font(DefaultFontName, 10.75, FontStyle.Regular, GraphicsUnit.Point)
             BaseFonts_1075Bold = New Font(DefaultFontName, 10.75, FontStyle.Bold, GraphicsUnit.Point)
             BaseFonts_105 = New Font(DefaultFontName, 10.5, FontStyle.Regular, GraphicsUnit.Point)
-            BaseFonts_105Bold = New Font(DefaultFontName, 5.75, FontStyle.Bold, GraphicsUnit.Point)
+            BaseFonts_105Bold = New Font(DefaultFontName, 10.5, FontStyle.Bold, GraphicsUnit.Point)
             BaseFonts_10Bold = New Font(DefaultFontName, 10, FontStyle.Bold, GraphicsUnit.Point)
             BaseFonts_11 = New Font(DefaultFontName, 11, FontStyle.Regular, GraphicsUnit.Point)
             BaseFonts_11Bold = New Font(DefaultFontName, 11, FontStyle.Bold, GraphicsUnit.Point)
@@ -90,7 +90,7 @@ Public Module mFonts
     Public BaseFonts_1075 As New Font("Times New Roman", 10.75, FontStyle.Regular, GraphicsUnit.Point)
     Public BaseFonts_1075Bold As New Font("Times New Roman", 10.75, FontStyle.Bold, GraphicsUnit.Point)
     Public BaseFonts_105 As New Font("Times New Roman", 10.5, FontStyle.Regular, GraphicsUnit.Point)
-    Public BaseFonts_105Bold As New Font("Times New Roman", 5.75, FontStyle.Bold, GraphicsUnit.Point)
+    Public BaseFonts_105Bold As New Font("Times New Roman", 10.5, FontStyle.Bold, GraphicsUnit.Point)
 
     Public BaseFonts_10Bold As New Font("Times New Roman", 10, FontStyle.Bold, GraphicsUnit.Point)
     Public BaseFonts_11 As New Font("Times New Roman", 11, FontStyle.Regular, GraphicsUnit.Point)
