@@ -36,7 +36,7 @@ Public Module Converts
                 End If
             End If
             ' With IsDouble the text goes through ToDbl, with DefaultValue passed on to it.
-            If IsDouble Then zValue = ToDbl(zValue, DefaultValue)
+            If IsDouble Then Return ToDbl(zValue, DefaultValue)
             Return zValue
         Catch ex As Exception
             mEEr.Report(ex, "Converts.CellValue", "", Nothing)
@@ -69,7 +69,7 @@ Public Module Converts
                     zValue = zRange.Value
                 End If
             End If
-            If IsDouble Then zValue = ToDbl(zValue, DefaultValue)
+            If IsDouble Then Return ToDbl(zValue, DefaultValue)
             Return zValue
         Catch ex As Exception
             mEEr.Report(ex, "Converts.CellValue", "", Nothing)
@@ -116,10 +116,10 @@ ReCheckToCode:
         End If
         ' When one unit is the other with a number in front, that number is the factor. "1000M3"
         ' to "M3" gives 1000, and "M3" to "1000M3" gives 0.001.
-        If TuSo.EndsWith(MauSo) Then
+        If TuSo.EndsWith(MauSo) AndAlso ToDbl(TuSo.Substring(0, TuSo.Length - MauSo.Length), 0) > 0 Then
             TuSo = TuSo.Substring(0, TuSo.Length - MauSo.Length)
             Return ToDbl(TuSo, 0)
-        ElseIf MauSo.EndsWith(TuSo) Then
+        ElseIf MauSo.EndsWith(TuSo) AndAlso ToDbl(MauSo.Substring(0, MauSo.Length - TuSo.Length), 0) > 0 Then
             MauSo = MauSo.Substring(0, MauSo.Length - TuSo.Length)
             Return 1 / ToDbl(MauSo, 0)
         Else
@@ -180,9 +180,9 @@ ReCheckToCode:
                 strMS = ToDbl(strMS.Substring(0, strMS.Length - 3).Replace(" ", ""), 1) * 1000
             End If
             ' "50KG" to "25KG" gives 2.
-            If TuSo.EndsWith("KG") And MauSo.EndsWith("KG") Then
-                strTS = TuSo.Replace("KG", "").Trim
-                strMS = MauSo.Replace("KG", "").Trim
+            If (TuSo.EndsWith("KG") Or TuSo.EndsWith("TẤN")) And (MauSo.EndsWith("KG") Or MauSo.EndsWith("TẤN")) Then
+                strTS = strTS.Replace("KG", "").Trim
+                strMS = strMS.Replace("KG", "").Trim
                 If strTS = "" Then strTS = 1
                 If strMS = "" Then strMS = 1
                 If ToDbl(strMS, 0) > 0 Then Return ToDbl(strTS, 0) / ToDbl(strMS, 0)
