@@ -21,11 +21,10 @@ Public Class MyADO
     Private Function _Connect(ByVal FileName As String, Optional ByVal ShowMsg As Boolean = False) As Boolean
         Try
             If IO.File.Exists(FileName) Then
-                ' An open connection is reused if its string contains FileName, which is a
-                ' substring match rather than an exact path match. Any other open connection is
-                ' closed first.
+                ' An open connection is reused if its data source equals FileName, ignoring case.
+                ' Any other open connection is closed first.
                 If IsConnected AndAlso Me.connection IsNot Nothing AndAlso Me.connection.State = ConnectionState.Open Then
-                    If Me.connection.ConnectionString.Contains(FileName) Then
+                    If String.Equals(Me.connection.DataSource, FileName, StringComparison.OrdinalIgnoreCase) Then
                         Return True
                     Else
                         connection.Close()
@@ -197,9 +196,8 @@ Public Class MyADO
             If DT.Rows.Count > 0 Then
                 For Each row In DT.Rows
                     For Each column In DT.Columns
-                        ' Every field of the schema row is compared case-insensitively, not just
-                        ' TABLE_NAME.
-                        If row(column).ToString.ToUpper = TableName.ToUpper Then
+                        ' Only TABLE_NAME of the schema row is compared, case-insensitively.
+                        If column.ColumnName = "TABLE_NAME" AndAlso row(column).ToString.ToUpper = TableName.ToUpper Then
                             Return True
                         End If
                     Next
