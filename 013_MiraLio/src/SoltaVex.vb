@@ -257,7 +257,9 @@ Public Class SoltaVex
         With e.Graphics
             .DrawLine(Pens.Gray, 0, 0, Me.pn_ToolBar.Width - 1, 0)
             .DrawLine(Pens.White, 0, 1, Me.pn_ToolBar.Width - 1, 1)
-            .DrawLine(New Pen(Color.FromArgb(126, 125, 104)), 0, 0, 0, Me.pn_ToolBar.Height - 1)
+            Using tbPen As New Pen(Color.FromArgb(126, 125, 104))
+                .DrawLine(tbPen, 0, 0, 0, Me.pn_ToolBar.Height - 1)
+            End Using
             .DrawLine(Pens.White, 1, 1, 1, Me.pn_ToolBar.Height - 2)
         End With
     End Sub
@@ -266,8 +268,10 @@ Public Class SoltaVex
         If MeLoadOK Then
             ' The top border stops at the horizontal scrollbar. That bar docks right inside 17
             ' pixels of padding left for the vertical bar.
-            e.Graphics.DrawLine(New Pen(Color.FromArgb(172, 168, 153)), 0, 0, Me.HScrollBar1.Left, 0)
-            e.Graphics.DrawLine(New Pen(Color.FromArgb(126, 125, 104)), 0, 0, 0, Me.pn_Bottom.Height - 1)
+            Using topPen As New Pen(Color.FromArgb(172, 168, 153)), leftPen As New Pen(Color.FromArgb(126, 125, 104))
+                e.Graphics.DrawLine(topPen, 0, 0, Me.HScrollBar1.Left, 0)
+                e.Graphics.DrawLine(leftPen, 0, 0, 0, Me.pn_Bottom.Height - 1)
+            End Using
         End If
     End Sub
 
