@@ -88,7 +88,7 @@ Public Module StringFunctions
             If Not ss Then FromIndex -= 1 : Exit Do
 
             FromIndex += 1
-            If FromIndex >= SortedArr.Length - 1 Then FromIndex = SortedArr.Length - 1 : Exit Do
+            If FromIndex > SortedArr.Length - 1 Then FromIndex = SortedArr.Length - 1 : Exit Do
         Loop
 
         Return FromIndex
@@ -181,7 +181,7 @@ Public Module StringFunctions
 
 lbe:
             For c As Integer = BeginIndex To EndIndex
-                If SortedArr(c).StartsWith(key) Then
+                If If(UCase, SortedArr(c).ToUpper.StartsWith(key.ToUpper), SortedArr(c).StartsWith(key)) Then
                     If rs.X = -1 Then rs.X = c
                     rs.Y = c
                 End If
