@@ -42,10 +42,15 @@ Namespace WelroVan
         ''' </summary>
         Private _Font As Font = mFonts.BaseFonts_Base
         ''' <summary>
-        ''' NonSerialized, and deserialization runs no field initializers. After a round trip this
-        ''' is Nothing until a StringFormat is assigned, and Alignment, VAlignment and Draw need it.
+        ''' NonSerialized, and deserialization runs no field initializers, so a new StringFormat is
+        ''' created after a round trip. Alignment, VAlignment and Draw need it.
         ''' </summary>
         <NonSerialized()> Private _StrFormat As New System.Drawing.StringFormat
+
+        <System.Runtime.Serialization.OnDeserialized()> _
+        Private Sub OnDeserializedRange(ByVal context As System.Runtime.Serialization.StreamingContext)
+            If _StrFormat Is Nothing Then _StrFormat = New System.Drawing.StringFormat
+        End Sub
 
         Private _ParentCell As Range
         ''' <summary>
@@ -569,7 +574,11 @@ Namespace WelroVan
                     _Text = Value
                     ' The fill is inset by one pixel on the top and left, so a grid line drawn on
                     ' those edges stays visible.
-                    If DrawBackColor Then gr.FillRectangle(New System.Drawing.SolidBrush(_BackColor), New Rectangle(Rectangle.Left + 1, Rectangle.Top + 1, Rectangle.Width - 1, Rectangle.Height - 1))
+                    If DrawBackColor Then
+                        Using br As New System.Drawing.SolidBrush(_BackColor)
+                            gr.FillRectangle(br, New Rectangle(Rectangle.Left + 1, Rectangle.Top + 1, Rectangle.Width - 1, Rectangle.Height - 1))
+                        End Using
+                    End If
                     ' The text always uses a black brush. ForeColor is not used when drawing.
                     gr.DrawString(_Text, _Font, Brushes.Black, _Rectangle, _StrFormat)
                 End If
@@ -940,7 +949,7 @@ Namespace WelroVan
             If strCol Is Nothing Or strRow Is Nothing Then Return res
             If strRow <> CInt(strRow) Then Return res
             strRow -= 1
-            res = New Point(strCol, strRow - 1)
+            res = New Point(ABCHexU(CStr(strCol)), strRow)
             strCol = Nothing
             strRow = Nothing
             Return res
