@@ -198,8 +198,12 @@ Public Class WorkSheet
 
     Private Sub pn_Bottom_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles pn_Bottom.Paint
         If Not MeLoadOK Then Return
-        e.Graphics.DrawLine(New Pen(Color.FromArgb(172, 168, 153)), 0, 0, HScrollBar1.Left, 0)
-        e.Graphics.DrawLine(New Pen(Color.FromArgb(126, 125, 104)), 0, 0, 0, pn_Bottom.Height - 1)
+        Using p1 As New Pen(Color.FromArgb(172, 168, 153))
+            e.Graphics.DrawLine(p1, 0, 0, HScrollBar1.Left, 0)
+        End Using
+        Using p2 As New Pen(Color.FromArgb(126, 125, 104))
+            e.Graphics.DrawLine(p2, 0, 0, 0, pn_Bottom.Height - 1)
+        End Using
     End Sub
 
     Private Sub Pic_Main_MouseMove(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles Pic_Main.MouseMove
