@@ -12,7 +12,7 @@ Namespace ZendariaFileIO
             ErrStep = "ReadFile: AAA"
             Dim OK As Byte()
             'Trước tiên lấy thử OKPass xem được không
-            If OKPass <> "" Then
+            If OKPass <> "" AndAlso IO.File.Exists(file) Then
                 OK = _ReadFileBytes(file, OKPass, UsingZendariaXEncrypt)
                 If OK IsNot Nothing Then
                     If OK.Length > 3 Then Return OK
@@ -85,7 +85,12 @@ nhayvenhay:
             End If
             For Each p In allkeys
                 rr = ReadFileBytes(bb.Clone(), p, False)
-                If rr IsNot Nothing Then Return CType(rr.Clone(), Byte())
+                If rr IsNot Nothing Then
+                    OKPass = p
+                    UsingZendariaXEncrypt = False
+                    OKPWs(filename) = UsingZendariaXEncrypt & OKPass
+                    Return CType(rr.Clone(), Byte())
+                End If
             Next
 
             thekey = MiraLio.ZendariaXEnde.mZendariaXEnde.GetKeys(filename)
@@ -98,7 +103,12 @@ nhayvenhay:
             allkeys = Split(thekey, "|")
             For Each p In allkeys
                 rr = ReadFileBytes(bb.Clone(), p, True)
-                If rr IsNot Nothing Then Return CType(rr.Clone(), Byte())
+                If rr IsNot Nothing Then
+                    OKPass = p
+                    UsingZendariaXEncrypt = True
+                    OKPWs(filename) = UsingZendariaXEncrypt & OKPass
+                    Return CType(rr.Clone(), Byte())
+                End If
             Next
 
             For i As Integer = 0 To allkeys.Length - 1
