@@ -298,8 +298,9 @@ Public Class cSheetView
     End Function
     ''' <summary>
     ''' The top comes from the first row of the range that is registered, so a range partly scrolled
-    ''' out of view starts at the first visible row. The last row and both end columns are looked up
-    ''' directly. Returns Nothing when no row of the range is registered.
+    ''' out of view starts at the first visible row. The bottom comes likewise from the last registered
+    ''' row, and both end columns are looked up directly. Returns Nothing when no row of the range is
+    ''' registered.
     ''' </summary>
     Public Function GetRectangle(ByVal Range As MiraLio.WelroVan.Range) As Rectangle
         If Range Is Nothing Then
@@ -319,7 +320,14 @@ Public Class cSheetView
         End If
         _Row1 = _RowsRec.Item(tmpRowIndex)
         _Col1 = _ColsRec.Item(Range.ColumnIndex)
-        _Row2 = _RowsRec.Item(Range.RowIndex + Range.RowCount - 1)
+        Dim tmpLastRowIndex As Integer = tmpRowIndex
+        For i As Integer = Range.RowIndex + Range.RowCount - 1 To tmpRowIndex Step -1
+            If Me._RowsRec.ContainsKey(i) Then
+                tmpLastRowIndex = i
+                Exit For
+            End If
+        Next
+        _Row2 = _RowsRec.Item(tmpLastRowIndex)
         _Col2 = _ColsRec.Item(Range.ColumnIndex + Range.ColumnCount - 1)
         Return New Rectangle(_Col1.Left, _Row1.Top, _Col2.Right - _Col1.Left, _Row2.Bottom - _Row1.Top)
     End Function
@@ -516,10 +524,14 @@ e_End:
             RowHeaderRec = New Rectangle(1, tTop + 1, RowHeaderWidth - 1, tBottom - tTop - 1)
             If IsSelect Then
                 _Pen = New Pen(Me.HeaderActiveGridColor)
-                gr.FillRectangle(New SolidBrush(Me.HeaderActiveBackColor), RowHeaderRec)
+                Using _Brush As New SolidBrush(Me.HeaderActiveBackColor)
+                    gr.FillRectangle(_Brush, RowHeaderRec)
+                End Using
             Else
                 _Pen = New Pen(Me.HeaderGridColor)
-                gr.FillRectangle(New SolidBrush(Me.HeaderBackColor), RowHeaderRec)
+                Using _Brush As New SolidBrush(Me.HeaderBackColor)
+                    gr.FillRectangle(_Brush, RowHeaderRec)
+                End Using
             End If
             gr.DrawLine(_Pen, RowHeaderWidth, tTop + 1, RowHeaderWidth, tBottom)
             '
@@ -539,6 +551,7 @@ e_End:
                     End If
                 End If
             Next
+            _Pen.Dispose()
         Catch ex As Exception
             mEEr.Report(ex, "cSheetView.DrawSelectedRowHeader", "", Nothing)
         End Try
@@ -580,10 +593,14 @@ e_End:
         ColHeaderRec = New Rectangle(tLeft + 1, 1, tRight - tLeft - 1, ColumnHeaderHeight - 1)
         If IsSelect Then
             _Pen = New Pen(Me.HeaderActiveGridColor)
-            gr.FillRectangle(New SolidBrush(Me.HeaderActiveBackColor), ColHeaderRec)
+            Using _Brush As New SolidBrush(Me.HeaderActiveBackColor)
+                gr.FillRectangle(_Brush, ColHeaderRec)
+            End Using
         Else
             _Pen = New Pen(Me.HeaderGridColor)
-            gr.FillRectangle(New SolidBrush(Me.HeaderBackColor), ColHeaderRec)
+            Using _Brush As New SolidBrush(Me.HeaderBackColor)
+                gr.FillRectangle(_Brush, ColHeaderRec)
+            End Using
         End If
         gr.DrawLine(_Pen, tLeft + 1, Me.ColumnHeaderHeight, tRight, Me.ColumnHeaderHeight)
         MyColIndex = tLeft
@@ -600,6 +617,7 @@ e_End:
                 gr.DrawLine(_Pen, MyColIndex, 1, MyColIndex, ColumnHeaderHeight - 1)
             End If
         Next
+        _Pen.Dispose()
     End Sub
     ''' <summary>
     ''' Inverts a frame around the range's rectangle on the picture box image, then fills its column
@@ -665,8 +683,12 @@ e_End:
             Return
         End If
         RowHeaderRec = New Rectangle(0, Top, RowHeaderWidth, Height)
-        gr.FillRectangle(New SolidBrush(Me.HeaderBackColor), RowHeaderRec)
-        gr.DrawRectangle(New Pen(Me.HeaderGridColor), RowHeaderRec)
+        Using _Brush As New SolidBrush(Me.HeaderBackColor)
+            gr.FillRectangle(_Brush, RowHeaderRec)
+        End Using
+        Using _Pen As New Pen(Me.HeaderGridColor)
+            gr.DrawRectangle(_Pen, RowHeaderRec)
+        End Using
         RowHeaderRec = New Rectangle(-2, Top, RowHeaderWidth + 4, Height)
         gr.DrawString(RowIndex + 1, mFonts.HeaderFont, Brushes.Black, RowHeaderRec, mStringFormats.StrFormatBottomCenter)
     End Sub
