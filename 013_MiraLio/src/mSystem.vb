@@ -195,7 +195,8 @@ Public Module mSystem
     End Function
 
     Private Function _isWin64bit() As Boolean
-        Dim platform As String = System.Environment.GetEnvironmentVariable("PROCESSOR_ARCHITECTURE")
+        Dim platform As String = System.Environment.GetEnvironmentVariable("PROCESSOR_ARCHITEW6432")
+        If platform = "" Then platform = System.Environment.GetEnvironmentVariable("PROCESSOR_ARCHITECTURE")
 
         ' A missing variable counts as 32-bit. Any value without "x86", such as AMD64, counts as
         ' 64-bit.
