@@ -239,7 +239,7 @@ Module NormInterpolator
         If strXs.Contains(" ") Then
             ' The literals line up their columns with runs of spaces, sometimes mixed with tabs.
             ' Runs are shrunk to one space, spaces become tabs, and doubled tabs are merged so
-            ' Split yields one field per value. An empty field left behind would make CDbl throw.
+            ' Split yields one field per value. An empty field left behind would make Double.Parse throw.
             strXs = strXs.Replace(Chr(32) & Chr(32) & Chr(32) & Chr(32), Chr(32))
             strXs = strXs.Replace(Chr(32) & Chr(32) & Chr(32), Chr(32))
             strXs = strXs.Replace(Chr(32) & Chr(32), Chr(32))
@@ -266,10 +266,9 @@ Module NormInterpolator
         ' Length - 2 drops the last field, which is the row label. The rate row must have at least
         ' as many numeric fields as the point row, or arrY(r) goes out of range.
         For r = 0 To arrX.Length - 2
-            ' CDbl parses with the current culture. The '.' decimals in the tables need a culture
-            ' where '.' is the decimal separator.
-            XsList.Add(CDbl(arrX(r)))
-            YsList.Add(CDbl(arrY(r)))
+            ' The tables use '.' decimals, so values are parsed with the invariant culture.
+            XsList.Add(Double.Parse(arrX(r), System.Globalization.CultureInfo.InvariantCulture))
+            YsList.Add(Double.Parse(arrY(r), System.Globalization.CultureInfo.InvariantCulture))
         Next
 
         Return _NoiSuy(X, XsList, YsList, 5, LayCanTren, IsPercent)
@@ -518,9 +517,10 @@ Module NormInterpolator
             If CapCTText = "4" Then Return CapCongTrinhEnum.CapDB
         End If
 
-        ' "db" and "đb" are checked before the digits and Roman numerals so a special-grade text
-        ' is not caught by the checks below.
+        ' "db", "đb" and the full special-grade name are checked before the digits and Roman
+        ' numerals so a special-grade text is not caught by the checks below.
         If CapCTText.Contains("db") OrElse CapCTText.Contains("đb") Then Return CapCongTrinhEnum.CapDB
+        If CapCTText.Contains("đặc biệt") OrElse CapCTText.Contains("dac biet") Then Return CapCongTrinhEnum.CapDB
         ' The Roman numerals are tested from longest to shortest, because "iii" also contains "ii"
         ' and "i". The final "i" check matches any text with the letter i.
         If CapCTText.Contains("4") OrElse CapCTText.Contains("iv") Then Return CapCongTrinhEnum.Cap4
