@@ -220,12 +220,14 @@ Friend Class ZendariaPrintPreview
         Try
             ' Clears the panel to grey, then draws a 1 px outline around the picture and a 3 px
             ' shadow on its right and bottom.
-            With Me.pn_Main.CreateGraphics
-                .Clear(Color.Gray)
-                .DrawRectangle(Pens.Black, New Rectangle(Me.pic_Main.Left - 1, Me.pic_Main.Top - 1, Me.pic_Main.Width + 1, Me.pic_Main.Height + 1))
-                .FillRectangle(Brushes.Black, New Rectangle(pic_Main.Right + 1, pic_Main.Top + 2, 3, pic_Main.Height + 2))
-                .FillRectangle(Brushes.Black, New Rectangle(pic_Main.Left + 2, pic_Main.Bottom + 1, pic_Main.Width, 3))
-            End With
+            Using g As Graphics = Me.pn_Main.CreateGraphics
+                With g
+                    .Clear(Color.Gray)
+                    .DrawRectangle(Pens.Black, New Rectangle(Me.pic_Main.Left - 1, Me.pic_Main.Top - 1, Me.pic_Main.Width + 1, Me.pic_Main.Height + 1))
+                    .FillRectangle(Brushes.Black, New Rectangle(pic_Main.Right + 1, pic_Main.Top + 2, 3, pic_Main.Height + 2))
+                    .FillRectangle(Brushes.Black, New Rectangle(pic_Main.Left + 2, pic_Main.Bottom + 1, pic_Main.Width, 3))
+                End With
+            End Using
         Catch ex As Exception
             mEEr.Report(ex, "ZendariaPrintPreview.DrawPicMainBorder", "", Nothing)
         End Try
@@ -243,6 +245,7 @@ Friend Class ZendariaPrintPreview
             Dim iWidth As Integer = Me.PageWidth
             Dim iHeight As Integer = Me.PageHeight
             Dim z As Integer
+            If iWidth <= 0 OrElse iHeight <= 0 Then Exit Sub
             If Me._prPage IsNot Nothing Then
                 Me.VScrollBar1.Visible = Me._prPage.PageCount > 1
             End If
@@ -327,9 +330,10 @@ Friend Class ZendariaPrintPreview
                 .Refresh()
             End With
 
-        Catch
+        Catch ex As Exception
+            mEEr.Report(ex, "ZendariaPrintPreview.UnFitpage", "", Nothing)
         Finally
-            ' In Finally so layout resumes even when an error is swallowed above.
+            ' In Finally so layout resumes even when an error is caught above.
             Me.ResumeLayout(True)
         End Try
     End Sub
@@ -439,8 +443,8 @@ Friend Class ZendariaPrintPreview
             End If
 
             If e.Button = MouseButtons.Left Then
-                Dim g As Graphics = Me.pic_Main.CreateGraphics()
-                Dim p As Pen = New Pen(Brushes.Black)
+                Using g As Graphics = Me.pic_Main.CreateGraphics()
+                Using p As Pen = New Pen(Brushes.Black)
                 p.DashStyle = System.Drawing.Drawing2D.DashStyle.Dot
                 ' Refresh erases the previous guide line. The line is drawn on screen only and
                 ' vanishes at the next repaint.
@@ -455,6 +459,8 @@ Friend Class ZendariaPrintPreview
                             g.DrawLine(p, e.X, 0, e.X, Me.pic_Main.Height)
                         End If
                 End Select
+                End Using
+                End Using
 
             Else
                 Dim p As Point = e.Location
