@@ -195,8 +195,11 @@ Public Class cPageFooter
                 End If
             Next
         End If
-        ' Always replaces the caller's font, even when no tag was found.
+        ' Always replaces the caller's font, even when no tag was found. The replaced font is
+        ' disposed.
+        Dim oldFO As Font = FO
         FO = New Font(FO.FontFamily, FO.Size, FS)
+        oldFO.Dispose()
         Return sResult
     End Function
 
@@ -223,6 +226,7 @@ Public Class cPageFooter
             gr.DrawString(tmpstr, FO, Brushes.Black, rect, StrFormatMiddleLeft)
         End If
 
+        FO.Dispose()
         FO = New Font(BaseFonts_Base.FontFamily, BaseFonts_Base.Size)
         tmpstr = InitSections(CenterSection, PageIndex, FO)
         If tmpstr = "" Then
@@ -230,12 +234,14 @@ Public Class cPageFooter
             gr.DrawString(tmpstr, FO, Brushes.Black, rect, StrFormatMiddleCenter)
         End If
 
+        FO.Dispose()
         FO = New Font(BaseFonts_Base.FontFamily, BaseFonts_Base.Size)
         tmpstr = InitSections(RightSection, PageIndex, FO)
         If tmpstr = "" Then
         Else
             gr.DrawString(tmpstr, FO, Brushes.Black, rect, StrFormatMiddleRight)
         End If
+        FO.Dispose()
 
     End Sub
 
