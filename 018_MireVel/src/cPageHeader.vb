@@ -191,7 +191,9 @@ Public Class cPageHeader
                 End If
             Next
         End If
-        FO = New Font(FO.FontFamily, FO.Size, FS)
+        Dim BaseFO As Font = FO
+        FO = New Font(BaseFO.FontFamily, BaseFO.Size, FS)
+        BaseFO.Dispose()
         Return sResult
     End Function
 
@@ -207,6 +209,7 @@ Public Class cPageHeader
             gr.DrawString(tmpstr, FO, Brushes.Black, rect, StrFormatMiddleLeft)
         End If
 
+        FO.Dispose()
         FO = New Font(BaseFonts_Base.FontFamily, BaseFonts_Base.Size)
         tmpstr = InitSections(CenterSection, PageIndex, FO)
         ' The centre text is never drawn on the first page (index 0), though it is still
@@ -219,12 +222,14 @@ Public Class cPageHeader
             gr.DrawString(tmpstr, FO, Brushes.Black, rect, StrFormatMiddleCenter)
         End If
 
+        FO.Dispose()
         FO = New Font(BaseFonts_Base.FontFamily, BaseFonts_Base.Size)
         tmpstr = InitSections(RightSection, PageIndex, FO)
         If tmpstr = "" Then
         Else
             gr.DrawString(tmpstr, FO, Brushes.Black, rect, StrFormatMiddleRight)
         End If
+        FO.Dispose()
 
     End Sub
 
