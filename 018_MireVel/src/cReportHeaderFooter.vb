@@ -54,6 +54,7 @@ Public Class cReportFooter
             ' RowIndex is the primary key, so adding a second row with the same index throws and
             ' RowAdd returns False.
             _Data.PrimaryKey = New System.Data.DataColumn() {_Data.Columns("RowIndex")}
+            Return True
         Catch ex As Exception
             Report(ex, "cReportHeader.CreateData", "", Nothing)
             Return False
@@ -168,6 +169,7 @@ Public Class cReportHeader
                 _Data.Columns.Add(ColumnNames(N), System.Type.GetType("System.String"))
             Next
             _Data.PrimaryKey = New System.Data.DataColumn() {_Data.Columns("RowIndex")}
+            Return True
         Catch ex As Exception
             Report(ex, "cReportHeader.CreateData", "", Nothing)
             Return False
