@@ -53,7 +53,7 @@ Friend Class frmEditColumnwidth
                                  Handles txt_Width.KeyPress
         ' Keys outside this set are swallowed by clearing KeyChar. Pasted text bypasses this
         ' filter, so Apply re-checks with IsNumeric.
-        If Not ("0123456789" & vbBack & "." & "#$%'").Contains(e.KeyChar) Then
+        If Not ("0123456789" & vbBack & ".").Contains(e.KeyChar) Then
             e.KeyChar = ChrW(0)
             Exit Sub
         End If
