@@ -24,8 +24,9 @@ Friend Class frmEditHeaderFooter
             ' Cutting the "cmdX_" prefix makes the button name the placeholder, so cmdX_Page
             ' inserts "[Page]"; renaming a button changes the inserted text.
             _name = _name.Substring(5)
+            Dim _start As Integer = txt_HasFocus.SelectionStart
             txt_HasFocus.SelectedText = "[" & _name & "]"
-            txt_HasFocus.SelectionStart = txt_HasFocus.SelectionStart + ("[" & _name & "]").Length
+            txt_HasFocus.SelectionStart = _start + ("[" & _name & "]").Length
             txt_HasFocus.SelectionLength = 0
             txt_HasFocus.Focus()
         Catch ex As Exception
