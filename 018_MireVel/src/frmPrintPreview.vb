@@ -10,7 +10,7 @@ Friend Class frmPrintPreview
     ''' </summary>
     Public Property prPage() = New Object
 
-    Private OldDefaultFontName As String, OldDefaultFontSize As Integer
+    Private OldDefaultFontName As String, OldDefaultFontSize As Single
     Private Lock_chk_ShowMarginGrids_CheckedChanged As Boolean = False
     Private Lock_nud_Adjust_ValueChanged As Boolean = False
     Private Lock_chk_BlackAndWhite_CheckedChanged As Boolean = False
@@ -107,7 +107,7 @@ Friend Class frmPrintPreview
             If (prPage IsNot Nothing) AndAlso _
              prPage.GetType.ToString.EndsWith("prVatLieu_cCuocOto_CaoBang") Then
                 OldDefaultFontName = mFonts.DefaultFontName
-                OldDefaultFontSize = CInt(mFonts.DefaultFontSize)
+                OldDefaultFontSize = mFonts.DefaultFontSize
                 ' Shrinks the shared default font by half a point for this page type before the
                 ' first pagination. BaseFonts_Reset makes the change take effect.
                 mFonts.DefaultFontSize = mFonts.DefaultFontSize - 0.5
@@ -229,6 +229,7 @@ Friend Class frmPrintPreview
                 prPage.Print()
             End If
         Catch ex As Exception
+            mEEr.Report(ex, "frmPrintPreview.cmd_Print_Click", "", Nothing)
         End Try
     End Sub
 
@@ -246,7 +247,7 @@ Friend Class frmPrintPreview
     Private Sub txt_StartPageNum_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txt_StartPageNum.KeyPress
         ' Disallowed keys are dropped by replacing them with Chr(0). Pasted text bypasses
         ' KeyPress, which is why LostFocus validates again.
-        If Not ("0123456789" & vbBack & "#$%'").Contains(e.KeyChar) Then e.KeyChar = Chr(0)
+        If Not ("0123456789" & vbBack).Contains(e.KeyChar) Then e.KeyChar = Chr(0)
     End Sub
 
     Private Sub txt_StartPageNum_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txt_StartPageNum.LostFocus
