@@ -77,6 +77,7 @@ Public Module mZendariaPrint
             ' The result is True however the preview is closed. False comes only from an
             ' exception.
             NewPreView.ShowDialog()
+            NewPreView.Dispose()
             Return True
         Catch ex As Exception
             Return False
