@@ -297,8 +297,9 @@ Public Class cPrintBase
             ' printable offset.
             mZendariaPrint.IsPrintPreview = False
             PrintDoc.DefaultPageSettings.PaperSize = mZendariaPrint.PrintPaperSize
-            ' PrintableArea is read here, before Landscape is applied below, so it reflects the
-            ' orientation the page settings had before this job.
+            ' PrintableArea is read in portrait, before Landscape is applied below, so it matches
+            ' the portrait mapping used by the margin properties.
+            PrintDoc.DefaultPageSettings.Landscape = False
             mZendariaPrint.PrintSettings.PrintableArea = PrintDoc.DefaultPageSettings.PrintableArea
 
             With PrintDoc.DefaultPageSettings
@@ -502,6 +503,8 @@ Public Class cPrintBase
                     Next
 
                 End With
+                p1.Dispose()
+                P3.Dispose()
             End If
         Catch ex As Exception
             mEEr.Report(ex, "cPrintBase.DrawMarginGrids", "", Nothing)
@@ -686,7 +689,7 @@ Public Class cPrintSettings
                 ' Hit rectangles are 4 units thick, start 1 unit before each line, and use
                 ' unscaled page units. A new table replaces the old one on every call, so the keys
                 ' never collide.
-                Dim V As Integer = .cmHeaderTopMargin * .OnePointInCm + IIf(.Landscape, PrintableArea.Top, PrintableArea.Left)
+                Dim V As Integer = .cmHeaderTopMargin * .OnePointInCm + IIf(.Landscape, PrintableArea.Left, PrintableArea.Top)
                 H.Add("Header", New Rectangle(0, V - 1, W, 4))
                 ' The footer handle sits 20 units below the bottom margin line.
                 V = -.cmBottomMargin * .OnePointInCm + 20 + IIf(.Landscape, PrintableArea.Right, PrintableArea.Bottom)
