@@ -81,7 +81,7 @@ Public Class prSGWorkSheet
                     End If
                     ' Clamped to the last row and column holding data, so trailing empty cells are
                     ' not paged.
-                    LastRow = PrintRange.Row + PrintRange.RowCount
+                    LastRow = PrintRange.Row + PrintRange.RowCount - 1
                     LastRow = Math.Min(LastRow, SG.SGearFuncs.GetLastRowWithData(WS))
                     LastColumn = PrintRange.Column + PrintRange.ColumnCount - 1
                     LastColumn = Math.Min(LastColumn, SG.SGearFuncs.GetLastColumnWithData(WS, 0, LastRow))
@@ -118,7 +118,7 @@ Public Class prSGWorkSheet
         _PagesBreak = 0
         Try
             BreakIndexs = Nothing
-            Dim gr As Graphics = Graphics.FromImage(New Bitmap(PrintSettings.PageWidth, PrintSettings.PageHeight))
+            Using bm As New Bitmap(PrintSettings.PageWidth, PrintSettings.PageHeight), gr As Graphics = Graphics.FromImage(bm)
 
             If ReAutoCelWidth Then
                 ColWidths = AutoColWidths(ColWidths)
@@ -192,6 +192,7 @@ Public Class prSGWorkSheet
             BreakIndexs(BreakIndex) = LastRow
             gr.Dispose()
             Return BreakIndexs.Length
+            End Using
         Catch ex As Exception
             mEEr.Report(ex, "prSGWorkSheet.PagesBreak", "", Nothing)
             Return 0
@@ -409,8 +410,9 @@ Public Class prSGWorkSheet
         gr.Dispose()
     End Function
     Private Function _DrawDataRow(ByRef gr As Graphics, ByVal row As Integer, ByRef T As Double) As Boolean
+        Dim H As Double = 0
         Try
-            Dim H As Double = RowHeights(row)
+            H = RowHeights(row)
 
             Dim W As Double
             Dim CellH As Double
@@ -572,6 +574,10 @@ Public Class prSGWorkSheet
                                 End If
                             End With
 
+                            If Not BlackAndWhite Then
+                                If sbs IsNot Brushes.Black Then sbs.Dispose()
+                                sbd.Dispose()
+                            End If
                             DrawedAddresses.Add(rge.Address)
 
                         End If
@@ -583,6 +589,8 @@ Public Class prSGWorkSheet
             End If
             Return True
         Catch ex As Exception
+            mEEr.Report(ex, "prSGWorkSheet._DrawDataRow", "", Nothing)
+            T += H
             Return False
         End Try
     End Function
