@@ -156,7 +156,7 @@ Public Class cInfoTable
             Me._Infos.Values.CopyTo(tmpIt, 0)
             Dim tmp(tmpIt.Length - 1) As String
             For i As Integer = 0 To tmpIt.Length - 1
-                tmp(i) = tmpIt(i).ToStrX
+                If tmpIt(i) Is Nothing Then tmp(i) = "" Else tmp(i) = tmpIt(i).ToStrX
             Next
             tmpIt = Nothing
             Return tmp
@@ -232,12 +232,12 @@ Public Class cInfoTable
         If t.Length > 1 Then
             Dim it As cInfoLine
             ' The empty piece produced by the double separator after the name parses to an InfoID
-            ' of "" and is skipped here, as is any malformed line. Two lines with the same InfoID
-            ' make Hashtable.Add throw.
+            ' of "" and is skipped here, as is any malformed line. A later line with the same InfoID
+            ' replaces the earlier one.
             For i As Integer = 1 To t.Length - 1
                 it = New cInfoLine(t(i))
                 If it.InfoID <> "" Then
-                    Me._Infos.Add(it.InfoID, it)
+                    Me._Infos(it.InfoID) = it
                 End If
             Next
         End If
