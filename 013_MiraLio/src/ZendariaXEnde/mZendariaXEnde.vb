@@ -14,7 +14,12 @@ Namespace ZendariaXEnde
 
         Public Function GetKeys(key As String) As String
             If Not loadFile() Then Return Nothing
-            Return Marshal.PtrToStringUni(_GetKeys(Marshal.StringToHGlobalUni(key)))
+            Dim ptrKey As IntPtr = Marshal.StringToHGlobalUni(key)
+            Try
+                Return Marshal.PtrToStringUni(_GetKeys(ptrKey))
+            Finally
+                Marshal.FreeHGlobal(ptrKey)
+            End Try
         End Function
 
         Friend Function ZendariaXEncrypt(b As Byte(), ASCII_pass As String, Optional BaseLen As Integer = 64) As Byte()
@@ -29,8 +34,13 @@ Namespace ZendariaXEnde
                 Dim str1 As IntPtr = Str2IntPtr(ToHexString(b), False)
                 Dim str2 As IntPtr = Str2IntPtr(ToHexString(ASCII_pass), False)
 
-                If Not loadFile() Then Return Nothing
-                Return BytesFromHexString(Marshal.PtrToStringAnsi(EncryptBytes(str1, str2)))
+                Try
+                    If Not loadFile() Then Return Nothing
+                    Return BytesFromHexString(Marshal.PtrToStringAnsi(EncryptBytes(str1, str2)))
+                Finally
+                    Marshal.FreeHGlobal(str1)
+                    Marshal.FreeHGlobal(str2)
+                End Try
             Else
                 Dim btemp As Byte() = New Byte(BaseLen - 1) {}
                 For j As Integer = 0 To BaseLen - 1
@@ -57,8 +67,13 @@ Namespace ZendariaXEnde
 
                 Dim str1 As IntPtr = Str2IntPtr(ToHexString(b), False)
                 Dim str2 As IntPtr = Str2IntPtr(ToHexString(ASCII_pass), False)
-                If Not loadFile() Then Return Nothing
-                Return BytesFromHexString(Marshal.PtrToStringAnsi(DecryptBytes(str1, str2)))
+                Try
+                    If Not loadFile() Then Return Nothing
+                    Return BytesFromHexString(Marshal.PtrToStringAnsi(DecryptBytes(str1, str2)))
+                Finally
+                    Marshal.FreeHGlobal(str1)
+                    Marshal.FreeHGlobal(str2)
+                End Try
             Else
                 Dim btemp As Byte() = New Byte(BaseLen - 1) {}
                 For j As Integer = 0 To BaseLen - 1
