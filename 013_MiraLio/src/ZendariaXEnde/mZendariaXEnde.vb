@@ -46,7 +46,7 @@ Namespace ZendariaXEnde
                 For j As Integer = 0 To BaseLen - 1
                     btemp(j) = b(j)
                 Next
-                btemp = ZendariaXEncrypt(btemp, ASCII_pass, 64)
+                btemp = ZendariaXEncrypt(btemp, ASCII_pass, BaseLen)
                 If btemp Is Nothing Then Return btemp
                 For j As Integer = 0 To btemp.Length - 1
                     b(j) = btemp(j)
@@ -79,7 +79,7 @@ Namespace ZendariaXEnde
                 For j As Integer = 0 To BaseLen - 1
                     btemp(j) = b(j)
                 Next
-                btemp = ZendariaXDecrypt(btemp, ASCII_pass, 64)
+                btemp = ZendariaXDecrypt(btemp, ASCII_pass, BaseLen)
                 If btemp Is Nothing Then Return btemp
                 For j As Integer = 0 To btemp.Length - 1
                     b(j) = btemp(j)
