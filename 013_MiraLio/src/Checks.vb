@@ -151,7 +151,7 @@ Public Module Checks
         Try
             ' Backspace stays in the list so deleting still works. Any key not listed is turned
             ' into vbNullChar, which suppresses it.
-            Dim s As String = "0123456789.,%-." & vbBack & "#$%'" & ChrW(20) & ChrW(16) & ChrW(17)
+            Dim s As String = "0123456789.,%-." & vbBack & ChrW(20) & ChrW(16) & ChrW(17)
 
             If Not s.Contains(e.KeyChar) Then
                 e.KeyChar = vbNullChar
