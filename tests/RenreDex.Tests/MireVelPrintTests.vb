@@ -111,4 +111,14 @@ Public Class MireVelPrintTests
       Assert.Equal(Enumerable.Repeat(2, 100), pages)
     End Using
   End Sub
+
+  ' A sheet whose print area ends above rows that still hold data: the page takes the print area's rows and not the
+  ' row below it.
+  <Fact>
+  Public Sub APrintAreaAboveMoreDataPagesItsOwnRowsAlone()
+    Dim ws As IWorksheet = Sheet(6)
+    ws.PageSetup.PrintArea = "$A$1:$C$3"
+    Dim pr As New MireVel.prSGWorkSheet(ws)
+    Assert.Equal("$A$1:$C$3", MireVel.mZendariaPrint.PrintSettings.PrintRangeAddr)
+  End Sub
 End Class
