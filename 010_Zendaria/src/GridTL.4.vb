@@ -504,6 +504,7 @@ Partial Friend Class GridTL
                     If _IsEditing Then Call CancelEdit()
                     Exit Sub
                 Case Keys.Delete
+                    If _IsEditing Then Exit Sub
                     ClearSelection(True)
                     Draw()
                     Exit Sub
