@@ -325,8 +325,8 @@ TimLai:
             If TLData.Data.Rows.Count = 0 Then Return -1
             Dim LastRowIndex As Integer = TLData.LastRowIndex
             If Direction = BrameNix.mEnums.VDirectionEnum.Down Then
-                ' Searching down from the last row returns that row itself rather than -1.
-                If CurrentRowIndex = LastRowIndex Then Return CurrentRowIndex
+                ' Searching down from the last row finds nothing below it.
+                If CurrentRowIndex = LastRowIndex Then Return -1
             ElseIf Direction = BrameNix.mEnums.VDirectionEnum.Up Then
                 ' Searching up from row 0 returns 0.
                 If CurrentRowIndex = 0 Then Return 0
