@@ -425,8 +425,9 @@ TimLai:
             If RangeSelected Is Nothing Then Exit Sub
 
             Dim tempRI As Integer = RangeSelected.RowIndex
-            ' The search never starts above row 5.
-            If tempRI < 5 Then tempRI = 5
+            ' From rows 0 to 4, a search down starts after row 4, so row 5 is searched too; a search
+            ' up starts at row 5.
+            If tempRI < 5 Then tempRI = If(Direction = BrameNix.mEnums.VDirectionEnum.Down, 4, 5)
             ' One wrap-around retry is allowed before reporting no result.
             Dim Count_TimLai As Integer = 0
             Dim ActualRowIndex As Integer
@@ -437,7 +438,7 @@ Iamere:
                 If Count_TimLai = 0 Then
                     Count_TimLai += 1
                     If Direction = BrameNix.mEnums.VDirectionEnum.Down Then
-                        tempRI = 5
+                        tempRI = 4
                     ElseIf Direction = BrameNix.mEnums.VDirectionEnum.Up Then
                         ' Wrapping up restarts from the last row; the match must lie strictly
                         ' below it.
