@@ -185,6 +185,7 @@ Partial Public Class GridGiaMQT
                     End If
                     Exit Sub
                 Case Keys.Delete
+                    If _IsEditing Then Exit Select
                     ClearSelection(True)
                     Draw()
                     Exit Sub
