@@ -377,4 +377,19 @@ Public Class QuantitiesSheetTests
     End Using
   End Sub
 
+  ' Find Next from the sheet's last row wraps to the top and finds the work in row 5, the first row of works, with
+  ' no "not found" box.
+  <Fact>
+  Public Sub FindNextFromTheLastRowWrapsToTheWorkInTheFirstRow()
+    Using s As New SheetOnScreen
+      s.Type(5, 2, "AB.11111")
+      s.Type(6, 3, "2*3+1")
+      Dim last As Integer = AppMain.MyGD.TLData.LastRowIndex
+      Assert.True(last > 5)
+      s.Sheet.GotoCell(last, 2)
+      Assert.Equal("", BoxesShownBy(Sub() s.Sheet.FindNext("AB.11111")))
+      Assert.Equal(5, s.Sheet.RangeSelected.RowIndex)
+    End Using
+  End Sub
+
 End Class
