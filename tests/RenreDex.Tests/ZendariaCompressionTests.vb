@@ -32,4 +32,23 @@ Public Class ZendariaCompressionTests
     Assert.Equal("hello rar" & vbLf, IO.File.ReadAllText(IO.Path.Combine(dest, "a.txt")))
     Assert.Equal(220, New IO.FileInfo(IO.Path.Combine(dest, "sub", "b.txt")).Length)
   End Sub
+
+  ' A file that is no packed file is refused, and the file already at the output path is kept.
+  <Fact>
+  Public Sub AFileThatDoesNotUnpackLeavesTheOutputFileAsItWas()
+    Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "zendaria-unpack-" & Guid.NewGuid().ToString("N"))
+    IO.Directory.CreateDirectory(dir)
+    Try
+      Dim packed As String = IO.Path.Combine(dir, "in.dat")
+      Dim output As String = IO.Path.Combine(dir, "out.txt")
+      IO.File.WriteAllText(packed, "this is a plain text file, not a packed one")
+      IO.File.WriteAllText(output, "earlier contents")
+      Dim ok As Boolean = True
+      BoxesShownBy(Sub() ok = CompressFileFunctions.DeCompressFile(packed, output, "pw"))
+      Assert.False(ok)
+      Assert.Equal("earlier contents", IO.File.ReadAllText(output))
+    Finally
+      IO.Directory.Delete(dir, True)
+    End Try
+  End Sub
 End Class
