@@ -168,11 +168,11 @@ Friend Class cInfoTable
         If ArrStr.Length <= 1 Then Return True
         Dim i As Integer, tmpInfL As cInfoLine
         ' Fields that give an empty InfoID are skipped, which drops the empty field written after
-        ' the name. A repeated InfoID makes Hashtable.Add throw.
+        ' the name. A later field with a repeated InfoID replaces the earlier one.
         For i = 1 To ArrStr.Length - 1
             tmpInfL = New cInfoLine(ArrStr(i))
             If tmpInfL.InfoID <> "" Then
-                _Infos.Add(tmpInfL.InfoID, tmpInfL)
+                _Infos(tmpInfL.InfoID) = tmpInfL
             End If
         Next i
         Return True
