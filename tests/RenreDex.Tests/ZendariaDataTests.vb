@@ -75,4 +75,20 @@ Public Class ZendariaDataTests
     Assert.NotEqual("", c.GetVTs("V02", ten))
     Assert.Equal("HaNoi_LD_DG12", ten)
   End Sub
+
+  <Fact>
+  Public Sub AMasterTableSavedWithoutMaterialsLoadsBackWithTheTimeInItsNorm()
+    Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "tdvt-" & Guid.NewGuid().ToString("N") & ".edb")
+    Dim t As New RenreDex.Zendaria.EtaData.cTDVT
+    t.DMs("P1") = ";A01;1.5;;VL;12:30:05;ghi chú"
+    Assert.True(t.Save(file))
+    Dim back As New RenreDex.Zendaria.EtaData.cTDVT
+    Dim ok As Boolean
+    Dim shown As String = ShownBoxes.BoxesShownBy(Sub() ok = back.Load(file))
+    Assert.Equal("", shown)
+    Assert.True(ok)
+    Assert.Equal(0, back.VTs.Count)
+    Assert.Equal(";A01;1.5;;VL;12:30:05;ghi chú", back.DMs("P1"))
+  End Sub
+
 End Class
