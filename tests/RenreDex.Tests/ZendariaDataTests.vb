@@ -91,4 +91,34 @@ Public Class ZendariaDataTests
     Assert.Equal(";A01;1.5;;VL;12:30:05;ghi chú", back.DMs("P1"))
   End Sub
 
+  <Fact>
+  Public Sub ShowingTheMergedMaterialsLeavesTheStoredItemsAsTheyWere()
+    Dim main As New cHP("", "XM", "", "Xi măng", "kg", 0.5, 100, 100, 100, "VL", "", "", "")
+    main.HSGiaTB = 1.2
+    Dim extra As New cHP("+", "XM", "", "Xi măng", "kg", 0.2, 100, 100, 100, "VL", "", "", "")
+    Dim hpcv As New RenreDex.Zendaria.EtaData.cHPCV("")
+    hpcv.VatLieuCs = {main}
+    hpcv.VatLieuPs = {extra}
+    For i As Integer = 1 To 2
+      Dim shown() As cHP = hpcv.ShowedVatLieus
+      Assert.Single(shown)
+      Assert.Equal(0.7, shown(0).KL, 6)
+      Assert.Equal(1.2, shown(0).HSGiaTB, 6)
+    Next
+    Assert.Equal(0.5, hpcv.VatLieuCs(0).KL, 6)
+    Assert.Equal("+", hpcv.VatLieuPs(0).State)
+  End Sub
+
+  <Fact>
+  Public Sub AWorksItemsWithAListOfNoItemsKeepTheOtherListsInTheirText()
+    Dim hpcv As New RenreDex.Zendaria.EtaData.cHPCV("")
+    hpcv.VatLieuCs = New cHP() {Nothing}
+    hpcv.NhanCongs = {New cHP("", "N1307", "", "Nhân công 3,5/7", "công", 2, 200, 200, 200, "NC", "", "", "")}
+    Dim text As String = ""
+    ShownBoxes.BoxesShownBy(Sub() text = hpcv.ToStrX)
+    Dim back As New RenreDex.Zendaria.EtaData.cHPCV(text)
+    Assert.Null(back.VatLieuCs)
+    Assert.Equal("N1307", back.NhanCongs(0).MSVT)
+    Assert.Equal(2.0, back.NhanCongs(0).KL, 6)
+  End Sub
 End Class
