@@ -484,12 +484,14 @@ Public Class Sheet
                 drawnCel.Add(key)
             Next
 
-            ' Marks the rows below that the span covers, in this cell's column.
+            ' Marks the rows below that the span covers, in every column it spans.
             For j = rowIdx To rowIdx + celRange.RowSpan - 1
-                key = ZentaLio.ABCHex(i) & j
-                If Not drawnCel.Contains(key) Then
-                    drawnCel.Add(key)
-                End If
+                For k As Integer = i To i + celRange.ColumnSpan - 1
+                    key = ZentaLio.ABCHex(k) & j
+                    If Not drawnCel.Contains(key) Then
+                        drawnCel.Add(key)
+                    End If
+                Next
             Next
 
             celRange.Draw(gr, gridDotPen)
@@ -542,7 +544,7 @@ Public Class Sheet
                     colW = ColWidth(i)
                 ElseIf 1 < def.ColumnSpan Then
                     Dim k As Integer
-                    For k = 0 To def.ColumnSpan - 1
+                    For k = 1 To def.ColumnSpan - 1
                         colW += ColWidth(i + k)
                     Next
 
@@ -557,7 +559,7 @@ Public Class Sheet
                 ' afterwards in calRelatedRow.
                 If def.RowSpan > 1 Then
                     ' nêú rowSpan >1 thì ghi nhận lại và xử lý sau
-                    r1.Add(i, {def.RowSpan, MaxHeight})
+                    r1.Add(i, {def.RowSpan, CInt(tempHeight)})
                     Continue For
                 End If
 
@@ -581,7 +583,7 @@ Public Class Sheet
         End If
 
 
-        Return MaxHeight
+        Return RowHeight(rowIdx)
     End Function
 
     Private Sub calRelatedRow(rowIdx As Integer, rowspan As Hashtable, top As Integer)
@@ -593,7 +595,7 @@ Public Class Sheet
         Dim divided As Integer
 
         Dim t As Integer
-        Dim isExtract As Boolean
+        Dim isExtract As Integer
 
         While mulable.MoveNext
             Dim key As Object = mulable.Current
@@ -618,13 +620,13 @@ Public Class Sheet
             ' spanning cell are their heights changed.
             If t < Heis(1) Then
 
-                isExtract = Heis(1) = t
-                isExtract = isExtract / totalRowSpan <> 0
+                isExtract = CInt(Math.Ceiling((Heis(1) - t) / totalRowSpan))
 
                 'Nếu nhỏ hơn thì phân bổ độ dài còn lại vào các row chứa nó
                 ' và giảm dần từ cuối lên đủ cho đến hết
                 For i = 0 To totalRowSpan - 1
-                    rowsRec(rowIdx + i).Height = RowRec(rowIdx + i).Height + isExtract
+                    Dim rec As Rectangle = RowRec(rowIdx + i)
+                    rowsRec(rowIdx + i) = New Rectangle(rec.X, rec.Y + i * isExtract, rec.Width, rec.Height + isExtract)
                 Next
 
             End If
@@ -645,6 +647,8 @@ Public Class Sheet
 #Region "Thuật toán đi chuyển Cell"
     Private Sub GotoCell_Home()
         Try
+            startRowIndex = vScrollMap(0)
+            startColumnIndex = hScrollMap(0)
             RangeSelected.RowIndex = startRowIndex
             RangeSelected.ColumnIndex = startColumnIndex
             lock_VScrollBar1_ValueChanged = True
@@ -690,6 +694,7 @@ Public Class Sheet
 
     Private Sub GotoCell_FirstRow()
         Try
+            startRowIndex = vScrollMap(0)
             RangeSelected.RowIndex = startRowIndex
 
             lock_VScrollBar1_ValueChanged = True
@@ -802,7 +807,7 @@ Public Class Sheet
                 vScrollBar1.Value -= 1
             Else
                 RangeSelected.Rectangle = GetRectangle(RangeSelected)
-                DrawRangeSelected(RangeSelected, (startRowIndex <> 0))
+                DrawRangeSelected(RangeSelected)
             End If
 
         Catch ex As Exception
@@ -825,7 +830,7 @@ Public Class Sheet
             ' Clears the old frame on its unchanged rectangle before the selection moves. See
             ' GotoCell_Up.
             DrawRangeSelected(RangeSelected, False)
-            If RangeSelected.RowIndex < lastRowIndex Then
+            If vScrollMapIndexes(RangeSelected.RowIndex) < VScrollMapLength - 1 Then
                 RangeSelected.RowIndex = vScrollMap(vScrollMapIndexes(RangeSelected.RowIndex) + 1)
             End If
 
@@ -893,7 +898,7 @@ Public Class Sheet
     ''' </summary>
     Private Function GetAlignment(RowIndex As Integer, ColumnIndex As Integer) As HorizontalAlignment
         If dataT IsNot Nothing AndAlso 0 < dataT.Rows.Count Then
-            Dim Exp = CStr(dataT.Rows(RowIndex)(ColumnIndex + colDeferData))
+            Dim Exp = ToStr(getDataRow(RowIndex)(ColumnIndex + colDeferData))
             Dim celRange As New CellRange(RowIndex, ColumnIndex, Exp)
 
             ' Alignment 1 is centre, 2 is right, and any other value is left.
@@ -1002,7 +1007,7 @@ Public Class Sheet
                 Dim Exp As New CellRange(-1, -1, 1, 1)
                 ' The existing cell string is parsed first so its other settings are kept and only
                 ' Value is replaced.
-                Exp.FromStr(1, 1, CStr(DR(RangeSelected.ColumnIndex + colDeferData)))
+                Exp.FromStr(1, 1, ToStr(DR(RangeSelected.ColumnIndex + colDeferData)))
 
 
                 Exp.Value = txt_Focus.Text
@@ -1179,6 +1184,7 @@ Public Class Sheet
 
             ' gr is pointed at the displayed image, so the header highlighting that follows lands
             ' on the bitmap the user sees.
+            If gr IsNot Nothing Then gr.Dispose()
             gr = Graphics.FromImage(pic_Main.Image)
         End If
 
@@ -1485,7 +1491,7 @@ Public Class Sheet
             If RowIndex >= startRowIndex Then
                 'Không bằng ô bắt đầu thì bottom của ô trước đó
                 If 0 < startRowIndex Then
-                    Return rowsRec(startRowIndex - 1).Bottom
+                    Return RowBottom(lastRowIndex, DefaultValue)
                 Else
                     Return DefaultValue
                 End If
@@ -2141,6 +2147,7 @@ Public Class Sheet
                     FrontX = e.X
                     G.DrawLine(gridDotPen, e.X, 0, e.X, pic_Main.Height - 1)
                 End If
+                G.Dispose()
 
 
             Else
@@ -2177,14 +2184,14 @@ Public Class Sheet
                             If CurrentRange.ColumnSpan + CurrentRange.RowSpan = 2 Then
                                 'Vẽ đơn ô thì phải lấy mã luôn để kiểm tra
                                 If RowCount > 0 Then
-                                    If RangeSelected.RowIndex > 4 Then
-                                        RaiseEvent RangeSelectionChanged(ZentaLio.ABCHex(RangeSelected.ColumnIndex) & RangeSelected.RowIndex + 1, getDataRow(RangeSelected.RowIndex), RangeSelected)
+                                    If CurrentRange.RowIndex > 4 Then
+                                        RaiseEvent RangeSelectionChanged(ZentaLio.ABCHex(CurrentRange.ColumnIndex) & CurrentRange.RowIndex + 1, getDataRow(CurrentRange.RowIndex), CurrentRange)
                                     End If
                                 End If
                             Else
                                 If RowCount > 0 Then
-                                    If RangeSelected.RowIndex > 4 Then
-                                        RaiseEvent RangeSelectionChanged(RangeSelected.RowSpan & "R x " & RangeSelected.ColumnSpan & "C", getDataRow(RangeSelected.RowIndex), RangeSelected)
+                                    If CurrentRange.RowIndex > 4 Then
+                                        RaiseEvent RangeSelectionChanged(CurrentRange.RowSpan & "R x " & CurrentRange.ColumnSpan & "C", getDataRow(CurrentRange.RowIndex), CurrentRange)
                                     End If
                                 End If
                             End If
