@@ -1535,7 +1535,7 @@ Public Class Sheet
 
         Dim r1 As New Rectangle(0, Top, RowHeaderWidth, Height)
         gr.FillRectangle(HeaderBGBrush, r1)
-        gr.DrawRectangle(New Pen(headerGridColor), r1)
+        gr.DrawRectangle(headerGridPen, r1)
         Dim r2 As New Rectangle(-2, Top, RowHeaderWidth + 4, Height)
 
         gr.DrawString(RowIndex + 1, mFonts.HeaderFont, Brushes.Black, r2, mStringFormats.StrFormatBottomCenter)
@@ -1584,7 +1584,9 @@ Public Class Sheet
                     Dim gp As Pen
                     If IsSelect Then
                         gp = New Pen(headerActiveGridColor)
-                        gr.FillRectangle(New SolidBrush(headerActiveBackColor), r1)
+                        Using br As New SolidBrush(headerActiveBackColor)
+                            gr.FillRectangle(br, r1)
+                        End Using
                     Else
                         gp = New Pen(headerGridColor)
                         gr.FillRectangle(HeaderBGBrush, r1)
@@ -1599,7 +1601,7 @@ Public Class Sheet
                     For sRow = i To j
                         i = sRow
                         ' Stops at the last laid-out row, since later rows have no height yet.
-                        If i > lastRowIndex Then Exit Sub '  Phan tử này đã chưa đc tính toán
+                        If i > lastRowIndex Then Exit For '  Phan tử này đã chưa đc tính toán
 
                         If RowHeight(i) <= 0 Then Continue For
                         r2 = New Rectangle(-2, Top, rowHeaderWidth + 4, RowHeight(i))
@@ -1611,6 +1613,7 @@ Public Class Sheet
 
                         gr.DrawLine(gp, 1, Top, rowHeaderWidth - 1, Top)
                     Next
+                    gp.Dispose()
 
                 End If
 
@@ -1828,7 +1831,9 @@ Public Class Sheet
         Dim gp As Pen
         If IsSelect Then
             gp = New Pen(headerActiveGridColor)
-            gr.FillRectangle(New SolidBrush(headerActiveBackColor), r1)
+            Using br As New SolidBrush(headerActiveBackColor)
+                gr.FillRectangle(br, r1)
+            End Using
         Else
             gp = New Pen(headerGridColor)
             gr.FillRectangle(HeaderBGBrush, r1)
@@ -1836,6 +1841,7 @@ Public Class Sheet
 
 
         gr.DrawLine(gp, L + 1, columnHeaderHeight, R, columnHeaderHeight)
+        gp.Dispose()
 
         DrawColumnHeader(i, j)
     End Sub
