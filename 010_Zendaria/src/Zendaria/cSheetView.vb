@@ -234,7 +234,7 @@ Namespace Zendaria
 		End Function
 		''' <summary>
 		''' The top comes from the first row of the range that has a stored rectangle, and the
-		''' bottom from the range's last row. Returns an empty rectangle when no row of the range is
+		''' bottom from the last such row. Returns an empty rectangle when no row of the range is
 		''' stored.
 		''' </summary>
 		Public Function GetRectangle(ByVal Range As WelroVan.Range) As Rectangle
@@ -250,7 +250,9 @@ Namespace Zendaria
 			If iItemArea = -1 Then Return New Rectangle(0, 0, 0, 0)
 			Rec1 = CType(_RowsRec(iItemArea), Rectangle)
 			Rec2 = CType(_ColsRec(Range.ColumnIndex), Rectangle)
-			Rec3 = CType(_RowsRec(Range.RowIndex + Range.RowCount - 1), Rectangle)
+			For i As Integer = Range.RowIndex + Range.RowCount - 1 To iItemArea Step -1
+				If _RowsRec.ContainsKey(i) Then Rec3 = CType(_RowsRec(i), Rectangle) : Exit For
+			Next
 			Rec4 = CType(_ColsRec(Range.ColumnIndex + Range.ColumnCount - 1), Rectangle)
 			GetRectangle = New Rectangle(Rec2.Left, Rec1.Top, Rec4.Right - Rec2.Left, Rec3.Bottom - Rec1.Top)
 		End Function
