@@ -114,4 +114,16 @@ Public Class BaseTests
   Public Sub ToPercentStrPadsAWholePercentAfterTheDecimalMark()
     Assert.Equal("12,00%", BrameNix.Converts.ToPercentStr(0.12, 2))
   End Sub
+  ' A selection whose last rows lie below the rows laid out on screen is framed down to the last row shown.
+  <Fact>
+  Public Sub ASelectionReachingBelowTheRowsShownIsFramedDownToTheLastOne()
+    Dim v As New cSheetView With {.StartDataRow = 5}
+    v.SetColumns({50, 60}, 30, 0)
+    For r As Integer = 0 To 9
+      v.RowAdd(r, New System.Drawing.Rectangle(0, 20 + r * 18, 30, 18))
+    Next
+    Dim rec As System.Drawing.Rectangle = v.GetRectangle(New MiraLio.WelroVan.Range(8, 0, 5, 2))
+    Assert.Equal(20 + 8 * 18, rec.Top)
+    Assert.Equal(20 + 10 * 18, rec.Bottom)
+  End Sub
 End Class
