@@ -475,6 +475,7 @@ Partial Public Class GridTinhGiaMQT
                     FrontX = e.X
                     gr1.DrawLine(GridDotPen, e.X, 0, e.X, Pic_Main.Height - 1)
                 End If
+                gr1.Dispose()
             Else
                 If e.Y < ColumnHeaderHeight Then
                     If MouseInColumnRight(e.Location) >= 0 Then
