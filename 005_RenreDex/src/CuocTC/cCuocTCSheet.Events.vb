@@ -76,6 +76,7 @@ Partial Public MustInherit Class cCuocTCSheet
                     FrontX = e.X
                     g.DrawLine(GridDotPen, e.X, 0, e.X, Pic_Main.Height - 1)
                 End If
+                g.Dispose()
             Else
                 If e.Y < ColumnHeaderHeight Then
                     If MouseInColumnRight(e.Location) >= 0 Then
