@@ -251,6 +251,7 @@ Partial Public MustInherit Class cCuocOtoSheet
                     FrontX = e.X
                     gr.DrawLine(GridDotPen, e.X, 0, e.X, CInt(Pic_Main.Height - 1))
                 End If
+                gr.Dispose()
             Else
                 If e.Y < ColumnHeaderHeight Then
                     If Not MouseInColumnRight(e.Location) < 0 Then
