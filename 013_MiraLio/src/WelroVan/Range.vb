@@ -579,8 +579,9 @@ Namespace WelroVan
                             gr.FillRectangle(br, New Rectangle(Rectangle.Left + 1, Rectangle.Top + 1, Rectangle.Width - 1, Rectangle.Height - 1))
                         End Using
                     End If
-                    ' The text always uses a black brush. ForeColor is not used when drawing.
-                    gr.DrawString(_Text, _Font, Brushes.Black, _Rectangle, _StrFormat)
+                    Using fr As New System.Drawing.SolidBrush(Me.ForeColor)
+                        gr.DrawString(_Text, _Font, fr, _Rectangle, _StrFormat)
+                    End Using
                 End If
             End If
         End Sub
