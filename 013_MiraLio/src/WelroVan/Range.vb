@@ -809,7 +809,7 @@ Namespace WelroVan
                 ElseIf reference.Contains(":") = False Then
                     Dim RowColPoint As Point = Address2RowCol(reference)
                     If RowColPoint.X >= 0 And RowColPoint.Y >= 0 Then
-                        Return _Default(RowColPoint.X, RowColPoint.Y)
+                        Return _Default(RowColPoint.Y, RowColPoint.X)
                     Else
                         Return Nothing
                     End If
