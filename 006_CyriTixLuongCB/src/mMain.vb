@@ -46,11 +46,11 @@ Module mMain
         Return _isWin64bit()
     End Function
     ''' <summary>
-    ''' Reads the process environment, so a 32-bit process on 64-bit Windows sees x86 and gets
-    ''' False.
+    ''' A 32-bit process on 64-bit Windows reads the real architecture from PROCESSOR_ARCHITEW6432.
     ''' </summary>
     Private Function _isWin64bit() As Boolean
-        Dim arch As String = Environment.GetEnvironmentVariable("PROCESSOR_ARCHITECTURE")
+        Dim arch As String = Environment.GetEnvironmentVariable("PROCESSOR_ARCHITEW6432")
+        If arch = "" Then arch = Environment.GetEnvironmentVariable("PROCESSOR_ARCHITECTURE")
         If arch = "" Then Return False
         If arch.ToLower.Contains("x86") Then Return False
         Return True
