@@ -109,6 +109,30 @@ Public Class BaseTests
     Dim okPass As String = "", usingX As Boolean
     Assert.Equal(data, ZendariaFileIO.ZendariaFileIO.ReadFile(f, okPass, usingX))
   End Sub
+  <Fact>
+  Public Sub ReadingAFileGivesBackTheKeyThatOpenedIt()
+    Dim setup As New AppDomainSetup With {.ApplicationBase = Path.GetDirectoryName(GetType(BaseTests).Assembly.Location) & Path.DirectorySeparatorChar}
+    Dim ad As AppDomain = AppDomain.CreateDomain("ZendariaFileIOKey", Nothing, setup)
+    Try
+      ad.DoCallBack(AddressOf ReadAFileAndItsKey)
+    Finally
+      AppDomain.Unload(ad)
+    End Try
+  End Sub
+
+  Private Shared Sub ReadAFileAndItsKey()
+    Dim dir As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+    Directory.CreateDirectory(dir)
+    Dim f As String = Path.Combine(dir, "Gia.gtb")
+    Dim data As Byte() = Encoding.UTF8.GetBytes(String.Join(ConstDefinition.sp_iDataRow, Enumerable.Range(0, 500).Select(Function(i) "Cát vàng " & i)))
+    Dim key As String = ZendariaXEnde.mZendariaXEnde.GetKeys(Path.GetFileName(f))
+    ZendariaFileIO.ZendariaFileIO.WriteFile(f, data, key, True)
+    Dim okPass As String = "", usingX As Boolean
+    Assert.Equal(data, ZendariaFileIO.ZendariaFileIO.ReadFile(f, okPass, usingX))
+    Assert.Equal(key, okPass)
+    Assert.True(usingX)
+  End Sub
+
   ' A percent that rounds to a whole number keeps its decimal mark before the padding zeros.
   <Fact>
   Public Sub ToPercentStrPadsAWholePercentAfterTheDecimalMark()
