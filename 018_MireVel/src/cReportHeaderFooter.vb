@@ -87,13 +87,13 @@ Public Class cReportFooter
 
             Dim y As Integer = Top
             For i As Integer = 0 To Rows.Length - 1
-                ' A null Height or text cell throws on conversion; the catch reports it and the
+                ' A null Height cell throws on conversion; the catch reports it and the
                 ' rows after it are not drawn.
                 Dim RowHeight As Integer = CInt(Rows(i).Item("Height"))
                 ' A negative height hides the row, and it takes no vertical space.
                 If RowHeight >= 0 Then
                     ' Column 3 is the first caller-named column, and only it is drawn.
-                    Dim Txt As String = CStr(Rows(i)(3))
+                    Dim Txt As String = Rows(i)(3).ToString()
                     If Txt <> "" Then
                         Dim c As New MiraLio.WelroVan.Range(-1, -1, 0, 0)
                         c.FromStr(1, 1, Txt)
@@ -201,7 +201,7 @@ Public Class cReportHeader
             For i As Integer = 0 To Rows.Length - 1
                 Dim RowHeight As Integer = CInt(Rows(i).Item("Height"))
                 If RowHeight >= 0 Then
-                    Dim Txt As String = CStr(Rows(i)(3))
+                    Dim Txt As String = Rows(i)(3).ToString()
                     If Txt <> "" Then
                         Dim c As New MiraLio.WelroVan.Range(-1, -1, 0, 0)
                         c.FromStr(1, 1, Txt)
