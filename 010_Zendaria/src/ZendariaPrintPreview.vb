@@ -170,6 +170,7 @@ Friend Class ZendariaPrintPreview
         Try
             Dim W As Integer = PageWidth
             Dim H As Integer = PageHeight
+            If W <= 0 OrElse H <= 0 Then Exit Sub
             If _prPage IsNot Nothing Then
                 '设置VScrollBar1的显示.
                 Me.VScrollBar1.Visible = _prPage.PageCount > 1
