@@ -267,7 +267,7 @@ Public Module mMath
         Next
         ' Plain numbers have already returned, so text with no operator or bracket cannot be
         ' evaluated.
-        If Not (rst.Contains("+") Or rst.Contains("-") Or rst.Contains("*") Or rst.Contains("x") Or rst.Contains("/") Or rst.Contains("(") Or rst.Contains("%") Or rst.Contains("^")) Then
+        If Not (rst.Contains("+") Or rst.Contains("-") Or rst.Contains("*") Or rst.Contains("x") Or rst.Contains("/") Or rst.Contains("\") Or rst.Contains("(") Or rst.Contains("%") Or rst.Contains("^")) Then
             Return "Error:Biểu thức không đúng."
         End If
         Dim lstNumber As String = " 0123456789()"
