@@ -229,6 +229,38 @@ Public Module mMath
     Public Function TinhBieuThuc(ByVal BieuThuc As String) As Object
         Return _TinhBieuThuc(BieuThuc)
     End Function
+    ''' <summary>
+    ''' Each "%" becomes "/100)" and its operand (the text back to the previous operator or
+    ''' bracket, or a bracket group with any function name before it) gets a "(" in front, so
+    ''' "50%" is "(50/100)" and "200/50%" is 200/(50/100).
+    ''' </summary>
+    Private Function ThayPhanTram(ByVal rst As String) As String
+        Dim p As Integer = rst.IndexOf("%")
+        Do While p >= 0
+            Dim j As Integer = p - 1
+            If j >= 0 AndAlso rst.Chars(j) = ")"c Then
+                Dim level As Integer = 0
+                Do While j >= 0
+                    If rst.Chars(j) = ")"c Then level += 1
+                    If rst.Chars(j) = "("c Then level -= 1
+                    If level = 0 Then Exit Do
+                    j -= 1
+                Loop
+                j -= 1
+                Do While j >= 0 AndAlso Char.IsLetter(rst.Chars(j))
+                    j -= 1
+                Loop
+            Else
+                Do While j >= 0 AndAlso "+-*/^\();%".Contains(rst.Chars(j)) = False
+                    j -= 1
+                Loop
+            End If
+            If j < -1 Then j = -1
+            rst = rst.Substring(0, j + 1) & "(" & rst.Substring(j + 1, p - j - 1) & "/100)" & rst.Substring(p + 1)
+            p = rst.IndexOf("%", p)
+        Loop
+        Return rst
+    End Function
     Private Function _TinhBieuThuc(ByVal BieuThuc As String) As Object
         If BieuThuc = "" Then
             Return "Error:Biểu thức rỗng."
@@ -277,9 +309,9 @@ Public Module mMath
             rst = rst.Replace(lstNumber.Chars(j) & "x", lstNumber.Chars(j) & "*")
             rst = rst.Replace("x" & lstNumber.Chars(j), "*" & lstNumber.Chars(j))
         Next
-        ' This must run before the implicit multiplications below: "50%(2)" becomes "50/100(2)",
-        ' then "50/100*(2)".
-        rst = rst.Replace("%", "/100")
+        ' This must run before the implicit multiplications below: "50%(2)" becomes "(50/100)(2)",
+        ' then "(50/100)*(2)".
+        rst = ThayPhanTram(rst)
         ' Juxtaposition means multiplication: "2(3+1)" becomes "2*(3+1)". Letters before "(", as
         ' in "sqrt(", are left alone.
         rst = rst.Replace(")(", ")*(")
