@@ -531,6 +531,7 @@ Namespace EtaMath
                     If k2 > k1 Then
                         Dim s1 = Expression.Substring(k1, k2 - k1)
                         s1 = RepairSUMIF(s1, Cells)
+                        If s1.Contains("+") Then s1 = "(" & s1 & ")"
                         Expression = s1 & Expression.Substring(k2 + 1)
                     End If
                 End If
