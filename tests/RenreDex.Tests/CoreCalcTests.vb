@@ -46,6 +46,14 @@ Public Class CoreCalcTests
     Assert.Equal(0.0, BrameNix.Converts.ToDbl(tl(0)("GTNC"), -1), 6)
   End Sub
 
+  ' A percent in a quantity's description divides its own number only, also when it is a divisor.
+  <Fact>
+  Public Sub APercentDivisorInAQuantitysDescriptionDividesByItsOwnValue()
+    Dim dg As New ElriNia.cDienGiaiKL("Móng", "3/50%")
+    Assert.True(dg.CoDGKL)
+    Assert.Equal(6.0, dg.GiaTri, 6)
+  End Sub
+
   ' A unit change rescales each price by its own coefficient column: the labour price (=1000*W1) by HSNC (W), not HSVL (V).
   <Fact>
   Public Sub AUnitChangeRescalesTheLabourPriceByItsOwnCoefficient()
