@@ -31,6 +31,26 @@ Public Class BaseTests
     Assert.Equal(1000.0, MiraLio.Converts.HSQuyDoiDonVi("m3", "lít", 0, "Nước"))
   End Sub
 
+  ' EtaMath works out the sheets' formulas over their cells: a SUM of a range times a number multiplies the whole sum.
+  <Fact>
+  Public Sub ASumOfARangeTimesANumberMultipliesTheWholeSum()
+    Dim cells(2, 0) As WelroVan.Range
+    For r As Integer = 0 To 2
+      cells(r, 0) = New WelroVan.Range(r, 0)
+      cells(r, 0).Value = CDbl(r + 1)
+      cells(r, 0).Description = "ValueOK"
+    Next
+    Assert.Equal(12.0, CDbl(MiraLio.EtaMath.EtaMath.EvaluateExpression("SUM(A1:A3)*2", cells)), 6)
+    Assert.Equal(12.0, CDbl(MiraLio.EtaMath.EtaMath.EvaluateExpression("2*SUM(A1:A3)", cells)), 6)
+  End Sub
+
+  <Fact>
+  Public Sub UnitFactorReadsAKiloLetterAndACountOfTons()
+    Assert.Equal(1000.0, MiraLio.Converts.HSQuyDoiDonVi("kW", "W"))
+    Assert.Equal(1000.0, MiraLio.Converts.HSQuyDoiDonVi("km", "m"))
+    Assert.Equal(2000.0, MiraLio.Converts.HSQuyDoiDonVi("2 tấn", "kg"))
+  End Sub
+
   <Fact>
   Public Sub DatesGoToTextAndBack()
     Dim d As New Date(2024, 3, 5, 14, 7, 9)
