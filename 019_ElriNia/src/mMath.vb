@@ -61,22 +61,22 @@ Module mMath
                                     ' evaluation is left-associative: 8-3-2 splits at the second
                                     ' '-' and gives (8-3)-2 = 3. This also makes 2^3^2 = (2^3)^2 =
                                     ' 64.
-                                    If CInt(lowestPrecedence) >= 9 Then
+                                    If lowestPrecedence >= Precedence.Power Then
                                         lowestPrecedence = Precedence.Power
                                         lowestPosition = i
                                     End If
                                 Case "*", "/"
-                                    If CInt(lowestPrecedence) >= 8 Then
+                                    If lowestPrecedence >= Precedence.Times Then
                                         lowestPrecedence = Precedence.Times
                                         lowestPosition = i
                                     End If
                                 Case "\"
-                                    If CInt(lowestPrecedence) >= 6 Then
+                                    If lowestPrecedence >= Precedence.IntDiv Then
                                         lowestPrecedence = Precedence.IntDiv
                                         lowestPosition = i
                                     End If
                                 Case "%"
-                                    If CInt(lowestPrecedence) >= 5 Then
+                                    If lowestPrecedence >= Precedence.Modulus Then
                                         lowestPrecedence = Precedence.Modulus
                                         lowestPosition = i
                                     End If
@@ -84,7 +84,7 @@ Module mMath
                                     ' A sign at the start, after '(' or right after another
                                     ' operator is unary and is never chosen as the split point. In
                                     ' 2*-3 the split is at '*'.
-                                    If IsMinus = False And CInt(lowestPrecedence) >= 4 Then
+                                    If IsMinus = False And lowestPrecedence >= Precedence.Plus Then
                                         lowestPrecedence = Precedence.Plus
                                         lowestPosition = i
                                     End If
@@ -96,7 +96,7 @@ Module mMath
             If ParenLevel <> 0 Then
                 Return "Error:Thiếu dấu ngoặc đóng ')' trong biểu thức '" + expression + "'."
             End If
-            If CInt(lowestPrecedence) < 11 Then
+            If lowestPrecedence < Precedence.None Then
                 ' There is a binary operator. Split the expression
                 ' around it and recursively evaluate the pieces.
                 Dim Lefthand As String = Trimmed.Substring(0, lowestPosition)
