@@ -121,9 +121,9 @@ Module CompressFuns
     Friend Function CompressString2Bytes(ByVal str As String, ByVal Password As String, ByVal TextEncoding As System.Text.Encoding) As Byte()
         If str = "" Then Return Nothing
         Try
-            Dim SourceBytes() As Byte = CType(TextEncoding.GetBytes(str), Byte())
+            Dim SourceBytes() As Byte = TextEncoding.GetBytes(str)
             If SourceBytes Is Nothing Then Return Nothing
-            SourceBytes = CType(CompressByte(SourceBytes), Byte())
+            SourceBytes = CompressByte(SourceBytes)
             If Password <> "" Then
                 SourceBytes = EnCryptFunctions.ZendariaEncrypt(SourceBytes, Password)
             End If
@@ -143,10 +143,10 @@ Module CompressFuns
         Try
             Dim SourceBytes() As Byte = compBytes
             If Password <> "" Then
-                SourceBytes = CType(EnCryptFunctions.ZendariaDecrypt(SourceBytes, Password), Byte())
+                SourceBytes = EnCryptFunctions.ZendariaDecrypt(SourceBytes, Password)
             End If
             SourceBytes = DecompressByte(SourceBytes)
-            Return CType(TextEncoding.GetString(SourceBytes), String)
+            Return TextEncoding.GetString(SourceBytes)
         Catch Ex As Exception
             Global.Zendaria.EEr.EEr.Report(Ex, "DeCompressString2Bytes", "")
             Return Nothing
