@@ -99,7 +99,7 @@ Friend Class uTaiDonGiaLine
         Me.OnMouseEnter(e)
     End Sub
 
-    Private Sub cmd_Download_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub Controls_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) _
     Handles pn_Right.MouseLeave, pn_Center.MouseLeave, pn_Left.MouseLeave
         Me.OnMouseLeave(e)
     End Sub
