@@ -20,7 +20,6 @@ Friend Module mWrite2Excel
     Private Function _Write2Excel(ByRef exWB As IWorkbook, ByVal wbTHKP As IWorkbook) As Boolean
         ' Both summary sheet names are removed from the target first, so the copy below never
         ' meets an existing sheet of the same name.
-        Dim shs As IWorksheets = exWB.Worksheets
         Dim shTHKP As IWorksheet = exWB.Worksheets("THKP")
         If shTHKP IsNot Nothing Then
             shTHKP.Delete()
