@@ -25,10 +25,10 @@ Module CompressFileFunctions
         Try
             If System.IO.File.Exists(inFile) = False Then Return False
             Dim b() As Byte = System.IO.File.ReadAllBytes(inFile)
-            Dim _B As Exception = Nothing
-            b = CompressFuns.DecompressByte(b, BasePassword & Password, _B)
-            If _B IsNot Nothing Then
-                EEr.EEr.Report(_B, "DeCompressFile", "")
+            Dim DecompressErr As Exception = Nothing
+            b = CompressFuns.DecompressByte(b, BasePassword & Password, DecompressErr)
+            If DecompressErr IsNot Nothing Then
+                EEr.EEr.Report(DecompressErr, "DeCompressFile", "")
                 Return False
             End If
             If System.IO.File.Exists(outFile) = True Then
