@@ -52,9 +52,7 @@ Friend Module mGetStandard_ETAX
     If str_Cab = "" Then Return Nothing
 
     Dim bt() As Byte = System.Text.Encoding.UTF8.GetBytes(str_Cab)
-    Dim cbt() As Byte = CompressFuns.CompressByte(bt, "ajs85asd09asadjasd")
-
-    Return cbt
+    Return CompressFuns.CompressByte(bt, "ajs85asd09asadjasd")
   End Function
 
   Private Function GetFromStr_Cab(ByVal str As String) As String

@@ -83,9 +83,7 @@ Friend Module mGetStandard_TELRAREN
 
     Dim bt() As Byte = System.Text.Encoding.UTF8.GetBytes(newstr)
     ' This is the same fixed key the ETAX converter uses for its output.
-    Dim cbt() As Byte = CompressFuns.CompressByte(bt, "ajs85asd09asadjasd")
-
-    Return cbt
+    Return CompressFuns.CompressByte(bt, "ajs85asd09asadjasd")
   End Function
 
   Private Function GetCellText(ByVal CellStr As String) As String
