@@ -17,15 +17,15 @@ Partial Class GridTHKPHM
             AppMain.CurentHM.getProperties("THKPHM.CoInChuKy") = Value.ToString
         End Set
     End Property
-    Private _mprnt As uTHKPHM
-    Friend Property mprnt() As uTHKPHM
+    Private _MyParent As uTHKPHM
+    Friend Property MyParent() As uTHKPHM
         Get
             ' Falls back to the editor's panel when no parent was assigned.
-            If _mprnt Is Nothing Then _mprnt = AppMain.MyHMEditor.UTHKPHM1
-            Return _mprnt
+            If _MyParent Is Nothing Then _MyParent = AppMain.MyHMEditor.UTHKPHM1
+            Return _MyParent
         End Get
         Set(ByVal Value As uTHKPHM)
-            _mprnt = Value
+            _MyParent = Value
         End Set
     End Property
 
@@ -191,15 +191,15 @@ Partial Class GridTHKPHM
 
 
             Dim mIsLock As Boolean = AppMain.CurentHM.isLock
-            If _mprnt IsNot Nothing Then
-                With _mprnt
+            If _MyParent IsNot Nothing Then
+                With _MyParent
                     .UFormatting1.Enabled = Not mIsLock
                     .TS_DSMau.Enabled = Not mIsLock
                 End With
             End If
 
             ' A locked item leaves the table empty and disables formatting and template choice.
-            ' Only an already assigned parent is touched, so the lazy fallback in mprnt is not
+            ' Only an already assigned parent is touched, so the lazy fallback in MyParent is not
             ' triggered here.
             If mIsLock = True Then
                 Return False
@@ -209,10 +209,10 @@ Partial Class GridTHKPHM
             If Me.MauTHKPHM Is Nothing Then
                 ' Setting Text to the value it already has would not fire the selection change, so
                 ' the handler is called directly.
-                If mprnt.cb_DSBangCuoc.Text = AppMain.TenMauTHKPHMMacDinh Then
-                    mprnt.cb_DSMau_SelectedIndexChanged(Nothing, Nothing)
+                If MyParent.cb_DSBangCuoc.Text = AppMain.TenMauTHKPHMMacDinh Then
+                    MyParent.cb_DSMau_SelectedIndexChanged(Nothing, Nothing)
                 Else
-                    mprnt.cb_DSBangCuoc.Text = AppMain.TenMauTHKPHMMacDinh
+                    MyParent.cb_DSBangCuoc.Text = AppMain.TenMauTHKPHMMacDinh
                 End If
                 ' Once the default template has coefficients and lines, this call returns without
                 ' adding rows itself.

@@ -27,7 +27,7 @@ Partial Public Class GridTHKPHM
             Dim htTuaDaCoGia As New Hashtable
             Dim MauTHKPHM As New Zendaria.cMauTHKPHM()
             For Each fileMau As String In DSFileMauTHKPHM
-                Dim strPattern As String = CStr(_mprnt.cb_DSBangCuoc.SelectedItem.Value)
+                Dim strPattern As String = CStr(_MyParent.cb_DSBangCuoc.SelectedItem.Value)
                 strPattern = IO.Path.GetFileNameWithoutExtension(strPattern)
 
                 ' Only template files whose names begin with the selected rate-table file name are
@@ -105,9 +105,9 @@ Partial Public Class GridTHKPHM
                     Else
                         ' The lock is held only while the current template's name is selected
                         ' again after the list is rebuilt.
-                        _mprnt.Lock_cb_DSMau_SelectedIndexChanged = True
+                        _MyParent.Lock_cb_DSMau_SelectedIndexChanged = True
                         setcbxDSBangCuoc(cbBox, MauTHKPHM(True).TenMau)
-                        _mprnt.Lock_cb_DSMau_SelectedIndexChanged = False
+                        _MyParent.Lock_cb_DSMau_SelectedIndexChanged = False
                     End If
 
                 End If

@@ -50,7 +50,7 @@ Partial Public Class GridTHKPHM
     ''' </summary>
     Friend Sub GridTHKPHM_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         If Not StartUpOK OrElse AppMain.CurentHM Is Nothing Then Exit Sub
-        If _mprnt IsNot Nothing Then _mprnt.uTHKPHM_Load(_mprnt, e)
+        If _MyParent IsNot Nothing Then _MyParent.uTHKPHM_Load(_MyParent, e)
         RefreshMe()
         DSMau2ContextMenu(mnu_MauChon)
     End Sub

@@ -22,7 +22,7 @@ Public Class uTHKPHM
         Me.Controls.Add(GridTHKPHM1)
         Me.Controls.Add(UFormatting1)
         Me.Controls.Add(TS_DSMau)
-        GridTHKPHM1.mprnt = Me
+        GridTHKPHM1.MyParent = Me
     End Sub
 
     Friend Sub uTHKPHM_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
