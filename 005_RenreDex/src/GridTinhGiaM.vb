@@ -43,8 +43,8 @@ Partial Public Class GridTinhGiaM
             Dim DMSuaChua As Double = 0
             Dim DMChiPhiKhac As Double = 0
 
-            Dim arrcdmml() As String = Nothing
-            Dim arrdmmtt() As String = Nothing
+            Dim DMTLs() As String = Nothing
+            Dim DMNLs() As String = Nothing
             Dim nlht As String
             Dim infoTen As String = ""
             Dim infoDVT As String = ""
@@ -55,37 +55,37 @@ Partial Public Class GridTinhGiaM
             Dim NguyenGiaMay As String = ""
             Dim NgayCheDoLuongMay As String = ""
 
-            Dim _dmmlgtlj As String = Zendaria.Mays.mMays.Getcdmmylgtlj(MSVT, CurentHM.VanBanTinhGiaCM, True, True, True, True, NgayCheDoLuongMay, CurentHM.VanBanTinhGiaNCLaiMay, NguyenGiaMay)
+            Dim ChuoiDMMay As String = Zendaria.Mays.mMays.Getcdmmylgtlj(MSVT, CurentHM.VanBanTinhGiaCM, True, True, True, True, NgayCheDoLuongMay, CurentHM.VanBanTinhGiaNCLaiMay, NguyenGiaMay)
             ' Under TT012015 and TT052016, the labour section (the part after "///") is rewritten
             ' when it holds N2 or NLX codes.
             If _VanBanTinhGiaNCLaiMay = "TT012015" OrElse _VanBanTinhGiaNCLaiMay = "TT052016" Then 'Neu tính theo TT05/2016 thì chuyển đổi sang N1, (UPDATE 08/05/2018)
 
-                If _dmmlgtlj.Contains(";N2") Or _dmmlgtlj.Contains("NLX") Then
-                    stemp = Split(_dmmlgtlj, "///")
+                If ChuoiDMMay.Contains(";N2") Or ChuoiDMMay.Contains("NLX") Then
+                    stemp = Split(ChuoiDMMay, "///")
                     If stemp.Length > 1 Then
                         stemp(1) = AutoConvertNCTheoVanBan(_VanBanTinhGiaNCLaiMay, stemp(1), MSVT, TenVT)
-                        _dmmlgtlj = Join(stemp, "///")
+                        ChuoiDMMay = Join(stemp, "///")
                     End If
                 End If
 
             End If
 
-            InitDinhMucMayInfo(_dmmlgtlj, NguyenGia, SoCaNam, NgayCong, DMKhauHao, DMSuaChua, DMChiPhiKhac, arrcdmml, arrdmmtt)
+            InitDinhMucMayInfo(ChuoiDMMay, NguyenGia, SoCaNam, NgayCong, DMKhauHao, DMSuaChua, DMChiPhiKhac, DMTLs, DMNLs)
             ' A project-level price recorded for the applied document replaces the library price.
             If CurentHM.NguyenGiaMay.Contains(NguyenGiaMay) Then NguyenGia = CDbl(CurentHM.NguyenGiaMay(NguyenGiaMay))
 
-            If _dmmlgtlj <> "" Then
-                cdmmylgtlj(MyCT, MSVT, CurentHM.VanBanTinhGiaCM) = _dmmlgtlj
+            If ChuoiDMMay <> "" Then
+                cdmmylgtlj(MyCT, MSVT, CurentHM.VanBanTinhGiaCM) = ChuoiDMMay
             End If
 
             Dim nHSPhu As Integer = 0
-            If arrcdmml IsNot Nothing Then
-                nHSPhu = arrcdmml.Length
+            If DMTLs IsNot Nothing Then
+                nHSPhu = DMTLs.Length
             End If
 
             Dim nnlht As Integer = 0
-            If arrdmmtt IsNot Nothing Then
-                nnlht = arrdmmtt.Length
+            If DMNLs IsNot Nothing Then
+                nnlht = DMNLs.Length
             End If
 
             Dim ts1, ts2, ts3 As Double
@@ -93,9 +93,9 @@ Partial Public Class GridTinhGiaM
             Dim iRow0 As Integer
             If MSVT.StartsWith("QM") Then '(14/03/2018)
                 ts1 = 0
-                If arrdmmtt Is Nothing = False AndAlso arrdmmtt.Length > 0 Then
-                    For i As Integer = 0 To arrdmmtt.Length - 1
-                        stemp = Split(arrdmmtt(i), ";")
+                If DMNLs Is Nothing = False AndAlso DMNLs.Length > 0 Then
+                    For i As Integer = 0 To DMNLs.Length - 1
+                        stemp = Split(DMNLs(i), ";")
                         nlht = stemp(1).Trim.ToUpper
                         SoLuong = Converts.ToDbl(stemp(2), 0)
                         ChiSoPhu = Converts.ToDbl(DGCollect.VTInfos(nlht, "HSPhu"), 1)
@@ -208,9 +208,9 @@ Partial Public Class GridTinhGiaM
             Dim SoCaNL As Double
             Dim GiaNC As Double
             Dim BieuThuc As String
-            If arrcdmml IsNot Nothing Then
-                For i As Integer = 0 To arrcdmml.Length - 1
-                    stemp = Split(arrcdmml(i), ";")
+            If DMTLs IsNot Nothing Then
+                For i As Integer = 0 To DMTLs.Length - 1
+                    stemp = Split(DMTLs(i), ";")
                     If stemp.Length >= 7 Then
                         infoTen = ""
                         infoDVT = ""
@@ -400,10 +400,10 @@ Partial Public Class GridTinhGiaM
             ts1 = 0
             ChiSoPhu = 1
             '-------------------------------------------------
-            If arrdmmtt Is Nothing = False AndAlso arrdmmtt.Length > 0 Then
+            If DMNLs Is Nothing = False AndAlso DMNLs.Length > 0 Then
 
-                For i As Integer = 0 To arrdmmtt.Length - 1
-                    stemp = Split(arrdmmtt(i), ";")
+                For i As Integer = 0 To DMNLs.Length - 1
+                    stemp = Split(DMNLs(i), ";")
                     nlht = stemp(1).Trim.ToUpper
 
                     DGCollect.Get_TenVT_DVTinh(nlht, infoTen, infoDVT)
