@@ -112,34 +112,34 @@ Partial Public Class cChietTinhDoc
                 Dim CV As New Zendaria.EtaData.cHPCV(VTs)
                 Dim GiaVL As BrameNix.mEnums.GiaEnum
 
-                GiaVL = CType(0, BrameNix.mEnums.GiaEnum)
-                ' Price calculation runs for each of price kinds 0 to 3 before any component list
+                GiaVL = BrameNix.mEnums.GiaEnum.GiaGoc
+                ' Price calculation runs for each of price kinds GiaGoc to GiaHT before any component list
                 ' is read below.
                 CV.TinhGiaVLKC(GiaVL)
-                GiaVL = CType(1, BrameNix.mEnums.GiaEnum)
+                GiaVL = BrameNix.mEnums.GiaEnum.GiaTB
                 CV.TinhGiaVLKC(GiaVL)
-                GiaVL = CType(2, BrameNix.mEnums.GiaEnum)
+                GiaVL = BrameNix.mEnums.GiaEnum.GiaTBxHS
                 CV.TinhGiaVLKC(GiaVL)
-                GiaVL = CType(3, BrameNix.mEnums.GiaEnum)
+                GiaVL = BrameNix.mEnums.GiaEnum.GiaHT
                 CV.TinhGiaVLKC(GiaVL)
 
 
-                Dim GiaVLP As BrameNix.mEnums.GiaEnum = CType(0, BrameNix.mEnums.GiaEnum)
+                Dim GiaVLP As BrameNix.mEnums.GiaEnum = BrameNix.mEnums.GiaEnum.GiaGoc
                 CV.TinhGiaVLKP(GiaVLP)
-                GiaVLP = CType(1, BrameNix.mEnums.GiaEnum)
+                GiaVLP = BrameNix.mEnums.GiaEnum.GiaTB
                 CV.TinhGiaVLKP(GiaVLP)
-                GiaVLP = CType(2, BrameNix.mEnums.GiaEnum)
+                GiaVLP = BrameNix.mEnums.GiaEnum.GiaTBxHS
                 CV.TinhGiaVLKP(GiaVLP)
-                GiaVLP = CType(3, BrameNix.mEnums.GiaEnum)
+                GiaVLP = BrameNix.mEnums.GiaEnum.GiaHT
                 CV.TinhGiaVLKP(GiaVLP)
 
-                Dim GiaM = CType(0, BrameNix.mEnums.GiaEnum)
+                Dim GiaM = BrameNix.mEnums.GiaEnum.GiaGoc
                 CV.TinhGiaMayKhac(GiaM)
-                GiaM = CType(1, BrameNix.mEnums.GiaEnum)
+                GiaM = BrameNix.mEnums.GiaEnum.GiaTB
                 CV.TinhGiaMayKhac(GiaM)
-                GiaM = CType(2, BrameNix.mEnums.GiaEnum)
+                GiaM = BrameNix.mEnums.GiaEnum.GiaTBxHS
                 CV.TinhGiaMayKhac(GiaM)
-                GiaM = CType(3, BrameNix.mEnums.GiaEnum)
+                GiaM = BrameNix.mEnums.GiaEnum.GiaHT
                 CV.TinhGiaMayKhac(GiaM)
 
                 Dim Chiettinhthanhcong As Boolean = False
