@@ -602,7 +602,7 @@ Partial Public Class GridTLQT
                 With Pic_Main
                     Dim bm As Bitmap = CType(.Image, Bitmap)
                     Zendaria.WelroVan.GridFunctions.InvertColorRectangle(bm, Rec, RowHeaderWidth + 1, ColumnHeaderHeight + 1)
-                    .Image = CType(bm, Image)
+                    .Image = bm
                 End With
                 ' Graphics is taken again from the image that was just reassigned, so header
                 ' drawing goes onto that bitmap.
