@@ -61,19 +61,19 @@ Partial Public Class GridBGCMQT
                 ' column width and kept at least DefaultRowHeight.
                 If H = 0 Then
                     Cell = CStr(.Item("TenVT"))
-                    If Cell <> "" Then H = CInt(gr.MeasureString(Cell, Fontchu, New SizeF(CInt(Me(Me.ColIndex_TenVT)), 100)).Height)
+                    If Cell <> "" Then H = CInt(gr.MeasureString(Cell, Fontchu, New SizeF(Me(Me.ColIndex_TenVT), 100)).Height)
                     If H < DefaultRowHeight Then
                         H = DefaultRowHeight
                     End If
                 End If
                 CT = CInt(.Item("RowIndex"))
-                M = New Rectangle(-2, T, CInt(Me.RowHeaderWidth) + 4, H)
+                M = New Rectangle(-2, T, Me.RowHeaderWidth + 4, H)
                 ' The label is RowIndex + 1, so row numbers are 1-based. The label box reaches 2
                 ' px past each side of the header.
                 gr.DrawString(CStr(CT + 1), mFonts.HeaderFont, Brushes.Black, M, mStringFormats.StrFormatBottomCenter)
                 ' Registers the row's header area for this pass. RowClear empties the list at the
                 ' start of every pass.
-                SheetView.RowAdd(CT, New Rectangle(0, T, CInt(Me.RowHeaderWidth), H))
+                SheetView.RowAdd(CT, New Rectangle(0, T, Me.RowHeaderWidth, H))
 
                 aa = Me.RowHeaderWidth
                 ' Starts empty so that a hidden State column adds 0 to aa for the next column.
@@ -81,7 +81,7 @@ Partial Public Class GridBGCMQT
 
                 C = Me.ColIndex_State
                 If ColWidths(C) > 0 AndAlso C >= StartColumn Then
-                    M = New Rectangle(aa, T, CInt(Me(0)), H)
+                    M = New Rectangle(aa, T, Me(0), H)
                     gr.DrawLine(Pens.Black, M.Right, M.Top, M.Right, M.Bottom)
                 End If
 
@@ -94,9 +94,9 @@ Partial Public Class GridBGCMQT
                 ' skipped and take no space.
                 If Me.ColWidths(C) > 0 AndAlso C >= StartColumn Then
                     aa = aa + M.Width
-                    M = New Rectangle(aa, T + 1, CInt(Me(C)), H - 1)
+                    M = New Rectangle(aa, T + 1, Me(C), H - 1)
                     If Cell <> "0" Then gr.DrawString(Cell, Fontchu, Bright, M, mStringFormats.StrFormatTopCenter)
-                    M = New Rectangle(aa, T, CInt(Me(C)), H)
+                    M = New Rectangle(aa, T, Me(C), H)
                     gr.DrawLine(Pens.Black, M.Right, M.Top, M.Right, M.Bottom)
                 End If
 
@@ -105,11 +105,11 @@ Partial Public Class GridBGCMQT
                 If HD And Not HienMSThanhPhan Then Cell = ""
                 If Me.ColWidths(C) > 0 AndAlso C >= StartColumn Then
                     aa = aa + M.Width
-                    M = New Rectangle(aa + 3, T + 1, CInt(Me(C)) - 3, H - 1)
+                    M = New Rectangle(aa + 3, T + 1, Me(C) - 3, H - 1)
                     If Cell <> "" Then gr.DrawString(Cell, Fontchu, Bright, M, mStringFormats.StrFormatTopLeft)
                     ' M is reset to the full cell because the next column adds M.Width. The inset
                     ' text rectangle above is 3 px narrower and would shift every later column.
-                    M = New Rectangle(aa, T, CInt(Me(C)), H)
+                    M = New Rectangle(aa, T, Me(C), H)
                     gr.DrawLine(Pens.Black, M.Right, M.Top, M.Right, M.Bottom)
                 End If
 
@@ -119,9 +119,9 @@ Partial Public Class GridBGCMQT
                     Cell = Converts.ToStr(.Item(C), "")
                     If HD Then Cell = " - " & Cell
                     aa = aa + M.Width
-                    M = New Rectangle(aa + 3, T + 1, CInt(Me(C)) - 3, H - 2)
+                    M = New Rectangle(aa + 3, T + 1, Me(C) - 3, H - 2)
                     If Cell <> "" Then gr.DrawString(Cell, Fontchu, Bright, M, mStringFormats.StrFormatTopLeft)
-                    M = New Rectangle(aa, T, CInt(Me(C)), H)
+                    M = New Rectangle(aa, T, Me(C), H)
                     gr.DrawLine(Pens.Black, M.Right, M.Top, M.Right, M.Bottom)
                 End If
 
@@ -129,9 +129,9 @@ Partial Public Class GridBGCMQT
                 If Me.ColWidths(C) > 0 AndAlso C >= StartColumn Then
                     Cell = Converts.ToStr(.Item(C), "")
                     aa = aa + M.Width
-                    M = New Rectangle(aa, T + 1, CInt(Me(C)), H - 1)
+                    M = New Rectangle(aa, T + 1, Me(C), H - 1)
                     If Cell <> "" Then gr.DrawString(Cell, Fontchu, Bright, M, mStringFormats.StrFormatTopCenter)
-                    M = New Rectangle(aa, T, CInt(Me(C)), H)
+                    M = New Rectangle(aa, T, Me(C), H)
                     gr.DrawLine(Pens.Black, M.Right, M.Top, M.Right, M.Bottom)
                 End If
 
@@ -140,17 +140,17 @@ Partial Public Class GridBGCMQT
                 If Me.ColWidths(C) > 0 AndAlso C >= StartColumn Then
                     Cell = Converts.FormatDouble(Converts.ToDbl(.Item(C), 0), 4, False, True)
                     aa = aa + M.Width
-                    M = New Rectangle(aa, T + 1, CInt(Me(C)), H - 1)
+                    M = New Rectangle(aa, T + 1, Me(C), H - 1)
                     If Not Me.IsReadOnlyCell(CT, C) Then  'Bôi màu trước khi vẽ String
                         ' An editable quantity that is empty or zero is shaded as an error.
                         If Cell = "" Or Cell = "0" Then
-                            gr.FillRectangle(ErrorCellBrush, New Rectangle(aa + 1, T + 1, CInt(Me(C)) - 1, H - 1))
+                            gr.FillRectangle(ErrorCellBrush, New Rectangle(aa + 1, T + 1, Me(C) - 1, H - 1))
                         Else
-                            gr.FillRectangle(EnableCellBrush, New Rectangle(aa + 1, T + 1, CInt(Me(C)) - 1, H - 1))
+                            gr.FillRectangle(EnableCellBrush, New Rectangle(aa + 1, T + 1, Me(C) - 1, H - 1))
                         End If
                     End If
                     If Cell <> "" Then gr.DrawString(Cell, Fontchu, Bright, M, mStringFormats.StrFormatTopRight)
-                    M = New Rectangle(aa, T, CInt(Me(C)), H)
+                    M = New Rectangle(aa, T, Me(C), H)
                     gr.DrawLine(Pens.Black, M.Right, M.Top, M.Right, M.Bottom)
                 End If
 
@@ -159,19 +159,19 @@ Partial Public Class GridBGCMQT
                 If Me.ColWidths(C) > 0 AndAlso C >= StartColumn Then
                     Cell = CStr(Converts.ToDbl(.Item(C), 0))
                     aa = aa + M.Width
-                    M = New Rectangle(aa, T + 1, CInt(Me(C)), H - 1)
+                    M = New Rectangle(aa, T + 1, Me(C), H - 1)
                     If Not Me.IsReadOnlyCell(CT, C) Then
                         ' An editable value of 0 is shaded as an error.
                         If CDbl(Cell) = 0 Then
-                            gr.FillRectangle(ErrorCellBrush, New Rectangle(aa + 1, T + 1, CInt(Me(C)) - 1, H - 1))
+                            gr.FillRectangle(ErrorCellBrush, New Rectangle(aa + 1, T + 1, Me(C) - 1, H - 1))
                         Else
-                            gr.FillRectangle(EnableCellBrush, New Rectangle(aa + 1, T + 1, CInt(Me(C)) - 1, H - 1))
+                            gr.FillRectangle(EnableCellBrush, New Rectangle(aa + 1, T + 1, Me(C) - 1, H - 1))
                         End If
                     End If
                     ' A value of exactly 1 is left blank, so only other factors show.
                     If CDbl(Cell) = 1 Then Cell = "" Else Cell = Converts.FormatDouble(Cell, 4, False, True)
                     If Cell <> "" Then gr.DrawString(Cell, Fontchu, Bright, M, mStringFormats.StrFormatTopRight)
-                    M = New Rectangle(aa, T, CInt(Me(C)), H)
+                    M = New Rectangle(aa, T, Me(C), H)
                     gr.DrawLine(Pens.Black, M.Right, M.Top, M.Right, M.Bottom)
                 End If
 
@@ -180,9 +180,9 @@ Partial Public Class GridBGCMQT
                 If Me.ColWidths(C) > 0 AndAlso C >= StartColumn Then
                     Cell = Converts.FormatDouble(.Item(C), 4, False, True)
                     aa = aa + M.Width
-                    M = New Rectangle(aa, T + 1, CInt(Me(C)), H - 1)
+                    M = New Rectangle(aa, T + 1, Me(C), H - 1)
                     If Cell <> "" Then gr.DrawString(Cell, Fontchu, Bright, M, mStringFormats.StrFormatTopRight)
-                    M = New Rectangle(aa, T, CInt(Me(C)), H)
+                    M = New Rectangle(aa, T, Me(C), H)
                     gr.DrawLine(Pens.Black, M.Right, M.Top, M.Right, M.Bottom)
                 End If
 
@@ -191,17 +191,17 @@ Partial Public Class GridBGCMQT
                 If Me.ColWidths(C) > 0 AndAlso C >= StartColumn Then
                     Cell = Converts.FormatDouble(New Range(1, 1, Converts.ToStr(.Item(C), "")).Value, Me.Round_LamTronGia, False, True)
                     aa = aa + M.Width
-                    M = New Rectangle(aa, T + 1, CInt(Me(C)), H - 1)
+                    M = New Rectangle(aa, T + 1, Me(C), H - 1)
                     ' NL rows shade this price even when the cell is read-only.
                     If Not Me.IsReadOnlyCell(CT, C) Or loaiHP = "NL" Then  'Bôi màu trước khi vẽ String
                         If Cell = "" Or Cell = "0" Then
-                            gr.FillRectangle(ErrorCellBrush, New Rectangle(aa + 1, T + 1, CInt(Me(C)) - 1, H - 1))
+                            gr.FillRectangle(ErrorCellBrush, New Rectangle(aa + 1, T + 1, Me(C) - 1, H - 1))
                         Else
-                            gr.FillRectangle(EnableCellBrush, New Rectangle(aa + 1, T + 1, CInt(Me(C)) - 1, H - 1))
+                            gr.FillRectangle(EnableCellBrush, New Rectangle(aa + 1, T + 1, Me(C) - 1, H - 1))
                         End If
                     End If
                     If Cell <> "" Then gr.DrawString(Cell, Fontchu, Bright, M, mStringFormats.StrFormatTopRight)
-                    M = New Rectangle(aa, T, CInt(Me(C)), H)
+                    M = New Rectangle(aa, T, Me(C), H)
                     gr.DrawLine(Pens.Black, M.Right, M.Top, M.Right, M.Bottom)
                 End If
 
@@ -214,16 +214,16 @@ Partial Public Class GridBGCMQT
                     heso = Converts.ToDbl(New Range(1, 1, Converts.ToStr(.Item(C), "")).Value, 0)
                     Cell = Converts.FormatDouble(heso, 4, False, True)
                     aa = aa + M.Width
-                    M = New Rectangle(aa, T + 1, CInt(Me(C)), H - 1)
+                    M = New Rectangle(aa, T + 1, Me(C), H - 1)
                     If Not Me.IsReadOnlyCell(CT, C) Then  'Bôi màu trước khi vẽ String
                         If heso <= 0 Then
-                            gr.FillRectangle(ErrorCellBrush, New Rectangle(aa + 1, T + 1, CInt(Me(C)) - 1, H - 1))
+                            gr.FillRectangle(ErrorCellBrush, New Rectangle(aa + 1, T + 1, Me(C) - 1, H - 1))
                         Else
-                            gr.FillRectangle(EnableCellBrush, New Rectangle(aa + 1, T + 1, CInt(Me(C)) - 1, H - 1))
+                            gr.FillRectangle(EnableCellBrush, New Rectangle(aa + 1, T + 1, Me(C) - 1, H - 1))
                         End If
                     End If
                     If Cell <> "" Then gr.DrawString(Cell, Fontchu, Bright, M, mStringFormats.StrFormatTopRight)
-                    M = New Rectangle(aa, T, CInt(Me(C)), H)
+                    M = New Rectangle(aa, T, Me(C), H)
                     gr.DrawLine(Pens.Black, M.Right, M.Top, M.Right, M.Bottom)
                 End If
 
@@ -233,18 +233,18 @@ Partial Public Class GridBGCMQT
                     Cell = New Range(1, 1, Converts.ToStr(.Item(C), "")).Value
                     Cell = Converts.FormatDouble(Cell, Me.Round_LamTronGia, False, True)
                     aa = aa + M.Width
-                    M = New Rectangle(aa, T + 1, CInt(Me(C)), H - 1)
+                    M = New Rectangle(aa, T + 1, Me(C), H - 1)
                     If Not Me.IsReadOnlyCell(CT, C) Or loaiHP = "NL" Then  'Bôi màu trước khi vẽ String
                         If Cell = "" Or Cell = "0" Then
-                            gr.FillRectangle(ErrorCellBrush, New Rectangle(aa + 1, T + 1, CInt(Me(C)) - 1, H - 1))
+                            gr.FillRectangle(ErrorCellBrush, New Rectangle(aa + 1, T + 1, Me(C) - 1, H - 1))
                         ElseIf Me.ErrorCells.ContainsKey(mMath.ABCHex(C) & (CT + 1)) Then
-                            gr.FillRectangle(ErrorCellBrush, New Rectangle(aa + 1, T + 1, CInt(Me(C)) - 1, H - 1))
+                            gr.FillRectangle(ErrorCellBrush, New Rectangle(aa + 1, T + 1, Me(C) - 1, H - 1))
                         Else
-                            gr.FillRectangle(EnableCellBrush, New Rectangle(aa + 1, T + 1, CInt(Me(C)) - 1, H - 1))
+                            gr.FillRectangle(EnableCellBrush, New Rectangle(aa + 1, T + 1, Me(C) - 1, H - 1))
                         End If
                     End If
                     If Cell <> "" Then gr.DrawString(Cell, Fontchu, Bright, M, mStringFormats.StrFormatTopRight)
-                    M = New Rectangle(aa, T, CInt(Me(C)), H)
+                    M = New Rectangle(aa, T, Me(C), H)
                     gr.DrawLine(Pens.Black, M.Right, M.Top, M.Right, M.Bottom)
                 End If
 
@@ -265,9 +265,9 @@ Partial Public Class GridBGCMQT
                     If Cell = "0" Then Cell = ""
 
                     aa = aa + M.Width
-                    M = New Rectangle(aa, T + 1, CInt(Me(C)), H - 1)
+                    M = New Rectangle(aa, T + 1, Me(C), H - 1)
                     If Cell <> "" Then gr.DrawString(Cell, Fontchu, Bright, M, mStringFormats.StrFormatTopRight)
-                    M = New Rectangle(aa, T, CInt(Me(C)), H)
+                    M = New Rectangle(aa, T, Me(C), H)
                     gr.DrawLine(Pens.Black, M.Right, M.Top, M.Right, M.Bottom)
                 End If
                 'Bu gia
@@ -283,9 +283,9 @@ Partial Public Class GridBGCMQT
                     If Cell = "0" Then Cell = ""
 
                     aa = aa + M.Width
-                    M = New Rectangle(aa, T + 1, CInt(Me(C)), H - 1)
+                    M = New Rectangle(aa, T + 1, Me(C), H - 1)
                     If Cell <> "" Then gr.DrawString(Cell, Fontchu, Bright, M, mStringFormats.StrFormatTopRight)
-                    M = New Rectangle(aa, T, CInt(Me(C)), H)
+                    M = New Rectangle(aa, T, Me(C), H)
                     gr.DrawLine(Pens.Black, M.Right, M.Top, M.Right, M.Bottom)
                 End If
 
@@ -423,10 +423,10 @@ Redraw:
             ' visible columns, so each label sits over its own column.
             For I As Integer = 0 To Me.ColWidths.Length - 1
                 If I >= Me.StartColumn AndAlso Me.ColWidths(I) > 0 Then
-                    X = X + CInt(Me(I))
+                    X = X + Me(I)
                     gr.DrawLine(Me.HeaderGridPen, X, 1, X, Me.ColumnHeaderHeight - 1)
 
-                    Dim R As New Rectangle(X - CInt(Me(I)), 0, CInt(Me(I)), Me.ColumnHeaderHeight)
+                    Dim R As New Rectangle(X - Me(I), 0, Me(I), Me.ColumnHeaderHeight)
                     gr.DrawString(mMath.ABCHex(I), mFonts.HeaderFont, Brushes.Black, R, mStringFormats.StrFormatMiddleCenter)
                 End If
             Next I
