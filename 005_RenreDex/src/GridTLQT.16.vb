@@ -33,7 +33,7 @@ Partial Public Class GridTLQT
                 If r IsNot Nothing Then
                     ' Columns are clipped to this row's format array, so a range wider than the
                     ' row does not index past its end.
-                    For j As Integer = Range.ColumnIndex To Math.Min(Range.RightColumnIndex, CInt(r.Length - 1))
+                    For j As Integer = Range.ColumnIndex To Math.Min(Range.RightColumnIndex, r.Length - 1)
                         If r(j) IsNot Nothing Then
                             With r(j)
                                 Select Case key
@@ -100,7 +100,7 @@ Partial Public Class GridTLQT
                 If Me(i) IsNot Nothing Then
                     r = Me.RowFormats(i)
                     If r IsNot Nothing Then
-                        For j As Integer = Range.ColumnIndex To Math.Min(Range.RightColumnIndex, CInt(r.Length - 1))
+                        For j As Integer = Range.ColumnIndex To Math.Min(Range.RightColumnIndex, r.Length - 1)
                             If r(j) IsNot Nothing Then
 
                                 Dim t As Object = Nothing
