@@ -344,7 +344,7 @@ Partial Public Class GridTHVLQT
                     CantId = ""
                 Else
                     ' Hệ số
-                    CantId = Converts.FormatDouble(.Item("HSGiaTB"), CInt(AppMain.DA.CongTrinh.Round_HeSo), False)
+                    CantId = Converts.FormatDouble(.Item("HSGiaTB"), AppMain.DA.CongTrinh.Round_HeSo, False)
                 End If
 
                 L = L + rec.Width
