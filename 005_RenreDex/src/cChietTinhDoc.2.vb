@@ -606,7 +606,7 @@ Partial Public Class cChietTinhDoc
                     sTT = sTT.Replace("M", "J" & (CInt(PosLine("M")) + 1))
                 End If
                 sTT = "=(" & sTT & ")*G" & (DGChietTinh_LastRowIndex + 1)
-                Dim CPTT_VL = CDbl(ThanhTien_VL + ThanhTien_VLP + ThanhTien_NC + ThanhTien_M)
+                Dim CPTT_VL = ThanhTien_VL + ThanhTien_VLP + ThanhTien_NC + ThanhTien_M
                 sTmp = ""
                 If ThanhTien_VL <> 0 Then sTmp = "VL"
                 If ThanhTien_VLP <> 0 Then sTmp += "+VLP"
