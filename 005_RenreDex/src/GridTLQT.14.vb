@@ -154,10 +154,10 @@ Partial Public Class GridTLQT
 
                         Dim dPrevCV As DataRow = Me.TLData.GetPrevCV(rowIndex - 1)
                         If Not dPrevCV Is Nothing Then
-                            Dim pSSd As String = Converts.ToStr(dPrevCV.Item("MSCV"), "")
+                            Dim PrevMSCV As String = Converts.ToStr(dPrevCV.Item("MSCV"), "")
                             ' Rows with a blank code or the markers GD, THM or Ñ never supply a
                             ' quantity.
-                            If Not (pSSd = "" Or pSSd = "GD" Or pSSd = "THM" Or pSSd = "Ñ") Then
+                            If Not (PrevMSCV = "" Or PrevMSCV = "GD" Or PrevMSCV = "THM" Or PrevMSCV = "Ñ") Then
                                 Dim pRange As MiraLio.WelroVan.Range = New MiraLio.WelroVan.Range(Converts.ToStr(dPrevCV.Item("KL"), ""))
                                 ' Stores the previous item's quantity plus a formula to its
                                 ' quantity cell in column M. A previous RowIndex of 7 gives "=M8".
