@@ -251,9 +251,9 @@ Partial Public Class GridTLQT
             If rows Is Nothing Then Return
             If rows.Length = 0 Then Return
             Dim wThanhTien As Double = 0
-            Dim wDonGiatu As Double = 0
-            Dim wCLiemts As Double = 0
-            Dim wDonGiachuaTrueLuong As Double = 0
+            Dim wGTVLp As Double = 0
+            Dim wGTNC As Double = 0
+            Dim wGTM As Double = 0
             Dim r As DataRow
             Dim c As String
             Dim w As Double
@@ -267,15 +267,15 @@ Partial Public Class GridTLQT
                 c = Converts.FormatDouble(r(18), 0, False, True)
                 w = 0
                 If Not c = "" Then w = gr.MeasureString(c, mFonts.BaseFonts_11, New SizeF(300, 24), mStringFormats.StrFormatTopRight).Width
-                If w > wDonGiatu Then wDonGiatu = w + 2
+                If w > wGTVLp Then wGTVLp = w + 2
                 c = Converts.FormatDouble(r(19), 0, False, True)
                 w = 0
                 If Not c = "" Then w = gr.MeasureString(c, mFonts.BaseFonts_11, New SizeF(300, 24), mStringFormats.StrFormatTopRight).Width
-                If w > wCLiemts Then wCLiemts = w + 2
+                If w > wGTNC Then wGTNC = w + 2
                 c = Converts.FormatDouble(r(20), 0, False, True)
                 w = 0
                 If Not c = "" Then w = gr.MeasureString(c, mFonts.BaseFonts_11, New SizeF(300, 24), mStringFormats.StrFormatTopRight).Width
-                If w > wDonGiachuaTrueLuong Then wDonGiachuaTrueLuong = w + 2
+                If w > wGTM Then wGTM = w + 2
             Next
 
             If ColWidths(17) > 0 AndAlso wThanhTien > ColWidths(17) Then
@@ -285,19 +285,19 @@ Partial Public Class GridTLQT
             ' VLPhu checkbox, gives it at least 55, and makes column 14 the same width. If no row
             ' has a value, the width stays 0 and nothing is shown.
             If ColWidths(18) > 0 Or TuDongHienCot_VLp_NeuCo_VLp Then
-                If wDonGiatu > ColWidths(18) Then
+                If wGTVLp > ColWidths(18) Then
                     chk_ShowCols_VLPhu.Checked = True
-                    If wDonGiatu < 55 Then wDonGiatu = 55
+                    If wGTVLp < 55 Then wGTVLp = 55
 
-                    Columns(14).Width = wDonGiatu
-                    Columns(18).Width = wDonGiatu
+                    Columns(14).Width = wGTVLp
+                    Columns(18).Width = wGTVLp
                 End If
             End If
-            If ColWidths(19) > 0 AndAlso wCLiemts > ColWidths(19) Then
-                Columns(19).Width = wCLiemts
+            If ColWidths(19) > 0 AndAlso wGTNC > ColWidths(19) Then
+                Columns(19).Width = wGTNC
             End If
-            If ColWidths(20) > 0 AndAlso wDonGiachuaTrueLuong > ColWidths(20) Then
-                Columns(20).Width = wDonGiachuaTrueLuong
+            If ColWidths(20) > 0 AndAlso wGTM > ColWidths(20) Then
+                Columns(20).Width = wGTM
             End If
             InitHeaderRanges()
         Catch ex As Exception
