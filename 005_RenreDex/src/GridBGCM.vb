@@ -337,7 +337,7 @@ Partial Public Class GridBGCM
                                     ElseIf CachTinhGiaHTNCLaiMay.Contains("GiaTB x ") Then
                                         Info = CachTinhGiaHTNCLaiMay
                                         GiaTB = 0
-                                        lst = AppMain.CurentHM.gbsxjFindByMSVT(MSNC_HT)
+                                        lst = AppMain.CurentHM.GiaTBs_FindByMSVT(MSNC_HT)
                                         ' Both branches read the last field of the first match, so
                                         ' extra matches are ignored.
                                         If lst.Count = 1 Then
@@ -365,7 +365,7 @@ Partial Public Class GridBGCM
                                         Donghiep = CStr(Converts.ToDbl(mMath.TinhBieuThuc(Donghiep.Replace(",", ".")), 0)) & sp_iCell & "=" & Donghiep
                                     ElseIf CachTinhGiaHTNCLaiMay.StartsWith("TheoGiaTBNC:") Then
                                         GiaHT_TP = GiaGoc_TP
-                                        lst = AppMain.CurentHM.gbsxjFindByMSVT(MSNC_HT)
+                                        lst = AppMain.CurentHM.GiaTBs_FindByMSVT(MSNC_HT)
                                         If lst.Count = 1 Then
                                             mArr = Split(lst(0), sp_iDataRow)
                                             GiaHT_TP = Converts.ToDbl(mArr(mArr.Length - 1), 0)

@@ -272,7 +272,7 @@ Partial Public Class GridTinhGiaM
                                 BieuThuc = _CachTinhGiaHTNCLaiMay
                                 'Lấy từ giá TB đầu vào.==============================================>
                                 GiaTB = 0
-                                thanhphan = CurentHM.gbsxjFindByMSVT(MaNC)
+                                thanhphan = CurentHM.GiaTBs_FindByMSVT(MaNC)
                                 ' When several average prices match the code, the first one is
                                 ' used.
                                 If thanhphan.Count = 1 Then
@@ -299,7 +299,7 @@ Partial Public Class GridTinhGiaM
                             ElseIf _CachTinhGiaHTNCLaiMay.StartsWith("TheoGiaTBNC:") Then
 
                                 GiaNC = 0
-                                thanhphan = CurentHM.gbsxjFindByMSVT(MaNC)
+                                thanhphan = CurentHM.GiaTBs_FindByMSVT(MaNC)
                                 If thanhphan.Count = 1 Then
                                     stemp = Split(thanhphan(0), ConstDefinition.sp_iDataRow)
                                     GiaNC = Converts.ToDbl(stemp(stemp.Length - 1), 0)
