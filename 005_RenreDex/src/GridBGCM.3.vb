@@ -383,7 +383,7 @@ Partial Public Class GridBGCM
             Dim MSVTCM As String = MyRow.Item("MSVT")
             If MSVTCM = "" Then Exit Sub
             Dim VB As String = CurentHM.VanBanTinhGiaCM
-            Dim CDMMAY As String = Zendaria.Mays.mMays.Getcdmmylgtlj(MSVTCM, VB, True, True, True, True, "", "", "")
+            Dim CDMMAY As String = Zendaria.Mays.mMays.GetChuoiDinhMucMay(MSVTCM, VB, True, True, True, True, "", "", "")
             Dim MyMay As New cDMMay(CDMMAY)
             Dim f As New frmTraVT With {.ChuoiTimKiem = "", .LoaiHP = "NC"}
             f.opt_Insert.Enabled = False : f.opt_ThayThe.Enabled = False
@@ -395,8 +395,8 @@ Partial Public Class GridBGCM
             If MyMay.ThoLais_Add(MyVatTu.MSVT, 1.0) Then
                 ' The norm string is written both with and without MyCT, so both stores stay in
                 ' step before saving.
-                Zendaria.Mays.mMays.set_cdmmylgtlj(MyCT, MSVTCM, VB, MyMay.ToChuoiDinhMucMay)
-                Zendaria.Mays.mMays.set_cdmmylgtlj(MSVTCM, VB, MyMay.ToChuoiDinhMucMay)
+                Zendaria.Mays.mMays.set_ChuoiDinhMucMay(MyCT, MSVTCM, VB, MyMay.ToChuoiDinhMucMay)
+                Zendaria.Mays.mMays.set_ChuoiDinhMucMay(MSVTCM, VB, MyMay.ToChuoiDinhMucMay)
                 DGCollection.DGCollect.Save("", True)
                 FillData()
                 Draw()
@@ -418,7 +418,7 @@ Partial Public Class GridBGCM
             Dim MS_ctCaMay As String = Converts.ToStr(myRow_ctCaMay.Item("MSVT"), "")
             If MSVTCM = "" Or MS_ctCaMay = "" Then Exit Sub
 
-            Dim CdmCaMay As String = Zendaria.Mays.mMays.Getcdmmylgtlj(MSVTCM, VB, True, True, True, True, "", "", "")
+            Dim CdmCaMay As String = Zendaria.Mays.mMays.GetChuoiDinhMucMay(MSVTCM, VB, True, True, True, True, "", "", "")
             Dim MyCaMay As New cDMMay(CdmCaMay)
             Dim bIsRemove As Boolean = False
             If LoaiHP_ctCaMay = "NC" Then
@@ -432,8 +432,8 @@ Partial Public Class GridBGCM
                 bIsRemove = MyCaMay.NhienLieus_Remove(MS_ctCaMay)
             End If
             If bIsRemove = True Then
-                Zendaria.Mays.mMays.set_cdmmylgtlj(MyCT, MSVTCM, VB, MyCaMay.ToChuoiDinhMucMay)
-                Zendaria.Mays.mMays.set_cdmmylgtlj(MSVTCM, VB, MyCaMay.ToChuoiDinhMucMay)
+                Zendaria.Mays.mMays.set_ChuoiDinhMucMay(MyCT, MSVTCM, VB, MyCaMay.ToChuoiDinhMucMay)
+                Zendaria.Mays.mMays.set_ChuoiDinhMucMay(MSVTCM, VB, MyCaMay.ToChuoiDinhMucMay)
                 DGCollection.DGCollect.Save("", True)
                 FillData()
                 Draw()
@@ -451,7 +451,7 @@ Partial Public Class GridBGCM
             Dim MSVTCM As String = MyRow.Item("MSVT")
             If MSVTCM = "" Then Exit Sub
             Dim VB As String = CurentHM.VanBanTinhGiaCM
-            Dim CDMMAY As String = Zendaria.Mays.mMays.Getcdmmylgtlj(MSVTCM, VB, True, True, True, True, "", "", "")
+            Dim CDMMAY As String = Zendaria.Mays.mMays.GetChuoiDinhMucMay(MSVTCM, VB, True, True, True, True, "", "", "")
             Dim MyMay As New cDMMay(CDMMAY)
             Dim f As New frmTraVT With {.ChuoiTimKiem = "", .LoaiHP = "NL"}
             f.opt_Insert.Enabled = False : f.opt_ThayThe.Enabled = False
@@ -459,8 +459,8 @@ Partial Public Class GridBGCM
             Dim MyVatTu As cVatTu = f.ChuoiVTChon : If MyVatTu Is Nothing Then Exit Sub
             ' The fuel is added with a norm of 0.0.
             MyMay.NhienLieus_Add(MyVatTu.MSVT, 0.0)
-            Zendaria.Mays.mMays.set_cdmmylgtlj(MyCT, MSVTCM, VB, MyMay.ToChuoiDinhMucMay)
-            Zendaria.Mays.mMays.set_cdmmylgtlj(MSVTCM, VB, MyMay.ToChuoiDinhMucMay)
+            Zendaria.Mays.mMays.set_ChuoiDinhMucMay(MyCT, MSVTCM, VB, MyMay.ToChuoiDinhMucMay)
+            Zendaria.Mays.mMays.set_ChuoiDinhMucMay(MSVTCM, VB, MyMay.ToChuoiDinhMucMay)
             DGCollection.DGCollect.Save("", True)
             FillData()
             Draw()

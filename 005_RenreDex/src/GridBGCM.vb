@@ -123,12 +123,12 @@ Partial Public Class GridBGCM
                 Dim TongGiaNL_GiaGoc As Double
                 Dim HSPhongphu As Double
 
-                Info = mMays.Getcdmmylgtlj(MSVT, _VanBanTinhGiaCM_HT, True, True, True, True, "", _VanBanTinhGiaTL_HT, "")
+                Info = mMays.GetChuoiDinhMucMay(MSVT, _VanBanTinhGiaCM_HT, True, True, True, True, "", _VanBanTinhGiaTL_HT, "")
                 mMays.InitDinhMucMayInfo(Info, NguyenGia, SoCaTrenNam, HSThu, CPKhauHao_BD, CPSCL_BD, CPKhac_HT, DM_NCKH, DM_NLKH)
 
                 ' Machine data is cached on the project only when the lookup returned something.
                 If Info <> "" Then
-                    mMays.set_cdmmylgtlj(AppMain.MyCT, MSVT, _VanBanTinhGiaCM_HT, Info)
+                    mMays.set_ChuoiDinhMucMay(AppMain.MyCT, MSVT, _VanBanTinhGiaCM_HT, Info)
                 End If
 
                 DR_NG = Nothing

@@ -55,7 +55,7 @@ Partial Public Class GridTinhGiaM
             Dim NguyenGiaMay As String = ""
             Dim NgayCheDoLuongMay As String = ""
 
-            Dim ChuoiDMMay As String = Zendaria.Mays.mMays.Getcdmmylgtlj(MSVT, CurentHM.VanBanTinhGiaCM, True, True, True, True, NgayCheDoLuongMay, CurentHM.VanBanTinhGiaNCLaiMay, NguyenGiaMay)
+            Dim ChuoiDMMay As String = Zendaria.Mays.mMays.GetChuoiDinhMucMay(MSVT, CurentHM.VanBanTinhGiaCM, True, True, True, True, NgayCheDoLuongMay, CurentHM.VanBanTinhGiaNCLaiMay, NguyenGiaMay)
             ' Under TT012015 and TT052016, the labour section (the part after "///") is rewritten
             ' when it holds N2 or NLX codes.
             If _VanBanTinhGiaNCLaiMay = "TT012015" OrElse _VanBanTinhGiaNCLaiMay = "TT052016" Then 'Neu tính theo TT05/2016 thì chuyển đổi sang N1, (UPDATE 08/05/2018)
@@ -75,7 +75,7 @@ Partial Public Class GridTinhGiaM
             If CurentHM.NguyenGiaMay.Contains(NguyenGiaMay) Then NguyenGia = CDbl(CurentHM.NguyenGiaMay(NguyenGiaMay))
 
             If ChuoiDMMay <> "" Then
-                cdmmylgtlj(MyCT, MSVT, CurentHM.VanBanTinhGiaCM) = ChuoiDMMay
+                ChuoiDinhMucMay(MyCT, MSVT, CurentHM.VanBanTinhGiaCM) = ChuoiDMMay
             End If
 
             Dim nHSPhu As Integer = 0
