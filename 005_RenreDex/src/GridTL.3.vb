@@ -495,7 +495,7 @@ Partial Public Class GridTL
                 ' recalculated only after both.
                 .TLData.TraLaiDG(RangeSelected.RowIndex, RangeSelected.BottomRowIndex, ThayTenCVKhiTraLaiCV, ThayTenCVKhiTraLaiCV, True, True, True, True)
                 .TLData.TraLaiDM(RangeSelected.RowIndex, RangeSelected.BottomRowIndex, PCVuaEnum.GiuLaiCV, CurentHM.GiaTBs)
-                .TLData.ttctt619ef(LoaiDGEnum.cttct, -1)
+                .TLData.TinhLaiGT(LoaiDGEnum.cttct, -1)
             End With
 
             DanhDauSaiLechDG(False, 0)
@@ -588,7 +588,7 @@ Partial Public Class GridTL
                     End If
                 End If
 
-                .TLData.ttctt619ef(LoaiDGEnum.cttct, -1)
+                .TLData.TinhLaiGT(LoaiDGEnum.cttct, -1)
             End With
             _Frm.Dispose()
 
@@ -618,7 +618,7 @@ Partial Public Class GridTL
             ' The recalculation and redraw happen only when TraLaiDG reports a change. The undo
             ' step is stored in either case.
             If CurentHM.TLData.TraLaiDG(RangeSelected.RowIndex, RangeSelected.BottomRowIndex, ThayTenCVKhiTraLaiCV, ThayTenCVKhiTraLaiCV, True, True, True, True) Then
-                CurentHM.TLData.ttctt619ef(LoaiDGEnum.cttct, -1)
+                CurentHM.TLData.TinhLaiGT(LoaiDGEnum.cttct, -1)
                 DanhDauSaiLechDG(False, 0)
                 Draw()
 
@@ -636,7 +636,7 @@ Partial Public Class GridTL
     Private Sub mnu_TraLaiDGAll_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         If CurentHM.TLData.TraLaiDG_All(False, False, True) Then
             CurentHM.VL_CuocOto588_HasLoaded = False
-            CurentHM.TLData.ttctt619ef(LoaiDGEnum.cttct, -1)
+            CurentHM.TLData.TinhLaiGT(LoaiDGEnum.cttct, -1)
             DA.Changed = True
             Draw()
         End If

@@ -134,7 +134,7 @@ Partial Public Class GridTL
                             If .TinhLaiDG_All(AppMain.DA.CongTrinh, opt, f.chk_DGVL.Checked, f.chk_DGVLp.Checked, f.chk_DGNC.Checked, f.chk_DGM.Checked) Then
                                 ' The whole-sheet branch passes -1 where the range branch passes a
                                 ' row index.
-                                .ttctt619ef(LoaiDGEnum.Tong, -1)
+                                .TinhLaiGT(LoaiDGEnum.Tong, -1)
                                 pkq = True
                             End If
 
@@ -146,10 +146,10 @@ Partial Public Class GridTL
                             If pFlag Then
                                 If RowIndexColect.Count > 0 Then
                                     For Each r As Integer In RowIndexColect
-                                        If f.chk_DGVL.Checked Then .ttctt619ef(LoaiDGEnum.VL, r)
-                                        If f.chk_DGVLp.Checked Then .ttctt619ef(LoaiDGEnum.VLP, r)
-                                        If f.chk_DGNC.Checked Then .ttctt619ef(LoaiDGEnum.NC, r)
-                                        If f.chk_DGM.Checked Then .ttctt619ef(LoaiDGEnum.M, r)
+                                        If f.chk_DGVL.Checked Then .TinhLaiGT(LoaiDGEnum.VL, r)
+                                        If f.chk_DGVLp.Checked Then .TinhLaiGT(LoaiDGEnum.VLP, r)
+                                        If f.chk_DGNC.Checked Then .TinhLaiGT(LoaiDGEnum.NC, r)
+                                        If f.chk_DGM.Checked Then .TinhLaiGT(LoaiDGEnum.M, r)
                                     Next
                                 End If
                                 ' pkq is set whenever the range call succeeds, even if no rows
