@@ -80,20 +80,20 @@ Public Class cCuocTC_TT12
     End Property
 
     Public Overrides Sub CellEndEdit(WBV As WorkbookView, ByVal e As CellEndEditEventArgs)
-        Dim CurVal = (CType(e, CellEndEditEventArgs)).RangeSelection.Text
+        Dim CurVal = e.RangeSelection.Text
 
         ' Rows above 4 are header rows and are never touched.
-        If (CType(e, CellEndEditEventArgs)).RangeSelection.Row >= 4 AndAlso (CType(e, CellEndEditEventArgs)).RangeSelection.Column = Col_CuLy Then
+        If e.RangeSelection.Row >= 4 AndAlso e.RangeSelection.Column = Col_CuLy Then
             ' kiểm tra nếu đang lặp
-            If CType(e, CellEndEditEventArgs).RangeSelection.Worksheet.Cells(CType(e, CellEndEditEventArgs).RangeSelection.Row, Col_MSVT).Value Is Nothing Then
+            If e.RangeSelection.Worksheet.Cells(e.RangeSelection.Row, Col_MSVT).Value Is Nothing Then
 
                 Dim ColY As Object = Col_CuLy
                 Dim DongDau As Integer = 10
 
-                Dim StartFormullaMul1 = String.Format("{0}{1}", mMath.ABCHex(ColY), (CType(e, CellEndEditEventArgs).RangeSelection.Row + 1))
+                Dim StartFormullaMul1 = String.Format("{0}{1}", mMath.ABCHex(ColY), (e.RangeSelection.Row + 1))
                 Dim RowHaveFormula As Integer = 0
-                For i As Int32 = (CType(e, CellEndEditEventArgs).RangeSelection.Row - 1) To DongDau Step -1
-                    If CType(e, CellEndEditEventArgs).RangeSelection.Worksheet.Cells(i, Col_MSVT).Value IsNot Nothing AndAlso CType(e, CellEndEditEventArgs).RangeSelection.Worksheet.Cells(i, Col_MSVT).Value.ToString <> "" Then
+                For i As Int32 = (e.RangeSelection.Row - 1) To DongDau Step -1
+                    If e.RangeSelection.Worksheet.Cells(i, Col_MSVT).Value IsNot Nothing AndAlso e.RangeSelection.Worksheet.Cells(i, Col_MSVT).Value.ToString <> "" Then
                         RowHaveFormula = i
                         Exit For
                     Else
@@ -101,16 +101,16 @@ Public Class cCuocTC_TT12
                     End If
                 Next
 
-                For i As Int32 = (CType(e, CellEndEditEventArgs).RangeSelection.Row + 1) To WBV.ActiveWorksheet.UsedRange.Rows.Count
+                For i As Int32 = (e.RangeSelection.Row + 1) To WBV.ActiveWorksheet.UsedRange.Rows.Count
 
-                    If CType(e, CellEndEditEventArgs).RangeSelection.Worksheet.Cells(i, Col_MSVT).Value IsNot Nothing AndAlso CType(e, CellEndEditEventArgs).RangeSelection.Worksheet.Cells(i, Col_MSVT).Value.ToString <> "" Then
+                    If e.RangeSelection.Worksheet.Cells(i, Col_MSVT).Value IsNot Nothing AndAlso e.RangeSelection.Worksheet.Cells(i, Col_MSVT).Value.ToString <> "" Then
                         Exit For
                     Else
                         StartFormullaMul1 &= String.Format("+{0}{1}", mMath.ABCHex(ColY), (i + 1))
                     End If
                 Next
 
-                Dim TienCong = CType(e, CellEndEditEventArgs).RangeSelection.Worksheet.Cells(RowHaveFormula, ColY).Formula
+                Dim TienCong = e.RangeSelection.Worksheet.Cells(RowHaveFormula, ColY).Formula
 
                 ' Cutting at the first "+" drops the terms appended by earlier edits, so repeated
                 ' edits do not stack duplicate terms.
@@ -119,61 +119,61 @@ Public Class cCuocTC_TT12
                 TienCong &= "+" & StartFormullaMul1
                 If Not TienCong.StartsWith("=") Then TienCong = "=" & TienCong
 
-                CType(e, CellEndEditEventArgs).RangeSelection.Worksheet.Cells(RowHaveFormula, ColY).Formula = TienCong
+                e.RangeSelection.Worksheet.Cells(RowHaveFormula, ColY).Formula = TienCong
             End If
         End If
 
     End Sub
 
     Public Overrides Sub RangeChanged(WBV As WorkbookView, ByVal e As RangeChangedEventArgs)
-        Dim Val = TryCast(e, RangeChangedEventArgs).Range.Text
+        Dim Val = e.Range.Text
 
-        If CType(e, RangeChangedEventArgs).Range.Row >= 4 Then
-            If CType(e, RangeChangedEventArgs).Range.Column = Col_NhomHang Then
+        If e.Range.Row >= 4 Then
+            If e.Range.Column = Col_NhomHang Then
                 ' The first category whose name contains the typed text wins. Empty text matches
                 ' the first category.
                 Dim LoaiHinhVanChuyen = LoaiHinhVanChuyens.Find(Function(x) x.LoaiVatLieu.Contains(Val.Trim))
                 If LoaiHinhVanChuyen IsNot Nothing Then
                     ' Only positive norms overwrite, so a category with a 0 norm keeps whatever
                     ' the row already holds.
-                    If LoaiHinhVanChuyen.BocXepLen > 0 Then CType(e, RangeChangedEventArgs).Range.Worksheet.Cells(CType(e, RangeChangedEventArgs).Range.Row, Col_Dm_BocLen).Value = LoaiHinhVanChuyen.BocXepLen
+                    If LoaiHinhVanChuyen.BocXepLen > 0 Then e.Range.Worksheet.Cells(e.Range.Row, Col_Dm_BocLen).Value = LoaiHinhVanChuyen.BocXepLen
 
-                    If LoaiHinhVanChuyen.BocXepXuong > 0 Then CType(e, RangeChangedEventArgs).Range.Worksheet.Cells(CType(e, RangeChangedEventArgs).Range.Row, Col_Dm_BocXuong).Value = LoaiHinhVanChuyen.BocXepXuong
-                    If LoaiHinhVanChuyen.CuLyDau > 0 Then CType(e, RangeChangedEventArgs).Range.Worksheet.Cells(CType(e, RangeChangedEventArgs).Range.Row, Col_Dm_10m_dau).Value = LoaiHinhVanChuyen.CuLyDau
-                    If LoaiHinhVanChuyen.CuLyTiepTheo > 0 Then CType(e, RangeChangedEventArgs).Range.Worksheet.Cells(CType(e, RangeChangedEventArgs).Range.Row, Col_Dm_10mTiep).Value = LoaiHinhVanChuyen.CuLyTiepTheo
+                    If LoaiHinhVanChuyen.BocXepXuong > 0 Then e.Range.Worksheet.Cells(e.Range.Row, Col_Dm_BocXuong).Value = LoaiHinhVanChuyen.BocXepXuong
+                    If LoaiHinhVanChuyen.CuLyDau > 0 Then e.Range.Worksheet.Cells(e.Range.Row, Col_Dm_10m_dau).Value = LoaiHinhVanChuyen.CuLyDau
+                    If LoaiHinhVanChuyen.CuLyTiepTheo > 0 Then e.Range.Worksheet.Cells(e.Range.Row, Col_Dm_10mTiep).Value = LoaiHinhVanChuyen.CuLyTiepTheo
                 End If
-            ElseIf CType(e, RangeChangedEventArgs).Range.Column = Col_DoDoc Then
+            ElseIf e.Range.Column = Col_DoDoc Then
                 ' A missing key yields Nothing, which converts to 0, so unknown text leaves the
                 ' coefficient cell unchanged.
                 Dim HeSo As Double = DoDoc(Val.Trim)
                 If HeSo <> 0 Then
-                    CType(e, RangeChangedEventArgs).Range.Worksheet.Cells(CType(e, RangeChangedEventArgs).Range.Row, Col_DoDocHeSo).Value = HeSo
+                    e.Range.Worksheet.Cells(e.Range.Row, Col_DoDocHeSo).Value = HeSo
                 End If
-            ElseIf CType(e, RangeChangedEventArgs).Range.Column = Col_DiaHinh Then
+            ElseIf e.Range.Column = Col_DiaHinh Then
                 Dim HeSo As Double = DiaHinh(Val.Trim)
                 If HeSo <> 0 Then
-                    CType(e, RangeChangedEventArgs).Range.Worksheet.Cells(CType(e, RangeChangedEventArgs).Range.Row, Col_DiaHinhHeSo).Value = HeSo
+                    e.Range.Worksheet.Cells(e.Range.Row, Col_DiaHinhHeSo).Value = HeSo
                 End If
 
-            ElseIf CType(e, RangeChangedEventArgs).Range.Column = Col_CuLy Then
+            ElseIf e.Range.Column = Col_CuLy Then
 
                 ' A row without a material code is a sub-row under a material. The loops find the
                 ' nearest material row above it and the next one below it.
-                If CType(e, RangeChangedEventArgs).Range.Worksheet.Cells(CType(e, RangeChangedEventArgs).Range.Row, Col_MSVT).Value Is Nothing Then
+                If e.Range.Worksheet.Cells(e.Range.Row, Col_MSVT).Value Is Nothing Then
 
                     Dim DongBatDau As Integer = 9
 
-                    Dim Fromula1 = String.Format("{0}{1}", mMath.ABCHex(Col_CuLy), CType(e, RangeChangedEventArgs).Range.Row + 1)
+                    Dim Fromula1 = String.Format("{0}{1}", mMath.ABCHex(Col_CuLy), e.Range.Row + 1)
 
                     Dim RowHaveFormula As Integer = 0
-                    Dim ToRong As Integer = CType(e, RangeChangedEventArgs).Range.Row
-                    Dim DongCuoi As Integer = CType(e, RangeChangedEventArgs).Range.Row
-                    Dim DongDauTien As Integer = CType(e, RangeChangedEventArgs).Range.Row
+                    Dim ToRong As Integer = e.Range.Row
+                    Dim DongCuoi As Integer = e.Range.Row
+                    Dim DongDauTien As Integer = e.Range.Row
                     ' The upward scan stops at row 9. If no material row is found, RowHaveFormula
                     ' stays 0.
                     For i As Int32 = DongDauTien To DongBatDau Step -1
 
-                        If CType(e, RangeChangedEventArgs).Range.Worksheet.Cells(i, Col_MSVT).Value IsNot Nothing AndAlso CType(e, RangeChangedEventArgs).Range.Worksheet.Cells(i, Col_MSVT).Value.ToString <> "" Then
+                        If e.Range.Worksheet.Cells(i, Col_MSVT).Value IsNot Nothing AndAlso e.Range.Worksheet.Cells(i, Col_MSVT).Value.ToString <> "" Then
                             RowHaveFormula = i
                             Exit For
                         Else
@@ -181,8 +181,8 @@ Public Class cCuocTC_TT12
                         End If
                     Next
 
-                    For i As Int32 = (CType(e, RangeChangedEventArgs).Range.Row + 1) To WBV.ActiveWorksheet.UsedRange.Rows.Count
-                        If CType(e, RangeChangedEventArgs).Range.Worksheet.Cells(i, Col_MSVT).Value IsNot Nothing AndAlso CType(e, RangeChangedEventArgs).Range.Worksheet.Cells(i, Col_MSVT).Value.ToString <> "" Then
+                    For i As Int32 = (e.Range.Row + 1) To WBV.ActiveWorksheet.UsedRange.Rows.Count
+                        If e.Range.Worksheet.Cells(i, Col_MSVT).Value IsNot Nothing AndAlso e.Range.Worksheet.Cells(i, Col_MSVT).Value.ToString <> "" Then
                             DongCuoi = i
                             Exit For
                         End If
@@ -190,7 +190,7 @@ Public Class cCuocTC_TT12
 
                     Dim StrSum = String.Format("SUM({0}{1}:{0}{2})", mMath.ABCHex(Col_CuLy), ToRong, DongCuoi)
 
-                    If CType(e, RangeChangedEventArgs).Range.Worksheet.Cells(RowHaveFormula, Col_HeSoQuyDoiDV).Value IsNot Nothing AndAlso CType(e, RangeChangedEventArgs).Range.Worksheet.Cells(RowHaveFormula, Col_NhomHang).Value IsNot Nothing Then
+                    If e.Range.Worksheet.Cells(RowHaveFormula, Col_HeSoQuyDoiDV).Value IsNot Nothing AndAlso e.Range.Worksheet.Cells(RowHaveFormula, Col_NhomHang).Value IsNot Nothing Then
                         ' Cell indexes are zero-based while A1 references are one-based, hence Row
                         ' + 1. The formula is wage H9 × (load norm + unload norm + first-10 m norm
                         ' × (1 + (slope − 1) + (terrain − 1)) + each further 10 m at the same
@@ -198,20 +198,20 @@ Public Class cCuocTC_TT12
                         ' slope 1.2, terrain 1 and factor 1, that is (0.5 + 0.3 + 0.48 + 0.48) ×
                         ' H9 = 1.76 × H9. A distance of 10 m or less still charges the full
                         ' first-10 m norm.
-                        CType(e, RangeChangedEventArgs).Range.Worksheet.Cells(CType(e, RangeChangedEventArgs).Range.Row, Col_TongCuoc).Formula =
+                        e.Range.Worksheet.Cells(e.Range.Row, Col_TongCuoc).Formula =
                String.Format(
                          "=H9*IF({1}{0}>0;(({2}{9}+{3}{9}+{4}{9}+{4}{9}*({5}{9}-1)+{4}{9}*({6}{9}-1)+IF({1}{0}>10;({1}{0}-10)*{7}{9}/10+({1}{0}-10)*{7}{9}/10*({5}{9}-1)+({1}{0}-10)*{7}{9}/10*({6}{9}-1);0))/{8}{9});0)",
-                         CType(e, RangeChangedEventArgs).Range.Row + 1, mMath.ABCHex(Col_CuLy), mMath.ABCHex(Col_Dm_BocLen), mMath.ABCHex(Col_Dm_BocXuong), mMath.ABCHex(Col_Dm_10m_dau), mMath.ABCHex(Col_DoDocHeSo), mMath.ABCHex(Col_DiaHinhHeSo), mMath.ABCHex(Col_Dm_10mTiep), mMath.ABCHex(Col_HeSoQuyDoiDV), RowHaveFormula + 1)
+                         e.Range.Row + 1, mMath.ABCHex(Col_CuLy), mMath.ABCHex(Col_Dm_BocLen), mMath.ABCHex(Col_Dm_BocXuong), mMath.ABCHex(Col_Dm_10m_dau), mMath.ABCHex(Col_DoDocHeSo), mMath.ABCHex(Col_DiaHinhHeSo), mMath.ABCHex(Col_Dm_10mTiep), mMath.ABCHex(Col_HeSoQuyDoiDV), RowHaveFormula + 1)
                     End If
                 Else
 
                     ' The formula is written only once the row has both a conversion factor and a
                     ' category.
-                    If CType(e, RangeChangedEventArgs).Range.Worksheet.Cells(CType(e, RangeChangedEventArgs).Range.Row, Col_HeSoQuyDoiDV).Value IsNot Nothing AndAlso CType(e, RangeChangedEventArgs).Range.Worksheet.Cells(CType(e, RangeChangedEventArgs).Range.Row, Col_NhomHang).Value IsNot Nothing Then
-                        CType(e, RangeChangedEventArgs).Range.Worksheet.Cells(CType(e, RangeChangedEventArgs).Range.Row, Col_TongCuoc).Formula =
+                    If e.Range.Worksheet.Cells(e.Range.Row, Col_HeSoQuyDoiDV).Value IsNot Nothing AndAlso e.Range.Worksheet.Cells(e.Range.Row, Col_NhomHang).Value IsNot Nothing Then
+                        e.Range.Worksheet.Cells(e.Range.Row, Col_TongCuoc).Formula =
               String.Format(
                         "=H9*IF({1}{0}>0;(({2}{0}+{3}{0}+{4}{0}+{4}{0}*({5}{0}-1)+{4}{0}*({6}{0}-1)+IF({1}{0}>10;({1}{0}-10)*{7}{0}/10+({1}{0}-10)*{7}{0}/10*({5}{0}-1)+({1}{0}-10)*{7}{0}/10*({6}{0}-1);0))/{8}{0});0)",
-                        CType(e, RangeChangedEventArgs).Range.Row + 1, mMath.ABCHex(Col_CuLy), mMath.ABCHex(Col_Dm_BocLen), mMath.ABCHex(Col_Dm_BocXuong), mMath.ABCHex(Col_Dm_10m_dau), mMath.ABCHex(Col_DoDocHeSo), mMath.ABCHex(Col_DiaHinhHeSo), mMath.ABCHex(Col_Dm_10mTiep), mMath.ABCHex(Col_HeSoQuyDoiDV))
+                        e.Range.Row + 1, mMath.ABCHex(Col_CuLy), mMath.ABCHex(Col_Dm_BocLen), mMath.ABCHex(Col_Dm_BocXuong), mMath.ABCHex(Col_Dm_10m_dau), mMath.ABCHex(Col_DoDocHeSo), mMath.ABCHex(Col_DiaHinhHeSo), mMath.ABCHex(Col_Dm_10mTiep), mMath.ABCHex(Col_HeSoQuyDoiDV))
 
                     End If
 
