@@ -397,7 +397,7 @@ Public Class cCuocTC_TT12
                 For iStr As Int32 = 0 To arr.Length - 1
                     ' Field 0 lines up with the MSVT column. Code, name and unit are skipped
                     ' because they were just written from the data row.
-                    _col = CInt(Col_MSVT) + iStr
+                    _col = Col_MSVT + iStr
                     If _col <= Col_DVTinh Then Continue For
                     ' Stored formulas are skipped. Only literal values are restored.
                     If (arr(iStr).ToString.StartsWith("=")) Then

@@ -357,9 +357,9 @@ testRowHeight:
                                     ' Numeric cells are normalised through a number first, so
                                     ' empty or non-numeric content opens as 0.
                                     TempStr = BrameNix.Converts.ToStr(BrameNix.Converts.ToDbl(TempStr, 0), "")
-                                    TempStr = TempStr.ToString.Replace(".", AppMain.Derchar)
+                                    TempStr = TempStr.Replace(".", AppMain.Derchar)
                                 End If
-                                .Text = CStr(TempStr)
+                                .Text = TempStr
                             End If
                         End If
                     End If
