@@ -510,8 +510,8 @@ Public Class FileCuoc588
                     Dim cu As Double = Converts.ToDbl(CuLy, 0)
                     Dim dm As Double = GetDinhMucMay(cu, PT, e.Range.Worksheet.Cells(e.Range.Row, Col_NhomHang).Value & "")
                     e.Range.Worksheet.Cells(e.Range.Row, Col_DinhMucCaMay).Value = dm
-                    Dim HSxeAdBT888 = GetHeSoDieuChinh(cu)
-                    e.Range.Worksheet.Cells(e.Range.Row, Col_HeSoDieuChinh).Value = HSxeAdBT888
+                    Dim HeSoDieuChinh = GetHeSoDieuChinh(cu)
+                    e.Range.Worksheet.Cells(e.Range.Row, Col_HeSoDieuChinh).Value = HeSoDieuChinh
                 End If
                 'DonGiaVanChuyen
                 If DonGiaVanChuyen.ContainsKey(PT) And
@@ -578,8 +578,8 @@ Public Class FileCuoc588
                         Dim cu As Double = Converts.ToDbl(CuLy, 0)
                         Dim dm As Double = GetDinhMucMay(cu, PT, e.Range.Worksheet.Cells(e.Range.Row, Col_NhomHang).Value & "")
                         e.Range.Worksheet.Cells(e.Range.Row, Col_DinhMucCaMay).Value = dm
-                        Dim HSxeAdBT888 = GetHeSoDieuChinh(cu)
-                        e.Range.Worksheet.Cells(e.Range.Row, Col_HeSoDieuChinh).Value = HSxeAdBT888
+                        Dim HeSoDieuChinh = GetHeSoDieuChinh(cu)
+                        e.Range.Worksheet.Cells(e.Range.Row, Col_HeSoDieuChinh).Value = HeSoDieuChinh
                     End If
                     'DonGiaVanChuyen
                     If DonGiaVanChuyen.ContainsKey(PT) And
