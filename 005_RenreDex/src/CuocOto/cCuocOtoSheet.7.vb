@@ -111,7 +111,7 @@ Partial Public MustInherit Class cCuocOtoSheet
                 ' follows its digit count, e.g. StartRow 995 with 10 rows in view gives 1005,
                 ' which needs width 34 instead of 27. A new width shifts every column, so the
                 ' whole pass is drawn again until the width stops changing.
-                RowText = StartRow + ViewDataRowCount - 1 + 1
+                RowText = StartRow + ViewDataRowCount
                 If RowText < 1000 Then
                     If Me.RowHeaderWidth = 27 Then
                         Exit Do

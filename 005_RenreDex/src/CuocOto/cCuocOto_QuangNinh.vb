@@ -525,7 +525,7 @@ Partial Public Class cCuocOto_QuangNinh
                 Me.ColWidths(Me.ColIndex_BocLen) = 0
                 Me.ColWidths(Me.ColIndex_DoXuong) = 0
                 Me.ColWidths(Me.ColIndex_ThanhTienBX) = 0
-                Me.DataRow(3).Item("Height") = 0 - 1
+                Me.DataRow(3).Item("Height") = -1
             End If
 
             Me.RefreshScrollMap()
@@ -584,7 +584,7 @@ Partial Public Class cCuocOto_QuangNinh
                             Thuc_te = BrameNix.Converts.ToDbl(Val, 0)
                         End If
                     End If
-                    DataRow.Item("Height") = IIf(Thuc_te <> 0, 0, 0 - 1)
+                    DataRow.Item("Height") = IIf(Thuc_te <> 0, 0, -1)
                 Next
             Else
                 ' Only rows currently hidden are restored. If none are hidden, False is returned
