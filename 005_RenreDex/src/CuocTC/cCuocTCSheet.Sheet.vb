@@ -191,7 +191,7 @@ Partial Public MustInherit Class cCuocTCSheet
             Next
             ' L starts left of the row header by the widths of the columns before StartColumn.
             ' For example, RowHeaderWidth 40, StartColumn 1 and ColWidth(0) 30 give L=10.
-            Dim L As Integer = (RowHeaderWidth) 'Bo cot
+            Dim L As Integer = RowHeaderWidth 'Bo cot
             For j As Integer = 0 To StartColumn - 1
                 L -= ColWidth(j)
             Next

@@ -291,13 +291,13 @@ Partial Public Class cCuocTC_DienBien
 
 #Region "Selected range"
     Friend Overrides Property FrontX As Integer = -1
-    Friend Overrides Property MouseDownColumn As Integer = (-1)
+    Friend Overrides Property MouseDownColumn As Integer = -1
     Friend Overrides Property MouseDownColumnLeft As Integer
     Friend Overrides Property GridRec As Rectangle
 
     Friend Overrides Property _ViewDataRowCount As Integer
-    Friend Overrides Property LastViewColumn As Integer = (-1)
-    Friend Overrides Property LastVisibleColumn As Integer = (-1) 'Cot nhin thay sau cung phia ben phai Len Man hinh
+    Friend Overrides Property LastViewColumn As Integer = -1
+    Friend Overrides Property LastVisibleColumn As Integer = -1 'Cot nhin thay sau cung phia ben phai Len Man hinh
     Friend ViewDataRowCountMax As Integer = 10
 
     Friend ColumnTitleBGBrush As New SolidBrush(AppMain.ColumnTitleBackColor)
