@@ -464,31 +464,31 @@ Public Class FileCuocTT12
 
 
         Dim _tonvi As Double
-        Dim _ktvidu As Double = 1
+        Dim _quydoi As Double = 1
 
-        ' _tonvi is the weight per unit and _ktvidu is the divisor used in ThanhTienSauThue. Tấn
+        ' _tonvi is the weight per unit and _quydoi is the divisor used in ThanhTienSauThue. Tấn
         ' gives 1 and 10; kg gives 0.001 and 10000; gam gives 1e-6 and 1e7. "gram" sets only the
         ' weight and leaves the divisor at 1. m3 sets only the divisor (10) and leaves the weight
         ' at 0.
         If DVTinh.ToLower = "tấn" Then
             _tonvi = 1
-            _ktvidu = 1E+1
+            _quydoi = 1E+1
         ElseIf DVTinh.ToLower = "kg" Then
             _tonvi = 1E-3
-            _ktvidu = 1E+4
+            _quydoi = 1E+4
         ElseIf DVTinh.ToLower = "gam" Then
             _tonvi = 1E-6
-            _ktvidu = 1E+7
+            _quydoi = 1E+7
         ElseIf DVTinh.ToLower = "gram" Then
             _tonvi = 1E-6
         ElseIf DVTinh.ToLower = "m3" Then
-            _ktvidu = 1E+1
+            _quydoi = 1E+1
         Else
             ' For other units, the density from VTInfos is used: a TyTrong of 2.5 gives a divisor
             ' of 10/2.5 = 4. A density of 0 or a missing density leaves the divisor at 1.
             _tonvi = Converts.ToDbl(DGCollection.DGCollect.VTInfos(MSVTTenVT, "TyTrong"), 0)
             If 0 < _tonvi Then
-                _ktvidu = 1E+1 / _tonvi
+                _quydoi = 1E+1 / _tonvi
             End If
         End If
 
@@ -500,7 +500,7 @@ Public Class FileCuocTT12
         ws.Cells(RowIndex, Col_TenVT).Value = TenVT
         ws.Cells(RowIndex, Col_DVTinh).Value = DVTinh
         ws.Cells(RowIndex, Col_KLDonVi).Value = _tonvi
-        ws.Cells(RowIndex, Col_QuyDoi).Value = _ktvidu
+        ws.Cells(RowIndex, Col_QuyDoi).Value = _quydoi
 
         With ws.Cells(RowIndex, Col_PhuongTien)
             .Validation.Delete()
