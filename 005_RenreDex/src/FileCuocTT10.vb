@@ -534,10 +534,10 @@ Public Class FileCuocTT10
             .Cells(RowIndex, Col_ThanhTienSauThue).Formula = String.Format("=({1}{0}/{2}{0})+{3}{0}+{4}{0}",
                                                                            RowIndex + 1, mMath.ABCHex(Col_ThanhTienDieuChinhCoThue), mMath.ABCHex(Col_QuyDoi), mMath.ABCHex(Col_BocXepLenTT), mMath.ABCHex(Col_BocXepXuongTT))
 
-            Dim depcongkey As String = MSVT & BrameNix.ConstDefinition.sp_iDataRow & TenVT & BrameNix.ConstDefinition.sp_iDataRow & DVTinh
+            Dim curkey As String = MSVT & BrameNix.ConstDefinition.sp_iDataRow & TenVT & BrameNix.ConstDefinition.sp_iDataRow & DVTinh
             ' This key must be built the same way as the key in GetCurData; otherwise the
             ' saved settings are not found and the defaults above stay.
-            Dim oj As CuocUser = AppMain.CurentHM.DataCuocTT10.Find(Function(x As CuocUser) x.CurrentKey.Contains(depcongkey))
+            Dim oj As CuocUser = AppMain.CurentHM.DataCuocTT10.Find(Function(x As CuocUser) x.CurrentKey.Contains(curkey))
             If (oj IsNot Nothing) Then
                 WBV.ActiveWorksheet.Cells(RowIndex, Col_KLDonVi).Value = oj.KLDonVi
                 WBV.ActiveWorksheet.Cells(RowIndex, Col_QuyDoi).Value = oj.KLQuyDoi
