@@ -494,18 +494,17 @@ Public Class cCuocTC_588
 
     ' Lay data cho dong
     Private Function Row2Str(ByVal WS As SpreadsheetGear.IWorksheet, ByVal row As Integer, ByVal col1 As String, ByVal col2 As Integer) As String
-        Dim AS1 As SpreadsheetGear.IWorksheet = WS
-        Dim rowstr As String = AS1.Cells(row, col1).Formula
+        Dim rowstr As String = WS.Cells(row, col1).Formula
         Dim col1Next As Integer = col1 + 1
         Dim cellData As Object
         For cIndex As Integer = col1Next To col2
-            cellData = AS1.Cells(row, cIndex).Formula
+            cellData = WS.Cells(row, cIndex).Formula
             If Not cellData.ToString.StartsWith("=") Then
                 ' Non-formula cells are stored as the cell text, then sp_iCell, then the value
                 ' type. Numbers use Value so they convert back with Converts.ToDbl.
-                cellData = String.Concat(AS1.Cells(row, cIndex).Formula, ConstDefinition.sp_iCell, AS1.Cells(row, cIndex).ValueType.ToString) ' Tao Fomula [Value] Typ
-                If AS1.Cells(row, cIndex).ValueType = SpreadsheetGear.ValueType.Number Then
-                    cellData = AS1.Cells(row, cIndex).Value & ConstDefinition.sp_iCell & AS1.Cells(row, cIndex).ValueType.ToString
+                cellData = String.Concat(WS.Cells(row, cIndex).Formula, ConstDefinition.sp_iCell, WS.Cells(row, cIndex).ValueType.ToString) ' Tao Fomula [Value] Typ
+                If WS.Cells(row, cIndex).ValueType = SpreadsheetGear.ValueType.Number Then
+                    cellData = WS.Cells(row, cIndex).Value & ConstDefinition.sp_iCell & WS.Cells(row, cIndex).ValueType.ToString
                 End If
             End If
 
