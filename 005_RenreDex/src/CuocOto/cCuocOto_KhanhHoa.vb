@@ -181,12 +181,12 @@ Partial Public Class cCuocOto_KhanhHoa
 
     Private Function _Undo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean
         ' Nothing means there is no step to take, and the method returns False without redrawing.
-        Dim uoIt As MiraLio.EtaUnReDo.cEtaUnReDoItem = _UnRedo.Undo
-        If uoIt Is Nothing Then Return False
+        Dim Item As MiraLio.EtaUnReDo.cEtaUnReDoItem = _UnRedo.Undo
+        If Item Is Nothing Then Return False
 
         ' True applies the item as an undo and False as a redo. The sheet is redrawn only after
         ' the item was applied and DrawWhenOK is set.
-        If Me.FillEtaUnReDoItem(uoIt, True) Then
+        If Me.FillEtaUnReDoItem(Item, True) Then
             If DrawWhenOK = True Then
                 Dim gr As Drawing.Graphics = Nothing
                 Me.Draw(gr)
@@ -196,10 +196,10 @@ Partial Public Class cCuocOto_KhanhHoa
         Return False
     End Function
     Private Function _Redo(Optional ByVal DrawWhenOK As Boolean = True) As Boolean
-        Dim uoIt As MiraLio.EtaUnReDo.cEtaUnReDoItem = _UnRedo.Redo
-        If uoIt Is Nothing Then Return False
+        Dim Item As MiraLio.EtaUnReDo.cEtaUnReDoItem = _UnRedo.Redo
+        If Item Is Nothing Then Return False
 
-        If Me.FillEtaUnReDoItem(uoIt, False) Then
+        If Me.FillEtaUnReDoItem(Item, False) Then
             If DrawWhenOK = True Then
                 Dim gr As Drawing.Graphics = Nothing
                 Me.Draw(gr)
