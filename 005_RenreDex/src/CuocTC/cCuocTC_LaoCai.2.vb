@@ -319,10 +319,10 @@ Partial Public Class cCuocTC_LaoCai
             ' "những " only pluralises the prompt when more than one row is selected.
             If Me.RangeSelected.RowCount > 1 Then s = "những "
             If MsgBox("Bạn có chắc chắn muốn xóa " & s & "dòng được chọn?  ", MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Dự toán Eta") = MsgBoxResult.Yes Then
-                Dim ZH As cEtaUnReDoItem = Nothing
+                Dim Item As cEtaUnReDoItem = Nothing
                 ' The snapshot is taken before RowRemove, so undo brings back the table as it was
                 ' before the delete.
-                ZH = New cEtaUnReDoItem("", "DataTable", "", "", mDataTable.Clone(Me._Data, ""), Nothing, Nothing)
+                Item = New cEtaUnReDoItem("", "DataTable", "", "", mDataTable.Clone(Me._Data, ""), Nothing, Nothing)
 
                 Me.RowRemove(Me.RangeSelected.RowIndex, Me.RangeSelected.RowCount)
                 ' The removed rows no longer exist, so the selection shrinks to the single row now
@@ -334,7 +334,7 @@ Partial Public Class cCuocTC_LaoCai
 
                 ' This stores the before and after copies as one undo step, and it runs only when
                 ' the user confirmed the delete.
-                Me._UnRedo.Store(ZH, mDataTable.Clone(Me._Data, ""))
+                Me._UnRedo.Store(Item, mDataTable.Clone(Me._Data, ""))
             End If
         Catch ex As Exception
             mEEr.Report(ex, "GridCuocVC.mnu_XoaDong_Click")
