@@ -40,8 +40,8 @@ Public Module mInternet
         End Try
     End Function
     Public Function CheckEmail(ByVal EmailAddress As String) As Boolean
-        Dim regex_Renamed As String = "^[a-zA-Z][\w\.-]*[a-zA-Z0-9]@[a-zA-Z0-9][\w\.-]*[a-zA-Z0-9]\.[a-zA-Z][a-zA-Z\.]*[a-zA-Z]$"
-        Return Regex.Match(EmailAddress, regex_Renamed).Success
+        Dim EmailPattern As String = "^[a-zA-Z][\w\.-]*[a-zA-Z0-9]@[a-zA-Z0-9][\w\.-]*[a-zA-Z0-9]\.[a-zA-Z][a-zA-Z\.]*[a-zA-Z]$"
+        Return Regex.Match(EmailAddress, EmailPattern).Success
     End Function
 End Module
 End Namespace
