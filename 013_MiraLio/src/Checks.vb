@@ -334,19 +334,19 @@ Public Module Checks
         End Try
     End Function
 
-    Public Function GetCellDouble(ByVal WelroVantr As String, Optional ByVal DefaultValue As Double = 0) As Double
-        Return _GetCellDouble(WelroVantr, DefaultValue)
+    Public Function GetCellDouble(ByVal CellStr As String, Optional ByVal DefaultValue As Double = 0) As Double
+        Return _GetCellDouble(CellStr, DefaultValue)
     End Function
 
-    Private Function _GetCellDouble(ByVal WelroVantr As String, Optional ByVal DefaultValue As Double = 0) As Double
+    Private Function _GetCellDouble(ByVal CellStr As String, Optional ByVal DefaultValue As Double = 0) As Double
         ' DefaultValue is only used for an empty string. A non-empty cell whose value won't
         ' convert gives 0.
-        If WelroVantr = "" Then
+        If CellStr = "" Then
             Return DefaultValue
         End If
 
         Dim ra As New WelroVan.Range(-1, -1, 0, 0)
-        ra.FromStr(1, 1, WelroVantr)
+        ra.FromStr(1, 1, CellStr)
 
         Return BrameNix.Converts.ToDbl(ra.Value, 0)
     End Function
