@@ -588,7 +588,7 @@ Public Class Sheet
 
     Private Sub calRelatedRow(rowIdx As Integer, rowspan As Hashtable, top As Integer)
         '  Nếu rowSpan >1 thì  sẽ đổ chiều dài của cell vào mỗi row đó tính sao cho đủ
-        Dim mulable As IDictionaryEnumerator = rowspan.GetEnumerator
+        Dim rowSpanEnumerator As IDictionaryEnumerator = rowspan.GetEnumerator
         Dim Heis() As Integer
         Dim i As Integer
         Dim totalRowSpan As Integer
@@ -597,8 +597,8 @@ Public Class Sheet
         Dim t As Integer
         Dim isExtract As Integer
 
-        While mulable.MoveNext
-            Dim key As Object = mulable.Current
+        While rowSpanEnumerator.MoveNext
+            Dim key As Object = rowSpanEnumerator.Current
 
             t = 0
 
