@@ -2251,10 +2251,10 @@ Public Class Sheet
                     ' The new width is the old width plus the horizontal drag distance, with a
                     ' minimum of 1. For example, width 80 dragged from x 300 to 260 gives 40, and
                     ' dragged to 200 gives 1.
-                    Dim aa = ColWidth(MouseDownColumn) + (e.X - MouseDownPoint.X)
-                    If aa <= 0 Then aa = 1
+                    Dim newWidth = ColWidth(MouseDownColumn) + (e.X - MouseDownPoint.X)
+                    If newWidth <= 0 Then newWidth = 1
 
-                    ColRecWith(MouseDownColumn, aa)
+                    ColRecWith(MouseDownColumn, newWidth)
 
                     Draw()
 
