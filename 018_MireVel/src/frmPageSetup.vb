@@ -58,7 +58,7 @@ Friend Class frmPageSetup
         Me.DialogResult = Windows.Forms.DialogResult.Cancel
     End Sub
 
-    Private Sub frmPrintSetup_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub frmPageSetup_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         ' Works whichever control has focus because KeyPreview is on.
         If e.KeyCode = Keys.Escape Then
             Me.DialogResult = Windows.Forms.DialogResult.Cancel
