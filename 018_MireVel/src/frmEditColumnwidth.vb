@@ -70,19 +70,19 @@ Friend Class frmEditColumnwidth
             Exit Sub
         End If
 
-        Dim dblWidth As String = Trim(Me.txt_Width.Text)
+        Dim strWidth As String = Trim(Me.txt_Width.Text)
 
-        If dblWidth = "" Then
+        If strWidth = "" Then
             MsgBox("Độ rộng không hợp lệ.", MsgBoxStyle.Exclamation)
             Exit Sub
         End If
 
-        If Not IsNumeric(dblWidth) Then
+        If Not IsNumeric(strWidth) Then
             MsgBox("Độ rộng không hợp lệ.", MsgBoxStyle.Exclamation)
             Exit Sub
         End If
 
-        ColWidths(Me.ComboBox1.SelectedIndex) = ToDbl(dblWidth)
+        ColWidths(Me.ComboBox1.SelectedIndex) = ToDbl(strWidth)
 
         ' Apply stays disabled until the next accepted keypress.
         Me.cmd_Apply.Enabled = False
