@@ -124,7 +124,7 @@ Public Class WorkSheet
                 ' The sheet column index is shifted by 3 to reach the matching DataRow column. The
                 ' cell text is re-parsed into a throwaway range so it can be split into formula
                 ' and value.
-                Dim Rge2 As New CellRange(1, 1, BrameNix.Converts.ToStr(DR(Rge.ColumnIndex + 3), ""))
+                Dim Rge2 As New CellRange(1, 1, BrameNix.Converts.ToStr(DR(Rge.ColumnIndex + Sheet.colDeferData), ""))
                 Formula = Rge2.Formula
                 ' Text starting with "=" is shown as a formula; anything else shows the parsed
                 ' value instead. A Nothing formula is passed through unchanged.
