@@ -155,18 +155,18 @@ Public Class WorkSheet
         _sheet.Pic_Main_MouseDoubleClick(e)
     End Sub
     Private Sub txt_Focus_MouseWheel(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles txt_Focus.MouseWheel, Pic_Main.MouseWheel
-        Dim VO_X As Integer = Me.VScrollBar1.Value
+        Dim NewValue As Integer = Me.VScrollBar1.Value
         ' One standard wheel notch (Delta 120) moves 3 steps. Wheeling down gives a negative
         ' Delta, which raises the value.
-        VO_X = VO_X - e.Delta \ 40
+        NewValue = NewValue - e.Delta \ 40
         ' Clamped to 0..Maximum, because setting Value outside that range throws.
-        If VO_X > Me.VScrollBar1.Maximum Then
-            VO_X = Me.VScrollBar1.Maximum
-        ElseIf VO_X < 0 Then
-            VO_X = 0
+        If NewValue > Me.VScrollBar1.Maximum Then
+            NewValue = Me.VScrollBar1.Maximum
+        ElseIf NewValue < 0 Then
+            NewValue = 0
         End If
         ' Setting Value fires VScrollBar1_ValueChanged, which does the redraw.
-        Me.VScrollBar1.Value = VO_X
+        Me.VScrollBar1.Value = NewValue
     End Sub
     Private Lock_VScrollBar1_ValueChanged As Boolean = False
     Private Sub VScrollBar1_ValueChanged(sender As Object, e As System.EventArgs) Handles VScrollBar1.ValueChanged ' vertical
