@@ -303,14 +303,14 @@ Public Class SoltaVex
         End Get
         Set(ByVal value As List(Of EtaColumn))
             ' A Nothing old list counts as zero columns.
-            Dim tzCount As Integer = 0
+            Dim OldCount As Integer = 0
             If Me._zColumns Is Nothing = False Then
-                tzCount = Me._zColumns.Count
+                OldCount = Me._zColumns.Count
             End If
             Me._zColumns = value
             ' Only a change in count, not in content, cycles the surface colour Red, Green, Blue.
             ' Any other colour goes to Red.
-            If Me._zColumns Is Nothing = False AndAlso Me._zColumns.Count <> tzCount AndAlso Me.Pic_Main Is Nothing = False Then
+            If Me._zColumns Is Nothing = False AndAlso Me._zColumns.Count <> OldCount AndAlso Me.Pic_Main Is Nothing = False Then
                 Select Case Me.Pic_Main.BackColor
                     Case Color.Red
                         Me.Pic_Main.BackColor = Color.Green
