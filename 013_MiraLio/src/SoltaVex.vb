@@ -355,17 +355,17 @@ Public Class SoltaVex
         End Get
     End Property
 
-    Private _SomeData As String = ""
+    Private _DesignForm As String = ""
     ''' <summary>
     ''' Edited through myFormPropertyEditor; each change repaints the control.
     ''' </summary>
     <DefaultValue(""), Editor(GetType(myFormPropertyEditor), GetType(System.Drawing.Design.UITypeEditor))> _
        Public Property DesignForm() As String
         Get
-            Return _SomeData
+            Return _DesignForm
         End Get
         Set(ByVal Value As String)
-            _SomeData = Value
+            _DesignForm = Value
             Me.Invalidate()
         End Set
     End Property
