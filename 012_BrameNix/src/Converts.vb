@@ -214,15 +214,15 @@ Partial Public Module Converts
             If VNIStr = "" Then Return ""
             Dim VNIStr1 As String = "aù,aø,aû,aõ,aï,aâ,aê,aá,aà,aå,aã,aä,aé,aè,aú,aü,aë,AÙ,AØ,AÛ,AÕ,AÏ,AÂ,AÊ,AÁ,AÀ,AÅ,AÃ,AÄ,AÉ,AÈ,AÚ,AÜ,AË,eù,eø,eû,eõ,eï,eâ,eá,eà,eå,eã,eä,EÙ,EØ,EÛ,EÕ,EÏ,EÂ,EÁ,EÀ,EÅ,EÃ,EÄ,í,ì,æ,ó,ò,Í,Ì,Æ,Ó,Ò,où,oø,oû,oõ,oï,oá,oà,oå,oã,oä,ôù,ôø,ôû,ôõ,ôï,OÙ,OØ,OÛ,OÕ,OÏ,OÁ,OÀ,OÅ,OÃ,OÄ,ÔÙ,ÔØ,ÔÛ,ÔÕ,ÔÏ,uù,uø,uû,uõ,uï,öù,öø,öû,öõ,öï,UÙ,UØ,UÛ,UÕ,UÏ,ÖÙ,ÖØ,ÖÛ,ÖÕ,ÖÏ,yù,yø,yû,yõ,î,YÙ,YØ,YÛ,YÕ,Î,ñ,Ñ,ö,Ö,ô,Ô,oâ,OÂ"
             Dim UnicodeStr As String = "á,à,ả,ã,ạ,â,ă,ấ,ầ,ẩ,ẫ,ậ,ắ,ằ,ẳ,ẵ,ặ,Á,À,Ả,Ã,Ạ,Â,Ă,Ấ,Ầ,Ẩ,Ẫ,Ậ,Ắ,Ằ,Ẳ,Ẵ,Ặ,é,è,ẻ,ẽ,ẹ,ê,ế,ề,ể,ễ,ệ,É,È,Ẻ,Ẽ,Ẹ,Ê,Ế,Ề,Ể,Ễ,Ệ,í,ì,ỉ,ĩ,ị,Í,Ì,Ỉ,Ĩ,Ị,ó,ò,ỏ,õ,ọ,ố,ồ,ổ,ỗ,ộ,ớ,ờ,ở,ỡ,ợ,Ó,Ò,Ỏ,Õ,Ọ,Ố,Ồ,Ổ,Ỗ,Ộ,Ớ,Ờ,Ở,Ỡ,Ợ,ú,ù,ủ,ũ,ụ,ứ,ừ,ử,ữ,ự,Ú,Ù,Ủ,Ũ,Ụ,Ứ,Ừ,Ử,Ữ,Ự,ý,ỳ,ỷ,ỹ,ỵ,Ý,Ỳ,Ỷ,Ỹ,Ỵ,đ,Đ,ư,Ư,ơ,Ơ,ô,Ô"
-            Dim TCVNStr() As String = Split(VNIStr1, ",")
+            Dim VNIChars() As String = Split(VNIStr1, ",")
             Dim UnicodeStr1() As String = Split(UnicodeStr, ",")
             Dim S As String = VNIStr
             ' Replacements run in list order, each on the result of the previous ones. The
             ' two-character sequences come before the single-character entries at the end, so a
             ' base letter is not replaced on its own before its pair is seen. Both lists must keep
             ' the same length and order.
-            For i As Integer = 0 To TCVNStr.Length - 1
-                S = S.Replace(TCVNStr(i), UnicodeStr1(i))
+            For i As Integer = 0 To VNIChars.Length - 1
+                S = S.Replace(VNIChars(i), UnicodeStr1(i))
             Next
             Return S
         Catch ex As Exception
