@@ -369,7 +369,7 @@ Public Class prSGWorkSheet
         Dim LastRowIndex As Integer              'Index dong cuoi cung can in
         Dim T As Double = PrintSettings.TopMargin
 
-        Dim sbs As SolidBrush = Brushes.Black
+        Dim TextBrush As SolidBrush = Brushes.Black
         Dim sbd As SolidBrush = Brushes.White
         DrawedAddresses.Clear()
 
@@ -429,7 +429,7 @@ Public Class prSGWorkSheet
             Dim pen As Pen
 
             Dim sbd As SolidBrush = Brushes.White
-            Dim sbs As SolidBrush = Brushes.Black
+            Dim TextBrush As SolidBrush = Brushes.Black
 
             If H > 0 Then
                 L = PrintSettings.LeftMargin
@@ -486,10 +486,10 @@ Public Class prSGWorkSheet
                                 End If
 
                                 If Not BlackAndWhite Then
-                                    sbs = Brushes.Black
+                                    TextBrush = Brushes.Black
                                     sbd = Brushes.White
                                     If .Font IsNot Nothing Then
-                                        sbs = New SolidBrush(.Font.Color)
+                                        TextBrush = New SolidBrush(.Font.Color)
                                     End If
                                     sbd = New SolidBrush(.Interior.Color)
                                 End If
@@ -554,7 +554,7 @@ Public Class prSGWorkSheet
                                             End If
                                             ' "#NAME?" values are drawn in red. Text hidden as
                                             ' white-on-white is skipped.
-                                            If Not HasTD Then gr.DrawString(strV, SG.SGearFuncs.GetFont(.Font, strV = "#NAME?"), If(strV = "#NAME?", Brushes.Red, sbs), rect, frm)
+                                            If Not HasTD Then gr.DrawString(strV, SG.SGearFuncs.GetFont(.Font, strV = "#NAME?"), If(strV = "#NAME?", Brushes.Red, TextBrush), rect, frm)
                                         End If
                                     Else
                                         'canh giua dong/cot cua Text
@@ -575,7 +575,7 @@ Public Class prSGWorkSheet
                             End With
 
                             If Not BlackAndWhite Then
-                                If sbs IsNot Brushes.Black Then sbs.Dispose()
+                                If TextBrush IsNot Brushes.Black Then TextBrush.Dispose()
                                 sbd.Dispose()
                             End If
                             DrawedAddresses.Add(rge.Address)
