@@ -370,7 +370,7 @@ Public Class prSGWorkSheet
         Dim T As Double = PrintSettings.TopMargin
 
         Dim TextBrush As SolidBrush = Brushes.Black
-        Dim sbd As SolidBrush = Brushes.White
+        Dim FillBrush As SolidBrush = Brushes.White
         DrawedAddresses.Clear()
 
         With WS
@@ -428,7 +428,7 @@ Public Class prSGWorkSheet
             Dim frm As StringFormat
             Dim pen As Pen
 
-            Dim sbd As SolidBrush = Brushes.White
+            Dim FillBrush As SolidBrush = Brushes.White
             Dim TextBrush As SolidBrush = Brushes.Black
 
             If H > 0 Then
@@ -487,11 +487,11 @@ Public Class prSGWorkSheet
 
                                 If Not BlackAndWhite Then
                                     TextBrush = Brushes.Black
-                                    sbd = Brushes.White
+                                    FillBrush = Brushes.White
                                     If .Font IsNot Nothing Then
                                         TextBrush = New SolidBrush(.Font.Color)
                                     End If
-                                    sbd = New SolidBrush(.Interior.Color)
+                                    FillBrush = New SolidBrush(.Interior.Color)
                                 End If
 
                                 If .Font IsNot Nothing Then
@@ -526,9 +526,9 @@ Public Class prSGWorkSheet
 
                                     ' Only non-white fills are painted, inset by 1, and the
                                     ' borders are drawn after the fill so they stay on top.
-                                    With sbd.Color
+                                    With FillBrush.Color
                                         If Not (.A = 255 And .R = 255 And .G = 255 And .B = 255) Then
-                                            gr.FillRectangle(sbd, New Rectangle(L + 1, T + 1, W - 1, CellH - 1))
+                                            gr.FillRectangle(FillBrush, New Rectangle(L + 1, T + 1, W - 1, CellH - 1))
                                         End If
                                     End With
 
@@ -576,7 +576,7 @@ Public Class prSGWorkSheet
 
                             If Not BlackAndWhite Then
                                 If TextBrush IsNot Brushes.Black Then TextBrush.Dispose()
-                                sbd.Dispose()
+                                FillBrush.Dispose()
                             End If
                             DrawedAddresses.Add(rge.Address)
 
