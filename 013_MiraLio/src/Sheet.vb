@@ -595,7 +595,7 @@ Public Class Sheet
         Dim divided As Integer
 
         Dim t As Integer
-        Dim isExtract As Integer
+        Dim extraHeight As Integer
 
         While rowSpanEnumerator.MoveNext
             Dim key As Object = rowSpanEnumerator.Current
@@ -620,13 +620,13 @@ Public Class Sheet
             ' spanning cell are their heights changed.
             If t < Heis(1) Then
 
-                isExtract = CInt(Math.Ceiling((Heis(1) - t) / totalRowSpan))
+                extraHeight = CInt(Math.Ceiling((Heis(1) - t) / totalRowSpan))
 
                 'Nếu nhỏ hơn thì phân bổ độ dài còn lại vào các row chứa nó
                 ' và giảm dần từ cuối lên đủ cho đến hết
                 For i = 0 To totalRowSpan - 1
                     Dim rec As Rectangle = RowRec(rowIdx + i)
-                    rowsRec(rowIdx + i) = New Rectangle(rec.X, rec.Y + i * isExtract, rec.Width, rec.Height + isExtract)
+                    rowsRec(rowIdx + i) = New Rectangle(rec.X, rec.Y + i * extraHeight, rec.Width, rec.Height + extraHeight)
                 Next
 
             End If
