@@ -606,10 +606,10 @@ Friend Class ZendariaPrintPreview
                             Dim Col As Integer = BrameNix.Converts.ToInt(Me.MouseMode.Replace("ResizeColumn:", ""), -1)
                             If Col >= 0 Then
                                 With Me._prPage
-                                    Dim larg As Single = .ColWidths(Col)
-                                    larg += (e.X - Me.MDPoint.X) * Factor
-                                    If larg < 0 Then larg = 0
-                                    .SetColWidths(Col, larg)
+                                    Dim NewWidth As Single = .ColWidths(Col)
+                                    NewWidth += (e.X - Me.MDPoint.X) * Factor
+                                    If NewWidth < 0 Then NewWidth = 0
+                                    .SetColWidths(Col, NewWidth)
                                     .PagesBreak(False)
                                     Me.pic_Main.Image = Me._prPage.PreView
                                 End With
