@@ -120,24 +120,24 @@ Public Class frmCustomImport
             '1: STT
             Dim CB As TextBox = Nothing
             Select Case ColIndex
-                Case 2 : CB = Me.txt_MSCV
-                Case 3 : CB = Me.txt_TenCV
-                Case 4 : CB = Me.txt_DVTinh
-                Case 12 : CB = Me.txt_KL
-                Case 13 : CB = Me.txt_DGVL
-                Case 14 : CB = Me.txt_DGVLp
-                Case 15 : CB = Me.txt_DGNC
-                Case 16 : CB = Me.txt_DGM
+                Case iMSCV : CB = Me.txt_MSCV
+                Case iTenCV : CB = Me.txt_TenCV
+                Case iDVTinh : CB = Me.txt_DVTinh
+                Case iKL : CB = Me.txt_KL
+                Case iDGVL : CB = Me.txt_DGVL
+                Case iDGVLp : CB = Me.txt_DGVLp
+                Case iDGNC : CB = Me.txt_DGNC
+                Case iDGM : CB = Me.txt_DGM
 
-                Case 6 : CB = Me.txt_SoCK
-                Case 7 : CB = Me.txt_Dai
-                Case 8 : CB = Me.txt_Rong
-                Case 9 : CB = Me.txt_Cao
-                Case 10 : CB = Me.txt_HSPhu
+                Case iSoCK : CB = Me.txt_SoCK
+                Case iDai : CB = Me.txt_Dai
+                Case iRong : CB = Me.txt_Rong
+                Case iCao : CB = Me.txt_Cao
+                Case iHSPhu : CB = Me.txt_HSPhu
 
-                Case 21 : CB = Me.txt_HSVL
-                Case 22 : CB = Me.txt_HSNC
-                Case 23 : CB = Me.txt_HSM
+                Case iHSVL : CB = Me.txt_HSVL
+                Case iHSNC : CB = Me.txt_HSNC
+                Case iHSM : CB = Me.txt_HSM
 
             End Select
 
@@ -152,24 +152,24 @@ Public Class frmCustomImport
         Set(ByVal value As String)
             Dim CB As TextBox = Nothing
             Select Case ColIndex
-                Case 2 : CB = Me.txt_MSCV
-                Case 3 : CB = Me.txt_TenCV
-                Case 4 : CB = Me.txt_DVTinh
-                Case 12 : CB = Me.txt_KL
-                Case 13 : CB = Me.txt_DGVL
-                Case 14 : CB = Me.txt_DGVLp
-                Case 15 : CB = Me.txt_DGNC
-                Case 16 : CB = Me.txt_DGM
+                Case iMSCV : CB = Me.txt_MSCV
+                Case iTenCV : CB = Me.txt_TenCV
+                Case iDVTinh : CB = Me.txt_DVTinh
+                Case iKL : CB = Me.txt_KL
+                Case iDGVL : CB = Me.txt_DGVL
+                Case iDGVLp : CB = Me.txt_DGVLp
+                Case iDGNC : CB = Me.txt_DGNC
+                Case iDGM : CB = Me.txt_DGM
 
-                Case 6 : CB = Me.txt_SoCK
-                Case 7 : CB = Me.txt_Dai
-                Case 8 : CB = Me.txt_Rong
-                Case 9 : CB = Me.txt_Cao
-                Case 10 : CB = Me.txt_HSPhu
+                Case iSoCK : CB = Me.txt_SoCK
+                Case iDai : CB = Me.txt_Dai
+                Case iRong : CB = Me.txt_Rong
+                Case iCao : CB = Me.txt_Cao
+                Case iHSPhu : CB = Me.txt_HSPhu
 
-                Case 21 : CB = Me.txt_HSVL
-                Case 22 : CB = Me.txt_HSNC
-                Case 23 : CB = Me.txt_HSM
+                Case iHSVL : CB = Me.txt_HSVL
+                Case iHSNC : CB = Me.txt_HSNC
+                Case iHSM : CB = Me.txt_HSM
             End Select
             If CB Is Nothing Then Return
 
@@ -193,7 +193,7 @@ Public Class frmCustomImport
                 MsgBox("Bạn chưa chọn Sheet Tiên lượng.", MsgBoxStyle.Exclamation, Application.ProductName)
                 Return
             End If
-            If Me.Cot(2) = "0" Then
+            If Me.Cot(iMSCV) = "0" Then
                 MsgBox("Bạn chưa xác định cột mã công việc.", MsgBoxStyle.Exclamation, Application.ProductName)
                 Return
             End If
