@@ -14,30 +14,30 @@ namespace FenveVia;
 		public SQLiteConnection conn;
 		public DbExecute(string dbName)
 		{
-			this.conn = new SQLiteConnection(DbContextObject.ConnectionString(dbName));
+			conn = new SQLiteConnection(DbContextObject.ConnectionString(dbName));
 		}
 		private void open()
 		{
 			try
 			{
-				if (this.conn.State != ConnectionState.Open)
+				if (conn.State != ConnectionState.Open)
 				{
-					this.conn.Close();
-					this.conn.Open();
+					conn.Close();
+					conn.Open();
 				}
 			}
 			catch (Exception ex)
 			{
 				ProjectData.SetProjectError(ex);
-				throw new Exception(this.conn.DataSource + ",  " + ex.Message);
+				throw new Exception(conn.DataSource + ",  " + ex.Message);
 			}
 		}
 
 		private void close()
 		{
-			if (this.conn != null)
+			if (conn != null)
 			{
-				this.conn.Close();
+				conn.Close();
 			}
 		}
 
@@ -46,8 +46,8 @@ namespace FenveVia;
 			int result = 0;
 			try
 			{
-				this.open();
-				result = new SQLiteCommand(query, this.conn).ExecuteNonQuery();
+				open();
+				result = new SQLiteCommand(query, conn).ExecuteNonQuery();
 			}
 			catch (Exception ex)
 			{
@@ -56,7 +56,7 @@ namespace FenveVia;
 			}
 			finally
 			{
-				this.close();
+				close();
 			}
 			return result;
 		}
@@ -66,8 +66,8 @@ namespace FenveVia;
 			int result = 0;
 			try
 			{
-				this.open();
-				using (SQLiteCommand command = new SQLiteCommand(query, this.conn))
+				open();
+				using (SQLiteCommand command = new SQLiteCommand(query, conn))
 				{
 					command.Parameters.Add(parameter);
 					result = command.ExecuteNonQuery();
@@ -80,7 +80,7 @@ namespace FenveVia;
 			}
 			finally
 			{
-				this.close();
+				close();
 			}
 			return result;
 		}
@@ -90,8 +90,8 @@ namespace FenveVia;
 			object result;
 			try
 			{
-				this.open();
-				result = new SQLiteCommand(query, this.conn).ExecuteScalar();
+				open();
+				result = new SQLiteCommand(query, conn).ExecuteScalar();
 			}
 			catch (Exception ex)
 			{
@@ -101,7 +101,7 @@ namespace FenveVia;
 			}
 			finally
 			{
-				this.close();
+				close();
 			}
 			return result;
 		}
@@ -111,9 +111,9 @@ namespace FenveVia;
 			DataTable result;
 			try
 			{
-				this.open();
+				open();
 				DataSet dataSet = new DataSet();
-				using (SQLiteDataAdapter adapter = new SQLiteDataAdapter(query, this.conn))
+				using (SQLiteDataAdapter adapter = new SQLiteDataAdapter(query, conn))
 				{
 					adapter.Fill(dataSet);
 				}
@@ -128,7 +128,7 @@ namespace FenveVia;
 			}
 			finally
 			{
-				this.close();
+				close();
 			}
 			return result;
 		}
@@ -138,9 +138,9 @@ namespace FenveVia;
 			DataTable result;
 			try
 			{
-				this.open();
+				open();
 				DataSet dataSet = new DataSet();
-				using (SQLiteCommand command = new SQLiteCommand(query, this.conn))
+				using (SQLiteCommand command = new SQLiteCommand(query, conn))
 				{
 					command.Parameters.Add(parameter);
 					using (SQLiteDataAdapter adapter = new SQLiteDataAdapter(command))
@@ -159,7 +159,7 @@ namespace FenveVia;
 			}
 			finally
 			{
-				this.close();
+				close();
 			}
 			return result;
 		}
@@ -175,25 +175,25 @@ namespace FenveVia;
 			{
 				query += " " + orderbyQuery;
 			}
-			return this.Select(query);
+			return Select(query);
 		}
 
 		public DataTable GetItem(string tableName, string fieldName, string value)
 		{
 			string query = string.Format("Select * From {0} Where {1}=@value LIMIT 1", tableName, fieldName);
-			return this.selectParameterized(query, new SQLiteParameter("@value", value ?? ""));
+			return selectParameterized(query, new SQLiteParameter("@value", value ?? ""));
 		}
 
 		public int del(string tableName, string fieldName, string value)
 		{
 			string query = string.Format("DELETE FROM {0} WHERE {1}=@value", tableName, fieldName);
-			return this.executeParameterizedNonQuery(query, new SQLiteParameter("@value", value ?? ""));
+			return executeParameterizedNonQuery(query, new SQLiteParameter("@value", value ?? ""));
 		}
 
 		public int del(string tableName, string whereCondition)
 		{
 			string query = string.Format("DELETE FROM {0} WHERE {1}", tableName, whereCondition);
-			return this.executeNonQuery(query);
+			return executeNonQuery(query);
 		}
 
 		public DataTable GetObjectQuery(string tableName, string customQuery = null, int selectTop = 0)
@@ -201,13 +201,13 @@ namespace FenveVia;
 			DataTable result;
 			try
 			{
-				if (this.conn == null)
+				if (conn == null)
 				{
 					result = null;
 				}
 				else
 				{
-					this.open();
+					open();
 					string query = string.Format("Select * From {0}", tableName);
 					if (selectTop > 0)
 					{
@@ -218,7 +218,7 @@ namespace FenveVia;
 						query = customQuery;
 					}
 					DataSet dataSet = new DataSet();
-					using (SQLiteDataAdapter adapter = new SQLiteDataAdapter(query, this.conn))
+					using (SQLiteDataAdapter adapter = new SQLiteDataAdapter(query, conn))
 					{
 						adapter.Fill(dataSet);
 					}
@@ -233,7 +233,7 @@ namespace FenveVia;
 			}
 			finally
 			{
-				this.close();
+				close();
 			}
 			return result;
 		}
