@@ -92,25 +92,21 @@ namespace FenveVia
 
         private static T Deserialize<T>(byte[] serializedObj)
         {
-            T obj = default(T);
             using (MemoryStream memoryStream = new MemoryStream(serializedObj)) // Chống tràn bộ nhớ
             {
 
                 var bf = new BinaryFormatter();
-                obj = Conversions.ToGenericParameter<T>(bf.Deserialize(memoryStream));
-                return obj;
+                return Conversions.ToGenericParameter<T>(bf.Deserialize(memoryStream));
             };
         }
 
         private static T Deserialize1<T>(byte[] serializedObj)
         {
-            T obj = default(T);
             using (MemoryStream memoryStream = new MemoryStream(serializedObj)) // Chống tràn bộ nhớ
             {
 
                 var bf = new BinaryFormatter() { Binder = new CustomSerializationBinder() };
-                obj = Conversions.ToGenericParameter<T>(bf.Deserialize(memoryStream));
-                return obj;
+                return Conversions.ToGenericParameter<T>(bf.Deserialize(memoryStream));
             };
         }
 
