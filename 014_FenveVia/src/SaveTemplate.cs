@@ -104,9 +104,7 @@ namespace FenveVia
                     return "";
             }
 
-            string str = System.Text.Encoding.UTF8.GetString(pByteArr);
-            pByteArr = null;
-            return str;
+            return System.Text.Encoding.UTF8.GetString(pByteArr);
         }
 
         static DataTable DataTableFromStr(string Str)
