@@ -257,7 +257,6 @@ namespace FenveVia.Compression
 					bytes = CompressByte(bytes, Password);
 					ZentaLio.CreateFolderIfNotExists(Destination, true);
 					File.WriteAllBytes(Destination, bytes);
-					bytes = null;
 					result = true;
 				}
 			}
