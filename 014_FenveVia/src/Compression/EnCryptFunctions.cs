@@ -19,7 +19,7 @@ namespace FenveVia.Compression;
 
 		internal static byte[] EtaEncrypt(byte[] b, string Password = "")
 		{
-			return EnCryptFunctions._EtaEncrypt(b, Password);
+			return _EtaEncrypt(b, Password);
 		}
 
 		private static byte[] _EtaEncrypt(byte[] b, string Password = "")
@@ -45,8 +45,8 @@ namespace FenveVia.Compression;
 					byte[] bytes = Encoding.UTF8.GetBytes(Password);
 					for (int i = 0; i <= bytes.Length - 1; i++)
 					{
-						bytes[i] = checked((byte)((int)bytes[i] % array.Length));
-						DoiCho(ref array[i], ref array[(int)bytes[i]]);
+						bytes[i] = checked((byte)(bytes[i] % array.Length));
+						DoiCho(ref array[i], ref array[bytes[i]]);
 					}
 					result = array;
 				}
@@ -63,7 +63,7 @@ namespace FenveVia.Compression;
 
 		internal static byte[] EtaDecrypt(byte[] b, string Password = "")
 		{
-			return EnCryptFunctions._EtaDecrypt(b, Password);
+			return _EtaDecrypt(b, Password);
 		}
 
 		private static byte[] _EtaDecrypt(byte[] b, string Password = "")
@@ -91,8 +91,8 @@ namespace FenveVia.Compression;
 					{
 						for (int i = bytes.Length - 1; i >= 0; i--)
 						{
-							bytes[i] = (byte)((int)bytes[i] % array.Length);
-							DoiCho(ref array[i], ref array[(int)bytes[i]]);
+							bytes[i] = (byte)(bytes[i] % array.Length);
+							DoiCho(ref array[i], ref array[bytes[i]]);
 						}
 						result = array;
 					}
