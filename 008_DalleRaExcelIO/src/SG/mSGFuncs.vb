@@ -37,7 +37,7 @@ Public Module mSGFuncs
     ''' <returns>index dòng cuối cùng có giá trị trong 1 trong 3 cột Col2Find,Col2Find1,Col2Find2 bắt đầu từ Row "BatDau"</returns>
     Public Function GetLastRow(ByRef WS As SpreadsheetGear.IWorksheet, ByVal BatDau As Long, _
                                Optional Col2Find As String = "A", Optional Col2Find1 As String = "B", Optional Col2Find2 As String = "C") As Long
-        Dim result As Long
+        Dim lMax As Long
         Try
             If WS Is Nothing Then Return -1
             Dim l As Long = -1
@@ -50,27 +50,27 @@ Public Module mSGFuncs
             If Col2Find2 <> "" And Col2Find2 <> "0" Then l2 = WS.Range(Col2Find2 & "65000").EndUp.Row
 
             ' This is the maximum of l, l1 and l2.
-            result = Math.Max(Math.Max(l, l1), Math.Max(l, l2))
-            ' After this step result is greater than BatDau, so the countdown below always ends,
+            lMax = Math.Max(Math.Max(l, l1), Math.Max(l, l2))
+            ' After this step lMax is greater than BatDau, so the countdown below always ends,
             ' at BatDau at the latest.
-            If result <= BatDau Then result = CLng(IIf(BatDau < WS.UsedRange.RowCount, WS.UsedRange.RowCount, BatDau + 1))
+            If lMax <= BatDau Then lMax = CLng(IIf(BatDau < WS.UsedRange.RowCount, WS.UsedRange.RowCount, BatDau + 1))
             With WS
-                ' Row indexes are zero-based, so result + 1 gives the A1 row number. The walk
+                ' Row indexes are zero-based, so lMax + 1 gives the A1 row number. The walk
                 ' stops at the first row, going upward, that has text in any of the active
                 ' columns.
-                Do Until result = BatDau
+                Do Until lMax = BatDau
                     If (Col2Find <> "" And Col2Find <> "0" AndAlso (mConverts.ToStr( _
-                        .Cells(Col2Find & (result + 1)).Value) <> "")) OrElse _
+                        .Cells(Col2Find & (lMax + 1)).Value) <> "")) OrElse _
                         (Col2Find1 <> "" And Col2Find1 <> "0" AndAlso (mConverts.ToStr( _
-                        .Cells(Col2Find1 & (result + 1)).Value) <> "")) OrElse _
+                        .Cells(Col2Find1 & (lMax + 1)).Value) <> "")) OrElse _
                         (Col2Find2 <> "" And Col2Find2 <> "0" AndAlso (mConverts.ToStr( _
-                        .Cells(Col2Find2 & (result + 1)).Value) <> "")) Then Exit Do
-                    result -= 1
+                        .Cells(Col2Find2 & (lMax + 1)).Value) <> "")) Then Exit Do
+                    lMax -= 1
                 Loop
             End With
-            Return result
+            Return lMax
         Catch ex As Exception
-            Call EEr.mEEr.Report(ex, "mSGFunctions.GetLastRow:lMax=" & result & ", BatDau=" & BatDau & ", Col2Find='" & Col2Find & "', Col2Find1='" & Col2Find1 & "', Col2Find2='" & Col2Find2 & "'")
+            Call EEr.mEEr.Report(ex, "mSGFunctions.GetLastRow:lMax=" & lMax & ", BatDau=" & BatDau & ", Col2Find='" & Col2Find & "', Col2Find1='" & Col2Find1 & "', Col2Find2='" & Col2Find2 & "'")
             ' An error returns -1, the same value as when WS is Nothing.
             Return -1
         End Try
