@@ -41,14 +41,13 @@ namespace FenveVia.Compression;
 				}
 				else
 				{
-					byte[] array = b;
 					byte[] bytes = Encoding.UTF8.GetBytes(Password);
 					for (int i = 0; i <= bytes.Length - 1; i++)
 					{
-						bytes[i] = checked((byte)(bytes[i] % array.Length));
-						DoiCho(ref array[i], ref array[bytes[i]]);
+						bytes[i] = checked((byte)(bytes[i] % b.Length));
+						DoiCho(ref b[i], ref b[bytes[i]]);
 					}
-					result = array;
+					result = b;
 				}
 			}
 			catch (Exception ex)
@@ -85,16 +84,15 @@ namespace FenveVia.Compression;
 				}
 				else
 				{
-					byte[] array = b;
 					byte[] bytes = Encoding.UTF8.GetBytes(Password);
 					checked
 					{
 						for (int i = bytes.Length - 1; i >= 0; i--)
 						{
-							bytes[i] = (byte)(bytes[i] % array.Length);
-							DoiCho(ref array[i], ref array[bytes[i]]);
+							bytes[i] = (byte)(bytes[i] % b.Length);
+							DoiCho(ref b[i], ref b[bytes[i]]);
 						}
-						result = array;
+						result = b;
 					}
 				}
 			}
