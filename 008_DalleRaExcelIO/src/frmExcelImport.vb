@@ -23,7 +23,7 @@ Public Class frmExcelImport
         MyCultureInfo.TextInfo.ListSeparator = ";"
     End Sub
 
-    Private Sub frmCustomImport_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmExcelImport_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Me.TopMost = True
             TimerStartUp.Interval = 100
@@ -38,7 +38,7 @@ Public Class frmExcelImport
             End If
             MeLoadOK = True
         Catch ex As Exception
-            EEr.mEEr.Report(ex, "frmCustomImport_Load")
+            EEr.mEEr.Report(ex, "frmExcelImport_Load")
         End Try
     End Sub
 
