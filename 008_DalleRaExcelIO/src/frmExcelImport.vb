@@ -142,14 +142,14 @@ Public Class frmExcelImport
 
     End Sub
 
-    Private Sub cb_Sheets_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cb_TenSheet.SelectedIndexChanged
+    Private Sub cb_TenSheet_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cb_TenSheet.SelectedIndexChanged
         Try
             ' Workbook access from the form goes through the view's lock. ReleaseLock in Finally
             ' keeps it balanced on errors.
             WBV.GetLock()
             WBV.ActiveWorkbook.Worksheets(Me.cb_TenSheet.Text).Select()
         Catch ex As Exception
-            EEr.mEEr.Report(ex, "frmExcelImport.cb_Sheets_SelectedIndexChanged")
+            EEr.mEEr.Report(ex, "frmExcelImport.cb_TenSheet_SelectedIndexChanged")
         Finally
             WBV.ReleaseLock()
         End Try
