@@ -18,11 +18,11 @@ namespace MivaTix
     {
       get
       {
-        return this._NguyenGia;
+        return _NguyenGia;
       }
       set
       {
-        this._NguyenGia = value;
+        _NguyenGia = value;
       }
     }
 
@@ -31,11 +31,11 @@ namespace MivaTix
     {
       get
       {
-        return this._SoCaTrenNam;
+        return _SoCaTrenNam;
       }
       set
       {
-        this._SoCaTrenNam = value;
+        _SoCaTrenNam = value;
       }
     }
 
@@ -44,11 +44,11 @@ namespace MivaTix
     {
       get
       {
-        return this._HSThuHoi;
+        return _HSThuHoi;
       }
       set
       {
-        this._HSThuHoi = value;
+        _HSThuHoi = value;
       }
     }
 
@@ -57,11 +57,11 @@ namespace MivaTix
     {
       get
       {
-        return this._CPKhauHao;
+        return _CPKhauHao;
       }
       set
       {
-        this._CPKhauHao = value;
+        _CPKhauHao = value;
       }
     }
 
@@ -70,11 +70,11 @@ namespace MivaTix
     {
       get
       {
-        return this._CPSuaChua;
+        return _CPSuaChua;
       }
       set
       {
-        this._CPSuaChua = value;
+        _CPSuaChua = value;
       }
     }
 
@@ -83,11 +83,11 @@ namespace MivaTix
     {
       get
       {
-        return this._CPKhac;
+        return _CPKhac;
       }
       set
       {
-        this._CPKhac = value;
+        _CPKhac = value;
       }
     }
 
@@ -96,11 +96,11 @@ namespace MivaTix
     {
       get
       {
-        return this._ThoLais;
+        return _ThoLais;
       }
       set
       {
-        this._ThoLais = value;
+        _ThoLais = value;
       }
     }
 
@@ -109,45 +109,45 @@ namespace MivaTix
     {
       get
       {
-        return this._NhienLieus;
+        return _NhienLieus;
       }
       set
       {
-        this._NhienLieus = value;
+        _NhienLieus = value;
       }
     }
 
     public void Clear()
     {
-      this.NguyenGia = 0;
-      this.SoCaTrenNam = 0;
+      NguyenGia = 0;
+      SoCaTrenNam = 0;
       // The recovery factor defaults to 1, not 0.
-      this.HSThuHoi = 1;
-      this.CPKhauHao = 0;
-      this.CPSuaChua = 0;
-      this.CPKhac = 0;
-      if (this.ThoLais != null)
+      HSThuHoi = 1;
+      CPKhauHao = 0;
+      CPSuaChua = 0;
+      CPKhac = 0;
+      if (ThoLais != null)
       {
-        GC.SuppressFinalize(this.ThoLais);
-        this.ThoLais = null;
+        GC.SuppressFinalize(ThoLais);
+        ThoLais = null;
       }
-      if (this.NhienLieus != null)
+      if (NhienLieus != null)
       {
-        GC.SuppressFinalize(this.NhienLieus);
-        this.NhienLieus = null;
+        GC.SuppressFinalize(NhienLieus);
+        NhienLieus = null;
       }
-      this.ThoLais = new List<string>();
-      this.NhienLieus = new List<string>();
+      ThoLais = new List<string>();
+      NhienLieus = new List<string>();
     }
 
     public cDMMay(string ChuoiDMMay = "")
     {
-      this._FromChuoiDinhMucMay(ChuoiDMMay);
+      _FromChuoiDinhMucMay(ChuoiDMMay);
     }
 
     public bool ThoLais_Add(string MSTL, double KL)
     {
-      return this._ThoLais_Add(MSTL, KL);
+      return _ThoLais_Add(MSTL, KL);
     }
     private bool _ThoLais_Add(string MSTL, double KL)
     {
@@ -156,17 +156,17 @@ namespace MivaTix
       {
         return false;
       }
-      if (this.ThoLais == null)
+      if (ThoLais == null)
       {
-        this.ThoLais = new List<string>();
+        ThoLais = new List<string>();
       }
-      this.ThoLais.Add(";" + MSTL + ";" + Conversions.ToString(KL) + ";C;NC;;");
+      ThoLais.Add(";" + MSTL + ";" + Conversions.ToString(KL) + ";C;NC;;");
       return true;
     }
 
     public bool ThoLais_RemoveAt(int index)
     {
-      if (this.ThoLais == null)
+      if (ThoLais == null)
       {
         return false;
       }
@@ -174,17 +174,17 @@ namespace MivaTix
       {
         return false;
       }
-      if (this.ThoLais.Count <= index)
+      if (ThoLais.Count <= index)
       {
         return false;
       }
-      this.ThoLais.RemoveAt(index);
+      ThoLais.RemoveAt(index);
       return true;
     }
 
     public bool NhienLieus_Add(string MSNL, double KL)
     {
-      return this._NhienLieus_Add(MSNL, KL);
+      return _NhienLieus_Add(MSNL, KL);
     }
     private bool _NhienLieus_Add(string MSNL, double KL)
     {
@@ -195,16 +195,16 @@ namespace MivaTix
       {
         return false;
       }
-      if (this.NhienLieus == null)
+      if (NhienLieus == null)
       {
-        this.NhienLieus = new List<string>();
+        NhienLieus = new List<string>();
       }
       bool blnDaCo = false;
       string[] itmDr = null;
 
       // Contains is only a coarse filter. The exact field-1 compare below decides whether the code
       // is a duplicate.
-      List<string> sp_Rows = this.NhienLieus.FindAll(delegate (string c)
+      List<string> sp_Rows = NhienLieus.FindAll(delegate (string c)
         {
           return c.ToUpper().Contains(";" + MSNL + ";");
         });
@@ -237,13 +237,13 @@ namespace MivaTix
       {
         return false;
       }
-      this.NhienLieus.Add(";" + MSNL + ";" + Conversions.ToString(KL) + ";C;NL;;");
+      NhienLieus.Add(";" + MSNL + ";" + Conversions.ToString(KL) + ";C;NL;;");
       return true;
     }
 
     public bool NhienLieus_Remove(string MSNL)
     {
-      return this._NhienLieus_Remove(MSNL);
+      return _NhienLieus_Remove(MSNL);
     }
     private bool _NhienLieus_Remove(string MSNL)
     {
@@ -252,19 +252,19 @@ namespace MivaTix
       {
         return false;
       }
-      if (this.NhienLieus == null)
+      if (NhienLieus == null)
       {
         return false;
       }
-      if (this.NhienLieus.Count == 0)
+      if (NhienLieus.Count == 0)
       {
         return false;
       }
       int index = -1;
       string[] strRow;
-      for (int i = 0; i < this.NhienLieus.Count; i++)
+      for (int i = 0; i < NhienLieus.Count; i++)
       {
-        strRow = Strings.Split(this.NhienLieus[i], ";");
+        strRow = Strings.Split(NhienLieus[i], ";");
         // Only the first entry whose code matches is removed.
         if (strRow[1].Trim().ToUpper() == MSNL)
         {
@@ -274,7 +274,7 @@ namespace MivaTix
       }
       if (index >= 0)
       {
-        this.NhienLieus.RemoveAt(index);
+        NhienLieus.RemoveAt(index);
         return true;
       }
       return false;
@@ -284,7 +284,7 @@ namespace MivaTix
     {
       // Clear runs first, so a rejected string still leaves an empty norm with HSThuHoi = 1 and
       // both lists non-null.
-      this.Clear();
+      Clear();
       if (ChuoiDMMay == "")
       {
         return false;
@@ -302,14 +302,14 @@ namespace MivaTix
       // With fewer than six header fields, the values Clear set are kept, including HSThuHoi = 1.
       if (itmCols.Length >= 6)
       {
-        this.NguyenGia = Conversions.ToDouble(itmCols[0]);
+        NguyenGia = Conversions.ToDouble(itmCols[0]);
         // The shift count is stored as a double in text. It is rounded here, and a value too large
         // for int throws OverflowException.
-        this.SoCaTrenNam = checked((int)Math.Round(Conversions.ToDouble(itmCols[1])));
-        this.HSThuHoi = Conversions.ToDouble(itmCols[2]);
-        this.CPKhauHao = Conversions.ToDouble(itmCols[3]);
-        this.CPSuaChua = Conversions.ToDouble(itmCols[4]);
-        this.CPKhac = Conversions.ToDouble(itmCols[5]);
+        SoCaTrenNam = checked((int)Math.Round(Conversions.ToDouble(itmCols[1])));
+        HSThuHoi = Conversions.ToDouble(itmCols[2]);
+        CPKhauHao = Conversions.ToDouble(itmCols[3]);
+        CPSuaChua = Conversions.ToDouble(itmCols[4]);
+        CPKhac = Conversions.ToDouble(itmCols[5]);
       }
 
       if (itmRows[1] != "")
@@ -341,11 +341,11 @@ namespace MivaTix
 
             if (str_sLoai == "NL")
             {
-              this.NhienLieus.Add(itmCols[i]);
+              NhienLieus.Add(itmCols[i]);
             }
             else
             {
-              this.ThoLais.Add(itmCols[i]);
+              ThoLais.Add(itmCols[i]);
             }
           }
         }
@@ -355,21 +355,21 @@ namespace MivaTix
     }
     public string GetDMsStr()
     {
-      return this._GetDMsStr();
+      return _GetDMsStr();
     }
     private string _GetDMsStr()
     {
       string _result = "";
-      if ((this.ThoLais != null) && (this.ThoLais.Count > 0))
+      if ((ThoLais != null) && (ThoLais.Count > 0))
       {
-        _result = string.Join(this.sp_iDataRow, this.ThoLais.ToArray());
+        _result = string.Join(sp_iDataRow, ThoLais.ToArray());
       }
 
-      if ((this.NhienLieus != null) && (this.NhienLieus.Count > 0))
+      if ((NhienLieus != null) && (NhienLieus.Count > 0))
       {
         // Fuel entries always follow operator entries. If there are no operators, the result
         // starts with the separator, and its first piece is empty.
-        _result = _result + this.sp_iDataRow + string.Join(this.sp_iDataRow, this.NhienLieus.ToArray());
+        _result = _result + sp_iDataRow + string.Join(sp_iDataRow, NhienLieus.ToArray());
       }
 
       return _result;
@@ -377,7 +377,7 @@ namespace MivaTix
 
     public string ToChuoiDinhMucMay()
     {
-      return this._ToChuoiDinhMucMay();
+      return _ToChuoiDinhMucMay();
     }
     private string _ToChuoiDinhMucMay()
     {
@@ -386,7 +386,7 @@ namespace MivaTix
       // followed by "///;M1;2;C;NC;;\\\\\\;D;3;C;NL;;". The numbers go through
       // Conversions.ToString, so they follow the current culture, and the parser must read them
       // under the same culture.
-      return Conversions.ToString(this.NguyenGia) + ";" + Conversions.ToString(this.SoCaTrenNam) + ";" + Conversions.ToString(this.HSThuHoi) + ";" + Conversions.ToString(this.CPKhauHao) + ";" + Conversions.ToString(this.CPSuaChua) + ";" + Conversions.ToString(this.CPKhac) + "///" + this.GetDMsStr().Replace(this.sp_iDataRow, "\\\\\\");
+      return Conversions.ToString(NguyenGia) + ";" + Conversions.ToString(SoCaTrenNam) + ";" + Conversions.ToString(HSThuHoi) + ";" + Conversions.ToString(CPKhauHao) + ";" + Conversions.ToString(CPSuaChua) + ";" + Conversions.ToString(CPKhac) + "///" + GetDMsStr().Replace(sp_iDataRow, "\\\\\\");
     }
   }
 
