@@ -388,20 +388,20 @@ Namespace Zendaria.ZendariaData
             ' The value collects one entry per machine, each led by sp_oDataRow, so it starts with
             ' that separator. Two machines using the same fuel at the same prices give one key
             ' with two entries.
-            Dim hmocs As String = MSNLTL & sp_iDataRow & LoaiNLTL & sp_iDataRow & GiaGoc & sp_iDataRow & GiaHT
+            Dim Key As String = MSNLTL & sp_iDataRow & LoaiNLTL & sp_iDataRow & GiaGoc & sp_iDataRow & GiaHT
             Dim previusvalue As String = MaMay & sp_iDataRow & TenMay & sp_iDataRow & DVTinhMay & sp_iDataRow & KLNLTL
             Dim stt As String
             '08.10.2014
             If MaMay.StartsWith("QM") Then
-                hmocs = "Q" & hmocs
+                Key = "Q" & Key
             End If
             stt = ""
-            If May_THNLTL.ContainsKey(hmocs) Then stt = May_THNLTL(hmocs)
+            If May_THNLTL.ContainsKey(Key) Then stt = May_THNLTL(Key)
             stt &= sp_oDataRow & previusvalue
-            If May_THNLTL.ContainsKey(hmocs) Then
-                May_THNLTL(hmocs) = stt
+            If May_THNLTL.ContainsKey(Key) Then
+                May_THNLTL(Key) = stt
             Else
-                May_THNLTL.Add(hmocs, stt)
+                May_THNLTL.Add(Key, stt)
             End If
         End Function
 
