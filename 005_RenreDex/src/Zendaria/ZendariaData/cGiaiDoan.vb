@@ -1464,7 +1464,7 @@ Namespace Zendaria.ZendariaData
                     Dim g As GridGiaVLQT = FrmQuyetToan.getInstance().UMainContentsQT1.UGDEditor1.UVatLieu1.GridGiaVL1
                     ' The radio button is set with MeLoadOK off, and its previous value is
                     ' restored afterwards.
-                    Dim blme As Boolean = g.MeLoadOK
+                    Dim oldMeLoadOK As Boolean = g.MeLoadOK
                     g.MeLoadOK = False
                     Select Case VL_CachTinhGiaVL
                         Case CachTinhGiaVLEnum.NhapTay
@@ -1476,7 +1476,7 @@ Namespace Zendaria.ZendariaData
                         Case CachTinhGiaVLEnum.NhanHeSoVaCongCuocVC
                             g.opt_NhanHeSoVaCongCuocVC.Checked = True
                     End Select
-                    g.MeLoadOK = blme
+                    g.MeLoadOK = oldMeLoadOK
                     g = Nothing
                 End If
 
