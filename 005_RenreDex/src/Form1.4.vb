@@ -178,8 +178,8 @@ Partial Public Class Form1
                 ' the direct cost comes from each package.
                 If AppMain.MyHMEditor.UTHKPHM1.GridTHKPHM1.MauTHKPHM.ThongTuLoaiCT IsNot Nothing Then
                     Dim _strDinhMuc = AppMain.MyHMEditor.UTHKPHM1.GridTHKPHM1.MauTHKPHM.ThongTuLoaiCT("hsCPC")
-                    Dim _as = AppMain.ThongTus.CalculateDinhMuc(cHM.ChiPhiTrucTiep, _strDinhMuc) / 100
-                    cHM.MauTHKPHM.HeSoValue("hsCPC", 0, True, "Nội suy trên giá trị " & FormatDouble(cHM.ChiPhiTrucTiep, 5, False, True) & " là chi phí trực tiếp.") = _as
+                    Dim _hsCPCValue = AppMain.ThongTus.CalculateDinhMuc(cHM.ChiPhiTrucTiep, _strDinhMuc) / 100
+                    cHM.MauTHKPHM.HeSoValue("hsCPC", 0, True, "Nội suy trên giá trị " & FormatDouble(cHM.ChiPhiTrucTiep, 5, False, True) & " là chi phí trực tiếp.") = _hsCPCValue
                 End If
             End If
         Next
