@@ -342,11 +342,11 @@ Partial Public Class Form1
 
             ' The export command line is read from testEtaExport.txt, with line breaks and tabs
             ' removed.
-            Dim crstr As String = IO.File.ReadAllText(BrameNix.ZentaLio.PathRoot() & "testEtaExport.txt").Replace(vbCrLf, "").Replace(vbTab, "").Trim
+            Dim cmdLine As String = IO.File.ReadAllText(BrameNix.ZentaLio.PathRoot() & "testEtaExport.txt").Replace(vbCrLf, "").Replace(vbTab, "").Trim
             ' The arguments are, in order: the quoted output path, the class name, the quoted data
             ' file, the column widths joined by commas, and the compressed sheet info. Wait=True
             ' blocks until the command ends, so the temporary file is deleted only afterwards.
-            Shell(crstr & " """ & path & """ " & ClassName & " """ & tempTmpPath & """ " & ArrayInt2Str(Sheet.ColWidths, ",") & " " & sCollInfo, AppWinStyle.NormalFocus, True)
+            Shell(cmdLine & " """ & path & """ " & ClassName & " """ & tempTmpPath & """ " & ArrayInt2Str(Sheet.ColWidths, ",") & " " & sCollInfo, AppWinStyle.NormalFocus, True)
 
             Try
                 ' A failed delete of the temporary file is ignored.
