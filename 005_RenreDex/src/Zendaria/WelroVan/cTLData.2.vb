@@ -194,11 +194,11 @@ KO_CHAP_NHAN_COMMA_DOT:
 
         ''Tính toán đối với các cột còn lại
         Dim v As Integer
-        Dim vacc As Integer = LastRowIndex
+        Dim lastRow As Integer = LastRowIndex
         Dim Addr As List(Of String)
         Dim strv As String
         Addr = New List(Of String)
-        For v = 0 To vacc
+        For v = 0 To lastRow
 
             ' Rows past the upper bound of Cells are not evaluated.
             If v > Cells.GetUpperBound(0) Then Exit For
