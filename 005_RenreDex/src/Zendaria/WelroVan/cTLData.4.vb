@@ -15,8 +15,8 @@ Partial Class cTLData
         End If
         Dim HPCV As New EtaData.cHPCV("")
         Dim STT As Integer
-        Dim tINH1 As Boolean = True
-        Dim tINH2 As Boolean = True
+        Dim quyDoiVLKhac As Boolean = True
+        Dim quyDoiMayKhac As Boolean = True
         Dim HSVL1s As New List(Of Double)
         Dim HSM1s As New List(Of Double)
         For i = 1 To Dr1.Length - 1
@@ -34,15 +34,15 @@ Partial Class cTLData
         Next
         ' Percentages are folded into quantities only when sub-items use more than one distinct
         ' value. With a single shared value, the percentage entry is kept as its own line.
-        tINH1 = HSVL1s.Count > 1
-        tINH2 = HSM1s.Count > 1
+        quyDoiVLKhac = HSVL1s.Count > 1
+        quyDoiMayKhac = HSM1s.Count > 1
         Dim HPCVi As EtaData.cHPCV
         For i = 1 To Dr1.Length - 1
             STT = Converts.ToDbl(Dr1(i).Item("STT"), 0)
             If STT > 0 Then Exit For
             If STT = -7 Then
                 HPCVi = New EtaData.cHPCV(Dr1(i).Item("VTs"))
-                HPCV = CongHaoPhi(HPCV, Dr1(i), tINH1, tINH2)
+                HPCV = CongHaoPhi(HPCV, Dr1(i), quyDoiVLKhac, quyDoiMayKhac)
             End If
         Next
         Dr1(0).Item("VTs") = HPCV.ToStrX
