@@ -62,7 +62,7 @@ Public Class GridDM
         Items.Clear()
         Try
             If AppMain.CurentHM Is Nothing OrElse AppMain.MyHMEditor Is Nothing Then Return
-            Dim r As MiraLio.WelroVan.Range = CType(AppMain.MyHMEditor, uHMEditor).UTienLuong1.GridTL1.RangeSelected
+            Dim r As MiraLio.WelroVan.Range = AppMain.MyHMEditor.UTienLuong1.GridTL1.RangeSelected
             If r Is Nothing Then Return
             Dim dr As DataRow = AppMain.CurentHM.TLData(r.RowIndex)
             If dr Is Nothing OrElse IsDBNull(dr(31)) Then Return
