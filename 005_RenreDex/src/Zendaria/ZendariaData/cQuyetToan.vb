@@ -808,16 +808,16 @@ Namespace Zendaria.ZendariaData
             ' Moving the first stage up, or the last one down, does nothing. Indexes past the end
             ' are not checked.
             If index <= 0 Then Exit Sub
-            Dim ConstA As cGiaiDoan = _GiaiDoans(index)
+            Dim GD As cGiaiDoan = _GiaiDoans(index)
             _GiaiDoans.RemoveAt(index)
-            _GiaiDoans.Insert(index - 1, ConstA)
+            _GiaiDoans.Insert(index - 1, GD)
         End Sub
         Friend Sub HM_MoveDown(ByVal index As Integer)
             If index < 0 Then Exit Sub
             If index = _GiaiDoans.Count - 1 Then Exit Sub
-            Dim ConstA As cGiaiDoan = _GiaiDoans(index)
+            Dim GD As cGiaiDoan = _GiaiDoans(index)
             _GiaiDoans.RemoveAt(index)
-            _GiaiDoans.Insert(index + 1, ConstA)
+            _GiaiDoans.Insert(index + 1, GD)
         End Sub
 
         Friend Property ChuoiDinhMucMay(ByVal MSDM As String) As String
