@@ -423,9 +423,9 @@ nextkey:
                             If _DGArr Is Nothing Then
                                 _DGArr = ds
                             Else
-                                Dim ux As Integer = _DGArr.Length
-                                ReDim Preserve _DGArr(ux + ds.Length - 1)
-                                ds.CopyTo(_DGArr, ux)
+                                Dim oldLen As Integer = _DGArr.Length
+                                ReDim Preserve _DGArr(oldLen + ds.Length - 1)
+                                ds.CopyTo(_DGArr, oldLen)
                             End If
                         End If
                     End If
