@@ -377,34 +377,34 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' The rate arrays line up by index with the breakpoints in _array1. For a value strictly
+    ''' The rate arrays line up by index with the breakpoints in _arrGXDTT. For a value strictly
     ''' between two breakpoints the lower and upper rates are returned, and on an exact match both
     ''' are the same rate.
     ''' </summary>
     Private Sub NoiSub_hsCPC_InitCan_hsCPC(ByVal GXDTT As Double, ByRef CanDuoi As Double, ByRef CanTren As Double)
-        Dim _array1() As Double = New Double() {-999999.0#, 15.0#, 100.0#, 500.0#, 1000.0#, 9999999.0#}
-        Dim _array2() As Double = Nothing
+        Dim _arrGXDTT() As Double = New Double() {-999999.0#, 15.0#, 100.0#, 500.0#, 1000.0#, 9999999.0#}
+        Dim _arrDinhMuc() As Double = Nothing
         Select Case AppMain.MyCT.LoaiCongTrinh
             Case BrameNix.mEnums.Dan_Dung
-                _array2 = New Double() {6.5, 6.5, 6.0, 5.6, 5.4, 5.2, 5.2}
+                _arrDinhMuc = New Double() {6.5, 6.5, 6.0, 5.6, 5.4, 5.2, 5.2}
             Case BrameNix.mEnums.Cong_Nghiep
-                _array2 = New Double() {5.5, 5.5, 5.0, 4.6, 4.4, 4.2, 4.2}
+                _arrDinhMuc = New Double() {5.5, 5.5, 5.0, 4.6, 4.4, 4.2, 4.2}
             Case BrameNix.mEnums.Giao_Thong
-                _array2 = New Double() {5.5, 5.5, 5.0, 4.6, 4.4, 4.2, 4.2}
+                _arrDinhMuc = New Double() {5.5, 5.5, 5.0, 4.6, 4.4, 4.2, 4.2}
             Case BrameNix.mEnums.NongNghiep_PTNongThon, BrameNix.mEnums.Thuy_Loi
-                _array2 = New Double() {5.5, 5.5, 5.0, 4.6, 4.4, 4.2, 4.2}
+                _arrDinhMuc = New Double() {5.5, 5.5, 5.0, 4.6, 4.4, 4.2, 4.2}
             Case BrameNix.mEnums.HaTangKyThuat
-                _array2 = New Double() {5.0, 5.0, 5.0, 4.1, 3.9, 3.7, 3.7}
+                _arrDinhMuc = New Double() {5.0, 5.0, 5.0, 4.1, 3.9, 3.7, 3.7}
         End Select
 
-        For i As Integer = 0 To _array1.Length - 2
-            If _array1(i) = GXDTT Then
-                CanDuoi = _array2(i) / 100.0#
-                CanTren = _array2(i) / 100.0#
+        For i As Integer = 0 To _arrGXDTT.Length - 2
+            If _arrGXDTT(i) = GXDTT Then
+                CanDuoi = _arrDinhMuc(i) / 100.0#
+                CanTren = _arrDinhMuc(i) / 100.0#
                 Exit For
-            ElseIf _array1(i) < GXDTT AndAlso GXDTT < _array1(i + 1) Then
-                CanDuoi = _array2(i) / 100.0#
-                CanTren = _array2(i + 1) / 100.0#
+            ElseIf _arrGXDTT(i) < GXDTT AndAlso GXDTT < _arrGXDTT(i + 1) Then
+                CanDuoi = _arrDinhMuc(i) / 100.0#
+                CanTren = _arrDinhMuc(i + 1) / 100.0#
                 Exit For
             End If
         Next
