@@ -459,9 +459,9 @@ nextkey:
                             If _VTArr Is Nothing Then
                                 _VTArr = ds
                             Else
-                                Dim ux As Integer = _VTArr.Length
-                                ReDim Preserve _VTArr(ux + ds.Length - 1)
-                                ds.CopyTo(_VTArr, ux)
+                                Dim oldLen As Integer = _VTArr.Length
+                                ReDim Preserve _VTArr(oldLen + ds.Length - 1)
+                                ds.CopyTo(_VTArr, oldLen)
                             End If
                         End If
                     End If
