@@ -132,12 +132,12 @@ Friend Class cSignature
                 aTxt = aTxt.Replace("#TinhTP", Form1.UToolBar1.cb_TinhTP.Text)
                 ' Day and month are padded to two digits. On 5 March this gives "05" and "03", and
                 ' #Year gives all four digits. The tags are matched case-sensitively.
-                Dim aG1 As String = Now.Day
-                If aG1.Length = 1 Then aG1 = "0" & aG1
-                aTxt = aTxt.Replace("#Day", aG1)
-                aG1 = Now.Month
-                If aG1.Length = 1 Then aG1 = "0" & aG1
-                aTxt = aTxt.Replace("#Month", aG1)
+                Dim aDayMonth As String = Now.Day
+                If aDayMonth.Length = 1 Then aDayMonth = "0" & aDayMonth
+                aTxt = aTxt.Replace("#Day", aDayMonth)
+                aDayMonth = Now.Month
+                If aDayMonth.Length = 1 Then aDayMonth = "0" & aDayMonth
+                aTxt = aTxt.Replace("#Month", aDayMonth)
                 aTxt = aTxt.Replace("#Year", Now.Year)
 
                 ' Tags are stripped before measuring so that they add no width. Each row is
@@ -209,12 +209,12 @@ Friend Class cSignature
                 ' combo box text, not DGCollect.TenTinh.
                 If TenTinhX.Trim = "" Then TenTinhX = Form1.UToolBar1.cb_TinhTP.Text
                 aTxt = aTxt.Replace("#TinhTP", TenTinhX)
-                Dim aG1 As String = Now.Day
-                If aG1.Length = 1 Then aG1 = "0" & aG1
-                aTxt = aTxt.Replace("#Day", aG1)
-                aG1 = Now.Month
-                If aG1.Length = 1 Then aG1 = "0" & aG1
-                aTxt = aTxt.Replace("#Month", aG1)
+                Dim aDayMonth As String = Now.Day
+                If aDayMonth.Length = 1 Then aDayMonth = "0" & aDayMonth
+                aTxt = aTxt.Replace("#Day", aDayMonth)
+                aDayMonth = Now.Month
+                If aDayMonth.Length = 1 Then aDayMonth = "0" & aDayMonth
+                aTxt = aTxt.Replace("#Month", aDayMonth)
                 aTxt = aTxt.Replace("#Year", Now.Year)
 
                 aF = GetFont(aTxt, BaseFonts_BaseItalic)
