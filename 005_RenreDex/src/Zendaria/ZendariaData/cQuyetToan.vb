@@ -665,13 +665,11 @@ Namespace Zendaria.ZendariaData
         End Property
 
         Private Function _ExcelAdditions_Get(ByVal key As String) As IWorkbook
-            Dim OutValue As IWorkbook
             If key = "" Then Return Nothing
             If Me.Infos.ContainsKey(key) = False Then Return Nothing
             Dim bytes() As Byte = System.Convert.FromBase64String(Me.Infos(key))
             If bytes Is Nothing Then Return Nothing
-            OutValue = SGFuncs.Workbook_From_Bytes(bytes)
-            Return OutValue
+            Return SGFuncs.Workbook_From_Bytes(bytes)
         End Function
 
         Private Function _ExcelAdditions_Set(ByVal key As String, ByVal WB As IWorkbook) As Boolean
