@@ -205,9 +205,7 @@ Module G8Reader
         R = R & vbNewLine & "   - Hệ số điều chỉnh thiết kế phí: "
         If TTCT(8) <> "" Then R = R & Trim(TTCT(8).Substring(1))
 
-        LayThongTinCongTrinh = R
-
-        Return LayThongTinCongTrinh
+        Return R
 
     End Function
 
