@@ -167,17 +167,17 @@ Partial Public Class Form1
             MenuStrip1.Renderer = New clsMenuRenderer()
 
             If My.Application.CommandLineArgs.Count > 0 Then
-                Dim BT As String = My.Application.CommandLineArgs.Item(0)
+                Dim FilePath As String = My.Application.CommandLineArgs.Item(0)
                 ' An unquoted path containing spaces arrives split over several arguments, so the
                 ' following arguments are joined back with single spaces until the text ends in
                 ' ".eta" or ".telraren". For example, "C:\My" and "Job.eta" become "C:\My Job.eta".
-                If (Not BT.ToLower.EndsWith(".eta") And Not BT.ToLower.EndsWith(".telraren")) AndAlso My.Application.CommandLineArgs.Count > 1 Then
+                If (Not FilePath.ToLower.EndsWith(".eta") And Not FilePath.ToLower.EndsWith(".telraren")) AndAlso My.Application.CommandLineArgs.Count > 1 Then
                     Dim i As Integer
                     For i = 1 To My.Application.CommandLineArgs.Count - 1
                         Dim MyString2 As String = My.Application.CommandLineArgs.Item(i)
-                        BT += " " + MyString2
+                        FilePath += " " + MyString2
 
-                        If BT.ToLower.EndsWith(".eta") Or BT.ToLower.EndsWith(".telraren") Then
+                        If FilePath.ToLower.EndsWith(".eta") Or FilePath.ToLower.EndsWith(".telraren") Then
                             Exit For
                         End If
                     Next
@@ -186,10 +186,10 @@ Partial Public Class Form1
 
                 ' Only an existing file is remembered here. The startup timer opens it once the
                 ' window is up.
-                If BT <> "" Then
-                    If File.Exists(BT) Then
+                If FilePath <> "" Then
+                    If File.Exists(FilePath) Then
                         IsOpenFileDirect = True
-                        OpenDirectFilePath = BT
+                        OpenDirectFilePath = FilePath
                     End If
                 End If
             End If
