@@ -165,7 +165,7 @@ Partial Module mExport_ChietTinh
                             End If
                             BMStartRowIndex = RowIndex
                             With SortedRows(i)
-                                ' Code, description and unit feed the ctmpfdst key at TongCP.
+                                ' Code, description and unit feed the ChietTinh_CVMap key at TongCP.
                                 MaCongViec = .Item("MSCV") : R.FromStr(1, 1, MaCongViec) : MaCongViec = R.Value
                                 TenCongViec = .Item("ThanhPhanHP") : R.FromStr(1, 1, TenCongViec) : TenCongViec = R.Value
                                 DonViTinh = .Item("DVTinh") : R.FromStr(1, 1, DonViTinh) : DonViTinh = R.Value
@@ -519,8 +519,8 @@ Partial Module mExport_ChietTinh
                             ' The key includes J's current value, read right after the formula is
                             ' set. If the key is already present, the first row's address is kept.
                             sCellValue = ChietTinh_CVMap_GetKey(iHMIndex, "", MaCongViec, TenCongViec, DonViTinh, BrameNix.Converts.ToDbl(.Cells(RowIndex, 9).Value, 0), -1)
-                            If Not ctmpfdst.ContainsKey(sCellValue) Then
-                                ctmpfdst.Add(sCellValue, "J" & RowIndex + 1)
+                            If Not ChietTinh_CVMap.ContainsKey(sCellValue) Then
+                                ChietTinh_CVMap.Add(sCellValue, "J" & RowIndex + 1)
                             End If
 
 

@@ -771,8 +771,8 @@ Partial Module mExport_ChietTinh
                                 Dim tlTT_ThanhTienQ As Double = ToDbl(cell.Value)
 
                                 sItemCode = ChietTinh_CVMap_GetKey(iHMIndex, "", SortedHeader, TenHeader, CheckData, tlTT_ThanhTienQ, -1)
-                                If ctmpfdst.ContainsKey(sItemCode) = False Then
-                                    ctmpfdst.Add(sItemCode, "J" & RowIndex + 1)
+                                If ChietTinh_CVMap.ContainsKey(sItemCode) = False Then
+                                    ChietTinh_CVMap.Add(sItemCode, "J" & RowIndex + 1)
                                 End If
                             Case Else
                                 If NhomVT.StartsWith("HSCP:") Then

@@ -327,8 +327,8 @@ Partial Module mExport_ChietTinh
                         ' later work with an equal key does not overwrite it.
                         sValue = ChietTinh_CVMap_GetKey(iHMIndex, "", sMSCongViec, sThanhPhanHP, sDVTinh, dDonGiaTH, -1)
 
-                        If Not ctmpfdst.ContainsKey(sValue) Then
-                            ctmpfdst.Add(sValue, "S" & RowIndex + 1)
+                        If Not ChietTinh_CVMap.ContainsKey(sValue) Then
+                            ChietTinh_CVMap.Add(sValue, "S" & RowIndex + 1)
                         End If
 
 

@@ -109,8 +109,8 @@ Namespace WeltaFen
                             Else
                                 value = ChietTinh_CVMap_GetKey(iHMIndex, CStr(GridChietTinh_CategoryType), MaCongViec, TenCongViec, DonViTinh, KL, -1)
                             End If
-                            If Not ctmpfdst.ContainsKey(value) Then
-                                ctmpfdst.Add(value, "J" & RowIndex)
+                            If Not ChietTinh_CVMap.ContainsKey(value) Then
+                                ChietTinh_CVMap.Add(value, "J" & RowIndex)
                             End If
                         End If
                     End If
@@ -836,8 +836,8 @@ Namespace WeltaFen
                                 eRange.FromStr(1, 1, value)
                                 KL = Converts.ToDbl(eRange.Value, 0)
                                 value = ChietTinh_CVMap_GetKey(iHMIndex, "", MaCongViec, TenCongViec, DonViTinh, KL, -1)
-                                If Not ctmpfdst.ContainsKey(value) Then
-                                    ctmpfdst.Add(value, "J" & (RowIndex + 1))
+                                If Not ChietTinh_CVMap.ContainsKey(value) Then
+                                    ChietTinh_CVMap.Add(value, "J" & (RowIndex + 1))
                                 End If
                             End If
                     End Select
@@ -872,8 +872,8 @@ Namespace WeltaFen
                     Else
                         value = ChietTinh_CVMap_GetKey(iHMIndex, CStr(GridChietTinh_CategoryType), MaCongViec, TenCongViec, DonViTinh, KL, -1)
                     End If
-                    If Not ctmpfdst.ContainsKey(value) Then
-                        ctmpfdst.Add(value, "J" & RowIndex)
+                    If Not ChietTinh_CVMap.ContainsKey(value) Then
+                        ChietTinh_CVMap.Add(value, "J" & RowIndex)
                     End If
                 End If
                 If BMStartRowIndex > 0 Then

@@ -466,8 +466,8 @@ Namespace WeltaFen
                                 sVal = ChietTinh_CVMap_GetKey(iHMIndex, "", sbMSVT, sbTenVT, sbDVT, iThanhTien, -1)
                                 ' The address of this work item's total is kept under the key, and
                                 ' the first row stored for a key is kept.
-                                If ctmpfdst.ContainsKey(sVal) = False Then
-                                    ctmpfdst.Add(sVal, "J" & (RowIndex + 1))
+                                If ChietTinh_CVMap.ContainsKey(sVal) = False Then
+                                    ChietTinh_CVMap.Add(sVal, "J" & (RowIndex + 1))
                                 End If
                             Case "CPTrucTiep"
                                 ' A work item that ends right after an item row still closes its

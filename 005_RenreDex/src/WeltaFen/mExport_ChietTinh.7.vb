@@ -12,7 +12,7 @@ Imports SpreadsheetGear.Windows.Forms
 
 Namespace WeltaFen
     Partial Module mExport_ChietTinh
-        Private ctmpfdst As New Hashtable
+        Private ChietTinh_CVMap As New Hashtable
 
 
         Public adressMaps As New Hashtable
@@ -190,7 +190,7 @@ Namespace WeltaFen
         ''' </summary>
         Friend Function Write_ChietTinh(ByVal HMDatas() As cHMData, ByRef WBV As WorkbookView) As Boolean
             Try
-                ctmpfdst.Clear()
+                ChietTinh_CVMap.Clear()
                 LogVTRows.Clear()
                 adressMaps.Clear()
                 Dim WS As IWorksheet = WBV.ActiveWorkbook.Worksheets("Chiết tính")
@@ -236,7 +236,7 @@ Namespace WeltaFen
         ''' </summary>
         Friend Function Write_ChietTinh_RutGon(ByRef WBV As WorkbookView) As Boolean
             Try
-                ctmpfdst.Clear()
+                ChietTinh_CVMap.Clear()
                 ' Set once for the whole short export.
                 ChiTinhCPVatTu = True
                 Dim WS As IWorksheet = WBV.ActiveWorkbook.Worksheets("Chiết tính rút gọn")

@@ -261,10 +261,10 @@ Partial Module mExport_ChietTinh
                             ' that item.
                             If ChiTinhCPVatTu Then
                                 sLuongKey = ChietTinh_CVMap_GetKey(iHMIndex, Stt, sMSCV_Key, sCP_ThanhPhan_Loai, sCP_ThanhPhan_Nhom, Converts.ToDbl(.Cells(NhomBegin, 9).Value, 0), -1)
-                                If Not ctmpfdst.ContainsKey(sLuongKey) Then
-                                    ctmpfdst.Add(sLuongKey, NhomVLBeginRow & ";" & NhomVLPBeginRow & ";" & NhomNCBeginRow & ";" & NhomMBeginRow)
+                                If Not ChietTinh_CVMap.ContainsKey(sLuongKey) Then
+                                    ChietTinh_CVMap.Add(sLuongKey, NhomVLBeginRow & ";" & NhomVLPBeginRow & ";" & NhomNCBeginRow & ";" & NhomMBeginRow)
                                 Else
-                                    ctmpfdst(sLuongKey) = NhomVLBeginRow & ";" & NhomVLPBeginRow & ";" & NhomNCBeginRow & ";" & NhomMBeginRow
+                                    ChietTinh_CVMap(sLuongKey) = NhomVLBeginRow & ";" & NhomVLPBeginRow & ";" & NhomNCBeginRow & ";" & NhomMBeginRow
                                 End If
                             End If
 
@@ -507,7 +507,7 @@ Partial Module mExport_ChietTinh
                             sLuongKey = ChietTinh_CVMap_GetKey(iHMIndex, Stt, sMSCV_Key, sCP_ThanhPhan_Loai, sCP_ThanhPhan_Nhom, Converts.ToDbl(.Cells(RowIndex, 9).Value, 0), -1)
                             ' Only the first J address per key is kept, unlike the group-start
                             ' entry, which is replaced.
-                            If Not ctmpfdst.ContainsKey(sLuongKey) Then ctmpfdst.Add(sLuongKey, "J" & RowIndex + 1)
+                            If Not ChietTinh_CVMap.ContainsKey(sLuongKey) Then ChietTinh_CVMap.Add(sLuongKey, "J" & RowIndex + 1)
                         Case "CPTrucTiep"
                             ' A group needs closing here only when a material row is directly
                             ' above.
