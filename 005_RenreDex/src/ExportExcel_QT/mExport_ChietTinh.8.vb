@@ -28,7 +28,7 @@ Partial Module mExport_ChietTinh
                     GridChietTinh_GiaVTTheo = Arr(5)
                 End If
                 If Arr.Length >= 7 Then
-                    ggctsamtt1 = BrameNix.Converts.ToBool(Arr(6), True)
+                    GopCacCongTacGiongNhau = BrameNix.Converts.ToBool(Arr(6), True)
                 End If
             End If
             ' With no data one row is still consumed, so the caller's layout moves on the same
@@ -92,10 +92,10 @@ Partial Module mExport_ChietTinh
                         ' old item to J20.
                         eC = New WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(sI - 1)(9), ""))
                         dThanhTien = BrameNix.Converts.ToDbl(eC.Value, 0)
-                        ' With ggctsamtt1 set, the ordinal is left out of the key, so items with
+                        ' With GopCacCongTacGiongNhau set, the ordinal is left out of the key, so items with
                         ' the same code, description, unit and amount share one entry. Only the
                         ' first address added is kept.
-                        If ggctsamtt1 Then
+                        If GopCacCongTacGiongNhau Then
                             sKey = ChietTinh_CVMap_GetKey(iHMIndex, "", sCVKey, sCVKey_Pre, sDVT, dThanhTien, -1)
                         Else
                             sKey = ChietTinh_CVMap_GetKey(iHMIndex, iCL_STT, sCVKey, sCVKey_Pre, sDVT, dThanhTien, -1)
@@ -878,7 +878,7 @@ Partial Module mExport_ChietTinh
                         Catch ex As Exception
                         End Try
 
-                        ' The SUMCVTH key never includes the ordinal, whatever ggctsamtt1 holds.
+                        ' The SUMCVTH key never includes the ordinal, whatever GopCacCongTacGiongNhau holds.
                         ' It points at this row's own J cell (RowIndex + 1), not at the previous
                         ' row.
                         If sNhomKey = "SUMCVTH" Then
@@ -918,7 +918,7 @@ Partial Module mExport_ChietTinh
 
                 eC = New WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(SortedRows.Length - 1)(9), ""))
                 dThanhTien = BrameNix.Converts.ToDbl(eC.Value, 0)
-                If ggctsamtt1 Then
+                If GopCacCongTacGiongNhau Then
                     sKey = ChietTinh_CVMap_GetKey(iHMIndex, "", sCVKey, sCVKey_Pre, sDVT, dThanhTien, -1)
                 Else
                     sKey = ChietTinh_CVMap_GetKey(iHMIndex, iCL_STT, sCVKey, sCVKey_Pre, sDVT, dThanhTien, -1)

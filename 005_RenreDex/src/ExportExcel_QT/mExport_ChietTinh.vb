@@ -16,7 +16,7 @@ Namespace ExportExcel_QT
         Private GridChietTinh_CoPhanTichBuGia As Boolean = True '' CoDungPhuongPhapTinhNoiSuy
         Private NhanHeSoTruocBuGiaCM As Boolean = False '' Không Cho Phép Tự Động Gán Giá VL, NC, Máy/1000V
 
-        Friend ggctsamtt1 As Boolean = True '' Giống ChietTinh
+        Friend GopCacCongTacGiongNhau As Boolean = True '' Giống ChietTinh
 
         Private PercentageRows As New List(Of Integer)
 

@@ -39,7 +39,7 @@ Namespace WeltaFen
                         GridChietTinh_GiaVTTheo = pDataInfos(5)
                     End If
                     If pDataInfos.Length >= 7 Then
-                        ggctsamtt1 = Converts.ToBool(pDataInfos(6), True)
+                        GopCacCongTacGiongNhau = Converts.ToBool(pDataInfos(6), True)
                     End If
                 End If
                 '-Nếu không có dữ liệu thì thoát
@@ -102,9 +102,9 @@ Namespace WeltaFen
                         If iRowIndex > 0 AndAlso MaCongViec <> "" Then
                             eRange = New WelroVan.Range(Converts.ToStr(arrRows(iRowIndex - 1).Item(9), ""))
                             KL = Converts.ToDbl(eRange.Value, 0)
-                            ' When ggctsamtt1 is set, the key leaves out the category type.
+                            ' When GopCacCongTacGiongNhau is set, the key leaves out the category type.
                             ' Otherwise the last positive STT seen goes into the key.
-                            If ggctsamtt1 Then
+                            If GopCacCongTacGiongNhau Then
                                 value = ChietTinh_CVMap_GetKey(iHMIndex, "", MaCongViec, TenCongViec, DonViTinh, KL, -1)
                             Else
                                 value = ChietTinh_CVMap_GetKey(iHMIndex, CStr(GridChietTinh_CategoryType), MaCongViec, TenCongViec, DonViTinh, KL, -1)
@@ -867,7 +867,7 @@ Namespace WeltaFen
                 If MaCongViec <> "" Then
                     eRange = New WelroVan.Range(Converts.ToStr(arrRows(arrRows.Length - 1).Item(9), ""))
                     KL = Converts.ToDbl(eRange.Value, 0)
-                    If ggctsamtt1 Then
+                    If GopCacCongTacGiongNhau Then
                         value = ChietTinh_CVMap_GetKey(iHMIndex, "", MaCongViec, TenCongViec, DonViTinh, KL, -1)
                     Else
                         value = ChietTinh_CVMap_GetKey(iHMIndex, CStr(GridChietTinh_CategoryType), MaCongViec, TenCongViec, DonViTinh, KL, -1)
