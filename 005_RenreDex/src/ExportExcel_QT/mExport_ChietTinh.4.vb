@@ -55,8 +55,8 @@ Partial Module mExport_ChietTinh
                 Dim RowIndex_NhomM As Integer = -1
                 Dim irwTTPK As Integer = -1
                 Dim MSVT_Row As String
-                Dim rwnuoc As Integer = -1
-                Dim _keynuoc As Integer = -1
+                Dim iBangGiaRow As Integer = -1
+                Dim iPTVTRow As Integer = -1
                 Dim _rwnhomhientai As String = ""
                 Dim HSKH_key As String = ""
                 Dim RowIndex_Z999 As Integer = -1
@@ -265,14 +265,14 @@ Partial Module mExport_ChietTinh
                             RowIndex_NhomBuGia = -1
 
                         Case "VT"
-                            rwnuoc = -1
-                            _keynuoc = FindPTVTRow(SortedRows(imaxrw), iHMIndex, TLRowIndex)
-                            If _keynuoc > 0 Then
-                                .Cells(RowIndex, 6).Formula = "=PTVT!G" & _keynuoc + 1
+                            iBangGiaRow = -1
+                            iPTVTRow = FindPTVTRow(SortedRows(imaxrw), iHMIndex, TLRowIndex)
+                            If iPTVTRow > 0 Then
+                                .Cells(RowIndex, 6).Formula = "=PTVT!G" & iPTVTRow + 1
                             End If
                             .Cells(RowIndex, 6).NumberFormat = "###,##0.0000"
 
-                            rwnuoc = -1
+                            iBangGiaRow = -1
 
                             ' A Z...999 code marks the percentage row that closes a group. Its H
                             ' is the summed G*H of the group's earlier rows divided by 100.
@@ -293,14 +293,14 @@ Partial Module mExport_ChietTinh
                                 ' summed.
                                 HSKH_key += "+Gz*Hz".Replace("z", RowIndex + 1)
                                 If _rwnhomhientai = "NhomM" Then
-                                    rwnuoc = FindMRow(SortedRows(imaxrw), iHMIndex)
-                                    If rwnuoc > 0 Then
+                                    iBangGiaRow = FindMRow(SortedRows(imaxrw), iHMIndex)
+                                    If iBangGiaRow > 0 Then
                                         ' Column E shows " - " followed by the name from the price
                                         ' sheet's column E.
-                                        .Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá Máy'!E" & rwnuoc + 1
-                                        .Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & rwnuoc + 1
+                                        .Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá Máy'!E" & iBangGiaRow + 1
+                                        .Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & iBangGiaRow + 1
                                         ' CoBuGiaCM chooses which 'Giá Máy' price column feeds G.
-                                        .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & rwnuoc + 1
+                                        .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & iBangGiaRow + 1
                                     ElseIf MSVT_Row = "" Then
                                         Value1 = SortedRows(imaxrw)("ThanhPhanHP")
                                         rc.FromStr(1, 1, Value1)
@@ -313,12 +313,12 @@ Partial Module mExport_ChietTinh
                                         End If
                                     End If
                                 ElseIf _rwnhomhientai = "NhomNC" Then
-                                    rwnuoc = FindNCRow(SortedRows(imaxrw), iHMIndex)
-                                    If rwnuoc > 0 Then
-                                        .Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá NC'!E" & rwnuoc + 1
-                                        .Cells(RowIndex, 5).Formula = "='Giá NC'!F" & rwnuoc + 1
+                                    iBangGiaRow = FindNCRow(SortedRows(imaxrw), iHMIndex)
+                                    If iBangGiaRow > 0 Then
+                                        .Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá NC'!E" & iBangGiaRow + 1
+                                        .Cells(RowIndex, 5).Formula = "='Giá NC'!F" & iBangGiaRow + 1
 
-                                        .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & rwnuoc + 1
+                                        .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & iBangGiaRow + 1
                                     ElseIf MSVT_Row = "" Then
                                         Value1 = SortedRows(imaxrw)("ThanhPhanHP")
                                         rc.FromStr(1, 1, Value1)
@@ -328,11 +328,11 @@ Partial Module mExport_ChietTinh
                                         End If
                                     End If
                                 ElseIf _rwnhomhientai.StartsWith("NhomVL") Then
-                                    rwnuoc = FindVLRow(SortedRows(imaxrw), iHMIndex)
-                                    If rwnuoc > 0 Then
-                                        .Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá VL'!E" & rwnuoc + 1
-                                        .Cells(RowIndex, 5).Formula = "='Giá VL'!F" & rwnuoc + 1
-                                        .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & rwnuoc + 1
+                                    iBangGiaRow = FindVLRow(SortedRows(imaxrw), iHMIndex)
+                                    If iBangGiaRow > 0 Then
+                                        .Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá VL'!E" & iBangGiaRow + 1
+                                        .Cells(RowIndex, 5).Formula = "='Giá VL'!F" & iBangGiaRow + 1
+                                        .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & iBangGiaRow + 1
                                     ElseIf MSVT_Row = "" Then
                                         Value1 = SortedRows(imaxrw)("ThanhPhanHP")
                                         rc.FromStr(1, 1, Value1)
@@ -355,10 +355,10 @@ Partial Module mExport_ChietTinh
 
                             .Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(_rwnhomhientai = "NhomM", "X", IIf(_rwnhomhientai = "NhomNC", "W", "V")) & (TLRowIndex + 1)
                             .Cells(RowIndex, 9).Formula = "=PRODUCT(Gz;Hz;Iz)".Replace("z", RowIndex + 1)
-                            If _rwnhomhientai = "NhomM" AndAlso rwnuoc > 0 Then
-                                geimaytrongcv += ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & rwnuoc + 1 & ")").Replace("z", RowIndex + 1)
-                                laimaytrongcv += ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & rwnuoc + 1 & ")").Replace("z", RowIndex + 1)
-                                nhieulieutrongcv += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & rwnuoc + 1 & ")").Replace("z", RowIndex + 1)
+                            If _rwnhomhientai = "NhomM" AndAlso iBangGiaRow > 0 Then
+                                geimaytrongcv += ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                laimaytrongcv += ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                nhieulieutrongcv += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
                             End If
                             RowIndex_NhomBuGia = -1
                         Case "HSCP:hsRVL", "HSCP:hsRNC", "HSCP:hsKVNC", "HSCP:hsBGNC", "HSCP:hsRM", "HSCP:hsKVM", "HSCP:hsBGM", "TichCacHeSo:VL", "TichCacHeSo:VLC", "TichCacHeSo:VLp", "TichCacHeSo:VLP", "TichCacHeSo:NC", "TichCacHeSo:M"
