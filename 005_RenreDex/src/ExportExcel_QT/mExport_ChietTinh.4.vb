@@ -60,9 +60,9 @@ Partial Module mExport_ChietTinh
                 Dim _rwnhomhientai As String = ""
                 Dim HSKH_key As String = ""
                 Dim RowIndex_Z999 As Integer = -1
-                Dim geimaytrongcv As String = ""
-                Dim laimaytrongcv As String = ""
-                Dim nhieulieutrongcv As String = ""
+                Dim GCTCongThucChoTP_Nguyengia As String = ""
+                Dim GCTCongThucChoTP_May As String = ""
+                Dim GCTCongThucChoTP_Nhienlieu As String = ""
                 Dim RowIndex_NhomVT As Integer = -1
                 ' RowIndex_NhomBuGia marks the current NhomBuGia row. -1 means none.
                 RowIndex_NhomBuGia = -1
@@ -209,9 +209,9 @@ Partial Module mExport_ChietTinh
                                 RowIndex_NhomM = -1
                                 RowIndex_NhomBuGia = -1
 
-                                geimaytrongcv = ""
-                                laimaytrongcv = ""
-                                nhieulieutrongcv = ""
+                                GCTCongThucChoTP_Nguyengia = ""
+                                GCTCongThucChoTP_May = ""
+                                GCTCongThucChoTP_Nhienlieu = ""
 
                                 HSKH_key = ""
                                 _rwnhomhientai = ""
@@ -253,9 +253,9 @@ Partial Module mExport_ChietTinh
                                     If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     RowIndex_NhomBuGia = -1
 
-                                    geimaytrongcv = ""
-                                    laimaytrongcv = ""
-                                    nhieulieutrongcv = ""
+                                    GCTCongThucChoTP_Nguyengia = ""
+                                    GCTCongThucChoTP_May = ""
+                                    GCTCongThucChoTP_Nhienlieu = ""
 
 
                             End Select
@@ -356,9 +356,9 @@ Partial Module mExport_ChietTinh
                             .Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(_rwnhomhientai = "NhomM", "X", IIf(_rwnhomhientai = "NhomNC", "W", "V")) & (TLRowIndex + 1)
                             .Cells(RowIndex, 9).Formula = "=PRODUCT(Gz;Hz;Iz)".Replace("z", RowIndex + 1)
                             If _rwnhomhientai = "NhomM" AndAlso iBangGiaRow > 0 Then
-                                geimaytrongcv += ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
-                                laimaytrongcv += ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
-                                nhieulieutrongcv += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                GCTCongThucChoTP_Nguyengia += ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                GCTCongThucChoTP_May += ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                GCTCongThucChoTP_Nhienlieu += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
                             End If
                             RowIndex_NhomBuGia = -1
                         Case "HSCP:hsRVL", "HSCP:hsRNC", "HSCP:hsKVNC", "HSCP:hsBGNC", "HSCP:hsRM", "HSCP:hsKVM", "HSCP:hsBGM", "TichCacHeSo:VL", "TichCacHeSo:VLC", "TichCacHeSo:VLp", "TichCacHeSo:VLP", "TichCacHeSo:NC", "TichCacHeSo:M"
@@ -406,16 +406,16 @@ Partial Module mExport_ChietTinh
                             If sNoiDung <> "" Then
                                 sNoiDung = sNoiDung.ToLower
                                 If sNoiDung.Contains("nguyên giá") Then
-                                    If geimaytrongcv <> "" Then
-                                        .Cells(RowIndex, 9).Formula = "=" & geimaytrongcv.Substring(1)
+                                    If GCTCongThucChoTP_Nguyengia <> "" Then
+                                        .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1)
                                     End If
                                 ElseIf sNoiDung.Contains("lái") Then
-                                    If laimaytrongcv <> "" Then
-                                        .Cells(RowIndex, 9).Formula = "=" & laimaytrongcv.Substring(1)
+                                    If GCTCongThucChoTP_May <> "" Then
+                                        .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1)
                                     End If
                                 ElseIf sNoiDung.Contains("nhiên liệu") Then
-                                    If nhieulieutrongcv <> "" Then
-                                        .Cells(RowIndex, 9).Formula = "=" & nhieulieutrongcv.Substring(1)
+                                    If GCTCongThucChoTP_Nhienlieu <> "" Then
+                                        .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1)
                                     End If
                                 End If
                             End If
@@ -462,14 +462,14 @@ Partial Module mExport_ChietTinh
 
                             sNoiDung = sNoiDung.ToLower
                             If sNoiDung.Contains("nguyên giá") Then
-                                If geimaytrongcv = "" Then Exit Select
-                                .Cells(RowIndex, 9).Formula = "=" & geimaytrongcv.Substring(1) & ChenhLechTHMFormula
+                                If GCTCongThucChoTP_Nguyengia = "" Then Exit Select
+                                .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & ChenhLechTHMFormula
                             ElseIf sNoiDung.Contains("lái") Then
-                                If laimaytrongcv = "" Then Exit Select
-                                .Cells(RowIndex, 9).Formula = "=" & laimaytrongcv.Substring(1) & ChenhLechTHMFormula
+                                If GCTCongThucChoTP_May = "" Then Exit Select
+                                .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & ChenhLechTHMFormula
                             ElseIf sNoiDung.Contains("nhiên liệu") Then
-                                If nhieulieutrongcv = "" Then Exit Select
-                                .Cells(RowIndex, 9).Formula = "=" & nhieulieutrongcv.Substring(1) & ChenhLechTHMFormula
+                                If GCTCongThucChoTP_Nhienlieu = "" Then Exit Select
+                                .Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & ChenhLechTHMFormula
                             End If
 
                         Case "NhomBuGia"
