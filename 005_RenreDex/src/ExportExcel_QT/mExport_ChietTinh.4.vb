@@ -57,7 +57,7 @@ Partial Module mExport_ChietTinh
                 Dim MSVT_Row As String
                 Dim iBangGiaRow As Integer = -1
                 Dim iPTVTRow As Integer = -1
-                Dim _rwnhomhientai As String = ""
+                Dim GridChietTinh_NhomPreviousTPHP As String = ""
                 Dim HSKH_key As String = ""
                 Dim RowIndex_Z999 As Integer = -1
                 Dim GCTCongThucChoTP_Nguyengia As String = ""
@@ -214,13 +214,13 @@ Partial Module mExport_ChietTinh
                                 GCTCongThucChoTP_Nhienlieu = ""
 
                                 HSKH_key = ""
-                                _rwnhomhientai = ""
+                                GridChietTinh_NhomPreviousTPHP = ""
                             End With
                         Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
                             ' Closes the previous group before the header row and the group state
                             ' move to this row.
                             EndNhomVT(WS, nhomtruoc, RowIndex_NhomVT, RowIndex)
-                            _rwnhomhientai = nhomhientai
+                            GridChietTinh_NhomPreviousTPHP = nhomhientai
 
                             RowIndex_NhomVT = RowIndex
                             RowIndex_NhomBuGia = -1
@@ -230,26 +230,26 @@ Partial Module mExport_ChietTinh
                                     ' NhomVL and NhomVLC share one header slot, so a later one of
                                     ' the two replaces the earlier.
                                     RowIndex_NhomVL = RowIndex
-                                    _rwnhomhientai = "NhomVL"
+                                    GridChietTinh_NhomPreviousTPHP = "NhomVL"
                                     ' Links the item's row on the TienLuong sheet back to this
                                     ' group total. Columns 13 to 16 hold VL, VLP, NC and M, and
                                     ' all are gated by TuDongTinhLaiDonGia_VL.
                                     If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomVLC"
                                     RowIndex_NhomVL = RowIndex
-                                    _rwnhomhientai = "NhomVLC"
+                                    GridChietTinh_NhomPreviousTPHP = "NhomVLC"
                                     If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomVLP"
                                     RowIndex_NhomVLP = RowIndex
-                                    _rwnhomhientai = "NhomVLP"
+                                    GridChietTinh_NhomPreviousTPHP = "NhomVLP"
                                     If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomNC"
                                     RowIndex_NhomNC = RowIndex
-                                    _rwnhomhientai = "NhomNC"
+                                    GridChietTinh_NhomPreviousTPHP = "NhomNC"
                                     If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomM"
                                     RowIndex_NhomM = RowIndex
-                                    _rwnhomhientai = "NhomM"
+                                    GridChietTinh_NhomPreviousTPHP = "NhomM"
                                     If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     RowIndex_NhomBuGia = -1
 
@@ -286,13 +286,13 @@ Partial Module mExport_ChietTinh
                                 End If
 
                                 RowIndex_Z999 = RowIndex
-                                .Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(_rwnhomhientai = "NhomM", "X", IIf(_rwnhomhientai = "NhomNC", "W", "V")) & (TLRowIndex + 1)
+                                .Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(GridChietTinh_NhomPreviousTPHP = "NhomM", "X", IIf(GridChietTinh_NhomPreviousTPHP = "NhomNC", "W", "V")) & (TLRowIndex + 1)
                             Else
                                 ' Collects this row's G*H for a later Z...999 row. The collection
                                 ' is reset at each group header, so only the current group is
                                 ' summed.
                                 HSKH_key += "+Gz*Hz".Replace("z", RowIndex + 1)
-                                If _rwnhomhientai = "NhomM" Then
+                                If GridChietTinh_NhomPreviousTPHP = "NhomM" Then
                                     iBangGiaRow = FindMRow(SortedRows(imaxrw), iHMIndex)
                                     If iBangGiaRow > 0 Then
                                         ' Column E shows " - " followed by the name from the price
@@ -312,7 +312,7 @@ Partial Module mExport_ChietTinh
                                             .Cells(RowIndex, 7).Formula = "='" & mExportExcFile.WSName_KLQT & "'!Q" & CStr(TLRowIndex + 1)
                                         End If
                                     End If
-                                ElseIf _rwnhomhientai = "NhomNC" Then
+                                ElseIf GridChietTinh_NhomPreviousTPHP = "NhomNC" Then
                                     iBangGiaRow = FindNCRow(SortedRows(imaxrw), iHMIndex)
                                     If iBangGiaRow > 0 Then
                                         .Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá NC'!E" & iBangGiaRow + 1
@@ -327,7 +327,7 @@ Partial Module mExport_ChietTinh
                                             .Cells(RowIndex, 7).Formula = "='" & mExportExcFile.WSName_KLQT & "'!P" & CStr(TLRowIndex + 1)
                                         End If
                                     End If
-                                ElseIf _rwnhomhientai.StartsWith("NhomVL") Then
+                                ElseIf GridChietTinh_NhomPreviousTPHP.StartsWith("NhomVL") Then
                                     iBangGiaRow = FindVLRow(SortedRows(imaxrw), iHMIndex)
                                     If iBangGiaRow > 0 Then
                                         .Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá VL'!E" & iBangGiaRow + 1
@@ -353,9 +353,9 @@ Partial Module mExport_ChietTinh
 
                             End If
 
-                            .Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(_rwnhomhientai = "NhomM", "X", IIf(_rwnhomhientai = "NhomNC", "W", "V")) & (TLRowIndex + 1)
+                            .Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(GridChietTinh_NhomPreviousTPHP = "NhomM", "X", IIf(GridChietTinh_NhomPreviousTPHP = "NhomNC", "W", "V")) & (TLRowIndex + 1)
                             .Cells(RowIndex, 9).Formula = "=PRODUCT(Gz;Hz;Iz)".Replace("z", RowIndex + 1)
-                            If _rwnhomhientai = "NhomM" AndAlso iBangGiaRow > 0 Then
+                            If GridChietTinh_NhomPreviousTPHP = "NhomM" AndAlso iBangGiaRow > 0 Then
                                 GCTCongThucChoTP_Nguyengia += ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
                                 GCTCongThucChoTP_May += ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
                                 GCTCongThucChoTP_Nhienlieu += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
