@@ -487,39 +487,39 @@ Module mExport_THNC
                     '---Chuyen phần sum tiền luong tiền công vào Nhóm
                     If AppMain.QuanDoiMode = True AndAlso CVTongHopRows.Count > 0 Then
                         CVTongHopRows.Sort()
-                        Dim iiD As Integer, iiC As Integer
-                        For uuj As Integer = 0 To CVTongHopRows.Count - 1
-                            iiD = CVTongHopRows(uuj)
-                            sager = Converts.ToStr(WS.Cells("E" & iiD + 1).Value, "").ToLower
+                        Dim irow As Integer, iEndRow As Integer
+                        For i As Integer = 0 To CVTongHopRows.Count - 1
+                            irow = CVTongHopRows(i)
+                            sager = Converts.ToStr(WS.Cells("E" & irow + 1).Value, "").ToLower
                             ' Headings whose text contains these words go to "NhomQ" and the rest
                             ' go to "NhomT". Only the first heading of each kind is recorded.
                             Dim TU As Boolean = sager.Contains("quân") Or sager.Contains("bộ đội") Or sager.Contains("đơn vị")
-                            With WS.Range("A" & iiD + 1 & ":AA" & iiD + 1)
+                            With WS.Range("A" & irow + 1 & ":AA" & irow + 1)
                                 .Font.Bold = True
                                 .Font.Color = Drawing.Color.Blue
                             End With
 
-                            If uuj < CVTongHopRows.Count - 1 Then
-                                iiC = CVTongHopRows(uuj + 1)
+                            If i < CVTongHopRows.Count - 1 Then
+                                iEndRow = CVTongHopRows(i + 1)
                             Else
-                                iiC = RowIndex - 1
+                                iEndRow = RowIndex - 1
                             End If
-                            Dim sstts As String
-                            sstts = "=SUMIF(Az1:Az2;'VT';[col]z1:[col]z2)".Replace("'", """")
-                            sstts = sstts.Replace("z1", iiD + 2)
-                            sstts = sstts.Replace("z2", iiC)
-                            WS.Cells("L" & iiD + 1).Formula = sstts.Replace("[col]", "L")
-                            WS.Cells("N" & iiD + 1).Formula = sstts.Replace("[col]", "N")
-                            WS.Cells("P" & iiD + 1).Formula = sstts.Replace("[col]", "P")
-                            WS.Cells("S" & iiD + 1).Formula = sstts.Replace("[col]", "S")
-                            WS.Cells("U" & iiD + 1).Formula = sstts.Replace("[col]", "U")
-                            WS.Cells("W" & iiD + 1).Formula = sstts.Replace("[col]", "W")
-                            WS.Cells("Y" & iiD + 1).Formula = sstts.Replace("[col]", "Y")
-                            WS.Cells("AA" & iiD + 1).Formula = sstts.Replace("[col]", "AA")
+                            Dim Formula As String
+                            Formula = "=SUMIF(Az1:Az2;'VT';[col]z1:[col]z2)".Replace("'", """")
+                            Formula = Formula.Replace("z1", irow + 2)
+                            Formula = Formula.Replace("z2", iEndRow)
+                            WS.Cells("L" & irow + 1).Formula = Formula.Replace("[col]", "L")
+                            WS.Cells("N" & irow + 1).Formula = Formula.Replace("[col]", "N")
+                            WS.Cells("P" & irow + 1).Formula = Formula.Replace("[col]", "P")
+                            WS.Cells("S" & irow + 1).Formula = Formula.Replace("[col]", "S")
+                            WS.Cells("U" & irow + 1).Formula = Formula.Replace("[col]", "U")
+                            WS.Cells("W" & irow + 1).Formula = Formula.Replace("[col]", "W")
+                            WS.Cells("Y" & irow + 1).Formula = Formula.Replace("[col]", "Y")
+                            WS.Cells("AA" & irow + 1).Formula = Formula.Replace("[col]", "AA")
                             If TU Then
-                                If Not THNC_Map.ContainsKey("NhomQ") Then THNC_Map.Add("NhomQ", iiD)
+                                If Not THNC_Map.ContainsKey("NhomQ") Then THNC_Map.Add("NhomQ", irow)
                             Else
-                                If Not THNC_Map.ContainsKey("NhomT") Then THNC_Map.Add("NhomT", iiD)
+                                If Not THNC_Map.ContainsKey("NhomT") Then THNC_Map.Add("NhomT", irow)
                             End If
                         Next
                     End If
