@@ -57,7 +57,7 @@ Partial Module mExport_ChietTinh
       Dim eRow1 As Integer = -1, ePTVTRow As Integer = -1 'Dòng ở bảng giá Máy/NC/VL, dòng ở bảng PTVT
       Dim TLRowsStr As String = "", KLQTRow As Integer = -1 'Dòng ở bảng tiên lượng, dòng ở bảng khối lượng
       Dim iTimeRow As Integer = -1
-      Dim rcform As String = "", iGiaCell As String = "", iGiaCellS As String = "", iGiaCellP As String = ""
+      Dim rcform As String = "", GCTCongThucChoTP_Nguyengia As String = "", GCTCongThucChoTP_May As String = "", GCTCongThucChoTP_Nhienlieu As String = ""
       RowIndex_NhomBuGia = -1
       Dim iGiaRow As Integer = -1 'Dòng tương ứng ở bảng tiên lượng
       Dim bMSCVCompare As Boolean = False
@@ -254,9 +254,9 @@ Partial Module mExport_ChietTinh
 
 
                 ' Machine sub-cost formulas accumulate only within one machine group.
-                iGiaCell = ""
-                iGiaCellS = ""
-                iGiaCellP = ""
+                GCTCongThucChoTP_Nguyengia = ""
+                GCTCongThucChoTP_May = ""
+                GCTCongThucChoTP_Nhienlieu = ""
 
 
             End Select
@@ -366,9 +366,9 @@ Partial Module mExport_ChietTinh
             ' columns K, L and M of that sheet times G and I.
             If NhomType = "NhomM" Then
               If eRow1 > 0 Then
-                iGiaCell &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & eRow1 + 1 & ")").Replace("z", RowIndex + 1)
-                iGiaCellS &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & eRow1 + 1 & ")").Replace("z", RowIndex + 1)
-                iGiaCellP &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & eRow1 + 1 & ")").Replace("z", RowIndex + 1)
+                GCTCongThucChoTP_Nguyengia &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & eRow1 + 1 & ")").Replace("z", RowIndex + 1)
+                GCTCongThucChoTP_May &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & eRow1 + 1 & ")").Replace("z", RowIndex + 1)
+                GCTCongThucChoTP_Nhienlieu &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & eRow1 + 1 & ")").Replace("z", RowIndex + 1)
               End If
             End If
             RowIndex_NhomBuGia = -1
@@ -380,11 +380,11 @@ Partial Module mExport_ChietTinh
             If DataStr <> "" Then
               DataStr = DataStr.ToLower
               If DataStr.Contains("nguyên giá") Then
-                If iGiaCell <> "" Then WSCT.Cells(RowIndex, 9).Formula = "=" & iGiaCell.Substring(1)
+                If GCTCongThucChoTP_Nguyengia <> "" Then WSCT.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1)
               ElseIf DataStr.Contains("lái") Then
-                If iGiaCellS <> "" Then WSCT.Cells(RowIndex, 9).Formula = "=" & iGiaCellS.Substring(1)
+                If GCTCongThucChoTP_May <> "" Then WSCT.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1)
               ElseIf DataStr.Contains("nhiên liệu") Then
-                If iGiaCellP <> "" Then WSCT.Cells(RowIndex, 9).Formula = "=" & iGiaCellP.Substring(1)
+                If GCTCongThucChoTP_Nhienlieu <> "" Then WSCT.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1)
               End If
             End If
             '--Bổ sung thêm nhóm VT và đang ghi bổ sung giá....
@@ -420,19 +420,19 @@ Partial Module mExport_ChietTinh
               '----------------------------------------
               DataStr = DataStr.ToLower
               If DataStr.Contains("nguyên giá") Then
-                If iGiaCell = "" Then
+                If GCTCongThucChoTP_Nguyengia = "" Then
                 Else
-                  WSCT.Cells(RowIndex, 9).Formula = "=" & iGiaCell.Substring(1) & RmxSub 'Save công thức để fill sum và tính giá
+                  WSCT.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & RmxSub 'Save công thức để fill sum và tính giá
                 End If
               ElseIf DataStr.Contains("lái") Then
-                If iGiaCellS = "" Then
+                If GCTCongThucChoTP_May = "" Then
                 Else
-                  WSCT.Cells(RowIndex, 9).Formula = "=" & iGiaCellS.Substring(1) & RmxSub 'Save công thức để fill sum và tính giá
+                  WSCT.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & RmxSub 'Save công thức để fill sum và tính giá
                 End If
               ElseIf DataStr.Contains("nhiên liệu") Then
-                If iGiaCellP = "" Then
+                If GCTCongThucChoTP_Nhienlieu = "" Then
                 Else
-                  WSCT.Cells(RowIndex, 9).Formula = "=" & iGiaCellP.Substring(1) & RmxSub 'Save công thức để fill sum và tính giá
+                  WSCT.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & RmxSub 'Save công thức để fill sum và tính giá
                 End If
               End If
 
@@ -449,9 +449,9 @@ Partial Module mExport_ChietTinh
             RowIndex_NhomBuGia = -1
             NhomType = ""
 
-            iGiaCell = ""
-            iGiaCellS = ""
-            iGiaCellP = ""
+            GCTCongThucChoTP_Nguyengia = ""
+            GCTCongThucChoTP_May = ""
+            GCTCongThucChoTP_Nhienlieu = ""
 
             With WSCT.Cells(RowIndex, 6)
               DataStr = .Value
