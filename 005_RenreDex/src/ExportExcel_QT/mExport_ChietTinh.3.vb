@@ -45,7 +45,7 @@ Partial Module mExport_ChietTinh
       Dim Rows() As DataRow = CTTable.Select("", "RowIndex")
       Dim RowIndex_Start As Integer = RowIndex
       Dim Start_STTRowS As Integer = -1 'dòng đầu tiên của nhóm vật tư.....
-      Dim PSTT As Integer = -1, iGia As String, MSCV As String = "", sThanhPhan As String = "", MSVTStr As String, sDVTinhfst As String = ""
+      Dim PSTT As Integer = -1, sLuongKey As String, MSCV As String = "", sThanhPhan As String = "", MSVTStr As String, sDVTinhfst As String = ""
       Dim STTNum As Integer
 
       Dim RowIndex_NhomVT As Integer = -1 'Lưu số dòng đầu của nhóm vật tư
@@ -268,11 +268,11 @@ Partial Module mExport_ChietTinh
             ' wins.
             If ChiTinhCPVatTu Then
               '------------------------------------------------------------------------------
-              iGia = ChietTinh_CVMap_GetKey(iHMIndex, STTNum, MSCV, sThanhPhan, sDVTinhfst, Converts.ToDbl(WSCT.Cells(Start_STTRowS, 9).Value, 0), -1)
-              If Not ChietTinh_CVMap.ContainsKey(iGia) Then
-                ChietTinh_CVMap.Add(iGia, RowIndex_NhomVLC & ";" & RowIndex_NhomVLP & ";" & RowIndex_NhomNC & ";" & RowIndex_NhomM)
+              sLuongKey = ChietTinh_CVMap_GetKey(iHMIndex, STTNum, MSCV, sThanhPhan, sDVTinhfst, Converts.ToDbl(WSCT.Cells(Start_STTRowS, 9).Value, 0), -1)
+              If Not ChietTinh_CVMap.ContainsKey(sLuongKey) Then
+                ChietTinh_CVMap.Add(sLuongKey, RowIndex_NhomVLC & ";" & RowIndex_NhomVLP & ";" & RowIndex_NhomNC & ";" & RowIndex_NhomM)
               Else
-                ChietTinh_CVMap(iGia) = RowIndex_NhomVLC & ";" & RowIndex_NhomVLP & ";" & RowIndex_NhomNC & ";" & RowIndex_NhomM
+                ChietTinh_CVMap(sLuongKey) = RowIndex_NhomVLC & ";" & RowIndex_NhomVLP & ";" & RowIndex_NhomNC & ";" & RowIndex_NhomM
               End If
 
             End If
@@ -505,9 +505,9 @@ Partial Module mExport_ChietTinh
             CellPos = New MiraLio.WelroVan.Range(Converts.ToStr(Rows(cni).Item(9), ""))
             WSCT.Cells(RowIndex, 9).Formula = "=" & RelocateFormula(CellPos.Formula, Rows(cni)("RowIndex"), RowIndex)
             '
-            iGia = ChietTinh_CVMap_GetKey(iHMIndex, STTNum, MSCV, sThanhPhan, sDVTinhfst, Converts.ToDbl(WSCT.Cells(RowIndex, 9).Value, 0), -1)
-            If Not ChietTinh_CVMap.ContainsKey(iGia) Then
-              ChietTinh_CVMap.Add(iGia, "J" & RowIndex + 1)
+            sLuongKey = ChietTinh_CVMap_GetKey(iHMIndex, STTNum, MSCV, sThanhPhan, sDVTinhfst, Converts.ToDbl(WSCT.Cells(RowIndex, 9).Value, 0), -1)
+            If Not ChietTinh_CVMap.ContainsKey(sLuongKey) Then
+              ChietTinh_CVMap.Add(sLuongKey, "J" & RowIndex + 1)
             End If
             '----------------------------------------------------------------------
 
