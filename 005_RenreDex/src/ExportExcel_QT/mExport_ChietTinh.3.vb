@@ -56,7 +56,7 @@ Partial Module mExport_ChietTinh
       Dim NhomType As String = "VL" 'Kiểu của nhóm
       Dim eRow1 As Integer = -1, ePTVTRow As Integer = -1 'Dòng ở bảng giá Máy/NC/VL, dòng ở bảng PTVT
       Dim TLRowsStr As String = "", KLQTRow As Integer = -1 'Dòng ở bảng tiên lượng, dòng ở bảng khối lượng
-      Dim iTimeRow As Integer = -1
+      Dim iDGRow As Integer = -1
       Dim rcform As String = "", GCTCongThucChoTP_Nguyengia As String = "", GCTCongThucChoTP_May As String = "", GCTCongThucChoTP_Nhienlieu As String = ""
       RowIndex_NhomBuGia = -1
       Dim iGiaRow As Integer = -1 'Dòng tương ứng ở bảng tiên lượng
@@ -262,7 +262,7 @@ Partial Module mExport_ChietTinh
             End Select
             rcform = ""
             '----------------------------------------------------------------------------------------
-            iTimeRow = -1
+            iDGRow = -1
             ' The value is "VLC;VLP;NC;M" header rows, with -1 for groups not yet seen, e.g.
             ' "12;-1;20;-1". Each later group header of the item overwrites it, so the last one
             ' wins.
@@ -303,7 +303,7 @@ Partial Module mExport_ChietTinh
                 WSCT.Cells(RowIndex, 7).Formula = "=(" & rcform.Substring(1) & ")/100"
               End If
 
-              iTimeRow = RowIndex
+              iDGRow = RowIndex
               WSCT.Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(NhomType = "NhomM", "X", IIf(NhomType = "NhomNC", "W", "V")) & KLQTRow + 1
             Else
               ' Only ordinary rows feed rcform. It is cleared at each group header.
@@ -389,16 +389,16 @@ Partial Module mExport_ChietTinh
             End If
             '--Bổ sung thêm nhóm VT và đang ghi bổ sung giá....
             If RowIndex_NhomBuGia > 0 Then
-              Dim RmxSub As String = ""
+              Dim sTHM As String = ""
               ' A percentage row seen earlier in the item adds G*I*(THM!X-THM!R) from the matching
               ' THM row. The THM lookup key is "item>MSCV>quantity row".
-              If iTimeRow > 0 Then
+              If iDGRow > 0 Then
                 If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV & ">" & iGiaRow) Then 'Kiểm tra và drag tới
                   Dim iTHMRow As Integer = mExport_THM.THM_CVMap(iHMIndex & ">" & MSCV & ">" & iGiaRow)
-                  If iTHMRow > 0 Then RmxSub = "+PRODUCT(G" & CStr(iTimeRow + 1) & ";I" & CStr(iTimeRow + 1) & ";THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
+                  If iTHMRow > 0 Then sTHM = "+PRODUCT(G" & CStr(iDGRow + 1) & ";I" & CStr(iDGRow + 1) & ";THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
                 End If
               End If
-              WSCT.Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & RowIndex_NhomBuGia + 2 & ":J" & RowIndex + 1 & ")" & RmxSub
+              WSCT.Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & RowIndex_NhomBuGia + 2 & ":J" & RowIndex + 1 & ")" & sTHM
             End If
           Case "NhomBuGia1"
             '-----------Nhóm vật liệu-------------------
@@ -408,11 +408,11 @@ Partial Module mExport_ChietTinh
             ' With an empty column E, the header keeps the J value written from the data.
             If DataStr = "" Then
             Else
-              Dim RmxSub As String = ""
-              If iTimeRow > 0 Then
+              Dim sTHM As String = ""
+              If iDGRow > 0 Then
                 If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV & ">" & iGiaRow) Then 'Kiểm tra và drag tới
                   Dim iTHMRow As Integer = mExport_THM.THM_CVMap(iHMIndex & ">" & MSCV & ">" & iGiaRow)
-                  If iTHMRow > 0 Then RmxSub = "+PRODUCT(G" & CStr(iTimeRow + 1) & ";I" & CStr(iTimeRow + 1) & ";THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
+                  If iTHMRow > 0 Then sTHM = "+PRODUCT(G" & CStr(iDGRow + 1) & ";I" & CStr(iDGRow + 1) & ";THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
                 End If
               End If
 
@@ -422,17 +422,17 @@ Partial Module mExport_ChietTinh
               If DataStr.Contains("nguyên giá") Then
                 If GCTCongThucChoTP_Nguyengia = "" Then
                 Else
-                  WSCT.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & RmxSub 'Save công thức để fill sum và tính giá
+                  WSCT.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & sTHM 'Save công thức để fill sum và tính giá
                 End If
               ElseIf DataStr.Contains("lái") Then
                 If GCTCongThucChoTP_May = "" Then
                 Else
-                  WSCT.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & RmxSub 'Save công thức để fill sum và tính giá
+                  WSCT.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & sTHM 'Save công thức để fill sum và tính giá
                 End If
               ElseIf DataStr.Contains("nhiên liệu") Then
                 If GCTCongThucChoTP_Nhienlieu = "" Then
                 Else
-                  WSCT.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & RmxSub 'Save công thức để fill sum và tính giá
+                  WSCT.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & sTHM 'Save công thức để fill sum và tính giá
                 End If
               End If
 
