@@ -57,7 +57,7 @@ Partial Module mExport_ChietTinh
       Dim eRow1 As Integer = -1, ePTVTRow As Integer = -1 'Dòng ở bảng giá Máy/NC/VL, dòng ở bảng PTVT
       Dim TLRowsStr As String = "", KLQTRow As Integer = -1 'Dòng ở bảng tiên lượng, dòng ở bảng khối lượng
       Dim iDGRow As Integer = -1
-      Dim rcform As String = "", GCTCongThucChoTP_Nguyengia As String = "", GCTCongThucChoTP_May As String = "", GCTCongThucChoTP_Nhienlieu As String = ""
+      Dim CongThucPhanTramCP As String = "", GCTCongThucChoTP_Nguyengia As String = "", GCTCongThucChoTP_May As String = "", GCTCongThucChoTP_Nhienlieu As String = ""
       RowIndex_NhomBuGia = -1
       Dim iGiaRow As Integer = -1 'Dòng tương ứng ở bảng tiên lượng
       Dim bMSCVCompare As Boolean = False
@@ -260,7 +260,7 @@ Partial Module mExport_ChietTinh
 
 
             End Select
-            rcform = ""
+            CongThucPhanTramCP = ""
             '----------------------------------------------------------------------------------------
             iDGRow = -1
             ' The value is "VLC;VLP;NC;M" header rows, with -1 for groups not yet seen, e.g.
@@ -298,16 +298,16 @@ Partial Module mExport_ChietTinh
               '------------------------------------------------------------------------------
               WSCT.Cells(RowIndex, 7).Formula = "=(0)/100"
 
-              ' rcform starts with "+", which Substring(1) drops.
-              If rcform.Length >= 2 Then
-                WSCT.Cells(RowIndex, 7).Formula = "=(" & rcform.Substring(1) & ")/100"
+              ' CongThucPhanTramCP starts with "+", which Substring(1) drops.
+              If CongThucPhanTramCP.Length >= 2 Then
+                WSCT.Cells(RowIndex, 7).Formula = "=(" & CongThucPhanTramCP.Substring(1) & ")/100"
               End If
 
               iDGRow = RowIndex
               WSCT.Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(NhomType = "NhomM", "X", IIf(NhomType = "NhomNC", "W", "V")) & KLQTRow + 1
             Else
-              ' Only ordinary rows feed rcform. It is cleared at each group header.
-              rcform &= "+Gz*Hz".Replace("z", RowIndex + 1)
+              ' Only ordinary rows feed CongThucPhanTramCP. It is cleared at each group header.
+              CongThucPhanTramCP &= "+Gz*Hz".Replace("z", RowIndex + 1)
 
               If NhomType = "NhomM" Then
                 eRow1 = FindMRow(Rows(cni), iHMIndex)
