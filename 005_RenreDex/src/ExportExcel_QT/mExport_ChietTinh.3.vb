@@ -54,7 +54,7 @@ Partial Module mExport_ChietTinh
       Dim RowIndex_NhomNC As Integer = -1 'Lưu số dòng đầu của nhóm nhân công
       Dim RowIndex_NhomM As Integer = -1 'Lưu số dòng đầu của nhóm Máy
       Dim NhomType As String = "VL" 'Kiểu của nhóm
-      Dim eRow1 As Integer = -1, ePTVTRow As Integer = -1 'Dòng ở bảng giá Máy/NC/VL, dòng ở bảng PTVT
+      Dim iBangGiaRow As Integer = -1, iPTVTRow As Integer = -1 'Dòng ở bảng giá Máy/NC/VL, dòng ở bảng PTVT
       Dim TLRowsStr As String = "", KLQTRow As Integer = -1 'Dòng ở bảng tiên lượng, dòng ở bảng khối lượng
       Dim iDGRow As Integer = -1
       Dim CongThucPhanTramCP As String = "", GCTCongThucChoTP_Nguyengia As String = "", GCTCongThucChoTP_May As String = "", GCTCongThucChoTP_Nhienlieu As String = ""
@@ -282,15 +282,15 @@ Partial Module mExport_ChietTinh
           Case "VT"
             '------Ghi định mức và đơn giá---------------------------------
 
-            eRow1 = -1
+            iBangGiaRow = -1
             ' Column G takes the price from column G of the PTVT sheet when a matching row is
             ' found.
-            ePTVTRow = FindPTVTRow(Rows(cni), iHMIndex, KLQTRow) 'Lấy đơn giá ở dòng nào....
-            If ePTVTRow > 0 Then WSCT.Cells(RowIndex, 6).Formula = "=PTVT!G" & ePTVTRow + 1 'Lấy giá.....
+            iPTVTRow = FindPTVTRow(Rows(cni), iHMIndex, KLQTRow) 'Lấy đơn giá ở dòng nào....
+            If iPTVTRow > 0 Then WSCT.Cells(RowIndex, 6).Formula = "=PTVT!G" & iPTVTRow + 1 'Lấy giá.....
             WSCT.Cells(RowIndex, 6).NumberFormat = "###,##0.0000"
 
             '~~~~~~~~~~~~~~~~~Xử lý cho máy~~~~~~~~~~~~~~~~~~~
-            eRow1 = -1
+            iBangGiaRow = -1
             ' A code starting with "Z" and ending in "999" is a percentage row. Its price is the
             ' sum of G*H over the earlier rows of the group divided by 100. Rows 10 and 11 give
             ' "=(G10*H10+G11*H11)/100". With none before it, the result is 0.
@@ -310,12 +310,12 @@ Partial Module mExport_ChietTinh
               CongThucPhanTramCP &= "+Gz*Hz".Replace("z", RowIndex + 1)
 
               If NhomType = "NhomM" Then
-                eRow1 = FindMRow(Rows(cni), iHMIndex)
-                If eRow1 > 0 Then
-                  WSCT.Cells(RowIndex, 4).Formula = "="" - "" & 'Giá Máy'!E" & eRow1 + 1
-                  WSCT.Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & eRow1 + 1
+                iBangGiaRow = FindMRow(Rows(cni), iHMIndex)
+                If iBangGiaRow > 0 Then
+                  WSCT.Cells(RowIndex, 4).Formula = "="" - "" & 'Giá Máy'!E" & iBangGiaRow + 1
+                  WSCT.Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & iBangGiaRow + 1
                   ' CoBuGiaCM picks column J or O of the machine price sheet as the unit price.
-                  WSCT.Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & eRow1 + 1
+                  WSCT.Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & iBangGiaRow + 1
                 Else
                   If MSVTStr = "" Then
                     DataStr = Rows(cni)("ThanhPhanHP")
@@ -327,11 +327,11 @@ Partial Module mExport_ChietTinh
                 End If
 
               ElseIf NhomType = "NhomNC" Then
-                eRow1 = FindNCRow(Rows(cni), iHMIndex)
-                If eRow1 > 0 Then
-                  WSCT.Cells(RowIndex, 4).Formula = "="" - "" & 'Giá NC'!E" & eRow1 + 1
-                  WSCT.Cells(RowIndex, 5).Formula = "='Giá NC'!F" & eRow1 + 1
-                  WSCT.Cells(RowIndex, 7).Formula = "='Giá NC'!K" & eRow1 + 1
+                iBangGiaRow = FindNCRow(Rows(cni), iHMIndex)
+                If iBangGiaRow > 0 Then
+                  WSCT.Cells(RowIndex, 4).Formula = "="" - "" & 'Giá NC'!E" & iBangGiaRow + 1
+                  WSCT.Cells(RowIndex, 5).Formula = "='Giá NC'!F" & iBangGiaRow + 1
+                  WSCT.Cells(RowIndex, 7).Formula = "='Giá NC'!K" & iBangGiaRow + 1
                 Else
                   If MSVTStr = "" Then
                     DataStr = Rows(cni)("ThanhPhanHP")
@@ -343,11 +343,11 @@ Partial Module mExport_ChietTinh
 
 
               ElseIf NhomType.StartsWith("NhomVL") Then
-                eRow1 = FindVLRow(Rows(cni), iHMIndex)
-                If eRow1 > 0 Then
-                  WSCT.Cells(RowIndex, 4).Formula = "="" - "" & 'Giá VL'!E" & eRow1 + 1
-                  WSCT.Cells(RowIndex, 5).Formula = "='Giá VL'!F" & eRow1 + 1
-                  WSCT.Cells(RowIndex, 7).Formula = "='Giá VL'!V" & eRow1 + 1
+                iBangGiaRow = FindVLRow(Rows(cni), iHMIndex)
+                If iBangGiaRow > 0 Then
+                  WSCT.Cells(RowIndex, 4).Formula = "="" - "" & 'Giá VL'!E" & iBangGiaRow + 1
+                  WSCT.Cells(RowIndex, 5).Formula = "='Giá VL'!F" & iBangGiaRow + 1
+                  WSCT.Cells(RowIndex, 7).Formula = "='Giá VL'!V" & iBangGiaRow + 1
                 Else
                   If MSVTStr = "" Then
                     DataStr = Rows(cni)("ThanhPhanHP")
@@ -365,10 +365,10 @@ Partial Module mExport_ChietTinh
             ' Only machines found in the price sheet add to the three sub-cost sums. They use
             ' columns K, L and M of that sheet times G and I.
             If NhomType = "NhomM" Then
-              If eRow1 > 0 Then
-                GCTCongThucChoTP_Nguyengia &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & eRow1 + 1 & ")").Replace("z", RowIndex + 1)
-                GCTCongThucChoTP_May &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & eRow1 + 1 & ")").Replace("z", RowIndex + 1)
-                GCTCongThucChoTP_Nhienlieu &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & eRow1 + 1 & ")").Replace("z", RowIndex + 1)
+              If iBangGiaRow > 0 Then
+                GCTCongThucChoTP_Nguyengia &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                GCTCongThucChoTP_May &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                GCTCongThucChoTP_Nhienlieu &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
               End If
             End If
             RowIndex_NhomBuGia = -1
