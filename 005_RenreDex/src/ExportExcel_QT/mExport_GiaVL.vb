@@ -316,12 +316,12 @@ Module mExport_GiaVL
                 .Range("C5:C" & RowIndex + TempKeys.Length).NumberFormat = "@"
                 Dim GiaVT_CotTongCuoc(21) As Integer
                 Dim GiaVT_RowIndexCuocChuyen As String = ""
-                Dim HoopID As Integer = -1
+                Dim iHMIndex As Integer = -1
                 Dim L As Integer
 
                 For J = 0 To TempKeys.Length - 1
                     Dim VLItems() As String = Split(TempKeys(J), sp_iDataRow)
-                    HoopID = ToInt(Split(Map_TempKeys(TempKeys(J)), ";")(0), 0)
+                    iHMIndex = ToInt(Split(Map_TempKeys(TempKeys(J)), ";")(0), 0)
 
                     MSVT = VLItems(0)
                     TenVT = VLItems(1)
@@ -357,7 +357,7 @@ Module mExport_GiaVL
 
                     ' When this column letter is "AL", the freight cells are skipped and Giá HT
                     ' links straight to the Cước ô tô sheet below.
-                    GiaVT_RowIndexCuocChuyen = CuocOto_CotTongCuoc(HoopID)
+                    GiaVT_RowIndexCuocChuyen = CuocOto_CotTongCuoc(iHMIndex)
 
                     '-----------------------------------------
                     If GiaVT_RowIndexCuocChuyen <> "AL" Then
@@ -366,18 +366,18 @@ Module mExport_GiaVL
                             ' link only when the freight sheet has a matching row, and L + 1 gives
                             ' that row's sheet number.
                             .Cells(RowIndex, CotCuoc).Value = CuocOto
-                            L = CuocOto_Find(HoopID, MSVT, TenVT, DVTinh, CuocOto)
-                            GiaVT_RowIndexCuocChuyen = CuocOto_CotTongCuoc(HoopID)
+                            L = CuocOto_Find(iHMIndex, MSVT, TenVT, DVTinh, CuocOto)
+                            GiaVT_RowIndexCuocChuyen = CuocOto_CotTongCuoc(iHMIndex)
                             If L > 0 Then .Cells(RowIndex, CotCuoc).Formula = "='Cước ô tô'!" & GiaVT_RowIndexCuocChuyen & L + 1
 
                             .Cells(RowIndex, 13).Value = CuocSong
-                            L = CuocSong_Find(HoopID, MSVT, TenVT, DVTinh, CuocSong)
-                            GiaVT_RowIndexCuocChuyen = CuocSong_CotTongCuoc(HoopID)
+                            L = CuocSong_Find(iHMIndex, MSVT, TenVT, DVTinh, CuocSong)
+                            GiaVT_RowIndexCuocChuyen = CuocSong_CotTongCuoc(iHMIndex)
                             If L > 0 Then .Cells(RowIndex, 13).Formula = "='Cước sông'!" & GiaVT_RowIndexCuocChuyen & L + 1
 
                             .Cells(RowIndex, 15).Value = CuocPur
-                            L = CuocTC_Find(HoopID, MSVT, TenVT, DVTinh, CuocPur)
-                            GiaVT_RowIndexCuocChuyen = CuocTC_CotTongCuoc(HoopID)
+                            L = CuocTC_Find(iHMIndex, MSVT, TenVT, DVTinh, CuocPur)
+                            GiaVT_RowIndexCuocChuyen = CuocTC_CotTongCuoc(iHMIndex)
                             If L > 0 Then .Cells(RowIndex, 15).Formula = "='Cước TC'!" & GiaVT_RowIndexCuocChuyen & L + 1
 
                         ElseIf CachTinhGiaVL.Contains("NhapTay") Then
@@ -397,7 +397,7 @@ Module mExport_GiaVL
                     ' the one from CuocTC_CotTongCuoc.
                     If GiaVT_RowIndexCuocChuyen = "AL" Then
                         If CachTinhGiaVL.Contains("CuocVC") Then
-                            L = CuocOto_Find(HoopID, MSVT, TenVT, DVTinh, CuocOto)
+                            L = CuocOto_Find(iHMIndex, MSVT, TenVT, DVTinh, CuocOto)
                             iStr = "='Cước ô tô'!" & GiaVT_RowIndexCuocChuyen & L + 1
                         End If
                     Else
