@@ -197,9 +197,9 @@ Namespace ExportExcel_QT
                                     .HorizontalAlignment = HAlign.Right
                                 End With
                                 '------------------------------------------------------------------------------
-                                Dim kRi As DataRow = r0, mStri As String
+                                Dim mStri As String
                                 '-------------------------------------------------------------------------------------
-                                mStri = kRi("STT")
+                                mStri = r0("STT")
                                 mStr = Split(mStri, " ")
                                 ' STT is split on spaces. With more than two parts, the second
                                 ' part is the row key and the text after "a b - " is the
@@ -212,7 +212,7 @@ Namespace ExportExcel_QT
                                     ' key instead.
                                     KLQTstrRowIndex = Now.Ticks
                                 End If
-                                ThanhTien_NhomVT = kRi("ThanhTien")
+                                ThanhTien_NhomVT = r0("ThanhTien")
                                 kX.FromStr(1, 1, ThanhTien_NhomVT)
                                 ThanhTien_NhomVT = kX.Value
                                 FindTLRow(iHMIndex, KLQTstrRowIndex, KLQTMoTaCV, ThanhTien_NhomVT)
