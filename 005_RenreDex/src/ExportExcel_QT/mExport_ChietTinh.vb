@@ -357,7 +357,7 @@ Namespace ExportExcel_QT
 
 
                     Dim fKey As String = mNewKeys(0)
-                    Dim mSpSplx() As String
+                    Dim mSpSplit() As String
                     Dim currExcelTLRowIndex, MaxLtExcelTLRowIndex As Integer
 
                     MaxLtExcelTLRowIndex = 999999
@@ -366,9 +366,9 @@ Namespace ExportExcel_QT
                     ' GreatThanExcelTLRowIndex. For trailing values 5, 12 and 20 with a limit of 10, 12
                     ' is chosen. If none exceed the limit, the first sorted key is used.
                     For mi As Integer = 0 To mNewKeys.Length - 1
-                        mSpSplx = Split(mNewKeys(mi), sp_iDataRow)
-                        If mSpSplx.Length > 1 Then
-                            currExcelTLRowIndex = Converts.ToInt(mSpSplx(mSpSplx.Length - 1), 0)
+                        mSpSplit = Split(mNewKeys(mi), sp_iDataRow)
+                        If mSpSplit.Length > 1 Then
+                            currExcelTLRowIndex = Converts.ToInt(mSpSplit(mSpSplit.Length - 1), 0)
                             If currExcelTLRowIndex > GreatThanExcelTLRowIndex Then
                                 If currExcelTLRowIndex < MaxLtExcelTLRowIndex Then
                                     MaxLtExcelTLRowIndex = currExcelTLRowIndex
