@@ -143,8 +143,8 @@ Module mExport_CuocTC
             If HMData Is Nothing Then Return False
             If Not Converts.ToStr(HMData.DatasInfos("GridGiaVL")).Contains("CuocVC") Then Return False
 
-            Dim rRowHead As Color = Color.FromArgb(CType(CType(238, Byte), Integer), CType(CType(238, Byte), Integer), CType(CType(238, Byte), Integer))
-            Dim rRowHead2 As Color = Color.FromArgb(CType(CType(200, Byte), Integer), CType(CType(200, Byte), Integer), CType(CType(200, Byte), Integer))
+            Dim rRowHead As Color = Color.FromArgb(238, 238, 238)
+            Dim rRowHead2 As Color = Color.FromArgb(200, 200, 200)
 
             Dim GridGIaVL As DataTable = HMData.Datas("GridCuocBo")
             Dim StrHash As New StringHash(DeCompressString(CStr(HMData.DatasInfos("GridCuocBo")), ""))
