@@ -20,7 +20,7 @@ Module mGetStandard_ETA
         GC.SuppressFinalize(bytedecompress) : bytedecompress = Nothing
         If data Is Nothing Then Return Nothing
 
-        Dim str As String = System.Text.Encoding.UTF8.GetString(CType(data, Byte()))
+        Dim str As String = System.Text.Encoding.UTF8.GetString(data)
         data = Nothing
         If str = "" Then Return Nothing
 
