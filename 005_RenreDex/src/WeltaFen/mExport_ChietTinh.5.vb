@@ -463,8 +463,8 @@ Namespace WeltaFen
                             ' carry over into the next group.
                             CongThucPhanTramCP = ""
                             GridChietTinh_Nguyenlieu_RowIndex = -1
-                            Dim _tp1 As String = Converts.ToStr(WSfr.Cells(RowIndex, 5).Value, "")
-                            If _tp1 <> "" AndAlso Not KyHieu_RowIndexMap.ContainsKey(_tp1) Then KyHieu_RowIndexMap.Add(_tp1, RowIndex)
+                            Dim sKyHieu As String = Converts.ToStr(WSfr.Cells(RowIndex, 5).Value, "")
+                            If sKyHieu <> "" AndAlso Not KyHieu_RowIndexMap.ContainsKey(sKyHieu) Then KyHieu_RowIndexMap.Add(sKyHieu, RowIndex)
                             RowIndex_NhomBuGia = -1
                         Case "VT"
                             iBangGiaRow = -1
