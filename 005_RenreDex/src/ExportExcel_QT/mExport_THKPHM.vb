@@ -423,7 +423,7 @@ Module mExport_THKPHM
         ' ByValue puts the cell value in, ChoDienGiai builds a text formula for the description,
         ' and otherwise a plain cell reference is used.
         If Formula = "" Then Return ""
-        Dim ir As Integer = CInt(GetNameRow(WBV.ActiveWorkbook, "StartInfo_MauTHKPHM", -1))
+        Dim ir As Integer = GetNameRow(WBV.ActiveWorkbook, "StartInfo_MauTHKPHM", -1)
         If ir < 0 Then ir = 56 ' 'kn..Note Chinh chi muc cua Name StartInfo_THKPHM khi thay doi File Mau
         If ir = -1 Then Return Formula
 
@@ -666,7 +666,7 @@ Module mExport_THKPHM
             If Delta Then MsgBox("whspxz.4")
 
             'Tim Dong Bat dau Cong thuc HSCP
-            Dim ir As Integer = CInt(GetNameRow(WB, "StartInfo_MauTHKPHM", -1))
+            Dim ir As Integer = GetNameRow(WB, "StartInfo_MauTHKPHM", -1)
             If ir <= 0 Then ir = 56
 
             st = 2
