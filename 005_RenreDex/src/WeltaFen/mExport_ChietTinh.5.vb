@@ -657,28 +657,28 @@ Namespace WeltaFen
                             ' row, so the last one leaves it summing the whole block. Example:
                             ' RowIndex_NhomBuGia=40, RowIndex=43 gives "=SUM(J42:J44)".
                             If RowIndex_NhomBuGia > 0 Then
-                                Dim vt_giatri As String = ""
+                                Dim sTHM As String = ""
                                 Dim THMRowIndex As Integer
 
                                 If GridChietTinh_Nguyenlieu_RowIndex > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & MaCongViec & ">" & TienLuong_TLinhRowIndex) Then
                                     THMRowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & MaCongViec & ">" & TienLuong_TLinhRowIndex)
                                     If THMRowIndex > 0 Then
-                                        vt_giatri = "+PRODUCT(G" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";I" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
+                                        sTHM = "+PRODUCT(G" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";I" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                     End If
                                 End If
 
-                                WSfr.Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & (RowIndex_NhomBuGia + 2) & ":J" & (RowIndex + 1) & ")" & vt_giatri
+                                WSfr.Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & (RowIndex_NhomBuGia + 2) & ":J" & (RowIndex + 1) & ")" & sTHM
                             End If
                         Case "NhomBuGia1"
                             RowIndex_NhomBuGia = RowIndex
                             Dim sHgia As String = Converts.ToStr(WSfr.Cells(RowIndex, 4).Value, "")
                             If sHgia <> "" Then
-                                Dim vt_giatri As String = ""
+                                Dim sTHM As String = ""
                                 Dim THMRowIndex As Integer
                                 If GridChietTinh_Nguyenlieu_RowIndex > 0 AndAlso mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & MaCongViec & ">" & TienLuong_TLinhRowIndex) Then
                                     THMRowIndex = mExport_THM.THM_CVMap(iHMIndex & ">" & MaCongViec & ">" & TienLuong_TLinhRowIndex)
                                     If THMRowIndex > 0 Then
-                                        vt_giatri = "+PRODUCT(G" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";I" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
+                                        sTHM = "+PRODUCT(G" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";I" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                     End If
                                 End If
                                 sHgia = sHgia.ToLower()
@@ -686,14 +686,14 @@ Namespace WeltaFen
                                 ' appended to the chosen sum.
                                 If sHgia.Contains("nguyên giá") Then
                                     If GCTCongThucChoTP_Nguyengia <> "" Then
-                                        WSfr.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & vt_giatri
+                                        WSfr.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & sTHM
                                     End If
                                 ElseIf sHgia.Contains("lái") Then
                                     If GCTCongThucChoTP_May <> "" Then
-                                        WSfr.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & vt_giatri
+                                        WSfr.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & sTHM
                                     End If
                                 ElseIf sHgia.Contains("nhiên liệu") AndAlso GCTCongThucChoTP_Nhienlieu <> "" Then
-                                    WSfr.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & vt_giatri
+                                    WSfr.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & sTHM
                                 End If
                             End If
                         Case "NhomBuGia"
