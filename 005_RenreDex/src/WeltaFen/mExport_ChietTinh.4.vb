@@ -537,18 +537,18 @@ Partial Module mExport_ChietTinh
                         ' last row of the group therefore leaves the sum over all of its rows,
                         ' plus the THM term when there is a percentage row.
                         If RowIndex_NhomBuGia > 0 Then
-                            Dim sFMMore As String = ""
+                            Dim sTHM As String = ""
                             Dim iTHMRow As Integer
                             If iVLTHTB > 0 Then
                                 If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sMSCongViec & ">" & SoThuTuTL) Then
                                     iTHMRow = mExport_THM.THM_CVMap(iHMIndex & ">" & sMSCongViec & ">" & SoThuTuTL)
                                     If iTHMRow > 0 Then
-                                        sFMMore = "+PRODUCT(" & "G" & (iVLTHTB + 1).ToString & ";" & "I" & (iVLTHTB + 1).ToString & ";" & "THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
+                                        sTHM = "+PRODUCT(" & "G" & (iVLTHTB + 1).ToString & ";" & "I" & (iVLTHTB + 1).ToString & ";" & "THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
                                     End If
                                 End If
                             End If
 
-                            WSt.Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & (RowIndex_NhomBuGia + 2).ToString & ":J" & (RowIndex + 1).ToString & ")" & sFMMore
+                            WSt.Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & (RowIndex_NhomBuGia + 2).ToString & ":J" & (RowIndex + 1).ToString & ")" & sTHM
 
                         End If
 
@@ -563,12 +563,12 @@ Partial Module mExport_ChietTinh
                             Exit Select
                         End If
 
-                        Dim sFMMore As String = ""
+                        Dim sTHM As String = ""
                         If iVLTHTB > 0 Then
                             If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sMSCongViec & ">" & SoThuTuTL) Then
                                 Dim iTHMRow As Integer = mExport_THM.THM_CVMap(iHMIndex & ">" & sMSCongViec & ">" & SoThuTuTL)
                                 If iTHMRow > 0 Then
-                                    sFMMore = "+PRODUCT(" & "G" & (iVLTHTB + 1).ToString & ";" & "I" & (iVLTHTB + 1).ToString & ";" & "THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
+                                    sTHM = "+PRODUCT(" & "G" & (iVLTHTB + 1).ToString & ";" & "I" & (iVLTHTB + 1).ToString & ";" & "THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
                                 End If
                             End If
                         End If
@@ -577,13 +577,13 @@ Partial Module mExport_ChietTinh
 
                         If sBGText.Contains("nguyên giá") Then
                             If GCTCongThucChoTP_Nguyengia = "" Then Exit Select
-                            WSt.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & sFMMore
+                            WSt.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nguyengia.Substring(1) & sTHM
                         ElseIf sBGText.Contains("lái") Then
                             If GCTCongThucChoTP_May = "" Then Exit Select
-                            WSt.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & sFMMore
+                            WSt.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_May.Substring(1) & sTHM
                         ElseIf sBGText.Contains("nhiên liệu") Then
                             If GCTCongThucChoTP_Nhienlieu = "" Then Exit Select
-                            WSt.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & sFMMore
+                            WSt.Cells(RowIndex, 9).Formula = "=" & GCTCongThucChoTP_Nhienlieu.Substring(1) & sTHM
                         End If
 
 
