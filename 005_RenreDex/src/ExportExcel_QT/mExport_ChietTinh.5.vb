@@ -389,12 +389,12 @@ Namespace ExportExcel_QT
                                     GoTo Lap_k
                                 End If
                                 If Formula.Contains("THM") Then
-                                    Dim _Formula2 As String = ""
+                                    Dim ChenhLechTHMFormula As String = ""
                                     If RowIndex_HM_TH_AbsNganCachID > 0 Then
                                         If THM_CVMap.ContainsKey(iHMIndex & ">" & KLQTstrRowIndex & ">" & RowIndex_TL) Then
-                                            Dim _RowIndex_THM_r As Integer = THM_CVMap(iHMIndex & ">" & KLQTstrRowIndex & ">" & RowIndex_TL)
-                                            If _RowIndex_THM_r > 0 Then
-                                                _Formula2 = "+PRODUCT(G" & (RowIndex_HM_TH_AbsNganCachID + 1) & ";I" & (RowIndex_HM_TH_AbsNganCachID + 1) & ";THM!Xz-THM!Rz".Replace("z", _RowIndex_THM_r + 1) & ")"
+                                            Dim THMRowIndex As Integer = THM_CVMap(iHMIndex & ">" & KLQTstrRowIndex & ">" & RowIndex_TL)
+                                            If THMRowIndex > 0 Then
+                                                ChenhLechTHMFormula = "+PRODUCT(G" & (RowIndex_HM_TH_AbsNganCachID + 1) & ";I" & (RowIndex_HM_TH_AbsNganCachID + 1) & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                             End If
                                         End If
                                     End If
@@ -411,7 +411,7 @@ Namespace ExportExcel_QT
                                         If Formula.StartsWith("+") Then Formula = Formula.Substring(1)
                                         Formula = "=" & Formula
                                     End If
-                                    Formula &= _Formula2
+                                    Formula &= ChenhLechTHMFormula
                                 ElseIf Formula.Contains("'Giá ca máy'!K") Then
                                     Formula = FormulaGia0
                                     If Formula.StartsWith("+") Then Formula = Formula.Substring(1)
