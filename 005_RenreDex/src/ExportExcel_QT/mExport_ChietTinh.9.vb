@@ -466,18 +466,18 @@ Namespace ExportExcel_QT
                                     Dim sFormul_thuebao As String = ""
 
                                     If ThietBiIndex_foThueVAT > 0 Then
-                                        Dim mTBiIdx = 0
+                                        Dim THMRowIndex = 0
 
                                         If THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV & ">" & iGrand) Then
 
-                                            mTBiIdx = THM_CVMap.Item(iHMIndex & ">" & MSCV & ">" & iGrand)
+                                            THMRowIndex = THM_CVMap.Item(iHMIndex & ">" & MSCV & ">" & iGrand)
 
-                                            If mTBiIdx > 0 Then
+                                            If THMRowIndex > 0 Then
 
                                                 'Ap %
                                                 sFormul_thuebao = "+PRODUCT(G" & ThietBiIndex_foThueVAT + 1 & _
                                                                   ";I" & ThietBiIndex_foThueVAT + 1 & _
-                                                                  ";THM!Xz-THM!Rz".Replace("z", mTBiIdx + 1) & ")"
+                                                                  ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
 
                                             End If
 
@@ -512,18 +512,18 @@ Namespace ExportExcel_QT
                                 Dim sFormul_thuebao As String = ""
 
                                 If ThietBiIndex_foThueVAT > 0 Then
-                                    Dim mTBiIdx = 0
+                                    Dim THMRowIndex = 0
 
                                     If THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV & ">" & iGrand) Then
 
-                                        mTBiIdx = THM_CVMap.Item(iHMIndex & ">" & MSCV & ">" & iGrand)
+                                        THMRowIndex = THM_CVMap.Item(iHMIndex & ">" & MSCV & ">" & iGrand)
 
-                                        If mTBiIdx > 0 Then
+                                        If THMRowIndex > 0 Then
 
                                             'Ap %
                                             sFormul_thuebao = "+PRODUCT(G" & ThietBiIndex_foThueVAT + 1 & _
                                                               ";I" & ThietBiIndex_foThueVAT + 1 & _
-                                                              ";THM!Xz-THM!Rz".Replace("z", mTBiIdx + 1) & ")"
+                                                              ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
 
                                         End If
 
@@ -574,18 +574,18 @@ Namespace ExportExcel_QT
                                 Dim sFormul_thuebao As String = ""
 
                                 If ThietBiIndex_foThueVAT > 0 Then
-                                    Dim mTBiIdx = 0
+                                    Dim THMRowIndex = 0
 
                                     If THM_CVMap.ContainsKey(iHMIndex & ">" & MSCV & ">" & iGrand) Then
 
-                                        mTBiIdx = THM_CVMap.Item(iHMIndex & ">" & MSCV & ">" & iGrand)
+                                        THMRowIndex = THM_CVMap.Item(iHMIndex & ">" & MSCV & ">" & iGrand)
 
-                                        If mTBiIdx > 0 Then
+                                        If THMRowIndex > 0 Then
 
                                             'Ap %
                                             sFormul_thuebao = "+PRODUCT(G" & ThietBiIndex_foThueVAT + 1 & _
                                                               ";I" & ThietBiIndex_foThueVAT + 1 & _
-                                                              ";THM!Xz-THM!Rz".Replace("z", mTBiIdx + 1) & ")"
+                                                              ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
 
                                         End If
 
