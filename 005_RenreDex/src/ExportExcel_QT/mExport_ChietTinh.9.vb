@@ -102,7 +102,7 @@ Namespace ExportExcel_QT
                     Dim sTLrowid As Integer = -1
                     Dim ThietBiIndex_foThueVAT As Integer = -1
 
-                    Dim sGiaVT As String = ""
+                    Dim CongThucPhanTramCP As String = ""
 
                     Dim ChiTietNguyenGia As String = ""
                     Dim ChiTietGiaNC As String = ""
@@ -325,7 +325,7 @@ Namespace ExportExcel_QT
                                 ' Cleared for every group, so a percentage line never reaches an
                                 ' earlier group's items. The equipment term needs a new Z...999
                                 ' line in this group.
-                                sGiaVT = ""
+                                CongThucPhanTramCP = ""
                                 ThietBiIndex_foThueVAT = -1
 
 
@@ -347,18 +347,18 @@ Namespace ExportExcel_QT
                                 VT1RowIndex = -1
 
                                 ' Every other item in the group appends its own G*H term to
-                                ' sGiaVT. A Z...999 line therefore covers only the items above it,
+                                ' CongThucPhanTramCP. A Z...999 line therefore covers only the items above it,
                                 ' never the ones below.
                                 If MSVT.StartsWith("Z") And MSVT.EndsWith("999") Then
 
                                     .Cells(RowIndex, 7).Formula = "=" & "(0)/100"
 
-                                    If sGiaVT.Length >= 2 Then
-                                        ' sGiaVT holds terms such as "+G12*H12+G13*H13".
+                                    If CongThucPhanTramCP.Length >= 2 Then
+                                        ' CongThucPhanTramCP holds terms such as "+G12*H12+G13*H13".
                                         ' Substring(1) drops the leading plus, giving
                                         ' "=(G12*H12+G13*H13)/100", so this line is priced as a
                                         ' percentage of the items listed above it.
-                                        .Cells(RowIndex, 7).Formula = "=" & "(" & sGiaVT.Substring(1) & ")/100"
+                                        .Cells(RowIndex, 7).Formula = "=" & "(" & CongThucPhanTramCP.Substring(1) & ")/100"
 
                                     End If
 
@@ -369,7 +369,7 @@ Namespace ExportExcel_QT
                                 Else
 
                                     'Gia Tong Hop
-                                    sGiaVT += "+Gz*Hz".Replace("z", CStr(RowIndex + 1))
+                                    CongThucPhanTramCP += "+Gz*Hz".Replace("z", CStr(RowIndex + 1))
 
                                     If loaiphi = "NhomM" Then
 
