@@ -684,14 +684,14 @@ Partial Module mExport_ChietTinh
                         End If
 
                         If RowIndex_NhomBuGia > 0 Then
-                            Dim ChiTiet_NC14_TLinx_Mult As String = ""
+                            Dim ChenhLechTHMFormula As String = ""
                             Dim NC14 As Integer
 
                             If LineK_NC_Insert > 0 Then
                                 If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sCVKey & ">" & CurrentTLInx) Then
                                     NC14 = mExport_THM.THM_CVMap(iHMIndex & ">" & sCVKey & ">" & CurrentTLInx)
                                     If NC14 > 0 Then
-                                        ChiTiet_NC14_TLinx_Mult = "+PRODUCT(G" & (LineK_NC_Insert + 1).ToString & ";I" & (LineK_NC_Insert + 1).ToString & ";THM!Xz-THM!Rz".Replace("z", NC14 + 1) & ")"
+                                        ChenhLechTHMFormula = "+PRODUCT(G" & (LineK_NC_Insert + 1).ToString & ";I" & (LineK_NC_Insert + 1).ToString & ";THM!Xz-THM!Rz".Replace("z", NC14 + 1) & ")"
                                     End If
                                 End If
                             End If
@@ -700,35 +700,35 @@ Partial Module mExport_ChietTinh
                             ' current row. Example: header at zero-based 60 and current row 63
                             ' gives =SUM(J62:J64). The extra THM term is added only when a Z…999
                             ' row was seen in this group.
-                            sSheet.Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & (RowIndex_NhomBuGia + 2).ToString & ":J" & (RowIndex + 1).ToString & ")" & ChiTiet_NC14_TLinx_Mult
+                            sSheet.Cells(RowIndex_NhomBuGia, 9).Formula = "=SUM(J" & (RowIndex_NhomBuGia + 2).ToString & ":J" & (RowIndex + 1).ToString & ")" & ChenhLechTHMFormula
                         End If
 
                     Case "NhomBuGia1"
                         RowIndex_NhomBuGia = RowIndex
                         sKey = BrameNix.Converts.ToStr(sSheet.Cells(RowIndex, 4).Value, "")
                         If sKey <> "" Then
-                            Dim ChiTiet_NC14_TLinx_Mult As String = ""
+                            Dim ChenhLechTHMFormula As String = ""
                             Dim NC14 As Integer
 
                             If LineK_NC_Insert > 0 Then
                                 If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sCVKey & ">" & CurrentTLInx) Then
                                     NC14 = mExport_THM.THM_CVMap(iHMIndex & ">" & sCVKey & ">" & CurrentTLInx)
                                     If NC14 > 0 Then
-                                        ChiTiet_NC14_TLinx_Mult = "+PRODUCT(G" & (LineK_NC_Insert + 1).ToString & ";I" & (LineK_NC_Insert + 1).ToString & ";THM!Xz-THM!Rz".Replace("z", NC14 + 1) & ")"
+                                        ChenhLechTHMFormula = "+PRODUCT(G" & (LineK_NC_Insert + 1).ToString & ";I" & (LineK_NC_Insert + 1).ToString & ";THM!Xz-THM!Rz".Replace("z", NC14 + 1) & ")"
                                     End If
                                 End If
                             End If
                             sKey = sKey.ToLower
                             If sKey.Contains("nguyên giá") Then
                                 If ChiTietNguyenGia <> "" Then
-                                    sSheet.Cells(RowIndex, 9).Formula = "=" & ChiTietNguyenGia.Substring(1) & ChiTiet_NC14_TLinx_Mult
+                                    sSheet.Cells(RowIndex, 9).Formula = "=" & ChiTietNguyenGia.Substring(1) & ChenhLechTHMFormula
                                 End If
                             ElseIf sKey.Contains("lái") Then
                                 If ChiTietGiaNC <> "" Then
-                                    sSheet.Cells(RowIndex, 9).Formula = "=" & ChiTietGiaNC.Substring(1) & ChiTiet_NC14_TLinx_Mult
+                                    sSheet.Cells(RowIndex, 9).Formula = "=" & ChiTietGiaNC.Substring(1) & ChenhLechTHMFormula
                                 End If
                             ElseIf sKey.Contains("nhiên liệu") AndAlso ChiTietNhienLieu <> "" Then
-                                sSheet.Cells(RowIndex, 9).Formula = "=" & ChiTietNhienLieu.Substring(1) & ChiTiet_NC14_TLinx_Mult
+                                sSheet.Cells(RowIndex, 9).Formula = "=" & ChiTietNhienLieu.Substring(1) & ChenhLechTHMFormula
                             End If
                         End If
 
