@@ -44,7 +44,7 @@ Namespace ExportExcel_QT
                     ' total formulas skip any group still at -1.
                     Dim RowIndex_NhomVL As Integer = -1, RowIndex_NhomVLP As Integer = -1, RowIndex_NhomNC As Integer = -1, RowIndex_NhomM As Integer = -1, HSCP_hsTTPK_RI As Integer = -1
                     Dim cVTh_NhomVTMode As String = "VL"
-                    Dim RowIndex_HM_BT3 As Integer = -1, RowIndex_RN As Integer = -1, RowIndex_HM_TH_AbsNganCachID As Integer = -1
+                    Dim iBangGiaRow As Integer = -1, iPTVTRow As Integer = -1, RowIndex_HM_TH_AbsNganCachID As Integer = -1
                     Dim FormulaVT As String = "", FormulaGia0 As String = "", FormulaGiaNC As String = "", FormulaGiaM As String = ""
                     Dim RowIndex_HM_NhomVT As Integer = -1, RowIndex_BT4 As Integer = -1
                     Dim RowIndexF As Integer = 0
@@ -272,18 +272,18 @@ Namespace ExportExcel_QT
                                 RowIndex_HM_NhomVT = RowIndex
                                 RowIndex_HM_TH_AbsNganCachID = -1
                             Case "VT"
-                                RowIndex_HM_BT3 = -1
-                                RowIndex_RN = FindPTVTRow(r0, iHMIndex, RowIndex_HM)
-                                If RowIndex_RN > 0 Then
+                                iBangGiaRow = -1
+                                iPTVTRow = FindPTVTRow(r0, iHMIndex, RowIndex_HM)
+                                If iPTVTRow > 0 Then
                                     ' The norm in G is linked to PTVT column G when a matching row
                                     ' is found. Otherwise G keeps the copied value.
-                                    .Cells(RowIndex, 6).Formula = "=PTVT!G" & RowIndex_RN + 1
+                                    .Cells(RowIndex, 6).Formula = "=PTVT!G" & iPTVTRow + 1
                                 End If
                                 With .Cells(RowIndex, 6)
                                     .NumberFormat = "###,##0.0000"
                                 End With
 
-                                RowIndex_HM_BT3 = -1
+                                iBangGiaRow = -1
                                 ' An item code of the form Z…999 is priced as a percentage of the
                                 ' items above it in the same group. For example, with items on
                                 ' rows 12 and 13, H becomes =(G12*H12+G13*H13)/100.
@@ -304,29 +304,29 @@ Namespace ExportExcel_QT
                                     '------------------------------------------------------------------------
                                     FormulaVT &= "+Gz*Hz".Replace("z", RowIndex + 1)
                                     If cVTh_NhomVTMode = "NhomM" Then
-                                        RowIndex_HM_BT3 = FindMRow(r0, iHMIndex)
-                                        If RowIndex_HM_BT3 > 0 Then
+                                        iBangGiaRow = FindMRow(r0, iHMIndex)
+                                        If iBangGiaRow > 0 Then
                                             ' When a price row is found, E shows " - " plus the
                                             ' name from the price sheet, F takes the unit and H
                                             ' takes the price. Machine prices use column J when
                                             ' CoBuGiaCM is set, otherwise O.
-                                            .Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá Máy'!E" & RowIndex_HM_BT3 + 1
-                                            .Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & RowIndex_HM_BT3 + 1
-                                            .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & RowIndex_HM_BT3 + 1
+                                            .Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá Máy'!E" & iBangGiaRow + 1
+                                            .Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & iBangGiaRow + 1
+                                            .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & iBangGiaRow + 1
                                         End If
                                     ElseIf cVTh_NhomVTMode = "NhomNC" Then
-                                        RowIndex_HM_BT3 = FindNCRow(r0, iHMIndex)
-                                        If RowIndex_HM_BT3 > 0 Then
-                                            .Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá NC'!E" & RowIndex_HM_BT3 + 1
-                                            .Cells(RowIndex, 5).Formula = "='Giá NC'!F" & RowIndex_HM_BT3 + 1
-                                            .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & RowIndex_HM_BT3 + 1
+                                        iBangGiaRow = FindNCRow(r0, iHMIndex)
+                                        If iBangGiaRow > 0 Then
+                                            .Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá NC'!E" & iBangGiaRow + 1
+                                            .Cells(RowIndex, 5).Formula = "='Giá NC'!F" & iBangGiaRow + 1
+                                            .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & iBangGiaRow + 1
                                         End If
                                     ElseIf cVTh_NhomVTMode.StartsWith("NhomVL") Then
-                                        RowIndex_HM_BT3 = FindVLRow(r0, iHMIndex)
-                                        If RowIndex_HM_BT3 > 0 Then
-                                            .Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá VL'!E" & RowIndex_HM_BT3 + 1
-                                            .Cells(RowIndex, 5).Formula = "='Giá VL'!F" & RowIndex_HM_BT3 + 1
-                                            .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & RowIndex_HM_BT3 + 1
+                                        iBangGiaRow = FindVLRow(r0, iHMIndex)
+                                        If iBangGiaRow > 0 Then
+                                            .Cells(RowIndex, 4).Formula = "=" & Chr(34) & " - " & Chr(34) & " & 'Giá VL'!E" & iBangGiaRow + 1
+                                            .Cells(RowIndex, 5).Formula = "='Giá VL'!F" & iBangGiaRow + 1
+                                            .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & iBangGiaRow + 1
                                         End If
                                     End If
                                 End If
@@ -339,12 +339,12 @@ Namespace ExportExcel_QT
                                 .Cells(RowIndex, 9).Formula = "=PRODUCT(Gz;Hz;Iz)".Replace("z", RowIndex + 1)
                                 ' Only machine items with a found 'Giá Máy' row feed the three
                                 ' component totals below. All other items go straight to Lap_k.
-                                If (cVTh_NhomVTMode = "NhomM" AndAlso RowIndex_HM_BT3 > 0) = False Then
+                                If (cVTh_NhomVTMode = "NhomM" AndAlso iBangGiaRow > 0) = False Then
                                     GoTo Lap_k
                                 End If
-                                FormulaGia0 &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & RowIndex_HM_BT3 + 1 & ")").Replace("z", RowIndex + 1)
-                                FormulaGiaNC &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & RowIndex_HM_BT3 + 1 & ")").Replace("z", RowIndex + 1)
-                                FormulaGiaM &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & RowIndex_HM_BT3 + 1 & ")").Replace("z", RowIndex + 1)
+                                FormulaGia0 &= ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                FormulaGiaNC &= ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                FormulaGiaM &= ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
                             Case "BuGia"
                                 ' Price-supplement rows are filled only when CoBuGiaCM is set, and
                                 ' only when column E has text.
