@@ -61,7 +61,7 @@ Partial Module mExport_ChietTinh
             Dim CurrentNhomVTBeginRow As Integer = -1 '---Dòng bắt đầu của nhóm VT ở đó. Bao gồm cả dòng tiêu đề
             Dim CurrentNhomKey As String = "VL"
             Dim GiaRowInx As Integer = -1
-            Dim INXLR_M As Integer = -1
+            Dim iPTVTRow As Integer = -1
             Dim CurrentTLRows As String = ""
             Dim INXLR_VT As Integer = -1
             Dim LineK_NC_Insert As Integer = -1
@@ -479,11 +479,11 @@ Partial Module mExport_ChietTinh
 
                     Case "VT"
                         GiaRowInx = -1
-                        INXLR_M = FindPTVTRow(SortedRows(sI), iHMIndex, INXLR_VT)
+                        iPTVTRow = FindPTVTRow(SortedRows(sI), iHMIndex, INXLR_VT)
                         ' Item rows link G to the PTVT row. If none is found, G is coloured as an
                         ' error, unless the item is under a TH work item or priced "theo đơn giá".
-                        If INXLR_M > 0 Then
-                            sSheet.Cells(RowIndex, 6).Formula = "=PTVT!G" & (INXLR_M + 1).ToString
+                        If iPTVTRow > 0 Then
+                            sSheet.Cells(RowIndex, 6).Formula = "=PTVT!G" & (iPTVTRow + 1).ToString
                         ElseIf Not lIsTH AndAlso Not BrameNix.Converts.ToStr(SortedRows(sI)("ThanhPhanHP"), "").Contains("theo đơn giá") Then
                             sSheet.Cells(RowIndex, 6).Interior.Color = AppMain.ErrorCellColor
                         End If
