@@ -95,7 +95,7 @@ Namespace ExportExcel_QT
 
                     Dim loaiphi As String = "VL" '"NhomVL"
 
-                    Dim VT1RowIndex As Integer = -1
+                    Dim iBangGiaRow As Integer = -1
                     Dim PTVT_RowIndex As Integer = -1
 
                     Dim sTL As String = ""
@@ -331,7 +331,7 @@ Namespace ExportExcel_QT
 
                             Case "VT" 'Vat Tu
 
-                                VT1RowIndex = -1
+                                iBangGiaRow = -1
 
                                 PTVT_RowIndex = FindPTVTRow(RS(iR), iHMIndex, sTLrowid)
                                 If PTVT_RowIndex > 0 Then
@@ -344,7 +344,7 @@ Namespace ExportExcel_QT
 
                                 .Cells(RowIndex, 6).NumberFormat = "###,##0.0000"
 
-                                VT1RowIndex = -1
+                                iBangGiaRow = -1
 
                                 ' Every other item in the group appends its own G*H term to
                                 ' CongThucPhanTramCP. A Z...999 line therefore covers only the items above it,
@@ -373,30 +373,30 @@ Namespace ExportExcel_QT
 
                                     If loaiphi = "NhomM" Then
 
-                                        VT1RowIndex = FindMRow(RS(iR), iHMIndex)
+                                        iBangGiaRow = FindMRow(RS(iR), iHMIndex)
 
-                                        If VT1RowIndex > 0 Then
+                                        If iBangGiaRow > 0 Then
 
-                                            .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & VT1RowIndex + 1
+                                            .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & iBangGiaRow + 1
 
                                         End If
 
                                     ElseIf loaiphi = "NhomNC" Then
 
-                                        VT1RowIndex = FindNCRow(RS(iR), iHMIndex)
+                                        iBangGiaRow = FindNCRow(RS(iR), iHMIndex)
 
-                                        If VT1RowIndex > 0 Then
+                                        If iBangGiaRow > 0 Then
 
-                                            .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & VT1RowIndex + 1
+                                            .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & iBangGiaRow + 1
 
                                         End If
 
                                     ElseIf loaiphi.StartsWith("NhomVL") Then
-                                        VT1RowIndex = FindVLRow(RS(iR), iHMIndex)
+                                        iBangGiaRow = FindVLRow(RS(iR), iHMIndex)
 
-                                        If VT1RowIndex > 0 Then
+                                        If iBangGiaRow > 0 Then
 
-                                            .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & VT1RowIndex + 1
+                                            .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & iBangGiaRow + 1
 
                                         End If
 
@@ -410,11 +410,11 @@ Namespace ExportExcel_QT
 
 
                                 If loaiphi = "NhomM" Then
-                                    If VT1RowIndex > 0 Then
+                                    If iBangGiaRow > 0 Then
 
-                                        ChiTietNguyenGia += ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & VT1RowIndex + 1 & ")").Replace("z", RowIndex + 1)
-                                        ChiTietGiaNC += ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & VT1RowIndex + 1 & ")").Replace("z", RowIndex + 1)
-                                        hsTM += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & VT1RowIndex + 1 & ")").Replace("z", RowIndex + 1)
+                                        ChiTietNguyenGia += ("+PRODUCT(Gz;Iz;'Giá Máy'!K" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                        ChiTietGiaNC += ("+PRODUCT(Gz;Iz;'Giá Máy'!L" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
+                                        hsTM += ("+PRODUCT(Gz;Iz;'Giá Máy'!M" & iBangGiaRow + 1 & ")").Replace("z", RowIndex + 1)
 
                                     End If
 
