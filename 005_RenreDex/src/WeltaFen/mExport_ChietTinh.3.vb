@@ -77,7 +77,7 @@ Partial Module mExport_ChietTinh
 
                 ' Rows are taken in RowIndex order because group state carries from one row to the
                 ' next.
-                Dim rNhomMVL() As DataRow = Data14.Select("", "RowIndex")
+                Dim SortedRows() As DataRow = Data14.Select("", "RowIndex")
                 Dim STTopRow As Integer = RowIndex
                 Dim CVTopRow As Integer = -1
                 Dim tlTT_TLRows As String = ""
@@ -108,21 +108,21 @@ Partial Module mExport_ChietTinh
 
                 Dim SoThuTuTL As Integer = -1
 
-                For i As Integer = 0 To rNhomMVL.Length - 1
+                For i As Integer = 0 To SortedRows.Length - 1
 
                     ' NhomVTPrev keeps the previous row's group, which EndNhomVT closes and the
                     ' coefficient chaining checks.
                     NhomVTPrev = NhomVT
-                    NhomVT = rNhomMVL(i).Item("Nhom")
-                    Dim RowIndexi As Integer = rNhomMVL(i).Item("RowIndex")
+                    NhomVT = SortedRows(i).Item("Nhom")
+                    Dim RowIndexi As Integer = SortedRows(i).Item("RowIndex")
 
-                    tlTT_MSVT = rNhomMVL(i).Item("MSVT")
+                    tlTT_MSVT = SortedRows(i).Item("MSVT")
 
 
-                    cell = New MiraLio.WelroVan.Range(1, 1, ToStr(rNhomMVL(i).Item("MSCV")))
+                    cell = New MiraLio.WelroVan.Range(1, 1, ToStr(SortedRows(i).Item("MSCV")))
                     sItemCode = ToStr(cell.Value).Trim
                     If sItemCode.Trim.StartsWith("#") Then
-                        cell = New MiraLio.WelroVan.Range(1, 1, ToStr(rNhomMVL(i).Item("ThanhPhanHP")))
+                        cell = New MiraLio.WelroVan.Range(1, 1, ToStr(SortedRows(i).Item("ThanhPhanHP")))
                         sItemCode = cell.Value
                         With .Range(RowIndex, 1, RowIndex, 9)
                             .Merge()
@@ -135,7 +135,7 @@ Partial Module mExport_ChietTinh
                         ' The first ten data columns are copied into A to J. Later cases overwrite
                         ' some of them with formulas.
                         For ic As Integer = 0 To 9
-                            sItemCode = CType(rNhomMVL(i).Item(ic), String)
+                            sItemCode = CType(SortedRows(i).Item(ic), String)
                             cell.FromStr(1, 1, sItemCode)
                             .Cells(RowIndex, ic).Value = cell.Value
 
@@ -191,8 +191,8 @@ Partial Module mExport_ChietTinh
                             Case "CV"
                                 KyHieu_RowIndexMap.Clear()
 
-                                tlTT_TLRows = rNhomMVL(i).Item("TLRows")
-                                tlTT_StartChietTinhRow = FindTLRow(rNhomMVL(i), iHMIndex, tlTT_TLRows, tlTT_StartChietTinhRow, True)
+                                tlTT_TLRows = SortedRows(i).Item("TLRows")
+                                tlTT_StartChietTinhRow = FindTLRow(SortedRows(i), iHMIndex, tlTT_TLRows, tlTT_StartChietTinhRow, True)
                                 SoThuTuTL = -1
 
                                 ' Map values have the form "…>n", where n is the item's sequence
@@ -280,7 +280,7 @@ Partial Module mExport_ChietTinh
                                                    " & 'Tiên lượng'!D" & tlTT_StartChietTinhRow + 1
 
                                     Else
-                                        sItemCode = rNhomMVL(i).Item("STT")
+                                        sItemCode = SortedRows(i).Item("STT")
                                         cell.FromStr(1, 1, sItemCode)
                                         .Value = cell.Value
                                     End If
@@ -293,7 +293,7 @@ Partial Module mExport_ChietTinh
                                         .Formula = "='Tiên lượng'!E" & (tlTT_StartChietTinhRow + 1)
 
                                     Else
-                                        sItemCode = rNhomMVL(i).Item("DVTinh")
+                                        sItemCode = SortedRows(i).Item("DVTinh")
                                         cell.FromStr(1, 1, sItemCode)
                                         .Value = cell.Value
                                     End If
@@ -301,7 +301,7 @@ Partial Module mExport_ChietTinh
                                     .HorizontalAlignment = HAlign.Right
                                 End With
 
-                                With rNhomMVL(i)
+                                With SortedRows(i)
                                     sItemCode = .Item("STT")
                                     ' An STT like "A 12 - name" gives the sort key "12" and the
                                     ' name "name". With fewer than three tokens the key falls back
@@ -383,7 +383,7 @@ Partial Module mExport_ChietTinh
 
                             Case "VT"
                                 Dim fVTRowIndex As Integer = -1
-                                Dim PTVTRowIndex As Integer = FindPTVTRow(rNhomMVL(i), iHMIndex, tlTT_StartChietTinhRow)
+                                Dim PTVTRowIndex As Integer = FindPTVTRow(SortedRows(i), iHMIndex, tlTT_StartChietTinhRow)
                                 If PTVTRowIndex > 0 Then
                                     .Cells(RowIndex, 6).Formula = "=PTVT!G" & (PTVTRowIndex + 1)
                                 End If
@@ -410,7 +410,7 @@ Partial Module mExport_ChietTinh
                                     TLTT_DinhMucVT += "+G" & RowIndex + 1 & "*H" & RowIndex + 1
 
                                     If tlTT_Nhom = "NhomM" Then
-                                        fVTRowIndex = FindMRow(rNhomMVL(i), iHMIndex)
+                                        fVTRowIndex = FindMRow(SortedRows(i), iHMIndex)
                                         If fVTRowIndex > 0 Then
 
                                             ' The price sheet used depends on the group. Machine
@@ -424,7 +424,7 @@ Partial Module mExport_ChietTinh
                                         End If
 
                                     ElseIf tlTT_Nhom = "NhomNC" Then
-                                        fVTRowIndex = FindNCRow(rNhomMVL(i), iHMIndex)
+                                        fVTRowIndex = FindNCRow(SortedRows(i), iHMIndex)
                                         If fVTRowIndex > 0 Then
 
                                             .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá NC'!E" & (fVTRowIndex + 1)
@@ -433,7 +433,7 @@ Partial Module mExport_ChietTinh
                                         End If
 
                                     ElseIf tlTT_Nhom.StartsWith("NhomVL") Then
-                                        fVTRowIndex = FindVLRow(rNhomMVL(i), iHMIndex)
+                                        fVTRowIndex = FindVLRow(SortedRows(i), iHMIndex)
 
                                         If fVTRowIndex > 0 Then
 
@@ -766,7 +766,7 @@ Partial Module mExport_ChietTinh
                                 ' The total's cell address is registered under a key built from
                                 ' the item, so other sheets can link to it. If the key repeats,
                                 ' the first address is kept.
-                                sItemCode = rNhomMVL(i).Item("ThanhTien")
+                                sItemCode = SortedRows(i).Item("ThanhTien")
                                 cell.FromStr(1, 1, sItemCode)
                                 Dim tlTT_ThanhTienQ As Double = ToDbl(cell.Value)
 
@@ -785,10 +785,10 @@ Partial Module mExport_ChietTinh
                                 ' Any other row gets its stored formula re-pointed from the source
                                 ' row index to the sheet row. If that fails, the error is reported
                                 ' and the copied value stays.
-                                cell = New MiraLio.WelroVan.Range(ToStr(rNhomMVL(i).Item(9)))
+                                cell = New MiraLio.WelroVan.Range(ToStr(SortedRows(i).Item(9)))
 
                                 Try
-                                    sItemCode = "=" & RelocateFormula(cell.Formula, rNhomMVL(i).Item("RowIndex"), RowIndex)
+                                    sItemCode = "=" & RelocateFormula(cell.Formula, SortedRows(i).Item("RowIndex"), RowIndex)
                                     .Cells(RowIndex, 9).Formula = sItemCode
                                 Catch ex As Exception
                                     Report(ex, "RelocateFormula ZZZ", "", Nothing)
@@ -813,7 +813,7 @@ Partial Module mExport_ChietTinh
 
                         ' A "#" row ends the item. Resetting CVTopRow means the next CV or the end
                         ' of the loop does not format a block for it.
-                        If ToStr(rNhomMVL(i).Item("MSCV"), "") = "#" Then
+                        If ToStr(SortedRows(i).Item("MSCV"), "") = "#" Then
                             .Cells(RowIndex, 3).Value = .Cells(RowIndex, 2).Value
                             With .Range(RowIndex, 0, RowIndex, 9).Font
                                 .Bold = True
