@@ -52,7 +52,7 @@ Namespace WeltaFen
 
                     ' An empty filter returns every row, sorted by the RowIndex column, so rows
                     ' are written in their source order.
-                    Dim ir As System.Data.DataRow() = dtThuyLoi.Select("", "RowIndex")
+                    Dim SortedRows As System.Data.DataRow() = dtThuyLoi.Select("", "RowIndex")
                     Dim iCCRowStartIndex As Integer = RowIndex
                     Dim iVTRowStartIndex As Integer = -1
                     Dim iNhomVtRowStartIndex As Integer = -1
@@ -79,19 +79,19 @@ Namespace WeltaFen
                     Dim SoThuTuTL As Integer = -1
 
 
-                    For i As Integer = 0 To ir.Length - 1
+                    For i As Integer = 0 To SortedRows.Length - 1
                         ' The previous row's group decides the subtotal formulas below, so it is
                         ' saved before reading the new one.
                         sVal_lastNhom = sVal_CurNhom
-                        sVal_CurNhom = ir(i).Item("Nhom")
+                        sVal_CurNhom = SortedRows(i).Item("Nhom")
 
-                        iNhomVtRowStartIndex = CInt(ir(i).Item("RowIndex"))
-                        sMSVT = ir(i).Item("MSVT")
+                        iNhomVtRowStartIndex = CInt(SortedRows(i).Item("RowIndex"))
+                        sMSVT = SortedRows(i).Item("MSVT")
 
                         ' Source columns 0-9 map to sheet columns A-J. The formulas written later
                         ' overwrite some of these copied values.
                         For j As Integer = 0 To 9
-                            sVal = ir(i).Item(j)
+                            sVal = SortedRows(i).Item(j)
                             r.FromStr(1, 1, sVal)
                             .Cells(RowIndex, j).Value = r.Value
                         Next
@@ -118,10 +118,10 @@ Namespace WeltaFen
                                 mSGFunctions.SetBorders(.Range(RowIndex, 0, RowIndex, 9), SpreadsheetGear.BorderWeight.Thin, SpreadsheetGear.LineStyle.None)
                                 .Cells("D5").Value = "Mã hiệu"
                             Case "CV"
-                                sCV = ir(i).Item("TLRows")
+                                sCV = SortedRows(i).Item("TLRows")
                                 ' TLRowIndex is the 0-based row on 'Tiên lượng'. Formulas add 1 to it,
                                 ' so TLRowIndex 4 gives 'Tiên lượng'!C5.
-                                TLRowIndex = FindTLRow(ir(i), iHMIndex, sCV, TLRowIndex, False)
+                                TLRowIndex = FindTLRow(SortedRows(i), iHMIndex, sCV, TLRowIndex, False)
                                 SoThuTuTL = -1
                                 If TienLuong_RowIndexConversionInv.ContainsKey(TLRowIndex) Then
                                     sVal = TienLuong_RowIndexConversionInv(TLRowIndex)
@@ -154,7 +154,7 @@ Namespace WeltaFen
 
                                 ' Code, name and unit are kept for the key built at the TongCP
                                 ' row.
-                                With ir(i)
+                                With SortedRows(i)
                                     sbMSVT = .Item("MSCV") : r.FromStr(1, 1, sbMSVT) : sbMSVT = r.Value
                                     sbTenVT = .Item("ThanhPhanHP") : r.FromStr(1, 1, sbTenVT) : sbTenVT = r.Value
                                     sbDVT = .Item("DVTinh") : r.FromStr(1, 1, sbDVT) : sbDVT = r.Value
@@ -210,7 +210,7 @@ Namespace WeltaFen
                                 GridChietTinh_Nguyenlieu_RowIndex = -1
                             Case "VT"
                                 iBangGiaRow = -1
-                                iPTVTRow = FindPTVTRow(ir(i), iHMIndex, TLRowIndex)
+                                iPTVTRow = FindPTVTRow(SortedRows(i), iHMIndex, TLRowIndex)
                                 If iPTVTRow > 0 Then
                                     .Cells(RowIndex, 6).Formula = "=PTVT!G" & iPTVTRow + 1
                                 End If
@@ -236,19 +236,19 @@ Namespace WeltaFen
                                     ' must contain no other lowercase z.
                                     CongThucPhanTramCP &= ("+Gz*Hz").Replace("z", RowIndex + 1)
                                     If GridChietTinh_NhomPreviousTPHP = "NhomM" Then
-                                        iBangGiaRow = FindMRow(ir(i), iHMIndex)
+                                        iBangGiaRow = FindMRow(SortedRows(i), iHMIndex)
                                         If iBangGiaRow > 0 Then
                                             ' The machine price comes from column J when CoBuGiaCM
                                             ' is set, otherwise from column O.
                                             .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & iBangGiaRow + 1
                                         End If
                                     ElseIf GridChietTinh_NhomPreviousTPHP = "NhomNC" Then
-                                        iBangGiaRow = FindNCRow(ir(i), iHMIndex)
+                                        iBangGiaRow = FindNCRow(SortedRows(i), iHMIndex)
                                         If iBangGiaRow > 0 Then
                                             .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & iBangGiaRow + 1
                                         End If
                                     ElseIf GridChietTinh_NhomPreviousTPHP.StartsWith("NhomVL") Then
-                                        iBangGiaRow = FindVLRow(ir(i), iHMIndex)
+                                        iBangGiaRow = FindVLRow(SortedRows(i), iHMIndex)
                                         If iBangGiaRow > 0 Then
                                             .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & iBangGiaRow + 1
                                         End If
@@ -420,10 +420,10 @@ Namespace WeltaFen
                                     .Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sVal_CurNhom.Substring(5), iHMIndex)
                                     .NumberFormat = "##0.000%"
                                 End With
-                                r = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(ir(i).Item(9), ""))
+                                r = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(i).Item(9), ""))
                                 ' The stored J formula is passed to RelocateFormula with the source and
                                 ' sheet row numbers before it is written.
-                                sVal = "=" & RelocateFormula(r.Formula, ir(i).Item("RowIndex"), RowIndex)
+                                sVal = "=" & RelocateFormula(r.Formula, SortedRows(i).Item("RowIndex"), RowIndex)
                                 ' If the formula is rejected, the value copied at the top of the
                                 ' loop stays.
                                 Try
@@ -457,12 +457,12 @@ Namespace WeltaFen
                                     .Size = 10
                                 End With
                                 ' Non-numeric ThanhTien counts as 0 in the key.
-                                sVal = ir(i).Item("ThanhTien") : r.FromStr(1, 1, sVal) : iThanhTien = BrameNix.Converts.ToDbl(r.Value, 0)
-                                r = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(ir(i).Item(9), ""))
+                                sVal = SortedRows(i).Item("ThanhTien") : r.FromStr(1, 1, sVal) : iThanhTien = BrameNix.Converts.ToDbl(r.Value, 0)
+                                r = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(i).Item(9), ""))
 
 
                                 ' This replaces the J formula written a few lines above.
-                                .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(r.Formula, ir(i).Item("RowIndex"), RowIndex)
+                                .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(r.Formula, SortedRows(i).Item("RowIndex"), RowIndex)
                                 sVal = ChietTinh_CVMap_GetKey(iHMIndex, "", sbMSVT, sbTenVT, sbDVT, iThanhTien, -1)
                                 ' The address of this work item's total is kept under the key, and
                                 ' the first row stored for a key is kept.
@@ -475,14 +475,14 @@ Namespace WeltaFen
                                 If sVal_lastNhom = "VT" Then
                                     EndNhomVT(WS, sVal_lastNhom, NhomVTBeginRow, RowIndex)
                                 End If
-                                r = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(ir(i).Item(9), ""))
-                                .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(r.Formula, ir(i).Item("RowIndex"), RowIndex)
+                                r = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(i).Item(9), ""))
+                                .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(r.Formula, SortedRows(i).Item("RowIndex"), RowIndex)
 
                             Case "HSCP:hsCPC"
                                 .Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sVal_CurNhom.Substring(5), iHMIndex)
                                 If Not PercentageRows.Contains(RowIndex) Then PercentageRows.Add(RowIndex)
-                                r = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(ir(i).Item(9), ""))
-                                .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(r.Formula, ir(i).Item("RowIndex"), RowIndex)
+                                r = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(i).Item(9), ""))
+                                .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(r.Formula, SortedRows(i).Item("RowIndex"), RowIndex)
 
                             Case Else 'Cvc_MayThiCong, CPNgoaiDinhMuc, CPTruocThue, CPSauThue
 
@@ -490,8 +490,8 @@ Namespace WeltaFen
                                     .Cells(RowIndex, 6).Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sVal_CurNhom.Substring(5), iHMIndex)
                                     If Not PercentageRows.Contains(RowIndex) Then PercentageRows.Add(RowIndex)
                                 End If
-                                r = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(ir(i).Item(9), ""))
-                                .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(r.Formula, ir(i).Item("RowIndex"), RowIndex)
+                                r = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(i).Item(9), ""))
+                                .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(r.Formula, SortedRows(i).Item("RowIndex"), RowIndex)
                                 If sVal_CurNhom = "CPTruocThue" Or sVal_CurNhom = "CPSauThue" Then
                                     With .Range(RowIndex, 0, RowIndex, 9).Font
                                         .Bold = True
@@ -503,7 +503,7 @@ Namespace WeltaFen
 
                         ' MSCV "#" marks a summary row. It closes the framed block above, copies C
                         ' into D (C is hidden) and stands alone with its own border.
-                        If BrameNix.Converts.ToStr(ir(i).Item("MSCV"), "") = "#" Then
+                        If BrameNix.Converts.ToStr(SortedRows(i).Item("MSCV"), "") = "#" Then
                             If iVTRowStartIndex > 0 Then
                                 mSGFunctions.SetBorders(.Range(iVTRowStartIndex, 0, RowIndex - 1, 9), SpreadsheetGear.BorderWeight.Hairline, SpreadsheetGear.LineStyle.None)
                                 .Range(iVTRowStartIndex, 0, RowIndex - 1, 9).VerticalAlignment = SpreadsheetGear.VAlign.Top
