@@ -32,7 +32,7 @@ Partial Module mExport_ChietTinh
                 Dim sNhomPrev As String = ""
                 ' An empty filter keeps every row. Sorting by RowIndex makes the loop follow data
                 ' order, which the group and item tracking rely on.
-                Dim aNC() As DataRow = Data.Select("", "RowIndex")
+                Dim SortedRows() As DataRow = Data.Select("", "RowIndex")
                 Dim tbRowAddBegin As Int32 = RowIndex
                 Dim NhomBegin As Int32 = -1
                 Dim sLuongKey As String
@@ -62,26 +62,26 @@ Partial Module mExport_ChietTinh
                 Dim InvTLRow As Int32 = -1
                 Dim C6Inx_BeforeWrite As Boolean = False
 
-                mExport1File_Eta.ExportProgress_ChildProg_MaxValue = aNC.Length
+                mExport1File_Eta.ExportProgress_ChildProg_MaxValue = SortedRows.Length
 
-                For RowIndexInTableData As Int32 = 0 To aNC.Length - 1
+                For RowIndexInTableData As Int32 = 0 To SortedRows.Length - 1
                     sNhomPrev = sNhomcp
-                    sNhomcp = aNC(RowIndexInTableData)("Nhom")
-                    Dim iDataRowIndex As Int32 = aNC(RowIndexInTableData)("RowIndex")
-                    R = New MiraLio.WelroVan.Range(1, 1, BrameNix.Converts.ToStr(aNC(RowIndexInTableData)("STT"), ""))
+                    sNhomcp = SortedRows(RowIndexInTableData)("Nhom")
+                    Dim iDataRowIndex As Int32 = SortedRows(RowIndexInTableData)("RowIndex")
+                    R = New MiraLio.WelroVan.Range(1, 1, BrameNix.Converts.ToStr(SortedRows(RowIndexInTableData)("STT"), ""))
                     Dim iSttRow As Int32 = Converts.ToInt(Val(R.Value), 0)
 
-                    sMSCV = aNC(RowIndexInTableData)("MSVT")
+                    sMSCV = SortedRows(RowIndexInTableData)("MSVT")
 
                     ' Read before the row is written and acted on after the Select below.
-                    C6Inx_BeforeWrite = BrameNix.Converts.ToStr(aNC(RowIndexInTableData)("MSCV"), "") = "#"
+                    C6Inx_BeforeWrite = BrameNix.Converts.ToStr(SortedRows(RowIndexInTableData)("MSCV"), "") = "#"
 
                     Dim sCotLoai As String = ""
                     ' Columns 0 to 9 of the data row become sheet columns A to J, and later cases
                     ' overwrite some of them with formulas. When HienMSVT is off and column B is
                     ' empty, the D text is made white so it does not show.
                     For ColInx As Int32 = 0 To 9
-                        sCP = aNC(RowIndexInTableData)(ColInx)
+                        sCP = SortedRows(RowIndexInTableData)(ColInx)
                         R.FromStr(1, 1, sCP)
                         .Cells(RowIndex, ColInx).Value = R.Value
                         If ColInx = 1 Then
@@ -117,9 +117,9 @@ Partial Module mExport_ChietTinh
                             .Cells("D5").Value = "Mã hiệu"
                         Case "CV"
                             'Nhóm chi phí VL, VLP, NC, M, vv
-                            sTLRows = aNC(RowIndexInTableData)("TLRows")
+                            sTLRows = SortedRows(RowIndexInTableData)("TLRows")
 
-                            TienLuongRow = FindTLRow(aNC(RowIndexInTableData), iHMIndex, sTLRows, TienLuongRow, False)
+                            TienLuongRow = FindTLRow(SortedRows(RowIndexInTableData), iHMIndex, sTLRows, TienLuongRow, False)
 
                             InvTLRow = -1
                             ' The stored value has the form "x>y". The part after the first ">"
@@ -145,10 +145,10 @@ Partial Module mExport_ChietTinh
                                 Call EndNhomVT(WS, sNhomPrev, NhomVTBeginRow, RowIndex)
                             End If
 
-                            R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(aNC(RowIndexInTableData)(9), ""))
+                            R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(RowIndexInTableData)(9), ""))
                             If R.Formula <> "" Then
                                 With .Cells(RowIndex, 9)
-                                    .Formula = "=" & RelocateFormula(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
+                                    .Formula = "=" & RelocateFormula(R.Formula, SortedRows(RowIndexInTableData)("RowIndex"), RowIndex)
                                     .Font.Bold = True
                                     .Font.Color = System.Drawing.Color.Blue
                                     .Font.Size = 10
@@ -172,7 +172,7 @@ Partial Module mExport_ChietTinh
                                 .Cells(RowIndex, 5).Formula = "='Tiên lượng'!E" & TienLuongRow + 1
                             End If
 
-                            With aNC(RowIndexInTableData)
+                            With SortedRows(RowIndexInTableData)
                                 sCP = .Item("STT")
                                 R.FromStr(1, 1, sCP)
                                 Stt = Converts.ToInt(R.Value, 0)
@@ -273,7 +273,7 @@ Partial Module mExport_ChietTinh
                             'Vật tư
                             iBangGiaRow = -1
 
-                            iPTVTRow = FindPTVTRow(aNC(RowIndexInTableData), iHMIndex, TienLuongRow)
+                            iPTVTRow = FindPTVTRow(SortedRows(RowIndexInTableData), iHMIndex, TienLuongRow)
                             If iPTVTRow > 0 Then
                                 .Cells(RowIndex, 6).Formula = "=PTVT!G" & iPTVTRow + 1
                             End If
@@ -299,13 +299,13 @@ Partial Module mExport_ChietTinh
                                 'Đơn giá, hệ số điều chỉnh, thành tiền
                                 gr = gr & "+Gz*Hz".Replace("z", RowIndex + 1)
                                 If GridChietTinh_NhomPreviousTPHP = "NhomM" Then
-                                    iBangGiaRow = FindMRow(aNC(RowIndexInTableData), iHMIndex)
+                                    iBangGiaRow = FindMRow(SortedRows(RowIndexInTableData), iHMIndex)
                                     If iBangGiaRow > 0 Then
                                         .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá Máy'!E" & iBangGiaRow + 1
                                         .Cells(RowIndex, 5).Formula = "='Giá Máy'!F" & iBangGiaRow + 1
                                         .Cells(RowIndex, 7).Formula = "='Giá Máy'!" & IIf(CoBuGiaCM, "J", "O") & iBangGiaRow + 1
                                     ElseIf sMSCV = "" Then
-                                        sCP = aNC(RowIndexInTableData)("ThanhPhanHP")
+                                        sCP = SortedRows(RowIndexInTableData)("ThanhPhanHP")
                                         R.FromStr(1, 1, sCP)
                                         sCP = Mid(Converts.ToStr(R.Value, ""), 4)
                                         If sCP.ToLower.Contains("theo đơn giá") Then
@@ -313,13 +313,13 @@ Partial Module mExport_ChietTinh
                                         End If
                                     End If
                                 ElseIf GridChietTinh_NhomPreviousTPHP = "NhomNC" Then
-                                    iBangGiaRow = FindNCRow(aNC(RowIndexInTableData), iHMIndex)
+                                    iBangGiaRow = FindNCRow(SortedRows(RowIndexInTableData), iHMIndex)
                                     If iBangGiaRow > 0 Then
                                         .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá NC'!E" & iBangGiaRow + 1
                                         .Cells(RowIndex, 5).Formula = "='Giá NC'!F" & iBangGiaRow + 1
                                         .Cells(RowIndex, 7).Formula = "='Giá NC'!K" & iBangGiaRow + 1
                                     ElseIf sMSCV = "" Then
-                                        sCP = aNC(RowIndexInTableData)("ThanhPhanHP")
+                                        sCP = SortedRows(RowIndexInTableData)("ThanhPhanHP")
                                         R.FromStr(1, 1, sCP)
                                         sCP = Mid(Converts.ToStr(R.Value, ""), 4)
                                         If sCP.ToLower.Contains("theo đơn giá") Then
@@ -327,14 +327,14 @@ Partial Module mExport_ChietTinh
                                         End If
                                     End If
                                 ElseIf GridChietTinh_NhomPreviousTPHP.StartsWith("NhomVL") Then
-                                    iBangGiaRow = FindVLRow(aNC(RowIndexInTableData), iHMIndex)
+                                    iBangGiaRow = FindVLRow(SortedRows(RowIndexInTableData), iHMIndex)
                                     'Đơn giá tại Giá VL có sẵn thì lấy đơn giá đó, không thì lấy đơn giá tại Tiên lượng
                                     If iBangGiaRow > 0 Then
                                         .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá VL'!E" & iBangGiaRow + 1
                                         .Cells(RowIndex, 5).Formula = "='Giá VL'!F" & iBangGiaRow + 1
                                         .Cells(RowIndex, 7).Formula = "='Giá VL'!V" & iBangGiaRow + 1
                                     ElseIf sMSCV = "" Then
-                                        sCP = aNC(RowIndexInTableData)("ThanhPhanHP")
+                                        sCP = SortedRows(RowIndexInTableData)("ThanhPhanHP")
                                         R.FromStr(1, 1, sCP)
                                         sCP = Mid(Converts.ToStr(R.Value, ""), 4)
                                         If sCP.ToLower.Contains("theo đơn giá") Then
@@ -447,8 +447,8 @@ Partial Module mExport_ChietTinh
                                 .Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sNhomcp.Substring(5), iHMIndex)
                             End With
                             If Not PercentageRows.Contains(RowIndex) Then PercentageRows.Add(RowIndex)
-                            R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(aNC(RowIndexInTableData)(9), ""))
-                            .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
+                            R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(RowIndexInTableData)(9), ""))
+                            .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(R.Formula, SortedRows(RowIndexInTableData)("RowIndex"), RowIndex)
                         Case "HSCP:hsRVL", "HSCP:hsRNC", "HSCP:hsKVNC",
                             "HSCP:hsBGNC",
                             "HSCP:hsRM", "HSCP:hsKVM", "HSCP:hsBGM",
@@ -497,12 +497,12 @@ Partial Module mExport_ChietTinh
                                 .Color = System.Drawing.Color.Blue
                                 .Size = 10
                             End With
-                            sCP = aNC(RowIndexInTableData)("ThanhTien")
+                            sCP = SortedRows(RowIndexInTableData)("ThanhTien")
                             R.FromStr(1, 1, sCP)
                             Dim ThanhTien As Double = Converts.ToDbl(R.Value, 0)
 
-                            R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(aNC(RowIndexInTableData)(9), ""))
-                            .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
+                            R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(RowIndexInTableData)(9), ""))
+                            .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(R.Formula, SortedRows(RowIndexInTableData)("RowIndex"), RowIndex)
 
                             sLuongKey = ChietTinh_CVMap_GetKey(iHMIndex, Stt, sMSCV_Key, sCP_ThanhPhan_Loai, sCP_ThanhPhan_Nhom, Converts.ToDbl(.Cells(RowIndex, 9).Value, 0), -1)
                             ' Only the first J address per key is kept, unlike the group-start
@@ -514,15 +514,15 @@ Partial Module mExport_ChietTinh
                             If sNhomPrev = "VT" Then
                                 EndNhomVT(WS, sNhomPrev, NhomVTBeginRow, RowIndex)
                             End If
-                            R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(aNC(RowIndexInTableData)(9), ""))
-                            .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
+                            R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(RowIndexInTableData)(9), ""))
+                            .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(R.Formula, SortedRows(RowIndexInTableData)("RowIndex"), RowIndex)
                         Case "HSCP:hsCPC"
                             With .Cells(RowIndex, 6)
                                 .Formula = "=" & FindHeSoAddress(WBV.ActiveWorkbook, sNhomcp.Substring(5), iHMIndex)
                             End With
                             If Not PercentageRows.Contains(RowIndex) Then PercentageRows.Add(RowIndex)
-                            R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(aNC(RowIndexInTableData)(9), ""))
-                            .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
+                            R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(RowIndexInTableData)(9), ""))
+                            .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(R.Formula, SortedRows(RowIndexInTableData)("RowIndex"), RowIndex)
 
                         Case Else
                             If sNhomcp.StartsWith("HSCP:") Then
@@ -532,8 +532,8 @@ Partial Module mExport_ChietTinh
                                 If Not PercentageRows.Contains(RowIndex) Then PercentageRows.Add(RowIndex)
                             End If
 
-                            R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(aNC(RowIndexInTableData)(9), ""))
-                            .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(R.Formula, aNC(RowIndexInTableData)("RowIndex"), RowIndex)
+                            R = New MiraLio.WelroVan.Range(BrameNix.Converts.ToStr(SortedRows(RowIndexInTableData)(9), ""))
+                            .Cells(RowIndex, 9).Formula = "=" & RelocateFormula(R.Formula, SortedRows(RowIndexInTableData)("RowIndex"), RowIndex)
 
                             If sNhomcp = "CPTruocThue" Or sNhomcp = "CPSauThue" Then
                                 With .Range(RowIndex, 0, RowIndex, 9).Font
@@ -564,7 +564,7 @@ Partial Module mExport_ChietTinh
                     End If
                     ' A negative Height hides the row instead of dropping it, so formulas that
                     ' refer to it still find it.
-                    If aNC(RowIndexInTableData)("Height") < 0 Then
+                    If SortedRows(RowIndexInTableData)("Height") < 0 Then
                         .Cells(RowIndex, 0).EntireRow.Hidden = True
                     End If
                     RowIndex += 1
