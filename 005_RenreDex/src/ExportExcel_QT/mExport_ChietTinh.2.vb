@@ -20,13 +20,13 @@ Partial Module mExport_ChietTinh
             If iHMIndex = 5 Then
                 iHMIndex = 5
             End If
-            Dim oXH As String
+            Dim TenVT As String
             sCell = DR("ThanhPhanHP")
             rng.FromStr(1, 1, sCell)
             ' Substring(3) drops the first three characters. Text shorter than three characters
             ' throws, and the Catch below turns that into -1.
             sCell = Converts.ToStr(rng.Value, "").Substring(3)
-            oXH = sCell
+            TenVT = sCell
             sCell = DR("DVTinh")
             rng.FromStr(1, 1, sCell)
             Dim DV As String = rng.Value
@@ -37,7 +37,7 @@ Partial Module mExport_ChietTinh
             ' The cache key includes CoBuGiaCM, so entries made under one setting are never reused
             ' under the other. DG goes in after mMath.Round(DG, 2), so prices that match after
             ' that rounding share an entry.
-            Dim OldKey As String = iHMIndex & "|||" & MSVT & "|||" & oXH & "|||" & DV & "|||" & mMath.Round(DG, 2) & "|||" & CoBuGiaCM
+            Dim OldKey As String = iHMIndex & "|||" & MSVT & "|||" & TenVT & "|||" & DV & "|||" & mMath.Round(DG, 2) & "|||" & CoBuGiaCM
             ' A cached -1 is not returned, so items that were not found are looked up again on
             ' every call.
             If LogVTRows.ContainsKey(OldKey) Then
@@ -48,12 +48,12 @@ Partial Module mExport_ChietTinh
             ' With CoBuGiaCM set, DG is first passed in the sixth value slot and then, only if
             ' that finds nothing, in the eighth. Otherwise it is passed only in the last slot.
             If CoBuGiaCM Then
-                FindMRow = GiaM_Map_Find(iHMIndex, MSVT, oXH, DV, -1, DG, -1, -1, -1, -1, -1, -1, -1)
+                FindMRow = GiaM_Map_Find(iHMIndex, MSVT, TenVT, DV, -1, DG, -1, -1, -1, -1, -1, -1, -1)
                 If FindMRow = -1 Then
-                    FindMRow = GiaM_Map_Find(iHMIndex, MSVT, oXH, DV, -1, -1, -1, DG, -1, -1, -1, -1, -1)
+                    FindMRow = GiaM_Map_Find(iHMIndex, MSVT, TenVT, DV, -1, -1, -1, DG, -1, -1, -1, -1, -1)
                 End If
             Else
-                FindMRow = GiaM_Map_Find(iHMIndex, MSVT, oXH, DV, -1, -1, -1, -1, -1, -1, -1, -1, DG)
+                FindMRow = GiaM_Map_Find(iHMIndex, MSVT, TenVT, DV, -1, -1, -1, -1, -1, -1, -1, -1, DG)
             End If
             ' Every result, -1 included, is written back and replaces any older entry under the
             ' same key.
@@ -76,14 +76,14 @@ Partial Module mExport_ChietTinh
                 Return -1
             End If
             Dim MSVT As String = (New Range(1, 1, Converts.ToStr(DR("MSVT"), ""))).Value
-            Dim oXH As String = Converts.ToStr((New Range(1, 1, Converts.ToStr(DR("ThanhPhanHP"), ""))).Value, "").Substring(3)
+            Dim TenVT As String = Converts.ToStr((New Range(1, 1, Converts.ToStr(DR("ThanhPhanHP"), ""))).Value, "").Substring(3)
             Dim DV As String = (New Range(1, 1, Converts.ToStr(DR("DVTinh"), ""))).Value
             ' The price is read from column ordinal 6, not by name.
             Dim DG As Double = Converts.ToDbl((New Range(1, 1, Converts.ToStr(DR(6), ""))).Value, 0)
             If MSVT = "07679" Then
                 MSVT = MSVT
             End If
-            Return PTVT_Map_Find("VT", iHMIndex, iExcelTLRowIndex, MSVT, oXH, DV, -1, DG, -1, "", 0, "")
+            Return PTVT_Map_Find("VT", iHMIndex, iExcelTLRowIndex, MSVT, TenVT, DV, -1, DG, -1, "", 0, "")
         Catch ex As Exception
             mEEr.Report(ex, "mExport_ChietTinh.FindVLRow", "", Nothing)
             Return -1
