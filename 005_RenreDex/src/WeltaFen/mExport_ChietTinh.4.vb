@@ -66,7 +66,7 @@ Partial Module mExport_ChietTinh
         Dim iBangGiaRow As Integer = -1
         Dim sHSX As String = ""
         Dim iVLTHTB As Integer = -1
-        Dim sDMBG As String = ""
+        Dim CongThucPhanTramCP As String = ""
         Dim GCTCongThucChoTP_Nguyengia As String = ""
         Dim GCTCongThucChoTP_May As String = ""
         Dim GCTCongThucChoTP_Nhienlieu As String = ""
@@ -338,7 +338,7 @@ Partial Module mExport_ChietTinh
                         iVLPTB = -1
                         iNCTB = -1
                         iMTB = -1
-                        sDMBG = ""
+                        CongThucPhanTramCP = ""
 
                     Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
 
@@ -372,7 +372,7 @@ Partial Module mExport_ChietTinh
                                 GCTCongThucChoTP_Nhienlieu = ""
                         End Select
 
-                        sDMBG = ""
+                        CongThucPhanTramCP = ""
                         iVLTHTB = -1
 
                     Case "HSCP:hsRVL", "HSCP:hsRNC", "HSCP:hsKVNC", "HSCP:hsBGNC", "HSCP:hsRM", "HSCP:hsKVM", "HSCP:hsBGM",
@@ -433,8 +433,8 @@ Partial Module mExport_ChietTinh
                         ' gives 0.
                         If sHSX.StartsWith("Z") And sHSX.EndsWith("999") Then
                             WSt.Cells(RowIndex, 7).Formula = "=(0)/100"
-                            If sDMBG.Length >= 2 Then
-                                WSt.Cells(RowIndex, 7).Formula = "=(" & sDMBG.Substring(1) & ")/100"
+                            If CongThucPhanTramCP.Length >= 2 Then
+                                WSt.Cells(RowIndex, 7).Formula = "=(" & CongThucPhanTramCP.Substring(1) & ")/100"
                             End If
 
                             iVLTHTB = RowIndex
@@ -446,7 +446,7 @@ Partial Module mExport_ChietTinh
 
                             ' Every other row is added to the running G*H sum. Substring(1) later
                             ' removes the leading "+".
-                            sDMBG += "+Gz*Hz".Replace("z", RowIndex + 1)
+                            CongThucPhanTramCP += "+Gz*Hz".Replace("z", RowIndex + 1)
 
                             sValue = VTRows(i)("ThanhPhanHP")
 
