@@ -58,7 +58,7 @@ Partial Module mExport_ChietTinh
                 Dim iBangGiaRow As Integer = -1
                 Dim iPTVTRow As Integer = -1
                 Dim GridChietTinh_NhomPreviousTPHP As String = ""
-                Dim HSKH_key As String = ""
+                Dim CongThucPhanTramCP As String = ""
                 Dim RowIndex_Z999 As Integer = -1
                 Dim GCTCongThucChoTP_Nguyengia As String = ""
                 Dim GCTCongThucChoTP_May As String = ""
@@ -213,7 +213,7 @@ Partial Module mExport_ChietTinh
                                 GCTCongThucChoTP_May = ""
                                 GCTCongThucChoTP_Nhienlieu = ""
 
-                                HSKH_key = ""
+                                CongThucPhanTramCP = ""
                                 GridChietTinh_NhomPreviousTPHP = ""
                             End With
                         Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
@@ -260,7 +260,7 @@ Partial Module mExport_ChietTinh
 
                             End Select
                             ' A new group starts its own percentage sum and Z...999 row.
-                            HSKH_key = ""
+                            CongThucPhanTramCP = ""
                             RowIndex_Z999 = -1
                             RowIndex_NhomBuGia = -1
 
@@ -281,8 +281,8 @@ Partial Module mExport_ChietTinh
                             If MSVT_Row.StartsWith("Z") And MSVT_Row.EndsWith("999") Then
                                 .Cells(RowIndex, 7).Formula = "=(0)/100"
 
-                                If HSKH_key.Length >= 2 Then
-                                    .Cells(RowIndex, 7).Formula = "=(" & HSKH_key.Substring(1) & ")/100"
+                                If CongThucPhanTramCP.Length >= 2 Then
+                                    .Cells(RowIndex, 7).Formula = "=(" & CongThucPhanTramCP.Substring(1) & ")/100"
                                 End If
 
                                 RowIndex_Z999 = RowIndex
@@ -291,7 +291,7 @@ Partial Module mExport_ChietTinh
                                 ' Collects this row's G*H for a later Z...999 row. The collection
                                 ' is reset at each group header, so only the current group is
                                 ' summed.
-                                HSKH_key += "+Gz*Hz".Replace("z", RowIndex + 1)
+                                CongThucPhanTramCP += "+Gz*Hz".Replace("z", RowIndex + 1)
                                 If GridChietTinh_NhomPreviousTPHP = "NhomM" Then
                                     iBangGiaRow = FindMRow(SortedRows(imaxrw), iHMIndex)
                                     If iBangGiaRow > 0 Then

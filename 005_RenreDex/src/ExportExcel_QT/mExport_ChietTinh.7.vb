@@ -61,7 +61,7 @@ Namespace ExportExcel_QT
                     Dim PriceRow As Integer = -1
                     Dim PTVTRowIndex As Integer = -1
                     Dim TLRowIndex As Integer = -1
-                    Dim HSKH_key As String = ""
+                    Dim CongThucPhanTramCP As String = ""
                     Dim RowIndex_Z999 As Integer = -1
                     Dim NhomM As String = ""
                     Dim RowIndex_Nhom As Integer = -1
@@ -293,7 +293,7 @@ Namespace ExportExcel_QT
                                 nhomvlp_rowindex = -1
                                 nhomnc_rowindex = -1
                                 nhomm_rowindex = -1
-                                HSKH_key = ""
+                                CongThucPhanTramCP = ""
                             Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
                                 .Range(RowIndex, 0, RowIndex, 9).Font.Color = System.Drawing.Color.Blue
 
@@ -322,7 +322,7 @@ Namespace ExportExcel_QT
                                         ChiTietNhienLieu = ""
 
                                 End Select
-                                HSKH_key = ""
+                                CongThucPhanTramCP = ""
 
                                 RowIndex_Z999 = -1
                             Case "HSCP:hsRVL", "HSCP:hsRNC", "HSCP:hsKVNC", "HSCP:hsBGNC", "HSCP:hsRM", "HSCP:hsKVM", "HSCP:hsBGM",
@@ -378,20 +378,20 @@ Namespace ExportExcel_QT
                                 .Cells(RowIndex, 6).NumberFormat = "###,##0.0000"
                                 ' A material code that starts with Z and ends in 999 is priced as
                                 ' a percentage of the G*H amounts of the items above it in the
-                                ' same group, as gathered in HSKH_key. Two items on sheet rows 21
+                                ' same group, as gathered in CongThucPhanTramCP. Two items on sheet rows 21
                                 ' and 22 give =(G21*H21+G22*H22)/100. With no item before it the
-                                ' price is =(0)/100. The Z row itself adds nothing to HSKH_key.
+                                ' price is =(0)/100. The Z row itself adds nothing to CongThucPhanTramCP.
                                 If MSVT_Row.StartsWith("Z") And MSVT_Row.EndsWith("999") Then
                                     .Cells(RowIndex, 7).Formula = "=(0)/100"
 
-                                    If HSKH_key.Length >= 2 Then
-                                        .Cells(RowIndex, 7).Formula = "=(" & HSKH_key.Substring(1) & ")/100"
+                                    If CongThucPhanTramCP.Length >= 2 Then
+                                        .Cells(RowIndex, 7).Formula = "=(" & CongThucPhanTramCP.Substring(1) & ")/100"
                                     End If
 
                                     RowIndex_Z999 = RowIndex
                                     .Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(NhomM = "NhomM", "X", IIf(NhomM = "NhomNC", "W", "V")) & TLRowIndex + 1
                                 Else
-                                    HSKH_key &= "+Gz*Hz".Replace("z", RowIndex + 1)
+                                    CongThucPhanTramCP &= "+Gz*Hz".Replace("z", RowIndex + 1)
                                     s = rZ(i)("ThanhPhanHP")
                                     r.FromStr(1, 1, s)
                                     If ToStr(r.Value, "").ToLower.Contains("theo đơn giá") Then
