@@ -70,10 +70,10 @@ Partial Module mExport_ChietTinh
         Dim GCTCongThucChoTP_Nguyengia As String = ""
         Dim GCTCongThucChoTP_May As String = ""
         Dim GCTCongThucChoTP_Nhienlieu As String = ""
-        Dim iVLCTB As Integer = -1
-        Dim iVLPTB As Integer = -1
-        Dim iNCTB As Integer = -1
-        Dim iMTB As Integer = -1
+        Dim RowNhomVLC As Integer = -1
+        Dim RowNhomVLP As Integer = -1
+        Dim RowNhomNC As Integer = -1
+        Dim RowNhomM As Integer = -1
         Dim GridChietTinh_NhomPreviousTPHP As String = ""
         Try
 
@@ -279,7 +279,7 @@ Partial Module mExport_ChietTinh
                             mSGFunctions.SetBorders(WSt.Range(CVRow, 0, RowIndex - 1, 18), SpreadsheetGear.BorderWeight.Hairline, SpreadsheetGear.LineStyle.Double)
                         End If
 
-                        EndCV_Of_ChietTinhNgang_HSDCDoc(WS, CVDataRow, CVRow, HSCPRow, iVLCTB, iVLPTB, iNCTB, iMTB)
+                        EndCV_Of_ChietTinhNgang_HSDCDoc(WS, CVDataRow, CVRow, HSCPRow, RowNhomVLC, RowNhomVLP, RowNhomNC, RowNhomM)
 
                         CVRow = RowIndex
 
@@ -334,10 +334,10 @@ Partial Module mExport_ChietTinh
 
                         ' Group row indices and the accumulated percentage terms are reset per
                         ' work so none carry over from the previous work.
-                        iVLCTB = -1
-                        iVLPTB = -1
-                        iNCTB = -1
-                        iMTB = -1
+                        RowNhomVLC = -1
+                        RowNhomVLP = -1
+                        RowNhomNC = -1
+                        RowNhomM = -1
                         CongThucPhanTramCP = ""
 
                     Case "NhomVL", "NhomVLC", "NhomVLP", "NhomNC", "NhomM"
@@ -349,19 +349,19 @@ Partial Module mExport_ChietTinh
 
                         Select Case sNhomcp
                             Case "NhomVL"
-                                iVLCTB = RowIndex
+                                RowNhomVLC = RowIndex
                                 GridChietTinh_NhomPreviousTPHP = "NhomVL"
                             Case "NhomVLC"
-                                iVLCTB = RowIndex
+                                RowNhomVLC = RowIndex
                                 GridChietTinh_NhomPreviousTPHP = "NhomVLC"
                             Case "NhomVLP"
-                                iVLPTB = RowIndex
+                                RowNhomVLP = RowIndex
                                 GridChietTinh_NhomPreviousTPHP = "NhomVLP"
                             Case "NhomNC"
-                                iNCTB = RowIndex
+                                RowNhomNC = RowIndex
                                 GridChietTinh_NhomPreviousTPHP = "NhomNC"
                             Case "NhomM"
-                                iMTB = RowIndex
+                                RowNhomM = RowIndex
                                 GridChietTinh_NhomPreviousTPHP = "NhomM"
                                 ' A machine group also clears the price-adjustment state. It
                                 ' starts with no open adjustment group and with empty K, L and M
@@ -599,7 +599,7 @@ Partial Module mExport_ChietTinh
                 mSGFunctions.SetBorders(WSt.Range(CVRow, 0, RowIndex - 1, 18), SpreadsheetGear.BorderWeight.Hairline, SpreadsheetGear.LineStyle.Double)
             End If
             ' Closes the last work, which no following CV row will close.
-            EndCV_Of_ChietTinhNgang_HSDCDoc(WS, CVDataRow, CVRow, HSCPRow, iVLCTB, iVLPTB, iNCTB, iMTB)
+            EndCV_Of_ChietTinhNgang_HSDCDoc(WS, CVDataRow, CVRow, HSCPRow, RowNhomVLC, RowNhomVLP, RowNhomNC, RowNhomM)
 
             WSt.Range("C5").EntireColumn.Hidden = True
 
