@@ -65,7 +65,7 @@ Partial Module mExport_ChietTinh
         Dim iPTVTRow As Integer = -1
         Dim iBangGiaRow As Integer = -1
         Dim sHSX As String = ""
-        Dim iVLTHTB As Integer = -1
+        Dim GridChietTinh_Nguyenlieu_RowIndex As Integer = -1
         Dim CongThucPhanTramCP As String = ""
         Dim GCTCongThucChoTP_Nguyengia As String = ""
         Dim GCTCongThucChoTP_May As String = ""
@@ -373,7 +373,7 @@ Partial Module mExport_ChietTinh
                         End Select
 
                         CongThucPhanTramCP = ""
-                        iVLTHTB = -1
+                        GridChietTinh_Nguyenlieu_RowIndex = -1
 
                     Case "HSCP:hsRVL", "HSCP:hsRNC", "HSCP:hsKVNC", "HSCP:hsBGNC", "HSCP:hsRM", "HSCP:hsKVM", "HSCP:hsBGM",
                             "TichCacHeSo:VL", "TichCacHeSo:VLC", "TichCacHeSo:VLp", "TichCacHeSo:VLP", "TichCacHeSo:NC", "TichCacHeSo:M"
@@ -437,7 +437,7 @@ Partial Module mExport_ChietTinh
                                 WSt.Cells(RowIndex, 7).Formula = "=(" & CongThucPhanTramCP.Substring(1) & ")/100"
                             End If
 
-                            iVLTHTB = RowIndex
+                            GridChietTinh_Nguyenlieu_RowIndex = RowIndex
 
                             ' Quantity comes from 'Tiên lượng' column X for machines, W for labour
                             ' and V for materials.
@@ -539,11 +539,11 @@ Partial Module mExport_ChietTinh
                         If RowIndex_NhomBuGia > 0 Then
                             Dim sTHM As String = ""
                             Dim iTHMRow As Integer
-                            If iVLTHTB > 0 Then
+                            If GridChietTinh_Nguyenlieu_RowIndex > 0 Then
                                 If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sMSCongViec & ">" & SoThuTuTL) Then
                                     iTHMRow = mExport_THM.THM_CVMap(iHMIndex & ">" & sMSCongViec & ">" & SoThuTuTL)
                                     If iTHMRow > 0 Then
-                                        sTHM = "+PRODUCT(" & "G" & (iVLTHTB + 1).ToString & ";" & "I" & (iVLTHTB + 1).ToString & ";" & "THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
+                                        sTHM = "+PRODUCT(" & "G" & (GridChietTinh_Nguyenlieu_RowIndex + 1).ToString & ";" & "I" & (GridChietTinh_Nguyenlieu_RowIndex + 1).ToString & ";" & "THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
                                     End If
                                 End If
                             End If
@@ -564,11 +564,11 @@ Partial Module mExport_ChietTinh
                         End If
 
                         Dim sTHM As String = ""
-                        If iVLTHTB > 0 Then
+                        If GridChietTinh_Nguyenlieu_RowIndex > 0 Then
                             If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sMSCongViec & ">" & SoThuTuTL) Then
                                 Dim iTHMRow As Integer = mExport_THM.THM_CVMap(iHMIndex & ">" & sMSCongViec & ">" & SoThuTuTL)
                                 If iTHMRow > 0 Then
-                                    sTHM = "+PRODUCT(" & "G" & (iVLTHTB + 1).ToString & ";" & "I" & (iVLTHTB + 1).ToString & ";" & "THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
+                                    sTHM = "+PRODUCT(" & "G" & (GridChietTinh_Nguyenlieu_RowIndex + 1).ToString & ";" & "I" & (GridChietTinh_Nguyenlieu_RowIndex + 1).ToString & ";" & "THM!Xz-THM!Rz".Replace("z", iTHMRow + 1) & ")"
                                 End If
                             End If
                         End If
