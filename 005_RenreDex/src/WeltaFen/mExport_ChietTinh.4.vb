@@ -64,7 +64,7 @@ Partial Module mExport_ChietTinh
         Dim DataStartRowIndex As Integer = -1
         Dim iPTVTRow As Integer = -1
         Dim iBangGiaRow As Integer = -1
-        Dim sHSX As String = ""
+        Dim MSVT As String = ""
         Dim GridChietTinh_Nguyenlieu_RowIndex As Integer = -1
         Dim CongThucPhanTramCP As String = ""
         Dim GCTCongThucChoTP_Nguyengia As String = ""
@@ -109,7 +109,7 @@ Partial Module mExport_ChietTinh
                 sNhomcp = VTRows(i)("Nhom")
                 OldRowIndex = VTRows(i)("RowIndex")
 
-                sHSX = VTRows(i)("MSVT")
+                MSVT = VTRows(i)("MSVT")
 
                 For ColIndex = 0 To 18
                     EtaR = New MiraLio.WelroVan.Range(1, 1, BrameNix.Converts.ToStr(VTRows(i)(ColIndex), ""))
@@ -431,7 +431,7 @@ Partial Module mExport_ChietTinh
                         ' percentage of the sum of G*H over the earlier rows of the group. For
                         ' example, rows 41 and 42 give "=(G41*H41+G42*H42)/100". An empty sum
                         ' gives 0.
-                        If sHSX.StartsWith("Z") And sHSX.EndsWith("999") Then
+                        If MSVT.StartsWith("Z") And MSVT.EndsWith("999") Then
                             WSt.Cells(RowIndex, 7).Formula = "=(0)/100"
                             If CongThucPhanTramCP.Length >= 2 Then
                                 WSt.Cells(RowIndex, 7).Formula = "=(" & CongThucPhanTramCP.Substring(1) & ")/100"
