@@ -43,7 +43,7 @@ Namespace ExportExcel_QT
 
                     ' Rows are ordered by the RowIndex column, which is the same numbering
                     ' GridRowIndex uses for rebasing.
-                    Dim rZ As DataRow() = GridChietTinh.Select("", "RowIndex")
+                    Dim SortedRows As DataRow() = GridChietTinh.Select("", "RowIndex")
                     Dim iHMStartRowIndex As Integer = RowIndex
                     Dim CVRow As Integer = -1
                     Dim GridRowIndex As Integer = -1
@@ -73,16 +73,16 @@ Namespace ExportExcel_QT
                     Dim nhomnc_rowindex As Integer = -1
                     Dim nhomm_rowindex As Integer = -1
 
-                    For i As Integer = 0 To rZ.Length - 1 Step 1
+                    For i As Integer = 0 To SortedRows.Length - 1 Step 1
                         PR_Nhom = CR_Nhom
-                        CR_Nhom = rZ(i)("Nhom")
+                        CR_Nhom = SortedRows(i)("Nhom")
 
-                        GridRowIndex = rZ(i)("RowIndex")
+                        GridRowIndex = SortedRows(i)("RowIndex")
 
-                        MSVT_Row = rZ(i)("MSVT")
+                        MSVT_Row = SortedRows(i)("MSVT")
 
                         For j As Integer = 0 To 18 Step 1
-                            r = New MiraLio.WelroVan.Range(1, 1, ToStr(rZ(i)(j), ""))
+                            r = New MiraLio.WelroVan.Range(1, 1, ToStr(SortedRows(i)(j), ""))
                             s = r.Value
                             If j = 3 Then s = "'" & s
                             .Cells(RowIndex, j).Value = s
@@ -92,8 +92,8 @@ Namespace ExportExcel_QT
                         ' row when EndCV is called in the CV case. CV rows show the column C value
                         ' in D, and column C is hidden at the end.
                         If CR_Nhom = "CV" Then
-                            rCV = rZ(i)
-                            s = rZ(i)(2)
+                            rCV = SortedRows(i)
+                            s = SortedRows(i)(2)
                             r.FromStr(1, 1, s)
                             .Cells(RowIndex, 3).Value = r.Value
                         End If
@@ -102,7 +102,7 @@ Namespace ExportExcel_QT
                         ' numbers, so each recognised pattern is rebuilt for this sheet. Sheet row
                         ' numbers here are RowIndex + 1 because Cells is zero-based and A1
                         ' references are one-based.
-                        s = rZ(i)(9)
+                        s = SortedRows(i)(9)
                         r.FromStr(1, 1, s)
                         s = r.Formula
                         If s = "" Then
@@ -247,8 +247,8 @@ Namespace ExportExcel_QT
 
                                 CVRow = RowIndex
 
-                                TLRows = rZ(i)("TLRows")
-                                TLRowIndex = FindTLRow(rZ(i), iHMIndex, TLRows, TLRowIndex, False)
+                                TLRows = SortedRows(i)("TLRows")
+                                TLRowIndex = FindTLRow(SortedRows(i), iHMIndex, TLRows, TLRowIndex, False)
 
                                 ' D, E and F link to columns C, D and E of the work item's row on
                                 ' the quantity sheet.
@@ -269,13 +269,13 @@ Namespace ExportExcel_QT
                                     cvtlkeyindex = ToInt(AS_START(1), 0)
                                 End If
 
-                                r = New MiraLio.WelroVan.Range(1, 1, ToStr(rZ(i)("MSCV"), ""))
+                                r = New MiraLio.WelroVan.Range(1, 1, ToStr(SortedRows(i)("MSCV"), ""))
                                 MSCV_CV = r.Value
-                                r = New MiraLio.WelroVan.Range(1, 1, ToStr(rZ(i)("ThanhPhanHP"), ""))
+                                r = New MiraLio.WelroVan.Range(1, 1, ToStr(SortedRows(i)("ThanhPhanHP"), ""))
                                 ThanhPhanHP_CV = r.Value
-                                r = New MiraLio.WelroVan.Range(1, 1, ToStr(rZ(i)("DVTinh"), ""))
+                                r = New MiraLio.WelroVan.Range(1, 1, ToStr(SortedRows(i)("DVTinh"), ""))
                                 DVTinh_CV = r.Value
-                                r = New MiraLio.WelroVan.Range(1, 1, ToStr(rZ(i)("DGTongHop"), ""))
+                                r = New MiraLio.WelroVan.Range(1, 1, ToStr(SortedRows(i)("DGTongHop"), ""))
                                 DGTongHop_CV = ToDbl(r.Value, 0)
 
                                 s = ChietTinh_CVMap_GetKey(iHMIndex, "", MSCV_CV, ThanhPhanHP_CV, DVTinh_CV, DGTongHop_CV, -1)
@@ -371,7 +371,7 @@ Namespace ExportExcel_QT
                             Case "VT"
                                 PriceRow = -1
 
-                                PTVTRowIndex = FindPTVTRow(rZ(i), iHMIndex, TLRowIndex)
+                                PTVTRowIndex = FindPTVTRow(SortedRows(i), iHMIndex, TLRowIndex)
                                 If PTVTRowIndex > 0 Then
                                     .Cells(RowIndex, 6).Formula = "=PTVT!G" & PTVTRowIndex + 1
                                 End If
@@ -392,7 +392,7 @@ Namespace ExportExcel_QT
                                     .Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(NhomM = "NhomM", "X", IIf(NhomM = "NhomNC", "W", "V")) & TLRowIndex + 1
                                 Else
                                     CongThucPhanTramCP &= "+Gz*Hz".Replace("z", RowIndex + 1)
-                                    s = rZ(i)("ThanhPhanHP")
+                                    s = SortedRows(i)("ThanhPhanHP")
                                     r.FromStr(1, 1, s)
                                     If ToStr(r.Value, "").ToLower.Contains("theo đơn giá") Then
 
@@ -410,7 +410,7 @@ Namespace ExportExcel_QT
                                         End If
                                     Else
                                         If NhomM = "NhomM" Then
-                                            PriceRow = FindMRow(rZ(i), iHMIndex)
+                                            PriceRow = FindMRow(SortedRows(i), iHMIndex)
                                             ' A value above 0 means the item was found; otherwise
                                             ' E, F and H keep the values copied from the grid.
                                             If PriceRow > 0 Then
@@ -422,7 +422,7 @@ Namespace ExportExcel_QT
                                             End If
                                         ElseIf NhomM = "NhomNC" Then
 
-                                            PriceRow = FindNCRow(rZ(i), iHMIndex)
+                                            PriceRow = FindNCRow(SortedRows(i), iHMIndex)
                                             If PriceRow > 0 Then
                                                 .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá NC'!E" & PriceRow + 1
                                                 .Cells(RowIndex, 5).Formula = "='Giá NC'!F" & PriceRow + 1
@@ -430,7 +430,7 @@ Namespace ExportExcel_QT
                                             End If
                                         ElseIf NhomM.StartsWith("NhomVL") Then
 
-                                            PriceRow = FindVLRow(rZ(i), iHMIndex)
+                                            PriceRow = FindVLRow(SortedRows(i), iHMIndex)
                                             If PriceRow > 0 Then
                                                 .Cells(RowIndex, 4).Formula = "="" - "" & 'Giá VL'!E" & PriceRow + 1
                                                 .Cells(RowIndex, 5).Formula = "='Giá VL'!F" & PriceRow + 1
