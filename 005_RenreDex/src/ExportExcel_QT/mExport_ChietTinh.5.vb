@@ -44,7 +44,7 @@ Namespace ExportExcel_QT
                     ' total formulas skip any group still at -1.
                     Dim RowIndex_NhomVL As Integer = -1, RowIndex_NhomVLP As Integer = -1, RowIndex_NhomNC As Integer = -1, RowIndex_NhomM As Integer = -1, HSCP_hsTTPK_RI As Integer = -1
                     Dim cVTh_NhomVTMode As String = "VL"
-                    Dim iBangGiaRow As Integer = -1, iPTVTRow As Integer = -1, RowIndex_HM_TH_AbsNganCachID As Integer = -1
+                    Dim iBangGiaRow As Integer = -1, iPTVTRow As Integer = -1, GridChietTinh_Nguyenlieu_RowIndex As Integer = -1
                     Dim FormulaVT As String = "", FormulaGia0 As String = "", FormulaGiaNC As String = "", FormulaGiaM As String = ""
                     Dim RowIndex_HM_NhomVT As Integer = -1, RowIndex_BT4 As Integer = -1
                     Dim RowIndexF As Integer = 0
@@ -158,7 +158,7 @@ Namespace ExportExcel_QT
                                     .Range("J" & (RowIndex_HM_TH + 3) & ":J" & RowIndex).NumberFormat = "###,###,###,###,##0"
                                 End If
                                 '----
-                                RowIndex_HM_TH_AbsNganCachID = -1
+                                GridChietTinh_Nguyenlieu_RowIndex = -1
                                 RowIndex_NhomVL = -1
                                 RowIndex_NhomVLP = -1
                                 RowIndex_NhomNC = -1
@@ -270,7 +270,7 @@ Namespace ExportExcel_QT
                                 FormulaGiaM = ""
                                 RowIndex_BT4 = -1
                                 RowIndex_HM_NhomVT = RowIndex
-                                RowIndex_HM_TH_AbsNganCachID = -1
+                                GridChietTinh_Nguyenlieu_RowIndex = -1
                             Case "VT"
                                 iBangGiaRow = -1
                                 iPTVTRow = FindPTVTRow(r0, iHMIndex, RowIndex_HM)
@@ -296,7 +296,7 @@ Namespace ExportExcel_QT
                                         .Cells(RowIndex, 7).Formula = "=(" & FormulaVT.Substring(1) & ")/100"
                                     End If
                                     ''----
-                                    RowIndex_HM_TH_AbsNganCachID = RowIndex
+                                    GridChietTinh_Nguyenlieu_RowIndex = RowIndex
                                     ' The quantity factor comes from the quantity sheet: column X
                                     ' for machine groups, W for labour and V for materials.
                                     .Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(cVTh_NhomVTMode = "NhomM", "X", IIf(cVTh_NhomVTMode = "NhomNC", "W", "V")) & (RowIndex_HM + 1)
@@ -390,11 +390,11 @@ Namespace ExportExcel_QT
                                 End If
                                 If Formula.Contains("THM") Then
                                     Dim ChenhLechTHMFormula As String = ""
-                                    If RowIndex_HM_TH_AbsNganCachID > 0 Then
+                                    If GridChietTinh_Nguyenlieu_RowIndex > 0 Then
                                         If THM_CVMap.ContainsKey(iHMIndex & ">" & KLQTstrRowIndex & ">" & RowIndex_TL) Then
                                             Dim THMRowIndex As Integer = THM_CVMap(iHMIndex & ">" & KLQTstrRowIndex & ">" & RowIndex_TL)
                                             If THMRowIndex > 0 Then
-                                                ChenhLechTHMFormula = "+PRODUCT(G" & (RowIndex_HM_TH_AbsNganCachID + 1) & ";I" & (RowIndex_HM_TH_AbsNganCachID + 1) & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
+                                                ChenhLechTHMFormula = "+PRODUCT(G" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";I" & (GridChietTinh_Nguyenlieu_RowIndex + 1) & ";THM!Xz-THM!Rz".Replace("z", THMRowIndex + 1) & ")"
                                             End If
                                         End If
                                     End If
