@@ -64,7 +64,7 @@ Partial Module mExport_ChietTinh
             Dim iPTVTRow As Integer = -1
             Dim CurrentTLRows As String = ""
             Dim INXLR_VT As Integer = -1
-            Dim LineK_NC_Insert As Integer = -1
+            Dim GridChietTinh_Nguyenlieu_RowIndex As Integer = -1
             Dim sKeyTL As String = ""
             Dim ChiTietNguyenGia As String = "", ChiTietGiaNC As String = "", ChiTietNhienLieu As String = ""
             ' A value of -1 means no bonus group header is open.
@@ -469,7 +469,7 @@ Partial Module mExport_ChietTinh
                                 End If
                         End Select
                         sKeyTL = ""
-                        LineK_NC_Insert = -1
+                        GridChietTinh_Nguyenlieu_RowIndex = -1
                         Dim sNhomTen As String = BrameNix.Converts.ToStr(sSheet.Cells(RowIndex, 5).Value, "")
                         ' Column F names are mapped to their first sheet row. The map is cleared
                         ' at the start and at each work item, so a name repeated within one item
@@ -508,7 +508,7 @@ Partial Module mExport_ChietTinh
                             End If
                             ' This row is remembered so the bonus group total can add its THM
                             ' term.
-                            LineK_NC_Insert = RowIndex
+                            GridChietTinh_Nguyenlieu_RowIndex = RowIndex
                             sKeyHS = sSheet.Cells(RowIndex, 8).Formula
                             ' Substring(1) drops the leading "=" so the reference can sit inside
                             ' the IF expression. Example: "='Sheet'!V12" becomes "'Sheet'!V12".
@@ -687,11 +687,11 @@ Partial Module mExport_ChietTinh
                             Dim ChenhLechTHMFormula As String = ""
                             Dim NC14 As Integer
 
-                            If LineK_NC_Insert > 0 Then
+                            If GridChietTinh_Nguyenlieu_RowIndex > 0 Then
                                 If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sCVKey & ">" & CurrentTLInx) Then
                                     NC14 = mExport_THM.THM_CVMap(iHMIndex & ">" & sCVKey & ">" & CurrentTLInx)
                                     If NC14 > 0 Then
-                                        ChenhLechTHMFormula = "+PRODUCT(G" & (LineK_NC_Insert + 1).ToString & ";I" & (LineK_NC_Insert + 1).ToString & ";THM!Xz-THM!Rz".Replace("z", NC14 + 1) & ")"
+                                        ChenhLechTHMFormula = "+PRODUCT(G" & (GridChietTinh_Nguyenlieu_RowIndex + 1).ToString & ";I" & (GridChietTinh_Nguyenlieu_RowIndex + 1).ToString & ";THM!Xz-THM!Rz".Replace("z", NC14 + 1) & ")"
                                     End If
                                 End If
                             End If
@@ -710,11 +710,11 @@ Partial Module mExport_ChietTinh
                             Dim ChenhLechTHMFormula As String = ""
                             Dim NC14 As Integer
 
-                            If LineK_NC_Insert > 0 Then
+                            If GridChietTinh_Nguyenlieu_RowIndex > 0 Then
                                 If mExport_THM.THM_CVMap.ContainsKey(iHMIndex & ">" & sCVKey & ">" & CurrentTLInx) Then
                                     NC14 = mExport_THM.THM_CVMap(iHMIndex & ">" & sCVKey & ">" & CurrentTLInx)
                                     If NC14 > 0 Then
-                                        ChenhLechTHMFormula = "+PRODUCT(G" & (LineK_NC_Insert + 1).ToString & ";I" & (LineK_NC_Insert + 1).ToString & ";THM!Xz-THM!Rz".Replace("z", NC14 + 1) & ")"
+                                        ChenhLechTHMFormula = "+PRODUCT(G" & (GridChietTinh_Nguyenlieu_RowIndex + 1).ToString & ";I" & (GridChietTinh_Nguyenlieu_RowIndex + 1).ToString & ";THM!Xz-THM!Rz".Replace("z", NC14 + 1) & ")"
                                     End If
                                 End If
                             End If
