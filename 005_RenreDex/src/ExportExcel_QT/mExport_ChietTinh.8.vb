@@ -65,7 +65,7 @@ Partial Module mExport_ChietTinh
             Dim CurrentTLRows As String = ""
             Dim INXLR_VT As Integer = -1
             Dim GridChietTinh_Nguyenlieu_RowIndex As Integer = -1
-            Dim sKeyTL As String = ""
+            Dim CongThucPhanTramCP As String = ""
             Dim ChiTietNguyenGia As String = "", ChiTietGiaNC As String = "", ChiTietNhienLieu As String = ""
             ' A value of -1 means no bonus group header is open.
             RowIndex_NhomBuGia = -1
@@ -468,7 +468,7 @@ Partial Module mExport_ChietTinh
                                     End If
                                 End If
                         End Select
-                        sKeyTL = ""
+                        CongThucPhanTramCP = ""
                         GridChietTinh_Nguyenlieu_RowIndex = -1
                         Dim sNhomTen As String = BrameNix.Converts.ToStr(sSheet.Cells(RowIndex, 5).Value, "")
                         ' Column F names are mapped to their first sheet row. The map is cleared
@@ -503,8 +503,8 @@ Partial Module mExport_ChietTinh
                             ' labour, V for all material groups. INXLR_VT is zero-based, hence +1.
                             sSheet.Cells(RowIndex, 8).Formula = "='" & WSName_KLQT & "'!" & IIf(CurrentNhomKey = "NhomM", "X", IIf(CurrentNhomKey = "NhomNC", "W", "V")) & (INXLR_VT + 1).ToString
                             sSheet.Cells(RowIndex, 7).Formula = "=(0)/100"
-                            If sKeyTL.Length >= 2 Then
-                                sSheet.Cells(RowIndex, 7).Formula = "=(" & sKeyTL.Substring(1) & ")/100"
+                            If CongThucPhanTramCP.Length >= 2 Then
+                                sSheet.Cells(RowIndex, 7).Formula = "=(" & CongThucPhanTramCP.Substring(1) & ")/100"
                             End If
                             ' This row is remembered so the bonus group total can add its THM
                             ' term.
@@ -516,7 +516,7 @@ Partial Module mExport_ChietTinh
                             sKeyHS = "=IF(" & sKeyHS & "<>0;SUM(Jz1:Jz2)/100/" & sKeyHS & ";0)"
                             ' The sum is written only when at least one item row lies between the
                             ' group header and this row. Otherwise the percentage built from
-                            ' sKeyTL stays in place.
+                            ' CongThucPhanTramCP stays in place.
                             If CurrentNhomVTBeginRow + 2 <= RowIndex Then
                                 sKeyHS = sKeyHS.Replace("z1", CurrentNhomVTBeginRow + 2)
                                 sKeyHS = sKeyHS.Replace("z2", RowIndex)
@@ -526,7 +526,7 @@ Partial Module mExport_ChietTinh
                             ' This collects G*H of each ordinary item in the current group for a
                             ' later Z…999 row. Example: zero-based row 44 appends "+G45*H45". The
                             ' leading "+" is dropped with Substring(1) when it is used.
-                            sKeyTL += ("+Gz*Hz".Replace("z", RowIndex + 1))
+                            CongThucPhanTramCP += ("+Gz*Hz".Replace("z", RowIndex + 1))
                             sKey = SortedRows(sI)("ThanhPhanHP")
                             eC.FromStr(1, 1, sKey)
                             ' This test lower-cases the text first. The tests on the group header
