@@ -63,6 +63,15 @@ Public Class CuocOtoSheetTests
         Assert.Equal(29700.0, Value(t.Rows(0)("CuocSauThue")), 6)
     End Sub
 
+    ' The road sheet's VAT row: its label "Thuế VAT:" in the other costs column retyped as "Thuế GTGT:" stays that text;
+    ' the rate typed as 10 in the total column is 10%.
+    <Fact>
+    Public Sub VATRowLabelRetypedStaysText()
+        Dim s As New cCuocOto_89
+        Assert.Equal("Thuế GTGT:", s.GetCellValueFromText("Thuế GTGT:", New MiraLio.WelroVan.Range(4, s.ColIndex_ChiPhiKhac, 1, 1)))
+        Assert.Equal(0.1, Converts.ToDbl(s.GetCellValueFromText("10", New MiraLio.WelroVan.Range(4, s.ColIndex_TongCuoc, 1, 1)), 0), 6)
+    End Sub
+
     Private Shared Function QBRow(ByVal t As DataTable, ByVal RowIndex As Integer, ByVal ParamArray kv() As String) As DataRow
         Dim r As DataRow = t.NewRow()
         r("RowIndex") = RowIndex

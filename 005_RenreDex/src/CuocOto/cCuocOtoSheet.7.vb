@@ -399,10 +399,10 @@ Partial Public MustInherit Class cCuocOtoSheet
             End If
         End If
 
-        ' Row 4 holds VAT as a fraction. A value of 1 or more is read as a percent, so 10 gives
+        ' Row 4 holds VAT as a fraction in TongCuoc. A value of 1 or more is read as a percent, so 10 gives
         ' 0.1 and 1 gives 0.01. A value below 1 is kept as typed, so 0.1 stays 0.1. Zero,
-        ' negatives and unreadable text give 0.
-        If Range.RowIndex = 4 Then
+        ' negatives and unreadable text give 0. Its other columns keep the text.
+        If Range.RowIndex = 4 AndAlso Range.ColumnIndex = ColIndex_TongCuoc Then
             If BrameNix.Converts.ToDbl(txt, 0) <= 0 Then
                 Return 0
             ElseIf BrameNix.Converts.ToDbl(txt, 0) < 1 Then
