@@ -132,6 +132,26 @@ Public Class CuocOtoSheetTests
         Assert.Equal("7", CStr(XiMang(0)("CuLy")))
     End Sub
 
+    ' Quảng Bình chosen on the item's road tab: in the second header row "CP vận chuyển nội bộ" spans its 5 columns, whose
+    ' other 4 (distance, norms of the first and further 10 m, amount) are hidden there and captioned in the third row.
+    <Fact>
+    Public Sub QuangBinh_SiteCarriageCaptionSpansItsFiveColumns()
+        Dim shown As String = OnMainWindow(
+            Sub(f)
+                Dim vl As RenreDex.uVatLieuQT = f.UMainContents1.UHMEditor1.UVatLieu1
+                ShowTab(f, "n_hm0", "CuocOto")
+                DirectCast(vl.es_CuocOto.Controls.Find("cb_CachTinhCuocOto", True)(0), Windows.Forms.ComboBox).SelectedItem = "Quảng Bình"
+                Dim s As cCuocOto_QuangBinh = DirectCast(vl.es_CuocOto.Sheet, cCuocOto_QuangBinh)
+                Dim CH() As DataRow = vl.es_CuocOto.Data.Select("Nhom='CH'", "RowIndex")
+                Assert.Equal("CP vận chuyển nội bộ" & ConstDefinition.sp_iCell & "5", CStr(CH(1)(s.ColIndex_HT_HinhThuc)))
+                For C As Integer = s.ColIndex_HT_CuLy To s.ColIndex_HT_ThanhTien
+                    Assert.Equal("Hide", CStr(CH(1)(C)))
+                    Assert.Equal(s.txt_TieuDeCot(C), CStr(CH(2)(C)))
+                Next
+            End Sub, {New ElriNia.cHP("", "X1", "", "Xi măng PC30", "tấn", 0.3, 1000, 1000, 1000, "VL", "", "", "")})
+        Assert.Equal("", shown)
+    End Sub
+
     ' Cao Bằng: a material of 1.5 t per unit (goods class factor 1.1) goes 2 km on a class 1 road, then 1 km on a class 2
     ' road; each leg takes its class's rate at the whole route (3 km, linear). Loading 0.5 workday at the wage of row 3,
     ' loss 2% of the price.

@@ -161,7 +161,7 @@ Namespace CuocOto
                             DataRowArr(Ij) = "Hide"
                         Case ColIndex_TC_DMBocXep, ColIndex_HT_DMBocXep
                             DataRowArr(Ij) = "Bốc xếp" & BrameNix.ConstDefinition.sp_iCell & "2"
-                        Case ColIndex_TC_TTBocXep, ColIndex_TC_TTHaoHut, ColIndex_HT_TTBocXep, ColIndex_HT_TTHaoHut
+                        Case ColIndex_TC_TTBocXep, ColIndex_TC_TTHaoHut, ColIndex_HT_TTBocXep, ColIndex_HT_TTHaoHut, ColIndex_HT_CuLy To ColIndex_HT_ThanhTien
                             DataRowArr(Ij) = "Hide"
                         Case ColIndex_TC_DMHaoHut
                             DataRowArr(Ij) = "Hao hụt trung chuyển" & BrameNix.ConstDefinition.sp_iCell & "2"
