@@ -228,7 +228,7 @@ Partial Public Class GridGiaMQT
                     End If
                     If My.Computer.Keyboard.CtrlKeyDown Then
                         e.SuppressKeyPress = True
-                        ClearSelection(True)
+                        Cut()
                         Draw()
                         Exit Sub
                     End If

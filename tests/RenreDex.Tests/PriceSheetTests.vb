@@ -1130,4 +1130,42 @@ Public Class PriceSheetTests
     End Try
   End Sub
 
+  ' The machine price sheet as the item's screen fills it (book HaNoi_2024, AF.11111 typed): Ctrl+X on the first
+  ' machine's average price puts that price on the clipboard, as Copy gives it, and clears it.
+  <Fact>
+  Public Sub CtrlXOnAMachinesAveragePricePutsItOnTheClipboardAndClearsIt()
+    Using t As New ToolBarBookTests
+      t.ChooseBook()
+      Dim ed As RenreDex.uHMEditor = t.Main.UMainContents1.UHMEditor1
+      Dim g As RenreDex.GridGiaMQT = ed.UMay1.GridGiaM1
+      Dim Copied As String = "", Machine As DataRow = Nothing
+      Assert.Equal("", BoxesShownBy(Sub()
+                                      t.TypeWork(5, "AF.11111", "3.5")
+                                      ed.TabControl_Content.SelectedIndex = 3
+                                      Machine = g.Data.Select("Nhom='VT'", "RowIndex")(0)
+                                      g.GotoCell(CInt(Machine("RowIndex")), g.ColIndex_GiaTB)
+                                      g.Copy()
+                                      Copied = Windows.Forms.Clipboard.GetText()
+                                      Windows.Forms.Clipboard.Clear()
+                                      WithCtrlDown(Sub() GetType(Windows.Forms.Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g.txt_Focus, {New Windows.Forms.KeyEventArgs(Windows.Forms.Keys.X Or Windows.Forms.Keys.Control)}))
+                                    End Sub, True))
+      Assert.NotEqual(0.0, MiraLio.GetCellDouble(Copied, 0))
+      Assert.Equal(Copied, Windows.Forms.Clipboard.GetText())
+      Assert.Equal(0.0, CDbl(Machine(g.ColIndex_GiaTB)))
+    End Using
+  End Sub
+
+  ' Holds Ctrl down for Act as Mono's X11 keyboard gives it to Control.ModifierKeys (My.Computer.Keyboard.CtrlKeyDown).
+  Private Shared Sub WithCtrlDown(ByVal Act As Action)
+    Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static Or Reflection.BindingFlags.Instance
+    Dim Keyboard As Object = GetType(Windows.Forms.Control).Assembly.GetType("System.Windows.Forms.XplatUIX11").GetField("Keyboard", Flags).GetValue(Nothing)
+    Dim KeyStates() As Byte = CType(Keyboard.GetType().GetField("key_state_table", Flags).GetValue(Keyboard), Byte())
+    KeyStates(&H11) = &H80
+    Try
+      Act()
+    Finally
+      KeyStates(&H11) = 0
+    End Try
+  End Sub
+
 End Class
