@@ -207,7 +207,7 @@ Partial Public Class GridGiaNCQT
                                 ' The columns GiaGoc through GiaHT are treated as one contiguous
                                 ' block of price columns. This file relies on that order wherever
                                 ' it tests the range.
-                                If RangeSelected.ColumnIndex >= ColIndex_GiaGoc And RangeSelected.ColumnIndex <= ColIndex_GiaHT Then
+                                If j >= ColIndex_GiaGoc And j <= ColIndex_GiaHT Then
                                     CellText = CellText.Replace(".", Derchar) ' Dau cham xem la dau ,
                                 End If
                                 RowText = RowText & Chr(9) & CellText

@@ -1130,6 +1130,17 @@ Public Class PriceSheetTests
     End Try
   End Sub
 
+  ' The labour price sheet's Copy (Ctrl+C) of a worker's row from its name across its prices: the prices are given with
+  ' the decimal comma, the name as it is.
+  <Fact>
+  Public Sub ALabourRowCopiedFromItsNameAcrossItsPricesGivesThePricesWithTheDecimalComma()
+    Dim g As New RenreDex.GridGiaNCQT
+    g.Data.Rows.Add("", "1", "N1307", "Nhân công 3.5/7", "công", "200000.5", "250000.5", "", "", "", "NC", 4, 0, "", "", "")
+    g.RangeSelected = New MiraLio.WelroVan.Range(4, g.ColIndex_TenVT, 1, 4)
+    g.Copy()
+    Assert.Equal("Nhân công 3.5/7" & vbTab & "công" & vbTab & "200000,5" & vbTab & "250000,5", Windows.Forms.Clipboard.GetText())
+  End Sub
+
   ' The machine price sheet as the item's screen fills it (book HaNoi_2024, AF.11111 typed): Ctrl+X on the first
   ' machine's average price puts that price on the clipboard, as Copy gives it, and clears it.
   <Fact>
