@@ -494,7 +494,8 @@ Partial Public Class FileCuocQNam38_2021
             If LastRow < 1 Then
                 Exit Sub
             End If
-            For i As Integer = 1 To LastRow
+            Dim i As Integer = 1
+            Do While i <= LastRow
                 s = Converts.ToStr(.Cells(i, Col_MSVT).Value, "").Trim.ToUpper
                 If String.IsNullOrEmpty(s) = False _
                     AndAlso AppMain.DA.CongTrinh.HangMucs(hmIndex).DataCuocTT10 IsNot Nothing _
@@ -515,6 +516,7 @@ Partial Public Class FileCuocQNam38_2021
                                 ' row is inserted for every source route.
                                 If ftcus Is Nothing OrElse ftcus.Count <> cus.Count Then
                                     .Range(i + ii + 1, 0).EntireRow.Insert(SpreadsheetGear.InsertShiftDirection.Down)
+                                    LastRow += 1
                                 End If
                                 .Cells(i + ii + 1, Col_CuLyTraCuoc).Value = cus(ii).CuLy
                                 .Cells(i + ii + 1, Col_VC1_LoaiDuong).Value = cus(ii).LoaiDuong
@@ -522,7 +524,8 @@ Partial Public Class FileCuocQNam38_2021
                         End If
                     End If
                 End If
-            Next
+                i += 1
+            Loop
             Me.GetCurData(WBV)
         End With
     End Sub

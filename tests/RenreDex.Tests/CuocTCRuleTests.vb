@@ -540,6 +540,45 @@ Public Class CuocTCRuleTests
         End Try
     End Sub
 
+    ' Quang Nam 38/2021, routes copied from another item (CopyCungDuongHM): the sand (A1) goes by five more legs there
+    ' (1 to 5 km), so five rows go in under it and push the stone (B1) below the sheet's last row as it was; the stone
+    ' still takes its own route (7 km, then a leg of 4 km), and the item keeps that leg.
+    <Fact>
+    Public Sub CuocOtoQNam38_RoutesCopiedFromAnotherItemReachAMaterialPushedDown()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+        Try
+            HangMucVoiVatLieu("A1", "Cát vàng", "m3")
+            Dim hpcv As New cHPCV("")
+            hpcv.VatLieuCs = {New ElriNia.cHP("", "A1", "", "Cát vàng", "m3", 1, 100, 100, 100, "VL", "", "", ""),
+                              New ElriNia.cHP("", "B1", "", "Đá dăm", "tấn", 1, 100, 100, 100, "VL", "", "", "")}
+            AppMain.CurentHM.TLData(0)("VTs") = hpcv.ToStrX
+            Dim Ka As String = "A1" & ConstDefinition.sp_iDataRow & "Cát vàng" & ConstDefinition.sp_iDataRow & "m3"
+            Dim Kb As String = "B1" & ConstDefinition.sp_iDataRow & "Đá dăm" & ConstDefinition.sp_iDataRow & "tấn"
+            Dim Nguon As New cHangMuc("")
+            Nguon.DataCuocTT10 = New List(Of CuocUser) From {
+                New CuocUser With {.CurrentKey = Ka, .ParentKey = "", .CuLy = 5, .LoaiDuong = "1"},
+                New CuocUser With {.CurrentKey = Kb, .ParentKey = "", .CuLy = 7, .LoaiDuong = "1"},
+                New CuocUser With {.CurrentKey = "", .ParentKey = Kb, .CuLy = 4, .LoaiDuong = "1"}}
+            For k As Integer = 1 To 5
+                Nguon.DataCuocTT10.Add(New CuocUser With {.CurrentKey = "", .ParentKey = Ka, .CuLy = k, .LoaiDuong = "1"})
+            Next
+            AppMain.DA.CongTrinh.HangMucs.Add(Nguon)
+            Dim ws As SpreadsheetGear.IWorksheet = v.ActiveWorksheet
+            Dim s As New FileCuocQNam38_2021
+            s.FillData(v)
+            Assert.Equal("B1", Converts.ToStr(ws.Cells(6, s.Col_MSVT).Value, ""))
+            s.CopyCungDuongHM(v, 1)
+            Assert.Equal("B1", Converts.ToStr(ws.Cells(11, s.Col_MSVT).Value, ""))
+            Assert.Equal(7.0, Converts.ToDbl(ws.Cells(11, s.Col_CuLyTraCuoc).Value, 0), 9)
+            Assert.Equal(4.0, Converts.ToDbl(ws.Cells(12, s.Col_CuLyTraCuoc).Value, 0), 9)
+            Assert.Equal({4.0}, AppMain.CurentHM.DataCuocTT10.FindAll(Function(x) x.ParentKey = Kb).Select(Function(x) x.CuLy).ToArray)
+        Finally
+            v.Dispose()
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
     ' Road by 588 (FileCuoc588): cement (t) 12 km by the 5 t tipper: the vehicle's machine shift norm of the 10 to
     ' 15 km band (LoaiHinhVC, B23:I23) times its shift price 1,000,000 times the distance, per 10 t.
     <Fact>
