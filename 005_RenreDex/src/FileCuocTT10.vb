@@ -1091,7 +1091,8 @@ Public Class FileCuocTT10
             Dim Lr As Integer = .UsedRange.Row + .UsedRange.RowCount
             Dim MSVT As String
             If Lr < 1 Then Exit Sub
-            For rIdx = 1 To Lr
+            Dim rIdx As Integer = 1
+            Do While rIdx <= Lr
                 MSVT = BrameNix.Converts.ToStr(.Cells(rIdx, Col_MSVT).Value, "").Trim.ToUpper
                 If Not String.IsNullOrEmpty(MSVT) Then
                     If AppMain.DA.CongTrinh.HangMucs(hmIndex).DataCuocTT10 IsNot Nothing AndAlso AppMain.DA.CongTrinh.HangMucs(hmIndex).DataCuocTT10.Count > 0 Then
@@ -1106,6 +1107,7 @@ Public Class FileCuocTT10
                                 For idx = 0 To lst.Count - 1
                                     If (lstChange Is Nothing OrElse lstChange.Count <> lst.Count) Then
                                         .Range(rIdx + idx + 1, 0).EntireRow.Insert(SpreadsheetGear.InsertShiftDirection.Down)
+                                        Lr += 1
                                     End If
                                     If (.Cells(rIdx, 0).Borders(SpreadsheetGear.BordersIndex.EdgeBottom).ColorIndex = 0) Then
                                         With .Range(String.Format("A{0}:AM{0}", rIdx + idx + 1)).Borders(SpreadsheetGear.BordersIndex.EdgeBottom)
@@ -1136,7 +1138,8 @@ Public Class FileCuocTT10
 
                     End If
                 End If
-            Next
+                rIdx += 1
+            Loop
 
             GetCurData(WBV)
         End With

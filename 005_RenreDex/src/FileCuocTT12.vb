@@ -1216,7 +1216,8 @@ Public Class FileCuocTT12
         If curRowCount < 1 Then
             Exit Sub
         End If
-        For i As Integer = 1 To curRowCount
+        Dim i As Integer = 1
+        Do While i <= curRowCount
             key = Converts.ToStr(ws.Cells(i, Col_MSVT).Value, "").Trim.ToUpper
 
             If Not String.IsNullOrEmpty(key) AndAlso _
@@ -1243,6 +1244,7 @@ Public Class FileCuocTT12
                             ' overwritten in place.
                             If lstCTAr Is Nothing OrElse lstCTAr.Count <> lstCT.Count Then
                                 ws.Range(i + j + 1, 0).EntireRow.Insert(InsertShiftDirection.Down)
+                                curRowCount += 1
                             End If
 
                             'Kẻ viền bảng biểu
@@ -1272,7 +1274,8 @@ Public Class FileCuocTT12
                     End If
                 End If
             End If
-        Next
+            i += 1
+        Loop
         ' The copied routes are saved into the current work item.
         Me.GetCurData(WBV)
         ws = Nothing

@@ -579,6 +579,45 @@ Public Class CuocTCRuleTests
         End Try
     End Sub
 
+    ' TT10 and TT12, routes copied from another item (CopyCungDuongHM) as for Quang Nam above: the sand's five more legs
+    ' push the stone below the sheet's last row as it was, and the stone still takes its own route (7 km, then 4 km).
+    <Fact>
+    Public Sub CuocOtoTT10AndTT12_RoutesCopiedFromAnotherItemReachAMaterialPushedDown()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        For Each s As FileCuocOto In {New FileCuocTT10, New FileCuocTT12}
+            Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+            Try
+                HangMucVoiVatLieu("A1", "Cát vàng", "m3")
+                Dim hpcv As New cHPCV("")
+                hpcv.VatLieuCs = {New ElriNia.cHP("", "A1", "", "Cát vàng", "m3", 1, 100, 100, 100, "VL", "", "", ""),
+                                  New ElriNia.cHP("", "B1", "", "Đá dăm", "tấn", 1, 100, 100, 100, "VL", "", "", "")}
+                AppMain.CurentHM.TLData(0)("VTs") = hpcv.ToStrX
+                Dim Ka As String = "A1" & ConstDefinition.sp_iDataRow & "Cát vàng" & ConstDefinition.sp_iDataRow & "m3"
+                Dim Kb As String = "B1" & ConstDefinition.sp_iDataRow & "Đá dăm" & ConstDefinition.sp_iDataRow & "tấn"
+                Dim Nguon As New cHangMuc("")
+                Nguon.DataCuocTT10 = New List(Of CuocUser) From {
+                    New CuocUser With {.CurrentKey = Ka, .ParentKey = "", .CuLy = 5, .LoaiDuong = "Loại 1"},
+                    New CuocUser With {.CurrentKey = Kb, .ParentKey = "", .CuLy = 7, .LoaiDuong = "Loại 1"},
+                    New CuocUser With {.CurrentKey = "", .ParentKey = Kb, .CuLy = 4, .LoaiDuong = "Loại 2"}}
+                For k As Integer = 1 To 5
+                    Nguon.DataCuocTT10.Add(New CuocUser With {.CurrentKey = "", .ParentKey = Ka, .CuLy = k, .LoaiDuong = "Loại 1"})
+                Next
+                AppMain.DA.CongTrinh.HangMucs.Add(Nguon)
+                Dim ws As SpreadsheetGear.IWorksheet = MauCuocOto(v, "Ô tô tự đổ 7T", 0.02, 0.01, 0.005, 0.004, "Bậc 1, Bậc 2")
+                MoCuocOto(s, v)
+                Assert.Equal("B1", Converts.ToStr(ws.Cells(6, s.Col_MSVT).Value, ""))
+                s.CopyCungDuongHM(v, 1)
+                Assert.Equal("B1", Converts.ToStr(ws.Cells(11, s.Col_MSVT).Value, ""))
+                Assert.Equal(7.0, Converts.ToDbl(ws.Cells(11, s.Col_CuLyTraCuoc).Value, 0), 9)
+                Assert.Equal(4.0, Converts.ToDbl(ws.Cells(12, s.Col_CuLyTraCuoc).Value, 0), 9)
+                Assert.Equal("Loại 2", Converts.ToStr(ws.Cells(12, s.Col_VC1_LoaiDuong).Value, ""))
+            Finally
+                v.Dispose()
+                AppMain.DA = DA : AppMain.HMIndex = HMIndex
+            End Try
+        Next
+    End Sub
+
     ' Road by 588 (FileCuoc588): cement (t) 12 km by the 5 t tipper: the vehicle's machine shift norm of the 10 to
     ' 15 km band (LoaiHinhVC, B23:I23) times its shift price 1,000,000 times the distance, per 10 t.
     <Fact>
