@@ -244,4 +244,41 @@ Public Class WeltaFenExportTests
             RenreDex.My.MyProject.Forms.Form1 = Nothing
         End Try
     End Sub
+
+    ' An item that adds river freight to its material prices (GridGiaVL "CongCuocVC") with its freight table
+    ' (GridCuocSong): one material and its total freight.
+    Private Shared Function RiverItem(ByVal Name As String, ByVal MSVT As String, ByVal TenVT As String, ByVal TongCuoc As String) As RenreDex.Zendaria.EtaData.cHMData
+        Dim tb As DataTable = Table("State,STT,MSVT,TenVT,DVTinh,CuLy,TongCuoc,Nhom,RowIndex",
+            New String() {"", "", "", "Vận chuyển bằng đường sông", "", "", "", "TH", "0"},
+            New String() {"", "1", MSVT, TenVT, "m3", "20", TongCuoc, "VT", "1"})
+        Return New RenreDex.Zendaria.EtaData.cHMData(Name & ConstDefinition.sp_oHMInfos & "GridGiaVL" & ConstDefinition.sp_iHMInfos & "CongCuocVC" & ConstDefinition.sp_iHMInfos & "" _
+            & ConstDefinition.sp_oHMInfos & "GridCuocSong" & ConstDefinition.sp_iHMInfos & "" & ConstDefinition.sp_iHMInfos & FenveVia.Compression.CompressFuns.CompressString(MiraLio.EtaDataTable.mDataTable.DataTable2Str(tb)))
+    End Function
+
+    ' The river freight sheet of twelve items, of which the first and the twelfth (index 11) carry sand at 5,000 and
+    ' the rest stone: the price sheet finds a material's freight row by its item, so each of those two finds its own
+    ' row, and the second item (index 1), which carries no sand, finds none and is still the item asked for.
+    <Fact>
+    Public Sub CuocSong_FindTakesOnlyTheRowOfTheItemAskedFor()
+        Dim f As String = IO.Path.Combine(IO.Path.GetTempPath(), "WeltaFen_CuocSong.xlsx")
+        Dim v = NewExportView(f, "Cước sông")
+        Dim hms(11) As RenreDex.Zendaria.EtaData.cHMData
+        For i As Integer = 0 To 11
+            If i = 0 OrElse i = 11 Then
+                hms(i) = RiverItem("Hạng mục " & (i + 1), "CAT", "Cát vàng", "5000")
+            Else
+                hms(i) = RiverItem("Hạng mục " & (i + 1), "DA", "Đá dăm", "7000")
+            End If
+        Next
+        RenreDex.ExportExcel_QT.mExport_CuocSong.Write_CuocSong(hms, v)
+        ' Each item takes four rows: its name, the table's heading, the material, a blank row.
+        Dim Item As Integer = 0
+        Assert.Equal(2, RenreDex.ExportExcel_QT.mExport_CuocSong.CuocSong_Find(Item, "CAT", "Cát vàng", "m3", 5000))
+        Item = 11
+        Assert.Equal(46, RenreDex.ExportExcel_QT.mExport_CuocSong.CuocSong_Find(Item, "CAT", "Cát vàng", "m3", 5000))
+        Item = 1
+        Assert.Equal(-1, RenreDex.ExportExcel_QT.mExport_CuocSong.CuocSong_Find(Item, "CAT", "Cát vàng", "m3", 5000))
+        Assert.Equal(1, Item)
+        Assert.Equal(6, RenreDex.ExportExcel_QT.mExport_CuocSong.CuocSong_Find(Item, "DA", "Đá dăm", "m3", 7000))
+    End Sub
 End Class

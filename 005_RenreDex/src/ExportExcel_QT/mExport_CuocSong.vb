@@ -101,6 +101,7 @@ Module mExport_CuocSong
                     If KeyArr.Length = 0 Then
                         Return -1
                     ElseIf KeyArr.Length = 1 Then
+                        If iHMIndex >= 0 AndAlso Not KeyArr(0).StartsWith(iHMIndex & ConstDefinition.sp_iDataRow) Then Return -1
                         KeyArrVals = Split(KeyArr(0), ConstDefinition.sp_iDataRow)
                         iHMIndex = Converts.ToInt(KeyArrVals(0))
                         Return CuocSong_VTMap.Item(KeyArr(0))
