@@ -142,7 +142,7 @@ Partial Class GridTHKPHM
         ' An index past the end is clamped to an append. Example: StartDataRow 2 with rows 2..4
         ' and RowAdd(10) inserts at 5.
         If RowIndex > LastRowIndex Then
-            RowIndex = LastRowIndex + 1
+            RowIndex = Math.Max(LastRowIndex + 1, StartDataRow)
         End If
 
 

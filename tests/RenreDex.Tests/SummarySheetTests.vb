@@ -62,6 +62,20 @@ Public Class SummarySheetTests
         Assert.Equal(532.5, Amount(7), 6)
     End Sub
 
+    ' A line added to an item's cost summary that has none yet goes on the first data row (below the five heading
+    ' rows), where the sheet shows and finds its lines; a second one added there pushes it down.
+    <Fact>
+    Public Sub THKPHM_ALineAddedToAnEmptySummaryIsItsFirstDataRow()
+        Dim g As New GridTHKPHM
+        Assert.Equal(0, g.Data.Rows.Count)
+        g.RowAdd(g.StartDataRow)
+        Assert.NotNull(g.Data.Rows.Find(g.StartDataRow))
+        g.Data.Rows.Find(g.StartDataRow)("KMCP") = "Chi phí vật liệu"
+        g.RowAdd(g.StartDataRow)
+        Assert.Equal("Chi phí vật liệu", g.Data.Rows.Find(g.StartDataRow + 1)("KMCP"))
+        Assert.Equal(2, g.Data.Select("RowIndex>=" & g.StartDataRow).Length)
+    End Sub
+
     ' Cost summary template: a rate kept with a formula of operators is worked out from its formula whatever value
     ' is given ("6,5% x 1,1" gives 7.15%), and read back as a fraction.
     <Fact>
