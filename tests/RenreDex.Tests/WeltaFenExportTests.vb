@@ -245,14 +245,14 @@ Public Class WeltaFenExportTests
         End Try
     End Sub
 
-    ' An item that adds river freight to its material prices (GridGiaVL "CongCuocVC") with its freight table
-    ' (GridCuocSong): one material and its total freight.
-    Private Shared Function RiverItem(ByVal Name As String, ByVal MSVT As String, ByVal TenVT As String, ByVal TongCuoc As String) As RenreDex.Zendaria.EtaData.cHMData
+    ' An item that adds freight to its material prices (GridGiaVL "CongCuocVC") with its freight table (river:
+    ' GridCuocSong, manual haulage: GridCuocBo): one material and its total freight.
+    Private Shared Function RiverItem(ByVal Name As String, ByVal MSVT As String, ByVal TenVT As String, ByVal TongCuoc As String, Optional ByVal Grid As String = "GridCuocSong") As RenreDex.Zendaria.EtaData.cHMData
         Dim tb As DataTable = Table("State,STT,MSVT,TenVT,DVTinh,CuLy,TongCuoc,Nhom,RowIndex",
             New String() {"", "", "", "Vận chuyển bằng đường sông", "", "", "", "TH", "0"},
             New String() {"", "1", MSVT, TenVT, "m3", "20", TongCuoc, "VT", "1"})
         Return New RenreDex.Zendaria.EtaData.cHMData(Name & ConstDefinition.sp_oHMInfos & "GridGiaVL" & ConstDefinition.sp_iHMInfos & "CongCuocVC" & ConstDefinition.sp_iHMInfos & "" _
-            & ConstDefinition.sp_oHMInfos & "GridCuocSong" & ConstDefinition.sp_iHMInfos & "" & ConstDefinition.sp_iHMInfos & FenveVia.Compression.CompressFuns.CompressString(MiraLio.EtaDataTable.mDataTable.DataTable2Str(tb)))
+            & ConstDefinition.sp_oHMInfos & Grid & ConstDefinition.sp_iHMInfos & "" & ConstDefinition.sp_iHMInfos & FenveVia.Compression.CompressFuns.CompressString(MiraLio.EtaDataTable.mDataTable.DataTable2Str(tb)))
     End Function
 
     ' The river freight sheet of twelve items, of which the first and the twelfth (index 11) carry sand at 5,000 and
@@ -280,5 +280,25 @@ Public Class WeltaFenExportTests
         Assert.Equal(-1, RenreDex.ExportExcel_QT.mExport_CuocSong.CuocSong_Find(Item, "CAT", "Cát vàng", "m3", 5000))
         Assert.Equal(1, Item)
         Assert.Equal(6, RenreDex.ExportExcel_QT.mExport_CuocSong.CuocSong_Find(Item, "DA", "Đá dăm", "m3", 7000))
+    End Sub
+
+    ' The manual haulage sheet (Cước TC, a region's layout as exCuocTC_DongThap writes it) of two items that carry the
+    ' same sand at different freights: a lookup by item, code, name and unit with no freight given (-1) finds the sand
+    ' of the item asked for.
+    <Fact>
+    Public Sub CuocTC_FindWithoutAFreightTakesTheRowOfTheItemAskedFor()
+        Dim v = NewExportView(IO.Path.Combine(IO.Path.GetTempPath(), "WeltaFen_CuocTC.xlsx"), "Cước TC")
+        Dim Map As Hashtable = RenreDex.ExportExcel_QT.mExport_CuocTC.CuocTC_VTMap
+        Map.Clear()
+        Dim Row As Integer = 0
+        Try
+            Assert.True(RenreDex.WeltaFen.exCuocTC.exCuocTC_DongThap.Write_CuocTC_DongThap_HM(RiverItem("Móng", "CAT", "Cát vàng", "87000", "GridCuocBo"), v.ActiveWorkbook.Worksheets("Cước TC"), Row, Map, 0))
+            Assert.True(RenreDex.WeltaFen.exCuocTC.exCuocTC_DongThap.Write_CuocTC_DongThap_HM(RiverItem("Thân", "CAT", "Cát vàng", "65000", "GridCuocBo"), v.ActiveWorkbook.Worksheets("Cước TC"), Row, Map, 1))
+            Assert.Equal(6, RenreDex.ExportExcel_QT.mExport_CuocTC.CuocTC_Find(1, "CAT", "Cát vàng", "m3"))
+            Assert.Equal(2, RenreDex.ExportExcel_QT.mExport_CuocTC.CuocTC_Find(0, "CAT", "Cát vàng", "m3"))
+            Assert.Equal(6, RenreDex.ExportExcel_QT.mExport_CuocTC.CuocTC_Find(1, "CAT", "Cát vàng", "m3", 65000))
+        Finally
+            Map.Clear()
+        End Try
     End Sub
 End Class

@@ -77,7 +77,7 @@ Module mExport_CuocTC
             Dim i As Integer
             For i = 0 To KeyArr.Length - 1
                 KeyArrVals = Split(KeyArr(i), ConstDefinition.sp_iDataRow)
-                If KeyArrVals.Length >= 5 Then
+                If KeyArrVals.Length >= 5 AndAlso GiaCuoc <> -1 Then
                     ' This is an exact comparison against the stored 2-decimal price. A GiaCuoc
                     ' with more decimals matches nothing here.
                     If Converts.ToDbl(KeyArrVals(4), 0) <> GiaCuoc Then
