@@ -270,7 +270,7 @@ Public Class WeltaFenExportTests
                 hms(i) = RiverItem("Hạng mục " & (i + 1), "DA", "Đá dăm", "7000")
             End If
         Next
-        RenreDex.ExportExcel_QT.mExport_CuocSong.Write_CuocSong(hms, v)
+        Assert.True(RenreDex.ExportExcel_QT.mExport_CuocSong.Write_CuocSong(hms, v))
         ' Each item takes four rows: its name, the table's heading, the material, a blank row.
         Dim Item As Integer = 0
         Assert.Equal(2, RenreDex.ExportExcel_QT.mExport_CuocSong.CuocSong_Find(Item, "CAT", "Cát vàng", "m3", 5000))
@@ -300,5 +300,23 @@ Public Class WeltaFenExportTests
         Finally
             Map.Clear()
         End Try
+    End Sub
+
+    ' The material price sheet (Giá VL) of an item whose sand is priced by coefficient (NhanHeSo): the sand's row is
+    ' written from row 5 and the export reports it written; so does the manual haulage sheet of items that carry no
+    ' freight.
+    <Fact>
+    Public Sub GiaVL_AMaterialsRowIsWrittenAndReportedDone()
+        Dim f As String = IO.Path.Combine(IO.Path.GetTempPath(), "WeltaFen_GiaVL.xlsx")
+        Dim v = NewExportView(f, "Giá VL", "Cước TC")
+        Dim tb As DataTable = Table("State,STT,MSVT,TenVT,DVTinh,GiaGoc,GiaTB,HSGiaTB,CuocOto,CuocDuongSong,CuocSucNguoi,CuocVCNoiBo,GiaHT,Nhom,RowIndex",
+            New String() {"", "1", "CAT", "Cát vàng", "m3", "100000", "120000", "1.1", "0", "0", "0", "0", "132000", "VL", "0"})
+        Dim hms() As RenreDex.Zendaria.EtaData.cHMData = {New RenreDex.Zendaria.EtaData.cHMData("Móng" & ConstDefinition.sp_oHMInfos & "GridGiaVL" & ConstDefinition.sp_iHMInfos & "NhanHeSo" _
+            & ConstDefinition.sp_iHMInfos & FenveVia.Compression.CompressFuns.CompressString(MiraLio.EtaDataTable.mDataTable.DataTable2Str(tb)))}
+        Assert.True(RenreDex.ExportExcel_QT.mExport_GiaVL.Write_GiaVL(hms, v))
+        Assert.True(RenreDex.ExportExcel_QT.mExport_CuocTC.Write_CuocTC(hms, v))
+        Dim ws As IWorksheet = SaveAndOpen(v, f).Worksheets("Giá VL")
+        Assert.Equal("CAT", CStr(ws.Cells("C5").Value))
+        Assert.Equal("=J5*K5", ws.Cells("L5").Formula)
     End Sub
 End Class

@@ -222,6 +222,7 @@ Module mExport_CuocSong
 
             SG.mSGFunctions.PageSetup(WS, CotIdx, True, 90, "Dự toán Eta 2012", "Trang &P", "", "5:6", "", 1, 3, _
                                       54, 54)
+            Return True
 
         Catch ex As Exception
             mEEr.Report(ex, "mExport_GiaVL.Write_CuocSong")

@@ -287,7 +287,7 @@ Module mExport_CuocTC
 
             WS.UsedRange.Font.Name = AppMain.DefaultFontName
 
-            Exit Function
+            Return True
 
         Catch ex As Exception
             mEEr.Report(ex, "mExport_GiaVL.Write_CuocTC")

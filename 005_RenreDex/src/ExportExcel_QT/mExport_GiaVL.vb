@@ -529,6 +529,7 @@ Module mExport_GiaVL
                 Call FormatGiaVTColor(WS, 2, 6, 9, 4, RowIndex - 1)
             End With
             WS.UsedRange.Font.Name = AppMain.DefaultFontName
+            Return True
 
         Catch ex As Exception
             mEEr.Report(ex, "mExport_GiaVL.Write_GiaVL", "", Nothing)
