@@ -430,6 +430,7 @@ Redraw:
                     gr.DrawString(mMath.ABCHex(I), mFonts.HeaderFont, Brushes.Black, R, mStringFormats.StrFormatMiddleCenter)
                 End If
             Next I
+            Return True
 
         Catch ex As Exception
             mEEr.Report(ex, "GridBGCM.Draw", "", Nothing)

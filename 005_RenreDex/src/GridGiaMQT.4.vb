@@ -93,6 +93,7 @@ Partial Public Class GridGiaMQT
             Next
 
             gr.DrawLine(HeaderGridPen, RowHeaderWidth, 0, RowHeaderWidth, ColumnHeaderHeight)
+            Return True
 
 
         Catch ex As Exception

@@ -331,6 +331,7 @@ Partial Public Class GridGiaNCQT
                 lkTT262015.Left = SheetView.ColRight(ColIndex_GiaTB, -1) + 3
                 lkTT262015.Top = SheetView.RowBottom(2, -1) + 2
             End If
+            Return True
         Catch ex As Exception
             mEEr.Report(ex, "GridGiaNC.Draw") : Return False
         Finally

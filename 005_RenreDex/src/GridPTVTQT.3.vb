@@ -416,6 +416,7 @@ Partial Public Class GridPTVTQT
                 ColHeaderRect = New Rectangle(StartX - Me(i), 0, Me(i), ColumnHeaderHeight)
                 gr.DrawString(mMath.ABCHex(i), HeaderFont, Brushes.Black, ColHeaderRect, StrFormatMiddleCenter)
             Next
+            Return True
         Catch ex As Exception
             mEEr.Report(ex, "GridGiaVL.Draw")
             Return False

@@ -120,6 +120,7 @@ Partial Public Class GridTHVLQT
                     gr.DrawString(mMath.ABCHex(ci), mFonts.HeaderFont, Brushes.Black, rec, mStringFormats.StrFormatMiddleCenter)
                 End If
             Next
+            Return True
 
         Catch ex As Exception
             mEEr.Report(ex, "GridTHVL.Draw", "", Nothing)

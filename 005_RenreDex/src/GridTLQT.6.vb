@@ -340,6 +340,7 @@ Partial Public Class GridTLQT
                     gr.DrawString(Txt, mFonts.HeaderFont, Brushes.Black, r, StrFormatMiddleCenter)
                 End If
             Next
+            Return True
         Catch ex As Exception
             mEEr.Report(ex, "GridTLQT.Draw", "", Nothing)
             Return False

@@ -96,4 +96,22 @@ Public Class CostSummarySheetTests
         Assert.Equal("=SUM(I12:I12)", total.Formula)
         Assert.Equal(200.0, Converts.ToDbl(total.Value, 0), 6)
     End Sub
+
+    ' The item's materials summary sheet on screen, once the program has started, draws and says so.
+    <Fact>
+    Public Sub THVL_TheSheetOnScreenReportsItsDrawingDone()
+        Dim Frm As New System.Windows.Forms.Form With {.Width = 1000, .Height = 600}
+        Try
+            RenreDex.AppMain.StartUpOK = True
+            Dim g As New GridTHVLQT With {.Dock = System.Windows.Forms.DockStyle.Fill}
+            Frm.Controls.Add(g)
+            Frm.Show()
+            Dim Drawn As Boolean
+            Assert.Equal("", BoxesShownBy(Sub() Drawn = g.Draw(), True))
+            Assert.True(Drawn)
+        Finally
+            Frm.Dispose()
+            RenreDex.AppMain.StartUpOK = False
+        End Try
+    End Sub
 End Class

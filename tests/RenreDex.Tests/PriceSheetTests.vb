@@ -1179,4 +1179,26 @@ Public Class PriceSheetTests
     End Try
   End Sub
 
+  ' The machine, labour and machine price supplement sheets on screen, once the program has started, draw and say so.
+  <Fact>
+  Public Sub ThePriceSheetsOnScreenReportTheirDrawingDone()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    For Each g As Windows.Forms.Control In New Windows.Forms.Control() {New RenreDex.GridGiaMQT, New RenreDex.GridGiaNCQT, New RenreDex.GridBGCMQT}
+      Dim Frm As New Windows.Forms.Form With {.Width = 1000, .Height = 600}
+      Try
+        AppMain.StartUpOK = True
+        g.Dock = Windows.Forms.DockStyle.Fill
+        Frm.Controls.Add(g)
+        Frm.Show()
+        Dim Drawn As Boolean
+        Assert.Equal("", BoxesShownBy(Sub() Drawn = CallByName(g, "Draw", CallType.Method), True))
+        Assert.True(Drawn, g.GetType.Name)
+      Finally
+        Frm.Dispose()
+        AppMain.StartUpOK = False
+      End Try
+    Next
+  End Sub
 End Class

@@ -392,4 +392,11 @@ Public Class QuantitiesSheetTests
     End Using
   End Sub
 
+  ' The quantities sheet on screen draws and says so.
+  <Fact>
+  Public Sub TheSheetOnScreenReportsItsDrawingDone()
+    Using s As New SheetOnScreen
+      Assert.True(s.Sheet.Draw())
+    End Using
+  End Sub
 End Class

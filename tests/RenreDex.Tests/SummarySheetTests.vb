@@ -37,6 +37,25 @@ Public Class SummarySheetTests
         Assert.Equal(60.0, Value(rows(1)("TTGiaGoc")), 6)
     End Sub
 
+    ' The material analysis sheet on screen, once the program has started, draws its heading rows and its (empty) data
+    ' and says so.
+    <Fact>
+    Public Sub PTVT_TheSheetOnScreenReportsItsDrawingDone()
+        Dim Frm As New System.Windows.Forms.Form With {.Width = 1000, .Height = 600}
+        Try
+            RenreDex.AppMain.StartUpOK = True
+            Dim g As New GridPTVTQT With {.Dock = System.Windows.Forms.DockStyle.Fill}
+            Frm.Controls.Add(g)
+            Frm.Show()
+            Dim Drawn As Boolean
+            Assert.Equal("", BoxesShownBy(Sub() Drawn = g.Draw(), True))
+            Assert.True(Drawn)
+        Finally
+            Frm.Dispose()
+            RenreDex.AppMain.StartUpOK = False
+        End Try
+    End Sub
+
     ' The item's cost summary (GridTHKPHM): a line from the quantities sheet's materials total (TienLuong.GTVL: 10 m3 x
     ' 0.5 x 100), a line from that line's symbol and the template's rate (VL x hsCPC, 6.5%), and a line summing both cells.
     <Fact>
