@@ -319,4 +319,54 @@ Public Class WeltaFenExportTests
         Assert.Equal("CAT", CStr(ws.Cells("C5").Value))
         Assert.Equal("=J5*K5", ws.Cells("L5").Formula)
     End Sub
+
+    ' One item whose unit price analysis (GridChietTinh, also read as Data14) is in the given layout: a row per
+    ' {Nhom, MSCV, CPChung} given, CPChung the overhead's formula (value, formula), the rest empty.
+    Private Shared Function Analysis(ByVal Layout As String, ByVal ParamArray Rows()() As String) As RenreDex.Zendaria.EtaData.cHMData
+        Dim tb As DataTable = Table("State,STT,MSCV,MSVT,ThanhPhanHP,DVTinh,DinhMuc,Gia,HS,ThanhTien,K,L,M,N,O,P,Q,R,S,Nhom,RowIndex,TLRows,DGTongHop,CPChung")
+        For i As Integer = 0 To Rows.Length - 1
+            Dim r As DataRow = tb.Rows.Add()
+            For Each c As DataColumn In tb.Columns : r(c) = "" : Next
+            r("Nhom") = Rows(i)(0) : r("MSCV") = Rows(i)(1) : r("CPChung") = Rows(i)(2) : r("RowIndex") = CStr(i)
+        Next
+        Return New RenreDex.Zendaria.EtaData.cHMData("Móng" & ConstDefinition.sp_oHMInfos & "GridChietTinh" & ConstDefinition.sp_iHMInfos & Layout _
+            & ConstDefinition.sp_iHMInfos & FenveVia.Compression.CompressFuns.CompressString(MiraLio.EtaDataTable.mDataTable.DataTable2Str(tb)))
+    End Function
+
+    ' A view for the analysis sheet, whose coefficient cells the writers link to: the item's coefficients are
+    ' listed below "[Name]" on the information sheet, as the template has them.
+    Private Shared Function AnalysisView() As SpreadsheetGear.Windows.Forms.WorkbookView
+        Dim v = NewExportView(IO.Path.Combine(IO.Path.GetTempPath(), "ChietTinh.xlsx"), "Thông tin", "Tiên lượng", "Chiết tính")
+        Dim tt As IWorksheet = v.ActiveWorkbook.Worksheets("Thông tin")
+        tt.Cells("A57").Value = "[Name]"
+        Dim ks() As String = {"hsTTPK", "hsCPC", "hsTLTTT", "hsVAT", "hsLTNT"}
+        For i As Integer = 0 To ks.Length - 1
+            tt.Cells("C" & 58 + i).Value = ks(i)
+        Next
+        Return v
+    End Function
+
+    ' The horizontal analysis (cChietTinhNgang_HSDCDoc) of two works, the first with overhead on its direct cost (=L),
+    ' the second on its labour (=J), by both exports' writers: each work's overhead (M) is worked out by its own
+    ' formula, the first's on its direct cost L, the second's on its labour group J, times the overhead rate of the
+    ' coefficients row (M3).
+    <Fact>
+    Public Sub HorizontalAnalysis_EachWorksOverheadByItsOwnFormula()
+        Dim hm = Analysis("RenreDex.cChietTinhNgang_HSDCDoc", New String() {"TH", "", ""}, New String() {"CH", "", ""}, New String() {"CH", "", ""},
+            New String() {"CV", "AF.11111", "0" & ConstDefinition.sp_iCell & "=L4*M3"}, New String() {"NhomNC", "", ""},
+            New String() {"CV", "AF.22222", "0" & ConstDefinition.sp_iCell & "=J7*M3"}, New String() {"NhomNC", "", ""})
+        For Each QT As Boolean In {True, False}
+            Dim v = AnalysisView()
+            Assert.Equal("", BoxesShownBy(Sub()
+                                              If QT Then
+                                                  RenreDex.ExportExcel_QT.mExport_ChietTinh.Write_ChietTinh({hm}, v)
+                                              Else
+                                                  RenreDex.WeltaFen.mExport_ChietTinh.Write_ChietTinh({hm}, v)
+                                              End If
+                                          End Sub, True))
+            Dim ws As IWorksheet = v.ActiveWorkbook.Worksheets("Chiết tính")
+            Assert.Equal("=L4*M3", ws.Cells("M4").Formula)
+            Assert.Equal("=J7*M3", ws.Cells("M6").Formula)
+        Next
+    End Sub
 End Class

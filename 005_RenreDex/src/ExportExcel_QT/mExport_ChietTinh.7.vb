@@ -88,11 +88,8 @@ Namespace ExportExcel_QT
                             .Cells(RowIndex, j).Value = s
                         Next
 
-                        ' rCV is set here, before the Select below, so it already holds this CV
-                        ' row when EndCV is called in the CV case. CV rows show the column C value
-                        ' in D, and column C is hidden at the end.
+                        ' CV rows show the column C value in D, and column C is hidden at the end.
                         If CR_Nhom = "CV" Then
-                            rCV = SortedRows(i)
                             s = SortedRows(i)(2)
                             r.FromStr(1, 1, s)
                             .Cells(RowIndex, 3).Value = r.Value
@@ -229,8 +226,8 @@ Namespace ExportExcel_QT
 
                             Case "CV"
                                 ' This closes the previous work item. Its rows get hairline
-                                ' borders, and EndCV runs while CVRow and the group row indexes
-                                ' still hold that item's values, which are overwritten below.
+                                ' borders, and EndCV runs while rCV, CVRow and the group row
+                                ' indexes still hold that item's values, which are overwritten below.
                                 If CVRow > 0 Then
                                     'Them duong ke ke cho cac dong tren - du chua gap Het CV
                                     Dim rMerge As IRange
@@ -246,6 +243,7 @@ Namespace ExportExcel_QT
                                                                     nhomm_rowindex)
 
                                 CVRow = RowIndex
+                                rCV = SortedRows(i)
 
                                 TLRows = SortedRows(i)("TLRows")
                                 TLRowIndex = FindTLRow(SortedRows(i), iHMIndex, TLRows, TLRowIndex, False)

@@ -134,7 +134,6 @@ Partial Module mExport_ChietTinh
                 ' Work rows show the text from source column 2 in column D, replacing the value
                 ' written in the loop above.
                 If sNhomcp = "CV" Then
-                    CVDataRow = VTRows(i)
                     sValue = VTRows(i)(2)
                     EtaR.FromStr(1, 1, sValue)
                     WSt.Cells(RowIndex, 3).Value = EtaR.Value
@@ -273,8 +272,8 @@ Partial Module mExport_ChietTinh
                     Case "CV"
 
                         ' A new work closes the previous one. Its rows are bordered, and EndCV
-                        ' runs while CVRow and the group row indices still describe the
-                        ' previous work. On the first work CVRow is still -1.
+                        ' runs while CVDataRow, CVRow and the group row indices still describe
+                        ' the previous work. On the first work CVRow is still -1.
                         If CVRow > 0 Then
                             mSGFunctions.SetBorders(WSt.Range(CVRow, 0, RowIndex - 1, 18), SpreadsheetGear.BorderWeight.Hairline, SpreadsheetGear.LineStyle.Double)
                         End If
@@ -282,6 +281,7 @@ Partial Module mExport_ChietTinh
                         EndCV_Of_ChietTinhNgang_HSDCDoc(WS, CVDataRow, CVRow, HSCPRow, RowNhomVLC, RowNhomVLP, RowNhomNC, RowNhomM)
 
                         CVRow = RowIndex
+                        CVDataRow = VTRows(i)
 
                         sTLRows = VTRows(i)("TLRows")
 
