@@ -321,13 +321,14 @@ Public Class WeltaFenExportTests
     End Sub
 
     ' One item whose unit price analysis (GridChietTinh, also read as Data14) is in the given layout: a row per
-    ' {Nhom, MSCV, CPChung} given, CPChung the overhead's formula (value, formula), the rest empty.
+    ' {Nhom, MSCV, CPChung, STT} given (STT when given), CPChung the overhead's formula (value, formula), the rest empty.
     Private Shared Function Analysis(ByVal Layout As String, ByVal ParamArray Rows()() As String) As RenreDex.Zendaria.EtaData.cHMData
         Dim tb As DataTable = Table("State,STT,MSCV,MSVT,ThanhPhanHP,DVTinh,DinhMuc,Gia,HS,ThanhTien,K,L,M,N,O,P,Q,R,S,Nhom,RowIndex,TLRows,DGTongHop,CPChung")
         For i As Integer = 0 To Rows.Length - 1
             Dim r As DataRow = tb.Rows.Add()
             For Each c As DataColumn In tb.Columns : r(c) = "" : Next
             r("Nhom") = Rows(i)(0) : r("MSCV") = Rows(i)(1) : r("CPChung") = Rows(i)(2) : r("RowIndex") = CStr(i)
+            If Rows(i).Length > 3 Then r("STT") = Rows(i)(3)
         Next
         Return New RenreDex.Zendaria.EtaData.cHMData("Móng" & ConstDefinition.sp_oHMInfos & "GridChietTinh" & ConstDefinition.sp_iHMInfos & Layout _
             & ConstDefinition.sp_iHMInfos & FenveVia.Compression.CompressFuns.CompressString(MiraLio.EtaDataTable.mDataTable.DataTable2Str(tb)))
@@ -367,6 +368,31 @@ Public Class WeltaFenExportTests
             Dim ws As IWorksheet = v.ActiveWorkbook.Worksheets("Chiết tính")
             Assert.Equal("=L4*M3", ws.Cells("M4").Formula)
             Assert.Equal("=J7*M3", ws.Cells("M6").Formula)
+        Next
+    End Sub
+
+    ' The vertical analyses (cChietTinhDoc_Chuan, by both exports' writers, and cChietTinhDoc_TachTieuDe) of two
+    ' works, the first with an other direct cost row (hsTTPK), the second without: each work's direct cost adds its
+    ' own material group, and the other direct cost row only in the work that has it.
+    <Fact>
+    Public Sub VerticalAnalysis_DirectCostAddsOnlyItsOwnWorksOtherDirectCost()
+        Dim Rows()() As String = {New String() {"TH", "", ""},
+            New String() {"CV", "AF.11111", "", "1) AF.11111 - Bê tông móng"}, New String() {"NhomVL", "", ""}, New String() {"HSCP:hsTTPK", "", ""}, New String() {"CPTrucTiep", "", ""},
+            New String() {"CV", "AF.22222", "", "2) AF.22222 - Bê tông cột"}, New String() {"NhomVL", "", ""}, New String() {"CPTrucTiep", "", ""}}
+        For Each w As String In {"QT:RenreDex.cChietTinhDoc_Chuan", "WeltaFen:RenreDex.cChietTinhDoc_Chuan", "QT:RenreDex.cChietTinhDoc_TachTieuDe"}
+            Dim hm = Analysis(Split(w, ":")(1), Rows)
+            Dim v = AnalysisView()
+            Assert.Equal("", BoxesShownBy(Sub()
+                                              If w.StartsWith("QT") Then
+                                                  RenreDex.ExportExcel_QT.mExport_ChietTinh.Write_ChietTinh({hm}, v)
+                                              Else
+                                                  RenreDex.WeltaFen.mExport_ChietTinh.Write_ChietTinh({hm}, v)
+                                              End If
+                                          End Sub, True))
+            Dim ws As IWorksheet = v.ActiveWorkbook.Worksheets("Chiết tính")
+            Assert.Equal("=(J3)*G4", ws.Cells("J4").Formula)
+            Assert.Equal("=J3+J4", ws.Cells("J5").Formula)
+            Assert.Equal("=J7", ws.Cells("J8").Formula)
         Next
     End Sub
 End Class

@@ -208,6 +208,7 @@ Partial Module mExport_ChietTinh
                                 RowIndex_NhomNC = -1
                                 RowIndex_NhomM = -1
                                 RowIndex_NhomBuGia = -1
+                                irwTTPK = -1
 
                                 GCTCongThucChoTP_Nguyengia = ""
                                 GCTCongThucChoTP_May = ""

@@ -163,6 +163,7 @@ Namespace ExportExcel_QT
                                 RowIndex_NhomVLP = -1
                                 RowIndex_NhomNC = -1
                                 RowIndex_NhomM = -1
+                                HSCP_hsTTPK_RI = -1
                                 RowIndex_HM_TH = RowIndex
                                 With .Range("B" & RowIndex + 1 & ":I" & RowIndex + 1)
                                     .Merge()

@@ -178,6 +178,7 @@ Partial Module mExport_ChietTinh
                                 NhomNCBeginRow = -1
                                 NhomMBeginRow = -1
                                 RowIndex_NhomBuGia = -1
+                                TTPKRowIndex = -1
                                 GCTCongThucChoTP_Nguyengia = ""
                                 GCTCongThucChoTP_May = ""
                                 GCTCongThucChoTP_Nhienlieu = ""
