@@ -140,13 +140,16 @@ Public Class ImportsTests
 
   <Fact>
   Public Sub DbfFileGivesItsWorksAndQuantities()
-    Dim txt As String = "HSMAY".PadRight(32) & DbfRecord("1", "Dao dat", "m3", "12.5", "1000", "250") & DbfRecord("2", "Be tong", "m3", "3", "900000", "80000") & Chr(26)
+    ' The third, a machine whose price fills its field (15) from its fourth character.
+    Dim txt As String = "HSMAY".PadRight(32) & DbfRecord("1", "Dao dat", "m3", "12.5", "1000", "250") & DbfRecord("2", "Be tong", "m3", "3", "900000", "80000") &
+      DbfRecord("3", "Tram tron", "bo", "2", "150000000.000", "0") & Chr(26)
     Dim f As String = TempFile(".dbf", System.Text.Encoding.ASCII.GetBytes(txt))
     Try
       Dim r = Rows(RenreDex.DCR.GetStandard_DBF(f))
-      Assert.Equal(2, r.Length)
+      Assert.Equal(3, r.Length)
       Assert.Equal({"1", "Dao dat", "m3", "", "", "", "", "", "12.5", "1000", "0", "250", "0", "1", "1", "1", ""}, r(0))
       Assert.Equal({"2", "Be tong", "3", "900000", "80000"}, {r(1)(0), r(1)(1), r(1)(8), r(1)(9), r(1)(11)})
+      Assert.Equal({"3", "2", "150000000"}, {r(2)(0), r(2)(8), r(2)(9)})
       ' No record of those factors: nothing is read.
       IO.File.WriteAllText(f, "HSMAY".PadRight(400))
       Assert.Null(RenreDex.DCR.GetStandard_DBF(f))

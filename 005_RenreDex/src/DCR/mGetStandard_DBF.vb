@@ -56,7 +56,7 @@ Module mGetStandard_DBF
 
 
                     ''DG VL
-                    Dim txtlnkVL As String = Converts.ToDbl(Trim(aLine(dd).Substring(220, 15)), 0)
+                    Dim txtlnkVL As String = Converts.ToDbl(Trim(aLine(dd).Substring(220, 11)), 0)
                     Dim txtDGVL As String = Converts.ToDbl(Trim(aLine(dd).Substring(231, 15)), 0)
                     Dim txtNC As String = Converts.ToDbl(Trim(aLine(dd).Substring(246, 15)), 0)
                     Dim txtMay As String = Converts.ToDbl(Trim(aLine(dd).Substring(261, 15)), 0)
