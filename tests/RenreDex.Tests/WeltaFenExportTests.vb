@@ -395,4 +395,21 @@ Public Class WeltaFenExportTests
             Assert.Equal("=J7", ws.Cells("J8").Formula)
         Next
     End Sub
+
+    ' The analysis finds a work's row of the machine summary by its item and code: neither another item's (11 after 1)
+    ' nor a longer code's row.
+    <Fact>
+    Public Sub AnalysisFindsTheMachineSummaryRowOfItsOwnItemAndCode()
+        Dim Find As Reflection.MethodInfo = GetType(RenreDex.ExportExcel_QT.mExport_ChietTinh).GetMethod("FindCLGiaMayKhacRowFromTHM", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim Map As Hashtable = RenreDex.mExport_THM.THM_CVMap
+        Try
+            Map.Clear()
+            Map.Add("11>AF.11111>0", 30) : Map.Add("1>AF.111112>0", 40)
+            Assert.Equal(-1, CInt(Find.Invoke(Nothing, {1, "AF.11111"})))
+            Map.Add("1>AF.11111>2", 7)
+            Assert.Equal(7, CInt(Find.Invoke(Nothing, {1, "AF.11111"})))
+        Finally
+            Map.Clear()
+        End Try
+    End Sub
 End Class

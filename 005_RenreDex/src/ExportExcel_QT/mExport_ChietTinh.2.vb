@@ -99,9 +99,9 @@ Partial Module mExport_ChietTinh
         End If
         Dim KeyArr(mExport_THM.THM_CVMap.Count - 1) As String
         mExport_THM.THM_CVMap.Keys.CopyTo(KeyArr, 0)
-        ' Filter keeps every key that contains the text anywhere in it. ks(0) is whichever match
+        ' Keeps the keys of this item and code, one per quantity row. ks(0) is whichever match
         ' Hashtable enumeration lists first.
-        Dim ks() As String = Filter(KeyArr, iHMIndex & ">" & MSCV)
+        Dim ks() As String = Array.FindAll(KeyArr, Function(k) k.StartsWith(iHMIndex & ">" & MSCV & ">"))
         If ks Is Nothing Then
             Return -1
         End If
