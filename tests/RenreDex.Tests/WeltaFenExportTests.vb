@@ -412,4 +412,27 @@ Public Class WeltaFenExportTests
             Map.Clear()
         End Try
     End Sub
+
+    ' The vertical analysis (cChietTinhDoc_Chuan, by both exports' writers) of two works, the first with a temporary
+    ' housing row (hsLTNT) above its total, the second without: the first's total adds the row above it and that
+    ' row's base, the second's is the row above it alone.
+    <Fact>
+    Public Sub VerticalAnalysis_TotalAddsTemporaryHousingOnlyInTheWorkThatHasIt()
+        Dim hm = Analysis("RenreDex.cChietTinhDoc_Chuan", New String() {"TH", "", ""},
+            New String() {"CV", "AF.11111", ""}, New String() {"CPSauThue", "", ""}, New String() {"HSCP:hsLTNT", "", ""}, New String() {"TongCP", "", ""},
+            New String() {"CV", "AF.22222", ""}, New String() {"CPSauThue", "", ""}, New String() {"TongCP", "", ""})
+        For Each QT As Boolean In {True, False}
+            Dim v = AnalysisView()
+            Assert.Equal("", BoxesShownBy(Sub()
+                                              If QT Then
+                                                  RenreDex.ExportExcel_QT.mExport_ChietTinh.Write_ChietTinh({hm}, v)
+                                              Else
+                                                  RenreDex.WeltaFen.mExport_ChietTinh.Write_ChietTinh({hm}, v)
+                                              End If
+                                          End Sub, True))
+            Dim ws As IWorksheet = v.ActiveWorkbook.Worksheets("Chiết tính")
+            Assert.Equal("=J3+J4", ws.Cells("J5").Formula)
+            Assert.Equal("=J7", ws.Cells("J8").Formula)
+        Next
+    End Sub
 End Class

@@ -209,6 +209,7 @@ Partial Module mExport_ChietTinh
                                 RowIndex_NhomM = -1
                                 RowIndex_NhomBuGia = -1
                                 irwTTPK = -1
+                                KyHieu_RowIndexMap.Remove("Gxdnt")
 
                                 GCTCongThucChoTP_Nguyengia = ""
                                 GCTCongThucChoTP_May = ""

@@ -179,6 +179,7 @@ Partial Module mExport_ChietTinh
                                 NhomMBeginRow = -1
                                 RowIndex_NhomBuGia = -1
                                 TTPKRowIndex = -1
+                                KyHieu_RowIndexMap.Remove("Gxdnt")
                                 GCTCongThucChoTP_Nguyengia = ""
                                 GCTCongThucChoTP_May = ""
                                 GCTCongThucChoTP_Nhienlieu = ""
@@ -495,8 +496,8 @@ Partial Module mExport_ChietTinh
 
 
                             .Range(RowIndex, 9).Formula = "=J" & RowIndex & "*G" & RowIndex + 1
-                            ' Only the first hsLTNT row is recorded. This method never removes the
-                            ' key, so from then on every TongCP row also adds the row above it.
+                            ' Only the first hsLTNT row of the work is recorded, and from then on the
+                            ' work's TongCP row also adds the row above it.
                             If KyHieu_RowIndexMap.ContainsKey("Gxdnt") = False Then
                                 KyHieu_RowIndexMap.Add("Gxdnt", RowIndex)
                             End If
