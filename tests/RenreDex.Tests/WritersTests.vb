@@ -138,6 +138,21 @@ Public Class WritersTests
         v.ActiveWorkbook.WorkbookSet.Calculate()
         Assert.Equal(120.0, Converts.ToDbl(v.ActiveWorkbook.Worksheets("ĐGTH").Cells("G2").Value, 0))
     End Sub
+    ' The breakdown export's map of works to their rows, with "Đào đất" of item 2 and of item 12 (index 11): item 1 (index
+    ' 1), which has none, finds none.
+    <Fact>
+    Public Sub BreakdownLookupTakesNoRowOfAnotherItem()
+        Dim map As Hashtable = CType(GetType(RenreDex.ExportExcel_QT.mExport_ChietTinh).GetField("ChietTinh_CVMap", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), Hashtable)
+        map.Clear()
+        map.Add(RenreDex.ExportExcel_QT.mExport_ChietTinh.ChietTinh_CVMap_GetKey(2, "3", "AB.1234", "Đào đất", "m3", 100), "-1;5;7;9")
+        map.Add(RenreDex.ExportExcel_QT.mExport_ChietTinh.ChietTinh_CVMap_GetKey(11, "3", "AB.1234", "Đào đất", "m3", 100), "-1;25;27;29")
+        Try
+            Assert.Equal("-1;25;27;29", RenreDex.ExportExcel_QT.mExport_ChietTinh.ChietTinh_CVMap_Find(11, "", "AB.1234", "", "m3"))
+            Assert.Equal("", RenreDex.ExportExcel_QT.mExport_ChietTinh.ChietTinh_CVMap_Find(1, "", "AB.1234", "", "m3"))
+        Finally
+            map.Clear()
+        End Try
+    End Sub
     ' The breakdown export moves a row's formula with the row (10 rows down here): the coefficient typed with spaces
     ' "(1 + G12)" points at G22, and a formula of two sums times a coefficient keeps all three factors.
     <Fact>

@@ -104,6 +104,7 @@ Namespace ExportExcel_QT
                 If NewKeys.Length = 0 Then
                     Return ""
                 ElseIf NewKeys.Length = 1 Then
+                    If Not NewKeys(0).StartsWith(iHMIndex & sp_iDataRow) Then Return ""
                     Return ChietTinh_CVMap(NewKeys(0))
                 Else
                     For mi As Integer = 0 To NewKeys.Length - 1
