@@ -199,6 +199,7 @@ Partial Public Class GridTinhGiaMQT
                     ThanhTienNhomCT = 0
                 Else
                     MSV = Converts.ToStr(dr.Item(ColIndex_MSVT), "")
+                    SVT = 0
                     If Sn = "CT" Then
                         If MSV = "CPKhauHao" Then
                             ' DinhMuc on CT rows is a percent of the machine price per year,

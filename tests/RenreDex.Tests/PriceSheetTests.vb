@@ -156,6 +156,24 @@ Public Class PriceSheetTests
     Assert.StartsWith("354000;", CStr(AppMain.MyGD.May_GiaTrucTieps("M101" & BrameNix.ConstDefinition.sp_iDataRow & "Máy trộn" & BrameNix.ConstDefinition.sp_iDataRow & "ca")))
   End Sub
 
+  ' A blank row under a machine's fuel costs nothing: the fuel total and the shift price stay the fuel row's.
+  <Fact>
+  Public Sub ABlankRowInAMachinesBlockAddsNothingToItsShiftPrice()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim g As New RenreDex.GridTinhGiaMQT
+    With g.Data.Rows
+      .Add("", "1", "M101", "Máy trộn", "ca", "", "300000000", "250", "", "", "M", 0, 20, "", "")
+      .Add("", "", "", "Nhiên liệu", "", "", "", "", "", "", "NL0", 1, 20, "", "")
+      .Add("", "", "X", "Xăng", "lít", "10", "20000", "", "1.05", "", "NL", 2, 20, "", "")
+      .Add("", "", "", "", "", "", "", "", "", "", "", 3, 20, "", "")
+    End With
+    GetType(RenreDex.GridTinhGiaMQT).GetMethod("TinhLaiGiaMay", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {2, False})
+    Assert.Equal("210000", g.Data.Rows(1)("ThanhTien"))
+    Assert.Equal("210000", g.Data.Rows(0)("ThanhTien"))
+  End Sub
+
   ' The item's materials and labour screens, once shown (as the item editor's tab shows them), fill the price sheet
   ' of their tab on screen from the item's work (on the quantities sheet's first data row, which its showing keeps):
   ' the sand and the worker are there to be priced.
