@@ -63,6 +63,25 @@ Public Class CuocOtoSheetTests
         Assert.Equal(29700.0, Value(t.Rows(0)("CuocSauThue")), 6)
     End Sub
 
+    ' Ctrl+V on a material row: text pasted on the worked-out total (read-only) leaves it, on the distance it is taken.
+    <Fact>
+    Public Sub PasteOnAReadOnlyCellLeavesIt()
+        Dim s As New cCuocOto_89
+        Dim t As DataTable = Nothing
+        s.DataClear(t)
+        t.Rows.Add(s.NewRowArr("", "1", "C1", "Cát vàng", "m3", "1.5", "Bậc 1", "1", "", "", "1", "Loại 1", "3", "", _
+                               "", "", "", "", "", "", "", "", "", "", "", "VT", "", "8", "20", "", ""))
+        s.Data = t
+        t.Rows(0)("TongCuoc") = "24000"
+        Windows.Forms.Clipboard.SetText("5")
+        s.RangeSelected = New MiraLio.WelroVan.Range(8, s.ColIndex_TongCuoc, 1, 1)
+        s.Paste()
+        s.RangeSelected = New MiraLio.WelroVan.Range(8, s.ColIndex_CuLy, 1, 1)
+        s.Paste()
+        Assert.Equal("24000", CStr(t.Rows(0)("TongCuoc")))
+        Assert.Equal("5", CStr(t.Rows(0)("CuLy")))
+    End Sub
+
     ' The road sheet's VAT row: its label "Thuế VAT:" in the other costs column retyped as "Thuế GTGT:" stays that text;
     ' the rate typed as 10 in the total column is 10%.
     <Fact>

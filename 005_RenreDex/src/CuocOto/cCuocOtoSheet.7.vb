@@ -624,6 +624,7 @@ Partial Public MustInherit Class cCuocOtoSheet
 
             DR = DataRow(RangeSelected.RowIndex)
             If DR Is Nothing Then Exit Sub
+            If IsReadOnlyCell(RangeSelected.RowIndex, RangeSelected.ColumnIndex) Then Exit Sub
 
             str = BrameNix.Converts.ToStr(Clipboard.GetText(), "")
 
