@@ -299,7 +299,7 @@ Public Class Form1Tests
     Dim tab As Integer = ed.TabControl_Content.SelectedIndex
     AppMain.MyHMEditor = ed
     Try
-      Zendaria.WelroVan.GridFunctions.GotoGridCell("='Tổng hợp máy'!B6")
+      Assert.True(Zendaria.WelroVan.GridFunctions.GotoGridCell("='Tổng hợp máy'!B6"))
       Assert.Equal(3, ed.TabControl_Content.SelectedIndex)
       Assert.Equal("Tab_THM", ed.UMay1.InvTabControl1.SelectedTab.Name)
     Finally

@@ -432,6 +432,7 @@ Friend Module GridFunctions
                     End If
                     .Draw()
                 End With
+                Return True
             End If
         End With
     End Function
@@ -474,6 +475,7 @@ Friend Module GridFunctions
                         End With
 
                     End If
+                    Return True
                 End If
             End If
         End With
@@ -512,6 +514,7 @@ Friend Module GridFunctions
                             .Draw()
                         End With
                     End If
+                    Return True
                 End If
             End If
         End With
@@ -565,6 +568,7 @@ Friend Module GridFunctions
                             .Draw()
                         End With
                     End If
+                    Return True
                 End If
             End If
         End With
