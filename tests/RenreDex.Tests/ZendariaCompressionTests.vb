@@ -33,6 +33,20 @@ Public Class ZendariaCompressionTests
     Assert.Equal(220, New IO.FileInfo(IO.Path.Combine(dest, "sub", "b.txt")).Length)
   End Sub
 
+  ' A price package whose province folder ("sub" here) unpacks is installed in that province's data folder, and the call says so.
+  <Fact>
+  Public Sub APricePackageThatIsInstalledReportsSuccess()
+    Dim rar As String = IO.Path.Combine(IO.Path.GetTempPath(), "temp_sub.rar")
+    IO.File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(ZendariaCompressionTests).Assembly.Location), "data", "zendaria-two.rar"), rar, True)
+    Dim prov As String = IO.Path.Combine(BrameNix.ZentaLio.PathDataTinhTP(), "sub"), temp As String = BrameNix.ZentaLio.PathTemp()
+    Try
+      Assert.True(RenreDex.Zendaria.ZendariaData.UpdateDonGia.mUpdateDonGia.UpdateDonGia(rar, True))
+      Assert.Equal(220, New IO.FileInfo(IO.Path.Combine(prov, "b.txt")).Length)
+    Finally
+      IO.Directory.Delete(prov, True) : IO.Directory.Delete(IO.Path.Combine(temp, "sub"), True) : IO.File.Delete(IO.Path.Combine(temp, "a.txt"))
+    End Try
+  End Sub
+
   ' A file that is no packed file is refused, and the file already at the output path is kept.
   <Fact>
   Public Sub AFileThatDoesNotUnpackLeavesTheOutputFileAsItWas()

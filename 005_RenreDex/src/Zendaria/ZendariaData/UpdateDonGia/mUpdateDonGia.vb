@@ -68,13 +68,14 @@ Namespace Zendaria.ZendariaData.UpdateDonGia
                         If System.IO.Directory.Exists(PathTemp & "\" & tTinhTP) Then
                             Try : System.IO.Directory.Delete(PathTemp & "\" & tTinhTP) : Catch ex As Exception : End Try
                         End If
-                        Exit Function
+                        Return True
                     End If
+                    Return True
                 End If
             Catch ex As Exception
                 mEEr.Report(ex, "_UpdateDonGia", "", Nothing)
             Finally
-                ' This runs on every path, including exceptions and the early Exit Function.
+                ' This runs on every path, including exceptions and the early Return.
                 If KillRARFile Then
                     If System.IO.File.Exists(RARFile) Then
                         Try : FileSystem.Kill(RARFile) : Catch ex As Exception : End Try
