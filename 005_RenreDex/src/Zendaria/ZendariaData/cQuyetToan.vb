@@ -453,7 +453,7 @@ Namespace Zendaria.ZendariaData
 
                         List_Index.Add(str.Length)
                         If Cnt > 0 Then
-                            ReDim Parts(Cnt - 1)
+                            ReDim Parts(Cnt)
                             index = 0
                             Dim nextIndex As Integer
                             ' This fallback walks the separator positions by hand and cuts out at
