@@ -113,8 +113,9 @@ Public Class ImportsTests
     Assert.Equal(GetType(Double), back.Columns("KL").DataType)
     Assert.Equal("AB.25", back.Rows(24)("MSCV"))
     Assert.Equal(37.5, back.Rows(24)("KL"))
-    ' A table of one column doesn't come back.
-    Assert.Null(RenreDex.EtaMDB.MDBFunctions.Str2DataTable("MSCV;System.String"))
+    ' A table of one column comes back too.
+    t.Columns.Remove("KL")
+    Assert.Equal("AB.25", RenreDex.EtaMDB.MDBFunctions.Str2DataTable(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(t)).Rows(24)("MSCV"))
   End Sub
 
   <Fact>

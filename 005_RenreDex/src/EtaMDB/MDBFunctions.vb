@@ -112,9 +112,8 @@ Phuong_Phap_Ve_Cong:
             If tbStr = "" Then Return Nothing
             Dim _aRows As String() = Split(tbStr, oDataRow)
             Dim _aCols As String() = Split(_aRows(0), iDataRow)
-            ' A header with a single field returns Nothing, so a one-column table does not come
-            ' back.
-            If _aCols.Length = 1 Then Return Nothing
+            ' A header with a single field that is no "name;type" column returns Nothing.
+            If _aCols.Length = 1 AndAlso Split(_aCols(0), ";").Length <> 2 Then Return Nothing
             Dim _aAtt() As String
             Dim tb As New DataTable, cCol As DataColumnCollection = tb.Columns
             For iCol As Integer = 0 To _aCols.Length - 1
