@@ -47,6 +47,22 @@ Public Class ZendariaCompressionTests
     End Try
   End Sub
 
+  ' An average price or fuel price package that does not unpack is reported as not installed.
+  <Fact>
+  Public Sub APricePackageThatDoesNotUnpackReportsFailure()
+    Dim f As String = IO.Path.Combine(IO.Path.GetTempPath(), "temp_" & Guid.NewGuid().ToString("N") & ".rar")
+    IO.File.WriteAllText(f, "this is a plain text file, not a packed one")
+    Dim ok As Boolean = True, okNL As Boolean = True
+    Try
+      BoxesShownBy(Sub() ok = RenreDex.Zendaria.ZendariaData.UpdateDonGia.mUpdateDonGia.UpdateGiaTB(f, False))
+      BoxesShownBy(Sub() okNL = RenreDex.Zendaria.ZendariaData.UpdateDonGia.mUpdateDonGia.UpdateGiaNL(f))
+      Assert.False(ok)
+      Assert.False(okNL)
+    Finally
+      IO.File.Delete(f)
+    End Try
+  End Sub
+
   ' A file that is no packed file is refused, and the file already at the output path is kept.
   <Fact>
   Public Sub AFileThatDoesNotUnpackLeavesTheOutputFileAsItWas()

@@ -149,9 +149,12 @@ Namespace Zendaria.ZendariaData.UpdateDonGia
                     If System.IO.Directory.Exists(PathTemp & "\" & tTinhTP) Then
                         Try : System.IO.Directory.Delete(PathTemp & "\" & tTinhTP, True) : Catch ex As Exception : End Try
                     End If
+                Else
+                    Return False
                 End If
             Catch ex As Exception
                 mEEr.Report(ex, "_UpdateDonGia", "", Nothing)
+                Return False
             Finally
                 If KillRARFile Then
                     If System.IO.File.Exists(RARFile) Then
@@ -181,9 +184,12 @@ Namespace Zendaria.ZendariaData.UpdateDonGia
                     If System.IO.File.Exists(RARFile) Then
                         Try : FileSystem.Kill(RARFile) : Catch ex As Exception : End Try
                     End If
+                Else
+                    Return False
                 End If
             Catch ex As Exception
                 mEEr.Report(ex, "_UpdateDonGia", "", Nothing)
+                Return False
             End Try
             Return True
         End Function
