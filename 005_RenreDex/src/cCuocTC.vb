@@ -108,7 +108,7 @@ Public Class cCuocTC_588
 
     Public Overrides Sub CellEndEdit(ByVal WBV As SpreadsheetGear.Windows.Forms.WorkbookView, ByVal e As SpreadsheetGear.Windows.Forms.CellEndEditEventArgs)
         Dim ctext As String = e.RangeSelection.Text
-        Dim colDinhMuc As Object
+        Dim colDinhMuc As Object = Col_CuLy
         If (e.RangeSelection.Row >= 4) AndAlso (e.RangeSelection.Column = Col_CuLy) AndAlso (e.RangeSelection.Worksheet.Cells(e.RangeSelection.Row, Col_MSVT).Value Is Nothing) Then
             Dim rowTB As Integer = 10
             Dim rng As String = String.Format("{0}{1}", mMath.ABCHex(colDinhMuc), (e.RangeSelection.Row + 1))
@@ -134,6 +134,7 @@ Public Class cCuocTC_588
                 strFormula = strFormula.Substring(0, strFormula.IndexOf("+"))
             End If
             strFormula = strFormula + "+" + rng
+            If Not strFormula.StartsWith("=") Then strFormula = "=" & strFormula
             e.RangeSelection.Worksheet.Cells(rowDau, colDinhMuc).Formula = strFormula
         End If
     End Sub

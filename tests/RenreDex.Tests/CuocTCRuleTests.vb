@@ -411,7 +411,8 @@ Public Class CuocTCRuleTests
     End Sub
 
     ' Manual transport by 588 (cCuocTC_588): sand carried 30 m, the item's wage 100,000 kept from before (H9): wage x
-    ' (loading 2 + 1 + first 10 m 0.5 + two further 10 m at 0.4), no slope or terrain.
+    ' (loading 2 + 1 + first 10 m 0.5 + two further 10 m at 0.4), no slope or terrain. A leg of 5 m typed in the row
+    ' below adds to the line's distance.
     <Fact>
     Public Sub CuocTC588_NormsOfTheGoodsTypeTimesKeptWage()
         Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
@@ -425,6 +426,10 @@ Public Class CuocTCRuleTests
             s.FillData(v)
             Nhap(s, v, 11, s.Col_CuLy, 30.0)
             Assert.Equal(430000.0, Converts.ToDbl(ws.Cells(11, s.Col_TongCuoc).Value, 0), 6)
+            s.CellEndEdit(v, New SpreadsheetGear.Windows.Forms.CellEndEditEventArgs(ws.Cells(12, s.Col_CuLy), "5"))
+            ws.Cells(12, s.Col_CuLy).Value = 5.0
+            Assert.Equal(35.0, Converts.ToDbl(ws.Cells(11, s.Col_CuLy).Value, 0), 9)
+            Assert.Equal(1.0, Converts.ToDbl(ws.Cells(11, s.Col_STT).Value, 0), 9)
         Finally
             v.Dispose()
             AppMain.DA = DA : AppMain.HMIndex = HMIndex
