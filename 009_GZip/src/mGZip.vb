@@ -38,6 +38,8 @@ Public Module mGZip
     Private Function _UnZIP(ByVal b As Byte()) As Byte()
         Try
             If b Is Nothing Then Return Nothing
+            ' GZipStream writes nothing for an empty input, so ZIP gives only its extra zero byte.
+            If b.Length = 1 Then Return New Byte() {}
 
             Dim ms As New MemoryStream(b)
             Dim gzs As New GZipStream(ms, CompressionMode.Decompress, True)
@@ -47,9 +49,8 @@ Public Module mGZip
             ms.Position = ms.Length - 5
             ms.Read(bint, 0, 4)
             Dim i As Integer = BitConverter.ToInt32(bint, 0)
-            ' An empty original stores size 0, so it comes back as Nothing rather than an empty
-            ' array.
-            If i <= 0 Then Return Nothing
+            ' An empty original stores size 0 and comes back as an empty array.
+            If i < 0 Then Return Nothing
 
             ms.Position = 0
             Dim res() As Byte
