@@ -167,13 +167,13 @@ namespace FenveVia;
 		public DataTable GetDataTables(string tableName, int selectTop = 0, string orderbyQuery = null)
 		{
 			string query = string.Format("Select * From {0}", tableName);
-			if (selectTop > 0)
-			{
-				query += " " + string.Format("LIMIT {0}", selectTop);
-			}
 			if (!string.IsNullOrEmpty(orderbyQuery))
 			{
 				query += " " + orderbyQuery;
+			}
+			if (selectTop > 0)
+			{
+				query += " " + string.Format("LIMIT {0}", selectTop);
 			}
 			return Select(query);
 		}

@@ -59,4 +59,18 @@ Public Class FenveViaTests
     Assert.NotEqual("OK", mInternet.RegisterKeyOnline("PC-1", "ANY-KEY"))
     Assert.False(mInternet.CheckKeyOnline("PC-1"))
   End Sub
+
+  <Fact>
+  Public Sub GetDataTablesOrdersTheRowsBeforeItTakesTheFirstOnes()
+    Dim f As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".db")
+    ' The SQLite library here has no encryption, so the database opens without the program's password.
+    Dim db As New DbExecute(f) With {.conn = New Data.SQLite.SQLiteConnection("Data Source=" & f)}
+    db.executeNonQuery("CREATE TABLE t (n INTEGER)")
+    db.executeNonQuery("INSERT INTO t VALUES (1), (2), (3)")
+    Dim dt As Data.DataTable = db.GetDataTables("t", 2, "ORDER BY n DESC")
+    Assert.NotNull(dt)
+    Assert.Equal({3L, 2L}, dt.Rows.Cast(Of Data.DataRow).Select(Function(r) CLng(r("n"))).ToArray())
+    db.conn.Dispose()
+    File.Delete(f)
+  End Sub
 End Class
