@@ -121,4 +121,18 @@ Public Class ZendariaDataTests
     Assert.Equal("N1307", back.NhanCongs(0).MSVT)
     Assert.Equal(2.0, back.NhanCongs(0).KL, 6)
   End Sub
+
+  <Fact>
+  Public Sub InfosSavedWithALineBreakOrTheSeparatorInAValueLoadBackWhole()
+    Dim f As String = IO.Path.GetTempFileName()
+    Dim t As New Global.Zendaria.Zendaria.Infos.cInfos()
+    t.Add("GhiChu", "Dòng 1" & vbNewLine & "Dòng 2")
+    t.Add("KyHieu", "AÆB")
+    Assert.True(t.Save(f))
+    Dim back As New Global.Zendaria.Zendaria.Infos.cInfos()
+    Assert.True(back.Load(f))
+    Assert.Equal("Dòng 1" & vbNewLine & "Dòng 2", back.Item("GhiChu"))
+    Assert.Equal("AÆB", back.Item("KyHieu"))
+    IO.File.Delete(f)
+  End Sub
 End Class

@@ -105,18 +105,25 @@ Class cInfos
             Dim ArrRows As String() = Split(str, vbNewLine)
 
             Dim ArrRowFW As String()
+            Dim LastName As String = ""
             For i As Integer = 0 To ArrRows.Length - 1
-                If ArrRows(i) <> "" Then
-                    ArrRowFW = Split(ArrRows(i), KeyValueSplitChar)
+                ' The name ends at the first separator; the value keeps any later one.
+                ArrRowFW = Split(ArrRows(i), KeyValueSplitChar, 2)
 
-                    If ArrRowFW.Length = 2 Then
-                        If Trim(ArrRowFW(0)) <> "" Then
-                            ' When trimmed names repeat, the first line wins. Values are kept
-                            ' untrimmed.
-                            If _Data.ContainsKey(Trim(ArrRowFW(0))) = False Then _
-                                _Data.Add(Trim(ArrRowFW(0)), ArrRowFW(1))
+                If ArrRowFW.Length = 2 Then
+                    LastName = ""
+                    If Trim(ArrRowFW(0)) <> "" Then
+                        ' When trimmed names repeat, the first line wins. Values are kept
+                        ' untrimmed.
+                        If _Data.ContainsKey(Trim(ArrRowFW(0))) = False Then
+                            LastName = Trim(ArrRowFW(0))
+                            _Data.Add(LastName, ArrRowFW(1))
                         End If
                     End If
+                ElseIf LastName <> "" Then
+                    ' ToStr starts every entry with its name and separator, so a line without one
+                    ' is the rest of a value that held a line break.
+                    _Data(LastName) &= vbNewLine & ArrRows(i)
                 End If
             Next
 
