@@ -145,7 +145,7 @@ Public Class SummarySheetTests
     ' A new project's cost summaries. The item's (its editor tab, as it loads) takes the shipped default template
     ' (Data\MauTHKPHM, "Mặc định") and works its lines out from the quantities sheet's materials: 10 m3 x 0.5 x 100 = 500, with
     ' 6.5% overheads, 5.5% pre-tax income and 10% VAT, 617.97 after tax. The works' summary exports (WeltaFen
-    ' Write_THKP: its line of 1000 in G5) with the template the new works have.
+    ' Write_THKP: its line of 1000 in G5, reported done) with the template the new works have.
     <Fact>
     Public Sub NewProject_ItemSummaryTakesTheDefaultTemplateAndTheWorksSummaryExports()
         Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
@@ -176,7 +176,7 @@ Public Class SummarySheetTests
             Dim v As New SpreadsheetGear.Windows.Forms.WorkbookView
             v.ActiveWorkbook = SpreadsheetGear.Factory.GetWorkbookSet(ZentaLio.GetCultureInfos).Workbooks.Add()
             v.ActiveWorkbook.Worksheets.Add().Name = "THKP"
-            RenreDex.WeltaFen.mExport_THKP.Write_THKP(FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(kp), "mHangMuc2Str"), "", v)
+            Assert.True(RenreDex.WeltaFen.mExport_THKP.Write_THKP(FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(kp), "mHangMuc2Str"), "", v))
             Assert.Equal(1000.0, Converts.ToDbl(v.ActiveWorkbook.Worksheets("THKP").Cells("G5").Value, 0), 6)
         Finally
             System.IO.File.Delete(Mau)

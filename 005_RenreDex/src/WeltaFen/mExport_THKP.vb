@@ -397,6 +397,7 @@ Module mExport_THKP
 
                 PageSetup(wsKP, "I", True, 100, "Dự toán Eta 2012", "Trang &P", , "4:4", "B:I")
             End With
+            Return True
         Catch ex As Exception
             mEEr.Report(ex, "mExport_THKP.Write_THKP")
             Return False
