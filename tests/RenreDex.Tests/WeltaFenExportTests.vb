@@ -245,6 +245,28 @@ Public Class WeltaFenExportTests
         End Try
     End Sub
 
+    ' The short analysis export (WeltaFen Write_ChietTinh_RutGon) of a project whose two items differ in costing
+    ' materials into the analysis (ChiTinhCPVatTu), the first item open: after the export each item keeps its own.
+    ' The messages it shows (the items' cost summaries not yet worked out) are answered as a user's OK.
+    <Fact>
+    Public Sub ShortAnalysis_EachItemKeepsItsOwnMaterialCostSetting()
+        Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
+        Try
+            RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+            RenreDex.AppMain.MyCT.HangMucs = New List(Of RenreDex.Zendaria.EtaData.cHangMuc) From {EstimateItem("Móng", "AF.11111", "10"), EstimateItem("Thân", "AF.22222", "2.5")}
+            RenreDex.AppMain.MyCT.HangMucs(0).getProperties.Item("ChiTinhCPVatTu") = "False"
+            RenreDex.AppMain.MyCT.HangMucs(1).getProperties.Item("ChiTinhCPVatTu") = "True"
+            RenreDex.AppMain.HMIndex = 0
+            Dim v = AnalysisView()
+            BoxesShownBy(Sub() RenreDex.WeltaFen.mExport_ChietTinh.Write_ChietTinh_RutGon(v))
+            Assert.Equal("False", RenreDex.AppMain.MyCT.HangMucs(0).getProperties.Item("ChiTinhCPVatTu"))
+            Assert.Equal("True", RenreDex.AppMain.MyCT.HangMucs(1).getProperties.Item("ChiTinhCPVatTu"))
+        Finally
+            RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
+            RenreDex.My.MyProject.Forms.Form1 = Nothing
+        End Try
+    End Sub
+
     ' An item that adds freight to its material prices (GridGiaVL "CongCuocVC") with its freight table (river:
     ' GridCuocSong, manual haulage: GridCuocBo): one material and its total freight.
     Private Shared Function RiverItem(ByVal Name As String, ByVal MSVT As String, ByVal TenVT As String, ByVal TongCuoc As String, Optional ByVal Grid As String = "GridCuocSong") As RenreDex.Zendaria.EtaData.cHMData

@@ -231,8 +231,9 @@ Namespace WeltaFen
 
         ''' <summary>
         ''' Writes a short breakdown for every item in the project. To do this it borrows the
-        ''' on-screen breakdown grid, so the grid's table, the current item index, the item's
-        ''' ChiTinhCPVatTu property and TuDongTinhLaiDonGia_VL are saved first and restored after the loop.
+        ''' on-screen breakdown grid, so the grid's table, the current item index and TuDongTinhLaiDonGia_VL
+        ''' are saved first and restored after the loop; each item's ChiTinhCPVatTu property is saved
+        ''' before that item is written and restored after it.
         ''' </summary>
         Friend Function Write_ChietTinh_RutGon(ByRef WBV As WorkbookView) As Boolean
             Try
@@ -256,15 +257,15 @@ Namespace WeltaFen
                 oK_TuDongTinhLaiDonGia_VL = TuDongTinhLaiDonGia_VL
                 oK_HMIndex = HMIndex
                 oK_Bang = Form1.UMainContents1.UHMEditor1.UDuThau1.GridChietTinh1.BangChietTinh
-                oK_ChiTinhCPVatTu = CurentHM.getProperties.Item("ChiTinhCPVatTu")
                 Dim oK_GridData_ChietTinh = CurentHM.GridData_ChietTinh
                 oK_CoPhanTichBuGia = ToBool(oK_GridData_ChietTinh.Item("CoPhanTichBuGia"), True)
                 oK_NhanHeSoTruocBuGiaCM = ToBool(oK_GridData_ChietTinh.Item("NhanHeSoTruocBuGiaCM"), False)
                 oK_HienMSVT = ToBool(oK_GridData_ChietTinh.Item("HienMSVT"), False)
                 For i As Integer = 0 To DA.CongTrinh.HangMucs.Count - 1
                     HMIndex = i
-                    ' Forced to True only while this item is written, then set back on the line
-                    ' after the write.
+                    ' Forced to True only while this item is written, then set back to this item's
+                    ' own value on the line after the write.
+                    oK_ChiTinhCPVatTu = CurentHM.getProperties.Item("ChiTinhCPVatTu")
                     CurentHM.getProperties.Item("ChiTinhCPVatTu") = True
                     Form1.UMainContents1.UHMEditor1.UDuThau1.GridChietTinh1.setBangChietTinh = New cChietTinhDoc()
                     With Form1.UMainContents1.UHMEditor1.UDuThau1.GridChietTinh1.BangChietTinh
