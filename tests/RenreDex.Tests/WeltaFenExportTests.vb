@@ -246,7 +246,8 @@ Public Class WeltaFenExportTests
     End Sub
 
     ' The short analysis export (WeltaFen Write_ChietTinh_RutGon) of a project whose two items differ in costing
-    ' materials into the analysis (ChiTinhCPVatTu), the first item open: after the export each item keeps its own.
+    ' materials into the analysis (ChiTinhCPVatTu), the first item open: the export is reported done, and after it each
+    ' item keeps its own.
     ' The messages it shows (the items' cost summaries not yet worked out) are answered as a user's OK.
     <Fact>
     Public Sub ShortAnalysis_EachItemKeepsItsOwnMaterialCostSetting()
@@ -258,7 +259,7 @@ Public Class WeltaFenExportTests
             RenreDex.AppMain.MyCT.HangMucs(1).getProperties.Item("ChiTinhCPVatTu") = "True"
             RenreDex.AppMain.HMIndex = 0
             Dim v = AnalysisView()
-            BoxesShownBy(Sub() RenreDex.WeltaFen.mExport_ChietTinh.Write_ChietTinh_RutGon(v))
+            BoxesShownBy(Sub() Assert.True(RenreDex.WeltaFen.mExport_ChietTinh.Write_ChietTinh_RutGon(v)))
             Assert.Equal("False", RenreDex.AppMain.MyCT.HangMucs(0).getProperties.Item("ChiTinhCPVatTu"))
             Assert.Equal("True", RenreDex.AppMain.MyCT.HangMucs(1).getProperties.Item("ChiTinhCPVatTu"))
         Finally

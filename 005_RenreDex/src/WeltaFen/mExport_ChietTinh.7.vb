@@ -323,6 +323,7 @@ Namespace WeltaFen
 
                 ' Applied last so that it covers every cell written above.
                 WS.UsedRange.Font.Name = DefaultFontName
+                Return True
 
             Catch ex As Exception
                 Report(ex, "mExport_ChietTinh.Write_ChietTinh_RutGon", "", Nothing)
