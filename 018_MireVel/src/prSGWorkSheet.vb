@@ -709,8 +709,8 @@ Public Class prSGWorkSheet
                 Case Printing.PrintRange.CurrentPage, Printing.PrintRange.Selection
                     pi = PageIndex : pt = PageIndex
                 Case Printing.PrintRange.SomePages
-                    pi = Me.PrintDoc.PrinterSettings.FromPage
-                    pt = Me.PrintDoc.PrinterSettings.ToPage
+                    pi = Me.PrintDoc.PrinterSettings.FromPage - 1
+                    pt = Me.PrintDoc.PrinterSettings.ToPage - 1
             End Select
 
             ' Printing uses a solid 0.25 grid pen, while preview uses a dotted pen of width 1.

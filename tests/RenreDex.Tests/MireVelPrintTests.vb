@@ -112,6 +112,54 @@ Public Class MireVelPrintTests
     End Using
   End Sub
 
+  ''' <summary>
+  ''' A printer, as there is none here: it asks the document for its pages, as the print loop does, counts them and
+  ''' then ends the job (the loop itself reads the installed printer's paper).
+  ''' </summary>
+  Private NotInheritable Class PagesPrinted
+    Inherits Printing.PrintController
+    Friend Pages As Integer
+    Public Overrides Sub OnStartPrint(ByVal document As Printing.PrintDocument, ByVal e As Printing.PrintEventArgs)
+      Dim page As Printing.PrintPageEventArgs
+      Do
+        Dim area As New Rectangle(0, 0, 827, 1169)
+        page = New Printing.PrintPageEventArgs(Graphics.FromImage(New Bitmap(area.Width, area.Height)), area, area, New Printing.PageSettings)
+        GetType(Printing.PrintDocument).GetMethod("OnPrintPage", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(document, {page})
+        Pages += 1
+      Loop While page.HasMorePages
+      e.Cancel = True
+    End Sub
+  End Class
+
+  ' File > Print of an item of two pages, the print dialog's pages 1 to 2 (its page numbers count from 1): both pages
+  ' go to the printer.
+  <Fact>
+  Public Sub FilePrintOfPagesOneToTwoPrintsBothPages()
+    Using s As New QuantitiesSheetTests.SheetOnScreen
+      AppMain.DA.CongTrinh.HangMucs(0).TLData = New RenreDex.Zendaria.WelroVan.cTLData(55)
+      AppMain.MyHMEditor.HM = AppMain.CurentHM
+      Dim printed As Integer = -1
+      With MireVel.mZendariaPrint.PrintSettings
+        Dim range As Printing.PrintRange = .PrintRange, fromPage As Integer = .FromPage, toPage As Integer = .ToPage
+        Try
+          Preview(Sub() RenreDex.My.MyProject.Forms.Form1.mnu_Print.PerformClick(),
+                  Sub(f)
+                    Dim p As MireVel.cPrintBase = f.prPage
+                    Assert.Equal(2, p.PageCount)
+                    .PrintRange = Printing.PrintRange.SomePages : .FromPage = 1 : .ToPage = 2
+                    Dim pc As New PagesPrinted
+                    p.PrintDoc.PrintController = pc
+                    Assert.True(p.Print())
+                    printed = pc.Pages
+                  End Sub)
+        Finally
+          .PrintRange = range : .FromPage = fromPage : .ToPage = toPage
+        End Try
+      End With
+      Assert.Equal(2, printed)
+    End Using
+  End Sub
+
   ' A sheet whose print area ends above rows that still hold data: the page takes the print area's rows and not the
   ' row below it.
   <Fact>

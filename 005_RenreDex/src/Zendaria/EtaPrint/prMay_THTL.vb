@@ -934,8 +934,8 @@ Public Class prMay_THTL
                     ToPage = Me.PageIndex
 
                 Case Printing.PrintRange.SomePages
-                    FromPage = Me.PrintDoc.PrinterSettings.FromPage
-                    ToPage = Me.PrintDoc.PrinterSettings.ToPage
+                    FromPage = Me.PrintDoc.PrinterSettings.FromPage - 1
+                    ToPage = Me.PrintDoc.PrinterSettings.ToPage - 1
             End Select
 
             ' Print output uses a thin solid line where the preview uses dots.

@@ -897,7 +897,7 @@ NextRow:        If Height > 0 Then T += Height
                     Case Printing.PrintRange.AllPages : aPageIndex = 0 : aToPage = PageCount - 1 'print all
                     ' The current page and the selection both print only the page now shown.
                     Case Printing.PrintRange.CurrentPage, Printing.PrintRange.Selection : aPageIndex = PageIndex : aToPage = PageIndex 'TU DONG QUA TRANG KE TIEP
-                    Case Printing.PrintRange.SomePages : aPageIndex = PrintDoc.PrinterSettings.FromPage : aToPage = PrintDoc.PrinterSettings.ToPage
+                    Case Printing.PrintRange.SomePages : aPageIndex = PrintDoc.PrinterSettings.FromPage - 1 : aToPage = PrintDoc.PrinterSettings.ToPage - 1
                 End Select
                 ' Print output uses a thin solid grid line, while the preview uses a dotted one.
                 GridDotPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Solid

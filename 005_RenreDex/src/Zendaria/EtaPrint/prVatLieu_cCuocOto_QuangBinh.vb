@@ -1438,8 +1438,8 @@ Public Class prVatLieu_cCuocOto_QuangBinh
 
     ''' <summary>
     ''' Works out the page range from the printer settings. Selection and CurrentPage both print
-    ''' only the current page. SomePages takes FromPage and ToPage from the settings as they are. A
-    ''' negative start prints the current page only. Otherwise ToPage is held between FromPage and
+    ''' only the current page. SomePages takes FromPage and ToPage, the dialog's page numbers from 1,
+    ''' less one. A negative start prints the current page only. Otherwise ToPage is held between FromPage and
     ''' the last page. Returns True once Print returns; if an error is reported, returns False.
     ''' </summary>
     Private Function _Print() As Boolean
@@ -1464,8 +1464,8 @@ Public Class prVatLieu_cCuocOto_QuangBinh
                     FromPage = Me.PageIndex
                     ToPage = Me.PageIndex
                 Case Printing.PrintRange.SomePages
-                    FromPage = Me.PrintDoc.PrinterSettings.FromPage
-                    ToPage = Me.PrintDoc.PrinterSettings.ToPage
+                    FromPage = Me.PrintDoc.PrinterSettings.FromPage - 1
+                    ToPage = Me.PrintDoc.PrinterSettings.ToPage - 1
             End Select
             GridDotPen.DashStyle = Drawing2D.DashStyle.Solid
             GridDotPen.Width = 0.25

@@ -885,9 +885,9 @@ Public Class prChietTinhDoc_Chuan
                     I_Page = Me.PageIndex
                     J_Page = Me.PageIndex
                 Case Printing.PrintRange.SomePages
-                    ' FromPage and ToPage are used directly as page indexes.
-                    I_Page = Me.PrintDoc.PrinterSettings.FromPage
-                    J_Page = Me.PrintDoc.PrinterSettings.ToPage
+                    ' FromPage and ToPage are the dialog's page numbers, from 1; the indexes are one less.
+                    I_Page = Me.PrintDoc.PrinterSettings.FromPage - 1
+                    J_Page = Me.PrintDoc.PrinterSettings.ToPage - 1
             End Select
             GridDotPen.DashStyle = Drawing2D.DashStyle.Solid
             GridDotPen.Width = 0.25

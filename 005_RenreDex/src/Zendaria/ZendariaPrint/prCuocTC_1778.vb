@@ -885,7 +885,7 @@ Public Class prCuocTC_1778
     End Function
     ''' <summary>
     ''' Turns the printer dialog's range into page indexes. Selection is treated the same as the
-    ''' current page, and SomePages uses FromPage and ToPage as they stand. A negative start falls
+    ''' current page, and SomePages uses FromPage and ToPage less one (they count from 1). A negative start falls
     ''' back to the current page only. Otherwise the end is clamped to between the start and
     ''' PageCount - 1.
     ''' </summary>
@@ -905,8 +905,8 @@ Public Class prCuocTC_1778
                 Case Printing.PrintRange.Selection
                     FromPageIndex = Me.PageIndex : ToPageIndex = Me.PageIndex
                 Case Printing.PrintRange.SomePages
-                    FromPageIndex = PrintDoc.PrinterSettings.FromPage
-                    ToPageIndex = PrintDoc.PrinterSettings.ToPage
+                    FromPageIndex = PrintDoc.PrinterSettings.FromPage - 1
+                    ToPageIndex = PrintDoc.PrinterSettings.ToPage - 1
             End Select
 
             GridDotPen.DashStyle = Drawing2D.DashStyle.Solid : GridDotPen.Width = 0.25

@@ -1598,13 +1598,13 @@ SkipThanhTienXX:
                     vFromPage = Me.PageIndex
                     vToPage = Me.PageIndex
                 Case Printing.PrintRange.SomePages
-                    vFromPage = Me.PrintDoc.PrinterSettings.FromPage
-                    vToPage = Me.PrintDoc.PrinterSettings.ToPage
+                    vFromPage = Me.PrintDoc.PrinterSettings.FromPage - 1
+                    vToPage = Me.PrintDoc.PrinterSettings.ToPage - 1
             End Select
             '-------------------------------------------
             Me.GridDotPen.DashStyle = DashStyle.Solid
             Me.GridDotPen.Width = 0.25F
-            ' A negative FromPage falls back to printing the current page only.
+            ' FromPage and ToPage count from 1; a FromPage of 0 falls back to printing the current page only.
             If vFromPage < 0 Then
                 Me.PrintingPageIndex = Me.PageIndex
                 Me.PrintingToPage = Me.PageIndex
