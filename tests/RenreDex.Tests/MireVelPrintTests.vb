@@ -160,6 +160,32 @@ Public Class MireVelPrintTests
     End Using
   End Sub
 
+  ' File > Print of an item whose first row is a heading (code * typed in the code column): its name, longer than the
+  ' name column but not than the span a heading is drawn across, takes one line there, as the page break measured it,
+  ' so the table's closing rule stands where it stands under a short heading.
+  <Fact>
+  Public Sub FilePrintKeepsALongStarHeadingOnOneLine()
+    Using s As New QuantitiesSheetTests.SheetOnScreen
+      Dim bottoms As New List(Of Integer)
+      s.Type(6, 2, "AB.11111")
+      s.Sheet.GotoCell(5, 2) : s.Press(System.Windows.Forms.Keys.A) : s.Sheet.txt_Focus.Text = "*" : s.Press(System.Windows.Forms.Keys.Down)
+      For Each name As String In {"Phần móng", "Phần móng, tầng hầm, bể nước ngầm, hố ga thoát nước và các công trình ngầm khác của khối nhà chính"}
+        Assert.Equal("", BoxesShownBy(Sub()
+                                        s.Type(5, 3, name)
+                                        Preview(Sub() RenreDex.My.MyProject.Forms.Form1.mnu_Print.PerformClick(),
+                                                Sub(f)
+                                                  Dim p As MireVel.cPrintBase = f.prPage
+                                                  Using page As Bitmap = p.PreView(0)
+                                                    Dim x As Integer = MireVel.mZendariaPrint.PrintSettings.PrintArea.Left + 2
+                                                    bottoms.Add(Enumerable.Range(0, page.Height).Last(Function(y) page.GetPixel(x, y).B < 128))
+                                                  End Using
+                                                End Sub)
+                                      End Sub, True))
+      Next
+      Assert.Equal(bottoms(0), bottoms(1))
+    End Using
+  End Sub
+
   ' A sheet whose print area ends above rows that still hold data: the page takes the print area's rows and not the
   ' row below it.
   <Fact>

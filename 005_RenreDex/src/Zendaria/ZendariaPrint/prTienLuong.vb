@@ -842,7 +842,7 @@ Public Class prTienLuong
             If Str <> "" Then
                 If (MSCV = "HM") Or
                         (MSCV = "THM") Or
-                        (MSCV = "T") Or
+                        (MSCV = "*") Or
                         (MSCV = "T*") Then
                     ' Heading rows wrap across TenCVWidth; other rows wrap within TenCV.
                     H = gr.MeasureString(Str, FontTimesBase,
