@@ -76,6 +76,9 @@ Namespace Zendaria.EtaPrint
                 ' Coordinates are divided by ScaleFactor to match the drawing space after
                 ' ScaleTransform in _Draw.
                 T = mEtaPrint.PrintSettings.PrintArea.Top / ScaleFactor
+                ' Column widths must be final before the title, header and rows are measured, because
+                ' their heights (TenVT's among them) depend on the widths, as _Draw draws them.
+                If ReAutoCelWidth Then Me.ColWidths = AutoColWidths(Me.Data, sheet.ColWidths, MinColWidths)
                 If PageNo = 0 Then
                     Draw_TieuDeBang(grr, T)
                     Draw_LU(grr, T)
@@ -89,9 +92,6 @@ Namespace Zendaria.EtaPrint
                 ' RowHeights is indexed by RowIndex, so it needs LastRowIndex + 1 slots. Rows that
                 ' are never measured keep 0.
                 ReDim RowHeights(LastRowIndex)
-                ' Column widths must be final before rows are measured, because TenVT heights
-                ' depend on the width of that column.
-                If ReAutoCelWidth Then Me.ColWidths = AutoColWidths(Me.Data, sheet.ColWidths, MinColWidths)
                 'fill header
                 DR = Data.Select("(Nhom<>'TH')AND(Nhom<>'LU')AND(Nhom<>'CH')AND(Height>=0)", "RowIndex")
                 ' With no data rows, this returns 0 pages and BreakIndexs stays Nothing.

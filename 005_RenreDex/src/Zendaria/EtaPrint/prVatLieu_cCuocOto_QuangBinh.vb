@@ -112,6 +112,12 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             ' drawing. Dividing here makes measured positions line up with drawn ones. Example: a
             ' top of 100 at ScaleFactor 2 gives T = 50.
             T = CInt(mEtaPrint.PrintSettings.PrintArea.Top / ScaleFactor)
+            ' Widths are settled before any measuring, the title and header included, because the
+            ' wrap heights (the name column's among them) depend on ColWidths.
+            If ReAutoCelWidth Then
+                Me.ColWidths = AutoColWidths(Me.Data, sheet.ColWidths, MinColWidths)
+            End If
+
             If PBIi = 0 Then
                 Draw_TieuDeBang(g, T)
                 Draw_LU(g, T)
@@ -125,12 +131,6 @@ Public Class prVatLieu_cCuocOto_QuangBinh
             ' Sized by LastRowIndex, so every RowIndex in Data must be at most LastRowIndex, or
             ' the assignment below throws and is reported.
             ReDim RowHeights(LastRowIndex)
-
-            ' Widths are settled before any measuring, because the wrap height of the name column
-            ' depends on ColWidths(ColIndex_TenVT).
-            If ReAutoCelWidth Then
-                Me.ColWidths = AutoColWidths(Me.Data, sheet.ColWidths, MinColWidths)
-            End If
 
             ' Only data rows are paged; hidden rows with negative Height are left out. Sorting by
             ' RowIndex keeps BreakIndexs ascending, which the page range arithmetic in _Draw

@@ -75,6 +75,10 @@ Public Class prCuocTC_1778
             Dim RowHeight As Integer, RowIndex As Integer = 0, rStr As String
             Dim PageIndex As Integer = 0, NewPage As Boolean = True
             Dim FromTop As Integer = mZendariaPrint.PrintSettings.PrintArea.Top / ScaleFactor
+            ' Widths are recomputed before any text is measured, because the wrapped heights below
+            ' depend on the column widths.
+            If ReAutoCelWidth Then ColWidths = AutoColWidths(Me.Data, sheet.ColWidths, MinColWidths)
+
             ' PageIndex is always 0 here, so the title and summary blocks always take space on the
             ' first page, the same as Draw does for page 0.
             If PageIndex = 0 Then
@@ -93,10 +97,6 @@ Public Class prCuocTC_1778
             ContentArea.Size = New Size(mZendariaPrint.PrintSettings.PrintArea.Width / ScaleFactor, mZendariaPrint.PrintSettings.PrintArea.Bottom / ScaleFactor - ReportFooterHeight - ContentArea.Top)
 
             ReDim RowHeights(LastRowIndex)
-
-            ' Widths are recomputed before any text is measured, because the wrapped heights below
-            ' depend on the column widths.
-            If ReAutoCelWidth Then ColWidths = AutoColWidths(Me.Data, sheet.ColWidths, MinColWidths)
 
             ' Only data rows are taken, in RowIndex order. Rows with a negative Height are left
             ' out and never start a page.
