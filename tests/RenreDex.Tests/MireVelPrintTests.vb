@@ -186,6 +186,33 @@ Public Class MireVelPrintTests
     End Using
   End Sub
 
+  ' File > Print of an item before and after Quantities > make groups and a name typed for the group: the group's
+  ' heading row, which prints its name alone, is one line tall, as the page break measures it, and not as tall as the
+  ' sums (formulas) that the name's Enter puts under its unit prices.
+  <Fact>
+  Public Sub FilePrintOfAGroupedItemGivesTheGroupsHeadingOneLine()
+    Using s As New QuantitiesSheetTests.SheetOnScreen
+      Dim bottoms As New List(Of Integer), rowHeight As Integer
+      s.Type(5, 2, "AB.11111")
+      For Each grouped As Boolean In {False, True}
+        If grouped Then AppMain.CurentHM.TLData.TaoNhomTheoDauMucCV(AppMain.CurentHM, 2) : s.Sheet.Draw() : s.Type(5, 3, "Phần móng")
+        Assert.Equal("", BoxesShownBy(Sub()
+                                        Preview(Sub() RenreDex.My.MyProject.Forms.Form1.mnu_Print.PerformClick(),
+                                                Sub(f)
+                                                  Dim p As MireVel.cPrintBase = f.prPage
+                                                  rowHeight = p.DefaultRowHeight
+                                                  Using page As Bitmap = p.PreView(0)
+                                                    Dim x As Integer = MireVel.mZendariaPrint.PrintSettings.PrintArea.Left + 2
+                                                    bottoms.Add(Enumerable.Range(0, page.Height).Last(Function(y) page.GetPixel(x, y).B < 128))
+                                                  End Using
+                                                End Sub)
+                                      End Sub, True))
+      Next
+      Assert.Equal("Ñ", AppMain.MyGD.TLData(5)("MSCV"))
+      Assert.Equal(rowHeight, bottoms(1) - bottoms(0))
+    End Using
+  End Sub
+
   ' A sheet whose print area ends above rows that still hold data: the page takes the print area's rows and not the
   ' row below it.
   <Fact>

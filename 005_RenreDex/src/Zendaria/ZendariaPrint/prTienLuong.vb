@@ -776,7 +776,7 @@ Public Class prTienLuong
 
     ''' <summary>
     ''' Draws one data row at T and advances T by its height. The height is measured again here from
-    ''' TenCV, DVTinh and KL to DGM, with a 100 px layout cap (NeedRowHeight uses 300) and
+    ''' TenCV, DVTinh and KL to DGM (a heading row's from its name alone), with a 100 px layout cap (NeedRowHeight uses 300) and
     ''' DefaultRowHeight as the minimum.
     ''' </summary>
     Private Sub DrawDataRow(ByRef gr As Graphics,
@@ -847,6 +847,8 @@ Public Class prTienLuong
                     ' Heading rows wrap across TenCVWidth; other rows wrap within TenCV.
                     H = gr.MeasureString(Str, FontTimesBase,
                                             New SizeF(TenCVWidth, 100)).Height
+                    ' A heading draws its name alone over TenCV to DGM, so only the name is measured, as PagesBreak does.
+                    H1 = H : GoTo SkipChieuCaoXX
                 Else
                     H = gr.MeasureString(Str, FontTimesBase,
                                             New SizeF(ColWidths(ColIndex_TenCV), 100)).Height
@@ -881,6 +883,7 @@ Public Class prTienLuong
             '---------------------------------------------------
             '===================================================
             '---------------------------------------------------
+SkipChieuCaoXX:
             If H1 < DefaultRowHeight Then H1 = DefaultRowHeight
             H = H1
             ' This is the row's interior, 1 px inside the rules, used for the heading fills.
