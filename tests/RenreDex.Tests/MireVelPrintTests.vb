@@ -160,6 +160,15 @@ Public Class MireVelPrintTests
     End Using
   End Sub
 
+  ''' <summary>The lowest rule of the preview's first page at the print area's left edge: the table's closing rule.</summary>
+  Private Shared Function TableBottom(ByVal f As MireVel.frmPrintPreview) As Integer
+    Dim p As MireVel.cPrintBase = f.prPage
+    Using page As Bitmap = p.PreView(0)
+      Dim x As Integer = MireVel.mZendariaPrint.PrintSettings.PrintArea.Left + 2
+      Return Enumerable.Range(0, page.Height).Last(Function(y) page.GetPixel(x, y).B < 128)
+    End Using
+  End Function
+
   ' File > Print of an item whose first row is a heading (code * typed in the code column): its name, longer than the
   ' name column but not than the span a heading is drawn across, takes one line there, as the page break measured it,
   ' so the table's closing rule stands where it stands under a short heading.
@@ -173,13 +182,7 @@ Public Class MireVelPrintTests
         Assert.Equal("", BoxesShownBy(Sub()
                                         s.Type(5, 3, name)
                                         Preview(Sub() RenreDex.My.MyProject.Forms.Form1.mnu_Print.PerformClick(),
-                                                Sub(f)
-                                                  Dim p As MireVel.cPrintBase = f.prPage
-                                                  Using page As Bitmap = p.PreView(0)
-                                                    Dim x As Integer = MireVel.mZendariaPrint.PrintSettings.PrintArea.Left + 2
-                                                    bottoms.Add(Enumerable.Range(0, page.Height).Last(Function(y) page.GetPixel(x, y).B < 128))
-                                                  End Using
-                                                End Sub)
+                                                Sub(f) bottoms.Add(TableBottom(f)))
                                       End Sub, True))
       Next
       Assert.Equal(bottoms(0), bottoms(1))
@@ -199,12 +202,8 @@ Public Class MireVelPrintTests
         Assert.Equal("", BoxesShownBy(Sub()
                                         Preview(Sub() RenreDex.My.MyProject.Forms.Form1.mnu_Print.PerformClick(),
                                                 Sub(f)
-                                                  Dim p As MireVel.cPrintBase = f.prPage
-                                                  rowHeight = p.DefaultRowHeight
-                                                  Using page As Bitmap = p.PreView(0)
-                                                    Dim x As Integer = MireVel.mZendariaPrint.PrintSettings.PrintArea.Left + 2
-                                                    bottoms.Add(Enumerable.Range(0, page.Height).Last(Function(y) page.GetPixel(x, y).B < 128))
-                                                  End Using
+                                                  rowHeight = CType(f.prPage, MireVel.cPrintBase).DefaultRowHeight
+                                                  bottoms.Add(TableBottom(f))
                                                 End Sub)
                                       End Sub, True))
       Next
