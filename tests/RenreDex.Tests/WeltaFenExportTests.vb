@@ -305,6 +305,15 @@ Public Class WeltaFenExportTests
         Assert.Equal(6, RenreDex.ExportExcel_QT.mExport_CuocSong.CuocSong_Find(Item, "DA", "Đá dăm", "m3", 7000))
     End Sub
 
+    ' The river freight sheet of two items that carry sand at 125 and 130: a lookup of sand at 12 finds no row,
+    ' though the one freight that begins with its digits is left.
+    <Fact>
+    Public Sub CuocSong_FindOfAFreightThatOnlyBeginsAnothersFindsNone()
+        Dim v = NewExportView(IO.Path.Combine(IO.Path.GetTempPath(), "WeltaFen_CuocSong.xlsx"), "Cước sông")
+        Assert.True(RenreDex.ExportExcel_QT.mExport_CuocSong.Write_CuocSong({RiverItem("Móng", "CAT", "Cát vàng", "125"), RiverItem("Thân", "CAT", "Cát vàng", "130")}, v))
+        Assert.Equal(-1, RenreDex.ExportExcel_QT.mExport_CuocSong.CuocSong_Find(0, "CAT", "Cát vàng", "m3", 12))
+    End Sub
+
     ' The manual haulage sheet (Cước TC, a region's layout as exCuocTC_DongThap writes it) of two items that carry the
     ' same sand at different freights: a lookup by item, code, name and unit with no freight given (-1) finds the sand
     ' of the item asked for.

@@ -67,6 +67,7 @@ Module mExport_CuocSong
             ElseIf KeyArr.Length = 1 Then
                 Dim KeyArrVals() As String
                 KeyArrVals = Split(KeyArr(0), ConstDefinition.sp_iDataRow)
+                If GiaCuoc <> -1 AndAlso MiraLio.EtaMath.mMath.Round(Converts.ToDbl(KeyArrVals(4), 0), 2) <> MiraLio.EtaMath.mMath.Round(GiaCuoc, 2) Then Return -1
                 iHMIndex = Converts.ToInt(KeyArrVals(0))
                 Return CuocSong_VTMap.Item(KeyArr(0))
             ElseIf KeyArr.Length > 1 Then
