@@ -316,7 +316,7 @@ Public Class WeltaFenExportTests
 
     ' The manual haulage sheet (Cước TC, a region's layout as exCuocTC_DongThap writes it) of two items that carry the
     ' same sand at different freights: a lookup by item, code, name and unit with no freight given (-1) finds the sand
-    ' of the item asked for.
+    ' of the item asked for; a third item's stone, alone of its kind, is not found at a freight it does not carry.
     <Fact>
     Public Sub CuocTC_FindWithoutAFreightTakesTheRowOfTheItemAskedFor()
         Dim v = NewExportView(IO.Path.Combine(IO.Path.GetTempPath(), "WeltaFen_CuocTC.xlsx"), "Cước TC")
@@ -329,6 +329,8 @@ Public Class WeltaFenExportTests
             Assert.Equal(6, RenreDex.ExportExcel_QT.mExport_CuocTC.CuocTC_Find(1, "CAT", "Cát vàng", "m3"))
             Assert.Equal(2, RenreDex.ExportExcel_QT.mExport_CuocTC.CuocTC_Find(0, "CAT", "Cát vàng", "m3"))
             Assert.Equal(6, RenreDex.ExportExcel_QT.mExport_CuocTC.CuocTC_Find(1, "CAT", "Cát vàng", "m3", 65000))
+            Assert.True(RenreDex.WeltaFen.exCuocTC.exCuocTC_DongThap.Write_CuocTC_DongThap_HM(RiverItem("Mái", "DA", "Đá dăm", "7000", "GridCuocBo"), v.ActiveWorkbook.Worksheets("Cước TC"), Row, Map, 2))
+            Assert.Equal(-1, RenreDex.ExportExcel_QT.mExport_CuocTC.CuocTC_Find(2, "DA", "Đá dăm", "m3", 9000))
         Finally
             Map.Clear()
         End Try

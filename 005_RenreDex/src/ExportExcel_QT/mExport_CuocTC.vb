@@ -69,7 +69,7 @@ Module mExport_CuocTC
 
         If KeyArr.Length = 0 Then
             Return -1
-        ElseIf KeyArr.Length = 1 Then
+        ElseIf KeyArr.Length = 1 AndAlso KeyArr(0) <> "" Then
             Return CuocTC_VTMap.Item(KeyArr(0))
         Else
 
