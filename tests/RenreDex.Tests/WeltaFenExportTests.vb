@@ -245,6 +245,31 @@ Public Class WeltaFenExportTests
         End Try
     End Sub
 
+    ' The works' cost summary (WeltaFen _Write_THKP) with the survey costs before and after tax (=#CPKSTruocThue,
+    ' =#CPKSSauThue) in column G: each links to the items' survey rows of its own (_Gtt, _Gxd) on THKPHM; with no
+    ' survey row after tax the export is still reported done.
+    <Fact>
+    Public Sub THKP_SurveyCostsLinkTheItemsSurveyRows()
+        Dim KP As DataTable = Table("State,STT,KMCP,KyHieu,DienGiaiCongThuc,TyLe,ThanhTien,ThueVAT,ThanhTienSauThue,Nhom,Height,RowIndex,MoreInfo")
+        For i As Integer = 0 To 5
+            KP.Rows.Add("", "", "", "", "", "", If(i = 4, Cell("=#CPKSTruocThue"), If(i = 5, Cell("=#CPKSSauThue"), "")), "", "", "", "", CStr(i), "")
+        Next
+        Dim s As String = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(KP), "mHangMuc2Str")
+        Dim Rows As Hashtable = RenreDex.ExportExcel_QT.mExport_THKPHM.HMKhaoSatRows
+        Try
+            Rows.Clear() : Rows.Add("Móng_Gtt", 10)
+            Dim f As String = IO.Path.Combine(IO.Path.GetTempPath(), "WeltaFen_THKP.xlsx")
+            Assert.True(RenreDex.WeltaFen.mExport_THKP._Write_THKP(s, "", NewExportView(f, "THKPHM", "THKP")))
+            Rows.Add("Móng_Gxd", 11)
+            Dim v = NewExportView(f, "THKPHM", "THKP")
+            Assert.True(RenreDex.WeltaFen.mExport_THKP._Write_THKP(s, "", v))
+            Assert.Equal("=THKPHM!F11", v.ActiveWorkbook.Worksheets("THKP").Cells("G5").Formula)
+            Assert.Equal("=THKPHM!F12", v.ActiveWorkbook.Worksheets("THKP").Cells("G6").Formula)
+        Finally
+            Rows.Clear()
+        End Try
+    End Sub
+
     ' The short analysis export (WeltaFen Write_ChietTinh_RutGon) of a project whose two items differ in costing
     ' materials into the analysis (ChiTinhCPVatTu), the first item open: the export is reported done, and after it each
     ' item keeps its own.

@@ -167,8 +167,13 @@ Module mExport_THKP
                                     s &= "+" & "THKPHM!F" & (HMKhaoSatRows.Item(h) + 1)
                                 End If
                             Next
-                            s = "=" & s.Substring(1)
+                            If s <> "" Then
+                                s = "=" & s.Substring(1)
+                            Else
+                                s = r.Value
+                            End If
                         End If
+                        .Cells(i, 6).Formula = s
                     ElseIf r.Formula.Trim.ToUpper.StartsWith("=#CPLanTrai".ToUpper) Then
                         s = r.Value
                         ' Each recognised divide form links to the THCPXD column G total. "/1,1"
