@@ -455,6 +455,72 @@ Public Class WeltaFenExportTests
         Next
     End Sub
 
+    ' The analysis (cChietTinhDoc_Chuan, by both exports' writers) of two items whose unit prices the export takes from
+    ' the analysis, the first, on screen, recalculating them (TuDongTinhLaiDonGia) and the second not: only the first
+    ' item's work on the quantities sheet (row 7; the second's row 10) takes its material price from its analysis.
+    <Fact>
+    Public Sub VerticalAnalysis_EachItemLinksItsPricesByItsOwnRecalculation()
+        Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
+        Dim Map As Hashtable = RenreDex.mExport_TienLuong.TienLuong_CVMap
+        Try
+            RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+            RenreDex.AppMain.MyCT.HangMucs = New List(Of RenreDex.Zendaria.EtaData.cHangMuc) From {New RenreDex.Zendaria.EtaData.cHangMuc(""), New RenreDex.Zendaria.EtaData.cHangMuc("")}
+            RenreDex.AppMain.MyCT.HangMucs(0).getProperties.Item("TuDongTinhLaiDonGia") = "True;False;False;False"
+            RenreDex.AppMain.HMIndex = 0
+            RenreDex.ExportExcel_QT.mExportExcFile.DonGia_TienLuong_Link_From = "ChietTinh" : RenreDex.WeltaFen.mExport1File_Zendaria.DonGia_TienLuong_Link_From = "ChietTinh"
+            Dim sp As String = ConstDefinition.sp_iDataRow
+            Map.Clear() : Map.Add("0" & sp & "AF.11111" & sp & sp & sp & "1", 6) : Map.Add("1" & sp & "AF.11111" & sp & sp & sp & "1", 9)
+            Dim hm = Analysis("RenreDex.cChietTinhDoc_Chuan", New String() {"TH", "", ""}, New String() {"CV", "AF.11111", ""}, New String() {"NhomVL", "", ""})
+            For Each QT As Boolean In {True, False}
+                Dim v = AnalysisView()
+                If QT Then
+                    RenreDex.ExportExcel_QT.mExport_ChietTinh.Write_ChietTinh({hm, hm}, v)
+                Else
+                    RenreDex.WeltaFen.mExport_ChietTinh.Write_ChietTinh({hm, hm}, v)
+                End If
+                Dim tl As IWorksheet = v.ActiveWorkbook.Worksheets("Tiên lượng")
+                Assert.StartsWith("='Chiết tính'!J", tl.Cells("N7").Formula)
+                Assert.Equal("", tl.Cells("N10").Formula)
+            Next
+        Finally
+            Map.Clear()
+            RenreDex.ExportExcel_QT.mExportExcFile.DonGia_TienLuong_Link_From = "" : RenreDex.WeltaFen.mExport1File_Zendaria.DonGia_TienLuong_Link_From = ""
+            RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
+        End Try
+    End Sub
+
+    ' The material analysis sheet (PTVT) of two items whose unit prices the export takes from it, the first, on screen,
+    ' recalculating its labour (TuDongTinhLaiDonGia) and the second not: only the first item's work on the quantities
+    ' sheet (row 7; the second's row 10) takes its labour price from the analysis.
+    <Fact>
+    Public Sub PTVT_EachItemLinksItsPricesByItsOwnRecalculation()
+        Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
+        Try
+            RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+            RenreDex.AppMain.MyCT.HangMucs = New List(Of RenreDex.Zendaria.EtaData.cHangMuc) From {New RenreDex.Zendaria.EtaData.cHangMuc(""), New RenreDex.Zendaria.EtaData.cHangMuc("")}
+            RenreDex.AppMain.MyCT.HangMucs(0).getProperties.Item("TuDongTinhLaiDonGia") = "False;False;True;False"
+            RenreDex.AppMain.HMIndex = 0
+            RenreDex.ExportExcel_QT.mExportExcFile.DonGia_TienLuong_Link_From = "PTVT"
+            Dim sp As String = ConstDefinition.sp_iDataRow
+            RenreDex.mRowIndexs.PTVT_TienLuong.Item("0" & sp & "0", "", True) = "1" : RenreDex.mRowIndexs.PTVT_TienLuong.Item("1" & sp & "0", "", True) = "1"
+            RenreDex.mRowIndexs.TL_xlsTL.Item("0" & sp & "1", "", True) = "6" : RenreDex.mRowIndexs.TL_xlsTL.Item("1" & sp & "1", "", True) = "9"
+            Dim tb As DataTable = Table("State,STT,MSCV,TenCV,DVTinh,KLTC,KLDM,GiaGoc,H,I,J,K,L,M,N,O,GiaHT,Nhom,Height,RowIndex",
+                New String() {"", "1", "AF.11111", "Bê tông", "m3", "10", "", "", "", "", "", "", "", "", "", "", "", "", "0", "0"},
+                New String() {"", "", "NC", "Nhân công", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "0", "1"},
+                New String() {"", "", "N1", "Nhân công 3/7", "công", "", "1", "200000", "", "", "", "", "", "", "", "", "200000", "", "0", "2"})
+            Dim hm As New RenreDex.Zendaria.EtaData.cHMData("Móng" & ConstDefinition.sp_oHMInfos & "GridPTVT" & ConstDefinition.sp_iHMInfos & "BangDGHT;True;True;True" & ConstDefinition.sp_iHMInfos & FenveVia.Compression.CompressFuns.CompressString(MiraLio.EtaDataTable.mDataTable.DataTable2Str(tb)))
+            Dim v = NewExportView(IO.Path.Combine(IO.Path.GetTempPath(), "WeltaFen_PTVT.xlsx"), "Tiên lượng", "PTVT")
+            Assert.True(RenreDex.ExportExcel_QT.mExport_PTVT.Write_PTVT({hm, hm}, v))
+            Dim tl As IWorksheet = v.ActiveWorkbook.Worksheets("Tiên lượng")
+            Assert.StartsWith("='PTVT'!Q", tl.Cells("P7").Formula)
+            Assert.Equal("", tl.Cells("P10").Formula)
+        Finally
+            RenreDex.mRowIndexs.PTVT_TienLuong.Clear() : RenreDex.mRowIndexs.TL_xlsTL.Clear()
+            RenreDex.ExportExcel_QT.mExportExcFile.DonGia_TienLuong_Link_From = ""
+            RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
+        End Try
+    End Sub
+
     ' The analysis finds a work's row of the machine summary by its item and code: neither another item's (11 after 1)
     ' nor a longer code's row.
     <Fact>

@@ -85,7 +85,7 @@ Partial Module mExport_ChietTinh
 
         ' Automatic recalculation is read only when unit prices are linked from this sheet.
         If mExportExcFile.DonGia_TienLuong_Link_From = "ChietTinh" Then
-            Infos = Converts.ToStr(AppMain.CurentHM.getProperties().Item("TuDongTinhLaiDonGia", "", True), "")
+            Infos = Converts.ToStr(AppMain.DA.QuyetToans.GiaiDoans(iHMIndex).getProperties().Item("TuDongTinhLaiDonGia", "", True), "")
             If Infos <> "" Then
                 Dim splits() As String = Split(Infos, ";")
                 ' Anything other than exactly four fields leaves all four flags False.

@@ -250,7 +250,7 @@ Module mExport_PTVT
                 ' DGVL, DGNC, DGM. Any other part count leaves every flag False, and nothing is
                 ' pushed to the Tiên lượng sheet.
                 If DonGia_TienLuong_Link_From = "PTVT" Then
-                    sKey = Converts.ToStr(CurentHM.getProperties.Item("TuDongTinhLaiDonGia", , True))
+                    sKey = Converts.ToStr(DA.QuyetToans.GiaiDoans(iHMIndex).getProperties.Item("TuDongTinhLaiDonGia", , True))
                     If sKey <> "" Then
                         Dim sParts() As String = Split(sKey, ";")
                         If sParts.Length = 4 Then

@@ -119,7 +119,7 @@ Namespace WeltaFen
             ' linked from this sheet. The setting must have exactly four fields, otherwise all
             ' four flags stay False.
             If DonGia_TienLuong_Link_From = "ChietTinh" Then
-                sInfo = ToStr(CurentHM.getProperties.Item("TuDongTinhLaiDonGia"), "")
+                sInfo = ToStr(DA.QuyetToans.GiaiDoans(iHMIndex).getProperties.Item("TuDongTinhLaiDonGia"), "")
 
                 If sInfo <> "" Then
                     Dim s1 As String()
