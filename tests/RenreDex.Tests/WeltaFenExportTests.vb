@@ -380,12 +380,14 @@ Public Class WeltaFenExportTests
     End Sub
 
     ' One item whose unit price analysis (GridChietTinh, also read as Data14) is in the given layout: a row per
-    ' {Nhom, MSCV, CPChung, STT} given (STT when given), CPChung the overhead's formula (value, formula), the rest empty.
+    ' {Nhom, MSCV, CPChung, STT} given (STT when given), CPChung the overhead's formula (value, formula), the row's height
+    ' 0, the rest empty.
     Private Shared Function Analysis(ByVal Layout As String, ByVal ParamArray Rows()() As String) As RenreDex.Zendaria.EtaData.cHMData
-        Dim tb As DataTable = Table("State,STT,MSCV,MSVT,ThanhPhanHP,DVTinh,DinhMuc,Gia,HS,ThanhTien,K,L,M,N,O,P,Q,R,S,Nhom,RowIndex,TLRows,DGTongHop,CPChung")
+        Dim tb As DataTable = Table("State,STT,MSCV,MSVT,ThanhPhanHP,DVTinh,DinhMuc,Gia,HS,ThanhTien,K,L,M,N,O,P,Q,R,S,Nhom,RowIndex,TLRows,DGTongHop,CPChung,Height")
         For i As Integer = 0 To Rows.Length - 1
             Dim r As DataRow = tb.Rows.Add()
             For Each c As DataColumn In tb.Columns : r(c) = "" : Next
+            r("Height") = "0"
             r("Nhom") = Rows(i)(0) : r("MSCV") = Rows(i)(1) : r("CPChung") = Rows(i)(2) : r("RowIndex") = CStr(i)
             If Rows(i).Length > 3 Then r("STT") = Rows(i)(3)
         Next
@@ -517,6 +519,38 @@ Public Class WeltaFenExportTests
         Finally
             RenreDex.mRowIndexs.PTVT_TienLuong.Clear() : RenreDex.mRowIndexs.TL_xlsTL.Clear()
             RenreDex.ExportExcel_QT.mExportExcFile.DonGia_TienLuong_Link_From = ""
+            RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
+        End Try
+    End Sub
+
+    ' The analyses of each vertical layout, by both exports' writers, of an item that recalculates its unit prices from
+    ' the analysis (TuDongTinhLaiDonGia) but whose works have no row on the quantities sheet: the analysis is written
+    ' with no error.
+    <Fact>
+    Public Sub Analysis_OfAWorkWithoutAQuantitiesRowIsWrittenWhole()
+        Dim OldDA = RenreDex.AppMain.DA, OldHMIndex As Integer = RenreDex.AppMain.HMIndex
+        Try
+            RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+            RenreDex.AppMain.HMIndex = 0
+            RenreDex.AppMain.CurentHM.getProperties.Item("TuDongTinhLaiDonGia") = "True;True;True;True"
+            RenreDex.ExportExcel_QT.mExportExcFile.DonGia_TienLuong_Link_From = "ChietTinh" : RenreDex.WeltaFen.mExport1File_Zendaria.DonGia_TienLuong_Link_From = "ChietTinh"
+            RenreDex.mExport_TienLuong.TienLuong_CVMap.Clear()
+            For Each w As String In {"QT:Doc", "QT:Doc_Chuan", "QT:Doc_TachTieuDe", "QT:Doc_ThuyLoi", "QT:TheoTHKPHM", "WeltaFen:Doc", "WeltaFen:Doc_Chuan", "WeltaFen:Doc_TachTieuDe", "WeltaFen:Doc_ThuyLoi"}
+                Dim Caption As Boolean = w.EndsWith("TachTieuDe")
+                Dim hm = Analysis("RenreDex.cChietTinh" & Split(w, ":")(1), New String() {"TH", "", ""},
+                    New String() {"CV", "AF.11111", "", If(Caption, "1) AF.11111 - Bê tông móng", "1")}, New String() {"NhomVL", "", ""}, New String() {"NhomNC", "", ""}, New String() {"NhomM", "", ""},
+                    New String() {"CV", "AF.22222", "", If(Caption, "2) AF.22222 - Bê tông cột", "2")}, New String() {"NhomVL", "", ""})
+                Dim v = AnalysisView()
+                Assert.Equal(w, w & BoxesShownBy(Sub()
+                                                     If w.StartsWith("QT") Then
+                                                         RenreDex.ExportExcel_QT.mExport_ChietTinh.Write_ChietTinh({hm}, v)
+                                                     Else
+                                                         RenreDex.WeltaFen.mExport_ChietTinh.Write_ChietTinh({hm}, v)
+                                                     End If
+                                                 End Sub, True))
+            Next
+        Finally
+            RenreDex.ExportExcel_QT.mExportExcFile.DonGia_TienLuong_Link_From = "" : RenreDex.WeltaFen.mExport1File_Zendaria.DonGia_TienLuong_Link_From = ""
             RenreDex.AppMain.DA = OldDA : RenreDex.AppMain.HMIndex = OldHMIndex
         End Try
     End Sub

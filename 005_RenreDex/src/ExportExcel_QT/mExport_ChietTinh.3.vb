@@ -215,7 +215,7 @@ Partial Module mExport_ChietTinh
                 'Type of rows
                 RowIndex_NhomVLC = RowIndex
                 NhomType = "NhomVL"
-                If TuDongTinhLaiDonGia_VL Then
+                If TuDongTinhLaiDonGia_VL AndAlso KLQTRow > 0 Then
                   ' Writes back into the quantity sheet a link to this header's total. Columns
                   ' 13/14/15/16 (N/O/P/Q) hold material, secondary material, labour and machine.
                   ' The "theo đơn giá" fallbacks below read N, P and Q of the same row.
@@ -225,14 +225,14 @@ Partial Module mExport_ChietTinh
                 'Type of rows
                 RowIndex_NhomVLC = RowIndex
                 NhomType = "NhomVLC"
-                If TuDongTinhLaiDonGia_VL Then
+                If TuDongTinhLaiDonGia_VL AndAlso KLQTRow > 0 Then
                   wsTL.Cells(KLQTRow, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                 End If
               Case "NhomVLP"
                 'Type of rows
                 RowIndex_NhomVLP = RowIndex
                 NhomType = "NhomVLP"
-                If TuDongTinhLaiDonGia_VL Then
+                If TuDongTinhLaiDonGia_VL AndAlso KLQTRow > 0 Then
                   wsTL.Cells(KLQTRow, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                 End If
 
@@ -240,14 +240,14 @@ Partial Module mExport_ChietTinh
                 'Type of rows
                 RowIndex_NhomNC = RowIndex
                 NhomType = "NhomNC"
-                If TuDongTinhLaiDonGia_VL Then
+                If TuDongTinhLaiDonGia_VL AndAlso KLQTRow > 0 Then
                   wsTL.Cells(KLQTRow, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                 End If
               Case "NhomM"
                 'Type of rows
                 RowIndex_NhomM = RowIndex
                 NhomType = "NhomM"
-                If TuDongTinhLaiDonGia_VL Then
+                If TuDongTinhLaiDonGia_VL AndAlso KLQTRow > 0 Then
                   wsTL.Cells(KLQTRow, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                 End If
                 RowIndex_NhomBuGia = -1

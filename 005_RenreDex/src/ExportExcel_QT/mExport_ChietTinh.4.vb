@@ -236,23 +236,23 @@ Partial Module mExport_ChietTinh
                                     ' Links the item's row on the TienLuong sheet back to this
                                     ' group total. Columns 13 to 16 hold VL, VLP, NC and M, and
                                     ' all are gated by TuDongTinhLaiDonGia_VL.
-                                    If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    If TuDongTinhLaiDonGia_VL AndAlso TLRowIndex > 0 Then wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomVLC"
                                     RowIndex_NhomVL = RowIndex
                                     GridChietTinh_NhomPreviousTPHP = "NhomVLC"
-                                    If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    If TuDongTinhLaiDonGia_VL AndAlso TLRowIndex > 0 Then wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomVLP"
                                     RowIndex_NhomVLP = RowIndex
                                     GridChietTinh_NhomPreviousTPHP = "NhomVLP"
-                                    If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    If TuDongTinhLaiDonGia_VL AndAlso TLRowIndex > 0 Then wsTL.Cells(TLRowIndex, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomNC"
                                     RowIndex_NhomNC = RowIndex
                                     GridChietTinh_NhomPreviousTPHP = "NhomNC"
-                                    If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    If TuDongTinhLaiDonGia_VL AndAlso TLRowIndex > 0 Then wsTL.Cells(TLRowIndex, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                                 Case "NhomM"
                                     RowIndex_NhomM = RowIndex
                                     GridChietTinh_NhomPreviousTPHP = "NhomM"
-                                    If TuDongTinhLaiDonGia_VL Then wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
+                                    If TuDongTinhLaiDonGia_VL AndAlso TLRowIndex > 0 Then wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     RowIndex_NhomBuGia = -1
 
                                     GCTCongThucChoTP_Nguyengia = ""

@@ -235,7 +235,7 @@ Namespace ExportExcel_QT
                                     Case "NhomVL"
                                         RowIndex_HM_NhomVT = RowIndex
                                         RowIndex_NhomVL = RowIndex
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso RowIndex_HM > 0 Then
                                             ' Writes a link back into wsTL on the item's row:
                                             ' column N for VL and VLC, O for VLP, P for NC and Q
                                             ' for M. The link points to this group's J total. VL
@@ -245,24 +245,24 @@ Namespace ExportExcel_QT
                                     Case "NhomVLC"
                                         RowIndex_HM_NhomVT = RowIndex
                                         RowIndex_NhomVL = RowIndex
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso RowIndex_HM > 0 Then
                                             wsTL.Cells(RowIndex_HM, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomVLP"
                                         RowIndex_HM_NhomVT = RowIndex
                                         RowIndex_NhomVLP = RowIndex
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso RowIndex_HM > 0 Then
                                             wsTL.Cells(RowIndex_HM, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomNC"
                                         RowIndex_HM_NhomVT = RowIndex
                                         RowIndex_NhomNC = RowIndex
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso RowIndex_HM > 0 Then
                                             wsTL.Cells(RowIndex_HM, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomM"
                                         RowIndex_NhomM = RowIndex
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso RowIndex_HM > 0 Then
                                             wsTL.Cells(RowIndex_HM, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                 End Select

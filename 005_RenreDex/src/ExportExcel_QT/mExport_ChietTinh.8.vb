@@ -339,10 +339,11 @@ Partial Module mExport_ChietTinh
                                     End If
                                 End If
                                 ' The group total is linked into wsTL column N, with O, P and Q
-                                ' used for the other groups. This is skipped when the next row's
-                                ' component text ends with "theo đơn giá". The lookup of sI + 1
+                                ' used for the other groups. This is skipped when the work has no
+                                ' row there or the next row's component text ends with "theo đơn
+                                ' giá". The lookup of sI + 1
                                 ' expects a row after every group header.
-                                If TuDongTinhLaiDonGia_VL Then
+                                If TuDongTinhLaiDonGia_VL AndAlso INXLR_VT > 0 Then
                                     sKey = SortedRows(sI + 1)("ThanhPhanHP")
                                     eC = New WelroVan.Range(1, 1, sKey)
                                     sKey = BrameNix.Converts.ToStr(eC.Value, "")
@@ -373,7 +374,7 @@ Partial Module mExport_ChietTinh
                                         End If
                                     End If
                                 End If
-                                If TuDongTinhLaiDonGia_VL Then
+                                If TuDongTinhLaiDonGia_VL AndAlso INXLR_VT > 0 Then
                                     sKey = SortedRows(sI + 1)("ThanhPhanHP")
                                     eC = New WelroVan.Range(1, 1, sKey)
                                     sKey = BrameNix.Converts.ToStr(eC.Value, "")
@@ -384,7 +385,7 @@ Partial Module mExport_ChietTinh
 
                             Case "NhomVLP"
                                 CurrentNhomKey = "NhomVLP"
-                                If TuDongTinhLaiDonGia_VLp Then
+                                If TuDongTinhLaiDonGia_VLp AndAlso INXLR_VT > 0 Then
                                     sKey = SortedRows(sI + 1)("ThanhPhanHP")
                                     eC = New WelroVan.Range(1, 1, sKey)
                                     sKey = BrameNix.Converts.ToStr(eC.Value, "")
@@ -415,7 +416,7 @@ Partial Module mExport_ChietTinh
                                         End If
                                     End If
                                 End If
-                                If TuDongTinhLaiDonGia_NC Then
+                                If TuDongTinhLaiDonGia_NC AndAlso INXLR_VT > 0 Then
                                     sKey = SortedRows(sI + 1)("ThanhPhanHP")
                                     eC = New WelroVan.Range(1, 1, sKey)
                                     sKey = BrameNix.Converts.ToStr(eC.Value, "")
@@ -459,7 +460,7 @@ Partial Module mExport_ChietTinh
                                         WS.Cells("J" & (RowIndex + 1).ToString).Formula = sKey
                                     End If
                                 End If
-                                If TuDongTinhLaiDonGia_May Then
+                                If TuDongTinhLaiDonGia_May AndAlso INXLR_VT > 0 Then
                                     sKey = SortedRows(sI + 1)("ThanhPhanHP")
                                     eC = New WelroVan.Range(1, 1, sKey)
                                     sKey = BrameNix.Converts.ToStr(eC.Value, "")

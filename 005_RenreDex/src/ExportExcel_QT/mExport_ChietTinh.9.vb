@@ -273,9 +273,9 @@ Namespace ExportExcel_QT
 
                                         loaiphi = "NhomVL"
 
-                                        If TuDongTinhLaiDonGia_VL Then
-                                            ' When TuDongTinhLaiDonGia_VL is set, the work row on wsTL links
-                                            ' back to this group's J total. NhomVL and NhomVLC
+                                        If TuDongTinhLaiDonGia_VL AndAlso sTLrowid > 0 Then
+                                            ' When TuDongTinhLaiDonGia_VL is set and the work has a row on
+                                            ' wsTL, that row links back to this group's J total. NhomVL and NhomVLC
                                             ' both use column 13, NhomVLP uses 14, NhomNC 15 and
                                             ' NhomM 16.
                                             wsTL.Cells(sTLrowid, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
@@ -285,7 +285,7 @@ Namespace ExportExcel_QT
 
                                         loaiphi = "NhomVLC"
 
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso sTLrowid > 0 Then
                                             wsTL.Cells(sTLrowid, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
 
@@ -293,13 +293,13 @@ Namespace ExportExcel_QT
 
                                         loaiphi = "NhomVLP"
 
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso sTLrowid > 0 Then
                                             wsTL.Cells(sTLrowid, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
 
                                     Case "NhomNC"
                                         loaiphi = "NhomNC"
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso sTLrowid > 0 Then
                                             wsTL.Cells(sTLrowid, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
 
                                         End If
@@ -308,7 +308,7 @@ Namespace ExportExcel_QT
                                     Case "NhomM"
                                         loaiphi = "NhomM"
 
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso sTLrowid > 0 Then
                                             wsTL.Cells(sTLrowid, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
 

@@ -206,7 +206,7 @@ Partial Module mExport_ChietTinh
                                     ' replaces an earlier VL one in the TTPK and direct-cost sums.
                                     NhomVLBeginRow = RowIndex
                                     GridChietTinh_NhomPreviousTPHP = "NhomVL"
-                                    If TuDongTinhLaiDonGia_VL = True Then
+                                    If TuDongTinhLaiDonGia_VL = True AndAlso TLRowIndex > 0 Then
                                         ' The link names the sheet 'Chiết tính', so it points into
                                         ' WS only when WS carries that name. Columns 13 to 16 are
                                         ' N to Q, the same columns the VT rows read back under
@@ -218,28 +218,28 @@ Partial Module mExport_ChietTinh
 
                                     NhomVLBeginRow = RowIndex
                                     GridChietTinh_NhomPreviousTPHP = "NhomVLC"
-                                    If TuDongTinhLaiDonGia_VL = True Then
+                                    If TuDongTinhLaiDonGia_VL = True AndAlso TLRowIndex > 0 Then
                                         wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
 
                                 Case "NhomVLP"
                                     NhomVLPBeginRow = RowIndex
                                     GridChietTinh_NhomPreviousTPHP = "NhomVLP"
-                                    If TuDongTinhLaiDonGia_VL = True Then
+                                    If TuDongTinhLaiDonGia_VL = True AndAlso TLRowIndex > 0 Then
                                         wsTL.Cells(TLRowIndex, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
 
                                 Case "NhomNC"
                                     NhomNCBeginRow = RowIndex
                                     GridChietTinh_NhomPreviousTPHP = "NhomNC"
-                                    If TuDongTinhLaiDonGia_VL = True Then
+                                    If TuDongTinhLaiDonGia_VL = True AndAlso TLRowIndex > 0 Then
                                         wsTL.Cells(TLRowIndex, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
 
                                 Case "NhomM"
                                     NhomMBeginRow = RowIndex
                                     GridChietTinh_NhomPreviousTPHP = "NhomM"
-                                    If TuDongTinhLaiDonGia_VL = True Then
+                                    If TuDongTinhLaiDonGia_VL = True AndAlso TLRowIndex > 0 Then
                                         wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
                                     RowIndex_NhomBuGia = -1

@@ -342,7 +342,7 @@ Partial Module mExport_ChietTinh
                                     Case "NhomVL"
                                         NhomVTBeginRow = RowIndex
                                         tlTT_VL = RowIndex
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso tlTT_StartChietTinhRow > 0 Then
                                             ' Each group's J is written back to 'Tiên lượng': VL
                                             ' and VLC to column N, VLP to O, NC to P and M to Q.
                                             wsTL.Cells(tlTT_StartChietTinhRow, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
@@ -350,13 +350,13 @@ Partial Module mExport_ChietTinh
                                     Case "NhomVLC"
                                         NhomVTBeginRow = RowIndex
                                         tlTT_VL = RowIndex
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso tlTT_StartChietTinhRow > 0 Then
                                             wsTL.Cells(tlTT_StartChietTinhRow, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomVLP"
                                         NhomVTBeginRow = RowIndex
                                         tlTT_VLp = RowIndex
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso tlTT_StartChietTinhRow > 0 Then
                                             wsTL.Cells(tlTT_StartChietTinhRow, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
 
@@ -364,13 +364,13 @@ Partial Module mExport_ChietTinh
                                     Case "NhomNC"
                                         NhomVTBeginRow = RowIndex
                                         tlTT_NC = RowIndex
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso tlTT_StartChietTinhRow > 0 Then
                                             wsTL.Cells(tlTT_StartChietTinhRow, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
 
                                     Case "NhomM"
                                         tlTT_M = RowIndex
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso tlTT_StartChietTinhRow > 0 Then
                                             wsTL.Cells(tlTT_StartChietTinhRow, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                 End Select

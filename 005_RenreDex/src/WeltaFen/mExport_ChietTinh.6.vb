@@ -168,7 +168,7 @@ Namespace WeltaFen
                                 Select Case sVal_CurNhom
                                     Case "NhomVL"
                                         GridChietTinh_NhomPreviousTPHP = "NhomVL"
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso TLRowIndex > 0 Then
                                             ' The header's J cell feeds the quantity sheet: column
                                             ' N for NhomVL and NhomVLC, O for NhomVLP, P for
                                             ' NhomNC, Q for NhomM. NhomVL and NhomVLC write the
@@ -178,22 +178,22 @@ Namespace WeltaFen
                                         End If
                                     Case "NhomVLC"
                                         GridChietTinh_NhomPreviousTPHP = "NhomVLC"
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso TLRowIndex > 0 Then
                                             wsTL.Cells(TLRowIndex, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomVLP"
                                         GridChietTinh_NhomPreviousTPHP = "NhomVLP"
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso TLRowIndex > 0 Then
                                             wsTL.Cells(TLRowIndex, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomNC"
                                         GridChietTinh_NhomPreviousTPHP = "NhomNC"
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso TLRowIndex > 0 Then
                                             wsTL.Cells(TLRowIndex, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                     Case "NhomM"
                                         GridChietTinh_NhomPreviousTPHP = "NhomM"
-                                        If TuDongTinhLaiDonGia_VL Then
+                                        If TuDongTinhLaiDonGia_VL AndAlso TLRowIndex > 0 Then
                                             wsTL.Cells(TLRowIndex, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                         End If
                                         ' Only a machine group clears the three adjustment

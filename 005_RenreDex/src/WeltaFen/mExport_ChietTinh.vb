@@ -213,25 +213,25 @@ Partial Module mExport_ChietTinh
                                     ' back to this group's J total. wsTL.Cells takes the
                                     ' zero-based TienLuongRow, while the A1 text adds one. NhomVL
                                     ' and NhomVLC both write column N, so the later header wins.
-                                    If TuDongTinhLaiDonGia_VL Then
+                                    If TuDongTinhLaiDonGia_VL AndAlso TienLuongRow > 0 Then
                                         wsTL.Cells(TienLuongRow, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
                                 Case "NhomVLC"
                                     NhomVLBeginRow = RowIndex
                                     GridChietTinh_NhomPreviousTPHP = "NhomVLC"
-                                    If TuDongTinhLaiDonGia_VL Then
+                                    If TuDongTinhLaiDonGia_VL AndAlso TienLuongRow > 0 Then
                                         wsTL.Cells(TienLuongRow, 13).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
                                 Case "NhomVLP"
                                     NhomVLPBeginRow = RowIndex
                                     GridChietTinh_NhomPreviousTPHP = "NhomVLP"
-                                    If TuDongTinhLaiDonGia_VL Then
+                                    If TuDongTinhLaiDonGia_VL AndAlso TienLuongRow > 0 Then
                                         wsTL.Cells(TienLuongRow, 14).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
                                 Case "NhomNC"
                                     NhomNCBeginRow = RowIndex
                                     GridChietTinh_NhomPreviousTPHP = "NhomNC"
-                                    If TuDongTinhLaiDonGia_VL Then
+                                    If TuDongTinhLaiDonGia_VL AndAlso TienLuongRow > 0 Then
                                         wsTL.Cells(TienLuongRow, 15).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
                                 ' The adjustment sums restart at each machine group, so a BuGia
@@ -239,7 +239,7 @@ Partial Module mExport_ChietTinh
                                 Case "NhomM"
                                     NhomMBeginRow = RowIndex
                                     GridChietTinh_NhomPreviousTPHP = "NhomM"
-                                    If TuDongTinhLaiDonGia_VL Then
+                                    If TuDongTinhLaiDonGia_VL AndAlso TienLuongRow > 0 Then
                                         wsTL.Cells(TienLuongRow, 16).Formula = "='Chiết tính'!J" & RowIndex + 1
                                     End If
 
