@@ -487,6 +487,10 @@ Public Class CuocTCRuleTests
             Assert.Equal(0.005, Converts.ToDbl(ws.Cells(5, s.Col_DinhMucCaMay2).Value, 0), 9)
             Assert.Equal(1000000.0, Converts.ToDbl(ws.Cells(5, s.Col_DonGiaCaMay).Value, 0), 6)
             Assert.Equal(18500.0, Converts.ToDbl(ws.Cells(5, s.Col_ThanhTienSauThue).Value, 0), 6)
+            ' A price cleared by the user is filled again from the vehicle once the goods group changes.
+            ws.Cells(5, s.Col_DonGiaCaMay).Value = Nothing
+            NhapOto(s, v, 5, s.Col_NhomHang, "Bậc 2")
+            Assert.Equal(1000000.0, Converts.ToDbl(ws.Cells(5, s.Col_DonGiaCaMay).Value, 0), 6)
         Finally
             v.Dispose()
             AppMain.DA = DA : AppMain.HMIndex = HMIndex
@@ -509,6 +513,9 @@ Public Class CuocTCRuleTests
             Assert.Equal(1.2, Converts.ToDbl(ws.Cells(5, s.Col_HSPhuongTien).Value, 0), 9)
             Assert.Equal(15.0, Converts.ToDbl(ws.Cells(5, s.Col_VC1_CuLy3).Value, 0), 9)
             Assert.Equal(50400.0, Converts.ToDbl(ws.Cells(5, s.Col_ThanhTienSauThue).Value, 0), 6)
+            ws.Cells(5, s.Col_DonGiaCaMay).Value = Nothing
+            NhapOto(s, v, 5, s.Col_NhomHang, "Bậc 2")
+            Assert.Equal(1000000.0, Converts.ToDbl(ws.Cells(5, s.Col_DonGiaCaMay).Value, 0), 6)
         Finally
             v.Dispose()
             AppMain.DA = DA : AppMain.HMIndex = HMIndex
