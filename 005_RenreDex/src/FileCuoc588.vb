@@ -572,8 +572,8 @@ Public Class FileCuoc588
                     ' For a material row, only the norm, adjustment factor and price are
                     ' refreshed, and no total is rebuilt.
                     Dim CuLy As Object = e.Range.Worksheet.Cells(e.Range.Row, Col_TongCuLyTraCuoc).Value
-                    Dim PT As Object = e.Range.Worksheet.Cells(e.Range.Row, Col_PhuongTien).Value
-                    If CuLy IsNot Nothing AndAlso PT IsNot Nothing AndAlso e.Range.Worksheet.Cells(e.Range.Row, Col_TenVT).Value IsNot Nothing _
+                    Dim PT As Object = e.Range.Worksheet.Cells(e.Range.Row, Col_PhuongTien).Value & ""
+                    If CuLy IsNot Nothing AndAlso PT <> "" AndAlso e.Range.Worksheet.Cells(e.Range.Row, Col_TenVT).Value IsNot Nothing _
                     AndAlso e.Range.Worksheet.Cells(e.Range.Row, Col_DVTinh).Value IsNot Nothing Then
                         Dim cu As Double = Converts.ToDbl(CuLy, 0)
                         Dim dm As Double = GetDinhMucMay(cu, PT, e.Range.Worksheet.Cells(e.Range.Row, Col_NhomHang).Value & "")

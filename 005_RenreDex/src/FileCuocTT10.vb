@@ -729,8 +729,8 @@ Public Class FileCuocTT10
                         ' A distance change on a main row repeats the norm lookup, but only
                         ' when a vehicle is set.
                         Dim clyVC As Object = e.Range.Worksheet.Cells(e.Range.Row, Col_CuLyTraCuoc).Value
-                        Dim PTVC As Object = e.Range.Worksheet.Cells(e.Range.Row, Col_PhuongTien).Value
-                        If (clyVC IsNot Nothing AndAlso PTVC IsNot Nothing) Then
+                        Dim PTVC As Object = e.Range.Worksheet.Cells(e.Range.Row, Col_PhuongTien).Value & ""
+                        If (clyVC IsNot Nothing AndAlso PTVC <> "") Then
                             If (e.Range.Worksheet.Cells(e.Range.Row, Col_TenVT).Value IsNot Nothing) Then
                                 If (e.Range.Worksheet.Cells(e.Range.Row, Col_DVTinh).Value IsNot Nothing) Then
                                     Dim dm1 As Double = 0

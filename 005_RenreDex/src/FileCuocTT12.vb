@@ -830,9 +830,9 @@ Public Class FileCuocTT12
                         ''CoSua
 
                         Dim cus_cula As Object = e.Range.Worksheet.Cells(e.Range.Row, Col_CuLyTraCuoc).Value
-                        Dim cus_maytv As Object = e.Range.Worksheet.Cells(e.Range.Row, Col_PhuongTien).Value
+                        Dim cus_maytv As Object = e.Range.Worksheet.Cells(e.Range.Row, Col_PhuongTien).Value & ""
                         If Not cus_cula Is Nothing AndAlso _
-                        Not cus_maytv Is Nothing _
+                        cus_maytv <> "" _
                         AndAlso Not e.Range.Worksheet.Cells(e.Range.Row, Col_TenVT).Value Is Nothing _
                         AndAlso Not e.Range.Worksheet.Cells(e.Range.Row, Col_DVTinh).Value Is Nothing Then
 

@@ -491,6 +491,10 @@ Public Class CuocTCRuleTests
             ws.Cells(5, s.Col_DonGiaCaMay).Value = Nothing
             NhapOto(s, v, 5, s.Col_NhomHang, "Bậc 2")
             Assert.Equal(1000000.0, Converts.ToDbl(ws.Cells(5, s.Col_DonGiaCaMay).Value, 0), 6)
+            ' With the vehicle cleared, a new distance leaves the norms and the price as they were.
+            ws.Cells(5, s.Col_PhuongTien).Value = Nothing
+            NhapOto(s, v, 5, s.Col_CuLyTraCuoc, 30.0)
+            Assert.Equal(1000000.0, Converts.ToDbl(ws.Cells(5, s.Col_DonGiaCaMay).Value, 0), 6)
         Finally
             v.Dispose()
             AppMain.DA = DA : AppMain.HMIndex = HMIndex
@@ -515,6 +519,9 @@ Public Class CuocTCRuleTests
             Assert.Equal(50400.0, Converts.ToDbl(ws.Cells(5, s.Col_ThanhTienSauThue).Value, 0), 6)
             ws.Cells(5, s.Col_DonGiaCaMay).Value = Nothing
             NhapOto(s, v, 5, s.Col_NhomHang, "Bậc 2")
+            Assert.Equal(1000000.0, Converts.ToDbl(ws.Cells(5, s.Col_DonGiaCaMay).Value, 0), 6)
+            ws.Cells(5, s.Col_PhuongTien).Value = Nothing
+            NhapOto(s, v, 5, s.Col_CuLyTraCuoc, 30.0)
             Assert.Equal(1000000.0, Converts.ToDbl(ws.Cells(5, s.Col_DonGiaCaMay).Value, 0), 6)
         Finally
             v.Dispose()
@@ -646,6 +653,9 @@ Public Class CuocTCRuleTests
             NhapOto(s, v, 5, s.Col_VC1_CuLy, 12.0)
             Assert.Equal(0.05, Converts.ToDbl(ws.Cells(5, s.Col_DinhMucCaMay).Value, 0), 9)
             Assert.Equal(60000.0, Converts.ToDbl(ws.Cells(5, s.Col_ThanhTienSauThue).Value, 0), 6)
+            ws.Cells(5, s.Col_PhuongTien).Value = Nothing
+            NhapOto(s, v, 5, s.Col_VC1_CuLy, 20.0)
+            Assert.Equal(0.05, Converts.ToDbl(ws.Cells(5, s.Col_DinhMucCaMay).Value, 0), 9)
         Finally
             v.Dispose()
             AppMain.DA = DA : AppMain.HMIndex = HMIndex
