@@ -330,7 +330,7 @@ Public Class FileCuoc588
         CurDVTinh = Converts.ToStr(DR("DVTinh"), "").Trim
         Dim PhuongTien As String = "Ô tô tự đổ 5T"
         Dim HeSoLoaiDuong As Double = 1
-        ' For tấn, kg and gam, KLQDoi equals 10 / KLDVTinh; for kg, 10 / 0.001 = 10000.
+        ' For tấn, kg and gam or gram, KLQDoi equals 10 / KLDVTinh; for kg, 10 / 0.001 = 10000.
         If CurDVTinh.ToLower = "tấn" Then
             KLDVTinh = 1
             KLQDoi = 10
@@ -342,7 +342,7 @@ Public Class FileCuoc588
             KLQDoi = 10000000
         ElseIf CurDVTinh.ToLower = "gram" Then
             KLDVTinh = 1 / 1000000
-            KLQDoi = 1
+            KLQDoi = 10000000
         ElseIf CurDVTinh.ToLower = "m3" Then
             KLDVTinh = 1
             KLQDoi = 10

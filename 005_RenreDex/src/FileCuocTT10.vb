@@ -418,7 +418,7 @@ Public Class FileCuocTT10
             PhuongTien = "Ô tô tự đổ 7T"
             HSPhuongTien = 1
 
-            ' Weight per unit and unit count are paired so that for tấn, kg and gam they
+            ' Weight per unit and unit count are paired so that for tấn, kg and gam or gram they
             ' multiply to 10: 10 × 1, 10000 × 0.001 and 10000000 × 0.000001.
             If DVTinh.ToLower = "tấn" Then
                 TrongLuong = 1
@@ -431,6 +431,7 @@ Public Class FileCuocTT10
                 SoLuong = 10000000
             ElseIf DVTinh.ToLower = "gram" Then
                 TrongLuong = 0.000001
+                SoLuong = 10000000
             ElseIf DVTinh.ToLower = "m3" Then
                 SoLuong = 10
             Else

@@ -467,9 +467,8 @@ Public Class FileCuocTT12
         Dim _quydoi As Double = 1
 
         ' _tonvi is the weight per unit and _quydoi is the divisor used in ThanhTienSauThue. Tấn
-        ' gives 1 and 10; kg gives 0.001 and 10000; gam gives 1e-6 and 1e7. "gram" sets only the
-        ' weight and leaves the divisor at 1. m3 sets only the divisor (10) and leaves the weight
-        ' at 0.
+        ' gives 1 and 10; kg gives 0.001 and 10000; gam or gram gives 1e-6 and 1e7. m3 sets only
+        ' the divisor (10) and leaves the weight at 0.
         If DVTinh.ToLower = "tấn" Then
             _tonvi = 1
             _quydoi = 1E+1
@@ -481,6 +480,7 @@ Public Class FileCuocTT12
             _quydoi = 1E+7
         ElseIf DVTinh.ToLower = "gram" Then
             _tonvi = 1E-6
+            _quydoi = 1E+7
         ElseIf DVTinh.ToLower = "m3" Then
             _quydoi = 1E+1
         Else

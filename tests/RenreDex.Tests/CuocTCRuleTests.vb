@@ -529,6 +529,24 @@ Public Class CuocTCRuleTests
         End Try
     End Sub
 
+    ' Road by 588, TT10 and TT12: a material in gram is priced per 10 t as one in gam, its amount divided by 10,000,000.
+    <Fact>
+    Public Sub CuocOto588TT10TT12_GramDividedAsGam()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        For Each s As FileCuocOto In {New FileCuoc588, New FileCuocTT10, New FileCuocTT12}
+            Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+            Try
+                HangMucVoiVatLieu("P1", "Phụ gia", "gram")
+                Dim ws As SpreadsheetGear.IWorksheet = MauCuocOto(v, "Ô tô tự đổ 7T", 0.1, 0.08, 0.06, 0.05, 0.04, 0.03, "Bậc 1, Bậc 2")
+                MoCuocOto(s, v)
+                Assert.Equal(10000000.0, Converts.ToDbl(ws.Cells(5, s.Col_QuyDoi).Value, 0), 6)
+            Finally
+                v.Dispose()
+                AppMain.DA = DA : AppMain.HMIndex = HMIndex
+            End Try
+        Next
+    End Sub
+
     ' Road by Quang Nam 38/2021 (FileCuocQNam38_2021): its CauHinh lists rates by vehicle, goods group and road class
     ' up to a distance (A..E: 10 km 5,000, 20 km 4,500, 30 km 4,000 a tonne-km); cement (t) 15 km takes the 20 km rate.
     <Fact>
