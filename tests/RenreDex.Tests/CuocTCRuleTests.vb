@@ -382,7 +382,8 @@ Public Class CuocTCRuleTests
 
     ' TT12: cement in kg (the per-tonne norms over 1,000), its line kept from before (8 m, marsh 1.5, wage 100,000)
     ' filled back with its factors; within the first 10 m: wage x (1.5 + 1 + 0.6 + 0.6 x 0.5) / 1,000. A leg of 4 m typed
-    ' in the row below adds to the line's distance.
+    ' in the row below adds to the line's distance. Filled again for an item without materials, the line's norms and
+    ' cost go.
     <Fact>
     Public Sub CuocTCTT12_KeptLineFilledBackAndPricedPerKg()
         Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
@@ -404,6 +405,10 @@ Public Class CuocTCRuleTests
             s.CellEndEdit(v, New SpreadsheetGear.Windows.Forms.CellEndEditEventArgs(ws.Cells(12, s.Col_CuLy), "4"))
             ws.Cells(12, s.Col_CuLy).Value = 4.0
             Assert.Equal(12.0, Converts.ToDbl(ws.Cells(11, s.Col_CuLy).Value, 0), 9)
+            AppMain.CurentHM.TLData(0)("VTs") = New cHPCV("").ToStrX : AppMain.CurentHM.CTVT = Nothing
+            s.FillData(v)
+            Assert.Null(ws.Cells(11, s.Col_Dm_10m_dau).Value)
+            Assert.Null(ws.Cells(11, s.Col_TongCuoc).Value)
         Finally
             v.Dispose()
             AppMain.DA = DA : AppMain.HMIndex = HMIndex
