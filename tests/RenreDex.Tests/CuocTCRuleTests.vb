@@ -96,6 +96,22 @@ Public Class CuocTCRuleTests
         Assert.Equal({"Loại 1", "Loại 2"}, Rows("X1").Select(Function(r) CStr(r("LoaiDuong"))).ToArray)
     End Sub
 
+    ' 442 with no rate tables in its list and none kept by the item: choosing the table selects nothing.
+    <Fact>
+    Public Sub CuocTC442_NoRateTableToChoose()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Try
+            AppMain.DA = New cDuAn : AppMain.HMIndex = 0
+            Dim s As New cCuocTC442
+            Dim cb As New Windows.Forms.ComboBox
+            GetType(cCuocTC442).GetProperty("cb_DSBangCuoc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(s, cb)
+            s.InitTenBangCuoc()
+            Assert.Equal(-1, cb.SelectedIndex)
+        Finally
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
     ' 1778: sand by barrow (0.8) 25 m on a slope (1.5): 37.5 m, the first 10 m step and 2.75 further steps (the
     ' distance interpolated), loading included; norms times the mode's coefficient, times the wage 200,000.
     <Fact>

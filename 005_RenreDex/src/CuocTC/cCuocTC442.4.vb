@@ -329,11 +329,11 @@ Partial Public Class cCuocTC442
 	Friend Overrides Sub InitTenBangCuoc()
 		Dim TenBangCuoc As String = ""
 		If (AppMain.CurentHM Is Nothing = False) Then TenBangCuoc = AppMain.CurentHM.VL_TenBangCuocTC
-		' With nothing selected, the saved table name is used, or else the first entry.
+		' With nothing selected, the saved table name is used, or else the first entry if the list has one.
 		If (cb_DSBangCuoc.SelectedIndex = -1) Then
 			If (TenBangCuoc <> "") Then
 				cb_DSBangCuoc.Text = TenBangCuoc
-			Else
+			ElseIf (cb_DSBangCuoc.Items.Count > 0) Then
 				cb_DSBangCuoc.SelectedIndex = 0
 			End If
 			Exit Sub
