@@ -248,7 +248,7 @@ Public Class cCuocBien_588
                 ' weight replaces the one computed from the unit.
                 Dim tmp = Split(CStr(CurentHM.VL_CuocBien588.Item(VTKey)), ConstDefinition.sp_iDataRow)
                 .Cells(RowIndex, Col_NguonMua).Value = tmp(0)
-                dTrongLuong = tmp(1)
+                dTrongLuong = Converts.ToDbl(tmp(1), 0)
                 .Cells(RowIndex, Col_TrongLuong).Value = dTrongLuong
             End If
             RowIndex += 1

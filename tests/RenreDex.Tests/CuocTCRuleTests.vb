@@ -308,7 +308,7 @@ Public Class CuocTCRuleTests
 
     ' Sea (cCuocBien_588): the rates per tonne of row 6 (G6..P6: 1,000 to 10,000) times the weight of a unit of the
     ' material (0.001 t a kg); the total of the line sums its ten costs. The weight the user keeps (GetCurData)
-    ' comes back on the next fill.
+    ' comes back on the next fill, also a weight cleared.
     <Fact>
     Public Sub CuocBien588_CostsPerTonneTimesWeight()
         Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
@@ -331,6 +331,10 @@ Public Class CuocTCRuleTests
             s.FillData(v)
             Assert.Equal("Mỏ A", Converts.ToStr(ws.Cells(6, s.Col_NguonMua).Value, ""))
             Assert.Equal(110.0, Converts.ToDbl(ws.Cells(6, s.Col_TongCuoc).Value, 0), 9)
+            ws.Cells(6, s.Col_TrongLuong).Value = Nothing
+            s.GetCurData(v)
+            s.FillData(v)
+            Assert.Equal(0.0, Converts.ToDbl(ws.Cells(6, s.Col_TongCuoc).Value, -1), 9)
         Finally
             v.Dispose()
             AppMain.DA = DA : AppMain.HMIndex = HMIndex
