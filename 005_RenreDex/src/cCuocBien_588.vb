@@ -166,6 +166,10 @@ Public Class cCuocBien_588
                 .ClearContents()
                 .ClearOutline()
             End With
+            ' The ten rates of row 6 kept by GetCurData come back over the template's.
+            For Each sCell As String In {"G6", "H6", "I6", "J6", "K6", "L6", "M6", "N6", "O6", "P6"}
+                If Not CurentHM.VL_CuocBien588 Is Nothing AndAlso CurentHM.VL_CuocBien588.ContainsKey(sCell) Then .Cells(sCell).Value = CurentHM.VL_CuocBien588.Item(sCell)
+            Next
         End With
         If Not VT Is Nothing AndAlso VT.Length > 0 Then
             Dim sMSVT As String = ""

@@ -308,7 +308,7 @@ Public Class CuocTCRuleTests
 
     ' Sea (cCuocBien_588): the rates per tonne of row 6 (G6..P6: 1,000 to 10,000) times the weight of a unit of the
     ' material (0.001 t a kg); the total of the line sums its ten costs. The weight the user keeps (GetCurData)
-    ' comes back on the next fill, also a weight cleared.
+    ' comes back on the next fill, also a weight cleared, and so does a rate of row 6 over the template's.
     <Fact>
     Public Sub CuocBien588_CostsPerTonneTimesWeight()
         Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
@@ -335,6 +335,11 @@ Public Class CuocTCRuleTests
             s.GetCurData(v)
             s.FillData(v)
             Assert.Equal(0.0, Converts.ToDbl(ws.Cells(6, s.Col_TongCuoc).Value, -1), 9)
+            ws.Cells("G6").Value = 2000.0
+            s.GetCurData(v)
+            ws.Cells("G6").Value = 1000.0
+            s.FillData(v)
+            Assert.Equal(2000.0, Converts.ToDbl(ws.Cells("G6").Value, 0), 9)
         Finally
             v.Dispose()
             AppMain.DA = DA : AppMain.HMIndex = HMIndex
