@@ -532,9 +532,9 @@ Partial Public Class GridBGCMQT
                 'neu chi la chep sang mot o
                 MaxColumns = Math.Max(MaxColumns, Cols.Length)
 
-                ' That trailing single empty row is skipped only when an earlier row had more than
-                ' one column.
-                If i = Rows.Length - 1 AndAlso Cols.Length = 1 AndAlso MaxColumns > 1 Then
+                ' That trailing single-cell row is skipped when an earlier row had more than one
+                ' column, or when it is empty.
+                If i = Rows.Length - 1 AndAlso Cols.Length = 1 AndAlso (MaxColumns > 1 OrElse Cols(0) = "") Then
                     'Den dong cuoi thi bo qua neu chi la chep sang mot o
                     Exit For
                 End If

@@ -45,12 +45,11 @@ Partial Public Class GridTinhGiaMQT
                 strc = Split(strs(i1), vbTab) 'Tach cot
                 MaxColCount = Math.Max(MaxColCount, strc.Length)
                 ' Text copied from a spreadsheet ends with a line break, which leaves an empty
-                ' last piece. That piece is skipped only when some earlier line had several
-                ' columns. A single-column paste still writes "" into the cell below the pasted
-                ' block.
+                ' last piece. A last single-cell piece is skipped when some earlier line had
+                ' several columns, or when it is empty.
                 If i1 = strs.Length - 1 Then
                     If strc.Length = 1 Then
-                        If MaxColCount > 1 Then
+                        If MaxColCount > 1 OrElse strc(0) = "" Then
                             Exit For
                         End If
                     End If

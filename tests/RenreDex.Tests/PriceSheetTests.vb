@@ -174,6 +174,41 @@ Public Class PriceSheetTests
     Assert.Equal("210000", g.Data.Rows(0)("ThanhTien"))
   End Sub
 
+  ' A column of one price copied from a spreadsheet (it ends with a line break) pasted into a fuel row's norm fills
+  ' that norm alone: the norm of the row below keeps its value.
+  <Fact>
+  Public Sub AOneCellColumnPastedFromASpreadsheetLeavesTheRowBelow()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim g As New RenreDex.GridTinhGiaMQT
+    With g.Data.Rows
+      .Add("", "1", "M101", "Máy trộn", "ca", "", "300000000", "250", "", "", "M", 0, 20, "", "")
+      .Add("", "", "", "Nhiên liệu", "", "", "", "", "", "", "NL0", 1, 20, "", "")
+      .Add("", "", "X", "Xăng", "lít", "10", "20000", "", "1", "", "NL", 2, 20, "", "")
+      .Add("", "", "D", "Dầu", "lít", "2", "20000", "", "1", "", "NL", 3, 20, "", "")
+    End With
+    g.RangeSelected = New MiraLio.WelroVan.Range(2, g.ColIndex_DinhMuc, 1, 1)
+    Windows.Forms.Clipboard.SetText("5" & vbCrLf)
+    g.Paste()
+    Assert.Equal("5", g.Data.Rows(2)("DinhMuc"))
+    Assert.Equal("2", g.Data.Rows(3)("DinhMuc"))
+  End Sub
+
+  ' The machine price supplement sheet's paste of a one-cell column copied from a spreadsheet (ending with a line
+  ' break) fills the cell chosen alone: the row below keeps its value.
+  <Fact>
+  Public Sub AOneCellColumnPastedIntoTheMachinePriceSupplementSheetLeavesTheRowBelow()
+    Dim g As New RenreDex.GridBGCMQT
+    g.Data.Rows.Add("", "1", "X", "Xăng", "lít", "10", "", "", "20000", "", "", "", "", "NL", 5, 20, "", "")
+    g.Data.Rows.Add("", "2", "D", "Dầu", "lít", "2", "", "", "20000", "", "", "", "", "NL", 6, 20, "", "")
+    g.RangeSelected = New MiraLio.WelroVan.Range(5, g.ColIndex_GiaGoc, 1, 1)
+    Windows.Forms.Clipboard.SetText("25000" & vbCrLf)
+    g.Paste()
+    Assert.Equal("25000", g.Data.Rows(0)("GiaGoc"))
+    Assert.Equal("20000", g.Data.Rows(1)("GiaGoc"))
+  End Sub
+
   ' The item's materials and labour screens, once shown (as the item editor's tab shows them), fill the price sheet
   ' of their tab on screen from the item's work (on the quantities sheet's first data row, which its showing keeps):
   ' the sand and the worker are there to be priced.
