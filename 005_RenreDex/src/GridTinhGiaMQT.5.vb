@@ -78,9 +78,12 @@ Partial Public Class GridTinhGiaMQT
                 Next
                 fRow = Nothing
             Next
-            ' Only the machine block of the first selected row is recalculated. Lines that land in
-            ' later blocks keep their old totals.
+            ' The machine block of the first selected row is recalculated, and so is the block of
+            ' each machine row that later lines reach.
             Call TinhLaiGiaMay(RangeSelected.RowIndex, True)
+            For i1 As Integer = i + 1 To Math.Min(i + strs.Length - 1, LastRowIndex)
+                If Converts.ToStr(_Data.Rows(i1)(ColIndex_Nhom), "") = "M" Then Call TinhLaiGiaMay(i1, True)
+            Next
             strs = Nothing
             strc = Nothing
         Catch ex As Exception

@@ -195,6 +195,30 @@ Public Class PriceSheetTests
     Assert.Equal("2", g.Data.Rows(3)("DinhMuc"))
   End Sub
 
+  ' A column of prices pasted from a fuel row's price down onto the next machine's original price prices both: the
+  ' fuel of the first machine (10 x 30,000) and the depreciation of the second (12% x 500,000,000 / 250 shifts).
+  <Fact>
+  Public Sub PricesPastedAcrossTwoMachinesRecalculateBoth()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim g As New RenreDex.GridTinhGiaMQT
+    With g.Data.Rows
+      .Add("", "1", "M101", "Máy trộn", "ca", "", "300000000", "250", "", "", "M", 0, 20, "", "")
+      .Add("", "", "", "Nhiên liệu", "", "", "", "", "", "", "NL0", 1, 20, "", "")
+      .Add("", "", "X", "Xăng", "lít", "10", "20000", "", "1", "", "NL", 2, 20, "", "")
+      .Add("", "2", "M102", "Máy đào", "ca", "", "300000000", "250", "", "", "M", 3, 20, "", "")
+      .Add("", "", "", "Chi phí", "", "", "", "", "", "", "CT0", 4, 20, "", "")
+      .Add("", "", "CPKhauHao", "Khấu hao", "", "12", "", "", "", "", "CT", 5, 20, "", "")
+    End With
+    g.RangeSelected = New MiraLio.WelroVan.Range(2, g.ColIndex_Gia, 1, 1)
+    Windows.Forms.Clipboard.SetText("30000" & vbCrLf & "500000000" & vbCrLf)
+    g.Paste()
+    Assert.Equal("300000", g.Data.Rows(0)("ThanhTien"))
+    Assert.Equal("240000", g.Data.Rows(5)("ThanhTien"))
+    Assert.Equal("240000", g.Data.Rows(3)("ThanhTien"))
+  End Sub
+
   ' The machine price supplement sheet's paste of a one-cell column copied from a spreadsheet (ending with a line
   ' break) fills the cell chosen alone: the row below keeps its value.
   <Fact>
