@@ -21,8 +21,8 @@ Public Class IDFormulaTests
     ' The rows of ids 11 and 12 change places: the formula now names their new rows.
     t.Rows(1)("RowIndex") = 99 : t.Rows(2)("RowIndex") = 1 : t.Rows(1)("RowIndex") = 2
     Assert.Equal("B3*C2+SUM(D1:D2)", RenreDex.IDFormula.mIDFormula.ConvertIDFormulaToFormula(t, fml))
-    ' A reference to a row that is not in the table gets id -1.
-    Assert.Equal("E«-1»", RenreDex.IDFormula.mIDFormula.ConvertFormulaToIDFormula(t, "E9"))
+    ' A reference to a row that is not in the table keeps its row number both ways.
+    Assert.Equal("B2+E9", RenreDex.IDFormula.mIDFormula.ConvertIDFormulaToFormula(t, RenreDex.IDFormula.mIDFormula.ConvertFormulaToIDFormula(t, "B2+E9")))
   End Sub
 
   ' An id written with a leading zero names its row as the plain id does (the conversion never ended).

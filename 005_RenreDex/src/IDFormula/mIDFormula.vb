@@ -249,8 +249,8 @@ Namespace IDFormula
                 Dim r_ID As Integer = GetRowID(Data, pt.X)
                 ' pt.X is used directly as the RowIndex key, and ConvertIDFormulaToFormula writes
                 ' RowIndex + 1 back, so pt.X must be the zero-based form of the row number in the
-                ' reference. A row that is not found gives RowID -1.
-                Formula = ABCHex(pt.Y) & "«" & r_ID & "»"
+                ' reference. A row that is not in the table keeps the reference as written.
+                If r_ID >= 0 OrElse Data.Select("RowIndex=" & pt.X).Length > 0 Then Formula = ABCHex(pt.Y) & "«" & r_ID & "»"
             End If
 
             Return Formula
