@@ -300,9 +300,10 @@ Partial Public Class Form1
                     NoiSub_hsCPC_InitCan_hsCPC(_GXDTT, l_Init_hsCPC, u_Init_hsCPC)
 
                     ' Equal bounds mean the value is outside the interpolated range, so the
-                    ' boundary rate is used directly.
+                    ' boundary rate is used directly: the upper one, which above 1000 is the
+                    ' table's last rate (the lower one is the rate at 1000).
                     If l_Init_GXDtt = u_Init_GXDtt Then
-                        _muTP = l_Init_hsCPC
+                        _muTP = u_Init_hsCPC
                     Else
                         ' Linear interpolation between bounds. Example: 300 billion for civil
                         ' works gives 0.06 − 0.004 / 400 × 200 = 0.058.

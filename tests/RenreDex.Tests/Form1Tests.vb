@@ -170,6 +170,17 @@ Public Class Form1Tests
     Assert.Equal(200.0, Amount(d, "SUM", 8), 6)
   End Sub
 
+  ' The overheads rate worked out over the project (no works type named, civil works) for items of 2000 billion direct
+  ' cost, past the table's top bracket (above 1000 billion): every item takes the table's last rate, 5.2%.
+  <Fact>
+  Public Sub OverheadsRateAboveTheTopBracketIsTheTablesLastRate()
+    Dim f = TwoItems()
+    AppMain.MyCT.LoaiCongTrinh = BrameNix.mEnums.Dan_Dung
+    For Each hm As Zendaria.EtaData.cHangMuc In AppMain.MyCT.HangMucs : hm.ChiPhiTrucTiep = 2000000000000.0 : Next
+    GetType(Form1).GetMethod("NoiSuy_hsCPC", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, Nothing)
+    Assert.All(AppMain.MyCT.HangMucs, Sub(hm) Assert.Equal(0.052, hm.MauTHKPHM.HeSoValue("hsCPC", 0, False, ""), 6))
+  End Sub
+
   ' The project's cost summary takes the shipped template's lines: construction (the items' costs before tax),
   ' equipment (as its sheet worked it out) and their total; saved and opened again, the pages give the same figures.
   <Fact>
