@@ -47,6 +47,25 @@ Public Class ZendariaCompressionTests
     End Try
   End Sub
 
+  Private Declare Function symlink Lib "libc" (ByVal Target As String, ByVal Link As String) As Integer
+
+  ' A price package with no province folder in it ("flat" here) put on a full disk (its file's place in the province's
+  ' price folder leads to /dev/full), so the file does not copy: it stays in the temp folder.
+  <Fact>
+  Public Sub APricePackageFileThatDoesNotCopyIsKept()
+    Dim rar As String = IO.Path.Combine(IO.Path.GetTempPath(), "temp_flat.rar")
+    IO.File.Copy(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(ZendariaCompressionTests).Assembly.Location), "data", "zendaria-two.rar"), rar, True)
+    Dim prov As String = IO.Path.Combine(BrameNix.ZentaLio.PathDataTinhTP(), "flat"), temp As String = BrameNix.ZentaLio.PathTemp()
+    IO.Directory.CreateDirectory(IO.Path.Combine(prov, "DonGia"))
+    Assert.Equal(0, symlink("/dev/full", IO.Path.Combine(prov, "DonGia", "a.txt").Replace("\", "/")))
+    Try
+      RenreDex.Zendaria.ZendariaData.UpdateDonGia.mUpdateDonGia.UpdateDonGia(rar, True)
+      Assert.Equal("hello rar" & vbLf, IO.File.ReadAllText(IO.Path.Combine(temp, "a.txt")))
+    Finally
+      IO.Directory.Delete(prov, True) : IO.Directory.Delete(IO.Path.Combine(temp, "sub"), True) : IO.File.Delete(IO.Path.Combine(temp, "a.txt"))
+    End Try
+  End Sub
+
   ' An average price or fuel price package that does not unpack is reported as not installed.
   <Fact>
   Public Sub APricePackageThatDoesNotUnpackReportsFailure()

@@ -38,11 +38,12 @@ Namespace Zendaria.ZendariaData.UpdateDonGia
                             PathDG_TinhTP_FileX = PathDG_TinhTP & "\" & System.IO.Path.GetFileName(xFileRar)
                             ' Existing .dge files are deleted before the copy so the new one takes
                             ' their place even if the overwriting copy alone would fail. Other
-                            ' files depend only on Copy with overwrite.
+                            ' files depend only on Copy with overwrite. A file that fails to copy
+                            ' stays in the temp folder.
                             If System.IO.Path.GetExtension(xFileRar).ToLower = ".dge" And System.IO.File.Exists(PathDG_TinhTP_FileX) Then
                                 Try : FileSystem.Kill(PathDG_TinhTP_FileX) : Catch ex As Exception : End Try
                             End If
-                            Try : System.IO.File.Copy(xFileRar, PathDG_TinhTP_FileX, True) : Catch ex As Exception : End Try
+                            Try : System.IO.File.Copy(xFileRar, PathDG_TinhTP_FileX, True) : Catch ex As Exception : Continue For : End Try
                             Try : FileSystem.Kill(xFileRar) : Catch ex As Exception : End Try
                         Next
                     Else
@@ -52,9 +53,10 @@ Namespace Zendaria.ZendariaData.UpdateDonGia
                             For Each xFileRar As String In xFiles
                                 PathDG_TinhTP_FileX = PathDG_TinhTP & "\" & System.IO.Path.GetFileName(xFileRar)
                                 ' Copy a price file only if it is new or its MD5 differs, so
-                                ' unchanged files are not rewritten.
+                                ' unchanged files are not rewritten. A file that fails to copy stays
+                                ' in the temp folder.
                                 If Not System.IO.File.Exists(PathDG_TinhTP_FileX) OrElse Converts.GetFileMD5(PathDG_TinhTP_FileX) <> Converts.GetFileMD5(xFileRar) Then
-                                    Try : System.IO.File.Copy(xFileRar, PathDG_TinhTP_FileX, True) : Catch ex As Exception : End Try
+                                    Try : System.IO.File.Copy(xFileRar, PathDG_TinhTP_FileX, True) : Catch ex As Exception : Continue For : End Try
                                 End If
                                 Try : FileSystem.Kill(xFileRar) : Catch ex As Exception : End Try
                             Next
