@@ -212,6 +212,49 @@ Public Class MireVelPrintTests
     End Using
   End Sub
 
+  ''' <summary>The sheet's table t with empty rows FromRow to ToRow (group VT, 20 high) added.</summary>
+  Private Shared Function WithRows(ByVal t As DataTable, ByVal FromRow As Integer, ByVal ToRow As Integer) As DataTable
+    For i As Integer = FromRow To ToRow
+      Dim r As DataRow = t.NewRow()
+      For Each c As DataColumn In t.Columns.Cast(Of DataColumn).Where(Function(k) k.DataType Is GetType(String)) : r(c) = "" : Next
+      r("RowIndex") = i : r("Height") = 20 : r("Nhom") = "VT"
+      t.Rows.Add(r)
+    Next
+    Return t
+  End Function
+
+  ''' <summary>Black ink, not the blue of the print area's margin lines.</summary>
+  Private Shared Function Ink(ByVal c As Color) As Boolean
+    Return c.R < 128 AndAlso c.B < 128
+  End Function
+
+  ' The haulage prints of a sheet of one material at half size: the page header stands at its margin, and (Khánh Hòa's,
+  ' with the signatures, on its last page) the signatures 12 dots under the table's closing rule, as at full size.
+  <Fact>
+  Public Sub HaulagePrintsAtHalfSizeKeepTheirHeaderAndSignaturesInPlace()
+    Dim kh As New RenreDex.CuocOto.cCuocOto_KhanhHoa, qb As New RenreDex.CuocOto.cCuocOto_QuangBinh, t As DataTable = Nothing
+    kh.DataClear(t) : kh.Data = WithRows(t, 8, 8)
+    qb.DataClear(t) : qb.Data = WithRows(t, 9, 9)
+    With MireVel.mZendariaPrint.PrintSettings
+      Dim margin As Single = .cmHeaderTopMargin
+      .PrintableArea = New RectangleF(0, 0, 827, 1169) : .cmHeaderTopMargin = 1
+      Try
+        Dim pr As New RenreDex.Zendaria.EtaPrint.prVatLieu_cCuocOto_KhanhHoa(kh) With {.ScaleFactor = 0.5, .CoInChuKy = True}
+        pr.PagesBreak()
+        Using page As Bitmap = pr.PreView(0)
+          Dim left As Integer = .PrintArea.Left
+          Dim rule As Integer = Enumerable.Range(0, page.Height).Last(Function(y) Enumerable.Range(left + 2, 30).All(Function(x) Ink(page.GetPixel(x, y))))
+          Assert.InRange(pr.ReportFooter.Top / 2 - rule, 11, 13)
+        End Using
+        Dim pq As New RenreDex.Zendaria.EtaPrint.prVatLieu_cCuocOto_QuangBinh(qb) With {.ScaleFactor = 0.5}
+        pq.PagesBreak() : pq.PreView(0).Dispose()
+        Assert.Equal({CInt(.HeaderTopMargin), CInt(.HeaderTopMargin)}, {pr.PageHeader.Top \ 2, pq.PageHeader.Top \ 2})
+      Finally
+        .cmHeaderTopMargin = margin
+      End Try
+    End With
+  End Sub
+
   ' A sheet whose print area ends above rows that still hold data: the page takes the print area's rows and not the
   ' row below it.
   <Fact>

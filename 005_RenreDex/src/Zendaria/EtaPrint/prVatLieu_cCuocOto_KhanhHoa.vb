@@ -786,7 +786,7 @@ NextRow:        If Height > 0 Then T += Height
             DrawPrintableBorder(gr)
             '-------ve bang---------
             With PageHeader
-                .Top = PageHeaderTop / ScaleFactor
+                .Top = PageHeaderTop
                 .Left = mEtaPrint.PrintSettings.LeftMargin / ScaleFactor
                 .Width = (mEtaPrint.PrintSettings.PageWidth - mEtaPrint.PrintSettings.HorizontalMargin) / ScaleFactor
                 If .Visible Then .Draw(gr, PageIndex)
@@ -814,7 +814,7 @@ NextRow:        If Height > 0 Then T += Height
             '----------------------
             'draw grid line
             With ReportFooter
-                .Top = (ContentBottom + 12) / ScaleFactor
+                .Top = ContentBottom + 12 / ScaleFactor
                 .Left = mEtaPrint.PrintSettings.LeftMargin / ScaleFactor
                 .Width = (mEtaPrint.PrintSettings.PageWidth - mEtaPrint.PrintSettings.HorizontalMargin) / ScaleFactor
                 If .Visible Then .Draw(gr, PageIndex)

@@ -1312,7 +1312,7 @@ Public Class prVatLieu_cCuocOto_QuangBinh
         gr.ScaleTransform(Me.ScaleFactor, Me.ScaleFactor)
         Me.DrawPrintableBorder(gr)
         With Me.PageHeader
-            .Top = CInt(Me.PageHeaderTop / ScaleFactor)
+            .Top = Me.PageHeaderTop
             .Left = CInt(mEtaPrint.PrintSettings.LeftMargin / ScaleFactor)
             .Width = CInt((mEtaPrint.PrintSettings.PageWidth - mEtaPrint.PrintSettings.HorizontalMargin) / ScaleFactor)
             If .Visible Then
