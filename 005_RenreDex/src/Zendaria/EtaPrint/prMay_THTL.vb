@@ -385,7 +385,7 @@ Public Class prMay_THTL
             End If
         End With
 
-        cH = ReportHeader.Rectangle.Bottom / Me.ScaleFactor
+        cH = ReportHeader.Rectangle.Bottom
         Me.ContentArea = New Rectangle(mEtaPrint.PrintSettings.PrintArea.Left / Me.ScaleFactor, cH, _
                                   mEtaPrint.PrintSettings.PrintArea.Width / Me.ScaleFactor, _
                                   mEtaPrint.PrintSettings.PrintArea.Bottom / Me.ScaleFactor - IIf(Me.ReportFooter.Visible, Me.ReportFooter.Height, 0) - cH)
