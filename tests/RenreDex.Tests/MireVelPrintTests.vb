@@ -255,6 +255,23 @@ Public Class MireVelPrintTests
     End With
   End Sub
 
+  ' The unit price breakdown print of 150 rows at half size: page one's rows (their left rule) end above the print
+  ' area's bottom, as the page break measured them under the title and column heads.
+  <Fact>
+  Public Sub ABreakdownPrintAtHalfSizeEndsPageOneInsideThePrintArea()
+    Using s As New QuantitiesSheetTests.SheetOnScreen
+      Dim g As RenreDex.GridChietTinh = RenreDex.My.MyProject.Forms.Form1.UMainContents1.UHMEditor1.UDuThau1.GridChietTinh1
+      g.FillData()
+      Dim pr As New RenreDex.Zendaria.ZendariaPrint.prChietTinhDoc_Chuan() With {.Data = WithRows(g.BangChietTinh.Data.Copy(), 5, 154), .ScaleFactor = 0.5}
+      MireVel.mZendariaPrint.PrintSettings.PrintableArea = New RectangleF(0, 0, 827, 1169)
+      Assert.True(pr.PagesBreak() > 1)
+      Dim area As Rectangle = MireVel.mZendariaPrint.PrintSettings.PrintArea
+      Using page As Bitmap = pr.PreView(0)
+        Assert.InRange(Enumerable.Range(0, page.Height).Last(Function(y) Enumerable.Range(area.Left - 1, 3).Any(Function(x) Ink(page.GetPixel(x, y)))), area.Top, area.Bottom - 1)
+      End Using
+    End Using
+  End Sub
+
   ' A sheet whose print area ends above rows that still hold data: the page takes the print area's rows and not the
   ' row below it.
   <Fact>

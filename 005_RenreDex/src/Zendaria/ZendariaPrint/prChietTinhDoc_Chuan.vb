@@ -101,7 +101,7 @@ Public Class prChietTinhDoc_Chuan
             ' Widths must be settled before measuring, because description row heights depend on
             ' the width of the ThanhPhanHP column.
             If ReAutoCelWidth Then Me.ColWidths = AutoColWidths(Me.Data, gChietTinh.BangChietTinh.ColWidths, MinColWidths)
-            Dim Top As Integer = PrintArea.Top
+            Dim Top As Integer = PrintArea.Top / ScaleFactor
             ' These calls draw on a scratch bitmap only to store the title and header heights and
             ' to move Top past them, so page 1 content starts below them.
             Draw_TieuDeBang(gr, Top, True)
