@@ -272,6 +272,28 @@ Public Class MireVelPrintTests
     End Using
   End Sub
 
+  ' The hand transport print (1778, drawn at its own 0.92) of a sheet showing three columns and the three norm columns
+  ' under their band "Định mức": each side the band's row draws stands on a column's side in the norms' row below it.
+  <Fact>
+  Public Sub TheNormBandOfAHandTransportPrintStandsOnItsColumns()
+    Dim s As New RenreDex.CuocTC.cCuocTC_1778, t As DataTable = Nothing
+    s.DataClear(t) : s.InitTieuDeCot()
+    Dim ch(s.ColIndex_MoreInfo) As Object
+    Array.Copy(s.txt_TieuDeCot, ch, s.txt_TieuDeCot.Length)
+    ch(s.ColIndex_Nhom) = "CH" : ch(s.ColIndex_RowIndex) = 0 : ch(s.ColIndex_Height) = 38
+    t.Rows.Add(ch)
+    s.Data = WithRows(t, 1, 1)
+    s.ColWidths = Enumerable.Range(0, s.ColWidths.Length).Select(Function(c) If(c >= 1 AndAlso c <= 3 OrElse c >= s.ColIndex_DMBocXep AndAlso c <= s.ColIndex_DM10mTiep, 80, 0)).ToArray()
+    MireVel.mZendariaPrint.PrintSettings.PrintableArea = New RectangleF(0, 0, 827, 1169)
+    Dim pr As New RenreDex.Zendaria.ZendariaPrint.prCuocTC_1778(s)
+    pr.PagesBreak(False)
+    Using page As Bitmap = pr.PreView(0)
+      Dim top As Integer = MireVel.mZendariaPrint.PrintSettings.PrintArea.Top
+      Dim sides As Func(Of Integer, ISet(Of Integer)) = Function(y0) Enumerable.Range(0, page.Width).Where(Function(x) Enumerable.Range(y0, 13).All(Function(y) Ink(page.GetPixel(x, y)))).ToHashSet()
+      Assert.Subset(sides(top + 22), sides(top + 3))
+    End Using
+  End Sub
+
   ' A sheet whose print area ends above rows that still hold data: the page takes the print area's rows and not the
   ' row below it.
   <Fact>

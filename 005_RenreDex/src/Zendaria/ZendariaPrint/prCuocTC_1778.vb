@@ -488,8 +488,7 @@ Public Class prCuocTC_1778
             Next
             Dim ChieuRongCotTong As Integer = ColWidths(sheet.ColIndex_DMBocXep) + ColWidths(sheet.ColIndex_DM10mDau) + ColWidths(sheet.ColIndex_DM10mTiep)
             If ChieuRongCotTong > 1 Then
-                ChieuRongCotTong = ChieuRongCotTong / ScaleFactor
-                Dim ChieuDaiTruocCotBocXep As Integer = PrintSettings.PrintArea.Left
+                Dim ChieuDaiTruocCotBocXep As Integer = PrintSettings.PrintArea.Left / ScaleFactor
                 For c As Integer = 1 To sheet.ColIndex_DMBocXep - 1
                     ChieuDaiTruocCotBocXep += ColWidths(c)
                 Next
