@@ -755,7 +755,7 @@ Partial Public MustInherit Class cCuocOtoSheet
       If cb_DSBangCuoc.SelectedIndex = -1 Then
          If VL_TenBangCuocOto <> "" Then
             cb_DSBangCuoc.Text = VL_TenBangCuocOto
-         Else
+         ElseIf cb_DSBangCuoc.Items.Count > 0 Then
             cb_DSBangCuoc.SelectedIndex = 0
          End If
       Else

@@ -386,7 +386,7 @@ Partial Public Class cCuocOto_CaoBang
         If cb_DSBangCuoc.SelectedIndex = -1 Then
             If SelectedItem <> "" Then
                 cb_DSBangCuoc.Text = SelectedItem
-            Else
+            ElseIf cb_DSBangCuoc.Items.Count > 0 Then
                 cb_DSBangCuoc.SelectedIndex = 0
             End If
         Else

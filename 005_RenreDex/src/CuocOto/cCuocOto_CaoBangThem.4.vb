@@ -473,11 +473,11 @@ MyExit:
 		If CurentHM IsNot Nothing Then TenBangCuoc = CurentHM.VL_TenBangCuocOto
 
 
-		' With nothing selected, the item's saved table name is used, or else the first table.
+		' With nothing selected, the item's saved table name is used, or else the first table, if the list holds one.
 		If cb_DSBangCuoc.SelectedIndex = -1 Then
 			If TenBangCuoc <> "" Then
 				cb_DSBangCuoc.Text = TenBangCuoc
-			Else
+			ElseIf cb_DSBangCuoc.Items.Count > 0 Then
 				cb_DSBangCuoc.SelectedIndex = 0
 			End If
 			Exit Sub

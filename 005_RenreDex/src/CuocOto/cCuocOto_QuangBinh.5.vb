@@ -276,13 +276,13 @@ Namespace CuocOto
         Friend Overrides Sub InitTenBangCuoc()
             Dim zSelect As String = ""
             If CurentHM IsNot Nothing Then zSelect = CurentHM.VL_TenBangCuocOto
-            ' With nothing selected and no saved name, item 0 is chosen, which needs at least one
-            ' table in the list. Names are compared ignoring case, and Text is reassigned only on
+            ' With nothing selected and no saved name, item 0 is chosen if the list holds a table.
+            ' Names are compared ignoring case, and Text is reassigned only on
             ' a mismatch.
             If cb_DSBangCuoc.SelectedIndex = -1 Then
                 If zSelect <> "" Then
                     cb_DSBangCuoc.Text = zSelect
-                Else
+                ElseIf cb_DSBangCuoc.Items.Count > 0 Then
                     cb_DSBangCuoc.SelectedIndex = 0
                 End If
             Else

@@ -357,7 +357,7 @@ Namespace CuocTC
             If cb_DSBangCuoc.SelectedIndex = -1 Then
                 If DMTenBC <> "" Then
                     cb_DSBangCuoc.Text = DMTenBC
-                Else
+                ElseIf cb_DSBangCuoc.Items.Count > 0 Then
                     cb_DSBangCuoc.SelectedIndex = 0
                 End If
             Else

@@ -351,12 +351,12 @@ End Function
         If AppMain.CurentHM IsNot Nothing Then
             tenbangcuocTC_Current = AppMain.CurentHM.VL_TenBangCuocTC
         End If
-        ' When the item has no saved table name, index 0 is selected, so the list must hold at
-        ' least one entry. The name comparison ignores case.
+        ' When the item has no saved table name, index 0 is selected if the list holds an entry.
+        ' The name comparison ignores case.
         If cb_DSBangCuoc.SelectedIndex = -1 Then
             If Not tenbangcuocTC_Current = "" Then
                 cb_DSBangCuoc.Text = tenbangcuocTC_Current
-            Else
+            ElseIf cb_DSBangCuoc.Items.Count > 0 Then
                 cb_DSBangCuoc.SelectedIndex = 0
             End If
         Else

@@ -274,7 +274,7 @@ Namespace CuocTC
 			If (Me.cb_DSBangCuoc.SelectedIndex = -1) Then
 				If BangCuoc2 <> "" Then
 					Me.cb_DSBangCuoc.Text = BangCuoc2
-				Else
+				ElseIf Me.cb_DSBangCuoc.Items.Count > 0 Then
 					Me.cb_DSBangCuoc.SelectedIndex = 0
 				End If
 			Else
