@@ -18,7 +18,7 @@ Public Module mGZip
 
             ms.Position = 0
             ' Dim res(n) makes n + 1 elements, so the result ends with one zero byte after the
-            ' gzip data. _UnZIP depends on this.
+            ' gzip data, which _UnZIP skips.
             Dim res(CInt(ms.Length)) As Byte
             ms.Read(res, 0, res.Length)
             ms.Dispose()
@@ -43,27 +43,17 @@ Public Module mGZip
 
             Dim ms As New MemoryStream(b)
             Dim gzs As New GZipStream(ms, CompressionMode.Decompress, True)
-            Dim bint(3) As Byte
-            ' The gzip footer ends with a 4-byte uncompressed size. Because of the extra trailing
-            ' byte from ZIP, it starts at Length - 5, not Length - 4.
-            ms.Position = ms.Length - 5
-            ms.Read(bint, 0, 4)
-            Dim i As Integer = BitConverter.ToInt32(bint, 0)
-            ' An empty original stores size 0 and comes back as an empty array.
-            If i < 0 Then Return Nothing
 
             ms.Position = 0
             Dim res() As Byte
             Using outMs As New MemoryStream
                 Dim buf(81919) As Byte
-                Dim remaining As Integer = i
-                Do While remaining > 0
-                    ' Reads never go past the recorded size. For example, 100000 bytes are read as
-                    ' 81920 and then 18080.
-                    Dim n As Integer = gzs.Read(buf, 0, Math.Min(buf.Length, remaining))
+                ' Reads run to the end of the gzip data, so both a standard gzip file and ZIP's,
+                ' with its extra trailing byte, come back whole.
+                Do
+                    Dim n As Integer = gzs.Read(buf, 0, buf.Length)
                     If n <= 0 Then Exit Do
                     outMs.Write(buf, 0, n)
-                    remaining -= n
                 Loop
                 res = outMs.ToArray()
             End Using

@@ -61,31 +61,28 @@ namespace FenveVia
                 {
                     var memoryStream = new MemoryStream(b);
                     var gzipStream = new GZipStream(memoryStream, CompressionMode.Decompress, true);
-                    var lengthBytes = new byte[4];
                     checked
                     {
-                        memoryStream.Position = memoryStream.Length - 5L;
-                        memoryStream.Read(lengthBytes, 0, 4);
-                        var length = BitConverter.ToInt32(lengthBytes, 0);
-                        if (length <= 0)
+                        // Reads run to the end of the gzip data, so both a standard gzip file and
+                        // ZIP's, with its extra trailing byte, come back whole.
+                        var unzipped = new MemoryStream();
+                        var buffer = new byte[81920];
+                        int read;
+                        while ((read = gzipStream.Read(buffer, 0, buffer.Length)) > 0)
+                        {
+                            unzipped.Write(buffer, 0, read);
+                        }
+                        if (unzipped.Length <= 0)
                         {
                             result = null;
                         }
                         else
                         {
-                            memoryStream.Position = 0L;
-                            var unzipped = new byte[length];
-                            var offset = 0;
-                            int read;
-                            while (offset < length && (read = gzipStream.Read(unzipped, offset, length - offset)) > 0)
-                            {
-                                offset += read;
-                            }
                             gzipStream.Dispose();
                             memoryStream.Dispose();
                             memoryStream = null;
                             gzipStream = null;
-                            result = unzipped;
+                            result = unzipped.ToArray();
                         }
                     }
                 }

@@ -18,4 +18,20 @@ Public Class GZipTests
     Assert.Empty(IO.File.ReadAllBytes(f & ".out"))
     IO.File.Delete(f) : IO.File.Delete(f & ".gz") : IO.File.Delete(f & ".out")
   End Sub
+
+  ' A standard gzip file (its size in the last four bytes, no extra byte after them) of some 9 MB unpacks whole.
+  <Fact>
+  Public Sub AStandardGzipFileUnZipsWhole()
+    Dim data As Byte() = Text.Encoding.UTF8.GetBytes(New String("y"c, 9000000) & "Công trình")
+    Dim ms As New IO.MemoryStream()
+    Using gz As New IO.Compression.GZipStream(ms, IO.Compression.CompressionMode.Compress, True)
+      gz.Write(data, 0, data.Length)
+    End Using
+    Dim f As String = IO.Path.GetTempFileName()
+    IO.File.WriteAllBytes(f & ".gz", ms.ToArray())
+    Assert.True(data.SequenceEqual(GZip.mGZip.UnZIP(ms.ToArray())))
+    Assert.True(GZip.mGZip.UnZIPFile(f & ".gz", f))
+    Assert.True(data.SequenceEqual(IO.File.ReadAllBytes(f)))
+    IO.File.Delete(f) : IO.File.Delete(f & ".gz")
+  End Sub
 End Class
