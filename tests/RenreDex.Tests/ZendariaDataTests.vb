@@ -91,6 +91,19 @@ Public Class ZendariaDataTests
     Assert.Equal(";A01;1.5;;VL;12:30:05;ghi chú", back.DMs("P1"))
   End Sub
 
+  ' A material's info is set, then set again over its ordinary text and over "False".
+  <Fact>
+  Public Sub AMaterialInfoIsSetAndSetAgain()
+    Dim t As New RenreDex.Zendaria.EtaData.cTDVT
+    t.VatTu("A01") = New cVatTu("", "A01", "", "Cát", "m3", "VL", "100", "", "", "", "")
+    t("A01", "Nhom") = "vàng"
+    t("A01", "Nhom") = "đen"
+    t("A01", "Loai") = "False"
+    t("A01", "Loai") = "True"
+    Assert.Equal("đen", t("A01", "Nhom"))
+    Assert.Equal("True", t("A01", "Loai"))
+  End Sub
+
   <Fact>
   Public Sub ShowingTheMergedMaterialsLeavesTheStoredItemsAsTheyWere()
     Dim main As New cHP("", "XM", "", "Xi măng", "kg", 0.5, 100, 100, 100, "VL", "", "", "")

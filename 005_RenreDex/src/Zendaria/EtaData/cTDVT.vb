@@ -653,7 +653,7 @@ Namespace Zendaria.EtaData
                 End If
                 Dim Infos As StringHash = VatTu.InfosStringHash
                 With Infos
-                    If Infos(InfosKey) Then
+                    If .ContainsKey(InfosKey) Then
                         .Item(InfosKey) = value
                     Else
                         .Add(InfosKey, value)
