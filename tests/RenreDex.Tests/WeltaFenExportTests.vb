@@ -379,6 +379,38 @@ Public Class WeltaFenExportTests
         Assert.Equal("=J5*K5", ws.Cells("L5").Formula)
     End Sub
 
+    ' The manual haulage sheet (Write_CuocTC) of three items, the first with no freight: the second's and the third's
+    ' hand haulage tables (Đồng Tháp, total in G, four head rows) carry sand at 87,000 and 65,000; each sand row is
+    ' kept under its own item only, so a lookup by item finds that item's row.
+    <Fact>
+    Public Sub CuocTC_AnItemWithoutFreightFirstLeavesEachBlockUnderItsOwnItem()
+        Dim Hand = Function(Name As String, TongCuoc As String)
+                       Dim tb As DataTable = Table("State,STT,MSVT,TenVT,DVTinh,CuLy,TongCuoc,Nhom,RowIndex")
+                       For i As Integer = 0 To 3
+                           tb.Rows.Add("", "", "", "Vận chuyển thủ công " & i, "", "", "", "TH", CStr(i))
+                       Next
+                       tb.Rows.Add("", "1", "CAT", "Cát vàng", "m3", "20", TongCuoc, "VT", "4")
+                       Dim h As New MiraLio.EtaData.StringHash("")
+                       h("SheetType") = "RenreDex.cCuocTC_DongThap" : h("CotTongCuoc") = "G"
+                       Return New RenreDex.Zendaria.EtaData.cHMData(Name & ConstDefinition.sp_oHMInfos & "GridGiaVL" & ConstDefinition.sp_iHMInfos & "CongCuocVC" & ConstDefinition.sp_iHMInfos & "" _
+                           & ConstDefinition.sp_oHMInfos & "GridCuocBo" & ConstDefinition.sp_iHMInfos & FenveVia.Compression.CompressFuns.CompressString(h.ToStrX) _
+                           & ConstDefinition.sp_iHMInfos & FenveVia.Compression.CompressFuns.CompressString(MiraLio.EtaDataTable.mDataTable.DataTable2Str(tb)))
+                   End Function
+        Dim v = NewExportView(IO.Path.Combine(IO.Path.GetTempPath(), "WeltaFen_CuocTC3.xlsx"), "Cước TC")
+        Dim Map As Hashtable = RenreDex.ExportExcel_QT.mExport_CuocTC.CuocTC_VTMap
+        Try
+            Assert.True(RenreDex.ExportExcel_QT.mExport_CuocTC.Write_CuocTC({Item("Mái", "NhanHeSo"), Hand("Móng", "87000"), Hand("Thân", "65000")}, v))
+            Assert.Equal("CAT", CStr(v.ActiveWorkbook.Worksheets("Cước TC").Cells("C13").Value))
+            For Each k As String In Map.Keys
+                If CInt(Map(k)) = 12 Then Assert.StartsWith("2" & ConstDefinition.sp_iDataRow, k)
+            Next
+            Assert.Equal(5, RenreDex.ExportExcel_QT.mExport_CuocTC.CuocTC_Find(1, "CAT", "Cát vàng", "m3"))
+            Assert.Equal(12, RenreDex.ExportExcel_QT.mExport_CuocTC.CuocTC_Find(2, "CAT", "Cát vàng", "m3"))
+        Finally
+            Map.Clear()
+        End Try
+    End Sub
+
     ' One item whose unit price analysis (GridChietTinh, also read as Data14) is in the given layout: a row per
     ' {Nhom, MSCV, CPChung, STT} given (STT when given), CPChung the overhead's formula (value, formula), the row's height
     ' 0, the rest empty.

@@ -238,9 +238,12 @@ Module mExport_CuocTC
             Dim iRow As Integer = 0
 
             Dim i As Integer
+            ' The item that wrote each row of the sheet (an item with no manual haulage writes none).
+            Dim HMOfRow As New List(Of Integer)
 
             For i = 0 To HMDatas.Length - 1
                 Write_CuocTC_HM(HMDatas(i), WS, iRow, i)
+                Do While HMOfRow.Count < iRow : HMOfRow.Add(i) : Loop
             Next
 
 
@@ -255,16 +258,15 @@ Module mExport_CuocTC
 
             Dim i2 As Integer
             ' A 1 in column 1 starts a new item block (a text there, a heading or an item's title,
-            ' counts as no number). NumOfCot starts at -1, so the first block reads key 0. Block n
-            ' uses the column stored under key n, so blocks must appear in item order with none
-            ' skipped.
+            ' counts as no number). The block takes the index of the item that wrote its row, and
+            ' that item's stored column.
             For i2 = 5 To iRow
                 Dim wsTemp As IWorksheet = WS
                 Dim tID As Integer
                 tID = Converts.ToDbl(wsTemp.Cells(i2, 1).Value, 0)
 
                 If tID = 1 Then
-                    NumOfCot += 1
+                    NumOfCot = HMOfRow(i2)
                     CotTongCuoc = mMath.ABCHexU(CType(CuocTC_CotTongCuoc.Item(NumOfCot), String))
                 End If
 
