@@ -270,6 +270,21 @@ Public Class WeltaFenExportTests
         End Try
     End Sub
 
+    ' The works' cost summary (WeltaFen _Write_THKP) with a design appraisal fee typed with spaced multiply signs
+    ' (=Gxd x nsThamTraTKKT(#LoaiCT;Gxd)) at 0.2% of Gxd: the fee's formula keeps the rule's minimum of 2,000,000, as
+    ' the summary grid does.
+    <Fact>
+    Public Sub THKP_AFeeTypedWithSpacedMultiplySignsKeepsItsMinimum()
+        Dim KP As DataTable = Table("State,STT,KMCP,KyHieu,DienGiaiCongThuc,TyLe,ThanhTien,ThueVAT,ThanhTienSauThue,Nhom,Height,RowIndex,MoreInfo")
+        For i As Integer = 0 To 5
+            KP.Rows.Add("", "", "", If(i = 4, "Gxd", ""), "", If(i = 5, "Gxd x 0,2%", ""), If(i = 5, Cell("=Gxd x nsThamTraTKKT(#LoaiCT;Gxd)"), ""), "", "", "", "", CStr(i), "")
+        Next
+        Dim s As String = FenveVia.Compression.CompressFuns.CompressString(RenreDex.EtaMDB.MDBFunctions.DataTable2Str(KP), "mHangMuc2Str")
+        Dim v = NewExportView(IO.Path.Combine(IO.Path.GetTempPath(), "WeltaFen_THKP2.xlsx"), "THKP")
+        Assert.True(RenreDex.WeltaFen.mExport_THKP._Write_THKP(s, "", v))
+        Assert.Contains("IF(G5*E6<2000000;2000000;G5*E6)", v.ActiveWorkbook.Worksheets("THKP").Cells("G6").Formula)
+    End Sub
+
     ' The short analysis export (WeltaFen Write_ChietTinh_RutGon) of a project whose two items differ in costing
     ' materials into the analysis (ChiTinhCPVatTu), the first item open: the export is reported done, and after it each
     ' item keeps its own.

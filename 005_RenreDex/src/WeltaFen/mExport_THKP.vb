@@ -263,8 +263,9 @@ Module mExport_THKP
                                     .Cells(i, 5).Formula = str
 
                                     ' Lower-casing and removing spaces lets the fee-rule names
-                                    ' match however they were typed.
-                                    f = f.ToLower.Replace(" ", "")
+                                    ' match however they were typed; the " x " turned into "*"
+                                    ' above is an "x" again, as the rules are written.
+                                    f = f.ToLower.Replace(" ", "").Replace("*", "x")
 
                                     ' These fee rules have a minimum charge. For example, with the
                                     ' "(gxd+gtb)xnsbcktkt" rule, any result below 10000000 becomes
