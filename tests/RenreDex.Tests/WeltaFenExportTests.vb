@@ -270,6 +270,29 @@ Public Class WeltaFenExportTests
         End Try
     End Sub
 
+    ' The items' cost summary sheet (THKPHM) of an item whose materials line is described "A1 x hsRVL", a symbol times
+    ' the item's own materials coefficient (1.1): the description links the coefficient on "Thông tin" and reads
+    ' "A1 x 1.1"; "(A1 + B1) x hsRVL" reads "(A1 + B1) x 1.1".
+    <Fact>
+    Public Sub THKPHM_ARowCoefficientAfterASymbolIsLinkedInTheDescription()
+        Dim OldDA = RenreDex.AppMain.DA
+        Try
+            RenreDex.AppMain.DA = New RenreDex.Zendaria.EtaData.cDuAn
+            Dim hm = EstimateItem("Móng", "AF.11111", "10")
+            hm.MauTHKPHM(True) = New RenreDex.Zendaria.cMauTHKPHM With {.HeSo = New Hashtable From {{"hsRVL", "1,1ÆHệ số riêng vật liệu"}},
+                .Lines = {New RenreDex.Zendaria.cMauTHKPHMLine("", "1", "Chi phí vật liệu", "VL", "A1 x hsRVL", "0", ""),
+                          New RenreDex.Zendaria.cMauTHKPHMLine("", "2", "Chi phí nhân công", "NC", "(A1 + B1) x hsRVL", "0", "")}}
+            RenreDex.AppMain.MyCT.HangMucs = New List(Of RenreDex.Zendaria.EtaData.cHangMuc) From {hm}
+            Dim v = NewExportView(IO.Path.Combine(IO.Path.GetTempPath(), "WeltaFen_THKPHM.xlsx"), "Thông tin", "THKPHM")
+            Assert.True(RenreDex.ExportExcel_QT.mExport_THKPHM.Write_THKPHM({New RenreDex.Zendaria.EtaData.cHMData("Móng")}, v))
+            Dim ws As IWorksheet = v.ActiveWorkbook.Worksheets("THKPHM")
+            Assert.Equal("A1 x 1.1", CStr(ws.Cells("E7").Value))
+            Assert.Equal("(A1 + B1) x 1.1", CStr(ws.Cells("E8").Value))
+        Finally
+            RenreDex.AppMain.DA = OldDA
+        End Try
+    End Sub
+
     ' The works' cost summary (WeltaFen _Write_THKP) with a design appraisal fee typed with spaced multiply signs
     ' (=Gxd x nsThamTraTKKT(#LoaiCT;Gxd)) at 0.2% of Gxd: the fee's formula keeps the rule's minimum of 2,000,000, as
     ' the summary grid does.

@@ -853,9 +853,10 @@ Module mExport_THKPHM
                     KhacPV = _F.Contains("%")
                 End If
 
-                ' Row coefficients print " x value" only when the cell is not 1.
+                ' Row coefficients print " x value" only when the cell is not 1. The space before "x"
+                ' is the name's separator, so it follows a plain symbol (A1 x hsRVL) as well as ")".
                 If NoKey.Contains(";" & HSKey & ";") Then
-                    Formula = ThayBien(Formula, " x " & HSKey, "&IF(TTAddr=1;``;` x `&TTAddr)".Replace("`", """").Replace("TTAddr", _Str))
+                    Formula = ThayBien(Formula, "x " & HSKey, "&IF(TTAddr=1;``;` x `&TTAddr)".Replace("`", """").Replace("TTAddr", _Str))
 
                 ElseIf KhacPV Then
 
@@ -927,16 +928,16 @@ Module mExport_THKPHM
         If Formula.StartsWith(")""") Then Formula = """" & Formula
 
 
-        ' When ")&IF(" follows two non-numeric characters, a quote is inserted to close the text.
-        ' After digits, such as the row number of a cell link, it is left as is. Example:
-        ' "CLM)&IF(" becomes "CLM)"&IF(".
-        If Formula.Contains(")&IF(") Then
+        ' When the first " &IF(" follows two non-numeric characters, its space becomes the quote that
+        ' closes the text. After digits, such as the row number of a cell link, it is left as is.
+        ' Example: "CLM) &IF(" becomes "CLM)"&IF(".
+        If Formula.Contains(" &IF(") Then
             Dim s As String
-            Dim index As Integer = Formula.IndexOf(")&IF(")
+            Dim index As Integer = Formula.IndexOf(" &IF(")
             If index > 2 Then
                 s = Formula.Substring(index - 2, 2)
                 If Not IsNumber(s) Then
-                    Formula = Formula.Replace(s & ")&IF(", s & ")`&IF(".Replace("`", """"))
+                    Formula = Formula.Remove(index, 1).Insert(index, """")
                 End If
             End If
         End If
