@@ -181,6 +181,37 @@ Public Class CuocTCTests
         Assert.Equal("", shown)
     End Sub
 
+    ' Cut (Ctrl+X) on the sand's distance of 5 m: the manual sheets copy no cell but one of row 1, so the distance, not
+    ' on the clipboard, stays; on a road sheet, Cut of a weight and the cell beside it, which it does not copy (one cell
+    ' only), leaves the weight.
+    <Fact>
+    Public Sub CutOfCellsTheSheetDoesNotCopyLeavesThem()
+        Dim shown As String = CuocOtoSheetTests.OnMainWindow(
+            Sub(f)
+                Dim vl As RenreDex.uVatLieuQT = f.UMainContents1.UHMEditor1.UVatLieu1
+                CuocOtoSheetTests.ShowTab(f, "n_hm0", "CuocBo")
+                For Each Method As String In {"Theo QĐ 1778", "Đồng Tháp", "Lào Cai"}
+                    DirectCast(vl.es_CuocTC.Controls.Find("cb_CachTinhCuocTC", True)(0), Windows.Forms.ComboBox).SelectedItem = Method
+                    Dim s As RenreDex.CuocTC.cCuocTCSheet = vl.es_CuocTC.Sheet
+                    Dim r As DataRow = vl.es_CuocTC.Data.Select("Nhom='VT'")(0)
+                    s.RangeSelected = New MiraLio.WelroVan.Range(CInt(r("RowIndex")), s.ColIndex_CuLy, 1, 1)
+                    s.BeginEdit() : s.txt_Focus.Text = "5" : s.EndEdit()
+                    s.RangeSelected = New MiraLio.WelroVan.Range(CInt(r("RowIndex")), s.ColIndex_CuLy, 1, 1)
+                    s.Cut()
+                    Assert.Equal(5.0, MiraLio.GetCellDouble(CStr(r(s.ColIndex_CuLy)), 0), 6)
+                Next
+                vl.SelectedTabChanged("CuocOto")
+                DirectCast(vl.es_CuocOto.Controls.Find("cb_CachTinhCuocOto", True)(0), Windows.Forms.ComboBox).SelectedItem = "Khánh Hòa"
+                Dim o As RenreDex.CuocOto.cCuocOtoSheet = vl.es_CuocOto.Sheet
+                Dim v As DataRow = vl.es_CuocOto.Data.Select("Nhom='VT'")(0)
+                v(o.ColIndex_KLDonVi) = "1.6"
+                o.RangeSelected = New MiraLio.WelroVan.Range(CInt(v("RowIndex")), o.ColIndex_KLDonVi, 1, 2)
+                o.Cut()
+                Assert.Equal("1.6", CStr(v(o.ColIndex_KLDonVi)))
+            End Sub, {New ElriNia.cHP("", "C1", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "")})
+        Assert.Equal("", shown)
+    End Sub
+
     ''' <summary>The item's manual tab on the main window with Method chosen on its toolbar, the wage (H9, 100,000) and the
     ''' distance of the first material (H12, 30 m) entered as the workbook view hands a user's entries on: its sheet.</summary>
     Private Shared Function Priced(ByVal f As RenreDex.Form1, ByVal Method As String) As SpreadsheetGear.IWorksheet

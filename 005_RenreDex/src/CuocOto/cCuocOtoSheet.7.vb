@@ -576,6 +576,8 @@ Partial Public MustInherit Class cCuocOtoSheet
 #Region "Ham copy paste"
     Public Sub Cut()
         Try
+            ' Only the one cell that Copy takes is cut; a larger selection stays as it is.
+            If RangeSelected Is Nothing OrElse RangeSelected.RowCount <> 1 OrElse RangeSelected.ColumnCount <> 1 Then Exit Sub
             Dim u As EtaUnReDo.cEtaUnReDoItem = Nothing
             ' Copy and clear share one undo entry, so a single undo restores the cut cell.
             u = New EtaUnReDo.cEtaUnReDoItem("", "DataTable", "", "", MiraLio.EtaDataTable.mDataTable.Clone(_Data, ""), Nothing, Nothing)

@@ -545,6 +545,8 @@ Partial Public Class cCuocTC_1778
 
     Public Overrides Sub Cut()
         Try
+            ' Only the one cell that Copy takes is cut; any other selection stays as it is.
+            If RangeSelected Is Nothing OrElse RangeSelected.RowIndex <> 1 OrElse RangeSelected.RowCount <> 1 OrElse RangeSelected.ColumnCount <> 1 Then Exit Sub
             Dim UnReItem As cEtaUnReDoItem = Nothing
             UnReItem = New cEtaUnReDoItem("", "DataTable", "", "", mDataTable.Clone(_Data), Nothing, Nothing)
 

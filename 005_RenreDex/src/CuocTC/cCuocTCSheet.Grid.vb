@@ -267,6 +267,8 @@ Partial Public MustInherit Class cCuocTCSheet
 
         Public Overridable Sub Cut()
             Try
+                ' Only the one cell that Copy takes is cut; any other selection stays as it is.
+                If Me.RangeSelected Is Nothing OrElse Me.RangeSelected.RowIndex <> 1 OrElse Me.RangeSelected.RowCount <> 1 OrElse Me.RangeSelected.ColumnCount <> 1 Then Exit Sub
                 Dim UnReDoItem As MiraLio.EtaUnReDo.cEtaUnReDoItem = Nothing
                 'Lưu dữ liệu chưa đổi để khi undo:
                 UnReDoItem = New MiraLio.EtaUnReDo.cEtaUnReDoItem("", "DataTable", "", "", MiraLio.EtaDataTable.mDataTable.Clone(_Data), Nothing, Nothing)

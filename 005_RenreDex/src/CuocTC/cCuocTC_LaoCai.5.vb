@@ -518,6 +518,8 @@ testRowHeight:
 
         Public Overrides Sub Cut()
             Try
+                ' Only the one cell that Copy takes is cut; any other selection stays as it is.
+                If RangeSelected Is Nothing OrElse RangeSelected.RowIndex <> 1 OrElse RangeSelected.RowCount <> 1 OrElse RangeSelected.ColumnCount <> 1 Then Exit Sub
                 Dim itm As cEtaUnReDoItem = Nothing
 
                 ' The snapshot is taken before Copy and ClearSelection, so undo restores the
