@@ -155,13 +155,13 @@ Partial Public Class GridTinhGiaMQT
             End If
             drs = _Data.Select("(RowIndex>=" & MRI & ")AND(RowIndex<=" & MRIM & ")", "RowIndex")
             ' A zero price or zero shifts per year would make the CT formulas divide by zero. For
-            ' such machines the whole block is zeroed and counted as done. Codes starting with
-            ' "QM" skip this and are always calculated.
+            ' such machines the whole block is zeroed, and its total of 0 is stored as any total.
+            ' Codes starting with "QM" skip this and are always calculated.
             If (GiaMay = 0 Or SoCa = 0) AndAlso Not MSVT.StartsWith("QM") Then
                 For i As Integer = 0 To drs.Length - 1
                     drs(i).Item(ColIndex_ThanhTien) = 0
                 Next
-                Return True
+                GoTo LuuGia
             End If
             ' The recovery coefficient is read from HSPhu two rows below the machine row, and
             ' defaults to 1 when empty.
@@ -239,6 +239,7 @@ Partial Public Class GridTinhGiaMQT
                 drs(MNR)(ColIndex_ThanhTien) = ThanhTienNhomCT
                 dm += ThanhTienNhomCT
             End If
+LuuGia:
             dr1(ColIndex_ThanhTien) = dm
             With AppMain.MyGD.May_GiaTrucTieps
                 Dim RI As Integer = CInt(dr1.Item("RowIndex"))

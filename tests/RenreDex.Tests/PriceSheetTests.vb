@@ -156,6 +156,27 @@ Public Class PriceSheetTests
     Assert.StartsWith("354000;", CStr(AppMain.MyGD.May_GiaTrucTieps("M101" & BrameNix.ConstDefinition.sp_iDataRow & "Máy trộn" & BrameNix.ConstDefinition.sp_iDataRow & "ca")))
   End Sub
 
+  ' A machine whose price is set to 0 after its shift price was worked out: the shift price kept for the item's works is
+  ' 0 too, as the sheet shows, not the earlier 144,000.
+  <Fact>
+  Public Sub AMachinePriceSetToZeroAfterwardsKeepsAShiftPriceOfZeroForTheWorks()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim g As New RenreDex.GridTinhGiaMQT
+    With g.Data.Rows
+      .Add("", "1", "M101", "Máy trộn", "ca", "", "300000000", "250", "", "", "M", 0, 20, "", "")
+      .Add("", "", "", "Chi phí", "", "", "", "", "", "", "CT0", 1, 20, "", "")
+      .Add("", "", "CPKhauHao", "Khấu hao", "", "12", "", "", "", "", "CT", 2, 20, "", "")
+    End With
+    Dim Calc As Reflection.MethodInfo = GetType(RenreDex.GridTinhGiaMQT).GetMethod("TinhLaiGiaMay", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+    Calc.Invoke(g, {2, False})
+    g.Data.Rows(0)("Gia") = "0"
+    Calc.Invoke(g, {2, False})
+    Assert.Equal("0", g.Data.Rows(0)("ThanhTien"))
+    Assert.StartsWith("0;", CStr(AppMain.MyGD.May_GiaTrucTieps("M101" & BrameNix.ConstDefinition.sp_iDataRow & "Máy trộn" & BrameNix.ConstDefinition.sp_iDataRow & "ca")))
+  End Sub
+
   ' A blank row under a machine's fuel costs nothing: the fuel total and the shift price stay the fuel row's.
   <Fact>
   Public Sub ABlankRowInAMachinesBlockAddsNothingToItsShiftPrice()
