@@ -55,8 +55,8 @@ Partial Public Class GridTinhGiaMQT
                     End If
                 End If
 
-                ' A paste that runs past the last row throws here. The error is reported, but rows
-                ' already written stay changed and no recalculation runs.
+                ' A paste that runs past the last row is cut off there, as in the other price sheets.
+                If i + i1 > LastRowIndex Then Exit For
                 Dim fRow As DataRow = _Data.Rows(i + i1)
 
                 For j1 As Integer = 0 To strc.Length - 1

@@ -177,6 +177,27 @@ Public Class PriceSheetTests
     Assert.StartsWith("0;", CStr(AppMain.MyGD.May_GiaTrucTieps("M101" & BrameNix.ConstDefinition.sp_iDataRow & "Máy trộn" & BrameNix.ConstDefinition.sp_iDataRow & "ca")))
   End Sub
 
+  ' A column of norms pasted on the last row of the sheet fills that row, the lines past it left out, and works the
+  ' machine out: the depreciation at 15% is 15/100 x 300,000,000 / 250 = 180,000.
+  <Fact>
+  Public Sub NormsPastedPastTheLastRowFillItAndWorkTheMachineOut()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim g As New RenreDex.GridTinhGiaMQT
+    With g.Data.Rows
+      .Add("", "1", "M101", "Máy trộn", "ca", "", "300000000", "250", "", "", "M", 0, 20, "", "")
+      .Add("", "", "", "Chi phí", "", "", "", "", "", "", "CT0", 1, 20, "", "")
+      .Add("", "", "CPKhauHao", "Khấu hao", "", "12", "", "", "", "", "CT", 2, 20, "", "")
+    End With
+    g.RangeSelected = New MiraLio.WelroVan.Range(2, g.ColIndex_DinhMuc, 1, 1)
+    Windows.Forms.Clipboard.SetText("15" & vbCrLf & "16" & vbCrLf)
+    g.Paste()
+    Assert.Equal("15", g.Data.Rows(2)("DinhMuc"))
+    Assert.Equal("180000", g.Data.Rows(2)("ThanhTien"))
+    Assert.Equal("180000", g.Data.Rows(0)("ThanhTien"))
+  End Sub
+
   ' A blank row under a machine's fuel costs nothing: the fuel total and the shift price stay the fuel row's.
   <Fact>
   Public Sub ABlankRowInAMachinesBlockAddsNothingToItsShiftPrice()
