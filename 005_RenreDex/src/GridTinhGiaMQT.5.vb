@@ -59,7 +59,8 @@ Partial Public Class GridTinhGiaMQT
                 If i + i1 > LastRowIndex Then Exit For
                 Dim fRow As DataRow = _Data.Rows(i + i1)
 
-                For j1 As Integer = 0 To strc.Length - 1
+                ' Fields past ThanhTien, the last column shown, are not written.
+                For j1 As Integer = 0 To Math.Min(strc.Length, ColIndex_ThanhTien + 1 - j) - 1
                     s1 = strc(j1)
                     ' Columns DinhMuc through HSPhu are numeric. When a comma is present, dots are
                     ' dropped as thousands separators and the comma becomes the decimal point, so

@@ -198,6 +198,26 @@ Public Class PriceSheetTests
     Assert.Equal("180000", g.Data.Rows(0)("ThanhTien"))
   End Sub
 
+  ' Three cells of a row pasted on a fuel row's coefficient, two columns before the sheet's last: the coefficient is
+  ' pasted, the rest left out, so the row stays a fuel row and the fuel is worked out (10 x 20,000 x 1.05).
+  <Fact>
+  Public Sub ARowPastedPastTheLastColumnLeavesTheRowsKind()
+    AppMain.DA = New cDuAn
+    AppMain.DA.CreateDefault()
+    AppMain.HMIndex = 0
+    Dim g As New RenreDex.GridTinhGiaMQT
+    With g.Data.Rows
+      .Add("", "1", "M101", "Máy trộn", "ca", "", "300000000", "250", "", "", "M", 0, 20, "", "")
+      .Add("", "", "", "Nhiên liệu", "", "", "", "", "", "", "NL0", 1, 20, "", "")
+      .Add("", "", "X", "Xăng", "lít", "10", "20000", "", "1", "", "NL", 2, 20, "", "")
+    End With
+    g.RangeSelected = New MiraLio.WelroVan.Range(2, g.ColIndex_HSPhu, 1, 1)
+    Windows.Forms.Clipboard.SetText("1.05" & vbTab & "0" & vbTab & "5")
+    g.Paste()
+    Assert.Equal("NL", g.Data.Rows(2)("Nhom"))
+    Assert.Equal("210000", g.Data.Rows(2)("ThanhTien"))
+  End Sub
+
   ' A blank row under a machine's fuel costs nothing: the fuel total and the shift price stay the fuel row's.
   <Fact>
   Public Sub ABlankRowInAMachinesBlockAddsNothingToItsShiftPrice()
