@@ -284,9 +284,8 @@ Partial Public Class GridGiaVL
                                                         End If
                                                     Else
                                                         If CotTongCuocOto <> "" AndAlso Not (CuocOtoValues Is Nothing) Then
-                                                            ' Key5 is passed ByRef. A key replaced here is the
-                                                            ' one the later tables are searched with, so the
-                                                            ' order of these lookups matters.
+                                                            ' Key5 is passed ByRef. Each later table is
+                                                            ' searched with the material's own key again.
                                                             updatezkey(CuocOtoValues, Key5)
                                                             If CuocOtoValues.ContainsKey(Key5) Then
                                                                 ' Each entry reads "value" & sp_iDataRow & "row".
@@ -303,6 +302,7 @@ Partial Public Class GridGiaVL
                                                             End If
                                                         End If
                                                         If CotTongCuocOto588 <> "" AndAlso Not (CuocOto588Values Is Nothing) Then
+                                                            Key5 = AppMain.GetVTKey(dr, New String() {"MSVT", "TenVT", "DVTinh"})
                                                             updatezkey(CuocOto588Values, Key5)
                                                             If CuocOto588Values.ContainsKey(Key5) Then
                                                                 SốDòng = Split(CuocOto588Values.Item(Key5), sp_iDataRow)
@@ -315,6 +315,7 @@ Partial Public Class GridGiaVL
                                                             End If
                                                         End If
                                                         If CotTongCuocSongKey <> "" AndAlso Not (CuocSongValues Is Nothing) Then
+                                                            Key5 = AppMain.GetVTKey(dr, New String() {"MSVT", "TenVT", "DVTinh"})
                                                             updatezkey(CuocSongValues, Key5)
                                                             If CuocSongValues.ContainsKey(Key5) Then
                                                                 SốDòng = Split(CuocSongValues.Item(Key5), sp_iDataRow)
@@ -330,6 +331,7 @@ Partial Public Class GridGiaVL
                                                         ' plain number with no formula. CuocBienValues is
                                                         ' set only when VL_IsUseCuocBien is true.
                                                         If Not (CuocBienValues Is Nothing) Then
+                                                            Key5 = AppMain.GetVTKey(dr, New String() {"MSVT", "TenVT", "DVTinh"})
                                                             updatezkey(CuocBienValues, Key5)
                                                             If CuocBienValues.ContainsKey(Key5) Then
                                                                 SốDòng = Split(CuocBienValues.Item(Key5), sp_iDataRow)
@@ -341,6 +343,7 @@ Partial Public Class GridGiaVL
                                                         End If
 
                                                         If CotTongCuocTC <> "" AndAlso Not (CuocTCValues Is Nothing) Then
+                                                            Key5 = AppMain.GetVTKey(dr, New String() {"MSVT", "TenVT", "DVTinh"})
                                                             updatezkey(CuocTCValues, Key5)
                                                             If CuocTCValues.ContainsKey(Key5) Then
                                                                 SốDòng = Split(CuocTCValues.Item(Key5), sp_iDataRow)
@@ -370,9 +373,8 @@ Partial Public Class GridGiaVL
                                                     Dim Key09 As String = AppMain.GetVTKey(dr, New String() {"MSVT", "TenVT", "DVTinh"})
 
                                                     If CotTongCuocOto <> "" AndAlso CuocOtoValues IsNot Nothing Then
-                                                        ' Key09 is passed ByRef as well. A match found in
-                                                        ' the road table changes the key used for the 588,
-                                                        ' river, sea and TC tables.
+                                                        ' Key09 is passed ByRef as well, and set again
+                                                        ' from the material for each later table.
                                                         updatezkey(CuocOtoValues, Key09)
                                                         If CuocOtoValues.ContainsKey(Key09) Then
                                                             SốDòng = Split(CuocOtoValues.Item(Key09), sp_iDataRow)
@@ -385,6 +387,7 @@ Partial Public Class GridGiaVL
                                                         End If
                                                     End If
                                                     If CotTongCuocOto588 <> "" AndAlso CuocOto588Values IsNot Nothing Then
+                                                        Key09 = AppMain.GetVTKey(dr, New String() {"MSVT", "TenVT", "DVTinh"})
                                                         updatezkey(CuocOto588Values, Key09)
                                                         If CuocOto588Values.ContainsKey(Key09) Then
                                                             SốDòng = Split(CuocOto588Values.Item(Key09), sp_iDataRow)
@@ -397,6 +400,7 @@ Partial Public Class GridGiaVL
                                                         End If
                                                     End If
                                                     If CotTongCuocSongKey <> "" AndAlso CuocSongValues IsNot Nothing Then
+                                                        Key09 = AppMain.GetVTKey(dr, New String() {"MSVT", "TenVT", "DVTinh"})
                                                         updatezkey(CuocSongValues, Key09)
                                                         If CuocSongValues.ContainsKey(Key09) Then
                                                             SốDòng = Split(CuocSongValues.Item(Key09), sp_iDataRow)
@@ -409,6 +413,7 @@ Partial Public Class GridGiaVL
                                                         End If
                                                     End If
                                                     If CuocBienValues IsNot Nothing Then
+                                                        Key09 = AppMain.GetVTKey(dr, New String() {"MSVT", "TenVT", "DVTinh"})
                                                         updatezkey(CuocBienValues, Key09)
                                                         If CuocBienValues.ContainsKey(Key09) Then
                                                             SốDòng = Split(CuocBienValues.Item(Key09), sp_iDataRow)
@@ -419,6 +424,7 @@ Partial Public Class GridGiaVL
                                                     End If
 
                                                     If CotTongCuocTC <> "" AndAlso CuocTCValues IsNot Nothing Then
+                                                        Key09 = AppMain.GetVTKey(dr, New String() {"MSVT", "TenVT", "DVTinh"})
                                                         updatezkey(CuocTCValues, Key09)
                                                         If CuocTCValues.ContainsKey(Key09) Then
                                                             SốDòng = Split(CuocTCValues.Item(Key09), sp_iDataRow)
@@ -537,8 +543,9 @@ Partial Public Class GridGiaVL
     ''' Shortens a key the table does not hold to the one stored key that matches it. Filter keeps
     ''' every key that contains the first i characters anywhere in it, ignoring case. The loop stops
     ''' when none are left, and zzKey stays unchanged. It also stops when exactly one is left, and
-    ''' zzKey becomes that key. Example: keys "ABC|x" and "ABD|y" with zzKey "ABC|z" keep both for
-    ''' "A" and "AB", and only "ABC|x" for "ABC". If several keys still match after the whole key,
+    ''' zzKey becomes that key if it is of the same material code (the part before the first
+    ''' sp_iDataRow), else stays unchanged. Example: keys "ABC|x" and "ABD|y" with zzKey "ABC|z"
+    ''' keep both for "A" and "AB", and only "ABC|x" for "ABC". If several keys still match after the whole key,
     ''' zzKey stays unchanged. An empty table gives an empty array and leaves zzKey as it is.
     ''' </summary>
     Private Sub updatezkey(ByVal ht As Hashtable, ByRef zzKey As String)
@@ -550,7 +557,7 @@ Partial Public Class GridGiaVL
                 If keys.Length = 0 Then
                     Exit For
                 ElseIf keys.Length = 1 Then
-                    zzKey = keys(0)
+                    If keys(0).StartsWith(Split(zzKey, sp_iDataRow)(0) & sp_iDataRow, StringComparison.OrdinalIgnoreCase) Then zzKey = keys(0)
                     Exit For
                 End If
             Next

@@ -291,10 +291,11 @@ Partial Public Class GridGiaVLQT
                                                                 ' VB.Filter keeps keys that contain that text
                                                                 ' anywhere, ignoring case. The search stops at zero
                                                                 ' matches (MaVT unchanged, no freight) or at exactly
-                                                                ' one match (MaVT becomes that key). For example,
-                                                                ' with keys {"XM01a", "XM02b"} and MaVT "XM01z",
+                                                                ' one match (MaVT becomes that key if it is of the
+                                                                ' same material code, else stays). For example,
+                                                                ' with keys {"XM01|a", "XM02|b"} and MaVT "XM01|z",
                                                                 ' "X", "XM" and "XM0" each leave two keys, and
-                                                                ' "XM01" leaves only "XM01a". If several keys still
+                                                                ' "XM01" leaves only "XM01|a". If several keys still
                                                                 ' match after the full MaVT, nothing is adopted.
                                                                 If CuocOtoValues.ContainsKey(MaVT) = False Then
                                                                     Dim keys_Oto(0 To CuocOtoValues.Count - 1) As String
@@ -307,7 +308,7 @@ Partial Public Class GridGiaVLQT
                                                                         If keys_Oto.Length = 0 Then
                                                                             Exit Do
                                                                         ElseIf keys_Oto.Length = 1 Then
-                                                                            MaVT = keys_Oto(0)
+                                                                            If keys_Oto(0).StartsWith(Split(MaVT, sp_iDataRow)(0) & sp_iDataRow, StringComparison.OrdinalIgnoreCase) Then MaVT = keys_Oto(0)
                                                                             Exit Do
                                                                         End If
                                                                     Loop
@@ -326,9 +327,9 @@ Partial Public Class GridGiaVLQT
                                                             End If
 
                                                             If CuocSongColTotal <> "" AndAlso CuocSongValues IsNot Nothing Then
-                                                                ' MaVT may already have been replaced by the
-                                                                ' road-freight match, so the river lookup starts
-                                                                ' from that key.
+                                                                ' The river lookup starts again from the material's
+                                                                ' own key.
+                                                                MaVT = GetVTKey(aRs(i), "MSVT", "TenVT", "DVTinh")
                                                                 If CuocSongValues.ContainsKey(MaVT) = False Then
                                                                     Dim keys_Oto(0 To CuocSongValues.Count - 1) As String
                                                                     CuocSongValues.Keys.CopyTo(keys_Oto, 0)
@@ -340,7 +341,7 @@ Partial Public Class GridGiaVLQT
                                                                         If keys_Oto.Length = 0 Then
                                                                             Exit Do
                                                                         ElseIf keys_Oto.Length = 1 Then
-                                                                            MaVT = keys_Oto(0)
+                                                                            If keys_Oto(0).StartsWith(Split(MaVT, sp_iDataRow)(0) & sp_iDataRow, StringComparison.OrdinalIgnoreCase) Then MaVT = keys_Oto(0)
                                                                             Exit Do
                                                                         End If
                                                                     Loop
@@ -355,8 +356,9 @@ Partial Public Class GridGiaVLQT
                                                             End If
 
                                                             If CuocTCColTotal <> "" AndAlso CuocTCValues IsNot Nothing Then
-                                                                ' The same narrowing again, starting from whatever
-                                                                ' MaVT the road and river lookups left behind.
+                                                                ' The same narrowing again, from the material's own
+                                                                ' key.
+                                                                MaVT = GetVTKey(aRs(i), "MSVT", "TenVT", "DVTinh")
                                                                 If CuocTCValues.ContainsKey(MaVT) = False Then
                                                                     Dim keys_Oto(0 To CuocTCValues.Count - 1) As String
                                                                     CuocTCValues.Keys.CopyTo(keys_Oto, 0)
@@ -368,7 +370,7 @@ Partial Public Class GridGiaVLQT
                                                                         If keys_Oto.Length = 0 Then
                                                                             Exit Do
                                                                         ElseIf keys_Oto.Length = 1 Then
-                                                                            MaVT = keys_Oto(0)
+                                                                            If keys_Oto(0).StartsWith(Split(MaVT, sp_iDataRow)(0) & sp_iDataRow, StringComparison.OrdinalIgnoreCase) Then MaVT = keys_Oto(0)
                                                                             Exit Do
                                                                         End If
                                                                     Loop
@@ -416,7 +418,7 @@ Partial Public Class GridGiaVLQT
                                                                     If keys_Oto.Length = 0 Then
                                                                         Exit Do
                                                                     ElseIf keys_Oto.Length = 1 Then
-                                                                        MaVT = keys_Oto(0)
+                                                                        If keys_Oto(0).StartsWith(Split(MaVT, sp_iDataRow)(0) & sp_iDataRow, StringComparison.OrdinalIgnoreCase) Then MaVT = keys_Oto(0)
                                                                         Exit Do
                                                                     End If
                                                                 Loop
@@ -431,6 +433,7 @@ Partial Public Class GridGiaVLQT
                                                         End If
 
                                                         If CuocSongColTotal <> "" AndAlso CuocSongValues IsNot Nothing Then
+                                                            MaVT = GetVTKey(aRs(i), "MSVT", "TenVT", "DVTinh")
                                                             If CuocSongValues.ContainsKey(MaVT) = False Then
                                                                 Dim keys_Oto(0 To CuocSongValues.Count - 1) As String
                                                                 CuocSongValues.Keys.CopyTo(keys_Oto, 0)
@@ -442,7 +445,7 @@ Partial Public Class GridGiaVLQT
                                                                     If keys_Oto.Length = 0 Then
                                                                         Exit Do
                                                                     ElseIf keys_Oto.Length = 1 Then
-                                                                        MaVT = keys_Oto(0)
+                                                                        If keys_Oto(0).StartsWith(Split(MaVT, sp_iDataRow)(0) & sp_iDataRow, StringComparison.OrdinalIgnoreCase) Then MaVT = keys_Oto(0)
                                                                         Exit Do
                                                                     End If
                                                                 Loop
@@ -457,6 +460,7 @@ Partial Public Class GridGiaVLQT
                                                         End If
 
                                                         If CuocTCColTotal <> "" AndAlso CuocTCValues IsNot Nothing Then
+                                                            MaVT = GetVTKey(aRs(i), "MSVT", "TenVT", "DVTinh")
                                                             If CuocTCValues.ContainsKey(MaVT) = False Then
                                                                 Dim keys_Oto(0 To CuocTCValues.Count - 1) As String
                                                                 CuocTCValues.Keys.CopyTo(keys_Oto, 0)
@@ -468,7 +472,7 @@ Partial Public Class GridGiaVLQT
                                                                     If keys_Oto.Length = 0 Then
                                                                         Exit Do
                                                                     ElseIf keys_Oto.Length = 1 Then
-                                                                        MaVT = keys_Oto(0)
+                                                                        If keys_Oto(0).StartsWith(Split(MaVT, sp_iDataRow)(0) & sp_iDataRow, StringComparison.OrdinalIgnoreCase) Then MaVT = keys_Oto(0)
                                                                         Exit Do
                                                                     End If
                                                                 Loop

@@ -442,6 +442,32 @@ Public Class PriceSheetTests
     Return ed.UVatLieu1
   End Function
 
+  ' The materials sheet, freight added ("Cộng cước VC"), with the sand (A01) absent from the road freight: the one road
+  ' line, a brick whose name holds an "a", gives the sand no road freight; and where the road's one line of code A01 is
+  ' another sand, the manual freight of the sand is its own line's, 30, not that other sand's.
+  <Fact>
+  Public Sub AMaterialTheRoadFreightLacksTakesNoOtherMaterialsFreight()
+    NewProjectWithSand()
+    AppMain.MyGD.VL_CachTinhGiaVL = BrameNix.mEnums.CachTinhGiaVLEnum.CongCuocVC
+    Dim Frm As New Windows.Forms.Form With {.Width = 1000, .Height = 700}
+    Try
+      Dim u As RenreDex.uVatLieuQT = MaterialsOnScreen(Frm)
+      Dim Sand = Function(TenVT As String) "A01" & sp_iDataRow & TenVT & sp_iDataRow & "m3"
+      Dim Freight = Function(Col As String) MiraLio.GetCellDouble(CStr(u.GridGiaVL1.Data.Select("MSVT='A01'")(0)(Col)), 0)
+      u.CotTongCuocOto = "M" : u.CotTongCuocTC = "M"
+      u.CuocOtoValues = New Hashtable From {{"B01" & sp_iDataRow & "Gạch ba banh" & sp_iDataRow & "viên", "50000" & sp_iDataRow & "7"}}
+      u.GridGiaVL1.FillData()
+      Assert.Equal(0.0, Freight("CuocOto"))
+      u.CuocOtoValues = New Hashtable From {{Sand("Cát đen"), "10" & sp_iDataRow & "7"}}
+      u.CuocTCValues = New Hashtable From {{Sand("Cát đen"), "20" & sp_iDataRow & "7"}, {Sand("Cát vàng"), "30" & sp_iDataRow & "8"}}
+      u.GridGiaVL1.FillData()
+      Assert.Equal(30.0, Freight("CuocSucNguoi"))
+    Finally
+      Frm.Dispose()
+      AppMain.StartUpOK = False
+    End Try
+  End Sub
+
   Private Shared Function SandWork() As String
     Return New ElriNia.cHP("", "A01", "", "Cát vàng", "m3", 0.5, 100, 120, 130, "VL", "", "", "").ToStrX & "§¿§¿§¿"
   End Function
