@@ -426,8 +426,8 @@ Partial Public Class FileCuocQNam38_2021
         End With
     End Sub
     ''' <summary>
-    ''' Prepares a route row the user has inserted: road-class list defaulting to "1", white input
-    ''' cells, and the freight formula for that row.
+    ''' Prepares a route row the user or a route copy has inserted: road-class list defaulting to
+    ''' "1", white input cells, and the freight formula for that row.
     ''' </summary>
     Public Overrides Sub AfferAddRow(ByVal WBV As SpreadsheetGear.Windows.Forms.WorkbookView, ByVal rowIndex As Integer)
         With WBV.ActiveWorksheet
@@ -474,9 +474,12 @@ Partial Public Class FileCuocQNam38_2021
                 If (cus Is Nothing) = False AndAlso cus.Count > 0 Then
                     For i As Integer = 0 To cus.Count - 1
                         .Range(SelectedRowIndex + i + 1, 0).EntireRow.Insert(SpreadsheetGear.InsertShiftDirection.Down)
+                        AfferAddRow(WBV, SelectedRowIndex + i + 1)
                         .Cells(SelectedRowIndex + i + 1, Col_CuLyTraCuoc).Value = cus(i).CuLy
                         .Cells(SelectedRowIndex + i + 1, Col_VC1_LoaiDuong).Value = cus(i).LoaiDuong
                     Next
+                    ' The material's sums take in the route rows now under it.
+                    updateSum(WBV.ActiveWorksheet, SelectedRowIndex, 4)
                 End If
             End If
             Me.GetCurData(WBV)
@@ -516,11 +519,14 @@ Partial Public Class FileCuocQNam38_2021
                                 ' row is inserted for every source route.
                                 If ftcus Is Nothing OrElse ftcus.Count <> cus.Count Then
                                     .Range(i + ii + 1, 0).EntireRow.Insert(SpreadsheetGear.InsertShiftDirection.Down)
+                                    AfferAddRow(WBV, i + ii + 1)
                                     LastRow += 1
                                 End If
                                 .Cells(i + ii + 1, Col_CuLyTraCuoc).Value = cus(ii).CuLy
                                 .Cells(i + ii + 1, Col_VC1_LoaiDuong).Value = cus(ii).LoaiDuong
                             Next
+                            ' The material's sums take in the route rows now under it.
+                            updateSum(WBV.ActiveWorksheet, i, 4)
                         End If
                     End If
                 End If

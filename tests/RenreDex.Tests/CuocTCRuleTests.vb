@@ -646,6 +646,50 @@ Public Class CuocTCRuleTests
         End Try
     End Sub
 
+    ' Quang Nam 38/2021, routes copied onto materials that had none: the stone takes another item's (7 km, then a leg of
+    ' 4 km) and the cement the sand's (5 km, then 3 km); each copied leg gets its freight formula and the material's
+    ' sums take it in (legs and materials priced 1,000 a km here).
+    <Fact>
+    Public Sub CuocOtoQNam38_CopiedRoutesCountInTheMaterialsSums()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+        Try
+            HangMucVoiVatLieu("A1", "Cát vàng", "m3")
+            Dim hpcv As New cHPCV("")
+            hpcv.VatLieuCs = {New ElriNia.cHP("", "A1", "", "Cát vàng", "m3", 1, 100, 100, 100, "VL", "", "", ""),
+                              New ElriNia.cHP("", "B1", "", "Đá dăm", "tấn", 1, 100, 100, 100, "VL", "", "", ""),
+                              New ElriNia.cHP("", "X1", "", "Xi măng", "tấn", 1, 100, 100, 100, "VL", "", "", "")}
+            AppMain.CurentHM.TLData(0)("VTs") = hpcv.ToStrX
+            Dim Ka As String = "A1" & ConstDefinition.sp_iDataRow & "Cát vàng" & ConstDefinition.sp_iDataRow & "m3"
+            Dim Kb As String = "B1" & ConstDefinition.sp_iDataRow & "Đá dăm" & ConstDefinition.sp_iDataRow & "tấn"
+            AppMain.CurentHM.DataCuocTT10 = New List(Of CuocUser) From {
+                New CuocUser With {.CurrentKey = Ka, .ParentKey = "", .CuLy = 5, .LoaiDuong = "1"},
+                New CuocUser With {.CurrentKey = "", .ParentKey = Ka, .CuLy = 3, .LoaiDuong = "1"}}
+            Dim Nguon As New cHangMuc("")
+            Nguon.DataCuocTT10 = New List(Of CuocUser) From {
+                New CuocUser With {.CurrentKey = Kb, .ParentKey = "", .CuLy = 7, .LoaiDuong = "1"},
+                New CuocUser With {.CurrentKey = "", .ParentKey = Kb, .CuLy = 4, .LoaiDuong = "1"}}
+            AppMain.DA.CongTrinh.HangMucs.Add(Nguon)
+            Dim ws As SpreadsheetGear.IWorksheet = v.ActiveWorksheet
+            ws.Cells("A1").Value = "BẢNG TÍNH CƯỚC"
+            Dim s As New FileCuocQNam38_2021
+            s.FillData(v)
+            s.CopyCungDuongHM(v, 1)
+            Assert.Equal("X1", Converts.ToStr(ws.Cells(9, s.Col_MSVT).Value, ""))
+            s.CopyCungDuong(v, 9, Ka)
+            For r As Integer = 7 To 10
+                ws.Cells(r, s.Col_VC1_DonGiaCuoc).Value = 1000.0
+            Next
+            Assert.Equal(11.0, Converts.ToDbl(ws.Cells(7, s.Col_TongCuLyTraCuoc).Value, 0), 9)
+            Assert.Equal(11000.0, Converts.ToDbl(ws.Cells(7, s.Col_ThanhTienCoThue).Value, 0), 6)
+            Assert.Equal(8.0, Converts.ToDbl(ws.Cells(9, s.Col_TongCuLyTraCuoc).Value, 0), 9)
+            Assert.Equal(8000.0, Converts.ToDbl(ws.Cells(9, s.Col_ThanhTienCoThue).Value, 0), 6)
+        Finally
+            v.Dispose()
+            AppMain.DA = DA : AppMain.HMIndex = HMIndex
+        End Try
+    End Sub
+
     ' TT10 and TT12, routes copied from another item (CopyCungDuongHM) as for Quang Nam above: the sand's five more legs
     ' push the stone below the sheet's last row as it was, and the stone still takes its own route (7 km, then 4 km).
     <Fact>
