@@ -513,11 +513,10 @@ Partial Public Class FileCuocQNam38_2021
                         If (cus Is Nothing) = False AndAlso cus.Count > 0 Then
                             Dim ftcus = AppMain.CurentHM.DataCuocTT10.FindAll(Function(x) x.ParentKey.Contains(sKey))
                             For ii As Integer = 0 To cus.Count - 1
-                                ' ftcus reflects the current item as it was before this loop. When
-                                ' its route count for the material equals the source count, the
-                                ' existing route rows are overwritten in place. Otherwise a new
-                                ' row is inserted for every source route.
-                                If ftcus Is Nothing OrElse ftcus.Count <> cus.Count Then
+                                ' ftcus reflects the current item as it was before this loop. Its
+                                ' own route rows for the material are overwritten in place, and a
+                                ' new row is inserted for each source route past them.
+                                If ftcus Is Nothing OrElse ii >= ftcus.Count Then
                                     .Range(i + ii + 1, 0).EntireRow.Insert(SpreadsheetGear.InsertShiftDirection.Down)
                                     AfferAddRow(WBV, i + ii + 1)
                                     LastRow += 1
@@ -525,7 +524,12 @@ Partial Public Class FileCuocQNam38_2021
                                 .Cells(i + ii + 1, Col_CuLyTraCuoc).Value = cus(ii).CuLy
                                 .Cells(i + ii + 1, Col_VC1_LoaiDuong).Value = cus(ii).LoaiDuong
                             Next
-                            ' The material's sums take in the route rows now under it.
+                            ' Its own route rows past the source's count go, and the material's
+                            ' sums take in the route rows now under it.
+                            For ii As Integer = cus.Count To ftcus.Count - 1
+                                DeleteRow(WBV, i + cus.Count + 1)
+                                LastRow -= 1
+                            Next
                             updateSum(WBV.ActiveWorksheet, i, 4)
                         End If
                     End If

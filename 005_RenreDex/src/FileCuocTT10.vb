@@ -1083,9 +1083,9 @@ Public Class FileCuocTT10
         End With
     End Sub
     ''' <summary>
-    ''' Copies routes from work item hmIndex onto matching main rows. Leg rows are inserted only
-    ''' when this item's leg count differs from the source; when the counts match, the existing
-    ''' leg rows are overwritten in place.
+    ''' Copies routes from work item hmIndex onto matching main rows. This item's own leg rows are
+    ''' overwritten in place; a leg row is inserted for each source leg past them, and those past
+    ''' the source's count are deleted.
     ''' </summary>
     Public Overrides Sub CopyCungDuongHM(ByVal WBV As SpreadsheetGear.Windows.Forms.WorkbookView, hmIndex As Integer)
         With WBV.ActiveWorksheet
@@ -1106,7 +1106,7 @@ Public Class FileCuocTT10
                             If lst IsNot Nothing AndAlso lst.Count > 0 Then
                                 Dim lstChange = AppMain.CurentHM.DataCuocTT10.FindAll(Function(x As CuocUser) x.ParentKey.Contains(key))
                                 For idx = 0 To lst.Count - 1
-                                    If (lstChange Is Nothing OrElse lstChange.Count <> lst.Count) Then
+                                    If (lstChange Is Nothing OrElse idx >= lstChange.Count) Then
                                         .Range(rIdx + idx + 1, 0).EntireRow.Insert(SpreadsheetGear.InsertShiftDirection.Down)
                                         Lr += 1
                                     End If
@@ -1133,6 +1133,11 @@ Public Class FileCuocTT10
 
                                     .Cells(rIdx + idx + 1, Col_CuLyTraCuoc).Value = lst(idx).CuLy
                                     .Cells(rIdx + idx + 1, Col_VC1_LoaiDuong).Value = lst(idx).LoaiDuong
+                                Next
+                                ' This item's own leg rows past the source's count go.
+                                For idx = lst.Count To lstChange.Count - 1
+                                    DeleteRow(WBV, rIdx + lst.Count + 1)
+                                    Lr -= 1
                                 Next
                             End If
                         End If

@@ -1239,10 +1239,9 @@ Public Class FileCuocTT12
                         Dim lstCTAr As List(Of CuocUser) = CurentHM.DataCuocTT10.FindAll(Function(x) x.ParentKey.Contains(myKeyCT))
 
                         For j As Integer = 0 To lstCT.Count - 1
-                            ' Rows are inserted only when the current work item's leg count
-                            ' differs from the source's. Otherwise the existing leg rows are
-                            ' overwritten in place.
-                            If lstCTAr Is Nothing OrElse lstCTAr.Count <> lstCT.Count Then
+                            ' The current work item's own leg rows are overwritten in place, and
+                            ' a row is inserted for each source leg past them.
+                            If lstCTAr Is Nothing OrElse j >= lstCTAr.Count Then
                                 ws.Range(i + j + 1, 0).EntireRow.Insert(InsertShiftDirection.Down)
                                 curRowCount += 1
                             End If
@@ -1270,6 +1269,11 @@ Public Class FileCuocTT12
 
                             ws.Cells(i + j + 1, Col_CuLyTraCuoc).Value = lstCT(j).CuLy
                             ws.Cells(i + j + 1, Col_VC1_LoaiDuong).Value = lstCT(j).LoaiDuong
+                        Next
+                        ' Its own leg rows past the source's count go.
+                        For j As Integer = lstCT.Count To lstCTAr.Count - 1
+                            Me.DeleteRow(WBV, i + lstCT.Count + 1)
+                            curRowCount -= 1
                         Next
                     End If
                 End If

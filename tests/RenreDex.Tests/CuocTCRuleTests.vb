@@ -729,6 +729,41 @@ Public Class CuocTCRuleTests
         Next
     End Sub
 
+    ' TT10, TT12 and Quang Nam 38/2021, routes copied from another item onto materials that have legs of their own, a
+    ' different number: the sand (three legs of 1 km) takes the one leg of 2 km there, the stone (one of 9 km) the two of
+    ' 4 and 6 km; each keeps the source's legs alone.
+    <Fact>
+    Public Sub CuocOto_RoutesCopiedFromAnotherItemReplaceTheMaterialsOwnLegs()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        For Each s As FileCuocOto In {New FileCuocTT10, New FileCuocTT12, New FileCuocQNam38_2021}
+            Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+            Try
+                HangMucVoiVatLieu("A1", "Cát vàng", "m3")
+                Dim hpcv As New cHPCV("")
+                hpcv.VatLieuCs = {New ElriNia.cHP("", "A1", "", "Cát vàng", "m3", 1, 100, 100, 100, "VL", "", "", ""),
+                                  New ElriNia.cHP("", "B1", "", "Đá dăm", "tấn", 1, 100, 100, 100, "VL", "", "", "")}
+                AppMain.CurentHM.TLData(0)("VTs") = hpcv.ToStrX
+                Dim Ka As String = "A1" & ConstDefinition.sp_iDataRow & "Cát vàng" & ConstDefinition.sp_iDataRow & "m3"
+                Dim Kb As String = "B1" & ConstDefinition.sp_iDataRow & "Đá dăm" & ConstDefinition.sp_iDataRow & "tấn"
+                Dim Chang = Function(Key As String, Cha As String, CuLy As Double) New CuocUser With {.CurrentKey = Key, .ParentKey = Cha, .CuLy = CuLy, .LoaiDuong = "Loại 1", .PTVC = "Ô tô tự đổ 7T"}
+                AppMain.CurentHM.DataCuocTT10 = New List(Of CuocUser) From {Chang(Ka, "", 5), Chang("", Ka, 1), Chang("", Ka, 1), Chang("", Ka, 1), Chang(Kb, "", 7), Chang("", Kb, 9)}
+                Dim Nguon As New cHangMuc("")
+                Nguon.DataCuocTT10 = New List(Of CuocUser) From {Chang(Ka, "", 5), Chang("", Ka, 2), Chang(Kb, "", 7), Chang("", Kb, 4), Chang("", Kb, 6)}
+                AppMain.DA.CongTrinh.HangMucs.Add(Nguon)
+                Dim ws As SpreadsheetGear.IWorksheet = MauCuocOto(v, "Ô tô tự đổ 7T", 0.02, 0.01, 0.005, 0.004, "Bậc 1, Bậc 2")
+                MoCuocOto(s, v)
+                Assert.Equal("B1", Converts.ToStr(ws.Cells(9, s.Col_MSVT).Value, ""))
+                s.CopyCungDuongHM(v, 1)
+                Assert.Equal({5.0, 2, 7, 4, 6, 0}, Enumerable.Range(5, 6).Select(Function(r) Converts.ToDbl(ws.Cells(r, s.Col_CuLyTraCuoc).Value, 0)).ToArray)
+                Assert.Equal("B1", Converts.ToStr(ws.Cells(7, s.Col_MSVT).Value, ""))
+                Assert.Equal({2.0}, AppMain.CurentHM.DataCuocTT10.FindAll(Function(x) x.ParentKey = Ka).Select(Function(x) x.CuLy).ToArray)
+            Finally
+                v.Dispose()
+                AppMain.DA = DA : AppMain.HMIndex = HMIndex
+            End Try
+        Next
+    End Sub
+
     ' Road by 588 (FileCuoc588): cement (t) 12 km by the 5 t tipper: the vehicle's machine shift norm of the 10 to
     ' 15 km band (LoaiHinhVC, B23:I23) times its shift price 1,000,000 times the distance, per 10 t.
     <Fact>
