@@ -398,8 +398,9 @@ Public Class cCuocTC_588
         ElseIf tenVatLieu.Substring(0, len).ToLower.Contains("sỏi") Or tenVatLieu.Substring(0, len).ToLower.Contains("đá dăm") Then
             loaiHinh = Me.LoaiHinhVanChuyens(2)
             loaiHinh.HeSoQuyDoi = 1
-            ' The norm for this group is per unit of volume. A unit in tonnes is scaled by 0.001.
-            If donVi.ToLower.Contains("tấn") Then loaiHinh.HeSoQuyDoi = 0.001
+            ' The norm for this group is per unit of volume. The sheet holds no weight per volume,
+            ' so a unit in tonnes takes the norm as it stands, as sand or stone in any unit does.
+            If donVi.ToLower.Contains("tấn") Then loaiHinh.HeSoQuyDoi = 1
         ElseIf tenVatLieu.Substring(0, len).ToLower.Contains("đá") Then
             loaiHinh = Me.LoaiHinhVanChuyens(3)
             loaiHinh.HeSoQuyDoi = 1

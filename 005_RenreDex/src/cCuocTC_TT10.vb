@@ -466,9 +466,9 @@ Public Class cCuocTC_TT10
             loaiHinhVanChuyen = LoaiHinhVanChuyens(2)
             loaiHinhVanChuyen.HeSoQuyDoi = 1
             If donVi.ToLower.Contains("tấn") Then
-                ' The cost formula divides by HeSoQuyDoi, so 1000 spreads the row's norms over
-                ' 1000 units of the item's unit, while 0.001 multiplies them by 1000.
-                loaiHinhVanChuyen.HeSoQuyDoi = 0.001
+                ' The cost formula divides by HeSoQuyDoi. The sheet holds no weight per volume, so a
+                ' tonne takes the group's norm as it stands, as sand or stone in any unit does.
+                loaiHinhVanChuyen.HeSoQuyDoi = 1
             End If
         ElseIf tenVatLieu.ToLower.Contains("đá") Then
             loaiHinhVanChuyen = LoaiHinhVanChuyens(3)

@@ -501,9 +501,10 @@ Public Class cCuocTC_TT12
         ElseIf tenVatLieu.ToLower.Contains("sỏi") Or tenVatLieu.ToLower.Contains("đá dăm") Then
             lhVanChuyen = LoaiHinhVanChuyens(2)
             lhVanChuyen.HeSoQuyDoi = 1
-            ' HeSoQuyDoi is the divisor in the haulage formula, so 0.001 multiplies a per-tonne
-            ' norm by 1000.
-            If donVi.ToLower.Contains("tấn") Then lhVanChuyen.HeSoQuyDoi = 0.001
+            ' HeSoQuyDoi is the divisor in the haulage formula. The sheet holds no weight per
+            ' volume, so a tonne takes the group's norm as it stands, as sand or stone in any unit
+            ' does.
+            If donVi.ToLower.Contains("tấn") Then lhVanChuyen.HeSoQuyDoi = 1
         ElseIf tenVatLieu.ToLower.Contains("đá") Then
             lhVanChuyen = LoaiHinhVanChuyens(3)
             lhVanChuyen.HeSoQuyDoi = 1

@@ -466,6 +466,29 @@ Public Class CuocTCRuleTests
         End Try
     End Sub
 
+    ' Manual transport by 588, TT10 and TT12: gravel in tonnes takes its group's norms (per m3 on CauHinh) as they stand,
+    ' as sand or stone in any unit, the sheet holding no weight per volume: 10 m at 100,000 x (1 + 1 + 1).
+    <Fact>
+    Public Sub CuocTC588TT10TT12_GravelInTonnesTakesItsGroupsNorms()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        For Each s As cCuocTC In {New cCuocTC_588, New cCuocTC_TT10, New cCuocTC_TT12}
+            Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+            Try
+                HangMucVoiVatLieu("S1", "Sỏi 1x2", "tấn")
+                Dim ws As SpreadsheetGear.IWorksheet = MauCuocTC(v)
+                s.InitLoaiHinhVanChuyen(v)
+                s.FillData(v)
+                ws.Cells("H9").Value = 100000.0
+                Nhap(s, v, 11, s.Col_CuLy, 10.0)
+                Assert.Equal(1.0, Converts.ToDbl(ws.Cells(11, s.Col_HeSoQuyDoiDV).Value, 0), 9)
+                Assert.Equal(300000.0, Converts.ToDbl(ws.Cells(11, s.Col_TongCuoc).Value, 0), 6)
+            Finally
+                v.Dispose()
+                AppMain.DA = DA : AppMain.HMIndex = HMIndex
+            End Try
+        Next
+    End Sub
+
     ' The workbook the road rules by TT10 and TT12 (FileCuocTT10, FileCuocTT12) fill, as their template holds it: a
     ' first sheet for the materials and "CauHinh" with the road types and factors (B1:C2), the vehicles' machine
     ' shift prices (C7:D7), the machine shift norms of a vehicle by distance band and the goods groups it carries
