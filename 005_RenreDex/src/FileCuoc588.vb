@@ -797,8 +797,8 @@ Public Class FileCuoc588
         End If
     End Sub
     ''' <summary>
-    ''' Copies a saved route onto the selected material row and inserts one row under it per saved
-    ''' leg.
+    ''' Copies a saved route onto the selected material row: its own leg rows take the saved legs,
+    ''' a row is inserted under them per saved leg past them, and its legs past the saved ones go.
     ''' </summary>
     Public Overrides Sub CopyCungDuong(ByVal WBV As SpreadsheetGear.Windows.Forms.WorkbookView, ByVal SelectedRowIndex As Integer, ByVal key As String)
         Dim WSheet As SpreadsheetGear.IWorksheet = WBV.ActiveWorksheet
@@ -816,10 +816,13 @@ Public Class FileCuoc588
             End If
             DuongLK = AppMain.CurentHM.DataCuoc588.FindAll(Function(x) x.ParentKey.Contains(key))
             If DuongLK IsNot Nothing AndAlso DuongLK.Count > 0 Then
+                Dim myKey As String = Converts.ToStr(WSheet.Cells(SelectedRowIndex, Col_MSVT).Value, "").Trim.ToUpper & ConstDefinition.sp_iDataRow & WSheet.Cells(SelectedRowIndex, Col_TenVT).Value.Trim & ConstDefinition.sp_iDataRow & WSheet.Cells(SelectedRowIndex, Col_DVTinh).Value.Trim
+                Dim DuongCu As List(Of CuocUser) = AppMain.CurentHM.DataCuoc588.FindAll(Function(x) x.ParentKey.Contains(myKey))
                 For iC As Integer = 0 To DuongLK.Count - 1
                     ' Each leg goes directly under the previous one, so its one-based row is
-                    ' SelectedRowIndex + iC + 2.
-                    WSheet.Range(SelectedRowIndex + iC + 1, 0).EntireRow.Insert()
+                    ' SelectedRowIndex + iC + 2. The material's own legs are overwritten in place,
+                    ' and a row is inserted for each leg past them.
+                    If iC >= DuongCu.Count Then WSheet.Range(SelectedRowIndex + iC + 1, 0).EntireRow.Insert()
                     If WSheet.Cells(SelectedRowIndex, 0).Borders(SpreadsheetGear.BordersIndex.EdgeBottom).ColorIndex = 0 Then
                         With WSheet.Range(String.Format("A{0}:AM{0}", SelectedRowIndex + iC + 1)).Borders(SpreadsheetGear.BordersIndex.EdgeBottom)
                             .LineStyle = SpreadsheetGear.LineStyle.None
@@ -845,10 +848,16 @@ Public Class FileCuoc588
                     WSheet.Cells(SelectedRowIndex + iC + 1, Col_VC1_CuLy).Value = DuongLK(iC).CuLy
                     WSheet.Cells(SelectedRowIndex + iC + 1, Col_VC1_LoaiDuong).Value = DuongLK(iC).LoaiDuong
 
-                    Dim sFormula As String = WSheet.Cells(SelectedRowIndex, Col_ThanhTienCoThue).Formula
-                    ' Each copied leg is added to the material row's amount.
-                    sFormula = sFormula & "+" & mMath.ABCHex(Col_ThanhTienCoThue) & SelectedRowIndex + iC + 2
-                    WSheet.Cells(SelectedRowIndex, Col_ThanhTienCoThue).Formula = sFormula
+                    If iC >= DuongCu.Count Then
+                        Dim sFormula As String = WSheet.Cells(SelectedRowIndex, Col_ThanhTienCoThue).Formula
+                        ' Each inserted leg is added to the material row's amount.
+                        sFormula = sFormula & "+" & mMath.ABCHex(Col_ThanhTienCoThue) & SelectedRowIndex + iC + 2
+                        WSheet.Cells(SelectedRowIndex, Col_ThanhTienCoThue).Formula = sFormula
+                    End If
+                Next
+                ' Its own legs past the saved route's count go.
+                For iC As Integer = DuongLK.Count To DuongCu.Count - 1
+                    DeleteRow(WBV, SelectedRowIndex + DuongLK.Count + 1)
                 Next
             End If
         End If

@@ -451,9 +451,10 @@ Partial Public Class FileCuocQNam38_2021
     End Sub
 
     ''' <summary>
-    ''' Copies the routes saved under key onto the selected material row and inserts one row per
-    ''' child route below it. The routes are read from DataCuocTT10 before GetCurData replaces that
-    ''' list from the sheet, so the refresh must stay last.
+    ''' Copies the routes saved under key onto the selected material row: its own route rows take
+    ''' them, one row per further child route is inserted below them, and its route rows past them
+    ''' go. The routes are read from DataCuocTT10 before GetCurData replaces that list from the
+    ''' sheet, so the refresh must stay last.
     ''' </summary>
     Public Overrides Sub CopyCungDuong(ByVal WBV As SpreadsheetGear.Windows.Forms.WorkbookView, ByVal SelectedRowIndex As Integer, key As String)
         With WBV.ActiveWorksheet
@@ -472,13 +473,23 @@ Partial Public Class FileCuocQNam38_2021
                 End If
                 cus = AppMain.CurentHM.DataCuocTT10.FindAll(Function(x) x.ParentKey.Contains(key))
                 If (cus Is Nothing) = False AndAlso cus.Count > 0 Then
+                    ' The selected material's own route rows are overwritten in place, and a row is
+                    ' inserted for each saved route past them.
+                    Dim sKey = Converts.ToStr(.Cells(SelectedRowIndex, Col_MSVT).Value, "").Trim.ToUpper & ConstDefinition.sp_iDataRow & .Cells(SelectedRowIndex, Col_TenVT).Value.Trim & ConstDefinition.sp_iDataRow & .Cells(SelectedRowIndex, Col_DVTinh).Value.Trim
+                    Dim ftcus = AppMain.CurentHM.DataCuocTT10.FindAll(Function(x) x.ParentKey.Contains(sKey))
                     For i As Integer = 0 To cus.Count - 1
-                        .Range(SelectedRowIndex + i + 1, 0).EntireRow.Insert(SpreadsheetGear.InsertShiftDirection.Down)
-                        AfferAddRow(WBV, SelectedRowIndex + i + 1)
+                        If i >= ftcus.Count Then
+                            .Range(SelectedRowIndex + i + 1, 0).EntireRow.Insert(SpreadsheetGear.InsertShiftDirection.Down)
+                            AfferAddRow(WBV, SelectedRowIndex + i + 1)
+                        End If
                         .Cells(SelectedRowIndex + i + 1, Col_CuLyTraCuoc).Value = cus(i).CuLy
                         .Cells(SelectedRowIndex + i + 1, Col_VC1_LoaiDuong).Value = cus(i).LoaiDuong
                     Next
-                    ' The material's sums take in the route rows now under it.
+                    ' Its own route rows past the saved count go, and the material's sums take in
+                    ' the route rows now under it.
+                    For i As Integer = cus.Count To ftcus.Count - 1
+                        DeleteRow(WBV, SelectedRowIndex + cus.Count + 1)
+                    Next
                     updateSum(WBV.ActiveWorksheet, SelectedRowIndex, 4)
                 End If
             End If

@@ -1028,9 +1028,10 @@ Public Class FileCuocTT10
     End Sub
 
     ''' <summary>
-    ''' Copies a saved route onto the selected main row; a row without a code is rejected. Each
-    ''' leg is inserted below the one before it, which keeps the saved order. GetCurData then
-    ''' saves the result.
+    ''' Copies a saved route onto the selected main row; a row without a code is rejected. The
+    ''' row's own legs take the saved legs, each further leg is inserted below the one before it,
+    ''' which keeps the saved order, and its legs past the saved ones go. GetCurData then saves the
+    ''' result.
     ''' </summary>
     Public Overrides Sub CopyCungDuong(ByVal WBV As SpreadsheetGear.Windows.Forms.WorkbookView, SelectedRowIndex As Integer, key As String)
         With WBV.ActiveWorksheet
@@ -1048,8 +1049,12 @@ Public Class FileCuocTT10
 
                 lst = AppMain.CurentHM.DataCuocTT10.FindAll(Function(x As CuocUser) x.ParentKey.Contains(key))
                 If lst IsNot Nothing AndAlso lst.Count > 0 Then
+                    ' The selected row's own legs are overwritten in place, and a leg row is inserted
+                    ' for each saved leg past them.
+                    Dim curkey = BrameNix.Converts.ToStr(.Cells(SelectedRowIndex, Col_MSVT).Value, "").Trim.ToUpper & BrameNix.ConstDefinition.sp_iDataRow & .Cells(SelectedRowIndex, Col_TenVT).Value.Trim & BrameNix.ConstDefinition.sp_iDataRow & .Cells(SelectedRowIndex, Col_DVTinh).Value.Trim
+                    Dim lstChange = AppMain.CurentHM.DataCuocTT10.FindAll(Function(x As CuocUser) x.ParentKey.Contains(curkey))
                     For idx = 0 To lst.Count - 1
-                        .Range(SelectedRowIndex + idx + 1, 0).EntireRow.Insert(SpreadsheetGear.InsertShiftDirection.Down)
+                        If (idx >= lstChange.Count) Then .Range(SelectedRowIndex + idx + 1, 0).EntireRow.Insert(SpreadsheetGear.InsertShiftDirection.Down)
                         ' Borders are drawn only when the selected row's bottom border has
                         ' color index 0.
                         If (.Cells(SelectedRowIndex, 0).Borders(SpreadsheetGear.BordersIndex.EdgeBottom).ColorIndex = 0) Then
@@ -1075,6 +1080,10 @@ Public Class FileCuocTT10
 
                         .Cells(SelectedRowIndex + idx + 1, Col_CuLyTraCuoc).Value = lst(idx).CuLy
                         .Cells(SelectedRowIndex + idx + 1, Col_VC1_LoaiDuong).Value = lst(idx).LoaiDuong
+                    Next
+                    ' Its own legs past the saved route's count go.
+                    For idx = lst.Count To lstChange.Count - 1
+                        DeleteRow(WBV, SelectedRowIndex + lst.Count + 1)
                     Next
                 End If
             End If

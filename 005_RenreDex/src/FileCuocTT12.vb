@@ -1171,11 +1171,13 @@ Public Class FileCuocTT12
 
             lstCT = CurentHM.DataCuocTT10.FindAll(Function(x) x.ParentKey.Contains(key))
             If Not lstCT Is Nothing AndAlso lstCT.Count > 0 Then
+                Dim myKey As String = Converts.ToStr(ws.Cells(SelectedRowIndex, Col_MSVT).Value, "").Trim.ToUpper & ConstDefinition.sp_iDataRow & ws.Cells(SelectedRowIndex, Col_TenVT).Value.Trim & ConstDefinition.sp_iDataRow & ws.Cells(SelectedRowIndex, Col_DVTinh).Value.Trim
+                Dim lstCTAr As List(Of CuocUser) = CurentHM.DataCuocTT10.FindAll(Function(x) x.ParentKey.Contains(myKey))
 
                 For rowInd As Integer = 0 To lstCT.Count - 1
-                    ' One row is inserted per saved leg directly under the material row, keeping
-                    ' the saved leg order.
-                    ws.Range(SelectedRowIndex + rowInd + 1, 0).EntireRow.Insert(InsertShiftDirection.Down)
+                    ' The material row's own legs are overwritten in place, and one row is
+                    ' inserted per saved leg past them, keeping the saved leg order.
+                    If rowInd >= lstCTAr.Count Then ws.Range(SelectedRowIndex + rowInd + 1, 0).EntireRow.Insert(InsertShiftDirection.Down)
                     'Kẻ viền bảng biểu
                     If ws.Cells(SelectedRowIndex, 0).Borders(BordersIndex.EdgeBottom).ColorIndex = 0 Then
                         ' Borders are drawn only when the material row's bottom edge has
@@ -1200,6 +1202,10 @@ Public Class FileCuocTT12
                     End If
                     ws.Cells(SelectedRowIndex + rowInd + 1, Col_CuLyTraCuoc).Value = lstCT(rowInd).CuLy
                     ws.Cells(SelectedRowIndex + rowInd + 1, Col_VC1_LoaiDuong).Value = lstCT(rowInd).LoaiDuong
+                Next
+                ' Its own legs past the saved route's count go.
+                For rowInd As Integer = lstCT.Count To lstCTAr.Count - 1
+                    Me.DeleteRow(WBV, SelectedRowIndex + lstCT.Count + 1)
                 Next
             End If
         End If

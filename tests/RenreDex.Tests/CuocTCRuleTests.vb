@@ -787,6 +787,40 @@ Public Class CuocTCRuleTests
         Next
     End Sub
 
+    ' 588, TT10, TT12 and Quang Nam 38/2021, the sand's route (5 km, then a leg of 2 km) copied onto the stone below it
+    ' (CopyCungDuong), which has two legs of its own: the stone takes the sand's route alone.
+    <Fact>
+    Public Sub CuocOto_RouteCopiedOntoAMaterialReplacesItsOwnLegs()
+        Dim DA As cDuAn = AppMain.DA, HMIndex As Integer = AppMain.HMIndex
+        For Each s As FileCuocOto In {New FileCuoc588, New FileCuocTT10, New FileCuocTT12, New FileCuocQNam38_2021}
+            Dim v As SpreadsheetGear.Windows.Forms.WorkbookView = SheetView()
+            Try
+                HangMucVoiVatLieu("A1", "Cát vàng", "m3")
+                Dim hpcv As New cHPCV("")
+                hpcv.VatLieuCs = {New ElriNia.cHP("", "A1", "", "Cát vàng", "m3", 1, 100, 100, 100, "VL", "", "", ""),
+                                  New ElriNia.cHP("", "B1", "", "Đá dăm", "tấn", 1, 100, 100, 100, "VL", "", "", "")}
+                AppMain.CurentHM.TLData(0)("VTs") = hpcv.ToStrX
+                Dim Ka As String = "A1" & ConstDefinition.sp_iDataRow & "Cát vàng" & ConstDefinition.sp_iDataRow & "m3"
+                Dim Kb As String = "B1" & ConstDefinition.sp_iDataRow & "Đá dăm" & ConstDefinition.sp_iDataRow & "tấn"
+                Dim Chang = Function(Key As String, Cha As String, CuLy As Double) New CuocUser With {.CurrentKey = Key, .ParentKey = Cha, .CuLy = CuLy, .LoaiDuong = "Loại 1", .PTVC = "Ô tô tự đổ 7T"}
+                Dim Duong As New List(Of CuocUser) From {Chang(Ka, "", 5), Chang("", Ka, 2), Chang(Kb, "", 7), Chang("", Kb, 1), Chang("", Kb, 1)}
+                Dim Is588 As Boolean = TypeOf s Is FileCuoc588
+                If Is588 Then AppMain.CurentHM.DataCuoc588 = Duong Else AppMain.CurentHM.DataCuocTT10 = Duong
+                Dim CotCuLy As Integer = If(Is588, s.Col_VC1_CuLy, s.Col_CuLyTraCuoc)
+                Dim ws As SpreadsheetGear.IWorksheet = MauCuocOto(v, "Ô tô tự đổ 7T", 0.1, 0.08, 0.06, 0.05, 0.04, 0.03, "Bậc 1, Bậc 2")
+                MoCuocOto(s, v)
+                Assert.Equal("B1", Converts.ToStr(ws.Cells(7, s.Col_MSVT).Value, ""))
+                s.CopyCungDuong(v, 7, Ka)
+                Assert.Equal({5.0, 2, 5, 2, 0}, Enumerable.Range(5, 5).Select(Function(r) Converts.ToDbl(ws.Cells(r, CotCuLy).Value, 0)).ToArray)
+                Dim Luu As List(Of CuocUser) = If(Is588, AppMain.CurentHM.DataCuoc588, AppMain.CurentHM.DataCuocTT10)
+                Assert.Equal({2.0}, Luu.FindAll(Function(x) x.ParentKey = Kb).Select(Function(x) x.CuLy).ToArray)
+            Finally
+                v.Dispose()
+                AppMain.DA = DA : AppMain.HMIndex = HMIndex
+            End Try
+        Next
+    End Sub
+
     ' Road by 588 (FileCuoc588): cement (t) 12 km by the 5 t tipper: the vehicle's machine shift norm of the 10 to
     ' 15 km band (LoaiHinhVC, B23:I23) times its shift price 1,000,000 times the distance, per 10 t.
     <Fact>
