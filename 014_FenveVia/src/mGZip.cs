@@ -66,12 +66,7 @@ namespace FenveVia
                         // Reads run to the end of the gzip data, so both a standard gzip file and
                         // ZIP's, with its extra trailing byte, come back whole.
                         var unzipped = new MemoryStream();
-                        var buffer = new byte[81920];
-                        int read;
-                        while ((read = gzipStream.Read(buffer, 0, buffer.Length)) > 0)
-                        {
-                            unzipped.Write(buffer, 0, read);
-                        }
+                        gzipStream.CopyTo(unzipped);
                         if (unzipped.Length <= 0)
                         {
                             result = null;
